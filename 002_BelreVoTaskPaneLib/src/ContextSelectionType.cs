@@ -1,0 +1,18 @@
+namespace BelreVo.TaskPane.Lib
+{
+    public enum ContextSelectionType
+    {
+        /// <summary>
+        /// Uninitialized is 0, the default value, distinct from None.
+        /// </summary>
+        Uninitialized,
+        None,
+        ActiveGraph,
+        AuditFormula,
+        LinkedItem,
+        LinkedSlide,
+        Other,
+        PptOtherView,
+        Unknown
+    }
+}

@@ -1,0 +1,8 @@
+Namespace DMPPTLib
+''' <summary>
+''' Has no members and holds no shared state.
+''' </summary>
+Public Class Globals
+
+End Class
+End Namespace

@@ -1,0 +1,10 @@
+Namespace DMPPTLib
+''' <summary>
+''' Has no members, so instances carry no state.
+''' </summary>
+Public Class iPPTLibPublic
+
+
+
+End Class
+End Namespace

@@ -1,0 +1,209 @@
+Imports System.IO
+Imports DMDMSLib
+Imports EvtaTra
+Imports EvtaTra.Utilities
+
+Namespace RalroRex
+Partial Public Class iPres
+
+    Public Shared Function IsHidden(ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation) As Boolean
+        ' A presentation opened without a window has a Windows count of 0, and that alone counts
+        ' as hidden.
+        Return vPres.Windows.Count = 0
+    End Function
+
+    Private Shared Function IsFinal(ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation) As Boolean
+        ' quick check to see if a file can be used with office interop.
+        'if not, then assume its too problematic to automate
+        If Not SafePPTCalls.CanAutomateDocument(vPres) Then
+            ' A document that can't be automated is reported as final, so IsWritable returns False
+            ' for it.
+            Return True
+        End If
+        Return vPres.Final
+    End Function
+
+    Public Shared Function IsWritable(ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation) As Boolean
+        Try
+
+            If vPres Is Nothing Then
+                Throw New ApplicationException("No presentation was passed in.")
+            End If
+
+            'First make sure its not final
+            If IsFinal(vPres) Then
+                Return False
+            Else
+                Return True
+            End If
+
+        Catch ex As System.Exception
+            Logger.LogError(ex)
+            Return False
+        End Try
+
+    End Function
+
+    Public Function MicrosoftTemplatesPath() As String
+        Try
+            Dim lPath As Object
+            ' The fallback order is the user templates path, then AppData\Microsoft\Templates,
+            ' then a Templates folder one level above the host application's path.
+            lPath = UserTemplatesPath()
+
+            ' in Office 16 the 'common templates' no longer contains the link to the default word template path - so we changed to using the
+            ' built in path for the default word path
+            If String.IsNullOrEmpty(lPath) Then
+                lPath = Path.Combine(mDom.oDMVBLib.iFilelocations.AppDataLocation, "Microsoft\Templates")
+            End If
+
+            If Not DMVBLibB.iFile.PathIsValid(lPath) Then
+                lPath = Path.Combine(DMVBLibB.iString.RaisePathLevel(mDom.HostApp.Path), "Templates")
+            End If
+
+            MicrosoftTemplatesPath = DMVBLibB.iFile.UseUNCs(lPath)
+        Catch ex As Exception
+            Logger.LogError(ex)
+            ' The error is logged here and still rethrown to the caller.
+            Throw
+        End Try
+    End Function
+
+    Public Function BrowseAndOpenSharePointFiles(ByVal parentWindowHandle As IntPtr, ByVal fileExtFilter As String, ByVal defaultFilePath As String, _
+        ByRef rOpenedFiles As Collection, ByRef rConflictFiles As Collection, ByRef rFailedFiles As Collection, _
+        ByVal openDocumentOptions As DMDMSLib.OpenDocumentOptions, Optional ByVal vMultiSelect As Boolean = False) As Collection
+        Dim lPath As String
+        Dim lName As String
+        Dim lWasOpened As Boolean
+        Dim lHasConflict As Boolean
+        Try
+            Dim lFiles As IEnumerable(Of String) = DMVBLibB.iFile.GetOpenFilesFullNameForCloud(parentWindowHandle, defaultFilePath, fileExtFilter, vMultiSelect)
+            ' With no selection the ByRef collections are left as the caller passed them.
+            If lFiles Is Nothing Then
+                Return Nothing
+            End If
+
+            ' The result collections are replaced only once files were picked.
+            rOpenedFiles = New Collection
+            rConflictFiles = New Collection
+            rFailedFiles = New Collection
+            Dim lPresentations As New Collection
+
+            For Each lFileFullName As String In lFiles
+                DMVBLibB.iString.SplitFileFullName(lFileFullName, lPath, lName)
+                Dim lPres As Microsoft.Office.Interop.PowerPoint.Presentation
+                lPres = GetPresB(lName, lPath, lFileFullName, openDocumentOptions, lWasOpened, lHasConflict, 0, "", "", 0, "")
+                If lPres Is Nothing Then
+                    rFailedFiles.Add(lFileFullName)
+                Else
+                    If lWasOpened Then
+                        rOpenedFiles.Add(lFileFullName)
+                    End If
+                    If lHasConflict Then
+                        rConflictFiles.Add(lFileFullName)
+                    End If
+                    ' Files that had a conflict are still returned when a presentation was
+                    ' obtained for them.
+                    lPresentations.Add(lPres)
+                End If
+                ' Only the local reference is dropped; the presentation stays in lPresentations.
+                lPres = Nothing
+            Next
+
+            Return lPresentations
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return Nothing
+        End Try
+    End Function
+
+    Public Shared Function FindShapeInPresentation(ByVal vName As String, ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation, _
+        Optional ByRef rSlide As Microsoft.Office.Interop.PowerPoint.Slide = Nothing) As Microsoft.Office.Interop.PowerPoint.Shape
+        Try
+            ' The first match in slide order wins. rSlide is set only when a match is found.
+            For Each lSlide As Microsoft.Office.Interop.PowerPoint.Slide In vPres.Slides
+                Dim lShape As Microsoft.Office.Interop.PowerPoint.Shape = FindShapeInSlide(vName, lSlide)
+                If lShape IsNot Nothing Then
+                    rSlide = lSlide
+                    Return lShape
+                End If
+            Next
+            Return Nothing
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return Nothing
+        End Try
+    End Function
+
+    <DebuggerStepThrough()> _
+    Public Shared Function IsReadOnlyFromServer(ByVal lPres As Microsoft.Office.Interop.PowerPoint.Presentation) As Boolean
+        On Error GoTo trap
+        ' CanCheckIn is called only for the error it may raise. A successful call, or an error
+        ' with any other message, means not read-only.
+        lPres.CanCheckIn()
+        Return False
+trap:
+        Return Err.Description.Contains("Presentation cannot be modified")
+    End Function
+
+    Public Shared Function CanUseAsSourceBasedOnReadOnlyAndSavedState( _
+   ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation) As Boolean
+        Try
+            If IsReadOnlyFromServer(vPres) Then
+                Return False
+            End If
+            ' A read-only file is still usable as a source when it has no unsaved changes.
+            Return (Not FileIsReadOnly(vPres) OrElse vPres.Saved)
+        Catch ex As Exception
+            Logger.LogError(ex)
+            ' On any error the presentation is treated as usable.
+            Return True
+        End Try
+    End Function
+
+    Public Sub EndUndo(ByVal vUndoText As String)
+        Try
+            mDom.Undo.EndUndo(vUndoText)
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+    Public Sub BeginUndo()
+        Try
+            mDom.Undo.BeginUndo()
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+    Public Shared Sub ClosePresentationIfHiddenAndIsntCurrentlyClosing(ByVal vPresentationToCloseName As String, ByVal vCurrentlyClosingPresentationName As String)
+        ' The presentation that is already being closed is left alone, so it isn't closed a second
+        ' time.
+        If vCurrentlyClosingPresentationName <> vPresentationToCloseName Then
+            ClosePresentationIfHidden(vPresentationToCloseName)
+        End If
+    End Sub
+
+    Public Shared Function GetAllDocumentWindowsHandles(ByVal app As Microsoft.Office.Interop.PowerPoint.Application) As Generic.IList(Of IntPtr)
+        Dim allOpenHandles As New Generic.List(Of IntPtr)
+        For Each window As Microsoft.Office.Interop.PowerPoint.DocumentWindow In app.Windows
+            Try
+                ' Several document windows can share one frame window, so handles are
+                ' de-duplicated.
+                Dim lHND As IntPtr = UIExtensions.GetParentWindowWithClassName(New System.IntPtr(window.HWND), "PPTFrameClass")
+                If Not lHND.Equals(IntPtr.Zero) Then
+                    If Not allOpenHandles.Contains(lHND) Then allOpenHandles.Add(lHND)
+                End If
+            Catch ex As Exception
+                ' A failing window is logged and skipped, and the other windows are still
+                ' collected.
+                Logger.LogError("Failed to get window handle for document window with caption:" & window.Caption)
+                'this can occur in ms office objects for perfectly valid reasons.
+            End Try
+        Next
+        Return allOpenHandles
+    End Function
+
+End Class
+End Namespace

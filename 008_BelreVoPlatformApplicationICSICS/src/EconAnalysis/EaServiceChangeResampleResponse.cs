@@ -1,0 +1,18 @@
+using Newtonsoft.Json;
+
+namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.EconAnalysis {
+    /// <summary>
+    /// Deserialized result of a resample item. It carries fql, label and seriesId.
+    /// </summary>
+    [JsonObject(MemberSerialization.OptIn)]
+    public class EaServiceChangeResampleResponse {
+        [JsonProperty("fql")]
+        public string Fql { get; set; }
+
+        [JsonProperty("label")]
+        public string Label { get; set; }
+
+        [JsonProperty("seriesId")]
+        public string SeriesId { get; set; }
+    }
+}

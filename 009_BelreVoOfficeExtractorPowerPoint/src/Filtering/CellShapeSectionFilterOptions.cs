@@ -1,0 +1,9 @@
+namespace BelreVo.OfficeExtractor.PowerPoint.Core.Filtering
+{
+    /// <summary>
+    /// Cell shape filter options.
+    /// </summary>
+    public class CellShapeSectionFilterOptions : ShapeSectionFilterOptions
+    {
+    }
+}

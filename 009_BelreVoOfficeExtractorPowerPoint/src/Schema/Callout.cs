@@ -1,0 +1,30 @@
+namespace BelreVo.OfficeExtractor.PowerPoint.Core.Schema
+{
+    using BelreVo.OfficeExtractor.PowerPoint.Core.Schema.Enums;
+
+    /// <summary>
+    /// Callout line settings. Drop, Gap and Length are only meaningful for the matching Type.
+    /// </summary>
+    public class Callout
+    {
+        public bool? Accent { get; set; }
+
+        public CalloutAngleType? Angle { get; set; }
+
+        public bool? AutoAttach { get; set; }
+
+        public bool? AutoLength { get; set; }
+
+        public bool? Border { get; set; }
+
+        public float? Drop { get; set; }
+
+        public CalloutDropType? DropType { get; set; }
+
+        public float? Gap { get; set; }
+
+        public float? Length { get; set; }
+
+        public CalloutType? Type { get; set; }
+    }
+}

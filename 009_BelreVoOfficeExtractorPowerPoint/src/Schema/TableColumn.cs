@@ -1,0 +1,14 @@
+namespace BelreVo.OfficeExtractor.PowerPoint.Core.Schema {
+    using System;
+
+    /// <summary>
+    /// TableColumn
+    /// </summary>
+    public partial class TableColumn {
+
+        /// <summary>
+        /// Width
+        /// </summary>
+        public Single? Width { get; set; }
+    }
+}

@@ -1,0 +1,7 @@
+Namespace VbaForms
+
+    Partial Public Class fUserSettings
+        Inherits DMVBLibB.ValidSettingCompatibleWindow
+
+    End Class
+End Namespace

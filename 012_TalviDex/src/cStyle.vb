@@ -1,0 +1,162 @@
+Imports EvtaTra
+Imports DMVBLibB.iEnum
+Imports Microsoft.Office.Interop
+Imports Newtonsoft.Json
+
+''' <summary>
+''' Serialisable cell style. The JSON keys are fixed by JsonProperty, so fields can be renamed
+''' freely, but changing a key string stops existing saved settings from being read into that field.
+''' </summary>
+Public Class cStyle
+
+    ''' <summary>
+    ''' Stored under the key "Name". Saved toggles refer to a style by this name and look it up
+    ''' again by name when read back.
+    ''' </summary>
+    <JsonProperty("Name")>
+    Public FriendlyName As String
+
+    <JsonProperty("NumberFormat")>
+    Public NumberFormat As String
+
+    <JsonProperty("FontName")>
+    Public FontName As String
+
+    <JsonProperty("Size")>
+    Public Size As Integer
+
+    <JsonProperty("Bold")>
+    Public Bold As Boolean
+
+    <JsonProperty("Italics")>
+    Public Italics As Boolean
+
+    ''' <summary>
+    ''' By default, Newtonsoft.Json writes Excel enum fields such as this one as their numeric
+    ''' values, not as names.
+    ''' </summary>
+    <JsonProperty("Underline")>
+    Public Underline As Excel.XlUnderlineStyle
+
+    <JsonProperty("FontColor")>
+    Public FontColor As Integer
+
+    <JsonProperty("AsFontColor")>
+    Public AsFontColor As Integer
+
+    <JsonProperty("CellColor")>
+    Public CellColor As Integer
+
+    <JsonProperty("AsCellColor")>
+    Public AsCellColor As Integer
+
+    <JsonProperty("HorizontalAlignment")>
+    Public HorizontalAlignment As Excel.XlHAlign
+
+    <JsonProperty("VerticalAlignment")>
+    Public VerticalAlignment As Excel.XlVAlign
+
+    <JsonProperty("Orientation")>
+    Public Orientation As Excel.XlOrientation
+
+    <JsonProperty("Indents")>
+    Public Indents As Integer
+
+    <JsonProperty("ShrinkToFit")>
+    Public ShrinkToFit As Boolean
+
+    <JsonProperty("WrapText")>
+    Public WrapText As Boolean
+
+    <JsonProperty("FontStrikeThrough")>
+    Public FontStrikeThrough As Boolean
+
+    <JsonProperty("AccessLevel")>
+    Public AccessLevel As ConstAccessLevel
+
+    <JsonProperty("Comments")>
+    Public Comments As String
+
+    <JsonProperty("BorderStyle")>
+    Public BorderStyle As Excel.XlLineStyle
+
+    <JsonProperty("BorderWeight")>
+    Public BorderWeight As Excel.XlBorderWeight
+
+    <JsonProperty("BorderColor")>
+    Public BorderColor As Integer
+
+    <JsonProperty("AsBorderColor")>
+    Public AsBorderColor As Integer
+
+    <JsonProperty("BorderTop")>
+    Public bBorderTop As Boolean
+
+    <JsonProperty("BorderBottom")>
+    Public bBorderBottom As Boolean
+
+    <JsonProperty("BorderLeft")>
+    Public bBorderLeft As Boolean
+
+    <JsonProperty("BorderRight")>
+    Public bBorderRight As Boolean
+
+    <JsonProperty("BorderInternal")>
+    Public bBordersInternal As Boolean
+
+    ''' <summary>
+    ''' These flags are saved under keys that spell out "Transparent" instead of the field's
+    ''' "bTrans" prefix. Keep both spellings unchanged when editing.
+    ''' </summary>
+    <JsonProperty("TransparentNumberFormat")>
+    Public bTransNumberFormat As Boolean
+
+    <JsonProperty("TransparentFontSetting")>
+    Public bTransFontSetting As Boolean
+
+    <JsonProperty("TransparentFontStyle")>
+    Public bTransFontStyle As Boolean
+
+    <JsonProperty("TransparentFontSize")>
+    Public bTransFontSize As Boolean
+
+    <JsonProperty("TransparentUnderline")>
+    Public bTransUnderline As Boolean
+
+    <JsonProperty("TransparentFontColor")>
+    Public bTransFontColor As Boolean
+
+    <JsonProperty("TransparentCellColor")>
+    Public bTransCellColor As Boolean
+
+    <JsonProperty("TransparentHorizontalAlignment")>
+    Public bTransHorizontalAlignment As Boolean
+
+    <JsonProperty("TransparentVerticalAlignment")>
+    Public bTransVerticalAlignment As Boolean
+
+    <JsonProperty("TransparentOrientation")>
+    Public bTransOrientation As Boolean
+
+    <JsonProperty("TransparentIndents")>
+    Public bTransIndents As Boolean
+
+    <JsonProperty("TransparentShrinkToFit")>
+    Public bTransShrinkToFit As Boolean
+
+    <JsonProperty("TransparentWrapText")>
+    Public bTransWrapText As Boolean
+
+    <JsonProperty("TransparentStrikeThrough")>
+    Public bTransStrikeThrough As Boolean
+
+    <JsonProperty("TransparentBorders")>
+    Public bTransBorders As Boolean
+
+    ''' <summary>
+    ''' Category is an mConst.DMStyleCategory enum. Like the Excel enums, it is saved as a number.
+    ''' </summary>
+    <JsonProperty("Category")>
+    Public Category As mConst.DMStyleCategory
+
+End Class

@@ -1,0 +1,8 @@
+using System.Windows;
+
+namespace TelneTec
+{
+    public partial class App : Application
+    {
+    }
+}

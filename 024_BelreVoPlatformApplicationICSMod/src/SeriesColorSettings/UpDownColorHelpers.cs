@@ -1,0 +1,51 @@
+using System.Diagnostics.Contracts;
+using BelreVo.Interop.ZendeNia;
+using BelreVo.Platform.Application.ICS.General;
+
+namespace BelreVo.Platform.Application.ICS.Model.SeriesColorSettings {
+	internal static class UpDownColorHelpers {
+		/// <summary>
+		/// Comparison series never qualify. Otherwise the role must exist, the price/volume rule
+		/// must pass and the series must have no color threshold; a null threshold counts as empty.
+		/// </summary>
+		public static bool IsUpDownSettingValid( ICS_Series series, string roleName, IcsDrawStyle desiredDrawStyle ) {
+			Contract.Requires(null != series);
+
+			if (series is ICS_CompSeries) {
+				return false;
+			}
+			var upDownMakesSenseForDrawStyle = SupportsUpDownColorsSpecializedForPriceVolume(series);
+
+			var thresholdsAreEmpty = string.IsNullOrEmpty(series.ColorThreshold);
+
+			var isValid = ColorSettingHelpers.RoleExists(roleName, series, desiredDrawStyle) && upDownMakesSenseForDrawStyle &&
+							  thresholdsAreEmpty;
+			return isValid;
+		}
+
+
+
+		/// <summary>
+		/// Series that are neither price nor volume always pass. Price or volume series fail with
+		/// the HiLo draw style and outside the time-dates data mode.
+		/// </summary>
+		private static bool SupportsUpDownColorsSpecializedForPriceVolume( ICS_Series series ) {
+			Contract.Requires(null != series);
+
+			bool isValid;
+			if (!series.IsPriceSeries && !series.IsVolumeSeries) {
+				isValid = true;
+			} else if (series.ActiveDrawStyle.FdsChartDrawStyle == DrawStyle.FdscHiLo) {
+
+				isValid = false;
+			} else if (series.GetMode() != DataMode.DM_TIMEDATES) {
+
+				isValid = false;
+			} else {
+				isValid = true;
+			}
+
+			return isValid;
+		}
+	}
+}

@@ -1,0 +1,19 @@
+using System.Xml.Serialization;
+using BelreVo.Platform.Application.ICS.Service;
+
+namespace BelreVo.Platform.Application.ICS.Model.Services
+{
+    /// <summary>
+    /// Reply to a rename, giving the owner and write time the server reports.
+    /// </summary>
+    [System.Serializable]
+    [XmlRoot]
+    public class RenameChartlistDocumentResponse : IcsServiceResponse
+    {
+        [XmlElement]
+        public string Owner { get; set; }
+
+        [XmlElement]
+        public string LastWriteTimeUtc { get; set; }
+    }
+}

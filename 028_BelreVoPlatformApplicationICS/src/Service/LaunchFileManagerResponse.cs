@@ -1,0 +1,14 @@
+using System;
+using System.Xml.Serialization;
+
+namespace BelreVo.Platform.Application.ICS.Service
+{
+	/// <summary>
+	/// The reply has no fields beyond status and message.
+	/// </summary>
+	[Serializable]
+	[XmlRoot]
+	public class LaunchFileManagerResponse : IcsServiceResponse
+	{
+	}
+}

@@ -1,0 +1,15 @@
+using System;
+using System.Xml.Serialization;
+
+namespace BelreVo.Platform.Application.ICS.Service
+{
+    /// <summary>
+    /// The reply has no fields beyond status and message.
+    /// </summary>
+    [Serializable]
+	[XmlRoot("SaveSettingsResponse")]
+	public class SaveSettingsResponse : IcsServiceResponse
+	{
+        private const string RootElementName = "SaveSettingsResponse";		
+	}
+}

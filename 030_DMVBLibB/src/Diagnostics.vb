@@ -1,0 +1,35 @@
+Imports DMUtilities.Utilities
+Imports DMUtilities.Models
+''' <summary>
+''' Applies diagnostic switches read from the RalroMex registry key under the current user.
+''' </summary>
+Public Class Diagnostics
+    Private Const RalroMexDiagnosticSubkey As String = "HKEY_CURRENT_USER\Software\BelreVo\RalroMex\Diagnostic"
+
+    Private Class DiagnosticReader
+        Protected RegBase As String
+        Public Sub New(vRegBase As String)
+            If String.IsNullOrEmpty(vRegBase) Then
+                Throw New ArgumentNullException(vRegBase)
+            End If
+            RegBase = vRegBase
+        End Sub
+    End Class
+
+    Private Shared _ralroMexSettings As DiagnosticReader
+    Private Shared ReadOnly Property RalroMex As DiagnosticReader
+        Get
+            ' Created once on first use; the subkey constant is non-empty, so the constructor
+            ' check passes.
+            If _ralroMexSettings Is Nothing Then _ralroMexSettings = New DiagnosticReader(RalroMexDiagnosticSubkey)
+            Return _ralroMexSettings
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' ByRef so the caller's flag can be changed in place.
+    ''' </summary>
+    Public Shared Sub TryApplySetting(settingName As String, ByRef settingVariable As Boolean)
+        RalroMex.TryApplySetting(settingName, settingVariable)
+    End Sub
+End Class

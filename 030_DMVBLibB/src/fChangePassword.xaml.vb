@@ -1,0 +1,5 @@
+Partial Public Class fChangePassword
+
+    Public Password As String
+
+End Class

@@ -1,0 +1,18 @@
+Public Class iEnum
+    'enumerations
+#Region "Public types, constants, and enums"
+    'don't put these back .........
+    ' "User”, “Administrator”, “RalroMex”
+    Public Enum ConstAccessLevel
+        UserLevel = 0   '"User"
+        AdminLevel = 1   '"Administrator"
+        DMLevel = 2  '"RalroMex"
+    End Enum
+
+    Public Enum dmTrueFalseUninit
+        dmTrueFalseUnint_True = True
+        dmTrueFalseUnint_Uninit = 0
+        dmTrueFalseUnint_False = 1
+    End Enum
+#End Region
+End Class

@@ -1,0 +1,20 @@
+Imports EvtaTra.Utilities
+
+Public Class iHotKeys
+    Public Function MacroHotKey(vMacroProdIndex As Integer) As String
+        Return ""
+    End Function
+    Public Function HotkeyModelKeyByActionID(vActionID As String) As String
+        Try
+            ' A new HotkeyCollection is built on every call. The result is "" when there is no
+            ' match and Nothing when the lookup throws, so callers must handle both.
+            Dim hkMacro As HotkeyModel = (New HotkeyCollection).GetHotkeyModelByActionID(vActionID)
+            Return If(hkMacro Is Nothing, "", hkMacro.HotKey)
+
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return Nothing
+
+        End Try
+    End Function
+End Class

@@ -1,0 +1,207 @@
+Imports DMUtilities.DMUtilities
+Imports DMUtilities.StringUtilities
+Imports EvtaTra.Utilities
+Imports EvtaTra
+Imports OnlineComponentsAPI
+Imports Newtonsoft.Json
+Imports BelreVo.Interop.CustomDialogBox
+
+Partial Public Class iVBLibPublic
+    Inherits EvtaTra.DisposableBase
+    Implements DMInterfaces.IHotKeyController
+    Dim gApp As iApp
+    Dim gConst As iVBLibConst
+    Dim gConst2 As iVBLibConst2
+    Dim gDate As iDate
+    Dim gKey As iKey
+    Dim gKeyCollection As iKeyCollection
+    Dim gHotKeyMacro As HotkeyModel
+    Dim gDate2 As iDate2
+    Dim gDocProp As iDocProp
+    Dim gEncrypt As iEncrypt
+    Dim gEncrypt2 As iEncrypt2
+    Dim gEnum As iEnum
+    Dim gFile As iFile
+    Dim gGUID As iGUID
+    Dim gHotKeys As iHotKeys
+    Dim gHTTP As iHTTP
+    Dim gIntl As iIntl
+    Dim gProduct As iVBLibProduct
+    Dim gProduct2 As iVBLibProduct2
+    Dim gRegistry As iRegistry
+    Dim gScreen As iScreen
+    Dim gSort As iSort
+    Dim gSort2 As iSort2
+    Dim gStdUnits As iStdUnits
+    Dim gString As iString
+    Dim gString2 As iString2
+    Dim gWinAPI As iWinAPI
+    Dim gWinEnum As iWinEnum
+    Dim gXML As iXML
+    Dim gRibCtrl As iRibCtrl
+    Dim gRibMenu As iRibMenu
+    Private Shared _hotkeyMappings As Dictionary(Of String, String)
+
+    Public Function FDSGeneric(ByRef rArgs As Object) As Boolean
+    End Function
+
+    Public Function AddHotkey(actionId As String, permanentName As String, friendlyName As String, keyCombo As String, category As String, productName As String, comments As String, shouldSaveToXml As Boolean) As Boolean _
+        Implements DMInterfaces.IHotKeyController.AddHotkey
+        Try
+            Logger.LogWarning("Not Implemented")
+        Catch ex As Exception
+
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Builds one line per hotkey registered for productName: "ActionID: HotKey | KeyValue".
+    ''' Returns Nothing when the lookup yields Nothing or when any entry fails, so one bad entry
+    ''' discards the whole list.
+    ''' </summary>
+    Public Function GetHotKeyStringByApplication(productName As String) As String() _
+        Implements DMInterfaces.IHotKeyController.GetHotKeyStringByApplication
+        Try
+            Dim hotKeyCollection = New HotkeyCollection()
+            Dim hotKeys As Collection = hotKeyCollection.GetHotkeysByApplication(productName)
+            If hotKeys Is Nothing Then Return Nothing
+            ' An upper bound of Count - 1 gives a zero-length array for an empty collection, so
+            ' the loop is skipped and an empty array is returned, not Nothing.
+            Dim hotKeysStringArray(hotKeys.Count - 1) As String
+            Dim hotKeyMacro As HotkeyModel
+            For hk As Long = 0 To hotKeys.Count - 1
+                ' The Collection is 1-based and the array is 0-based, hence hk + 1.
+                hotKeyMacro = CType(hotKeys(CInt(hk + 1)), HotkeyModel)
+                ' If GetKey returns Nothing, reading KeyValue throws, and the catch below returns
+                ' Nothing for the whole call.
+                Dim key As iKey = iHotKeys(False).GetKeys.GetKey(hotKeyMacro.HotKey)
+                hotKeysStringArray(hk) = hotKeyMacro.ActionID & ": " & hotKeyMacro.HotKey & " | " & CStr(key.KeyValue)
+            Next
+            Return hotKeysStringArray
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Any failure reading the flag returns False, so hotkeys count as enabled when the setting
+    ''' cannot be read.
+    ''' </summary>
+    Public Shared Function AreHotKeysDisabled() As Boolean
+        Try
+            Return mDOM.DisableHotkeys
+        Catch ex As Exception
+            Logger.LogWarning("Could not get mDOM.DisableHotkeys: ", ex)
+            Return False
+        End Try
+    End Function
+
+    Protected Overrides Sub OnDispose()
+
+    End Sub
+
+    ''' <summary>
+    ''' Shared across all instances. It is built on the first read while the cache is Nothing, and
+    ''' later reads return that same dictionary.
+    ''' </summary>
+    Public Shared ReadOnly Property HotKeyMappings() As Dictionary(Of String, String)
+        Get
+            If _hotkeyMappings Is Nothing Then
+                RefreshHotKeyMappings()
+            End If
+            Return _hotkeyMappings
+        End Get
+    End Property
+End Class
+
+Partial Public Class iRibCtrl
+    Private gActionID As String
+    Private gParameter As String
+    Private gCaption As String
+    Private gColorSwatch As String
+    Private gBeginGroup As Boolean
+
+    ''' <summary>
+    ''' Emits one button element, preceded by a separator when this control begins a group. The tag
+    ''' and colorswatch attributes appear only when their values are non-empty, so the %T and %C
+    ''' replacements find nothing to replace otherwise. Every value goes through Quoted.
+    ''' </summary>
+    Public Function ToXML() As String
+        Dim template As String
+        If Me.gBeginGroup = True Then
+            template = "<menuSeparator />"
+        End If
+        template = template + "<button label=%L"
+        If Me.gParameter <> "" Then
+            template = template + " tag=%T"
+        End If
+        If Me.gColorSwatch <> "" Then
+            template = template + " colorswatch=%C"
+        End If
+        template = template + ">" + "<Actions><Action ActionID=%A /></Actions></button>"
+        template = Replace(template, "%L", Quoted(Me.gCaption))
+        template = Replace(template, "%A", Quoted(Me.gActionID))
+        template = Replace(template, "%T", Quoted(Me.gParameter))
+        template = Replace(template, "%C", Quoted(Me.gColorSwatch))
+        ToXML = template
+    End Function
+
+    Public ReadOnly Property Caption() As String
+        Get
+            Caption = Me.gCaption
+        End Get
+    End Property
+    Public ReadOnly Property Parameter() As String
+        Get
+            Parameter = Me.gParameter
+        End Get
+    End Property
+End Class
+
+''' <summary>
+''' Holds controls converted from a command bar, in the bar's order, and renders them as
+''' concatenated ribbon button markup.
+''' </summary>
+Public Class iRibMenu
+    Private gControls As Collection
+    Public ReadOnly Property Controls() As Collection
+        Get
+            Controls = Me.gControls
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Returns "" before LoadFromCommandBar has run or when the bar had no controls.
+    ''' </summary>
+    Public Function ToXML() As String
+        Dim aControl As iRibCtrl
+        Dim template As String
+        template = ""
+        If Me.gControls IsNot Nothing Then
+            For Each aControl In Me.Controls
+                template = template & aControl.ToXML
+            Next
+        End If
+        ToXML = template
+    End Function
+
+    ''' <summary>
+    ''' vBar is late-bound and must expose Controls with Count and enumeration. Each call replaces
+    ''' any previously loaded controls.
+    ''' </summary>
+    Public Sub LoadFromCommandBar(vBar As Object)
+        Me.gControls = New Collection
+
+        Dim aMember As Object
+        Dim aControl As iRibCtrl
+
+        If vBar.Controls.Count <> 0 Then
+            For Each aMember In vBar.Controls
+                aControl = New iRibCtrl
+                aControl.LoadFromOfficeControl(aMember)
+                Me.gControls.Add(aControl)
+            Next
+        End If
+    End Sub
+End Class

@@ -1,0 +1,24 @@
+Option Explicit On
+
+Imports EvtaTra.Utilities
+
+Partial Public Class iSrcLMs
+    Implements IEnumerable
+    ''' <summary>
+    ''' Enumerating yields the items of gCollection in the order they were added, so For Each over
+    ''' this class follows the stored order.
+    ''' </summary>
+    Private gCollection As Collection
+    Private Const gcSelection As String = "Active Selection"
+    Private Const gcXMLSrcLMs As String = "SrcLMs"
+    Private Const gcXMLSrcLM As String = "Main"
+
+    Public Sub New()
+        Class_Initialize_Renamed()
+    End Sub
+
+    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return gCollection.GetEnumerator
+    End Function
+
+End Class

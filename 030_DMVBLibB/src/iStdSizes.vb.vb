@@ -1,0 +1,14 @@
+Partial Public Class iStdSizes
+    ''' <summary>
+    ''' Holds the preset sizes in gCollection. Setup happens in Class_Initialize_Renamed.
+    ''' </summary>
+    Public Loaded As Boolean
+    Private gCollection As Collection
+    Private Const gcXMLMain As String = "Main"
+    Private Const gcXMLItem As String = "Item"
+
+    Public Sub New()
+        Class_Initialize_Renamed()
+    End Sub
+
+End Class

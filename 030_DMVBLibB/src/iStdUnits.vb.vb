@@ -1,0 +1,8 @@
+''' <summary>
+''' Pixels per inch are kept separately for X and Y, since horizontal and vertical resolution need
+''' not match.
+''' </summary>
+Public Class iStdUnits
+    Private gPixelsXPerInch As Integer
+    Private gPixelsYPerInch As Integer
+End Class

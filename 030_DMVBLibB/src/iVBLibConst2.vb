@@ -1,0 +1,90 @@
+''' <summary>
+''' Each property returns a fixed message number. The quoted text beside each number is the message
+''' that number identifies.
+''' </summary>
+Public Class iVBLibConst2
+
+#Region "Locate"
+    Public ReadOnly Property dmLocateInvalidVersionPowerPointTable() As Integer
+        Get
+            Return 75 '"Locate only supports table link version 5.0 or later in PowerPoint."
+        End Get
+    End Property
+
+    Public ReadOnly Property dmLocateInvalidExportIntoLinkedPowerPointTable() As Integer
+        Get
+            Return 76 '"Exporting native cells into a PowerPoint table is only supported in table format."
+        End Get
+    End Property
+
+    Public ReadOnly Property dmLocateInvalidExportAsTextIntoMultipleCells() As Integer
+        Get
+            Return 77 '"Exporting As Text into multiple cells is recommended only when Transpose is selected within the Export To dialog box."
+        End Get
+    End Property
+
+    Public ReadOnly Property dmLocateInvalidExportAsTextIntoLinkedPowerPointTable() As Integer
+        Get
+            Return 78 '"Exporting As Text into a PowerPoint table is only supported in table format when exporting into a cell range and a single cell is selected."
+        End Get
+    End Property
+
+    Public ReadOnly Property dmLocateXLCopyFailedNew2016ChartAsChartSheet() As Integer
+        Get
+            Return 79 '"After exporting to Excel you will need to paste the chart sheet. Use CTRL+C, then CTRL+ALT+V.  In the Paste Special dialog, select Paste."
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The numbers are not in declaration order: 74 comes after 79 here. Check the whole region
+    ''' before choosing a new number so it stays unique.
+    ''' </summary>
+    Public ReadOnly Property dmLocateGroupedChartSel() As Integer
+        Get
+            Return 74 '"Select a grouped chart and click Locate Data in Model button to use this button."
+        End Get
+    End Property
+
+    Public ReadOnly Property dmLocateSingleRowSel() As Integer
+        Get
+            Return 80 '"Please select only one row before clicking on Update OFD."
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Field-backed and literal properties behave the same way. Neither has a setter, so each value
+    ''' is fixed once the instance exists.
+    ''' </summary>
+    Private _dmLocateNoGroupSel As Integer = 85
+    Public ReadOnly Property dmLocateNoGroupSel() As Integer
+        Get
+            Return _dmLocateNoGroupSel '"No group selected."
+        End Get
+    End Property
+
+    'Localization for Multi-Locate
+    Private _dmLocateRequestTimeout As Integer = 81
+    Public ReadOnly Property dmLocateRequestTimeout() As Integer
+        Get
+            Return _dmLocateRequestTimeout '"Your request timed out. Please try again."
+        End Get
+    End Property
+
+    Private _dmLocateDataServiceRequestFailed As Integer = 82
+    Public ReadOnly Property dmLocateDataServiceRequestFailed() As Integer
+        Get
+            Return _dmLocateDataServiceRequestFailed '"Data Service request failed. Please try again."
+        End Get
+    End Property
+
+
+    'Constants for Lima
+    Private _dmLimaAuthenticationFailed As Integer = 84
+    Public ReadOnly Property dmLimaAuthenticationFailed() As Integer
+        Get
+            Return _dmLimaAuthenticationFailed  '"Failed to authenticate user for current LiMa"
+        End Get
+    End Property
+#End Region
+
+End Class

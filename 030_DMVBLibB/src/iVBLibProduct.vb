@@ -1,0 +1,89 @@
+Imports EvtaTra.Utilities
+
+Partial Public Class iVBLibProduct
+
+    Public gCodeName As String
+    Private gSilentCodeName As String
+    Private gName As String
+    Private gMsgBoxCaption As String
+    Private gFixedExpDate As Date
+    Private gUpdateInterval As Integer
+    Private gOrderID As String
+    Private gLicensedTo As String
+    Private gDoubleUsers As Boolean
+    Private gEntRegistration As Boolean
+    Private gHelpFileName As String
+
+
+    'these will hold the Keys and Hotkey windows list with their appropriate items
+    Public HotKeysIF As DMInterfaces.IHotKeyHandler
+    Public HotkeyWindows As Collection
+
+    Public Sub LogFlexLinkingEnabled()
+        ' The path is sent only when flexible linking is enabled.
+        LogFlexibleLinkingSetting("DMFlexLinking", FlexibleLinkingPath(), SettingTools.IsFlexibleLinkingEnabled)
+    End Sub
+
+    Public Sub LogFlexLinkingEval(settingValue As String)
+        ' Always passes True, so the supplied value is always sent.
+        LogFlexibleLinkingSetting("DMFlexConvertPath", settingValue, True)
+    End Sub
+
+    ''' <summary>
+    ''' Sends a usage log for flexible linking.
+    ''' </summary>
+    ''' <param name="usageEventName">The name of the event.</param>
+    ''' <param name="settingValue">The value to send if usage is enabled.</param>
+    ''' <param name="isEnabled">Pass True to, also, send a value if Flexible Linking is enabled. 
+    ''' Pass False to send only the event name with a Boolean of false.</param>
+    Private Sub LogFlexibleLinkingSetting(usageEventName As String, settingValue As String, isEnabled As Boolean)
+        Try
+            ' The name and value lists are parallel, so additions must stay paired. When
+            ' disabled, they are {"flexibleLinkingEnabled"} and {"False"}. When enabled,
+            ' "flexibleLinkingPath" is added with the path.
+            Dim propertiesSent As New List(Of String) From {"flexibleLinkingEnabled"}
+            Dim propertiesValues As New List(Of String) From {isEnabled.ToString}
+
+            If isEnabled Then
+                Dim p = settingValue
+                propertiesSent.Add("flexibleLinkingPath")
+                propertiesValues.Add(p)
+            End If
+
+            EvtaTra.Utilities.Logger.LogUsage(usageEventName, propertiesSent.ToArray(), propertiesValues.ToArray())
+        Catch ex As Exception
+            ' Failures are only logged, so usage logging never interrupts the caller.
+            Logger.LogError("Error logging flexible linking setting.", ex)
+        End Try
+    End Sub
+
+    Public Sub SetActiveTemplateName(ByVal vVal As String)
+        ' The HKCU value under PresLink is written first, then SetRegistryActiveTemplate is
+        ' called.
+        DMProductSetRegKeyValue("ActiveTemplate", vVal, False, "PresLink", iWinAPI.HKEY_CURRENT_USER)
+        SetRegistryActiveTemplate(vVal)
+    End Sub
+
+    Private Function GetDefaultOrFirstColor(vSettingsManager As DMCoiCom.SettingsMgr, vColorMenuSettingName As String, vLastColor As String) As Integer
+        Try
+            Dim ButtonData As String = Nothing
+            vSettingsManager.GetSetting(vColorMenuSettingName, ButtonData)
+            ' The stored setting is a fragment of sibling button elements, so it is wrapped in
+            ' a root to parse. Any failure, including a setting with no buttons, returns 0.
+            Dim buttons As IEnumerable(Of XElement) = XDocument.Parse("<Root>" & ButtonData & "</Root>").Root _
+                                                              .Elements("button")
+            Dim tags As New List(Of String)
+            For Each button As XElement In buttons
+                tags.Add(button.Attribute("tag"))
+            Next
+
+            ' Keeps vLastColor while it is still one of the menu tags. Otherwise falls back to
+            ' the first button's tag.
+            Return If(Not tags.Contains(vLastColor), tags.Item(0), vLastColor)
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return Nothing
+        End Try
+    End Function
+
+End Class

@@ -1,0 +1,28 @@
+using System;
+using BelreVo.Interop.ZendeNia;
+using BelreVo.Utilities.Atlas;
+using System.Windows.Forms;
+using System.Windows.Forms.Integration;
+
+namespace BelreVo.Fuel.Jag
+{
+    /// <summary>
+    /// Carries no data, so handlers learn only that the chart raised an event.
+    /// </summary>
+    public class ChartObjectEventArgs : EventArgs
+    {
+    }
+    public delegate void ChartHandler(object sender, ChartObjectEventArgs e);
+
+    public interface IFDSChartWrapper
+    {
+        void SetChartToHost(WindowsFormsHost control);
+        event ChartHandler ChartEvent;
+        string ExecuteAction(object[] arguments);
+        void Refresh();
+        string GetXml();
+        void SetXml(string xml);
+        bool DeleteSeries(string seriesName);
+        void ClearAll();
+    }
+}

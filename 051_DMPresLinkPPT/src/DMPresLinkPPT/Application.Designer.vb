@@ -1,0 +1,16 @@
+Namespace DMPresLinkPPT
+    '''<summary>
+    '''Provides application-level information for the assembly.
+    '''</summary>
+    Friend Class Application
+        Inherits Global.System.Windows.Application
+
+        Friend ReadOnly Property Info() As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+            <Global.System.Diagnostics.DebuggerHiddenAttribute()> _
+            Get
+                Return New Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Global.System.Reflection.Assembly.GetExecutingAssembly)
+            End Get
+        End Property
+
+    End Class
+End Namespace

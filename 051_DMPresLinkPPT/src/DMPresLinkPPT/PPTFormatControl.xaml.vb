@@ -1,0 +1,4 @@
+Namespace DMPresLinkPPT
+Partial Public Class PPTFormatControl
+End Class
+End Namespace

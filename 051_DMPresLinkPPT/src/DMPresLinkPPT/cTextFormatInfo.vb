@@ -1,0 +1,25 @@
+Imports DMPPTLib = DMPPTLib_NET.mPPTLib
+Imports DMXLLibB = DMXLLibB_NET.mXLLibB
+Imports DMVBLibB = DMVBLibB_NET.mVBLibB
+Imports DMDMSLib = DMDMSLib_NET.mDMSLib
+
+
+Namespace DMPresLinkPPT
+''' <summary>
+''' Plain holder for one text style. Nothing is validated or defaulted, so FontName stays Nothing
+''' until it is set.
+''' </summary>
+Public Class cTextFormatInfo
+    Public FontName As String
+    Public FontSize As Integer
+    Public FontColor As Integer '*** changed from Long due to comp error ***
+    Public Bold As Boolean
+    Public Italic As Boolean
+    Public Underline As Boolean
+    Public Shadow As Boolean
+    Public SpaceBefore As Single
+    Public SpaceAfter As Single
+    Public BoundHeight As Double
+    Public LineSpacing As Single
+End Class
+End Namespace

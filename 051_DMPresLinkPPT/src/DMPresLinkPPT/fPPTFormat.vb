@@ -1,0 +1,22 @@
+Imports System.Windows.Forms
+
+Namespace DMPresLinkPPT
+Partial Public Class fPPTFormat
+    Private ReadOnly Property PPTFormatUserControl() As PPTFormatControl
+        Get
+            ' Nothing when the hosted child isn't a PPTFormatControl.
+            Return TryCast(ctlPPTFormat.Child, PPTFormatControl)
+        End Get
+    End Property
+
+    Private Sub OnShouldShow(sender As Object, e As EventArgs)
+        Me.ShowDialog()
+    End Sub
+
+    Private Sub OnShouldHide(sender As Object, e As EventArgs)
+        ' Hiding a modal form ends its ShowDialog call.
+        Me.Hide()
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,48 @@
+using BelreVo.Platform.Application.ICS.Core.Services;
+using System.Collections.Generic;
+using System.Diagnostics.Contracts;
+
+namespace BelreVo.Platform.Application.ICS.Core.Logging
+{
+   /// <summary>
+   /// Hands out a new passthrough logger on every call; the Create, Get and GetOrCreate variants
+   /// behave identically and none cache.
+   /// </summary>
+   public class DefaultLoggingService : ILoggingService
+   {
+      public ILogInfoManager CreateLogger(string loggingKey)
+      {
+         Contract.Ensures(Contract.Result<ILogInfoManager>() != null);
+         var logger = new PassthroughLogManager(loggingKey);
+         return logger;
+      }
+
+      public ILogInfoManager GetLogger(string loggingKey)
+      {
+         Contract.Ensures(Contract.Result<ILogInfoManager>() != null);
+         var logger = new PassthroughLogManager(loggingKey);
+         return logger;
+      }
+
+      public ILogInfoManager GetOrCreateLogger(string loggingKey)
+      {
+         Contract.Ensures(Contract.Result<ILogInfoManager>() != null);
+         var logger = new PassthroughLogManager(loggingKey);
+         return logger;
+      }
+
+      public ILoggerCollectionManager GetLoggers(ISet<string> loggingKeys)
+      {
+         // An empty set is accepted; a null set is not.
+         Contract.Requires(loggingKeys != null);
+         var loggerCollectionManager = new PassthroughLoggerCollectionManager(loggingKeys);
+         return loggerCollectionManager;
+      }
+
+      public bool IsCurrentlyLoggingForKey(string loggingKey)
+      {
+         // Always false, so callers that gate logging on this check will skip it.
+         return false;
+      }
+   }
+}

@@ -1,0 +1,12 @@
+namespace BelreVo.Utilities.Office.Finster.JsonTypes
+{
+    /// <summary>
+    /// Lowercase vertical alignment names.
+    /// </summary>
+    internal enum ShapeVerticalAlignment
+    {
+        top,
+        middle,
+        bottom
+    }
+}

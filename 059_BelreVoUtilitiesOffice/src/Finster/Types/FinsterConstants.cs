@@ -1,0 +1,10 @@
+namespace BelreVo.Utilities.Office.Finster.Types
+{
+    internal static class FinsterConstants
+    {
+        /// <summary>
+        /// Operation name string.
+        /// </summary>
+        public const string CatchAllOperation = "TopLevelCatchAll";
+    }
+}

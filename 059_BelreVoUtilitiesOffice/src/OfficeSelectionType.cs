@@ -1,0 +1,33 @@
+namespace BelreVo.Utilities.Office
+{
+    /// <summary>
+    /// Represents different clicked objects on Office documents that we support.
+    /// </summary>
+    public enum OfficeSelectionType
+    {
+        /// <summary>
+        /// NoSelection is 0, so a default value means no selection.
+        /// </summary>
+        NoSelection = 0,
+        Cell,
+        OleObject,
+        Shape,
+        Chart,
+        Range,
+        Mail,
+        WordRange,
+        WordShapeRange,
+        // In Word, a selected active field (like an fdsprices Dynamic Formula) is detected as an OleObject, even though
+        // we can't actually perform standard OleObject actions on it (like Preview, Edit, Change Type)
+        ActiveField,
+        PowerPointShapeRange,
+        PowerPointSlideRange,
+        PowerPointTextRange,
+        PowerPointOther,
+        ActiveGraph,
+        LinkedItem,
+        LinkedSlide,
+        Appointment,
+        Other
+    }
+}

@@ -1,0 +1,4 @@
+namespace BelreVo.Utilities.Office.OiRemote.Excel.Models {
+  public partial class ChartInfo : IWorkbookObject {
+  }
+}

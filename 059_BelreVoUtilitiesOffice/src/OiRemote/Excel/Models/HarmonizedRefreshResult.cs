@@ -1,0 +1,44 @@
+using Newtonsoft.Json;
+
+namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
+{
+    /// <summary>
+    /// A class to hold the result of the harmonized refresh request.
+    /// </summary>
+    public class HarmonizedRefreshResult
+    {
+        /// <summary>
+        /// Indicates whether the operation was successful.
+        /// </summary>
+        [JsonProperty("success")]
+        public bool Success { get; }
+
+        /// <summary>
+        /// Error message if the operation failed.
+        /// </summary>
+        [JsonProperty("error", NullValueHandling = NullValueHandling.Ignore)]
+        public string? Error { get; }
+
+        /// <summary>
+        /// Default constructor for success case.
+        /// </summary>
+        public HarmonizedRefreshResult()
+        {
+            // The parameterless constructor always means success, and the null error is left out
+            // of the JSON.
+            Success = true;
+            Error = null;
+        }
+
+        /// <summary>
+        /// Constructor for error case.
+        /// </summary>
+        /// <param name="error">The error message.</param>
+        public HarmonizedRefreshResult(string error)
+        {
+            // The string overload always means failure and carries the message.
+            Success = false;
+            Error = error;
+        }
+    }
+}

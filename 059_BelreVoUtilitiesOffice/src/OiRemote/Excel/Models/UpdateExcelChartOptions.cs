@@ -1,0 +1,16 @@
+using Newtonsoft.Json;
+
+namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
+{
+    /// <summary>
+    /// Options for the update_excel_chart operation.
+    /// </summary>
+    public class UpdateExcelChartOptions : ChartTargetOptions
+    {
+        /// <summary>
+        /// The chart configuration to apply.
+        /// </summary>
+        [JsonProperty("chartInfo")]
+        public ChartInfo ChartInfo { get; set; } = null!;
+    }
+}

@@ -1,0 +1,29 @@
+namespace BelreVo.Utilities.Office.Outlook
+{
+    /// <summary>
+    /// Outlook object handle types.
+    /// </summary>
+    public enum OutlookHandleType
+    {
+        Invalid = 0,
+
+        /// <summary>
+        /// Explorer handles come first, then inspector handles, then the others; inserting a member
+        /// renumbers every one after it.
+        /// </summary>
+        ExplorerWindow,
+        ExplorerWordEditor,
+        ExplorerSelectionPane,
+        ExplorerReadingPane,
+        ExplorerFolderBar,
+        ExplorerFolderBar2007,
+        ExplorerAwesomeBar,
+
+        InspectorWindow,
+        InspectorWordEditor,
+        InspectorPrincipalActionButton,
+
+        AttachmentPreview,
+        FloatingMsoCommandBar,
+    }
+}

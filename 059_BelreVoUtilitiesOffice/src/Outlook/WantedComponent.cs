@@ -1,0 +1,13 @@
+namespace BelreVo.Utilities.Office.Outlook
+{
+    /// <summary>
+    /// NumOfTypes counts the real members and is not a component itself; keep it last.
+    /// </summary>
+    public enum WantedComponent : int
+    {
+        Explorer = 0,
+        Inspector = 1,
+        Any = 2,
+        NumOfTypes = 3,
+    }
+}

@@ -1,0 +1,13 @@
+namespace BelreVo.Utilities.Office.Outlook
+{
+    /// <summary>
+    /// NumOfTypes counts the real members and is not a subcomponent; keep it last.
+    /// </summary>
+    public enum WantedSubComponent : int
+    {
+        Window = 0,
+        Editor = 1,
+        Any = 2,
+        NumOfTypes = 3,
+    }
+}

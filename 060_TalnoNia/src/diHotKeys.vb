@@ -1,0 +1,7 @@
+Imports EvtaTra
+
+''' <summary>
+''' Declares no members.
+''' </summary>
+Public Class diHotKeys
+End Class

@@ -1,0 +1,39 @@
+using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.Querying;
+using System.Collections.Generic;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying;
+
+namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
+{
+    /// <summary>
+    /// A glow request. Radius and transparency are flags, and Color nests a colour request.
+    /// </summary>
+    public class GlowFormatQuery : IQueryNode
+	{
+		public bool? Radius { get; set; }
+		public bool? Transparency { get; set; }
+		public ColorFormatQuery Color { get; set; }
+		[JsonProperty("$where")]
+		public GlowFormatWhere Where { get; set; }
+
+		[JsonExtensionData]
+		public Dictionary<string, JToken> UnknownProperties { get; set; }
+
+		/// <summary>
+		/// Yields "color" before "$where", each only when set.
+		/// </summary>
+		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		{
+			if (Color != null)
+			{
+				yield return ("color", Color);
+			}
+			if(Where != null)
+			{
+				yield return ("$where", Where);
+			}
+		}
+
+		}
+	}

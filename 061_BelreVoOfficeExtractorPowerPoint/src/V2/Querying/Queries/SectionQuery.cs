@@ -1,0 +1,35 @@
+using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.Querying;
+using System.Collections.Generic;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying;
+
+namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
+{
+    /// <summary>
+    /// A section request with three flags and an optional filter. It has no nested requests.
+    /// </summary>
+    public class SectionQuery : IQueryNode
+	{
+		public bool? Name { get; set; }
+		public bool? SlidesCount { get; set; }
+		public bool? FirstSlideIndex { get; set; }
+		[JsonProperty("$where")]
+		public SectionWhere Where { get; set; }
+
+		[JsonExtensionData]
+		public Dictionary<string, JToken> UnknownProperties { get; set; }
+
+		/// <summary>
+		/// Returns nothing unless a "$where" clause was given.
+		/// </summary>
+		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		{
+			if(Where != null)
+			{
+				yield return ("$where", Where);
+			}
+		}
+
+		}
+	}

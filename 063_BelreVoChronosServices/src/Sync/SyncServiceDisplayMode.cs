@@ -1,0 +1,13 @@
+namespace BelreVo.Chronos.Services.Sync
+{
+    /// <summary>
+    /// How visibly the sync service reports itself, from silent to a progress bar.
+    /// </summary>
+    public enum SyncServiceDisplayMode
+    {
+        Stealth,
+        NotificationIcon,
+        NotificationIconWithBalloon,
+        ProgressBar
+    }
+}

@@ -1,0 +1,12 @@
+namespace BelreVo.Platform.Browser
+{
+    using static JavascriptRegistration;
+
+    /// <summary>
+    /// Receives the active symbols after they change.
+    /// </summary>
+    public interface ActiveSymbolsObserver
+    {
+        void OnSymbolsChanged(ActiveSymbols activeSymbols);
+    }
+}

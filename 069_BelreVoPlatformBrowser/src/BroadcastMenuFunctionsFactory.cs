@@ -1,0 +1,22 @@
+using BelreVo.Platform.ApplicationInterface;
+using BelreVo.Platform.Browser.JavascriptRegistration;
+
+namespace BelreVo.Platform.Browser
+{
+    public static class BroadcastMenuFunctionsFactory
+    {
+        /// <summary>
+        /// Without an application a NullFunctionNotary is returned, and no broadcast menu functions
+        /// are wired.
+        /// </summary>
+        public static FunctionNotary Create(ComponentApplication app)
+        {
+            if (app == null)
+            {
+                return new NullFunctionNotary();
+            }
+
+            return new BroadcastMenuFunctions(new BroadcastMenuFunctionsDelegateImpl(new BroadcastMenuWrapperImpl(app)));
+        }
+    }
+}

@@ -1,0 +1,9 @@
+namespace BelreVo.Platform.Browser
+{
+	public class NullClipboardDataWriter : ClipboardDataWriter
+	{
+		public void Write(string data)
+		{
+		}
+	}
+}

@@ -1,0 +1,4 @@
+Partial Class fResizeTableFirstCol
+    Inherits EvtaTra.UIControls.VBCompatibleControls.CompatibleWindow
+
+End Class

@@ -1,0 +1,11 @@
+Imports DMVBLibB
+Imports EvtaTra.UIControls.VBCompatibleControls
+
+Partial Public Class fUserSettings
+
+    Inherits ValidSettingCompatibleWindow
+#Region "   Fields - XAML"
+
+#End Region
+
+End Class

@@ -1,0 +1,59 @@
+Option Explicit On
+
+Imports DMVBLibB.iDirector
+Imports DMUtilities
+Imports DMLinkLib
+Imports BelreVo.Interop.OfficeProgressMeter
+Imports EvtaTra.Utilities
+
+Imports System.Runtime.InteropServices
+
+Friend Module mXLA
+
+    'contains a reference to the Excel Application object
+    Private gOpenXL As Object
+
+    'whether querying XL for open status has happened yet ... 
+    'only query the first time to save time and avoid calling XL if it isn't open
+    Private gXLQueried As Boolean
+
+    Public LastXLErrMsg As String
+    Public LastXLErrLocateResult As Integer
+
+    '*************************************************************************************
+    'IsExcelOpen
+    'Inputs:     none
+    'Returns:    True if Excel is open, false if not
+    'Purpose:    figures out whether the Excel application is open
+    '*************************************************************************************
+    Public Function IsExcelOpen() As Boolean
+
+        Dim lEx As Boolean = False
+        Dim XLInst As Object
+        Dim IsOpen As Boolean
+
+        'call GetOpenXL to get an instance of Excel
+        XLInst = GetOpenXL(lEx)
+
+        IsOpen = Not XLInst Is Nothing
+        ' Only presence is reported, so the instance is released at once; holding the reference
+        ' would keep the Excel COM object alive.
+        If XLInst IsNot Nothing Then Marshal.ReleaseComObject(XLInst)
+
+        Return IsOpen
+
+    End Function
+
+    Public Sub ClearRedoStack()
+
+        Try
+            ' Any failure, including Excel not being reachable, is logged and not rethrown, so
+            ' clearing the redo stack never interrupts the caller.
+            mDOM.CallXL(False).ClearRedoStack()
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+
+    End Sub
+
+End Module

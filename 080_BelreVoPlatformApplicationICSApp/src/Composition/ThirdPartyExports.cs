@@ -1,0 +1,19 @@
+using System.ComponentModel.Composition;
+using BelreVo.Platform.ALVATECChart;
+
+namespace BelreVo.Platform.Application.ICS.Application.Composition
+{
+	/// <summary>
+	/// MEF part that exports the third-party chart control; the getter returns a new control on
+	/// every read.
+	/// </summary>
+	[PartCreationPolicy(CreationPolicy.Shared)]
+	class ThirdPartyExports
+	{
+		[Export(typeof(ALVATECChartUnicode))]
+		public ALVATECChartUnicode ALVATECChart
+		{
+			get { return new ALVATECChartUnicode(); }
+		}
+	}
+}

@@ -1,0 +1,37 @@
+namespace EvtaTra.UIControls.VBCompatibleControls
+{
+    using System.Windows;
+    using System.Windows.Controls;
+    using System.Windows.Input;
+
+    public class CompatibleGroupBox : GroupBox
+    {
+        public CompatibleGroupBox()
+        {
+            // Local tab navigation keeps Tab cycling inside the group box and stops it from
+            // running on into sibling controls.
+            KeyboardNavigation.SetTabNavigation(this, KeyboardNavigationMode.Local);
+        }
+
+        public string Caption
+        {
+            get { return UIExtensions.SafeToString(this.Header); }
+            set { this.Header = value; }
+        }
+
+        public bool Enabled
+        {
+            get { return this.IsEnabled; }
+            set { this.IsEnabled = value; }
+        }
+
+        public int HelpContextId { get; set; }
+
+        public bool Visible
+        {
+            get { return this.Visibility == Visibility.Visible; }
+            // False maps to Hidden, not Collapsed, so the group keeps its layout space.
+            set { this.Visibility = value ? Visibility.Visible : Visibility.Hidden; }
+        }
+    }
+}

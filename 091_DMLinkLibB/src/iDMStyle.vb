@@ -1,0 +1,143 @@
+Partial Public Class iDMStyle
+    ''' <summary>
+    ''' Marks an undefined value. It lies outside the range of every enum declared in this class.
+    ''' </summary>
+    Private Const gcStyleUndefined As Integer = -1337
+    Private gStyleVar As Object
+
+    ''' <summary>
+    ''' None is 0, so it is the default for an unset variable of this type.
+    ''' </summary>
+    Public Enum dmStyleUnderlineType
+        dmUnderlineNone = 0
+        dmUnderlineSingle = 1
+        dmUnderlineDouble = 2
+    End Enum
+
+    Public Enum dmStyleNumberType
+        dmNumberTypeGeneral = 0     'move numeric strings on decimals
+        dmNumberTypeCurrency = 1
+        dmNumberTypePercent = 2
+        dmNumberTypeMultiple = 3
+        dmNumberTypeDate = 4
+        dmNumberTypeYearOnly = 5
+        dmNumberTypebp = 6
+    End Enum
+
+    Public Enum dmStyleAlignHorizontalType
+        dmAlignHorizontalLeft = 0
+        dmAlignHorizontalCenter = 1
+        dmAlignHorizontalRight = 2
+        dmAlignHorizontalCenterAcrossSelection = 3
+        dmAlignHorizontalJustify = 4
+    End Enum
+
+    ''' <summary>
+    ''' Bottom, not Top, is 0, so Bottom is the default for an unset variable of this type.
+    ''' </summary>
+    Public Enum dmStyleAlignVerticalType
+        dmAlignVerticalBottom = 0
+        dmAlignVerticalTop = 1
+        dmAlignVerticalCenter = 2
+    End Enum
+
+    ''' <summary>
+    ''' dmStyleComponentMax equals the number of components (11) and is not a component itself.
+    ''' </summary>
+    Private Enum dmStyleComponentType
+        dmStyleComponentUnderline = 0
+        dmStyleComponentBold = 1
+        dmStyleComponentItalic = 2
+        dmStyleComponentSuperscript = 3
+        dmStyleComponentAlignHorizontal = 4
+        dmStyleComponentAlignVertical = 5
+        dmStyleComponentNumberType = 6
+        dmStyleComponentIsNegative = 7
+        dmStyleComponentIsNumeric = 8
+        dmStyleComponentDecimalPlaces = 9
+        dmStyleComponentNumberTypeChar = 10
+        dmStyleComponentMax = 11
+    End Enum
+
+    ''' <summary>
+    ''' These indices start at 1, not 0.
+    ''' </summary>
+    Private Enum dmVarIndexType
+        dmVarIndexHasComponent = 1
+        dmVarIndexComponentValue = 2
+    End Enum
+
+    Public Sub New()
+        Call Class_Initialize_Renamed()
+    End Sub
+    ''' <summary>
+    ''' This and each Has* property below only report whether a component is present. None of them
+    ''' returns the component's value.
+    ''' </summary>
+    Public ReadOnly Property HasUnderline() As Boolean
+        Get
+            HasUnderline = HasStyleComponent(dmStyleComponentType.dmStyleComponentUnderline)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasItalic() As Boolean
+        Get
+            HasItalic = HasStyleComponent(dmStyleComponentType.dmStyleComponentItalic)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasBold() As Boolean
+        Get
+            HasBold = HasStyleComponent(dmStyleComponentType.dmStyleComponentBold)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasSuperscript() As Boolean
+        Get
+            HasSuperscript = HasStyleComponent(dmStyleComponentType.dmStyleComponentSuperscript)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasAlignHorizontal() As Boolean
+        Get
+            HasAlignHorizontal = HasStyleComponent(dmStyleComponentType.dmStyleComponentAlignHorizontal)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasAlignVertical() As Boolean
+        Get
+            HasAlignVertical = HasStyleComponent(dmStyleComponentType.dmStyleComponentAlignVertical)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasNumberType() As Boolean
+        Get
+            HasNumberType = HasStyleComponent(dmStyleComponentType.dmStyleComponentNumberType)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasNumberTypeChar() As Boolean
+        Get
+            HasNumberTypeChar = HasStyleComponent(dmStyleComponentType.dmStyleComponentNumberTypeChar)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasDecimalPlaces() As Boolean
+        Get
+            HasDecimalPlaces = HasStyleComponent(dmStyleComponentType.dmStyleComponentDecimalPlaces)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasIsNegative() As Boolean
+        Get
+            HasIsNegative = HasStyleComponent(dmStyleComponentType.dmStyleComponentIsNegative)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasIsNumeric() As Boolean
+        Get
+            HasIsNumeric = HasStyleComponent(dmStyleComponentType.dmStyleComponentIsNumeric)
+        End Get
+    End Property
+
+End Class

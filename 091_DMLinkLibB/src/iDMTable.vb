@@ -1,0 +1,128 @@
+'Wrapper for the native DM table object
+Imports EvtaTra
+
+Partial Public Class iDMTable
+#Region "New vars"
+    Dim gTableCellMatrix As Object
+    Dim gRowCount As Integer
+#End Region
+
+#Region "Public Methods"
+    ''' <summary>
+    ''' Returns False when either count is below 1 or an error occurs. Errors are logged, not
+    ''' raised.
+    ''' </summary>
+    Public Function Create(ByVal vRowCount As Integer, ByVal vColCount As Integer) As Boolean
+
+        On Error GoTo ErrHandler
+
+        ' When this returns early, gRowCount and the matrix keep whatever they held before.
+        If vRowCount < 1 Or vColCount < 1 Then
+            GoTo lExit
+        End If
+
+        gRowCount = vRowCount
+        ' ReDim takes upper bounds, so indices run from 0 to vRowCount and 0 to vColCount. For
+        ' example, Create(3, 2) allocates 4 x 3 slots.
+        ReDim gTableCellMatrix(vRowCount, vColCount)
+        Create = True
+
+lExit:
+        Exit Function
+ErrHandler:
+        Utilities.Logger.LogError(Err.Description)
+        Resume lExit
+
+    End Function
+
+    ''' <summary>
+    ''' Gets the list of row headers for a <see cref="iDMTable">Table</see> based 
+    ''' on the <see cref="iDMTableCellTextRange.RowContext">RowContext</see> and 
+    ''' <see cref="iDMTableCellTextRange.ColumnContext">ColumnContext</see> properties
+    ''' of the table Cells' TextRanges
+    ''' </summary>
+    ''' <returns>The list of row headers if successful, or Nothing if an error occurs</returns>
+    ''' <remarks>Works for both Excel and Word tables</remarks>
+    Public Function GetRowHeadersFromTextRange() As String()
+        Try
+            Dim rowHeaders As New Dictionary(Of Integer, String)
+
+            'find all the unique row contexts 
+            For Each cell As iDMTableCell In Cells()
+                If cell.HasTextRange Then
+                    ' Keys are zero-based because RowIndex is one-based. Only the first cell seen
+                    ' in each row sets that row's header.
+                    If Not rowHeaders.ContainsKey(cell.RowIndex - 1) Then
+                        rowHeaders(cell.RowIndex - 1) = cell.TextRange.RowContext
+                    End If
+                End If
+            Next
+
+            'put rowHeaders into an array
+            Dim rowHeadersArray As String() = New String(Me.RowCount) {}
+
+            ' The array has RowCount + 1 slots. Rows with no text range, and the last slot, stay
+            ' Nothing. A RowIndex above RowCount + 1 throws and the method returns Nothing.
+            For Each rowINdex As Integer In rowHeaders.Keys
+                rowHeadersArray(rowINdex) = rowHeaders(rowINdex)
+            Next
+
+            'return the rowheaders
+            Return rowHeadersArray
+        Catch ex As Exception
+            Utilities.Logger.LogError(ex)
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Find any row and column header information for all cells in the table
+    ''' </summary>
+    ''' <param name="rowHeaders">list of row headers for table</param>
+    ''' <param name="columnHeaders">list of column headers for table</param>
+    ''' <remarks>Either or both parameters may be null, in which case 
+    ''' the row or column header information will not be populated 
+    ''' </remarks>
+    Public Sub StoreCellContextInfo(ByVal rowHeaders As String(), ByVal columnHeaders As String())
+        Try
+            For Each cell As iDMTableCell In Cells()
+
+                Dim rowHeader As String = ""
+                Dim columnHeader As String = ""
+
+                'get the row header if a row header list has been passed
+                If rowHeaders IsNot Nothing Then
+                    ' Both arrays are read by zero-based position. An array that is too short
+                    ' throws here.
+                    rowHeader = rowHeaders(cell.RowIndex - 1)
+                End If
+
+                'get the column header if a column header list has been passed
+                If columnHeaders IsNot Nothing Then
+                    columnHeader = columnHeaders(cell.ColIndex - 1)
+                End If
+
+                'set the cell's context
+                cell.SetCellContext(rowHeader, columnHeader)
+            Next
+        Catch ex As Exception
+            ' The first failure ends the loop. Cells already handled keep their new context, and
+            ' the rest keep their old one.
+            Utilities.Logger.LogError(ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Private Utility Methods"
+    Private Function Max(ByVal vNum1 As Integer, ByVal vNum2 As Integer) As Integer
+        'simple function to return the higher of the 2 arguments
+        If vNum1 > vNum2 Then
+            Max = vNum1
+        Else
+            Max = vNum2
+        End If
+    End Function
+#End Region
+
+End Class

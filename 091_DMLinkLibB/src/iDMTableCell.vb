@@ -1,0 +1,151 @@
+Imports SDMUtilities.Models
+Imports SDMUtilities
+Imports EvtaTra
+
+''' <summary>
+''' A cell within an <see cref="iDMTable">iDMTable</see>
+''' </summary>
+''' <remarks>Interface to the native DM table cell object.</remarks>
+Partial Public Class iDMTableCell
+    Implements ICultureDependent
+
+    Private gTextRange As IDMTableCellTextRange
+    Private gContext As String
+    Private gRowIndex As Integer
+    Private gColIndex As Integer
+    Private gColSpan As Integer
+    Private gRowSpan As Integer
+    Private gText As String
+    Private gLoaded As Boolean
+    Private gParentTable As iDMTable
+    Private gDMStyle As iDMStyle
+    Private gContextSet As Boolean
+
+    ''' <summary>
+    ''' dmvMax equals the number of slots (10) and is not a slot itself.
+    ''' </summary>
+    Private Enum dmCellVarValues
+        dmvText = 0
+        dmvSource = 1
+        dmvColIndex = 2
+        dmvRowIndex = 3
+        dmvColSpan = 4
+        dmvRowSpan = 5
+        dmvLoaded = 6
+        dmvStyle = 7
+        dmvSuperscriptText = 8
+        dmvfootnoteText = 9
+        dmvMax = 10
+    End Enum
+
+#Region "Properites"
+    Public Property Source As iSource
+
+    ''' <summary>
+    ''' indicates whether the cell spans more than one column. 
+    ''' </summary>
+    ''' <remarks>Only valid for RTF.</remarks>
+    Public ReadOnly Property SpansMultipleColumns As Boolean
+        Get
+            '******************
+            '* If the column 
+            '* span is greater than 1,
+            '* the cell spans multiple columns.
+            '******************
+            If gColSpan > 1 Then
+                SpansMultipleColumns = True
+            Else
+                SpansMultipleColumns = False
+            End If
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' superscript text trimmed from the cell's text range.
+    ''' </summary>
+    Public SuperscriptText As String
+
+    ''' <summary>
+    ''' footnote text trimmed from the cell's text range.
+    ''' </summary>
+    Public FootnoteText As String
+
+    ''' <summary>
+    ''' Used to store strings which define the row header,
+    ''' column header, page name etc.  It is used when used in
+    ''' conjunction with consolidating cell values in iDMChartObject
+    ''' </summary>
+    Public Tag As String
+
+    ''' <summary>
+    ''' Gives writing and changing access to the gTextRange field.
+    ''' </summary>
+    ''' <value>
+    ''' (\iInterfaces\iDMTableCell.cls).
+    ''' </value>
+    Public Property TextRange() As IDMTableCellTextRange
+        Set(ByVal Value As IDMTableCellTextRange)
+            ' This setter stores the range as given and does not strip footnotes or superscripts.
+            ' SetTextRangeWithScriptInfo does that.
+            gTextRange = Value
+        End Set
+        Get
+            TextRange = gTextRange
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Returns text of the TextRange object associated with this
+    ''' cell.
+    ''' </summary>
+    ''' <remarks>(\iInterfaces\iDMTableCell.cls)</remarks>
+    ReadOnly Property CultureDependentContent As String Implements SDMUtilities.Models.ICultureDependent.CultureDependentContent
+        Get
+            ' Returns an empty string rather than Nothing when no text range is set.
+            If HasTextRange Then
+                Return TextRange.Text
+            Else
+                Return ""
+            End If
+        End Get
+    End Property
+
+#End Region
+
+#Region "Public Methods/Functions"
+
+    ''' <summary>
+    ''' Assigns a <see cref="iDMTableCellTextRange">TextRange</see> to a <see cref="iDMTableCell">DMTableCell</see> and
+    ''' trims any footnotes/superscripts, storing the text in the
+    ''' appropriate members of the <see cref="iDMTableCell">DMTableCell</see> object.
+    ''' </summary>
+    ''' <param name="range">The <see cref="iDMTableCellTextRange">TextRange</see> object to set; its spaces are trimmed with
+    ''' <see cref="iDMTableCellTextRange.TrimSpaces">TrimSpaces</see></param>
+    Public Sub SetTextRangeWithScriptInfo(ByVal range As IDMTableCellTextRange)
+        ' If range is Nothing or any step throws, the error is logged and TextRange keeps its
+        ' previous value. Steps that ran before the failure may already have changed range or the
+        ' script fields.
+        Try
+            ' Spaces are trimmed first, so TrimRangeScripts works on the trimmed range.
+            range.TrimSpaces()
+
+            'the TrimRangeScripts mutates 'range' - it delinks the superscript and footnotes.  It
+            '   returns an object that contain that superscript and footnote text that was stripped
+            '   off.
+            Dim scriptInfo As TextRangeScriptInfo = range.TrimRangeScripts()
+
+            'Now, store the superscript and footnote text on our class.
+            Me.FootnoteText = scriptInfo.Footnote
+            ' Both fields are overwritten, not appended to, so no text from an earlier range
+            ' remains after a successful call.
+            Me.SuperscriptText = scriptInfo.Superscript
+
+            'set range
+            TextRange = range
+        Catch ex As Exception
+            Utilities.Logger.LogError(ex)
+        End Try
+    End Sub
+#End Region
+
+End Class

@@ -1,0 +1,128 @@
+Imports System.Windows.Forms
+Imports System.Windows
+Imports EvtaTra
+Imports EvtaTra.UIUtils.InterfaceConstants
+Imports SDMUtilities
+
+Partial Public Class iDocDefn
+    Private Const gcVersionCurrent As Short = 2
+    Private Const gcVersionCleanDocbodyStart As Short = 2
+    Private Const gcRegDocs As String = "Docs"
+    Private Const gcDocLocations As String = "DocLocations"
+    Private Const gcLocationMarkup As String = "LocationMarkup"
+    Private Const gcDocSize As String = "DocSize"
+    Private Const gcFileSize As String = "FileSize"
+    Private Const gcDocBodyStart As String = "DocBodyStart"
+    Private Const gcCompanyName As String = "CompanyName"
+    Private Const gcDocClass As String = "DocClass"
+    Private Const gcPeriodEnd As String = "PeriodEnd"
+    Private Const gcMosInPeriod As String = "MosInPeriod"
+    Private Const gcFriendlyName As String = "FriendlyName"
+    Private Const gcDescription As String = "Description"
+    Private Const gcLastModifiedBy As String = "LastModifiedBy"
+    Private Const gcLastModifiedWhen As String = "LastModifiedWhen"
+    Private Const gcLastAltPath As String = "AltPath"
+    Private Const gcSourceApp As String = "SourceApp"
+    Private Const gcFdsUsername As String = "FdsUsername"
+    Private Const gcFdsSerial As String = "FdsSerial"
+    Private Const gcFdsDocName As String = "FdsDocName"
+    Private Const gcFdsDocUrl As String = "FdsDocUrl"
+    Private Const gcID As String = "ID"
+    Private Const gcCOrder As String = "COrder"
+    Private Const gcVersion As String = "Version"
+    Private Const gcIsPointer As String = "IsPtr"
+    Private Const gcUsernamePlaceholder As String = "$$FDS_USER$$"
+    Private Const gcSerialPlaceholder As String = "$$FDS_SERIAL$$"
+    ''' <summary>
+    ''' A Microsoft.VisualBasic.Collection, so its indices start at 1.
+    ''' </summary>
+    Public DocLocations As Collection
+    'Note these are private because the diffLoadXXX functions perform
+    '   special processing.  But we probally don't need to be vigilate
+    '   about everyone's disiplin so they are public
+    Public FdsDocUrl As String
+    Public AltPath As String 'these is transient so I didn't
+    '   feel that we needed to create accessors
+    Public LocationMarkup As String
+    Public DocSize As Integer
+    Public CompanyName As String
+    Public DocClass As String
+    Public PeriodEnd As String
+    Public MosInPeriod As Integer
+    Public FriendlyName As String
+    Public Description As String
+    Public LastModifiedBy As String
+    Public LastModifiedWhen As String
+    Public Index As Integer
+    Public COrder As Integer
+    Public Version As Integer
+    Public Tag As String
+    ''' <summary>
+    ''' These are private, and only read-only properties expose them, so only this class changes
+    ''' them.
+    ''' </summary>
+    Private gFileSize As Integer
+    Private gDocBodyStart As String
+    Private gSourceApp As iLinkLibConst.dmSourceApp
+    Private gOrigLocations As Collection
+    'codified
+    Private gUsername As String, gSerial As String
+    Private gFdsDocName As String, gID As String
+    Private gIsPointer As Boolean
+
+    Public Sub New()
+        Call Class_Initialize_Renamed()
+    End Sub
+
+    ''' <summary>
+    ''' Returns the <see cref="iDocDefn">document</see>'s file size.
+    ''' </summary>
+    ''' <value>Read only.</value>
+    Public ReadOnly Property FileSize() As Integer
+        Get
+            FileSize = gFileSize
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Returns the file-locator of the starting point of the
+    ''' body portion of a <see cref="iDocDefn">document</see>.
+    ''' </summary>
+    ''' <value>Read only.</value>
+    Public ReadOnly Property DocBodyStart() As String
+        Get
+            DocBodyStart = gDocBodyStart
+        End Get
+    End Property
+
+    Public ReadOnly Property IsPointer() As Boolean
+        Get
+            IsPointer = gIsPointer
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Populate this object (<see cref="iDocDefn"></see>) from the XML
+    ''' </summary>
+    Public Function LoadFromXMLStr(Optional ByVal vXML As String = "", Optional ByVal vFileFullName As String = "") As Boolean
+        'DON'T ASSUME ANYTHING IS CLEAR
+        On Error GoTo ErrHandler
+
+        'get the root node of the XML; return w/ error if we were unable to
+        'XML parse (call ClearAll INSIDE the On Error GoTo)
+        oDMVBLib.iXML.ClearAll()
+        ' If no top node is returned, the function exits with the default False. ClearAll runs
+        ' before the parse, so nothing from an earlier load stays in iXML.
+        If oDMVBLib.iXML.GetTopXMLNode(vFileFullName, vXML, "C591227E-C126-49DE-B816-0EB840665770", True, "BelreVo") Is Nothing Then Exit Function
+        oDMVBLib.iXML.WNode("DocDefn", Nothing, False)
+        'get the info
+        If LoadFromXMLNode(oDMVBLib.iXML.oNode) Then LoadFromXMLStr = True
+
+lExit:
+        Exit Function
+ErrHandler:
+        ' Errors are not logged here. Any failure simply returns False.
+        Resume lExit
+    End Function
+
+End Class

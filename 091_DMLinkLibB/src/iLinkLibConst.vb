@@ -1,0 +1,106 @@
+Public Class iLinkLibConst
+
+#Region " Enumerations "
+
+    ''' <summary>
+    ''' Implicit values: rensaLor is 0 and dmOnline is 1.
+    ''' </summary>
+    Public Enum dmAppType
+        rensaLor
+        dmOnline
+    End Enum
+
+    Public Enum dmDestApp
+        dmDestAppExcel = 1
+        dmDestAppPowerPoint = 2
+        dmDestAppWord = 3
+    End Enum
+
+    Public Enum dmDestinationType
+        ''' <summary>
+        ''' dmHomePage is 0, so an unset field of this type reads as the home page.
+        ''' </summary>
+        dmHomePage = 0
+        dmUrl = 1
+        dmLink = 2
+    End Enum
+
+    Public Enum dmDocLoad
+        ''' <summary>
+        ''' OK is -1, the value of True converted to Integer, and Uninit is 0, so a fresh field
+        ''' reads as not yet loaded.
+        ''' </summary>
+        dmDocLoadOK = -1
+        dmDocLoadUninit = 0
+        dmDocLoadCantFindPage = 1
+        dmDocNoRegDefn = 2
+        dmDocSizeNoMatch = 3
+        dmDocBodyStartNoMatch = 4
+        dmDocMustPrompt = 5
+        dmDocCanceled = 6
+    End Enum
+
+    Public Enum dmLocateResult
+        ''' <summary>
+        ''' Same scheme as dmDocLoad: -1 for success, 0 for not yet tried, and other numbers for
+        ''' each kind of failure.
+        ''' </summary>
+        dmLocateOK = -1
+        dmLocateUninit = 0
+        dmLocateUnknownError = 27
+        dmLocateNoHTMLTxtRange = 38
+        dmLocateNoHTMLDoc = 39
+        dmLocateNoHTMLElement = 40
+        dmLocateNoSourceObject = 41
+        dmLocateWrongMethodSourceApp = 42
+        dmLocateBrowserLaunchIssue = 43
+        dmLocateBrowserNotOpen = 44
+        dmLocateFileFoundButReadOnly = 45
+        dmLocateDMSNA = 46
+        dmLocateContentsDontMatch = 47
+        'change the following value so we can throw the exception
+        dmLocateUserAbortNoMsg = 100
+    End Enum
+
+    Public Enum dmLocationType
+        dmLocTypeUnknown
+        dmLocTypeNTFS
+        dmLocTypeURL
+        dmLocTypeDMS
+    End Enum
+
+    Public Enum dmSourceApp
+        dmSourceAppExcel = 1
+        dmSourceAppPowerPoint = 2
+        dmSourceAppWord = 3
+        dmSourceAppIE = 4
+        dmSourceAppAdobe = 5
+        dmSourceAppBelreVo = 7
+        dmSourceAppDocMgrHtml = 8
+        dmSourceAppDocMgrPdf = 9
+        dmSourceAppDocMgrHtmlOnline = 10
+        dmSourceAppDocMgrPdfOnline = 11
+    End Enum
+
+    ''' <summary>
+    ''' Numbering starts at 1, so an Integer StepMethod left at 0 matches no method.
+    ''' </summary>
+    Public Enum dmStepMethod
+        dmMethodHTMLDocByURL = 1
+        dmMethodHTMLDocClickAnchor = 2
+        dmMethodHTMLDocClickForm = 3
+        dmMethodHTMLElementByTagIdx = 4
+        dmMethodHTMLTxtRangeByCharPos = 5
+        dmMethodBasicDelimitedList = 6
+        dmMethodHTMLTableCellTxtRange = 7
+    End Enum
+
+    Public Enum dmTargetControlType
+        dmSameTab
+        dmNewTab
+        dmNewWindow
+    End Enum
+
+#End Region
+
+End Class

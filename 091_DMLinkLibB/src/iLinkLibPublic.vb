@@ -1,0 +1,26 @@
+Imports BelreVo.Interop.DMNative
+Imports SDMUtilities
+Imports SDMUtilities.Models
+Imports SDMUtilities.Utilities
+Imports SDMUtilities.DMAPI
+
+''' <summary>
+''' This stores the public interface for iLink, including public Properties and Methods.
+''' </summary>
+Public Class iLinkLibPublic
+    Implements IStringSettingsStorage
+    ''' <summary>
+    ''' Members have implicit values, so None is 0 and reordering them changes the value of every
+    ''' member after the moved one.
+    ''' </summary>
+    Public Enum dmTransferOptions
+        None
+        Replace
+        Append
+        CreateContextLink
+    End Enum
+
+    Private gParseLib As iParseLib
+    Private gTools As iTools
+
+End Class

@@ -1,0 +1,166 @@
+Imports System.IO
+Imports DMUtilities
+Imports BelreVo.Interop.DMNative
+Imports SDMUtilities
+Imports SDMUtilities.Utilities
+
+''' <summary>
+''' This class stores the information for a source/destination document/location
+''' </summary>
+Partial Public Class iSource
+    ''' <summary>The application in which Source exists</summary>
+    Public SourceApp As iLinkLibConst.dmSourceApp
+    Public DocDefn As iDocDefn
+    Public LMSteps As Microsoft.VisualBasic.Collection
+    ''' <summary>
+    ''' The public field and the Context property hold the same value, so setting either changes
+    ''' what the other returns.
+    ''' </summary>
+    Public _context As String
+    Public SyvarelUrl As String
+    Public LocateResult As iLinkLibConst.dmLocateResult
+
+    ''' <summary> the fresh value SDM retrieved from document</summary>
+    Private Property gUpdateValue As Object
+
+#Region " SourceSup "
+    ''' <summary>
+    ''' Storing the original LinkValue or LastValue from Excel. This is used to
+    ''' be compared with the fresh value to determine if the LastValue in XL
+    ''' should be auto overwritten or not. When we don't have a LastValue,
+    ''' we will pop up a dialog for the user to decide whether to Simply
+    ''' Update the LastValue or Create a New Link
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private gLastValue As Object
+
+#End Region
+
+#Region " XML Constants "
+    Private Const gcSource As String = "Src"
+    Private Const gcSourceApp As String = "App"
+    Private Const gcSourceSyvarel As String = "Syvarel"
+    Private Const gcLMSteps As String = "Stps"
+    Private Const gcContext As String = "Ctxt"
+    ''' <summary>
+    ''' These short tag names are what the stored XML contains, so renaming one stops earlier XML
+    ''' from matching.
+    ''' </summary>
+    Private Const gcUpdateValue As String = "Val"
+    Private Const gcLastValue As String = "Old"
+
+    Private Const gcCreateUser As String = "CrtBy"
+
+    Private Const gcCreateTime As String = "CrtOn"
+
+    Private Const gcUpdateUser As String = "UpdBy"
+
+    Private Const gcUpdateTime As String = "UpdOn"
+#End Region
+
+    ''' <summary>
+    ''' Both are created here, so LMSteps and DocDefn are never Nothing on a new instance.
+    ''' </summary>
+    Public Sub New()
+        Me.LMSteps = New Microsoft.VisualBasic.Collection
+        DocDefn = New iDocDefn
+    End Sub
+
+    ''' <summary>
+    ''' version descriptor for PDF documents
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Enum PdfVersions
+        Foxit
+        Pdfium
+    End Enum
+
+    ''' <summary>
+    ''' Store the Page Number for fdpdf source
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private gPDFPageNumber As Integer
+
+    Private gRectRotation As Integer
+    Private gRectTop As Integer
+    Private gRectBottom As Integer
+    Private gRectLeft As Integer
+    Private gRectRight As Integer
+
+    Private gCreateUser As String
+
+
+    Private gCreateTime As Date
+
+
+    Private gUpdateUser As String
+
+    Private gUpdateTime As Date
+
+
+    Public Property Context() As String
+        Get
+            Context = _context
+        End Get
+        Set(vContext As String)
+            _context = vContext
+        End Set
+    End Property
+
+    Private Const gcPDFPageNumber As String = "PDFPageNumber"
+    Private Const gcRectRotation As String = "PDFRectRotation"
+    Private Const gcRectTop As String = "PDFRectTop"
+    Private Const gcRectBottom As String = "PDFRectBottom"
+    Private Const gcRectLeft As String = "PDFRectLeft"
+    Private Const gcRectRight As String = "PDFRectRight"
+    Private Const gcPDFVersion As String = "PDFVersion"
+    Private Const gcPDFSelectionMode As String = "PDFSelectionMode"
+
+    Private gPDFVersion As Integer '  Store the version of pdf used to generate the link.
+    Private gPDFSelectionMode As Integer ' Textual selection mode for fdpdf sources.
+
+    ''' <summary>
+    ''' Block is 0, so it is also the value of an unset field.
+    ''' </summary>
+    Public Enum SelectionMode
+        ''' <summary>
+        ''' Block selection (the default mode)
+        ''' </summary>
+        ''' <remarks></remarks>
+        Block
+        ''' <summary>
+        ''' Flowing selection
+        ''' </summary>
+        ''' <remarks></remarks>
+        Flowing
+    End Enum
+
+    ''' <summary>
+    ''' Integers that match no member fall back to Block. For example, 1 gives Flowing and 5 gives
+    ''' Block.
+    ''' </summary>
+    Private Function ConvertToSelectionMode(value As Integer) As SelectionMode
+        If [Enum].IsDefined(GetType(SelectionMode), value) Then Return value
+
+        Return SelectionMode.Block
+    End Function
+
+    Public Function LoadFromXMLStr(Optional vXML As String = "", Optional vFileFullName As String = "") As Boolean
+		' Any runtime error, including a missing file, returns False.
+		On Error GoTo LoadFromXMLStrErr        ' File does not exist?  
+		oDMVBLib.iXML.ClearAll()
+		If oDMVBLib.iXML.GetTopXMLNode(vFileFullName, vXML, dmXMLVersionLinkLib) _
+			Is Nothing Then
+			GoTo LoadFromXMLStrErr
+		Else
+			' Selects the Src element on the shared reader before LoadFromXMLNode reads it.
+			oDMVBLib.iXML.WNode(gcSource)
+			If LoadFromXMLNode(oDMVBLib.iXML.oNode) Then LoadFromXMLStr = True : GoTo LoadFromXMLStrExit
+		End If
+
+LoadFromXMLStrErr:
+		LoadFromXMLStr = False
+LoadFromXMLStrExit:
+	End Function
+
+End Class

@@ -1,0 +1,37 @@
+Partial Public Class iStep
+
+    Public StepMethod As Integer
+    Public Dimensions As Microsoft.VisualBasic.Collection
+
+#Region " XML Constants "
+
+    Private Const gcDims As String = "Dims"
+    Private Const gcMethod As String = "M"
+
+#End Region
+
+    Public Sub New()
+        Class_Initialize_Renamed()
+    End Sub
+
+    Public Function LoadFromXMLStr(vXML As String) As Boolean
+
+        ' Any runtime error lands on the error label and returns False.
+        On Error GoTo LoadFromXMLStrErr      ' File does not exist?  
+        oDMVBLib.iXML.ClearAll()
+        ' Only an XML string is read here; no file name is passed.
+        If oDMVBLib.iXML.GetTopXMLNode("", vXML, dmXMLVersionLinkLib) Is Nothing Then
+            GoTo LoadFromXMLStrErr
+        Else
+            oDMVBLib.iXML.WNode(dmXMLStep)
+            ' Nothing is passed as the node, because the Stp element was selected on the shared
+            ' reader just before.
+            If LoadFromXMLNode(Nothing) Then LoadFromXMLStr = True : GoTo LoadFromXMLStrExit
+        End If
+
+LoadFromXMLStrErr:
+        LoadFromXMLStr = False
+LoadFromXMLStrExit:
+    End Function
+
+End Class

@@ -1,0 +1,17 @@
+Partial Public Class iTree
+
+    Public RootNode As iTreeNode
+    Public AllNodes As Microsoft.VisualBasic.Collection
+    Public RegTopParentKeyFullName As String
+    Public RegPrintMe As String
+    Public FlatIDBase As String
+    Public FlatIDNums As Microsoft.VisualBasic.Collection
+
+    ''' <summary>
+    ''' All field setup is left to Class_Initialize_Renamed.
+    ''' </summary>
+    Public Sub New()
+        Class_Initialize_Renamed()
+    End Sub
+
+End Class

@@ -1,0 +1,155 @@
+Imports DMLinkLibB
+
+''' <summary>
+''' One piece of a linked item's formula, with its start position and text, as used for comment
+''' export.
+''' </summary>
+Public Class cLinkInfo
+    Implements DMInterfaces.ILinkedItemPiece
+
+    Private _pieceStart As Integer
+    Private _pieceValue As String
+
+    Private gDocDefns As iDocDefns
+    Private gURI As cURI
+
+    Private _linkedPart As iLinkedPart
+    Private _xlItem As iLinkedItemXL
+    Private _source As iSource
+    Private _linkedItem As iLinkedItem
+
+    Public Defn As iDocDefn 'Corresponding to the piece
+    Public PartPosition As Integer
+
+    Private _deleted As Boolean
+    Public Property Deleted As Boolean Implements DMInterfaces.ICommentExportable.Deleted
+        Get
+            Return _deleted
+        End Get
+        Set(value As Boolean)
+            _deleted = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' XLItem must be assigned before these members are used, or they throw.
+    ''' </summary>
+    Public Function IsWithinRange(range As Object) As Boolean Implements DMInterfaces.ICommentExportable.IsWithinRange
+        Return XLItem.IsInRange(range)
+    End Function
+
+    Public ReadOnly Property ExternalAddress As String Implements DMInterfaces.ICommentExportable.ExternalAddress
+        Get
+            Return XLItem.ExternalAddress
+        End Get
+    End Property
+
+    Public ReadOnly Property ParentCell Implements DMInterfaces.ILinkedItemPiece.ParentCell
+        Get
+            Return XLItem.Range
+        End Get
+    End Property
+
+    Public ReadOnly Property ParentLinkedItem Implements DMInterfaces.ILinkedItemPiece.ParentLinkedItem
+        Get
+            Return LinkedItem
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True only for parts of the comment-or-context type; LinkedPart must be set.
+    ''' </summary>
+    Public ReadOnly Property IsCommentOrContext As Boolean Implements DMInterfaces.ILinkedItemPiece.IsCommentOrContext
+        Get
+            Return LinkedPart.PartType = iLinkedPart.LinkedPartType.dmCommentOrContextPart
+        End Get
+    End Property
+
+    Public Property Source() As iSource
+        Get
+            Return _source
+        End Get
+        Set(value As iSource)
+            _source = value
+        End Set
+    End Property
+
+    Public Property LinkedItem() As iLinkedItem
+        Get
+            Return _linkedItem
+        End Get
+        Set(value As iLinkedItem)
+            _linkedItem = value
+        End Set
+    End Property
+
+    Public Property XLItem() As iLinkedItemXL
+        Get
+            Return _xlItem
+        End Get
+        Set(value As iLinkedItemXL)
+            _xlItem = value
+        End Set
+    End Property
+
+    Public Property LinkedPart() As iLinkedPart
+        Get
+            Return _linkedPart
+        End Get
+        Set(value As iLinkedPart)
+            _linkedPart = value
+        End Set
+    End Property
+
+    Public Property PieceValue As String Implements DMInterfaces.ILinkedItemPiece.PieceValue
+        Get
+            Return _pieceValue
+        End Get
+        Set(value As String)
+            _pieceValue = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Read on every call, so the creator is whoever is running now, not who made the piece.
+    ''' </summary>
+    Public ReadOnly Property Creator As String Implements DMInterfaces.ICreatorAwareContent.Creator
+        Get
+            Return DMUtilities.Globals.CurrentEnvironmentUserName
+        End Get
+    End Property
+
+    Public Property PieceStart As Integer Implements DMInterfaces.ILinkedItemPiece.PieceStart
+        Get
+            Return _pieceStart
+        End Get
+        Set(value As Integer)
+            _pieceStart = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The linked item itself serves as the comment controller.
+    ''' </summary>
+    Public ReadOnly Property CommentController As DMInterfaces.ICommentController Implements DMInterfaces.ILinkedItemPiece.CommentController
+        Get
+            Return LinkedItem
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A negative current value widens the piece one character left to take in its preceding
+    ''' operator. Example: StartPos 5, operator "-", piece "3" gives start 4 and value "-3".
+    ''' </summary>
+    Private Sub ParseFormulaPiece(formulaPiece As GaldaTro.iFormula.FmlaPiece, vLinkedPart As iLinkedPart)
+        ' CurrentValue must not be Nothing, or ToString throws.
+        If vLinkedPart.CurrentValue.ToString.StartsWith("-") Then 'When using refresh current, the current value replace comes here to handle pieces including minus sign
+            _pieceStart = formulaPiece.StartPos - 1
+            _pieceValue = formulaPiece.PrecedingOperator & formulaPiece.ThePiece
+        Else
+            _pieceStart = formulaPiece.StartPos
+            _pieceValue = formulaPiece.ThePiece
+        End If
+    End Sub
+
+End Class

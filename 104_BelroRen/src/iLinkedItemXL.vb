@@ -1,0 +1,46 @@
+Imports System.Reflection
+Imports BelroRen.mdlGeneral
+Imports DMInterfaces
+Imports Microsoft.Office.Interop
+Imports EvtaTra.Utilities.Logger
+Partial Public Class iLinkedItemXL : Implements IExcelCellInfo
+  Public DMWksName As String
+  Public DMRangeName As String
+  Private gRange As Excel.Range
+  Private gParsedFmla As String
+  Public ReadOnly Property ExternalAddress As String Implements IExcelCellInfo.ExternalAddress
+    Get
+      ' External:=True includes the workbook and sheet names, for example [Book1.xlsx]Sheet1!$A$1,
+      ' instead of just $A$1.
+      Return XLRange.Address(, , Excel.XlReferenceStyle.xlA1, True, Missing.Value)
+    End Get
+  End Property
+  Public ReadOnly Property Range As Object Implements IExcelCellInfo.Range
+    Get
+      Return XLRange
+    End Get
+  End Property
+
+  Public Function IsInRange(ByVal vRange As Object) As Boolean Implements IExcelCellInfo.IsInRange
+    Try
+      ' TryCast gives Nothing when vRange is not an Excel.Range. Any error is logged and reported
+      ' as not in range.
+      Return mDOM.oDMXLLib.iRange(False).InRange(XLRange, TryCast(vRange, Excel.Range))
+
+    Catch ex As Exception
+      LogError(ex)
+      Return False
+    End Try
+  End Function
+
+  Public Sub AutoColorCellIfAutoColorOnEntry() Implements IExcelCellInfo.AutoColorCellIfAutoColorOnEntry
+    Try
+      ' Cells are coloured only while auto-colour is switched on.
+      If mDOM.oDMXLLib.iAutoColor(False).AutoColorOn Then
+        mDOM.oDMXLLib.iAutoColor(False).AutoColorOnEntry(Me.Range)
+      End If
+    Catch ex As Exception
+      LogError(ex)
+    End Try
+  End Sub
+End Class

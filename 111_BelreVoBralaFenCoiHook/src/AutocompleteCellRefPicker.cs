@@ -1,0 +1,14 @@
+using BelreVo.Interop.Browser;
+using BelreVo.Utilities.Office.CellRefPicker;
+
+namespace BelreVo.BralaFen.CoiHook
+{
+    /// <summary>
+    /// Cell reference picker used by the typeahead; when every cell is selected it returns the
+    /// active cell instead of the whole sheet.
+    /// </summary>
+    internal class AutocompleteCellRefPicker : DefaultCellRefPickerForm
+    {
+        protected override bool ShouldReturnActiveCellWhenAllCellsAreSelected => true;
+    }
+}

@@ -1,0 +1,63 @@
+using BelreVo.Utilities.Atlas;
+using System;
+
+namespace BelreVo.BralaFen.CoiHook
+{
+    /// <summary>
+    /// Parses the height and width sent by the page; both must be positive numbers. Example:
+    /// ["300", "420.5"] gives Height 300 and Width 420.5.
+    /// </summary>
+    public class WindowResizeData
+    {
+        public readonly double Height;
+        public readonly double Width;
+
+        public WindowResizeData(Array resizeArguments)
+        {
+            ValidateArguments(resizeArguments);
+            var heightInString = resizeArguments.GetValue(0).ToString();
+            var widthInString = resizeArguments.GetValue(1).ToString();
+
+            // double.TryParse uses the current culture, so the decimal separator the page sends
+            // has to match it.
+            if (!double.TryParse(heightInString, out Height))
+            {
+                throw new InvalidBrowserDataException($"Unable to parse {heightInString} to double for the new Height of the window");
+            }
+
+            if (!double.TryParse(widthInString, out Width))
+            {
+                throw new InvalidBrowserDataException($"Unable to parse {widthInString} to double for the new Width of the window");
+            }
+
+            if (Height <= 0)
+            {
+                throw new InvalidBrowserDataException($"Height cannot be less than or equal to zero. Height received is: {Height}");
+            }
+
+            if (Width <= 0)
+            {
+                throw new InvalidBrowserDataException($"Width cannot be less than or equal to zero. Width received is: {Width}");
+            }
+        }
+
+        private void ValidateArguments(Array arguments)
+        {
+            if (arguments == null)
+            {
+                throw new ArgumentNullException("arguments");
+            }
+
+            // Exactly two arguments, in the order height then width.
+            if (arguments.Length != 2)
+            {
+                throw new InvalidBrowserDataException($"Incorrect number of arguments passed by the browser callback. Expected 2, received {arguments.Length}");
+            }
+
+            if (arguments.GetValue(0) == null || arguments.GetValue(1) == null)
+            {
+                throw new InvalidBrowserDataException("One or both of the arguments passed by the browser callback are null");
+            }
+        }
+    }
+}

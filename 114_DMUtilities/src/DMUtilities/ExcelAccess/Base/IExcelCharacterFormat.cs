@@ -1,0 +1,11 @@
+namespace DMUtilities.ExcelAccess.Base
+{
+  /// <summary>
+  /// Text holds only the characters of the selected run, and Font describes that run alone.
+  /// </summary>
+  public interface IExcelCharacterFormat
+  {
+    string Text { get; }
+    IExcelFontFormat Font { get; }
+  }
+}

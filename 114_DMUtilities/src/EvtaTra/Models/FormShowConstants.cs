@@ -1,0 +1,13 @@
+namespace EvtaTra.Models
+{
+    /// <summary>
+    /// Ways a form can be shown; the numbers are kept explicit.
+    /// </summary>
+    public enum FormShowConstants
+    {
+        Modeless = 0,
+        Modal = 1,
+        VariableOwnerModal = 2,
+        NonBlockingModal = 3
+    }
+}

@@ -1,0 +1,9 @@
+namespace EvtaTra
+{
+    public class ProductBase : DisposableBase
+    {
+        public virtual void OnInstantiate() { }
+        protected override void OnDispose() { }
+
+    }
+}
