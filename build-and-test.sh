@@ -1,0 +1,37 @@
+#!/usr/bin/env bash
+# Builds the whole program (Program.sln) and runs every test project under Mono.
+# The last line is "N passed, N failed" for the whole run; the exit code is 0 only when all pass.
+set -uo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+dotnet build Program.sln -nologo -v q -clp:ErrorsOnly -p:Configuration=Debug || { echo "build failed"; exit 1; }
+
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+
+# Windows of WinForms tests open on a virtual display.
+if [ -z "${DISPLAY:-}" ] && command -v Xvfb >/dev/null; then
+  Xvfb :97 -screen 0 1280x1024x24 >/dev/null 2>&1 &
+  xvfb=$!
+  trap 'kill $xvfb 2>/dev/null' EXIT
+  export DISPLAY=:97
+fi
+
+passed=0; failed=0
+for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
+  [ -e "$dll" ] || continue
+  out=$(timeout 900 mono "$runner" "$dll" -nologo -noshadow -parallel none 2>&1)
+  echo "$out" | grep -E '^\s*\[FAIL\]|^\s+(Assert|Expected|Actual|at )|Total:' | head -200
+  line=$(echo "$out" | grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' | tail -1)
+  if [ -z "$line" ]; then
+    echo "$dll: the runner gave no result"; echo "$out" | tail -20
+    failed=$((failed + 1)); continue
+  fi
+  t=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
+  e=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
+  f=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/')
+  s=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
+  passed=$((passed + t - f - s)); failed=$((failed + f + e))
+done
+echo "$passed passed, $failed failed"
+[ "$failed" -eq 0 ]
