@@ -63,7 +63,7 @@ namespace BelreVo.Utilities.Atlas
             }
             finally
             {
-                Marshal.ReleaseComObject(atlasOfficeService);
+                if (Marshal.IsComObject(atlasOfficeService)) Marshal.ReleaseComObject(atlasOfficeService);
             }
         }
 

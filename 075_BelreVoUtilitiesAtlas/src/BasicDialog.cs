@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Threading;
 using System.Windows.Forms;
-using BelreVo.Interop.AtlasLogging.Extensions;
 
 namespace BelreVo.Utilities.Atlas
 {

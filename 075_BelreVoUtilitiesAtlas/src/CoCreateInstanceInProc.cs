@@ -13,14 +13,24 @@ namespace BelreVo.Utilities.Atlas
 
 	    /// <summary>
 	    /// Creates the COM class in-process only and returns a runtime callable wrapper; the caller
-	    /// must release it with ReleaseComObject.
+	    /// must release it with ReleaseComObject. Where the process has no COM runtime (ole32), the
+	    /// program's own class of that id, beside the interface, is made directly: no COM object.
 	    /// </summary>
 	    public static T Create<T>(Guid clsid)
 	    {
 	        var iid = typeof(T).GUID;
 	        var curPtr = IntPtr.Zero;
+	        int hresult;
+	        try
+	        {
+	            hresult = CoCreateInstance(ref clsid, IntPtr.Zero, CLSCTX_INPROC_SERVER, ref iid, out curPtr);
+	        }
+	        catch (DllNotFoundException)
+	        {
+	            return (T)Activator.CreateInstance(Array.Find(typeof(T).Assembly.GetTypes(), t => t.IsClass && t.GUID == clsid));
+	        }
 	        // A failing HRESULT throws before any pointer needs releasing.
-	        Marshal.ThrowExceptionForHR(CoCreateInstance(ref clsid, IntPtr.Zero, CLSCTX_INPROC_SERVER, ref iid, out curPtr));
+	        Marshal.ThrowExceptionForHR(hresult);
 	        try
 	        {
 	            return (T)Marshal.GetObjectForIUnknown(curPtr);

@@ -10,14 +10,14 @@ namespace BelreVo.Utilities.Atlas
             uint acceptBtnIdxArg, uint cancelBtnIdxArg, bool useHyperlinkedText)
         {
             var btnLabelAsStrings = btnLabel.OfType<object>().Select(o => o.ToString()).ToArray();
-            return CustomDialog.ShowDialog(caption, message, btnLabelAsStrings, iconType, acceptBtnIdxArg, cancelBtnIdxArg, useHyperlinkedText);
+            return CustomDialog.ShowDialog(caption, message, btnLabelAsStrings, (IconType)iconType, acceptBtnIdxArg, cancelBtnIdxArg, useHyperlinkedText);
         }
 
         public uint ShowDialogWithCheckBox(string caption, string message, System.Array btnLabel, ICON_TYPE iconType,
             uint acceptBtnIdxArg, uint cancelBtnIdxArg, string checkBoxMessage, out bool isCheckBoxChecked)
         {
             var btnLabelAsStrings = btnLabel.OfType<object>().Select(o => o.ToString()).ToArray();
-            var customDialog = CustomDialog.ShowDialogWithChkBox(caption, message, btnLabelAsStrings, iconType, acceptBtnIdxArg, cancelBtnIdxArg, checkBoxMessage);
+            var customDialog = CustomDialog.ShowDialogWithChkBox(caption, message, btnLabelAsStrings, (IconType)iconType, acceptBtnIdxArg, cancelBtnIdxArg, checkBoxMessage);
 
             isCheckBoxChecked = customDialog.IsCheckBoxChecked;
             return customDialog.BtnClickResult;
@@ -35,7 +35,7 @@ namespace BelreVo.Utilities.Atlas
             if (RegistryHelper.GetRegistryIntSetting(regKeyPath, regValueName) != compareValue)
             {
                 var btnLabelAsStrings = btnLabel.OfType<object>().Select(o => o.ToString()).ToArray();
-                var customDialog = CustomDialog.ShowDialogWithChkBox(caption, message, btnLabelAsStrings, iconType, acceptBtnIdxArg, cancelBtnIdxArg, checkBoxMessage);
+                var customDialog = CustomDialog.ShowDialogWithChkBox(caption, message, btnLabelAsStrings, (IconType)iconType, acceptBtnIdxArg, cancelBtnIdxArg, checkBoxMessage);
 
                 if (customDialog.IsCheckBoxChecked)
                 {

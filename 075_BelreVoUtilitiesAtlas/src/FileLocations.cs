@@ -40,7 +40,7 @@ namespace BelreVo.Utilities.Atlas
             }
             finally
             {
-                if (fdsSettings != null)
+                if (fdsSettings != null && Marshal.IsComObject(fdsSettings))
                     Marshal.ReleaseComObject(fdsSettings);
             }
         }

@@ -17,7 +17,7 @@ namespace BelreVo.Utilities.Atlas
 				RegistryHelper.SetRegistryBoolSetting(_registryPath, _settingName, value);
 
 				// Update lazy object to newly written value
-				_setting = new Lazy<bool>(() => value, LazyThreadSafetyMode.None);
+				_setting = new System.Lazy<bool>(() => value, LazyThreadSafetyMode.None);
 			}
 		}
 
@@ -27,11 +27,11 @@ namespace BelreVo.Utilities.Atlas
 			_settingName = settingName;
 			// No synchronization is used for the first read. The value is read from storage once,
 			// then cached.
-			_setting = new Lazy<bool>(() => RegistryHelper.GetRegistryBoolSetting(
+			_setting = new System.Lazy<bool>(() => RegistryHelper.GetRegistryBoolSetting(
 				registryPath, settingName, defaultVal), LazyThreadSafetyMode.None);
 		}
 
-		private Lazy<bool> _setting;
+		private System.Lazy<bool> _setting;
 		private readonly string _registryPath;
 		private readonly string _settingName;
 	}

@@ -178,15 +178,15 @@ namespace BelreVo.Utilities.Atlas
 		/// Static method for logging exceptions from everywhere.
 		/// </summary>
 		[MethodImpl(MethodImplOptions.NoInlining)]
-		public void Write(AtlasLoggingLevel atlasLevel, string message, Exception exception, int callDepthOffset = 0,
-			string callerFile = null, int callerLine = 0, string callerMember = null)
+		public void Write(AtlasLoggingLevel atlasLevel, string message, Exception exception = null, int callDepthOffset = 0,
+			string callerFile = null, int lineNo = 0, string callerMemberName = null)
 		{
 			// Caller line and file attributes describe the direct caller. When an offset points
 			// further up the stack they would not match, so line and file are left for the
 			// exception or the stack to supply.
-			bool isLineFromCaller = callerLine > 0 && callDepthOffset == 0;
+			bool isLineFromCaller = lineNo > 0 && callDepthOffset == 0;
 
-			int lineNumber = isLineFromCaller ? callerLine : 0;
+			int lineNumber = isLineFromCaller ? lineNo : 0;
 			string fileName = isLineFromCaller
 				? // Our best bet for an appropriate filename is to use the caller's file path. To support the 
 					// CallerFilePath attribute, do not accept a filename that came from elsewhere.

@@ -1,4 +1,3 @@
-using Atlas.Logging.Manager;
 using System;
 using System.Diagnostics;
 

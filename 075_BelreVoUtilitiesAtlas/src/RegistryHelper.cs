@@ -61,7 +61,7 @@ namespace BelreVo.Utilities.Atlas
 				if (settings != null)
 				{
 					settings.close();
-					Marshal.ReleaseComObject(settings);
+					if (Marshal.IsComObject(settings)) Marshal.ReleaseComObject(settings);
 				}
 			}
 		}
@@ -90,7 +90,7 @@ namespace BelreVo.Utilities.Atlas
 				if (settings != null)
 				{
 					settings.close();
-					Marshal.ReleaseComObject(settings);
+					if (Marshal.IsComObject(settings)) Marshal.ReleaseComObject(settings);
 				}
 			}
 		}
@@ -122,7 +122,7 @@ namespace BelreVo.Utilities.Atlas
 				if (settings != null)
 				{
 					settings.close();
-					Marshal.ReleaseComObject(settings);
+					if (Marshal.IsComObject(settings)) Marshal.ReleaseComObject(settings);
 				}
 			}
 		}
@@ -199,7 +199,7 @@ namespace BelreVo.Utilities.Atlas
 				if (settings != null)
 				{
 					settings.close();
-					Marshal.ReleaseComObject(settings);
+					if (Marshal.IsComObject(settings)) Marshal.ReleaseComObject(settings);
 				}
 			}
 		}
@@ -269,7 +269,7 @@ namespace BelreVo.Utilities.Atlas
 				if (settings != null)
 				{
 					settings.close();
-					Marshal.ReleaseComObject(settings);
+					if (Marshal.IsComObject(settings)) Marshal.ReleaseComObject(settings);
 				}
 			}
 
@@ -309,7 +309,7 @@ namespace BelreVo.Utilities.Atlas
 				if (settings != null)
 				{
 					settings.close();
-					Marshal.ReleaseComObject(settings);
+					if (Marshal.IsComObject(settings)) Marshal.ReleaseComObject(settings);
 				}
 			}
 

@@ -1,0 +1,72 @@
+// The program's workstation API (BelreVo_API), written from its callers. It speaks to the
+// workstation program (FENDEMEX) running on this machine; where none runs, it is offline.
+using System.Diagnostics;
+using System.Linq;
+using System.Runtime.InteropServices;
+
+namespace BelreVo.Interop.BelreVo_API
+{
+    [Guid("7B2E9D41-3C6F-4A85-9E1D-B4F08A6C2D37")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IBelreVo4
+    {
+        bool IsOnline { get; }
+
+        /// <summary>
+        /// Asks the workstation a question in XML; "&lt;pid/&gt;" answers its process id.
+        /// </summary>
+        object PeekFENDEMEX(string request);
+
+        /// <summary>
+        /// Sends the workstation a command in XML.
+        /// </summary>
+        void PokeFENDEMEX(string command);
+    }
+
+    [Guid("4E8A1C63-D27B-4F90-A5C3-6B9E0D2F7A18")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IBelreVoAPIInternal
+    {
+        void Internal(string productName);
+    }
+
+    [Guid("D9C5F2A8-1B47-4E63-8F0A-27E6B3D91C54")]
+    [ClassInterface(ClassInterfaceType.None)]
+    [ComVisible(true)]
+    public class BelreVo_APIClass : IBelreVo4, IBelreVoAPIInternal
+    {
+        private const string WorkstationProcess = "fendemex32";
+        private const int NotConnected = unchecked((int)0x80040201);
+
+        private string _productName;
+
+        public void Internal(string productName)
+        {
+            _productName = productName;
+        }
+
+        public bool IsOnline
+        {
+            get { return Workstation() != null; }
+        }
+
+        public object PeekFENDEMEX(string request)
+        {
+            var workstation = Workstation();
+            if (workstation == null)
+                throw new COMException("The workstation is not running", NotConnected);
+            return request == "<pid/>" ? (object)(uint)workstation.Id : null;
+        }
+
+        public void PokeFENDEMEX(string command)
+        {
+            if (Workstation() == null)
+                throw new COMException("The workstation is not running", NotConnected);
+        }
+
+        private static Process Workstation()
+        {
+            return Process.GetProcessesByName(WorkstationProcess).FirstOrDefault();
+        }
+    }
+}

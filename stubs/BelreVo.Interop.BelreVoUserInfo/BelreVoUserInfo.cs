@@ -1,0 +1,49 @@
+// Stand-in for the maker's sign-in and user information service (BelreVoUserInfo), which this
+// program cannot reach. Nobody is signed in: a test's own call to StandInSignIn.SignIn sets a user.
+using System.Runtime.InteropServices;
+
+namespace BelreVo.Interop.BelreVoUserInfo
+{
+    /// <summary>
+    /// The signed-in user of the stand-in. Only a test's own call signs in.
+    /// </summary>
+    public static class StandInSignIn
+    {
+        public static string UserName { get; private set; }
+        public static string Serial { get; private set; }
+        public static bool IsSignedIn => UserName != null;
+
+        public static void SignIn(string userName, string serial)
+        {
+            UserName = userName;
+            Serial = serial;
+        }
+
+        public static void SignOut()
+        {
+            UserName = null;
+            Serial = null;
+        }
+    }
+
+    [Guid("1C7E4B92-5A3D-4F06-B8E2-9D0F6A3C7E15")]
+    [ClassInterface(ClassInterfaceType.None)]
+    [ComVisible(true)]
+    public class BelreVoUserInfoClass
+    {
+        /// <summary>
+        /// The user whose data is shown; the stand-in never shows another user's data.
+        /// </summary>
+        public void EffectiveUserInfo(out string userName, out string serial, out bool morphed)
+        {
+            ActualUserInfo(out userName, out serial);
+            morphed = false;
+        }
+
+        public void ActualUserInfo(out string userName, out string serial)
+        {
+            userName = StandInSignIn.UserName;
+            serial = StandInSignIn.Serial;
+        }
+    }
+}

@@ -1,0 +1,60 @@
+// Stand-in for the maker's data services (DataService): the types its callers use.
+using System.Runtime.InteropServices;
+
+namespace BelreVo.Interop.DataService
+{
+    public enum ParameterType_t
+    {
+        SERIAL_PARAM = 1,
+    }
+
+    [Guid("F3B81E6C-2D49-4A7F-9C05-8E1A6D4B3F72")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IRequest
+    {
+        void SetAllowResync(bool allowResync);
+        void SetRawParameters(ParameterType_t type, string parameters);
+        void SetHeader(string name, string value);
+    }
+
+    [Guid("6D0A4C27-8B5E-4F13-A9D6-1C7F3E8B2A40")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IResponse
+    {
+        int StatusCode { get; }
+        string StatusText { get; }
+        string DataAsString { get; }
+        string GetHeaderValue(string name);
+        bool RequestSucceeded();
+    }
+
+    [Guid("B7E24F90-3A6C-4D18-8E5B-0F9D2C7A4E61")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IReceiverCallback
+    {
+        void OnResponseReceived(IResponse response);
+    }
+
+    [Guid("2A5C9E13-7F4B-4D60-B1A8-D3E6F0C9B752")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IReceiver
+    {
+        void CancelRequest();
+    }
+
+    [Guid("8E1F6B34-C5A7-4290-9D3E-4B0A7C1F5D86")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IExecutor
+    {
+        IRequest CreateRequest(string serviceName, string path);
+        IResponse Execute(IRequest request);
+        IReceiver AsyncExecute(IRequest request, IReceiverCallback callback);
+    }
+
+    [ComImport]
+    [Guid("8E1F6B34-C5A7-4290-9D3E-4B0A7C1F5D86")]
+    [CoClass(typeof(ExecutorClass))]
+    public interface Executor : IExecutor
+    {
+    }
+}

@@ -1,0 +1,168 @@
+// Stand-in for the maker's data services (DataService), which this program cannot reach. A request
+// for service S and path P is answered from the file stubs/data/DataService/S/P (P empty: "index");
+// the serial parameters name the file more closely: P with "section=X" reads P/X. Every answer needs
+// a signed-in user (401 otherwise); the user administration service (ALVATECAdmin) answers the
+// signed-in user's entry of ALVATECAdmin/users.json, under the key USER-SERIAL.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Runtime.InteropServices;
+using System.Threading;
+using BelreVo.Interop.BelreVoUserInfo;
+
+namespace BelreVo.Interop.DataService
+{
+    [Guid("C0D93A57-4E1B-4F82-A6C9-7B2E5D8F1A30")]
+    [ClassInterface(ClassInterfaceType.None)]
+    [ComVisible(true)]
+    public class ExecutorClass : Executor
+    {
+        public IRequest CreateRequest(string serviceName, string path)
+        {
+            return new Request(serviceName, path);
+        }
+
+        public IResponse Execute(IRequest request)
+        {
+            return Answer((Request)request);
+        }
+
+        public IReceiver AsyncExecute(IRequest request, IReceiverCallback callback)
+        {
+            var receiver = new Receiver();
+            ThreadPool.QueueUserWorkItem(_ =>
+            {
+                var response = Answer((Request)request);
+                if (!receiver.Cancelled)
+                    callback.OnResponseReceived(response);
+            });
+            return receiver;
+        }
+
+        private static Response Answer(Request request)
+        {
+            if (!StandInSignIn.IsSignedIn)
+                return new Response(401, "Unauthorized", string.Empty);
+
+            if (request.ServiceName == "ALVATECAdmin")
+                return UserAdministration();
+
+            var file = Path.Combine(DataDirectory, request.ServiceName, string.IsNullOrEmpty(request.Path) ? "index" : request.Path);
+            string section;
+            if (request.Parameters.TryGetValue("section", out section))
+                file = Path.Combine(file, section);
+            return File.Exists(file)
+                ? new Response(200, "OK", File.ReadAllText(file))
+                : new Response(404, "Not Found", string.Empty);
+        }
+
+        private static Response UserAdministration()
+        {
+            var users = Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(Path.Combine(DataDirectory, "ALVATECAdmin", "users.json")));
+            var key = StandInSignIn.UserName + "-" + StandInSignIn.Serial;
+            var entry = users[key];
+            if (entry == null)
+                return new Response(404, "Not Found", string.Empty);
+            return new Response(200, "OK", new Newtonsoft.Json.Linq.JObject { { key, entry } }.ToString(Newtonsoft.Json.Formatting.None));
+        }
+
+        /// <summary>
+        /// BELREVO_STUB_DATA names the data folder, else the first stubs/data above the running program.
+        /// </summary>
+        private static string DataDirectory
+        {
+            get
+            {
+                var root = Environment.GetEnvironmentVariable("BELREVO_STUB_DATA");
+                for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); string.IsNullOrEmpty(root) && dir != null; dir = dir.Parent)
+                {
+                    var candidate = Path.Combine(dir.FullName, "stubs", "data");
+                    if (Directory.Exists(candidate))
+                        root = candidate;
+                }
+                return Path.Combine(root ?? string.Empty, "DataService");
+            }
+        }
+
+        private class Request : IRequest
+        {
+            public readonly string ServiceName;
+            public readonly string Path;
+            public readonly Dictionary<string, string> Parameters = new Dictionary<string, string>();
+            public readonly Dictionary<string, string> Headers = new Dictionary<string, string>();
+
+            public Request(string serviceName, string path)
+            {
+                ServiceName = serviceName;
+                Path = path;
+            }
+
+            public void SetAllowResync(bool allowResync)
+            {
+            }
+
+            public void SetRawParameters(ParameterType_t type, string parameters)
+            {
+                foreach (var pair in parameters.Split('&').Where(p => p.Length > 0))
+                {
+                    var at = pair.IndexOf('=');
+                    Parameters[at < 0 ? pair : pair.Substring(0, at)] = at < 0 ? string.Empty : Uri.UnescapeDataString(pair.Substring(at + 1));
+                }
+            }
+
+            public void SetHeader(string name, string value)
+            {
+                Headers[name] = value;
+            }
+        }
+
+        private class Response : IResponse
+        {
+            public Response(int statusCode, string statusText, string data)
+            {
+                StatusCode = statusCode;
+                StatusText = statusText;
+                DataAsString = data;
+            }
+
+            public int StatusCode { get; }
+            public string StatusText { get; }
+            public string DataAsString { get; }
+
+            public string GetHeaderValue(string name)
+            {
+                return null;
+            }
+
+            public bool RequestSucceeded()
+            {
+                return StatusCode == 200;
+            }
+        }
+
+        private class Receiver : IReceiver
+        {
+            public volatile bool Cancelled;
+
+            public void CancelRequest()
+            {
+                Cancelled = true;
+            }
+        }
+    }
+
+    [Guid("5B8D2F41-9E6A-4C37-B0D5-3A1F7E4C8B29")]
+    [ClassInterface(ClassInterfaceType.None)]
+    [ComVisible(true)]
+    public class AuthDialogClass
+    {
+        /// <summary>
+        /// The stand-in shows no sign-in dialog: it answers whether someone is signed in.
+        /// </summary>
+        public bool LogOn()
+        {
+            return StandInSignIn.IsSignedIn;
+        }
+    }
+}
