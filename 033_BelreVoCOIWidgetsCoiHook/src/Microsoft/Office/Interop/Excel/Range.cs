@@ -6,9 +6,9 @@ namespace Microsoft.Office.Interop.Excel
     [
         System.Runtime.InteropServices.ComImport(),
         System.Runtime.InteropServices.Guid("00020846-0000-0000-C000-000000000046"),
-        System.Runtime.InteropServices.InterfaceType(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch), System.Reflection.DefaultMember("_Default")
+        System.Runtime.InteropServices.InterfaceType(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)
     ]
-    public interface Range : System.Collections.IEnumerable
+    public partial interface Range : System.Collections.IEnumerable
     {
         #region DispID: 258
         /// <summary>

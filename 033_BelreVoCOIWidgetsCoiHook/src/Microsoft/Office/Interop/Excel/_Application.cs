@@ -6,7 +6,7 @@ namespace Microsoft.Office.Interop.Excel
     [System.Runtime.InteropServices.ComImportAttribute()]
     [System.Runtime.InteropServices.GuidAttribute("000208D5-0000-0000-C000-000000000046")]
     [System.Reflection.DefaultMemberAttribute("_Default")]
-    public interface _Application
+    public partial interface _Application
     {
         #region MethodID : 308
         /// <summary>

@@ -6,7 +6,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     [System.Runtime.InteropServices.ComImportAttribute()]
     [System.Runtime.InteropServices.GuidAttribute("91493442-5A91-11CF-8700-00AA0060263B")]
     [System.Reflection.DefaultMemberAttribute("Name")]
-    public interface _Application
+    public partial interface _Application
     {
         #region MethodID : 0
         /// <summary>

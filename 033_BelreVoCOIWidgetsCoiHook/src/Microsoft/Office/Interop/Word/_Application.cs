@@ -6,7 +6,7 @@ namespace Microsoft.Office.Interop.Word
     [System.Runtime.InteropServices.ComImportAttribute()]
     [System.Runtime.InteropServices.GuidAttribute("00020970-0000-0000-C000-000000000046")]
     [System.Reflection.DefaultMemberAttribute("Name")]
-    public interface _Application
+    public partial interface _Application
     {
         #region MethodID : 0
         /// <summary>

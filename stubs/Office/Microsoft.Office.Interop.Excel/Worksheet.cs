@@ -1,0 +1,140 @@
+// Stands in for Office (Excel): a worksheet, its cells and selection, and the class behind it.
+using System;
+using System.Collections.Generic;
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Office.Interop.Excel
+{
+    [ComImport, Guid("DB44140D-A9DA-4B30-A8BA-1DBEE40348DE")]
+    public interface _Worksheet
+    {
+        string Name { get; set; }
+
+        /// <summary>The sheet's 1-based position in its workbook.</summary>
+        int Index { get; }
+
+        dynamic Parent { get; }
+        Application Application { get; }
+        RangeIndexer Range { get; }
+        Range Cells { get; }
+        Range Rows { get; }
+        Range Columns { get; }
+        Names Names { get; }
+        void Activate();
+    }
+
+    [ComImport, Guid("7DC4450D-997F-4515-9E5B-6DDB40CDBE49")]
+    public interface Worksheet : _Worksheet
+    {
+    }
+
+    public class WorksheetClass : Worksheet
+    {
+        internal readonly WorkbookClass Book;
+        private readonly Dictionary<long, Cell> _cells = new Dictionary<long, Cell>();
+        private string _name;
+
+        internal WorksheetClass(WorkbookClass book, string name)
+        {
+            Book = book;
+            _name = name;
+            SelectedRange = ActiveCellRange = new RangeClass(this, 1, 1, 1, 1);
+        }
+
+        internal RangeClass SelectedRange { get; private set; }
+        internal RangeClass ActiveCellRange { get; private set; }
+
+        public string Name
+        {
+            get => _name;
+            set
+            {
+                if (string.IsNullOrEmpty(value) || value.Length > 31 || value.IndexOfAny(new[] { ':', '\\', '/', '?', '*', '[', ']' }) >= 0)
+                    throw A1.Error("That name isn't valid for a sheet.");
+                if (Book.FindSheet(value) is WorksheetClass other && other != this)
+                    throw A1.Error("Another sheet is named " + value + ".");
+                _name = value;
+            }
+        }
+
+        public int Index => Book.SheetList.IndexOf(this) + 1;
+        public dynamic Parent => Book;
+        public Application Application => Book.App;
+        public RangeIndexer Range => new RangeIndexer((cell1, cell2) => Resolve(cell1, cell2, null));
+        public Range Cells => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns);
+        public Range Rows => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns, RangeUnit.Rows);
+        public Range Columns => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns, RangeUnit.Columns);
+        public Names Names => new NamesClass(Book, this);
+
+        public void Activate()
+        {
+            Book.Activate();
+            Book.ActivateSheet(this);
+        }
+
+        /// <summary>The cell as it stands, empty where nothing was entered.</summary>
+        internal Cell Peek(int row, int column)
+        {
+            return _cells.TryGetValue(Key(row, column), out Cell cell) ? cell : Cell.Empty;
+        }
+
+        /// <summary>The cell to write to.</summary>
+        internal Cell WritableCell(int row, int column)
+        {
+            long key = Key(row, column);
+            if (!_cells.TryGetValue(key, out Cell cell))
+                _cells[key] = cell = new Cell();
+            return cell;
+        }
+
+        private static long Key(int row, int column) => (long)row * (A1.MaxColumns + 1) + column;
+
+        internal void Select(RangeClass selection, RangeClass activeCell)
+        {
+            if (Book.App.ActiveBook != Book || Book.ActiveSheetObject != this)
+                throw A1.Error("Select method of Range class failed: the sheet isn't active.");
+            bool changed = selection.Row1 != SelectedRange.Row1 || selection.Column1 != SelectedRange.Column1 ||
+                           selection.Row2 != SelectedRange.Row2 || selection.Column2 != SelectedRange.Column2;
+            SelectedRange = selection;
+            ActiveCellRange = new RangeClass(this, activeCell.Row1, activeCell.Column1, activeCell.Row1, activeCell.Column1);
+            if (changed)
+                Book.App.OnSheetSelectionChange(this, selection);
+        }
+
+        /// <summary>
+        /// Range[Cell1, Cell2]: an address ("B2", "A1:C3", "Sheet2!A1"), a defined name or a range; with
+        /// Cell2 the area that spans both. An address without a sheet counts from origin's top-left cell.
+        /// </summary>
+        internal Range Resolve(object cell1, object cell2, RangeClass origin)
+        {
+            RangeClass first = Area(cell1, origin), second = A1.Given(cell2) == null ? first : Area(cell2, origin);
+            if (first.Sheet != second.Sheet)
+                throw A1.Error("The two cells are on different sheets.");
+            return new RangeClass(first.Sheet, Math.Min(first.Row1, second.Row1), Math.Min(first.Column1, second.Column1),
+                                  Math.Max(first.Row2, second.Row2), Math.Max(first.Column2, second.Column2));
+        }
+
+        private RangeClass Area(object cell, RangeClass origin)
+        {
+            if (cell is RangeClass range)
+                return range;
+            string reference = Convert.ToString(A1.Given(cell)) ?? "";
+            string area = A1.SplitSheet(reference, out string sheetName);
+            WorksheetClass sheet = this;
+            if (sheetName != null)
+            {
+                sheet = Book.FindSheet(sheetName) ?? throw A1.Error("No sheet " + sheetName + ".");
+                origin = null;
+            }
+            if (A1.TryParseArea(area, out int row1, out int column1, out int row2, out int column2))
+            {
+                int rows = origin == null ? 0 : origin.Row1 - 1, columns = origin == null ? 0 : origin.Column1 - 1;
+                return new RangeClass(sheet, row1 + rows, column1 + columns, row2 + rows, column2 + columns);
+            }
+            NameClass name = Book.FindName(reference, this);
+            if (name != null)
+                return (RangeClass)name.RefersToRange;
+            throw A1.Error("Method 'Range' failed: no range " + reference + ".");
+        }
+    }
+}

@@ -1,0 +1,34 @@
+// Stands in for Office (Outlook): the application's explorer windows, and the class behind it.
+using System.Collections;
+using System.Collections.Generic;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Office.Interop.Outlook
+{
+    [ComImport, Guid("277E19A8-DBCE-463A-A05B-E39FCA0A3DE2")]
+    public interface Explorers : IEnumerable
+    {
+        int Count { get; }
+
+        [IndexerName("_Default")]
+        Explorer this[object Index] { get; }
+    }
+
+    public class ExplorersClass : Explorers
+    {
+        internal readonly List<ExplorerClass> List = new List<ExplorerClass>();
+
+        public int Count => List.Count;
+
+        [IndexerName("_Default")]
+        public Explorer this[object Index] => Index is int position && position >= 1 && position <= Count
+            ? List[position - 1]
+            : throw new COMException("No explorer " + Index + ".");
+
+        public IEnumerator GetEnumerator()
+        {
+            return List.ToArray().GetEnumerator();
+        }
+    }
+}

@@ -1,0 +1,66 @@
+// Stands in for Office (Outlook): a mail item, and the class behind it. Sent mail goes to Sent Items:
+// there is no mail server behind the stand-in.
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Office.Interop.Outlook
+{
+    [ComImport, Guid("993B50DB-46F7-4AE3-99E9-FFF8AAA243A0")]
+    public interface _MailItem
+    {
+        OlObjectClass Class { get; }
+
+        /// <summary>Empty until the item is saved.</summary>
+        string EntryID { get; }
+
+        string Subject { get; set; }
+        string Body { get; set; }
+        string HTMLBody { get; set; }
+        string To { get; set; }
+        dynamic Parent { get; }
+        NameSpace Session { get; }
+        Inspector GetInspector { get; }
+        void Save();
+        void Send();
+        void Display([Optional] object Modal);
+        void Close(OlInspectorClose SaveMode);
+    }
+
+    [ComImport, Guid("61C196A1-E432-48DF-A457-5CDD7C2B2C54")]
+    public interface MailItem : _MailItem
+    {
+    }
+
+    public class MailItemClass : MailItem, IItem
+    {
+        internal MailItemClass(NameSpaceClass session)
+        {
+            State = new ItemState(this, session, OlDefaultFolders.olFolderDrafts);
+        }
+
+        ItemState IItem.State => State;
+        internal ItemState State { get; }
+
+        public OlObjectClass Class => OlObjectClass.olMail;
+        public string EntryID => State.EntryID;
+        public string Subject { get; set; } = "";
+        public string Body { get; set; } = "";
+        public string HTMLBody { get; set; } = "";
+        public string To { get; set; } = "";
+        public dynamic Parent => State.Folder;
+        public NameSpace Session => State.Session;
+        public Inspector GetInspector => State.GetInspector;
+        public void Save() => State.Save();
+
+        /// <summary>Sends the mail: it needs a recipient, and it closes its inspector and lands in Sent Items.</summary>
+        public void Send()
+        {
+            if (string.IsNullOrWhiteSpace(To))
+                throw new COMException("Outlook does not recognize one or more names.");
+            State.Close(OlInspectorClose.olDiscard);
+            State.MoveTo(State.Session.Default(OlDefaultFolders.olFolderSentMail));
+        }
+
+        public void Display([Optional] object Modal) => State.Display();
+        public void Close(OlInspectorClose SaveMode) => State.Close(SaveMode);
+    }
+}

@@ -1,0 +1,51 @@
+// Stands in for Office (PowerPoint): the application, and the class that `new Application()` and
+// CreateObject("PowerPoint.Application") make. The interface's first part is the copy in
+// 033_BelreVoCOIWidgetsCoiHook (Name); this part adds what the callers use.
+using System;
+using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
+
+namespace Microsoft.Office.Interop.PowerPoint
+{
+    public partial interface _Application
+    {
+        string Version { get; }
+        MsoTriState Visible { get; set; }
+        Presentations Presentations { get; }
+        Presentation ActivePresentation { get; }
+        DocumentWindow ActiveWindow { get; }
+        void Quit();
+    }
+
+    [ComImport, Guid("2EF52CBC-C16A-4C44-BED3-8843404B6C70"), CoClass(typeof(ApplicationClass))]
+    public interface Application : _Application
+    {
+    }
+
+    [ProgId("PowerPoint.Application"), ComVisible(true), ClassInterface(ClassInterfaceType.None)]
+    public class ApplicationClass : Application
+    {
+        private readonly PresentationsClass _presentations;
+
+        public ApplicationClass()
+        {
+            _presentations = new PresentationsClass(this);
+        }
+
+        internal PresentationClass Active { get; set; }
+
+        public string Name => "Microsoft PowerPoint";
+        public string Version => "16.0";
+        public MsoTriState Visible { get; set; } = MsoTriState.msoFalse;
+        public Presentations Presentations => _presentations;
+        public Presentation ActivePresentation => Active ?? throw new COMException("No presentation is open.");
+        public DocumentWindow ActiveWindow => (Active ?? throw new COMException("No presentation is open.")).Window;
+
+        /// <summary>Closes every presentation without saving.</summary>
+        public void Quit()
+        {
+            _presentations.List.Clear();
+            Active = null;
+        }
+    }
+}

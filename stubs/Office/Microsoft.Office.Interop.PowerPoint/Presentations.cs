@@ -1,0 +1,68 @@
+// Stands in for Office (PowerPoint): the application's open presentations, and the class behind it.
+using System.Collections;
+using System.Collections.Generic;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
+
+namespace Microsoft.Office.Interop.PowerPoint
+{
+    [ComImport, Guid("4714BB33-5BC9-494D-82E0-163F2FE34E7A")]
+    public interface Presentations : IEnumerable
+    {
+        int Count { get; }
+
+        /// <summary>A presentation by its 1-based position or its name.</summary>
+        [IndexerName("_Default")]
+        Presentation this[object Index] { get; }
+
+        /// <summary>A new, empty presentation, made the active one.</summary>
+        Presentation Add(MsoTriState WithWindow = MsoTriState.msoTrue);
+    }
+
+    public class PresentationsClass : Presentations
+    {
+        private readonly ApplicationClass _app;
+        internal readonly List<PresentationClass> List = new List<PresentationClass>();
+        private int _made;
+
+        internal PresentationsClass(ApplicationClass app)
+        {
+            _app = app;
+        }
+
+        public int Count => List.Count;
+
+        [IndexerName("_Default")]
+        public Presentation this[object Index]
+        {
+            get
+            {
+                PresentationClass found = Index is string name
+                    ? List.Find(p => p.Name == name)
+                    : Index is int position && position >= 1 && position <= Count ? List[position - 1] : null;
+                return found ?? throw new COMException("No presentation " + Index + ".");
+            }
+        }
+
+        public Presentation Add(MsoTriState WithWindow = MsoTriState.msoTrue)
+        {
+            var presentation = new PresentationClass(_app, "Presentation" + ++_made);
+            List.Add(presentation);
+            _app.Active = presentation;
+            return presentation;
+        }
+
+        internal void Remove(PresentationClass presentation)
+        {
+            List.Remove(presentation);
+            if (_app.Active == presentation)
+                _app.Active = List.Count > 0 ? List[List.Count - 1] : null;
+        }
+
+        public IEnumerator GetEnumerator()
+        {
+            return List.ToArray().GetEnumerator();
+        }
+    }
+}

@@ -1,0 +1,81 @@
+// Stands in for Office (PowerPoint): the shapes on a slide, and the class behind it.
+using System.Collections;
+using System.Collections.Generic;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
+
+namespace Microsoft.Office.Interop.PowerPoint
+{
+    [ComImport, Guid("809D25F5-C6AB-4139-91A7-FC8AD5CA41CA")]
+    public interface Shapes : IEnumerable
+    {
+        int Count { get; }
+
+        /// <summary>A shape by its 1-based position or its name.</summary>
+        [IndexerName("_Default")]
+        Shape this[object Index] { get; }
+
+        Shape AddTextbox(MsoTextOrientation Orientation, float Left, float Top, float Width, float Height);
+        Shape AddShape(MsoAutoShapeType Type, float Left, float Top, float Width, float Height);
+        Shape AddTable(int NumRows, int NumColumns, float Left = -1, float Top = -1, float Width = -1, float Height = -1);
+    }
+
+    public class ShapesClass : Shapes
+    {
+        internal readonly SlideClass Slide;
+        internal readonly List<ShapeClass> List = new List<ShapeClass>();
+        private int _lastId = 1;
+
+        internal ShapesClass(SlideClass slide)
+        {
+            Slide = slide;
+        }
+
+        public int Count => List.Count;
+
+        [IndexerName("_Default")]
+        public Shape this[object Index]
+        {
+            get
+            {
+                ShapeClass found = Index is string name
+                    ? List.Find(s => s.Name == name)
+                    : Index is int position && position >= 1 && position <= Count ? List[position - 1] : null;
+                return found ?? throw new COMException("No shape " + Index + ".");
+            }
+        }
+
+        public Shape AddTextbox(MsoTextOrientation Orientation, float Left, float Top, float Width, float Height)
+        {
+            return Add(MsoShapeType.msoTextBox, "TextBox", Left, Top, Width, Height, null);
+        }
+
+        public Shape AddShape(MsoAutoShapeType Type, float Left, float Top, float Width, float Height)
+        {
+            return Add(MsoShapeType.msoAutoShape, Type.ToString().Replace("msoShape", ""), Left, Top, Width, Height, null);
+        }
+
+        /// <summary>A table; left out, its place and size are PowerPoint's defaults for a 960 by 540 slide.</summary>
+        public Shape AddTable(int NumRows, int NumColumns, float Left = -1, float Top = -1, float Width = -1, float Height = -1)
+        {
+            if (NumRows < 1 || NumColumns < 1)
+                throw new COMException("A table has at least one row and one column.");
+            var table = new TableClass(NumRows, NumColumns);
+            return Add(MsoShapeType.msoTable, "Table", Left < 0 ? 80 : Left, Top < 0 ? 120 : Top, Width < 0 ? 800 : Width, Height < 0 ? 40 * NumRows : Height, table);
+        }
+
+        private Shape Add(MsoShapeType type, string kind, float left, float top, float width, float height, TableClass table)
+        {
+            int id = ++_lastId;
+            var shape = new ShapeClass(this, id, kind + " " + (id - 1), type, table) { Left = left, Top = top, Width = width, Height = height };
+            List.Add(shape);
+            return shape;
+        }
+
+        public IEnumerator GetEnumerator()
+        {
+            return List.ToArray().GetEnumerator();
+        }
+    }
+}

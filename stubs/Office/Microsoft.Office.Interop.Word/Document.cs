@@ -1,0 +1,75 @@
+// Stands in for Office (Word): a document, its text and tables, and the class behind it.
+using System;
+using System.Reflection;
+using System.Runtime.InteropServices;
+using System.Text;
+
+namespace Microsoft.Office.Interop.Word
+{
+    [ComImport, Guid("DBFA36D0-06CB-4829-9242-BC7F6BDCC7C0")]
+    public interface _Document
+    {
+        string Name { get; }
+        string FullName { get; }
+        Application Application { get; }
+
+        /// <summary>The whole text, which always ends in a paragraph mark ("\r").</summary>
+        Range Content { get; }
+
+        /// <summary>The text between two character positions; left out, the whole text.</summary>
+        Range Range([Optional] ref object Start, [Optional] ref object End);
+
+        Tables Tables { get; }
+        void Activate();
+
+        /// <summary>Closes the document; nothing is saved.</summary>
+        void Close([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
+    }
+
+    [ComImport, Guid("813B2BA3-E267-4E96-8AD7-D075E54C170B")]
+    public interface Document : _Document
+    {
+    }
+
+    public class DocumentClass : Document
+    {
+        private readonly ApplicationClass _app;
+
+        internal DocumentClass(ApplicationClass app, string name)
+        {
+            _app = app;
+            Name = name;
+            Tables = new TablesClass();
+        }
+
+        /// <summary>The document's text before its last paragraph mark; a table's cells hold their own.</summary>
+        internal readonly StringBuilder Text = new StringBuilder();
+
+        public string Name { get; }
+
+        /// <summary>A document that was never saved has no path: its full name is its name.</summary>
+        public string FullName => Name;
+
+        public Application Application => _app;
+        public Range Content => new RangeClass(Text, "\r", 0, Text.Length + 1);
+
+        public Range Range([Optional] ref object Start, [Optional] ref object End)
+        {
+            int start = Start == null || Start is Missing ? 0 : Convert.ToInt32(Start);
+            int end = End == null || End is Missing ? Text.Length + 1 : Convert.ToInt32(End);
+            return new RangeClass(Text, "\r", start, end);
+        }
+
+        public Tables Tables { get; }
+
+        public void Activate()
+        {
+            _app.Active = this;
+        }
+
+        public void Close([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument)
+        {
+            ((DocumentsClass)_app.Documents).Remove(this);
+        }
+    }
+}

@@ -1,0 +1,80 @@
+// Stands in for Office (Word): a stretch of a document's or a table cell's text, and the class behind it.
+using System;
+using System.Runtime.InteropServices;
+using System.Text;
+
+namespace Microsoft.Office.Interop.Word
+{
+    [ComImport, Guid("461F9E21-C804-4B63-98F3-1CB4D9E9155F")]
+    public interface Range
+    {
+        /// <summary>The text; set, it takes the place of the range's text, and the range spans the new text.</summary>
+        string Text { get; set; }
+
+        int Start { get; set; }
+        int End { get; set; }
+        void InsertAfter(string Text);
+        void InsertBefore(string Text);
+    }
+
+    /// <summary>
+    /// A range over a text that ends in a mark Word keeps: a document's last paragraph mark ("\r"), a
+    /// cell's end-of-cell mark ("\r\a"). Reading gives the mark; writing never removes it.
+    /// </summary>
+    public class RangeClass : Range
+    {
+        private readonly StringBuilder _content;
+        private readonly string _endMark;
+        private int _start, _end;
+
+        internal RangeClass(StringBuilder content, string endMark, int start, int end)
+        {
+            if (start < 0 || end < start || end > content.Length + endMark.Length)
+                throw new COMException("The range " + start + " to " + end + " is outside the text.");
+            _content = content;
+            _endMark = endMark;
+            _start = start;
+            _end = end;
+        }
+
+        private string All => _content + _endMark;
+
+        public string Text
+        {
+            get => All.Substring(_start, _end - _start);
+            set
+            {
+                string text = value ?? "";
+                int start = Math.Min(_start, _content.Length), end = Math.Min(_end, _content.Length);
+                _content.Remove(start, end - start).Insert(start, text);
+                _start = start;
+                _end = start + text.Length;
+            }
+        }
+
+        public int Start
+        {
+            get => _start;
+            set => _start = Math.Max(0, Math.Min(value, _end));
+        }
+
+        public int End
+        {
+            get => _end;
+            set => _end = Math.Max(_start, Math.Min(value, All.Length));
+        }
+
+        public void InsertAfter(string Text)
+        {
+            int at = Math.Min(_end, _content.Length);
+            _content.Insert(at, Text ?? "");
+            _end = at + (Text ?? "").Length;
+        }
+
+        public void InsertBefore(string Text)
+        {
+            _content.Insert(Math.Min(_start, _content.Length), Text ?? "");
+            _end += (Text ?? "").Length;
+        }
+    }
+}

@@ -1,0 +1,42 @@
+// Stands in for Office (Word): a table's rows, columns and cells, and the class behind it.
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Office.Interop.Word
+{
+    [ComImport, Guid("517835C9-9F56-4D36-8CA8-0FD586F823D8")]
+    public interface Table
+    {
+        Rows Rows { get; }
+        Columns Columns { get; }
+
+        /// <summary>The cell at a 1-based row and column.</summary>
+        Cell Cell(int Row, int Column);
+    }
+
+    public class TableClass : Table
+    {
+        private readonly CellClass[,] _cells;
+
+        internal TableClass(int position, int rows, int columns)
+        {
+            Position = position;
+            _cells = new CellClass[rows, columns];
+            for (int row = 0; row < rows; row++)
+                for (int column = 0; column < columns; column++)
+                    _cells[row, column] = new CellClass(row + 1, column + 1);
+        }
+
+        /// <summary>Where in the document's text the table was put.</summary>
+        internal int Position { get; }
+
+        public Rows Rows => new RowsClass(_cells.GetLength(0));
+        public Columns Columns => new ColumnsClass(_cells.GetLength(1));
+
+        public Cell Cell(int Row, int Column)
+        {
+            if (Row < 1 || Row > _cells.GetLength(0) || Column < 1 || Column > _cells.GetLength(1))
+                throw new COMException("The requested member of the collection does not exist: cell " + Row + ", " + Column + ".");
+            return _cells[Row - 1, Column - 1];
+        }
+    }
+}
