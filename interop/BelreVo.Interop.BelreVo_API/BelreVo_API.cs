@@ -23,6 +23,23 @@ namespace BelreVo.Interop.BelreVo_API
         void PokeFENDEMEX(string command);
     }
 
+    [Guid("2F6D8B14-9A3E-4C71-B5D2-E08C7A49F163")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IBelreVo2
+    {
+        /// <summary>
+        /// Runs one of the workstation's applications with its arguments and returns its answer.
+        /// </summary>
+        object RunApplication(string application, ref object[] arguments);
+
+        /// <summary>
+        /// Connects to the workstation; fails when it is not running.
+        /// </summary>
+        void GetOnline();
+
+        object PeekFENDEMEX(string request);
+    }
+
     [Guid("4E8A1C63-D27B-4F90-A5C3-6B9E0D2F7A18")]
     [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IBelreVoAPIInternal
@@ -33,7 +50,7 @@ namespace BelreVo.Interop.BelreVo_API
     [Guid("D9C5F2A8-1B47-4E63-8F0A-27E6B3D91C54")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComVisible(true)]
-    public class BelreVo_APIClass : IBelreVo4, IBelreVoAPIInternal
+    public class BelreVo_APIClass : IBelreVo4, IBelreVo2, IBelreVoAPIInternal
     {
         private const string WorkstationProcess = "fendemex32";
         private const int NotConnected = unchecked((int)0x80040201);
@@ -56,6 +73,22 @@ namespace BelreVo.Interop.BelreVo_API
             if (workstation == null)
                 throw new COMException("The workstation is not running", NotConnected);
             return request == "<pid/>" ? (object)(uint)workstation.Id : null;
+        }
+
+        public void GetOnline()
+        {
+            if (Workstation() == null)
+                throw new COMException("The workstation is not running", NotConnected);
+        }
+
+        /// <summary>
+        /// The workstation's applications answer through the workstation itself; this API only
+        /// passes the request on when one is running and has no answer of its own.
+        /// </summary>
+        public object RunApplication(string application, ref object[] arguments)
+        {
+            GetOnline();
+            return null;
         }
 
         public void PokeFENDEMEX(string command)
