@@ -6,6 +6,14 @@ namespace BelreVo.Interop.DataService
     public enum ParameterType_t
     {
         SERIAL_PARAM = 1,
+        FDS_PARAM_TYPE_STRING = 2,
+    }
+
+    public enum HttpMethod_t
+    {
+        kHttpMethodGet,
+        kHttpMethodPost,
+        kHttpMethodPut,
     }
 
     [Guid("F3B81E6C-2D49-4A7F-9C05-8E1A6D4B3F72")]
@@ -15,6 +23,9 @@ namespace BelreVo.Interop.DataService
         void SetAllowResync(bool allowResync);
         void SetRawParameters(ParameterType_t type, string parameters);
         void SetHeader(string name, string value);
+        void SetParameter(ParameterType_t type, string name, string value);
+        HttpMethod_t HttpMethod { get; set; }
+        byte[] Data { get; set; }
     }
 
     [Guid("6D0A4C27-8B5E-4F13-A9D6-1C7F3E8B2A40")]

@@ -2,7 +2,8 @@
 // for service S and path P is answered from the file stubs/data/DataService/S/P (P empty: "index");
 // the serial parameters name the file more closely: P with "section=X" reads P/X. Every answer needs
 // a signed-in user (401 otherwise); the user administration service (ALVATECAdmin) answers the
-// signed-in user's entry of ALVATECAdmin/users.json, under the key USER-SERIAL.
+// signed-in user's entry of ALVATECAdmin/users.json, under the key USER-SERIAL. The market data
+// services (DFSnapshot, TickHistory, TS) compute their answers from trades (MarketDataServices).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -47,6 +48,10 @@ namespace BelreVo.Interop.DataService
 
             if (request.ServiceName == "ALVATECAdmin")
                 return UserAdministration();
+
+            string answer;
+            if (MarketDataServices.TryAnswer(DataDirectory, request.ServiceName, request.Path, request.Parameters, out answer))
+                return new Response(200, "OK", answer);
 
             var file = Path.Combine(DataDirectory, request.ServiceName, string.IsNullOrEmpty(request.Path) ? "index" : request.Path);
             string section;
@@ -115,6 +120,15 @@ namespace BelreVo.Interop.DataService
             {
                 Headers[name] = value;
             }
+
+            public void SetParameter(ParameterType_t type, string name, string value)
+            {
+                Parameters[name] = value;
+            }
+
+            public HttpMethod_t HttpMethod { get; set; }
+
+            public byte[] Data { get; set; }
         }
 
         private class Response : IResponse
