@@ -11,6 +11,15 @@ namespace BelreVo.Platform.Application.ICS.Core
 	/// </summary>
 	public class ComputedProperty<T> : ObservablePropertyBase<T>
 	{
+		protected internal
+		ComputedProperty(string name, ObservableObject owner, Func<T> compute, Func<T, T, bool> equalityComparer)
+			: base(name, owner, default(T), equalityComparer)
+		{
+			Contract.Requires(compute != null);
+
+			_Compute = compute;
+		}
+
 		public T
 		Value
 		{

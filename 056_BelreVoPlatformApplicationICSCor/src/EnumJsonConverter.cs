@@ -2,7 +2,6 @@ using System;
 using Newtonsoft.Json;
 using System.Diagnostics.Contracts;
 using System.Runtime.Serialization;
-using BelreVo.Utilities.ThirdParty.Runtime;
 
 namespace BelreVo.Platform.Application.ICS.Core {
     /// <summary>

@@ -251,6 +251,34 @@ namespace BelreVo.Platform.Application.ICS.Core
             return result;
         }
 
+        KeyValuePair<K, V> IList<KeyValuePair<K, V>>.this[int index]
+        {
+            get { return base[index]; }
+            set
+            {
+                _dictionary.Remove(base[index].Key);
+                _dictionary.Add(value.Key, value.Value);
+                Replace(index, value);
+            }
+        }
+
+        void IList<KeyValuePair<K, V>>.Insert(int index, KeyValuePair<K, V> item)
+        {
+            _dictionary.Add(item.Key, item.Value);
+            Insert(index, item);
+        }
+
+        void IList<KeyValuePair<K, V>>.RemoveAt(int index)
+        {
+            _dictionary.Remove(base[index].Key);
+            RemoveAt(index);
+        }
+
+        bool ICollection<KeyValuePair<K, V>>.Remove(KeyValuePair<K, V> item)
+        {
+            return Contains(item) && Remove(item.Key);
+        }
+
         #endregion
     }
 }

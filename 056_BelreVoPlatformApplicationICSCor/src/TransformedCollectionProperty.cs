@@ -23,7 +23,7 @@ namespace BelreVo.Platform.Application.ICS.Core
         }
 
         protected internal TransformedCollectionProperty(string name, ObservableObject owner, ObservableCollectionPropertyBase<TSource> source, Func<TSource, T> transform)
-            : base(name, owner)
+            : base(name, owner, null)
         {
             Contract.Requires(source != null);
             Contract.Requires(transform != null);

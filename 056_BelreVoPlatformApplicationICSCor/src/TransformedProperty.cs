@@ -14,6 +14,17 @@ namespace BelreVo.Platform.Application.ICS.Core
         readonly ObservablePropertyBase<TSource> _Source;
         readonly Func<TSource, T> _Transform;
 
+        protected internal TransformedProperty(string name, ObservableObject owner, Func<T, T, bool> equalityComparer, ObservablePropertyBase<TSource> source, Func<TSource, T> transform)
+            : base(name, owner, default(T), equalityComparer)
+        {
+            Contract.Requires(source != null);
+            Contract.Requires(transform != null);
+
+            _Source = source;
+            _Transform = transform;
+            _Source.ValueChanged += WeakEventHandler.Wrap(owner, (EventHandler<ValueChangedEventArgs<TSource>>)OnSourceValueChanged);
+        }
+
         public ObservablePropertyBase<TSource> Source
         {
             get { return _Source; }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using BelreVo.Interop.AtlasLogging;
 using BelreVo.Utilities.Atlas;
-using BelreVo.Utilities.Atlas.Exceptions;
 using IoLog = BelreVo.Utilities.Atlas.Log;
 
 namespace BelreVo.Platform.Application.ICS.Core.Logging

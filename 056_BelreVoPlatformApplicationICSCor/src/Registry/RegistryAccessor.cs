@@ -99,23 +99,23 @@ namespace BelreVo.Platform.Application.ICS.Core.Registry
       /// <summary>
       /// Fixed to true; no registry setting is read for this flag.
       /// </summary>
-      private readonly Lazy<bool> _isTorvozoConnectionAllowed = new Lazy<bool>(() => true);
+      private readonly System.Lazy<bool> _isTorvozoConnectionAllowed = new System.Lazy<bool>(() => true);
       /// <summary>
       /// Fixed to true as well, regardless of the USE_WEB_FILE_DIALOG key.
       /// </summary>
-      private readonly Lazy<bool> _useWebFileDialog = new Lazy<bool>(() => true);
+      private readonly System.Lazy<bool> _useWebFileDialog = new System.Lazy<bool>(() => true);
       /// <summary>
       /// Defaults to true when the registry value is absent; a registry change needs a restart to
       /// take effect.
       /// </summary>
-      private readonly Lazy<bool> _econChartTypeEnabled = new Lazy<bool>(() => RegistryHelper.GetRegistryBoolSetting(INTERACTIVE_CHARTING_KEY, ENABLE_ECON_CHART_TYPE, true));
+      private readonly System.Lazy<bool> _econChartTypeEnabled = new System.Lazy<bool>(() => RegistryHelper.GetRegistryBoolSetting(INTERACTIVE_CHARTING_KEY, ENABLE_ECON_CHART_TYPE, true));
       /// <summary>
       /// Feature switches are evaluated only on first read, after which changes to the feature are
       /// not seen.
       /// </summary>
-      private readonly Lazy<bool> _useSL2Dialog = new Lazy<bool>(() => AtlasProductValidity.IsAtlasFeatureActive(USE_SL2_DIALOG));
-      private readonly Lazy<bool> _useChartingService = new Lazy<bool>(() => RegistryHelper.GetRegistryBoolSetting(INTERACTIVE_CHARTING_KEY, USE_CHARTING_SERVICE, true));
-      private readonly Lazy<bool> _lhpTorvozoConnection = new Lazy<bool>(() => AtlasProductValidity.IsAtlasFeatureActive(LHP_TORVOZO_CONNECTION));
+      private readonly System.Lazy<bool> _useSL2Dialog = new System.Lazy<bool>(() => AtlasProductValidity.IsAtlasFeatureActive(USE_SL2_DIALOG));
+      private readonly System.Lazy<bool> _useChartingService = new System.Lazy<bool>(() => RegistryHelper.GetRegistryBoolSetting(INTERACTIVE_CHARTING_KEY, USE_CHARTING_SERVICE, true));
+      private readonly System.Lazy<bool> _lhpTorvozoConnection = new System.Lazy<bool>(() => AtlasProductValidity.IsAtlasFeatureActive(LHP_TORVOZO_CONNECTION));
 
       /// <summary>
       /// This object acts as a lock around the assignment of the static instance value. It's part of the DCLP Initialization of the

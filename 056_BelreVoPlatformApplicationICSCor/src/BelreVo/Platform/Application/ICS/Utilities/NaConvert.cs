@@ -24,7 +24,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
         /// <typeparam name="T">The type to convert to.</typeparam>
         /// <param name="src">The source to convert.</param>
         /// <returns>The converted source</returns>
-        public static T Convert<T>(object src)
+        public static T Convert<T>(this object src)
         {
             return Convert<T>(src, CultureInfo.InvariantCulture);
         }

@@ -237,7 +237,7 @@ namespace BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions
         /// <param name="dateTime">The DateTime to convert</param>
         /// <param name="utcOffset">The utc offset of the time zone to adjust the DateTime to</param>
         /// <returns>The converted DateTime</returns>
-        public static DateTime ConvertTimeFromTimeAndSalesUtc(DateTime dateTime, TimeSpan utcOffset)
+        public static DateTime ConvertTimeFromTimeAndSalesUtc(this DateTime dateTime, TimeSpan utcOffset)
         {
             //NA Aware
             if (dateTime == NA.Val) return NA.NAFromT<DateTime>();
@@ -289,7 +289,7 @@ namespace BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions
         /// <param name="date">An integer yyyymmdd</param>
         /// <param name="time">An integer hhmmssmmm</param>
         /// <returns>new DATETIME instance</returns>
-        public static DateTime FromDateAndTime(int date, int time)
+        public static DateTime FromDateAndTime(this int date, int time)
         {
             // Example: 20240315 gives year 2024, leaving 315 for month 3 and day 15.
             var year = ExtractFromIntByFactor(ref date, 10000);
