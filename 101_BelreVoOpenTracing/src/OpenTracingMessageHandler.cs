@@ -85,7 +85,7 @@ namespace BelreVo.OpenTracing
                     // Tag span with response http code & errors if any
                     span.Span.ParseHttpResponse(
                         response: response,
-                        parseHttpResponseMessage: Config.ParseHttpResponseMessage,
+                        responseParser: Config.ParseHttpResponseMessage,
                         true);
 
                     return response;
