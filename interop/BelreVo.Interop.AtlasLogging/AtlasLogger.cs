@@ -22,6 +22,10 @@ namespace BelreVo.Interop.AtlasLogging
         AtlasLogLevelWarning = 3,
         AtlasLogLevelError = 4,
         AtlasLoggingLevel_Error = AtlasLogLevelError,
+        Debug = AtlasLogLevelDebug,
+        Info = AtlasLogLevelInfo,
+        Warn = AtlasLogLevelWarning,
+        Error = AtlasLogLevelError,
     }
 
     [Guid("3E9A6C15-2B7D-4F80-8E41-D5C09B7A2F63")]
