@@ -9,6 +9,8 @@ using UserInformation = BelreVo.Utilities.Atlas.UserInformation;
 
 namespace BelreVo.Office.MenuResource
 {
+    using System;
+
     public static class OfficeMenuResourceManager
     {
         /// <summary>

@@ -26,6 +26,8 @@ namespace BelreVo.Interop.DataService
         void SetParameter(ParameterType_t type, string name, string value);
         HttpMethod_t HttpMethod { get; set; }
         byte[] Data { get; set; }
+        /// <summary>How long a sign-in dialog may wait, in seconds; 0 shows none.</summary>
+        int AuthDialogTimeout { get; set; }
     }
 
     [Guid("6D0A4C27-8B5E-4F13-A9D6-1C7F3E8B2A40")]

@@ -46,7 +46,7 @@ namespace BelreVo.Interop.DataService
             if (!StandInSignIn.IsSignedIn)
                 return new Response(401, "Unauthorized", string.Empty);
 
-            if (request.ServiceName == "ALVATECAdmin")
+            if (request.ServiceName == "ALVATECAdmin" || request.ServiceName == "FDSAdmin")
                 return UserAdministration();
 
             string answer;
@@ -129,6 +129,8 @@ namespace BelreVo.Interop.DataService
             public HttpMethod_t HttpMethod { get; set; }
 
             public byte[] Data { get; set; }
+
+            public int AuthDialogTimeout { get; set; }
         }
 
         private class Response : IResponse
