@@ -10,7 +10,7 @@ namespace Microsoft.Office.Core
     /// </summary>
     [ComImport()]
     [Guid("000C0395-0000-0000-C000-000000000046")]
-    public interface IRibbonControl
+    public partial interface IRibbonControl
     {
         [DispId(1)]
         string Id { [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] [DispId(1)] get; }
