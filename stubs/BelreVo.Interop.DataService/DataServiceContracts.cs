@@ -7,6 +7,8 @@ namespace BelreVo.Interop.DataService
     {
         SERIAL_PARAM = 1,
         FDS_PARAM_TYPE_STRING = 2,
+        Function = 3,
+        PARM_CMDLINE = 4,
     }
 
     public enum HttpMethod_t
