@@ -1,7 +1,10 @@
 using System;
+using System.ComponentModel;
 using System.Diagnostics;
 using System.IO;
 using System.Runtime.InteropServices;
+using System.Windows;
+using System.Windows.Interop;
 
 namespace BelreVo.Utilities.Atlas
 {
@@ -27,6 +30,22 @@ namespace BelreVo.Utilities.Atlas
 
 		[DllImport("user32.dll", SetLastError = true)]
 		public static extern uint GetWindowThreadProcessId(IntPtr hWnd, out uint lpdwProcessId);
+
+		[DllImport("user32.dll")]
+		public static extern bool SetForegroundWindow(IntPtr hWnd);
+
+		/// <summary>
+		/// Closing handler of a WPF window that has a Win32 owner: brings the owner to the front, so
+		/// the caller's window gets the focus back when the window goes.
+		/// </summary>
+		public static void SetOwnerAsForegroundOnClosing(object sender, CancelEventArgs e)
+		{
+			var owner = new WindowInteropHelper((Window)sender).Owner;
+			if (owner != IntPtr.Zero)
+			{
+				SetForegroundWindow(owner);
+			}
+		}
 
 		/// <summary>
 		/// Whether a process of the given executable name ("name.exe") runs on this machine.

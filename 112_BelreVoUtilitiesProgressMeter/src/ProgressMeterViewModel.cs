@@ -1,6 +1,7 @@
 	#region
 
 	using System.Windows.Input;
+	using BelreVo.Utilities.Atlas;
 
 	#endregion
 
