@@ -15,7 +15,7 @@ namespace BelreVo.Platform.Presentation
     /// The template should contain an InfoBoxDecorator with this name; without it the tip keeps
     /// plain ToolTip placement and no arrow offset is computed.
     /// </summary>
-    [TemplatePart(Name = "PART_InfoBoxDecorator", Type = typeof(InfoBoxDecorator))]
+    [TemplatePart(Name = "PART_InfoBoxDecorator", Type = typeof(InfoBoxPopupDecorator))]
     public class InfoBoxToolTip : ToolTip
     {
         private readonly InfoBoxPlacementCalculator _placementCalculator = new InfoBoxPlacementCalculator();
@@ -28,7 +28,7 @@ namespace BelreVo.Platform.Presentation
         private double _oldVerticalOffset;
         private PlacementMode _oldPlacement;
 
-        private InfoBoxDecorator _decorator;
+        private InfoBoxPopupDecorator _decorator;
 
         public InfoBoxToolTip()
         {
@@ -83,7 +83,7 @@ namespace BelreVo.Platform.Presentation
         public override void OnApplyTemplate()
         {
             base.OnApplyTemplate();
-            _decorator = Template.FindName("PART_InfoBoxDecorator", this) as InfoBoxDecorator;
+            _decorator = Template.FindName("PART_InfoBoxDecorator", this) as InfoBoxPopupDecorator;
         }
 
         /// <summary>

@@ -45,7 +45,8 @@ namespace BelreVo.Platform.Presentation
     public enum HeaderLayoutMode
     {
         Default = 0,
-        Stretch = 1
+        Stretch = 1,
+        Condensed = 2
     }
 
     /// <summary>

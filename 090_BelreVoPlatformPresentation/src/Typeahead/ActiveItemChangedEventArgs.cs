@@ -2,8 +2,14 @@ using System;
 
 namespace BelreVo.Platform.Presentation.Typeahead
 {
-    public class ActiveItemChangedEventArgs : EventArgs
+    public class ActiveItemChangedEventArgs : System.Windows.RoutedEventArgs
     {
+        public ActiveItemChangedEventArgs(object oldItem, object newItem)
+        {
+            OldItem = oldItem as TypeaheadDataSetItem;
+            NewItem = newItem as TypeaheadDataSetItem;
+        }
+
         /// <summary>
         /// Settable only inside this assembly so handlers cannot alter the reported items; either
         /// may be null when there is no active item.

@@ -1,4 +1,3 @@
-using BelreVo.Platform.Presentation.Notify;
 
 namespace BelreVo.Platform.Presentation.Typeahead
 {
