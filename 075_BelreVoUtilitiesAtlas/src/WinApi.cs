@@ -48,6 +48,72 @@ namespace BelreVo.Utilities.Atlas
 		}
 
 		/// <summary>
+		/// Virtual-key codes of the keys the callers test.
+		/// </summary>
+		public enum VirtualKeyCodes
+		{
+			VK_BACK = 0x08,
+			VK_RETURN = 0x0D,
+			VK_SHIFT = 0x10,
+			VK_CONTROL = 0x11,
+			VK_CAPITAL = 0x14,
+			VK_ESCAPE = 0x1B,
+			VK_LEFT = 0x25,
+			VK_UP = 0x26,
+			VK_RIGHT = 0x27,
+			VK_DELETE = 0x2E,
+			VK_DIVIDE = 0x6F,
+			VK_F4 = 0x73,
+			VK_OEM_1 = 0xBA,
+			VK_OEM_3 = 0xC0
+		}
+
+		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
+		public static extern IntPtr FindWindow(string lpClassName, string lpWindowName);
+
+		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
+		public static extern IntPtr FindWindowEx(IntPtr hwndParent, IntPtr hwndChildAfter, string lpszClass, string lpszWindow);
+
+		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
+		public static extern IntPtr FindWindowEx(IntPtr hwndParent, IntPtr hwndChildAfter, string lpszClass, IntPtr lpszWindow);
+
+		[DllImport("user32.dll")]
+		public static extern bool IsWindow(IntPtr hWnd);
+
+		[DllImport("user32.dll")]
+		public static extern bool IsWindowVisible(IntPtr hWnd);
+
+		[DllImport("user32.dll")]
+		public static extern bool BringWindowToTop(IntPtr hWnd);
+
+		[DllImport("user32.dll")]
+		public static extern IntPtr GetDesktopWindow();
+
+		[DllImport("user32.dll")]
+		public static extern IntPtr GetParent(IntPtr hWnd);
+
+		[DllImport("user32.dll")]
+		public static extern IntPtr GetDlgItem(IntPtr hDlg, int nIDDlgItem);
+
+		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
+		public static extern int GetClassName(IntPtr hWnd, System.Text.StringBuilder lpClassName, int nMaxCount);
+
+		[DllImport("user32.dll", EntryPoint = "GetWindowLongPtrW")]
+		public static extern IntPtr GetWindowLongPtr(IntPtr hWnd, int nIndex);
+
+		[DllImport("user32.dll")]
+		public static extern short GetKeyState(VirtualKeyCodes nVirtKey);
+
+		[DllImport("user32.dll")]
+		public static extern short GetAsyncKeyState(int vKey);
+
+		[DllImport("user32.dll")]
+		public static extern bool PostMessage(IntPtr hWnd, uint Msg, IntPtr wParam, IntPtr lParam);
+
+		[DllImport("oleacc.dll")]
+		public static extern int AccessibleObjectFromWindow(IntPtr hwnd, uint dwObjectID, ref Guid riid, [MarshalAs(UnmanagedType.IDispatch)] ref object ppvObject);
+
+		/// <summary>
 		/// Whether a process of the given executable name ("name.exe") runs on this machine.
 		/// </summary>
 		public static bool IsProcessRunning(string executableName)
