@@ -9,6 +9,7 @@ namespace BelreVo.Interop.DataService
         FDS_PARAM_TYPE_STRING = 2,
         Function = 3,
         PARM_CMDLINE = 4,
+        PARAMETER_TYPE_PATH = 5,
     }
 
     public enum HttpMethod_t
@@ -16,6 +17,8 @@ namespace BelreVo.Interop.DataService
         kHttpMethodGet,
         kHttpMethodPost,
         kHttpMethodPut,
+        HTTP_GET = kHttpMethodGet,
+        HTTP_PUT = kHttpMethodPut,
     }
 
     [Guid("F3B81E6C-2D49-4A7F-9C05-8E1A6D4B3F72")]

@@ -168,11 +168,27 @@ namespace BelreVo.Interop.DataService
         }
     }
 
+    [Guid("A8C43E19-7F25-4B6D-9E01-2D5B8F3C6A74")]
+    [ComVisible(true)]
+    public interface IAuthDialog
+    {
+        bool IsOnline();
+        bool LogOn();
+    }
+
     [Guid("5B8D2F41-9E6A-4C37-B0D5-3A1F7E4C8B29")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComVisible(true)]
-    public class AuthDialogClass
+    public class AuthDialogClass : IAuthDialog
     {
+        /// <summary>
+        /// Online when someone is signed in to the stand-in.
+        /// </summary>
+        public bool IsOnline()
+        {
+            return StandInSignIn.IsSignedIn;
+        }
+
         /// <summary>
         /// The stand-in shows no sign-in dialog: it answers whether someone is signed in.
         /// </summary>
