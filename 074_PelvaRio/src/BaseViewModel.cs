@@ -5,7 +5,7 @@ using BelreVo.Utilities.Atlas;
 
 namespace PelvaRio
 {
-  public class BaseViewModel : ViewModelBase
+  public class BaseViewModel : GalaSoft.MvvmLight.ViewModelBase
   {
     private readonly RelayCommand<ApplicationViewModel> _resetCommand;
     /// <summary>

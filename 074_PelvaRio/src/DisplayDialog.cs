@@ -9,7 +9,6 @@ using System.Windows.Interop;
 using System.Windows.Threading;
 using BelreVo.Interop.AtlasLogging;
 using BelreVo.Interop.OnlineComponentsAPI;
-using BelreVo.Platform.Presentation.DiagnosticsService;
 using BelreVo.Platform.Presentation.Theming;
 using BelreVo.Utilities.Atlas;
 
@@ -29,7 +28,7 @@ namespace PelvaRio
         /// Named with the Local prefix, so every process in the same session shares this event;
         /// manual reset keeps it set until a new dialog resets it.
         /// </summary>
-        private static readonly Lazy<EventWaitHandle> _authSucceededEvent = new Lazy<EventWaitHandle>(() => new EventWaitHandle(false, EventResetMode.ManualReset, AuthSucceededEventName));
+        private static readonly System.Lazy<EventWaitHandle> _authSucceededEvent = new System.Lazy<EventWaitHandle>(() => new EventWaitHandle(false, EventResetMode.ManualReset, AuthSucceededEventName));
 
         private class Options
         {

@@ -87,7 +87,7 @@ namespace PelvaRio
       }
 
       // Logged after the switch so the message text is already set.
-      BelreVo.Utilities.Atlas.Log.LogMessage(BelreVo.Interop.AtlasLogging.AtlasLoggingLevel.LOG_INFORMATION,
+      BelreVo.Utilities.Atlas.Log.LogMessage(BelreVo.Interop.AtlasLogging.AtlasLoggingLevel.AtlasLogLevelInfo,
         callingFilePath,
         callingFileLineNumber,
         $"Triggered EID {(int)EID}. UI Message: \"{MessageLine}\"");

@@ -38,6 +38,29 @@ namespace PelvaRio
     }
 
     /// <summary>
+    /// Adds the non-modal dialog, whose callback is told when the user is authenticated.
+    /// </summary>
+    [ComVisible(true)]
+    [Guid("3D0B6E4A-8C21-4F57-9A3E-5B7C2D14E690")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IDisplayDialog2 : IDisplayDialog
+    {
+        [DispId(8)]
+        void ShowNonModalDialog(IAuthDialogCallback callback);
+    }
+
+    /// <summary>
+    /// Told by a non-modal dialog once the user has been authenticated.
+    /// </summary>
+    [ComVisible(true)]
+    [Guid("B6A41F2C-7D93-4E08-8C15-2E9F0A7D3B61")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IAuthDialogCallback
+    {
+        void OnAuthenticated();
+    }
+
+    /// <summary>
     /// Extends IDisplayDialog2, and its DispIds start at 9 to continue that numbering.
     /// </summary>
     [ComVisible(true)]

@@ -3,7 +3,6 @@ using System.Windows.Controls;
 using System.Windows.Input;
 using BelreVo.Interop;
 using BelreVo.Utilities.Atlas;
-using BelreVo.Utilities.Atlas.Exceptions;
 
 namespace PelvaRio
 {

@@ -7,7 +7,6 @@ using Newtonsoft.Json;
 using GalaSoft.MvvmLight.Command;
 using PelvaRio.Serializations;
 using PelvaRio.Helpers;
-using PelvaRio.Client;
 
 namespace PelvaRio
 {

@@ -2,7 +2,6 @@ using System.Net;
 using System.Windows.Input;
 using System.Security;
 using GalaSoft.MvvmLight.Command;
-using PelvaRio.Client;
 using PelvaRio.Helpers;
 
 namespace PelvaRio
@@ -19,6 +18,11 @@ namespace PelvaRio
             // SecureString keeps the button disabled.
             get { return !string.IsNullOrEmpty(_proxyUserName) && (_proxyPassword != null && _proxyPassword.Length > 0); }
         }
+
+        /// <summary>
+        /// Marks the constructor that only asks for proxy credentials.
+        /// </summary>
+        public struct PromptForCredentialsOnly { }
 
         #region Properties
 

@@ -1,5 +1,6 @@
 // The program's environment (Environment), written from its callers; it answers from this machine.
 // A standalone Office user has the Office add-ins without the workstation program beside them.
+// The service environment (production or staging) is a setting: Environment\ServiceEnvironment.
 using System.IO;
 using System.Runtime.InteropServices;
 using BelreVo.Interop.FDSSettingsDLL;
@@ -13,12 +14,27 @@ namespace BelreVo.Interop.Environment
         bool IsStandaloneOfficeUser { get; }
     }
 
+    public enum EnvironmentType_t
+    {
+        e_production = 0,
+        e_staging = 1,
+    }
+
+    [Guid("5E0C7A92-D4B1-4E36-8F27-A93B6C15D8E4")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IEnvironmentManager3
+    {
+        EnvironmentType_t ServiceEnvironment { get; set; }
+    }
+
     [Guid("2B94D6F1-7E3A-4C58-A1B7-0F8E5D3C9A62")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComVisible(true)]
-    public class EnvironmentManagerClass : IEnvironmentManager
+    public class EnvironmentManagerClass : IEnvironmentManager, IEnvironmentManager3
     {
         private const string WorkstationProgram = "fendemex32.exe";
+        private const string EnvironmentPath = "Environment";
+        private const string ServiceEnvironmentName = "ServiceEnvironment";
 
         public bool IsStandaloneOfficeUser
         {
@@ -26,6 +42,42 @@ namespace BelreVo.Interop.Environment
             {
                 var programDir = new FDSFileLocationsClass().getFileLocationsDirectory("ProgramDir");
                 return !File.Exists(Path.Combine(programDir, WorkstationProgram));
+            }
+        }
+
+        /// <summary>
+        /// Production unless the setting names another environment.
+        /// </summary>
+        public EnvironmentType_t ServiceEnvironment
+        {
+            get
+            {
+                var settings = new FDSSettingsClass();
+                try
+                {
+                    settings.open(EnvironmentPath, (int)FDSSettingsConstants.FDS_RA, (int)FDSSettingsConstants.FDS_MP);
+                    if (!System.Array.Exists((string[])settings.getValueNames(), n => n == ServiceEnvironmentName))
+                        return EnvironmentType_t.e_production;
+                    settings.getDWORDValue(ServiceEnvironmentName, out var value);
+                    return (EnvironmentType_t)value;
+                }
+                finally
+                {
+                    settings.close();
+                }
+            }
+            set
+            {
+                var settings = new FDSSettingsClass();
+                try
+                {
+                    settings.open(EnvironmentPath, (int)FDSSettingsConstants.FDS_RA, (int)FDSSettingsConstants.FDS_RW);
+                    settings.setDWORDValue(ServiceEnvironmentName, (int)value);
+                }
+                finally
+                {
+                    settings.close();
+                }
             }
         }
     }

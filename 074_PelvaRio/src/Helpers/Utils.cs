@@ -2,11 +2,10 @@ using System.IO;
 using System.Collections.Generic;
 using System.Net;
 using BelreVo.Interop.FDSSettingsDLL;
-using PelvaRio.Client;
 using BelreVo.Interop.Environment;
 using BelreVo.Utilities.Atlas;
 
-namespace PelvaRio.Helpers
+namespace PelvaRio
 {
     public static class Utils
     {

@@ -1,0 +1,68 @@
+// The program's configuration of its online components (OnlineComponentsAPI), written from its
+// callers. The user's current configuration is the file OnlineComponents.ini in the BelreVo folder
+// of FDSFileLocations: a section per component GUID, whose PATH names the component's file,
+// relative to the program's folder unless it is absolute.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Runtime.InteropServices;
+using BelreVo.Interop.FDSSettingsDLL;
+
+namespace BelreVo.Interop.OnlineComponentsAPI
+{
+    [Guid("EF43AB6D-72A7-4C51-A353-F967AB429078")]
+    [ClassInterface(ClassInterfaceType.None)]
+    [ComVisible(true)]
+    public class ConfigFileClass
+    {
+        private const string CurrentConfigFile = "OnlineComponents.ini";
+
+        private readonly Dictionary<string, Dictionary<string, string>> _sections =
+            new Dictionary<string, Dictionary<string, string>>(StringComparer.OrdinalIgnoreCase);
+
+        /// <summary>
+        /// Reads the user's current configuration. A missing file throws FileNotFoundException
+        /// when it must exist, and otherwise leaves the configuration empty.
+        /// </summary>
+        public void LoadFromUsersCurrentConfig(bool mustExist)
+        {
+            _sections.Clear();
+            var file = Path.Combine(new FDSFileLocationsClass().getFileLocationsDirectory("BelreVoDir"), CurrentConfigFile);
+            if (!File.Exists(file))
+            {
+                if (mustExist)
+                    throw new FileNotFoundException("No configuration of the online components", file);
+                return;
+            }
+
+            Dictionary<string, string> section = null;
+            foreach (var raw in File.ReadAllLines(file))
+            {
+                var line = raw.Trim();
+                if (line.StartsWith("[") && line.EndsWith("]"))
+                {
+                    section = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+                    _sections[line.Substring(1, line.Length - 2).Trim()] = section;
+                }
+                else if (section != null && line.IndexOf('=') > 0)
+                {
+                    var at = line.IndexOf('=');
+                    section[line.Substring(0, at).Trim()] = line.Substring(at + 1).Trim();
+                }
+            }
+        }
+
+        /// <summary>
+        /// The full path of the component's file, or an empty string when the configuration does
+        /// not name it.
+        /// </summary>
+        public string GetFullPathFromGuid(string guid)
+        {
+            if (!_sections.TryGetValue(guid.Trim('{', '}'), out var section) && !_sections.TryGetValue("{" + guid.Trim('{', '}') + "}", out section))
+                return string.Empty;
+            if (!section.TryGetValue("PATH", out var path) || string.IsNullOrEmpty(path))
+                return string.Empty;
+            return Path.IsPathRooted(path) ? path : Path.Combine(new FDSFileLocationsClass().getFileLocationsDirectory("ProgramDir"), path);
+        }
+    }
+}
