@@ -26,6 +26,24 @@ namespace Microsoft.Office.Interop.Excel
         Range Cells { get; }
         Names Names { get; }
         void Quit();
+
+        bool DisplayAlerts { get; set; }
+        bool ScreenUpdating { get; set; }
+        bool Interactive { get; set; }
+        bool DisplayFullScreen { get; set; }
+        XlCalculation Calculation { get; set; }
+        XlCalculationInterruptKey CalculationInterruptKey { get; set; }
+        Microsoft.Office.Core.MsoAutomationSecurity AutomationSecurity { get; set; }
+        int Hwnd { get; }
+
+        /// <summary>The cells of both ranges, when together they make one area of one sheet.</summary>
+        Range Union(Range Arg1, Range Arg2);
+
+        /// <summary>The chart being edited; this stand-in activates none.</summary>
+        Chart ActiveChart { get; }
+
+        /// <summary>The active workbook's window; this stand-in opens none.</summary>
+        Window ActiveWindow { get; }
     }
 
     public delegate void AppEvents_SheetSelectionChangeEventHandler(object Sh, Range Target);
@@ -36,6 +54,8 @@ namespace Microsoft.Office.Interop.Excel
 
     public delegate void AppEvents_WorkbookNewSheetEventHandler(Workbook Wb, object Sh);
 
+    public delegate void AppEvents_WindowActivateEventHandler(Workbook Wb, Window Wn);
+
     [ComImport, Guid("CA71BEF5-51F2-4E5C-90B7-053F2603508C")]
     public interface AppEvents_Event
     {
@@ -44,6 +64,7 @@ namespace Microsoft.Office.Interop.Excel
         event AppEvents_WorkbookActivateEventHandler WorkbookActivate;
         event AppEvents_WorkbookNewSheetEventHandler WorkbookNewSheet;
         event AppEvents_WorkbookBeforeCloseEventHandler WorkbookBeforeClose;
+        event AppEvents_WindowActivateEventHandler WindowActivate;
     }
 
     [ComImport, Guid("F020291C-FE76-4254-81CD-61B23EF90DA8"), CoClass(typeof(ApplicationClass))]
@@ -80,6 +101,35 @@ namespace Microsoft.Office.Interop.Excel
         public RangeIndexer Range => new RangeIndexer((cell1, cell2) => ActiveWorksheetOrFail.Resolve(cell1, cell2, null));
         public Range Cells => ActiveWorksheetOrFail.Cells;
         public Names Names => (ActiveBook ?? throw A1.Error("No workbook is open.")).Names;
+        public bool DisplayAlerts { get; set; } = true;
+        public bool ScreenUpdating { get; set; } = true;
+        public bool Interactive { get; set; } = true;
+        public bool DisplayFullScreen { get; set; }
+        public XlCalculation Calculation { get; set; } = XlCalculation.xlCalculationAutomatic;
+        public XlCalculationInterruptKey CalculationInterruptKey { get; set; } = XlCalculationInterruptKey.xlAnyKey;
+        public Microsoft.Office.Core.MsoAutomationSecurity AutomationSecurity { get; set; } = Microsoft.Office.Core.MsoAutomationSecurity.msoAutomationSecurityLow;
+        public int Hwnd => 0;
+        public Chart ActiveChart => null;
+
+        public Range Union(Range Arg1, Range Arg2)
+        {
+            var first = (RangeClass)Arg1;
+            var second = (RangeClass)Arg2;
+            if (first.Sheet != second.Sheet)
+                throw A1.Error("Union method of Application class failed: the ranges are on different sheets.");
+            int r1 = Math.Min(first.Row1, second.Row1), c1 = Math.Min(first.Column1, second.Column1);
+            int r2 = Math.Max(first.Row2, second.Row2), c2 = Math.Max(first.Column2, second.Column2);
+            var union = new RangeClass(first.Sheet, r1, c1, r2, c2);
+            long covered = 0;
+            for (int row = r1; row <= r2; row++)
+                for (int column = c1; column <= c2; column++)
+                    if (first.Holds(row, column) || second.Holds(row, column))
+                        covered++;
+            if (covered != (long)(r2 - r1 + 1) * (c2 - c1 + 1))
+                throw A1.Error("The cells make several areas, which the stand-in's ranges do not hold.");
+            return union;
+        }
+        public Window ActiveWindow => null;
 
         /// <summary>Closes every workbook without saving.</summary>
         public void Quit()
@@ -93,6 +143,7 @@ namespace Microsoft.Office.Interop.Excel
         public event AppEvents_WorkbookActivateEventHandler WorkbookActivate;
         public event AppEvents_WorkbookNewSheetEventHandler WorkbookNewSheet;
         public event AppEvents_WorkbookBeforeCloseEventHandler WorkbookBeforeClose;
+        public event AppEvents_WindowActivateEventHandler WindowActivate;
 
         internal void ActivateBook(WorkbookClass book)
         {

@@ -1,6 +1,18 @@
 // Stands in for Office (Excel): the enumerations that the model and the parts' copies name.
 namespace Microsoft.Office.Interop.Excel
 {
+    public enum XlLookAt
+    {
+        xlWhole = 1,
+        xlPart = 2
+    }
+
+    public enum XlSearchDirection
+    {
+        xlNext = 1,
+        xlPrevious = 2
+    }
+
     public enum XlReferenceStyle
     {
         xlA1 = 1,
@@ -12,5 +24,49 @@ namespace Microsoft.Office.Interop.Excel
     /// </summary>
     public enum XlBordersIndex
     {
+    }
+
+    public enum XlCalculation
+    {
+        xlCalculationAutomatic = -4105,
+        xlCalculationManual = -4135,
+        xlCalculationSemiautomatic = 2
+    }
+
+    public enum XlCalculationInterruptKey
+    {
+        xlNoKey = 0,
+        xlEscKey = 1,
+        xlAnyKey = 2
+    }
+
+    public enum XlCellType
+    {
+        xlCellTypeConstants = 2,
+        xlCellTypeBlanks = 4,
+        xlCellTypeLastCell = 11,
+        xlCellTypeVisible = 12,
+        xlCellTypeFormulas = -4123,
+        xlCellTypeComments = -4144
+    }
+
+    public enum XlFileFormat
+    {
+        xlOpenXMLWorkbook = 51,
+        xlOpenXMLWorkbookMacroEnabled = 52,
+        xlWorkbookNormal = -4143
+    }
+
+    public enum XlFindLookIn
+    {
+        xlFormulas = -4123,
+        xlComments = -4144,
+        xlValues = -4163
+    }
+
+    public enum XlSearchOrder
+    {
+        xlByRows = 1,
+        xlByColumns = 2
     }
 }

@@ -38,6 +38,37 @@ namespace Microsoft.Office.Interop.Excel
 
         object Select();
         object Activate();
+
+        Range EntireRow { get; }
+        Range EntireColumn { get; }
+        Areas Areas { get; }
+
+        /// <summary>True when every cell holds a formula, false when none does, null when some do.</summary>
+        dynamic HasFormula { get; }
+
+        /// <summary>The formulas with their references in R1C1 form, relative to each cell.</summary>
+        dynamic FormulaR1C1 { get; set; }
+
+        /// <summary>The stand-in keeps no array formulas: a formula set here goes to every cell.</summary>
+        dynamic FormulaArray { get; set; }
+
+        dynamic HasArray { get; }
+
+        /// <summary>The array a cell belongs to; with no array formulas in the stand-in, this throws as Excel does.</summary>
+        Range CurrentArray { get; }
+
+        /// <summary>The cells that this range's formulas refer to on its sheet, when they make one area.</summary>
+        dynamic Precedents { get; }
+
+        /// <summary>The first cell after After (or the range's first) whose formula or value holds What; null if none.</summary>
+        Range Find(object what, [Optional] object after, [Optional] object lookIn, [Optional] object lookAt, [Optional] object searchOrder, [Optional] object searchDirection, [Optional] object matchCase, [Optional] object matchByte, [Optional] object searchFormat);
+
+        /// <summary>Replaces What with Replacement in every cell's formula text.</summary>
+        bool Replace(object What, object Replacement, [Optional] object LookAt, [Optional] object SearchOrder, [Optional] object MatchCase,
+                     [Optional] object MatchByte, [Optional] object SearchFormat, [Optional] object ReplaceFormat);
+
+        /// <summary>The cells of a type (constants, formulas, blanks, last cell), when they make one area; none found throws, as in Excel.</summary>
+        Range SpecialCells(XlCellType Type, [Optional] object Value);
     }
 
     /// <summary>What a range counts and walks through: its cells, or its rows or columns (Range.Rows, Range.Columns).</summary>
@@ -48,7 +79,7 @@ namespace Microsoft.Office.Interop.Excel
         Columns
     }
 
-    public class RangeClass : Range
+    public partial class RangeClass : Range
     {
         internal readonly WorksheetClass Sheet;
         internal readonly int Row1, Column1, Row2, Column2;

@@ -17,6 +17,9 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>Adds Count new sheets before Before, after After, or before the active sheet, and activates the last.</summary>
         dynamic Add([Optional] object Before, [Optional] object After, [Optional] object Count, [Optional] object Type);
+
+        /// <summary>Selects the sheets; the stand-in selects one sheet at a time, the first of them.</summary>
+        void Select([Optional] object Replace);
     }
 
     public class SheetsClass : Sheets
@@ -60,6 +63,12 @@ namespace Microsoft.Office.Interop.Excel
             }
             added?.Activate();
             return added;
+        }
+
+        public void Select([Optional] object Replace)
+        {
+            if (_book.SheetList.Count > 0)
+                _book.SheetList[0].Activate();
         }
 
         public IEnumerator GetEnumerator()

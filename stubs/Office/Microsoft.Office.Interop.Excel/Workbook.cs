@@ -15,6 +15,23 @@ namespace Microsoft.Office.Interop.Excel
         Sheets Sheets { get; }
         dynamic ActiveSheet { get; }
         Names Names { get; }
+
+        /// <summary>The workbook's custom properties (a DocumentProperties).</summary>
+        dynamic CustomDocumentProperties { get; }
+
+        /// <summary>The workbook's built-in properties (a DocumentProperties).</summary>
+        dynamic BuiltinDocumentProperties { get; }
+
+        /// <summary>False after a change; Save sets it, as nothing is written to disk here.</summary>
+        bool Saved { get; set; }
+
+        /// <summary>The folder the workbook was saved in; empty for one never saved.</summary>
+        string Path { get; }
+
+        /// <summary>The workbook's cell styles, by name.</summary>
+        Styles Styles { get; }
+
+        void Save();
         void Activate();
         void Close([Optional] object SaveChanges, [Optional] object Filename, [Optional] object RouteWorkbook);
     }
@@ -49,6 +66,16 @@ namespace Microsoft.Office.Interop.Excel
         public Sheets Sheets => new SheetsClass(this);
         public dynamic ActiveSheet => ActiveSheetObject;
         public Names Names => new NamesClass(this, null);
+        public dynamic CustomDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
+        public dynamic BuiltinDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
+        public bool Saved { get; set; }
+        public string Path => "";
+        public Styles Styles { get; } = new StylesClass();
+
+        public void Save()
+        {
+            Saved = true;
+        }
 
         public void Activate()
         {

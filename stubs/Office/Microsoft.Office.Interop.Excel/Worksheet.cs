@@ -89,6 +89,14 @@ namespace Microsoft.Office.Interop.Excel
 
         private static long Key(int row, int column) => (long)row * (A1.MaxColumns + 1) + column;
 
+        /// <summary>The cells that hold something.</summary>
+        internal IEnumerable<(int Row, int Column)> UsedCells()
+        {
+            foreach (var pair in _cells)
+                if (pair.Value.Formula != null || pair.Value.Constant != null)
+                    yield return ((int)(pair.Key / (A1.MaxColumns + 1)), (int)(pair.Key % (A1.MaxColumns + 1)));
+        }
+
         internal void Select(RangeClass selection, RangeClass activeCell)
         {
             if (Book.App.ActiveBook != Book || Book.ActiveSheetObject != this)

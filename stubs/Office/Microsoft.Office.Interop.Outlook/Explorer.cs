@@ -15,10 +15,27 @@ namespace Microsoft.Office.Interop.Outlook
         string Caption { get; }
 
         void Close();
+
+        /// <summary>The stand-in's explorers show no navigation pane.</summary>
+        NavigationPane NavigationPane { get; }
+    }
+
+    public delegate void ExplorerEvents_10_ActivateEventHandler();
+
+    public delegate void ExplorerEvents_10_CloseEventHandler();
+
+    public delegate void ExplorerEvents_10_SelectionChangeEventHandler();
+
+    [ComImport, Guid("0006300F-0000-0000-C000-000000000046")]
+    public interface ExplorerEvents_10_Event
+    {
+        event ExplorerEvents_10_ActivateEventHandler Activate;
+        event ExplorerEvents_10_CloseEventHandler Close;
+        event ExplorerEvents_10_SelectionChangeEventHandler SelectionChange;
     }
 
     [ComImport, Guid("143D522F-A71A-474A-9D80-FB210DB0326C")]
-    public interface Explorer : _Explorer
+    public interface Explorer : _Explorer, ExplorerEvents_10_Event
     {
     }
 
@@ -46,8 +63,23 @@ namespace Microsoft.Office.Interop.Outlook
         public Selection Selection { get; private set; } = new SelectionClass();
         public string Caption => _folder.Name + " - Outlook";
 
+        public NavigationPane NavigationPane => null;
+
+        private ExplorerEvents_10_ActivateEventHandler _activate;
+        private ExplorerEvents_10_CloseEventHandler _close;
+        private ExplorerEvents_10_SelectionChangeEventHandler _selectionChange;
+
+        event ExplorerEvents_10_ActivateEventHandler ExplorerEvents_10_Event.Activate { add => _activate += value; remove => _activate -= value; }
+        event ExplorerEvents_10_CloseEventHandler ExplorerEvents_10_Event.Close { add => _close += value; remove => _close -= value; }
+        event ExplorerEvents_10_SelectionChangeEventHandler ExplorerEvents_10_Event.SelectionChange { add => _selectionChange += value; remove => _selectionChange -= value; }
+
+        internal void OnActivate() => _activate?.Invoke();
+
+        internal void OnSelectionChange() => _selectionChange?.Invoke();
+
         public void Close()
         {
+            _close?.Invoke();
             _explorers.List.Remove(this);
         }
     }

@@ -6,8 +6,16 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Outlook
 {
+    public delegate void ExplorersEvents_NewExplorerEventHandler(Explorer Explorer);
+
+    [ComImport, Guid("00063078-0000-0000-C000-000000000046")]
+    public interface ExplorersEvents_Event
+    {
+        event ExplorersEvents_NewExplorerEventHandler NewExplorer;
+    }
+
     [ComImport, Guid("277E19A8-DBCE-463A-A05B-E39FCA0A3DE2")]
-    public interface Explorers : IEnumerable
+    public interface Explorers : IEnumerable, ExplorersEvents_Event
     {
         int Count { get; }
 
@@ -25,6 +33,16 @@ namespace Microsoft.Office.Interop.Outlook
         public Explorer this[object Index] => Index is int position && position >= 1 && position <= Count
             ? List[position - 1]
             : throw new COMException("No explorer " + Index + ".");
+
+        public event ExplorersEvents_NewExplorerEventHandler NewExplorer;
+
+        internal void Open(ExplorerClass explorer)
+        {
+            if (List.Contains(explorer))
+                return;
+            List.Add(explorer);
+            NewExplorer?.Invoke(explorer);
+        }
 
         public IEnumerator GetEnumerator()
         {

@@ -17,6 +17,16 @@ namespace Microsoft.Office.Interop.Outlook
         Items Items { get; }
         Folders Folders { get; }
         dynamic Parent { get; }
+        Application Application { get; }
+        NameSpace Session { get; }
+        Store Store { get; }
+
+        /// <summary>"IPM.Appointment" for a calendar, "IPM.Note" for a mail folder.</summary>
+        string DefaultMessageClass { get; }
+
+        string FullFolderPath { get; }
+        bool IsSharePointFolder { get; }
+        PropertyAccessor PropertyAccessor { get; }
     }
 
     [ComImport, Guid("2F1142A4-237B-44A0-821E-224A8AE9B47F")]
@@ -52,6 +62,13 @@ namespace Microsoft.Office.Interop.Outlook
         public Items Items => ItemList;
         public Folders Folders => _folders;
         public dynamic Parent => (object)_parent ?? _session;
+        public Application Application => _session.App;
+        NameSpace MAPIFolder.Session => _session;
+        public Store Store => _session.DefaultStore;
+        public string DefaultMessageClass => DefaultItemType == OlItemType.olAppointmentItem ? "IPM.Appointment" : "IPM.Note";
+        public string FullFolderPath => FolderPath;
+        public bool IsSharePointFolder => false;
+        public PropertyAccessor PropertyAccessor { get; } = new PropertyAccessorClass();
 
         /// <summary>This folder, an item in it or a folder below it, by EntryID.</summary>
         internal object Find(string entryId)

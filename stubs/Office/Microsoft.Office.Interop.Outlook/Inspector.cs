@@ -13,10 +13,26 @@ namespace Microsoft.Office.Interop.Outlook
         string Caption { get; }
 
         void Close(OlInspectorClose SaveMode);
+
+        Microsoft.Office.Core.CommandBars CommandBars { get; }
+
+        /// <summary>The Word document that edits the item's body; the stand-in edits bodies as text, so there is none.</summary>
+        dynamic WordEditor { get; }
+    }
+
+    public delegate void InspectorEvents_10_ActivateEventHandler();
+
+    public delegate void InspectorEvents_10_CloseEventHandler();
+
+    [ComImport, Guid("0006302A-0000-0000-C000-000000000046")]
+    public interface InspectorEvents_10_Event
+    {
+        event InspectorEvents_10_ActivateEventHandler Activate;
+        event InspectorEvents_10_CloseEventHandler Close;
     }
 
     [ComImport, Guid("4856378E-B203-4C38-AE86-F7A75C87B53A")]
-    public interface Inspector : _Inspector
+    public interface Inspector : _Inspector, InspectorEvents_10_Event
     {
     }
 
@@ -41,6 +57,19 @@ namespace Microsoft.Office.Interop.Outlook
                 return (string.IsNullOrEmpty(subject) ? "Untitled" : subject) + " - " + kind;
             }
         }
+
+        public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBarsClass();
+        public dynamic WordEditor => null;
+
+        private InspectorEvents_10_ActivateEventHandler _activate;
+        private InspectorEvents_10_CloseEventHandler _close;
+
+        event InspectorEvents_10_ActivateEventHandler InspectorEvents_10_Event.Activate { add => _activate += value; remove => _activate -= value; }
+        event InspectorEvents_10_CloseEventHandler InspectorEvents_10_Event.Close { add => _close += value; remove => _close -= value; }
+
+        internal void OnActivate() => _activate?.Invoke();
+
+        internal void OnClose() => _close?.Invoke();
 
         public void Close(OlInspectorClose SaveMode)
         {

@@ -25,11 +25,29 @@ namespace Microsoft.Office.Interop.Outlook
         }
 
         public NameSpaceClass Session { get; }
+        public ItemEvents Events { get; } = new ItemEvents();
+        public PropertyAccessorClass PropertyAccessor { get; } = new PropertyAccessorClass();
+        public UserPropertiesClass UserProperties { get; } = new UserPropertiesClass();
+        public AttachmentsClass Attachments { get; } = new AttachmentsClass();
+        public bool Saved { get; set; }
+
+        /// <summary>Removes the item from its folder unless a BeforeDelete handler cancels.</summary>
+        public void Delete()
+        {
+            if (!Events.OnBeforeDelete(_item))
+                return;
+            Folder.ItemList.List.Remove(_item);
+            if (_inspector != null)
+                Session.App.InspectorList.List.Remove(_inspector);
+        }
         public FolderClass Folder { get; set; }
         public string EntryID { get; private set; } = "";
 
         public void Save()
         {
+            if (!Events.OnWrite())
+                return;
+            Saved = true;
             if (EntryID.Length == 0)
                 EntryID = Session.NewEntryId();
             if (!Folder.ItemList.List.Contains(_item))
@@ -53,6 +71,8 @@ namespace Microsoft.Office.Interop.Outlook
 
         public void Close(OlInspectorClose SaveMode)
         {
+            if (!Events.OnClose())
+                return;
             if (SaveMode == OlInspectorClose.olSave)
                 Save();
             if (_inspector != null)

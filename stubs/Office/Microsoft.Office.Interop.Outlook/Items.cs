@@ -18,6 +18,11 @@ namespace Microsoft.Office.Interop.Outlook
 
         /// <summary>A new, unsaved item of the folder's kind, or of Type (an OlItemType).</summary>
         dynamic Add([Optional] object Type);
+
+        /// <summary>The items that match a filter. The stand-in takes the DASL form
+        /// "@SQL=(NOT("schema name" IS NULL))" or "@SQL=("schema name" IS NULL)", matched against an item's
+        /// properties and, for a name in the public strings property set, its user properties.</summary>
+        Items Restrict(string Filter);
     }
 
     public class ItemsClass : Items
@@ -36,6 +41,39 @@ namespace Microsoft.Office.Interop.Outlook
         public dynamic this[object Index] => Index is int position && position >= 1 && position <= Count
             ? List[position - 1]
             : throw new COMException("No item " + Index + ".");
+
+        public Items Restrict(string Filter)
+        {
+            var match = System.Text.RegularExpressions.Regex.Match(Filter ?? "", "^\\s*@SQL=\\s*\\(?\\s*(NOT\\s*\\()?\\s*\"([^\"]+)\"\\s+IS\\s+NULL\\s*\\)?\\s*\\)?\\s*$", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            if (!match.Success)
+                throw new COMException("The stand-in does not understand the filter " + Filter + ".");
+            bool wantPresent = match.Groups[1].Success;
+            string schemaName = match.Groups[2].Value;
+            string userProperty = schemaName.Substring(schemaName.LastIndexOf('/') + 1);
+            bool isPublicString = schemaName.IndexOf("/mapi/string/", StringComparison.OrdinalIgnoreCase) >= 0;
+            var restricted = new ItemsClass(_folder);
+            foreach (var item in List)
+            {
+                var state = ((IItem)item).State;
+                bool present = (isPublicString && state.UserProperties.Find(userProperty) != null) || HasProperty(state.PropertyAccessor, schemaName);
+                if (present == wantPresent)
+                    restricted.List.Add(item);
+            }
+            return restricted;
+        }
+
+        private static bool HasProperty(PropertyAccessorClass accessor, string schemaName)
+        {
+            try
+            {
+                accessor.GetProperty(schemaName);
+                return true;
+            }
+            catch (COMException)
+            {
+                return false;
+            }
+        }
 
         public dynamic Add([Optional] object Type)
         {

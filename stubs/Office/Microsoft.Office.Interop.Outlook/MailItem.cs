@@ -1,5 +1,6 @@
 // Stands in for Office (Outlook): a mail item, and the class behind it. Sent mail goes to Sent Items:
 // there is no mail server behind the stand-in.
+using System;
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Outlook
@@ -23,10 +24,19 @@ namespace Microsoft.Office.Interop.Outlook
         void Send();
         void Display([Optional] object Modal);
         void Close(OlInspectorClose SaveMode);
+        void Delete();
+        Attachments Attachments { get; }
+        DateTime ReceivedTime { get; }
+
+        /// <summary>When the mail was sent; for one not sent, the far date Outlook uses (4501-01-01).</summary>
+        DateTime SentOn { get; }
+
+        PropertyAccessor PropertyAccessor { get; }
+        UserProperties UserProperties { get; }
     }
 
     [ComImport, Guid("61C196A1-E432-48DF-A457-5CDD7C2B2C54")]
-    public interface MailItem : _MailItem
+    public interface MailItem : _MailItem, ItemEvents_10_Event
     {
     }
 
@@ -35,7 +45,20 @@ namespace Microsoft.Office.Interop.Outlook
         internal MailItemClass(NameSpaceClass session)
         {
             State = new ItemState(this, session, OlDefaultFolders.olFolderDrafts);
+            ReceivedTime = DateTime.Now;
         }
+
+        public void Delete() => State.Delete();
+        public Attachments Attachments => State.Attachments;
+        public DateTime ReceivedTime { get; }
+        public DateTime SentOn { get; private set; } = new DateTime(4501, 1, 1);
+        public PropertyAccessor PropertyAccessor => State.PropertyAccessor;
+        public UserProperties UserProperties => State.UserProperties;
+
+        event ItemEvents_10_BeforeDeleteEventHandler ItemEvents_10_Event.BeforeDelete { add => State.Events.BeforeDelete += value; remove => State.Events.BeforeDelete -= value; }
+        event ItemEvents_10_WriteEventHandler ItemEvents_10_Event.Write { add => State.Events.Write += value; remove => State.Events.Write -= value; }
+        event ItemEvents_10_SendEventHandler ItemEvents_10_Event.Send { add => State.Events.Send += value; remove => State.Events.Send -= value; }
+        event ItemEvents_10_CloseEventHandler ItemEvents_10_Event.Close { add => State.Events.Close += value; remove => State.Events.Close -= value; }
 
         ItemState IItem.State => State;
         internal ItemState State { get; }
@@ -56,6 +79,9 @@ namespace Microsoft.Office.Interop.Outlook
         {
             if (string.IsNullOrWhiteSpace(To))
                 throw new COMException("Outlook does not recognize one or more names.");
+            if (!State.Events.OnSend())
+                return;
+            SentOn = DateTime.Now;
             State.Close(OlInspectorClose.olDiscard);
             State.MoveTo(State.Session.Default(OlDefaultFolders.olFolderSentMail));
         }

@@ -18,6 +18,18 @@ namespace Microsoft.Office.Interop.Outlook
 
         /// <summary>A saved item or a folder by its EntryID.</summary>
         dynamic GetItemFromID(string EntryIDItem, [Optional] object EntryIDStore);
+
+        MAPIFolder GetFolderFromID(string EntryIDFolder, [Optional] object EntryIDStore);
+
+        /// <summary>True when both EntryIDs name the same object.</summary>
+        bool CompareEntryIDs(string FirstEntryID, string SecondEntryID);
+
+        Recipient CreateRecipient(string RecipientName);
+
+        /// <summary>The store of the stand-in's one local mailbox.</summary>
+        Store DefaultStore { get; }
+
+        Accounts Accounts { get; }
     }
 
     [ComImport, Guid("B324B8B0-24C8-458B-8DDB-9B248772B4DC")]
@@ -65,6 +77,26 @@ namespace Microsoft.Office.Interop.Outlook
         {
             return _defaults.TryGetValue(FolderType, out FolderClass folder) ? folder : throw new COMException("No default folder " + FolderType + ".");
         }
+
+        public MAPIFolder GetFolderFromID(string EntryIDFolder, [Optional] object EntryIDStore)
+        {
+            return _root.Find(EntryIDFolder) as FolderClass ?? throw new COMException("No folder has the EntryID " + EntryIDFolder + ".");
+        }
+
+        public bool CompareEntryIDs(string FirstEntryID, string SecondEntryID)
+        {
+            return string.Equals(FirstEntryID, SecondEntryID, StringComparison.OrdinalIgnoreCase);
+        }
+
+        public Recipient CreateRecipient(string RecipientName)
+        {
+            return new RecipientClass(this, RecipientName);
+        }
+
+        public Store DefaultStore => _store ?? (_store = new StoreClass());
+        private StoreClass _store;
+
+        public Accounts Accounts { get; } = new AccountsClass();
 
         public dynamic GetItemFromID(string EntryIDItem, [Optional] object EntryIDStore)
         {

@@ -13,10 +13,14 @@ namespace Microsoft.Office.Interop.Outlook
 
         [IndexerName("_Default")]
         dynamic this[object Index] { get; }
+
+        dynamic Item(object Index);
     }
 
     public class SelectionClass : Selection
     {
+        public dynamic Item(object Index) => this[Index];
+
         internal readonly List<object> List = new List<object>();
 
         public int Count => List.Count;

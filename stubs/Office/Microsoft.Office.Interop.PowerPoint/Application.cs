@@ -15,6 +15,14 @@ namespace Microsoft.Office.Interop.PowerPoint
         Presentation ActivePresentation { get; }
         DocumentWindow ActiveWindow { get; }
         void Quit();
+        int HWND { get; }
+        PpAlertLevel DisplayAlerts { get; set; }
+        Microsoft.Office.Core.CommandBars CommandBars { get; }
+        DefaultWebOptions DefaultWebOptions { get; }
+        SlideShowWindows SlideShowWindows { get; }
+
+        /// <summary>Runs a macro; the stand-in holds none, so every name is unknown.</summary>
+        object Run(string MacroName, params object[] safeArrayOfParams);
     }
 
     [ComImport, Guid("2EF52CBC-C16A-4C44-BED3-8843404B6C70"), CoClass(typeof(ApplicationClass))]
@@ -42,6 +50,20 @@ namespace Microsoft.Office.Interop.PowerPoint
         public DocumentWindow ActiveWindow => (Active ?? throw new COMException("No presentation is open.")).Window;
 
         /// <summary>Closes every presentation without saving.</summary>
+        public int HWND => 0;
+        public PpAlertLevel DisplayAlerts { get; set; } = PpAlertLevel.ppAlertsAll;
+        public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBarsClass();
+        public DefaultWebOptions DefaultWebOptions { get; } = new DefaultWebOptionsClass();
+        public SlideShowWindows SlideShowWindows { get; } = new SlideShowWindowsClass();
+
+        /// <summary>The shapes that Cut put on the clipboard, for Paste.</summary>
+        internal ShapeClass[] Clipboard { get; set; }
+
+        public object Run(string MacroName, params object[] safeArrayOfParams)
+        {
+            throw new COMException("Cannot run the macro '" + MacroName + "'. The macro may not be available.");
+        }
+
         public void Quit()
         {
             _presentations.List.Clear();

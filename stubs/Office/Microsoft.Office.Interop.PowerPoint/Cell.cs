@@ -7,10 +7,14 @@ namespace Microsoft.Office.Interop.PowerPoint
     public interface Cell
     {
         Shape Shape { get; }
+
+        /// <summary>Whether the cell is selected; the stand-in selects no cells.</summary>
+        bool Selected { get; }
     }
 
     public class CellClass : Cell
     {
         public Shape Shape { get; } = ShapeClass.ForCell();
+        public bool Selected => false;
     }
 }

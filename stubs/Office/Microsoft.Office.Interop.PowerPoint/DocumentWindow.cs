@@ -8,6 +8,15 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         Selection Selection { get; }
         Presentation Presentation { get; }
+        Panes Panes { get; }
+        Pane ActivePane { get; }
+        PpViewType ViewType { get; set; }
+
+        /// <summary>The application.</summary>
+        dynamic Parent { get; }
+
+        /// <summary>The view of the window: its Slide is the first selected slide, or the first slide.</summary>
+        View View { get; }
     }
 
     public class DocumentWindowClass : DocumentWindow
@@ -17,12 +26,51 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal DocumentWindowClass(PresentationClass presentation)
         {
             _presentation = presentation;
-            SelectionObject = new SelectionClass();
+            SelectionObject = new SelectionClass { App = presentation.App };
         }
 
         internal SelectionClass SelectionObject { get; }
 
         public Selection Selection => SelectionObject;
         public Presentation Presentation => _presentation;
+        public Panes Panes => _panes;
+        public Pane ActivePane => _panes.ActivePane;
+        public PpViewType ViewType { get; set; } = PpViewType.ppViewNormal;
+        public dynamic Parent => _presentation.App;
+        public View View => new ViewClass(this);
+
+        private readonly PanesClass _panes = new PanesClass();
+    }
+
+    [ComImport, Guid("2D7B9E40-81C5-4A36-9F0E-B4C13D6A5E82")]
+    public interface View
+    {
+        dynamic Slide { get; }
+    }
+
+    public class ViewClass : View
+    {
+        private readonly DocumentWindowClass _window;
+
+        internal ViewClass(DocumentWindowClass window)
+        {
+            _window = window;
+        }
+
+        public dynamic Slide
+        {
+            get
+            {
+                var slides = _window.Presentation.Slides;
+                try
+                {
+                    return _window.Selection.SlideRange[1];
+                }
+                catch (COMException)
+                {
+                    return slides.Count > 0 ? slides[1] : null;
+                }
+            }
+        }
     }
 }

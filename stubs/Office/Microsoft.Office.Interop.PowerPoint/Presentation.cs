@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 namespace Microsoft.Office.Interop.PowerPoint
 {
     [ComImport, Guid("FDE4A4AC-C6DE-46F4-97CA-2CBE5C473457")]
-    public interface Presentation
+    public interface Presentation : _Presentation
     {
         string Name { get; }
         string FullName { get; }
@@ -13,6 +13,33 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Closes the presentation; nothing is saved.</summary>
         void Close();
+        PageSetup PageSetup { get; }
+
+        /// <summary>The presentation's built-in properties (a DocumentProperties).</summary>
+        dynamic BuiltInDocumentProperties { get; }
+
+        /// <summary>The application.</summary>
+        dynamic Parent { get; }
+
+        Tags Tags { get; }
+
+        /// <summary>The windows on the presentation: the one window of the stand-in.</summary>
+        DocumentWindows Windows { get; }
+
+        /// <summary>Names the next entry of the undo list; the stand-in keeps the last name given.</summary>
+        void SetUndoText(string Text);
+    }
+
+    [ComImport, Guid("5C8E1A37-2D49-4B06-A8F3-9E1B7C0D42A6")]
+    public interface _Presentation
+    {
+        Application Application { get; }
+
+        /// <summary>Writes the presentation to a file of the stand-in's own XML form, and takes that name.</summary>
+        void SaveAs(string FileName, PpSaveAsFileType FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation, Microsoft.Office.Core.MsoTriState EmbedTrueTypeFonts = Microsoft.Office.Core.MsoTriState.msoTriStateMixed);
+
+        /// <summary>As SaveAs, keeping the presentation's name.</summary>
+        void SaveCopyAs(string FileName, PpSaveAsFileType FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation, Microsoft.Office.Core.MsoTriState EmbedTrueTypeFonts = Microsoft.Office.Core.MsoTriState.msoTriStateMixed);
     }
 
     public class PresentationClass : Presentation
@@ -31,13 +58,44 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>The presentation's one window, where its selection is.</summary>
         internal DocumentWindowClass Window { get; }
 
-        public string Name { get; }
+        public string Name { get; private set; }
+
+        private string _fullName;
 
         /// <summary>A presentation that was never saved has no path: its full name is its name.</summary>
-        public string FullName => Name;
+        public string FullName
+        {
+            get => _fullName ?? Name;
+            private set => _fullName = value;
+        }
 
         public Application Application => App;
         public Slides Slides => _slides;
+        public PageSetup PageSetup { get; } = new PageSetupClass();
+        public dynamic BuiltInDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
+        public dynamic Parent => App;
+        public Tags Tags { get; } = new TagsClass();
+        public DocumentWindows Windows => new DocumentWindowsClass(Window);
+
+        /// <summary>The name that SetUndoText gave the next undo entry.</summary>
+        internal string UndoText { get; private set; }
+
+        public void SetUndoText(string Text)
+        {
+            UndoText = Text;
+        }
+
+        public void SaveAs(string FileName, PpSaveAsFileType FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation, Microsoft.Office.Core.MsoTriState EmbedTrueTypeFonts = Microsoft.Office.Core.MsoTriState.msoTriStateMixed)
+        {
+            PresentationFile.Save(this, FileName);
+            FullName = FileName;
+            Name = System.IO.Path.GetFileName(FileName);
+        }
+
+        public void SaveCopyAs(string FileName, PpSaveAsFileType FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation, Microsoft.Office.Core.MsoTriState EmbedTrueTypeFonts = Microsoft.Office.Core.MsoTriState.msoTriStateMixed)
+        {
+            PresentationFile.Save(this, FileName);
+        }
 
         public void Close()
         {

@@ -18,6 +18,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>A new, empty presentation, made the active one.</summary>
         Presentation Add(MsoTriState WithWindow = MsoTriState.msoTrue);
+
+        /// <summary>Opens a file that this stand-in saved (SaveAs, SaveCopyAs).</summary>
+        Presentation Open(string FileName, MsoTriState ReadOnly = MsoTriState.msoFalse, MsoTriState Untitled = MsoTriState.msoFalse, MsoTriState WithWindow = MsoTriState.msoTrue);
     }
 
     public class PresentationsClass : Presentations
@@ -43,6 +46,16 @@ namespace Microsoft.Office.Interop.PowerPoint
                     : Index is int position && position >= 1 && position <= Count ? List[position - 1] : null;
                 return found ?? throw new COMException("No presentation " + Index + ".");
             }
+        }
+
+        public Presentation Open(string FileName, MsoTriState ReadOnly = MsoTriState.msoFalse, MsoTriState Untitled = MsoTriState.msoFalse, MsoTriState WithWindow = MsoTriState.msoTrue)
+        {
+            if (!System.IO.File.Exists(FileName))
+                throw new COMException("PowerPoint could not open the file " + FileName + ".");
+            var presentation = PresentationFile.Load(_app, FileName);
+            List.Add(presentation);
+            _app.Active = presentation;
+            return presentation;
         }
 
         public Presentation Add(MsoTriState WithWindow = MsoTriState.msoTrue)

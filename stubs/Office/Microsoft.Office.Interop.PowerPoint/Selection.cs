@@ -17,6 +17,10 @@ namespace Microsoft.Office.Interop.PowerPoint
         SlideRange SlideRange { get; }
 
         void Unselect();
+        Application Application { get; }
+
+        /// <summary>Selected text; the stand-in selects shapes and slides only, so this throws as Office does.</summary>
+        TextRange TextRange { get; }
     }
 
     public class SelectionClass : Selection
@@ -32,6 +36,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         public SlideRange SlideRange => Type == PpSelectionType.ppSelectionNone
             ? throw new COMException("Nothing appropriate is currently selected.")
             : new SlideRangeClass(_shapes.Count > 0 ? _shapes.Select(s => s.Slide).Distinct().ToArray() : _slides.ToArray());
+
+        internal ApplicationClass App { get; set; }
+
+        public Application Application => App;
+
+        public TextRange TextRange => throw new COMException("Nothing appropriate is currently selected.");
 
         public void Unselect()
         {

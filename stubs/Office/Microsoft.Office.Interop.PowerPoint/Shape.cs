@@ -21,6 +21,25 @@ namespace Microsoft.Office.Interop.PowerPoint
         MsoTriState HasTable { get; }
         Table Table { get; }
         dynamic Parent { get; }
+        Application Application { get; }
+        Tags Tags { get; }
+        dynamic Fill { get; }
+        dynamic Line { get; }
+        dynamic Shadow { get; }
+        dynamic ThreeD { get; }
+        dynamic TextFrame2 { get; }
+
+        /// <summary>The shapes of a group; a shape that is no group throws, as in Office.</summary>
+        GroupShapes GroupItems { get; }
+
+        /// <summary>The OLE object of an embedded object; any other shape throws, as in Office.</summary>
+        OLEFormat OLEFormat { get; }
+
+        /// <summary>Removes the shape and keeps it on the application's clipboard.</summary>
+        void Cut();
+
+        /// <summary>Adds a copy of the shape to its slide, offset as Office does.</summary>
+        ShapeRange Duplicate();
 
         /// <summary>Selects the shape, in place of the selection or, with msoFalse, beside it.</summary>
         void Select(MsoTriState Replace = MsoTriState.msoTrue);
@@ -41,7 +60,7 @@ namespace Microsoft.Office.Interop.PowerPoint
             Name = name;
             Type = type;
             _table = table;
-            _textFrame = table == null ? new TextFrameClass() : null;
+            _textFrame = table == null ? new TextFrameClass(this) : null;
         }
 
         public int Id { get; }
@@ -56,6 +75,34 @@ namespace Microsoft.Office.Interop.PowerPoint
         public MsoTriState HasTable => _table != null ? MsoTriState.msoTrue : MsoTriState.msoFalse;
         public Table Table => _table ?? throw new COMException("This shape is not a table.");
         public dynamic Parent => _shapes?.Slide;
+        public Application Application => _shapes?.Slide.Slides.Presentation.App;
+        public Tags Tags { get; } = new TagsClass();
+        public dynamic Fill { get; } = new FormatBag();
+        public dynamic Line { get; } = new FormatBag();
+        public dynamic Shadow { get; } = new FormatBag();
+        public dynamic ThreeD { get; } = new FormatBag();
+        public dynamic TextFrame2 { get; } = new FormatBag();
+        public GroupShapes GroupItems => throw new COMException("This member can only be accessed for a group.");
+        public OLEFormat OLEFormat => throw new COMException("This member can only be accessed for an OLE object.");
+
+        internal TableClass TableObject => _table;
+
+        public void Cut()
+        {
+            var app = _shapes?.Slide.Slides.Presentation.App ?? throw new COMException("A table cell's shape can't be cut.");
+            Delete();
+            app.Clipboard = new[] { this };
+        }
+
+        public ShapeRange Duplicate()
+        {
+            if (_shapes == null)
+                throw new COMException("A table cell's shape can't be duplicated.");
+            var copy = _shapes.AddCopy(this);
+            copy.Left += 10;
+            copy.Top += 10;
+            return new ShapeRangeClass(new[] { copy });
+        }
 
         internal SlideClass Slide => _shapes?.Slide;
 

@@ -1,6 +1,7 @@
 // Stands in for Office (PowerPoint): the shapes on a slide, and the class behind it.
 using System.Collections;
 using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using Microsoft.Office.Core;
@@ -19,6 +20,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         Shape AddTextbox(MsoTextOrientation Orientation, float Left, float Top, float Width, float Height);
         Shape AddShape(MsoAutoShapeType Type, float Left, float Top, float Width, float Height);
         Shape AddTable(int NumRows, int NumColumns, float Left = -1, float Top = -1, float Width = -1, float Height = -1);
+
+        /// <summary>The shapes named or numbered by Index (one or an array), or all of them.</summary>
+        ShapeRange Range([Optional] object Index);
+
+        /// <summary>Adds copies of the shapes on the application's clipboard.</summary>
+        ShapeRange Paste();
     }
 
     public class ShapesClass : Shapes
@@ -71,6 +78,41 @@ namespace Microsoft.Office.Interop.PowerPoint
             var shape = new ShapeClass(this, id, kind + " " + (id - 1), type, table) { Left = left, Top = top, Width = width, Height = height };
             List.Add(shape);
             return shape;
+        }
+
+        public ShapeRange Range([Optional] object Index)
+        {
+            if (Index == null || Index == System.Type.Missing)
+                return new ShapeRangeClass(List.ToArray());
+            var indexes = Index is System.Array array ? array.Cast<object>() : new[] { Index };
+            return new ShapeRangeClass(indexes.Select(i => (ShapeClass)this[i]).ToArray());
+        }
+
+        public ShapeRange Paste()
+        {
+            var clipboard = Slide.Slides.Presentation.App.Clipboard;
+            if (clipboard == null || clipboard.Length == 0)
+                throw new COMException("The clipboard is empty.");
+            return new ShapeRangeClass(clipboard.Select(AddCopy).ToArray());
+        }
+
+        internal ShapeClass AddCopy(ShapeClass source)
+        {
+            TableClass table = null;
+            if (source.TableObject != null)
+            {
+                table = new TableClass(source.TableObject.Rows.Count, source.TableObject.Columns.Count);
+                for (int row = 1; row <= table.Rows.Count; row++)
+                    for (int column = 1; column <= table.Columns.Count; column++)
+                        table.Cell(row, column).Shape.TextFrame.TextRange.Text = source.TableObject.Cell(row, column).Shape.TextFrame.TextRange.Text;
+            }
+            var copy = (ShapeClass)Add(source.Type, "Copy", source.Left, source.Top, source.Width, source.Height, table);
+            copy.Name = source.Name;
+            if (source.HasTextFrame == MsoTriState.msoTrue)
+                copy.TextFrame.TextRange.Text = source.TextFrame.TextRange.Text;
+            for (int i = 1; i <= source.Tags.Count; i++)
+                copy.Tags.Add(source.Tags.Name(i), source.Tags.Value(i));
+            return copy;
         }
 
         public IEnumerator GetEnumerator()

@@ -17,6 +17,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         PpSlideLayout Layout { get; set; }
         Shapes Shapes { get; }
         dynamic Parent { get; }
+        Tags Tags { get; }
+
+        /// <summary>Writes a picture of the slide. The stand-in renders nothing: the picture is blank, of the
+        /// slide's size or of the size asked for.</summary>
+        void Export(string FileName, string FilterName, int ScaleWidth = 0, int ScaleHeight = 0);
         void Select();
         void Delete();
     }
@@ -46,6 +51,21 @@ namespace Microsoft.Office.Interop.PowerPoint
         public PpSlideLayout Layout { get; set; }
         public Shapes Shapes { get; }
         public dynamic Parent => Slides.Presentation;
+        public Tags Tags { get; } = new TagsClass();
+
+        public void Export(string FileName, string FilterName, int ScaleWidth = 0, int ScaleHeight = 0)
+        {
+            var setup = Slides.Presentation.PageSetup;
+            int width = ScaleWidth > 0 ? ScaleWidth : (int)setup.SlideWidth;
+            int height = ScaleHeight > 0 ? ScaleHeight : (int)setup.SlideHeight;
+            using (var picture = new System.Drawing.Bitmap(width, height))
+            {
+                using (var graphics = System.Drawing.Graphics.FromImage(picture))
+                    graphics.Clear(System.Drawing.Color.White);
+                var format = string.Equals(FilterName, "jpg", System.StringComparison.OrdinalIgnoreCase) ? System.Drawing.Imaging.ImageFormat.Jpeg : System.Drawing.Imaging.ImageFormat.Png;
+                picture.Save(FileName, format);
+            }
+        }
 
         public void Select()
         {

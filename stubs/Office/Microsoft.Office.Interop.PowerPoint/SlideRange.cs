@@ -12,6 +12,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         [IndexerName("_Default")]
         Slide this[object Index] { get; }
+
+        /// <summary>Selects the slides; the stand-in selects the first of them.</summary>
+        void Select();
     }
 
     public class SlideRangeClass : SlideRange
@@ -29,6 +32,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Slide this[object Index] => Index is int position && position >= 1 && position <= Count
             ? _slides[position - 1]
             : System.Array.Find(_slides, s => s.Name == Index as string) ?? throw new COMException("No slide " + Index + ".");
+
+        public void Select()
+        {
+            if (_slides.Length > 0)
+                _slides[0].Select();
+        }
 
         public IEnumerator GetEnumerator()
         {

@@ -19,6 +19,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         Slide Add(int Index, PpSlideLayout Layout);
 
         Slide FindBySlideID(int SlideID);
+
+        /// <summary>The slides named or numbered by Index (one or an array), or all of them.</summary>
+        SlideRange Range([Optional] object Index);
     }
 
     public class SlidesClass : Slides
@@ -53,6 +56,17 @@ namespace Microsoft.Office.Interop.PowerPoint
             var slide = new SlideClass(this, ++_lastSlideId, Layout);
             List.Insert(Index - 1, slide);
             return slide;
+        }
+
+        public SlideRange Range([Optional] object Index)
+        {
+            if (Index == null || Index == System.Type.Missing)
+                return new SlideRangeClass(List.ToArray());
+            var indexes = Index is System.Array array ? (System.Collections.IEnumerable)array : new[] { Index };
+            var slides = new List<SlideClass>();
+            foreach (var index in indexes)
+                slides.Add((SlideClass)this[index]);
+            return new SlideRangeClass(slides.ToArray());
         }
 
         public Slide FindBySlideID(int SlideID)

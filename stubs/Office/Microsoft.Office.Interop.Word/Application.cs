@@ -12,6 +12,22 @@ namespace Microsoft.Office.Interop.Word
         Documents Documents { get; }
         Document ActiveDocument { get; }
         void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
+
+        /// <summary>The active document's window; with no document open, this throws as Word does.</summary>
+        Window ActiveWindow { get; }
+
+        Windows Windows { get; }
+
+        /// <summary>"Name - Word" of the active document, or "Word".</summary>
+        string Caption { get; set; }
+
+        /// <summary>True when a user, not a program, started Word.</summary>
+        bool UserControl { get; set; }
+
+        Microsoft.Office.Core.CommandBars CommandBars { get; }
+
+        /// <summary>The web options (UpdateLinksOnSave, ...), as a property bag.</summary>
+        dynamic DefaultWebOptions();
     }
 
     [ComImport, Guid("085C7E77-015C-4278-8E63-1B7B3B06AA98"), CoClass(typeof(ApplicationClass))]
@@ -38,6 +54,27 @@ namespace Microsoft.Office.Interop.Word
         public Document ActiveDocument => Active ?? throw new COMException("No document is open.");
 
         /// <summary>Closes every document without saving.</summary>
+        private readonly dynamic _webOptions = new Microsoft.Office.Core.FormatBag();
+        private string _caption;
+
+        public Window ActiveWindow => (Active ?? throw new COMException("This command is not available because no document is open.")).Window;
+        public Windows Windows => new WindowsClass(_documents.List.ConvertAll(d => d.Window).ToArray());
+
+        public string Caption
+        {
+            get => _caption ?? (Active != null ? Active.Window.Caption : "Word");
+            set => _caption = value;
+        }
+
+        public bool UserControl { get; set; }
+        public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBarsClass();
+
+        public dynamic DefaultWebOptions()
+        {
+            _webOptions.UpdateLinksOnSave = _webOptions.UpdateLinksOnSave is bool ? _webOptions.UpdateLinksOnSave : true;
+            return _webOptions;
+        }
+
         public void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument)
         {
             _documents.List.Clear();

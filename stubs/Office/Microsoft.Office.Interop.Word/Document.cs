@@ -24,6 +24,12 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>Closes the document; nothing is saved.</summary>
         void Close([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
+
+        /// <summary>The windows on the document: its one window in the stand-in.</summary>
+        Windows Windows { get; }
+
+        /// <summary>Writes the document's text to a file; as HTML, each paragraph is a p element.</summary>
+        void SaveAs(object FileName, object FileFormat);
     }
 
     [ComImport, Guid("813B2BA3-E267-4E96-8AD7-D075E54C170B")]
@@ -40,6 +46,20 @@ namespace Microsoft.Office.Interop.Word
             _app = app;
             Name = name;
             Tables = new TablesClass();
+            Window = new WindowClass(this) { Caption = name + " - Word" };
+        }
+
+        internal WindowClass Window { get; }
+
+        public Windows Windows => new WindowsClass(new[] { Window });
+
+        public void SaveAs(object FileName, object FileFormat)
+        {
+            var paragraphs = Text.ToString().Split('\r');
+            string content = FileFormat is WdSaveFormat format && format == WdSaveFormat.wdFormatHTML
+                ? "<html><body>" + string.Concat(Array.ConvertAll(paragraphs, p => "<p>" + System.Net.WebUtility.HtmlEncode(p) + "</p>")) + "</body></html>"
+                : Text.ToString();
+            System.IO.File.WriteAllText(Convert.ToString(FileName), content, Encoding.UTF8);
         }
 
         /// <summary>The document's text before its last paragraph mark; a table's cells hold their own.</summary>

@@ -15,6 +15,16 @@ namespace Microsoft.Office.Interop.Word
         int End { get; set; }
         void InsertAfter(string Text);
         void InsertBefore(string Text);
+
+        /// <summary>Information[type]: where the range is on its page, in points; the stand-in lays out no pages,
+        /// so text starts at the top left.</summary>
+        InformationIndexer Information { get; }
+
+        /// <summary>The floating shapes anchored in the range; the stand-in's documents hold none.</summary>
+        ShapeRange ShapeRange { get; }
+
+        /// <summary>True when the range spans the same characters of the same text.</summary>
+        bool IsEqual(Range Range);
     }
 
     /// <summary>
@@ -64,6 +74,12 @@ namespace Microsoft.Office.Interop.Word
             set => _end = Math.Max(_start, Math.Min(value, All.Length));
         }
 
+        public InformationIndexer Information => new InformationIndexer();
+
+        public ShapeRange ShapeRange => throw new COMException("The range holds no shapes.");
+
+        public bool IsEqual(Range Range) => Range is RangeClass other && ReferenceEquals(other._content, _content) && other.Start == Start && other.End == End;
+
         public void InsertAfter(string Text)
         {
             int at = Math.Min(_end, _content.Length);
@@ -76,5 +92,11 @@ namespace Microsoft.Office.Interop.Word
             _content.Insert(Math.Min(_start, _content.Length), Text ?? "");
             _end += (Text ?? "").Length;
         }
+    }
+
+    /// <summary>Range.Information[type], a property that takes an argument.</summary>
+    public class InformationIndexer
+    {
+        public dynamic this[WdInformation Type] => 0f;
     }
 }

@@ -13,7 +13,7 @@ namespace Microsoft.Office.Interop.Excel
     [DefaultMember("_Default")]
     [InterfaceType(2)] //(short) ComInterfaceType.InterfaceIsIDispatch
     [Guid("00020860-0000-0000-C000-000000000046")]
-    public interface Areas : IEnumerable
+    public partial interface Areas : IEnumerable
     {
         /// <summary>
         /// DispId -4 is DISPID_NEWENUM. The custom marshaler turns the COM enumerator into an

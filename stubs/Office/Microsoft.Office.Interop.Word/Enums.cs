@@ -1,0 +1,41 @@
+// Stands in for Office (Word): the enumerations that the model and the parts name.
+namespace Microsoft.Office.Interop.Word
+{
+    public enum WdInformation
+    {
+        wdHorizontalPositionRelativeToPage = 5,
+        wdVerticalPositionRelativeToPage = 6
+    }
+
+    public enum WdInlineShapeType
+    {
+        wdInlineShapeEmbeddedOLEObject = 1,
+        wdInlineShapeLinkedOLEObject = 2,
+        wdInlineShapePicture = 3
+    }
+
+    public enum WdViewType
+    {
+        wdNormalView = 1,
+        wdOutlineView = 2,
+        wdPrintView = 3,
+        wdPrintPreview = 4,
+        wdMasterView = 5,
+        wdWebView = 6,
+        wdReadingView = 7
+    }
+
+    public enum WdSelectionType
+    {
+        wdNoSelection = 0,
+        wdSelectionIP = 1,
+        wdSelectionNormal = 2
+    }
+
+    public enum WdSaveFormat
+    {
+        wdFormatDocument = 0,
+        wdFormatText = 2,
+        wdFormatHTML = 8
+    }
+}

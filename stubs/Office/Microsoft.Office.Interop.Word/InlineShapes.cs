@@ -1,0 +1,15 @@
+// Stands in for Office (Word): the inline shapes of a range or document.
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Office.Interop.Word
+{
+    [ComImport, Guid("FEA6A5F1-1F10-42EA-ABF8-4A94A5EF4741")]
+    public interface InlineShapes : System.Collections.IEnumerable
+    {
+        int Count { get; }
+
+        [IndexerName("_Default")]
+        InlineShape this[int Index] { get; }
+    }
+}

@@ -1,0 +1,137 @@
+// Stands in for Office (Word): a window on a document and its selection, and the classes behind them. The
+// stand-in has one window a document; its selection is an insertion point until a range is selected.
+using System.Collections;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
+
+namespace Microsoft.Office.Interop.Word
+{
+    [ComImport, Guid("3773D4AA-317E-483B-BCE0-D4F595961E0F")]
+    public interface Window
+    {
+        /// <summary>"Name - Word".</summary>
+        string Caption { get; set; }
+
+        Document Document { get; }
+        Selection Selection { get; }
+
+        /// <summary>The window's view (Type, Zoom.Percentage, ...), as a property bag.</summary>
+        dynamic View { get; }
+
+        Pane ActivePane { get; }
+    }
+
+    [ComImport, Guid("06B48773-7E6A-436E-AC74-4198D51FF1BF")]
+    public interface Pane
+    {
+        /// <summary>The pane's view, the window's.</summary>
+        dynamic View { get; }
+    }
+
+    [ComImport, Guid("CB31504E-5C29-4FE4-9C70-25BFC94CEDD8")]
+    public interface Windows : IEnumerable
+    {
+        int Count { get; }
+
+        [IndexerName("_Default")]
+        Window this[object Index] { get; }
+    }
+
+    [ComImport, Guid("142422AF-7E9F-4DA1-9E81-658815D89ECF")]
+    public interface Selection
+    {
+        int Start { get; set; }
+        int End { get; set; }
+        WdSelectionType Type { get; }
+        Range Range { get; }
+        Document Document { get; }
+        InlineShapes InlineShapes { get; }
+        ShapeRange ShapeRange { get; }
+
+        /// <summary>Selects from Start to End of the document's text.</summary>
+        void SetRange(int Start, int End);
+    }
+
+    public class WindowClass : Window, Pane
+    {
+        private readonly DocumentClass _document;
+
+        internal WindowClass(DocumentClass document)
+        {
+            _document = document;
+            SelectionObject = new SelectionClass(document);
+            View.Type = WdViewType.wdPrintView;
+            View.Zoom.Percentage = 100;
+        }
+
+        internal SelectionClass SelectionObject { get; }
+
+        public string Caption { get; set; }
+        public Document Document => _document;
+        public Selection Selection => SelectionObject;
+        public dynamic View { get; } = new FormatBag();
+        public Pane ActivePane => this;
+    }
+
+    public class WindowsClass : Windows
+    {
+        private readonly WindowClass[] _windows;
+
+        internal WindowsClass(WindowClass[] windows)
+        {
+            _windows = windows;
+        }
+
+        public int Count => _windows.Length;
+
+        [IndexerName("_Default")]
+        public Window this[object Index] => Index is int position && position >= 1 && position <= _windows.Length ? _windows[position - 1] : throw new COMException("No window " + Index + ".");
+
+        public IEnumerator GetEnumerator() => _windows.GetEnumerator();
+    }
+
+    public class SelectionClass : Selection
+    {
+        private readonly DocumentClass _document;
+
+        internal SelectionClass(DocumentClass document)
+        {
+            _document = document;
+        }
+
+        public int Start { get; set; }
+        public int End { get; set; }
+        public WdSelectionType Type => Start == End ? WdSelectionType.wdSelectionIP : WdSelectionType.wdSelectionNormal;
+        public Range Range
+        {
+            get
+            {
+                object start = Start, end = End;
+                return _document.Range(ref start, ref end);
+            }
+        }
+        public Document Document => _document;
+        public InlineShapes InlineShapes { get; } = new InlineShapesClass();
+        public ShapeRange ShapeRange => throw new COMException("Nothing floating is selected.");
+
+        public void SetRange(int Start, int End)
+        {
+            if (Start < 0 || End < Start || End > _document.Text.Length)
+                throw new COMException("The range is outside the document.");
+            this.Start = Start;
+            this.End = End;
+        }
+    }
+
+    /// <summary>The stand-in's documents hold text only: no inline shapes.</summary>
+    public class InlineShapesClass : InlineShapes
+    {
+        public int Count => 0;
+
+        [IndexerName("_Default")]
+        public InlineShape this[int Index] => throw new COMException("No inline shape " + Index + ".");
+
+        public IEnumerator GetEnumerator() => new InlineShape[0].GetEnumerator();
+    }
+}

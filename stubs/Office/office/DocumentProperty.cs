@@ -1,0 +1,33 @@
+// Stands in for Office (Office): a built-in or custom property of a document, and the class behind it.
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Office.Core
+{
+    [ComImport, Guid("34F3A35C-F9D8-4DA4-AAC4-C4B243D8FF7C")]
+    public interface DocumentProperty
+    {
+        string Name { get; set; }
+        object Value { get; set; }
+        MsoDocProperties Type { get; set; }
+        void Delete();
+    }
+
+    public class DocumentPropertyClass : DocumentProperty
+    {
+        private readonly DocumentPropertiesClass _owner;
+
+        internal DocumentPropertyClass(DocumentPropertiesClass owner, string name, MsoDocProperties type, object value)
+        {
+            _owner = owner;
+            Name = name;
+            Type = type;
+            Value = value;
+        }
+
+        public string Name { get; set; }
+        public object Value { get; set; }
+        public MsoDocProperties Type { get; set; }
+
+        public void Delete() => _owner.List.Remove(this);
+    }
+}
