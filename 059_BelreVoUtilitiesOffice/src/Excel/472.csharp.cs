@@ -5,7 +5,6 @@ using BelreVo.Utilities.Office.Excel.Exceptions;
 using CoiEvent = BelreVo.Interop.CoiEvent;
 using CoiDirector = BelreVo.Interop.CoiDirector;
 using BelreVo.Utilities.Office.Excel;
-using BelreVo.Platform.Office.Data.OutputPlacement;
 using System.Windows.Interop;
 using Microsoft.Office.Interop.Excel;
 using System.Collections.Generic;

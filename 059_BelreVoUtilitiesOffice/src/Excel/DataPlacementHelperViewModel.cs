@@ -177,7 +177,7 @@ namespace BelreVo.Utilities.Office.Excel
             {
                 // Only NONE and OVERWRITE allow the fill; any other action disables the action
                 // button in the window.
-                return this.PlacementAction == DataPlacementActions.NONE
+                return this.PlacementAction == DataPlacementActions.INSERT
                     || this.PlacementAction == DataPlacementActions.OVERWRITE;
             }
         }
@@ -229,7 +229,7 @@ namespace BelreVo.Utilities.Office.Excel
             {
                 // Extract the system icons depending on the placement action
                 var handle =
-                    this.PlacementAction == DataPlacementActions.NONE ?
+                    this.PlacementAction == DataPlacementActions.INSERT ?
                     SystemIcons.Information.Handle :
                     (this.PlacementAction == DataPlacementActions.OVERWRITE) ?
                         SystemIcons.Warning.Handle :

@@ -11,7 +11,7 @@ namespace BelreVo.Utilities.Office.Excel
     /// <summary>
     /// Data Placement Helper
     /// </summary>
-    internal partial class DataPlacementHelperWindow : Window
+    internal partial class DataPlacementHelperWindow : System.Windows.Window
     {
         internal DataPlacementHelperWindow(ExcelApplication excelRef, ICoiDirectorInternal director, OutputData outputData, Range targetRange, DataPlacementActions placementAction, bool useManualCalculation, UndoInfo undoInfo)
         {

@@ -2,10 +2,10 @@ using System;
 using System.IO;
 using System.IO.Abstractions;
 using System.Threading.Tasks;
-using Interop = Microsoft.Office.Interop.Excel;
 
 namespace BelreVo.Utilities.Office.Excel
 {
+    using Interop = Microsoft.Office.Interop.Excel;
     /// <summary>
     /// Exports an Excel chart
     /// </summary>

@@ -3,12 +3,12 @@ using System.Collections.Generic;
 using Microsoft.Office.Interop.Excel;
 using BelreVo.Utilities.Office.Excel;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
-using Excel = Microsoft.Office.Interop.Excel;
 using BelreVo.Utilities.Office.Excel.Exceptions;
 using System.Linq;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {
+    using Excel = Microsoft.Office.Interop.Excel;
     /// <summary>
     /// Inherits from <see cref="IExcelApplicationWrapper"/> to wrap a <see cref="ExcelApplication"/> object.
     /// </summary>

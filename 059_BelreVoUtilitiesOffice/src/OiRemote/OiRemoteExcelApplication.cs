@@ -1,5 +1,5 @@
 using BelreVo.Utilities.Office.Excel;
-using BelreVo.Utilities.Atlas.Logger;
+using static BelreVo.Utilities.Atlas.Logger;
 
 using Excel = Microsoft.Office.Interop.Excel;
 using System;
@@ -15,7 +15,7 @@ namespace BelreVo.Utilities.Office.OiRemote
         /// Creates a <see cref="OiRemoteExcelApplication"/> instance.
         /// </summary>
         /// <param name="app">The Excel application to wrap.</param>
-        public OiRemoteExcelApplication(Excel.Application app) : base(app)  
+        public OiRemoteExcelApplication(Microsoft.Office.Interop.Excel.Application app) : base(app)  
         {            
         }
 

@@ -1,12 +1,12 @@
 using BelreVo.Utilities.Office.Excel;
 using System.Collections.Generic;
-using Excel = Microsoft.Office.Interop.Excel;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using BelreVo.Utilities.Office.Excel.Exceptions;
 using Newtonsoft.Json;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {
+    using Excel = Microsoft.Office.Interop.Excel;
     /// <summary>
     /// A model for a cell with a value and/or a formula, split into <see cref="ExcelFormulaToken"/>s.
     /// </summary>

@@ -50,34 +50,34 @@ namespace BelreVo.Utilities.Office.OiRemote
         SPILLPARENTADDRESS,
 
         // Property Type FORMAT
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  FONTCOLOR,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  FONTCOLOR,
 
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  FILLCOLOR,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  NUMBERFORMAT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  HIDDEN,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  ROWHIDDEN,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  COLUMNHIDDEN,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  HORIZONTALALIGNMENT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  VERTICALALIGNMENT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  HEIGHT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  WIDTH,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  ROWHEIGHT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  COLUMNWIDTH,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  WRAPTEXT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  USESTANDARDWIDTH,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  USESTANDARDHEIGHT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  FORMULAHIDDEN,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  TOP,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  LEFT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  MERGECELLS,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  READINGORDER,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  SHRINKTOFIT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  NUMBERFORMATLOCAL,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  STYLENAME,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  ORIENTATION,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  INDENTLEVEL,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  FONT,
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  INTERIOR,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  FILLCOLOR,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  NUMBERFORMAT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  HIDDEN,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  ROWHIDDEN,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  COLUMNHIDDEN,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  HORIZONTALALIGNMENT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  VERTICALALIGNMENT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  HEIGHT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  WIDTH,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  ROWHEIGHT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  COLUMNWIDTH,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  WRAPTEXT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  USESTANDARDWIDTH,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  USESTANDARDHEIGHT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  FORMULAHIDDEN,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  TOP,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  LEFT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  MERGECELLS,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  READINGORDER,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  SHRINKTOFIT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  NUMBERFORMATLOCAL,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  STYLENAME,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  ORIENTATION,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  INDENTLEVEL,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  FONT,
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  INTERIOR,
 
         /// <summary>
         /// VALIDATION carries no group, so a FORMAT request leaves it out even though it sits among
@@ -86,22 +86,22 @@ namespace BelreVo.Utilities.Office.OiRemote
         VALIDATION,
 
         // Property Type BORDER
-        [PropertyGroup(RangePropertyTypes.BORDER)]
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  DIAGONALDOWN,
+        [PropertyGroupAttribute(RangePropertyTypes.BORDER)]
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  DIAGONALDOWN,
 
-        [PropertyGroup(RangePropertyTypes.BORDER)]
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  DIAGONALUP,
+        [PropertyGroupAttribute(RangePropertyTypes.BORDER)]
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  DIAGONALUP,
 
-        [PropertyGroup(RangePropertyTypes.BORDER)]
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  EDGEBOTTOM,
+        [PropertyGroupAttribute(RangePropertyTypes.BORDER)]
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  EDGEBOTTOM,
 
-        [PropertyGroup(RangePropertyTypes.BORDER)]
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  EDGELEFT,
+        [PropertyGroupAttribute(RangePropertyTypes.BORDER)]
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  EDGELEFT,
 
-        [PropertyGroup(RangePropertyTypes.BORDER)]
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  EDGERIGHT,
+        [PropertyGroupAttribute(RangePropertyTypes.BORDER)]
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  EDGERIGHT,
 
-        [PropertyGroup(RangePropertyTypes.BORDER)]
-        [PropertyGroup(RangePropertyTypes.FORMAT)]  EDGETOP,
+        [PropertyGroupAttribute(RangePropertyTypes.BORDER)]
+        [PropertyGroupAttribute(RangePropertyTypes.FORMAT)]  EDGETOP,
     }
 }

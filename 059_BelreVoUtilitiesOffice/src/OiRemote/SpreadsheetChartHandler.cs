@@ -8,6 +8,7 @@ using BelreVo.Utilities.Office.Excel;
 using BelreVo.Utilities.Office.Excel.Exceptions;
 using BelreVo.Utilities.Office.OiRemote.Charting;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;
+using ChartDetailLevel = BelreVo.Utilities.Office.OiRemote.Excel.Models.ChartDetailLevel;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using Microsoft.CSharp.RuntimeBinder;
 using Microsoft.Office.Interop.Excel;
@@ -496,7 +497,7 @@ namespace BelreVo.Utilities.Office.OiRemote
         /// Resolves the target ALVATEC chart (ActiveGraph OLE object's COM interop object) given the specified parameters.
         /// If `sheetRef` is omitted, the active sheet is searched.
         /// </summary>
-        public object ResolveTargetAlvatecChart(ChartTargetOptions target)
+        public object ResolveTargetFdsChart(ChartTargetOptions target)
         {
             if (target == null)
             {

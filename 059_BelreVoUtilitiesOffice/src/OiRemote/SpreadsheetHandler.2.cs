@@ -11,7 +11,6 @@ using BelreVo.Utilities.Office.Excel.Exceptions;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 
 using XL = Microsoft.Office.Interop.Excel;
-using BelreVo.Utilities.Office.XlsxVisualizer;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {

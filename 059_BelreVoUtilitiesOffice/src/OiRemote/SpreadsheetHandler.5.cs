@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using BelreVo.UtilitiesDotNet;
 using BelreVo.Utilities.Office.Excel;
 using BelreVo.Utilities.Office.Excel.Exceptions;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;

@@ -1,14 +1,13 @@
 using System;
 using Microsoft.Office.Interop.Excel;
-using Excel = Microsoft.Office.Interop.Excel;
 using System.Diagnostics.CodeAnalysis;
 using BelreVo.Utilities.Office.Excel;
-using BelreVo.Utilities.Office.OiRemote.Excel.Enums;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {
+	using Excel = Microsoft.Office.Interop.Excel;
 	/// <summary>
 	/// Wrapper class for Excel.Worksheet. Provides methods for updating the current spreadsheet.
 	/// </summary>

@@ -10,7 +10,6 @@ using BelreVo.Utilities.Office.OiRemote.Excel.Models.WorkbookObjects;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using Microsoft.Office.Interop.Excel;
 using Application = Microsoft.Office.Interop.Excel.Application;
-using BelreVo.Utilities.Office.OiRemote.Excel.Models.Errors;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {

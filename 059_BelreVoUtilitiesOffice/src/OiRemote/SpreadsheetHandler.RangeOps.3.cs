@@ -1,15 +1,12 @@
-using BelreVo.Utilities.Office.OiRemote.UserFunctionality;
 using Microsoft.Office.Interop.Excel;
 using System;
 using System.Xml.XPath;
 using BelreVo.Interop.CoiDirector;
-using BelreVo.Utilities.Office.OiRemote.Dialogs;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using Excel = Microsoft.Office.Interop.Excel;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {
-    [System.Diagnostics.CodeAnalysis.ExcludeFromCodeCoverage]
     public partial class SpreadsheetHandler
     {
         #region Search
@@ -17,7 +14,7 @@ namespace BelreVo.Utilities.Office.OiRemote
         /// <summary>
         /// Returns true if the cell contains the search term, false otherwise.
         /// </summary>
-        private bool CellMatchesSearch(Excel.Range cell, string searchTerm, bool matchCase, bool matchEntireCellContents)
+        private bool CellMatchesSearch(Microsoft.Office.Interop.Excel.Range cell, string searchTerm, bool matchCase, bool matchEntireCellContents)
         {
             // Reading any cell property can throw, which is why the whole check sits in one try
             // block. A failure on any source, even after earlier sources were checked, makes the
@@ -38,7 +35,7 @@ namespace BelreVo.Utilities.Office.OiRemote
                 {
                     // A match in either the display text or the address of any hyperlink is
                     // enough. Checking stops at the first match.
-                    foreach (Excel.Hyperlink hyperlink in cell.Hyperlinks)
+                    foreach (Microsoft.Office.Interop.Excel.Hyperlink hyperlink in cell.Hyperlinks)
                     {
                         if ((hyperlink.TextToDisplay != null && TextMatches(hyperlink.TextToDisplay, searchTerm, matchCase, matchEntireCellContents)) ||
                             (hyperlink.Address != null && TextMatches(hyperlink.Address, searchTerm, matchCase, matchEntireCellContents))) return true;

@@ -7,7 +7,6 @@ using Microsoft.Office.Interop.Excel;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {
-	[System.Diagnostics.CodeAnalysis.ExcludeFromCodeCoverage]
 	public partial class SpreadsheetHandler : ISpreadsheetHandler
 	{
 		#region Constants

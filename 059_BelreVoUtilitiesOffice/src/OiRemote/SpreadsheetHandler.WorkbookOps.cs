@@ -6,7 +6,6 @@ using System.Runtime.InteropServices;
 using Microsoft.Office.Interop.Excel;
 using BelreVo.Utilities.Office.OiRemote.Excel;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;
-using BelreVo.Utilities.Office.OiRemote.Excel.Models.Commands;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models.Results;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using BelreVo.Utilities.Office.Excel;

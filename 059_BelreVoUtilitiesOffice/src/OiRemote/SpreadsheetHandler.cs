@@ -2,16 +2,12 @@ using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.Threading.Tasks;
-using BelreVo.Utilities.Atlas.Logging;
 using BelreVo.Utilities.Office.Excel;
-using BelreVo.Utilities.Office.Excel.Models;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;
 using Microsoft.Office.Interop.Excel;
 using Application = Microsoft.Office.Interop.Excel.Application;
 using Window = Microsoft.Office.Interop.Excel.Window;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
-using Belrevo.Excel.Interop;
-using BelreVo.Utilities.Office.XllInterface.Models;
 using CfExcelApplication = BelreVo.Utilities.Office.Excel.ExcelApplication;
 
 namespace BelreVo.Utilities.Office.OiRemote

@@ -834,6 +834,50 @@ namespace BelreVo.Utilities.Office.Outlook
             return status;
         }
 
+        /// <summary>
+        /// Starts or stops following Outlook's explorers or inspectors: while on, each window gets a
+        /// handler that raises this object's Explorer* or Inspector* events.
+        /// </summary>
+        public void SetNotify(OutlookApplicationEvent applicationEvents, bool enable)
+        {
+            switch (applicationEvents)
+            {
+                case OutlookApplicationEvent.ExplorerEvents:
+                    if (enable && _appExplorers == null)
+                    {
+                        _appExplorers = OutlookApp.Explorers;
+                        ((Microsoft.Office.Interop.Outlook.ExplorersEvents_Event)_appExplorers).NewExplorer += AppExplorers_OnNewExplorer;
+                        foreach (Microsoft.Office.Interop.Outlook.Explorer explorer in _appExplorers)
+                            AppExplorers_OnNewExplorer(explorer);
+                    }
+                    else if (!enable && _appExplorers != null)
+                    {
+                        ((Microsoft.Office.Interop.Outlook.ExplorersEvents_Event)_appExplorers).NewExplorer -= AppExplorers_OnNewExplorer;
+                        foreach (var handle in new System.Collections.Generic.List<IntPtr>(_explorerHandlers.Keys))
+                            AppExplorers_Closed(handle);
+                        _appExplorers = null;
+                    }
+                    break;
+
+                case OutlookApplicationEvent.InspectorEvents:
+                    if (enable && _appInspectors == null)
+                    {
+                        _appInspectors = OutlookApp.Inspectors;
+                        ((Microsoft.Office.Interop.Outlook.InspectorsEvents_Event)_appInspectors).NewInspector += AppInspectors_OnNewInspector;
+                        foreach (Microsoft.Office.Interop.Outlook.Inspector inspector in _appInspectors)
+                            AppInspectors_OnNewInspector(inspector);
+                    }
+                    else if (!enable && _appInspectors != null)
+                    {
+                        ((Microsoft.Office.Interop.Outlook.InspectorsEvents_Event)_appInspectors).NewInspector -= AppInspectors_OnNewInspector;
+                        foreach (var handle in new System.Collections.Generic.List<IntPtr>(_inspectorHandlers.Keys))
+                            AppInspectors_Closed(handle);
+                        _appInspectors = null;
+                    }
+                    break;
+            }
+        }
+
         private void OnExplorerActivated(object sender, OutlookExplorerActivatedArgs args)
         {
             if (ExplorerActivated != null)

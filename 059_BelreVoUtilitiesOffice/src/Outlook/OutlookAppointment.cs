@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.Runtime.InteropServices;
 using System.Text;
-using BelreVo.Utilities.Office.OfficeProgressMeter;
 using BelreVo.Utilities.Atlas;
 using static BelreVo.Utilities.Atlas.WinApi;
 namespace BelreVo.Utilities.Office.Outlook {
@@ -392,7 +391,27 @@ namespace BelreVo.Utilities.Office.Outlook {
         }
         public bool DisableGarbageCollectOnDispose { get; set; }
 
-        public OutlookAppointmentEventType HookedEvents { get { return _hookedEvents; } }
+        public OutlookAppointmentEventType HookedEvents {
+            get { return _hookedEvents; }
+            private set {
+                // Each event is hooked on the COM item when it joins the set and unhooked when it
+                // leaves it, so no handler is ever attached twice.
+                var events = OomAppointmentItem as Microsoft.Office.Interop.Outlook.ItemEvents_10_Event;
+                if (events != null) {
+                    var added = value & ~_hookedEvents;
+                    var removed = _hookedEvents & ~value;
+                    if (added.HasFlag(OutlookAppointmentEventType.Delete)) events.BeforeDelete += AppointmentItem_Delete;
+                    if (removed.HasFlag(OutlookAppointmentEventType.Delete)) events.BeforeDelete -= AppointmentItem_Delete;
+                    if (added.HasFlag(OutlookAppointmentEventType.Write)) events.Write += AppointmentItem_Write;
+                    if (removed.HasFlag(OutlookAppointmentEventType.Write)) events.Write -= AppointmentItem_Write;
+                    if (added.HasFlag(OutlookAppointmentEventType.Send)) events.Send += AppointmentItem_Send;
+                    if (removed.HasFlag(OutlookAppointmentEventType.Send)) events.Send -= AppointmentItem_Send;
+                    if (added.HasFlag(OutlookAppointmentEventType.Close)) events.Close += AppointmentItem_Close;
+                    if (removed.HasFlag(OutlookAppointmentEventType.Close)) events.Close -= AppointmentItem_Close;
+                }
+                _hookedEvents = events != null ? value : OutlookAppointmentEventType.Unknown;
+            }
+        }
         /// <summary>
         /// Zero when the inspector has no window or the lookup fails.
         /// </summary>

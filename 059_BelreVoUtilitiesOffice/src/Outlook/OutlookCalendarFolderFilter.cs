@@ -1,9 +1,9 @@
 using System;
-using Outlook = Microsoft.Office.Interop.Outlook;
 
 #nullable enable
 namespace BelreVo.Utilities.Office.Outlook
 {
+    using Outlook = Microsoft.Office.Interop.Outlook;
     public class OutlookCalendarFolderFilter : IFolderFilter
     {
         private const string AppointmentMessageClass = "IPM.Appointment";

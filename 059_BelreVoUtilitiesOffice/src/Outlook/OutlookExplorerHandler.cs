@@ -93,6 +93,33 @@ namespace BelreVo.Utilities.Office.Outlook
 
         #endregion
 
+        #region Constructor and Dispose
+        internal OutlookExplorerHandler(IntPtr handle, Outlook.Explorer explorer)
+        {
+            Handle = handle;
+            SubjectExplorer = explorer;
+
+            if (explorer is Outlook.ExplorerEvents_10_Event events)
+            {
+                events.Activate += Explorer_Activate;
+                events.Close += Explorer_Close;
+                events.SelectionChange += Explorer_SelectionChange;
+            }
+        }
+
+        public void Dispose()
+        {
+            if (SubjectExplorer is Outlook.ExplorerEvents_10_Event events)
+            {
+                events.Activate -= Explorer_Activate;
+                events.Close -= Explorer_Close;
+                events.SelectionChange -= Explorer_SelectionChange;
+            }
+
+            SubjectExplorer = null;
+        }
+        #endregion
+
         #region Private Methods
         private void OnSubjectActivated(object? sender, EventArgs args)
         {

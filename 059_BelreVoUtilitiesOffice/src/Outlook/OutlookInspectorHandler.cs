@@ -19,6 +19,32 @@ namespace BelreVo.Utilities.Office.Outlook {
 
 		internal OutlookObjKey ObjKey { get; private set; }
 
+		internal OutlookInspectorHandler(IntPtr handle, Outlook.Inspector inspector, OutlookObjKey objKey)
+		{
+			this.Handle = handle;
+			this.Inspector = inspector;
+			this.ObjKey = objKey;
+
+			var events = inspector as Outlook.InspectorEvents_10_Event;
+			if (events != null)
+			{
+				events.Activate += this.Inspector_Activate;
+				events.Close += this.Inspector_Close;
+			}
+		}
+
+		public void Dispose()
+		{
+			var events = this.Inspector as Outlook.InspectorEvents_10_Event;
+			if (events != null)
+			{
+				events.Activate -= this.Inspector_Activate;
+				events.Close -= this.Inspector_Close;
+			}
+
+			this.Inspector = null;
+		}
+
 		private void OnSubjectActivated(object sender, EventArgs args)
 		{
 			if (this.SubjectActivated != null)

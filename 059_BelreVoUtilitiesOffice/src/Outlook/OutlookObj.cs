@@ -17,7 +17,7 @@ namespace BelreVo.Utilities.Office.Outlook
         /// <summary>
         /// Backing COM object.
         /// </summary>
-        protected abstract object OutlookModelObject { get; set; }
+        protected abstract dynamic OutlookModelObject { get; set; }
 
         /// <summary>
         /// Message type.

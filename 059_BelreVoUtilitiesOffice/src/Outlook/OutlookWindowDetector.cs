@@ -225,8 +225,8 @@ namespace BelreVo.Utilities.Office.Outlook
                                     // labelled as an explorer editor.
                                     handleType =
                                         (found == true) ?
-                                            OutlookHandleType.ExplorerEditor
-                                            : OutlookHandleType.InspectorEditor;
+                                            OutlookHandleType.ExplorerWordEditor
+                                            : OutlookHandleType.InspectorWordEditor;
                                     editorHandle = outlookFrameHandle;
                                 }
                                 break;
@@ -367,7 +367,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
             // The handle type is mapped from isInspector as written; a found frame gives
             // ExplorerEditor.
-            return new OutlookWindowRef(isInspector ? OutlookHandleType.ExplorerEditor : OutlookHandleType.InspectorEditor, editorHandle);
+            return new OutlookWindowRef(isInspector ? OutlookHandleType.ExplorerWordEditor : OutlookHandleType.InspectorWordEditor, editorHandle);
         }
 
         /// <summary>

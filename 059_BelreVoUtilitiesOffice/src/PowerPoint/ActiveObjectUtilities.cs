@@ -1,8 +1,8 @@
 using System;
 using System.IO;
 using System.Xml;
+using BelreVo.Interop.FDSChart;
 
-using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Utilities.Office.PowerPoint
 {

@@ -1,8 +1,8 @@
 using System;
-using Word=Microsoft.Office.Interop.Word;
 
 namespace BelreVo.Utilities.Office.Word
 {
+    using Word=Microsoft.Office.Interop.Word;
     /// <summary>
     /// Represents an address embedded on a SPAD with WordApplication.AfGetAddressInfo
     /// </summary>

@@ -1,15 +1,14 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
-using DMInterfaces.Word;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
 using BelreVo.Utilities.Atlas;
-using Word = Microsoft.Office.Interop.Word;
-using Office = Microsoft.Office.Core;
 
 namespace BelreVo.Utilities.Office.Word
 {
+    using Word = Microsoft.Office.Interop.Word;
+    using Office = Microsoft.Office.Core;
     /// <summary>
     /// Factory class to help gather and compile the active Objects in a Word Document + Current Selection
     ///  - Linked Items

@@ -1,10 +1,10 @@
 using BelreVo.Utilities.Office.Word.Interfaces;
 using System;
 using System.Collections.Generic;
-using Word = Microsoft.Office.Interop.Word;
 
 namespace BelreVo.Utilities.Office.Word
 {
+    using Word = Microsoft.Office.Interop.Word;
     /// <summary>
     /// Represents a Worksheet Link object placed in the DMLinksInfo XML of a Word Document Custom XML Part
     /// </summary>

@@ -1,8 +1,8 @@
 using System;
-using Word = Microsoft.Office.Interop.Word;
 
 namespace BelreVo.Utilities.Office.Word
 {
+    using Word = Microsoft.Office.Interop.Word;
     /// <summary>
     /// Office monitor to catch changes to the user's selection in Word and inform any interested parties
     /// </summary>

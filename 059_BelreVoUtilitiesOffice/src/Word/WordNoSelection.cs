@@ -1,7 +1,7 @@
-using Word = Microsoft.Office.Interop.Word;
 
 namespace BelreVo.Utilities.Office.Word
 {
+    using Word = Microsoft.Office.Interop.Word;
     /// <summary>
     /// Subclass of WordSelectionInfoBase to handle the selection IP/Insertion Point
     /// </summary>

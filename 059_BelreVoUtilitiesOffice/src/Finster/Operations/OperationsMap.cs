@@ -6,6 +6,7 @@ using BelreVo.Utilities.Office.Finster.Attributes;
 using BelreVo.Utilities.Office.Finster.Interfaces;
 using BelreVo.Utilities.Office.Finster.JsonTypes;
 using BelreVo.Utilities.Office.Finster.Types;
+using BelreVo.Utilities.Office.Finster.Utilities;
 
 namespace BelreVo.Utilities.Office.Finster.Operations
 {

@@ -67,7 +67,7 @@ namespace BelreVo.Utilities.Office.Finster.Operations
             {
                 var targetType = op.Target.Type;
                 
-                if(targetType == ParagraphOpTarget.TypeEnum.All)
+                if(targetType == ParagraphOpTargetType.all)
                 {
                     // Paragraphs(-1, -1) returns the whole range, whose Count gives the paragraph
                     // total; interop paragraphs are numbered from 1.

@@ -49,10 +49,10 @@ namespace BelreVo.Utilities.Office.Finster.Services
 
             try
             {
-                var u = new PowerPointUtilities(presentation, chartCreateMethod ?? ChartCreateMethod.OpenXml);
+                var u = new PowerPointUtilities(presentation, chartCreateMethod ?? ChartCreateMethod.Atomic);
                 // The scratch presentation exists only for OpenXml, otherwise null is passed down.
                 // It is disposed when this method leaves the try block.
-                using var scratchPresentation = u.ChartCreateMethod == ChartCreateMethod.OpenXml ? new ScratchPresentation(presentation) : null;
+                using var scratchPresentation = u.ChartCreateMethod == ChartCreateMethod.Atomic ? new ScratchPresentation(presentation) : null;
                 var presentationModification = JsonUtilities.ParseFinsterJson(json);
                 // Set only after parsing succeeds, so it stays false when parsing throws.
                 ret.IsJsonParsed = true;

@@ -30,7 +30,7 @@ namespace BelreVo.Utilities.Office.Finster.Utilities
 			return value;
 		}
 
-		public static T Optional<T>( T? value, T defaultValue ) where T : struct => value.HasValue ? value.Value : defaultValue;
+		public static T Optional<T>( this T? value, T defaultValue ) where T : struct => value.HasValue ? value.Value : defaultValue;
 		/// <summary>
 		/// Each token is converted with Value&lt;T&gt;, so a token that cannot convert throws; a
 		/// null array also throws.

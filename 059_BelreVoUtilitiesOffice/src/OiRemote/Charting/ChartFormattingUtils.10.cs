@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Text.RegularExpressions;
-using BelreVo.Utilities.Excel;
-using BelreVo.Utilities.Office.Models;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;
 
 namespace BelreVo.Utilities.Office.OiRemote.Charting

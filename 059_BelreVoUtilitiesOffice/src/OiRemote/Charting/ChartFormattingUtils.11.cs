@@ -1,5 +1,3 @@
-using BelreVo.Atlas.Logging.AtlasLoggerLib;
-using BelreVo.Utilities.Office.OiRemote.Charting.Models;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;
 using System;
 using System.Collections.Generic;

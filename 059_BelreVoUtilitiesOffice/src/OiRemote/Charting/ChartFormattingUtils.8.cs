@@ -1,10 +1,10 @@
 using System.Collections.Generic;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;
-using Excel = Microsoft.Office.Interop.Excel;
-using PowerPoint = Microsoft.Office.Interop.PowerPoint;
 
 namespace BelreVo.Utilities.Office.OiRemote.Charting
 {
+    using Excel = Microsoft.Office.Interop.Excel;
+    using PowerPoint = Microsoft.Office.Interop.PowerPoint;
     /// <summary>
     /// Shared formatting utilities for Excel and PowerPoint charts:
     /// fill/line/chart scalar application.

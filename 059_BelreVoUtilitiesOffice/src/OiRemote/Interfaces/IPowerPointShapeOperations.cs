@@ -1,4 +1,3 @@
-using BelreVo.Utilities.Office.Finster.Types.Slides;
 using Microsoft.Office.Interop.PowerPoint;
 using System.Collections.Generic;
 

@@ -5,7 +5,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// The options for adding an excel chart file to the active Excel workbook.
     /// </summary>
-    public class AddExcelChartOptions
+    public partial class AddExcelChartOptions
     {
         /// <summary>
         /// The path to the chart .xls or .xlsx file that will be used to build the new Excel chart.

@@ -6,7 +6,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// Options for the add_excel_chart operation.
     /// </summary>
-    public class AddExcelChartOptions : ChartTargetOptions
+    public partial class AddExcelChartOptions : ChartTargetOptions
     {
         /// <summary>
         /// The range address (e.g., "A1:D1" or "Sheet1!$A$1:$D$1").

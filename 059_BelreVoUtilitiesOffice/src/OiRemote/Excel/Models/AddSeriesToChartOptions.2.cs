@@ -1,11 +1,9 @@
-using BelreVo.Utilities.Office.Finster.Types.Chart;
-
 namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
 {
     /// <summary>
     /// The options for adding series to an excel chart.
     /// </summary>
-    public class AddSeriesToChartOptions
+    public partial class AddSeriesToChartOptions
     {
         /// <summary>
         /// (OPTIONAL) The options for specifying the chart to add the series to.
@@ -13,11 +11,6 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
         /// selection, the active worksheet will be used to find the chart.
         /// </summary>
         public ChartTargetOptions Target { get; set; }
-
-        /// <summary>
-        /// The series to add to the chart.
-        /// </summary>
-        public SeriesInfo Series { get; set; }
 
         /// <summary>
         /// (OPTIONAL) The name of the series to add (cannot be duplicate).

@@ -5,7 +5,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// Options for the add_series_to_chart operation.
     /// </summary>
-    public class AddSeriesToChartOptions : ChartTargetOptions
+    public partial class AddSeriesToChartOptions : ChartTargetOptions
     {
         /// <summary>
         /// The series to add.

@@ -7,7 +7,7 @@ using BelreVo.Utilities.Office.OiRemote.Charting;
 
 namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
 {
-	public class ChartInfo : IWorkbookObject
+	public partial class ChartInfo : IWorkbookObject
 	{
 		[JsonProperty("type")]
 		public string Type => "Chart";

@@ -7,7 +7,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// Result of a chart operation.
     /// </summary>
-    public class ChartOperationResult
+    public partial class ChartOperationResult
     {
         /// <summary>
         /// Indicates whether the operation was successful.

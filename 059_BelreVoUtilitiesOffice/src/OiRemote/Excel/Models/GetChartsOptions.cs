@@ -7,7 +7,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// Options for the get_charts operation.
     /// </summary>
-    public class GetChartsOptions : ChartTargetOptions
+    public partial class GetChartsOptions : ChartTargetOptions
     {
         /// <summary>
         /// Filter charts by type. If null, returns all charts.

@@ -3,7 +3,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// The options for removing series to an excel chart.
     /// </summary>
-    public class RemoveSeriesFromChartOptions
+    public partial class RemoveSeriesFromChartOptions
     {
         /// <summary>
         /// (OPTIONAL) The options for specifying the chart to remove the series from.

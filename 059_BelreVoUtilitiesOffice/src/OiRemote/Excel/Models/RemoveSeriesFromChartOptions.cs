@@ -5,7 +5,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// Options for the remove_series_from_chart operation.
     /// </summary>
-    public class RemoveSeriesFromChartOptions : ChartTargetOptions
+    public partial class RemoveSeriesFromChartOptions : ChartTargetOptions
     {
         /// <summary>
         /// Zero-based index of the series to remove.

@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using BelreVo.Utilities.Office.Finster.Types.Chart;
 
 namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
 {
@@ -18,7 +17,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// A generic action that can be used for a variety of worksheet/workbook operations
     /// </summary>
-    public class ChartOperationResult
+    public partial class ChartOperationResult
     {
         /// <summary>
         /// The number of edits made during the operation
@@ -29,7 +28,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// Selects charts by name; names that cannot be found are reported, not silently dropped.
     /// </summary>
-    public class GetChartsOptions
+    public partial class GetChartsOptions
     {
         /// <summary>
         /// Define the reference charts to target

@@ -5,7 +5,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// The options for updating excel charts in the active Excel workbook.
     /// </summary>
-    public class UpdateExcelChartOptions
+    public partial class UpdateExcelChartOptions
     {
         /// <summary>
         /// (OPTIONAL) An enumerable of the names of charts that this action should be targeted against.
@@ -17,6 +17,6 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
         /// (OPTIONAL) An enumerable of the series that should be updated in every chart.
         /// Not case sensitive. Pass in null to update every series in the active chart.
         /// </summary>
-        public IEnumerable<UpdateExcelChartSeriesInfo> SeriesUpdates { get; set; }
+        public IEnumerable<ChartSeriesInfo> SeriesUpdates { get; set; }
     }
 }

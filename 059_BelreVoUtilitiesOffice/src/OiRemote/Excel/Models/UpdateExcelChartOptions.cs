@@ -5,7 +5,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// Options for the update_excel_chart operation.
     /// </summary>
-    public class UpdateExcelChartOptions : ChartTargetOptions
+    public partial class UpdateExcelChartOptions : ChartTargetOptions
     {
         /// <summary>
         /// The chart configuration to apply.

@@ -1,12 +1,11 @@
 using System.Collections.Generic;
-using BelreVo.Utilities.Office.Finster.Types.Chart;
 
 namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
 {
     /// <summary>
     /// The options for updating series on an excel chart.
     /// </summary>
-    public class UpdateSeriesInChartOptions
+    public partial class UpdateSeriesInChartOptions
     {
         /// <summary>
         /// (OPTIONAL) The options for specifying the chart in which to update series for.
@@ -19,6 +18,6 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
         /// An enumerable of the series that should be updated in every chart.
         /// Not case sensitive. Pass in null to update every series in the active chart.
         /// </summary>
-        public IEnumerable<SeriesInfo> SeriesOptions { get; set; }
+        public IEnumerable<ChartSeriesInfo> SeriesOptions { get; set; }
     }
 }

@@ -5,7 +5,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
     /// <summary>
     /// Options for the update_series_in_chart operation.
     /// </summary>
-    public class UpdateSeriesInChartOptions : ChartTargetOptions
+    public partial class UpdateSeriesInChartOptions : ChartTargetOptions
     {
         /// <summary>
         /// Zero-based index of the series to update.

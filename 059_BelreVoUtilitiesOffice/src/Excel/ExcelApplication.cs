@@ -1,0 +1,410 @@
+namespace BelreVo.Utilities.Office.Excel
+{
+   using System;
+   using System.Diagnostics;
+   using System.Runtime.InteropServices;
+   using Microsoft.Office.Interop.Excel;
+
+   /// <summary>
+   /// Excel's wrapper, as PowerPointApplication and WordApplication are PowerPoint's and Word's:
+   /// the application object of the host and what the program asks of it.
+   /// </summary>
+   public class ExcelApplication : OfficeApplication
+   {
+      public ExcelApplication(object app) : base(app)
+      {
+      }
+
+      protected Application XLApp
+      {
+         get
+         {
+            return OfficeApp as Application;
+         }
+      }
+
+      public Application GetApp()
+      {
+         return XLApp;
+      }
+
+      public override OfficeAppInfo GetOfficeAppInfo()
+      {
+         try
+         {
+            this.CheckContext();
+            return new OfficeAppInfo(this.XLApp.Name, this.XLApp.Version, "XLMAIN");
+         }
+         catch (Exception e)
+         {
+            this.HandleError(e);
+            return null;
+         }
+      }
+
+      [DebuggerStepThrough]
+      public override bool AppIsValid()
+      {
+         try
+         {
+            return this.OfficeApp != null && this.OfficeApp is Application;
+         }
+         catch
+         {
+            return false;
+         }
+      }
+
+      public override IntPtr Hwnd
+      {
+         get
+         {
+            try
+            {
+               return new IntPtr(this.XLApp.Hwnd);
+            }
+            catch (Exception e)
+            {
+               this.HandleError(e);
+               return IntPtr.Zero;
+            }
+         }
+      }
+
+      public override bool IsSingleDocumentInterface
+      {
+         get
+         {
+            return true;
+         }
+      }
+
+      public override void Save()
+      {
+         try
+         {
+            this.CheckContext();
+            this.XLApp.ActiveWorkbook?.Save();
+         }
+         catch (Exception e)
+         {
+            this.HandleError(e);
+         }
+      }
+
+      public override bool DisplayFullScreen
+      {
+         get
+         {
+            try
+            {
+               return this.XLApp.DisplayFullScreen;
+            }
+            catch (Exception e)
+            {
+               this.HandleError(e);
+               return false;
+            }
+         }
+      }
+
+      [DebuggerStepThrough]
+      protected override void DummyOpCheckBusy()
+      {
+         // Reading and writing back a setting is refused while Excel is busy or a cell is edited.
+         this.XLApp.DisplayAlerts = this.XLApp.DisplayAlerts;
+      }
+
+      #region Application state
+
+      public Workbook ActiveWorkbook => this.XLApp.ActiveWorkbook;
+
+      public bool HasActiveWorkbook => this.XLApp.ActiveWorkbook != null;
+
+      public dynamic ActiveSheet => this.XLApp.ActiveSheet;
+
+      public Worksheet ActiveWorksheet => this.XLApp.ActiveSheet as Worksheet;
+
+      public Range ActiveCell => this.XLApp.ActiveCell;
+
+      public Chart ActiveChart => this.XLApp.ActiveChart;
+
+      /// <summary>
+      /// The selected object: a Range while cells are selected. Setting a range selects it.
+      /// </summary>
+      public object Selection
+      {
+         get { return this.XLApp.Selection; }
+         set
+         {
+            if (value is Range range)
+            {
+               SelectRange(range);
+            }
+         }
+      }
+
+      public Sheets SelectedSheetsInActiveWindow => this.XLApp.ActiveWindow?.SelectedSheets;
+
+      public bool DisplayAlerts
+      {
+         get { return this.XLApp.DisplayAlerts; }
+         set { this.XLApp.DisplayAlerts = value; }
+      }
+
+      public bool ScreenUpdating
+      {
+         get { return this.XLApp.ScreenUpdating; }
+         set { this.XLApp.ScreenUpdating = value; }
+      }
+
+      public bool Interactive
+      {
+         get { return this.XLApp.Interactive; }
+         set { this.XLApp.Interactive = value; }
+      }
+
+      public XlCalculation Calculation
+      {
+         get { return this.XLApp.Calculation; }
+         set { this.XLApp.Calculation = value; }
+      }
+
+      public XlCalculationInterruptKey CalculationInterruptKey
+      {
+         get { return this.XLApp.CalculationInterruptKey; }
+         set { this.XLApp.CalculationInterruptKey = value; }
+      }
+
+      public Microsoft.Office.Core.MsoAutomationSecurity AutomationSecurity
+      {
+         get { return this.XLApp.AutomationSecurity; }
+         set { this.XLApp.AutomationSecurity = value; }
+      }
+
+      /// <summary>
+      /// True while a cell is being edited: Excel then refuses to change a setting such as
+      /// Interactive.
+      /// </summary>
+      public bool IsInEditMode
+      {
+         get
+         {
+            try
+            {
+               this.XLApp.Interactive = this.XLApp.Interactive;
+               return false;
+            }
+            catch (COMException)
+            {
+               return true;
+            }
+         }
+      }
+
+      /// <summary>
+      /// True when the whole sheet is selected.
+      /// </summary>
+      public bool IsSelectedAllCells
+      {
+         get
+         {
+            var range = this.XLApp.Selection as Range;
+            var sheet = range?.Worksheet;
+            return sheet != null && range.Rows.Count == sheet.Rows.Count && range.Columns.Count == sheet.Columns.Count;
+         }
+      }
+
+      #endregion
+
+      #region Ranges
+
+      /// <summary>
+      /// A range by its address, on the active sheet or, as "Sheet!A1", on the sheet it names.
+      /// </summary>
+      public Range GetRange(string address)
+      {
+         if (string.IsNullOrEmpty(address))
+         {
+            return null;
+         }
+
+         var bang = address.LastIndexOf('!');
+         if (bang > 0 && this.XLApp.ActiveWorkbook != null)
+         {
+            var sheetName = address.Substring(0, bang).Trim('\'', '=');
+            var sheet = (Worksheet)this.XLApp.ActiveWorkbook.Worksheets[sheetName];
+            return sheet.Range[address.Substring(bang + 1)];
+         }
+
+         return this.XLApp.Range[address.TrimStart('=')];
+      }
+
+      public void SelectRange(Range range)
+      {
+         if (range == null)
+         {
+            return;
+         }
+
+         var sheet = range.Worksheet;
+         if (sheet != null && !ReferenceEquals(sheet, this.XLApp.ActiveSheet))
+         {
+            sheet.Activate();
+         }
+
+         range.Select();
+      }
+
+      public void SelectRangeByAddress(string address)
+      {
+         SelectRange(GetRange(address));
+      }
+
+      /// <summary>
+      /// The active cell as Sheet!A1, each part anchored with $ as asked.
+      /// </summary>
+      public string ActiveCellFullAddress(bool rowAnchor, bool columnAnchor)
+      {
+         var cell = this.XLApp.ActiveCell;
+         if (cell == null)
+         {
+            return string.Empty;
+         }
+
+         return cell.SafeGetFullAddress(rowAnchor, columnAnchor);
+      }
+
+      /// <summary>
+      /// Writes a formula, or a value, into the cell.
+      /// </summary>
+      public void SetCellContents(string contents, Range cell)
+      {
+         cell.Formula = contents;
+      }
+
+      /// <summary>
+      /// The whole array when the cell is part of an array formula, otherwise null.
+      /// </summary>
+      public Range Array(Range cell)
+      {
+         try
+         {
+            return cell != null && (bool)cell.HasArray ? cell.CurrentArray : null;
+         }
+         catch (Exception)
+         {
+            return null;
+         }
+      }
+
+      public enum SpillType
+      {
+         Nonspilled,
+         Spilled,
+         AllSpill
+      }
+
+      /// <summary>
+      /// AllSpill when the cell holds a formula whose result spills, Spilled when the cell is
+      /// filled by another cell's spill, Nonspilled otherwise.
+      /// </summary>
+      public SpillType GetRangeSpillType(Range cell)
+      {
+         try
+         {
+            dynamic dynamicCell = cell;
+            if ((bool)dynamicCell.HasSpill)
+            {
+               return GetSpillingToRange(cell) != null ? SpillType.AllSpill : SpillType.Spilled;
+            }
+         }
+         catch (Exception)
+         {
+            // An application without dynamic arrays knows no spill.
+         }
+
+         return SpillType.Nonspilled;
+      }
+
+      public Range GetSpillingToRange(Range cell)
+      {
+         try
+         {
+            dynamic dynamicCell = cell;
+            return dynamicCell.SpillingToRange as Range;
+         }
+         catch (Exception)
+         {
+            return null;
+         }
+      }
+
+      public dynamic WorksheetFunction => ((dynamic)this.XLApp).WorksheetFunction;
+
+      public Range Union(Range first, Range second)
+      {
+         return ((dynamic)this.XLApp).Union(first, second);
+      }
+
+      #endregion
+
+      #region Sheets
+
+      public static void SelectSheets(Sheets sheets)
+      {
+         sheets?.Select();
+      }
+
+      public static void ActivateSheet(object sheet)
+      {
+         (sheet as Worksheet)?.Activate();
+      }
+
+      #endregion
+
+      #region Document properties
+
+      /// <summary>
+      /// The active workbook's custom property of that name, or null.
+      /// </summary>
+      public Microsoft.Office.Core.DocumentProperty GetDocumentProperty(string name)
+      {
+         var properties = this.XLApp.ActiveWorkbook?.CustomDocumentProperties as Microsoft.Office.Core.DocumentProperties;
+         if (properties == null)
+         {
+            return null;
+         }
+
+         foreach (Microsoft.Office.Core.DocumentProperty property in properties)
+         {
+            if (property.Name == name)
+            {
+               return property;
+            }
+         }
+
+         return null;
+      }
+
+      public void SetDocumentProperty(string name, object value, Microsoft.Office.Core.MsoDocProperties type)
+      {
+         var property = GetDocumentProperty(name);
+         if (property != null)
+         {
+            property.Value = value;
+            return;
+         }
+
+         var properties = (Microsoft.Office.Core.DocumentProperties)this.XLApp.ActiveWorkbook.CustomDocumentProperties;
+         properties.Add(name, false, type, value);
+      }
+
+      public void DeleteDocumentProperty(string name)
+      {
+         GetDocumentProperty(name)?.Delete();
+      }
+
+      #endregion
+   }
+}
