@@ -108,7 +108,7 @@ namespace BelreVo.Interop.CoiAddin
     [ComSourceInterfaces("BelreVo.Interop.CoiAddin._IOfficeAddinEvents\0BelreVo.Interop.CoiAddin._IOfficeAddinMenuEvents\0\0")]
     [ClassInterface(ClassInterfaceType.None)]
     [Guid("9353FFB0-64CD-433F-948E-28E0A513D1C9"), TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class OfficeAddinImplClass : IOfficeAddin, OfficeAddinImpl, _IOfficeAddinEvents_Event, _IOfficeAddinMenuEvents_Event
+    public partial class OfficeAddinImplClass : IOfficeAddin, OfficeAddinImpl, _IOfficeAddinEvents_Event, _IOfficeAddinMenuEvents_Event
     {
         [DispId(1), MethodImpl(MethodImplOptions.InternalCall)]
         [return: MarshalAs(UnmanagedType.Interface)]
@@ -238,7 +238,7 @@ namespace BelreVo.Interop.CoiAddin
     [ClassInterface(ClassInterfaceType.None)]
     [Guid("0B623463-D435-4E36-93A8-26DF0B1F98AF"), TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ComSourceInterfaces("BelreVo.Interop.CoiAddin._IOfficeAddinEvents\0BelreVo.Interop.CoiAddin._IOfficeAddinMenuEvents\0\0")]
-    public class OfficeAddinClass : IOfficeAddin, OfficeAddin, _IOfficeAddinEvents_Event, _IOfficeAddinMenuEvents_Event
+    public partial class OfficeAddinClass : IOfficeAddin, OfficeAddin, _IOfficeAddinEvents_Event, _IOfficeAddinMenuEvents_Event
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(1)]
         [return: MarshalAs(UnmanagedType.Interface)]

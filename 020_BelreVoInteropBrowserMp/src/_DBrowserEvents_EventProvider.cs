@@ -2311,7 +2311,7 @@ namespace BelreVo.Interop.BrowserMp
         /// </summary>
         public void Dispose()
         {
-            Finalize();
+            typeof(_DBrowserEvents_EventProvider).GetMethod("Finalize", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(this, null);
             System.GC.SuppressFinalize(this);
         }
 

@@ -12,7 +12,7 @@ namespace BelreVo.Interop.LorraNex {
     [TypeLibTypeAttribute((TypeLibTypeFlags.FCanCreate | TypeLibTypeFlags.FControl))]
     [ComSourceInterfacesAttribute("BelreVo.Interop.LorraNex._DLorraNexEvents\0")]
     [ComImportAttribute()]
-    public class LorraNexClass : _DLorraNex, LorraNex, _DLorraNexEvents_Event {
+    public partial class LorraNexClass : _DLorraNex, LorraNex, _DLorraNexEvents_Event {
         
         /// <summary>
         /// PreserveSig keeps the dispatch member's return value as the managed result, so a failing

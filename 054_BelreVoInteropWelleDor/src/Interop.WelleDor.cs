@@ -41,6 +41,8 @@ namespace BelreVo.Interop.WelleDor
         sbyte UnsetChild([MarshalAs(UnmanagedType.BStr)] string Parent, [MarshalAs(UnmanagedType.Struct)] object Child, [ComAliasName("BelreVo.Interop.WelleDor.ChildFlags")] BelreVo.Interop.WelleDor.ChildFlags Flags);
         [DispId(10), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         sbyte SetNamedChild([MarshalAs(UnmanagedType.BStr)] string Parent, [MarshalAs(UnmanagedType.BStr)] string Name, [MarshalAs(UnmanagedType.Struct)] object Child, [ComAliasName("BelreVo.Interop.WelleDor.ChildFlags")] BelreVo.Interop.WelleDor.ChildFlags Flags);
+        [DispId(11)]
+        string Source { [return: MarshalAs(UnmanagedType.BStr)] get; [param: MarshalAs(UnmanagedType.BStr)] set; }
         [DispId(12), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         sbyte UnsetNamedChild([MarshalAs(UnmanagedType.BStr)] string Parent, [MarshalAs(UnmanagedType.BStr)] string Name, [MarshalAs(UnmanagedType.Struct)] object Child, [ComAliasName("BelreVo.Interop.WelleDor.ChildFlags")] BelreVo.Interop.WelleDor.ChildFlags Flags);
         [DispId(13), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]

@@ -136,7 +136,7 @@ namespace BelreVo.Interop.WelleDor
     /// one helper exists. After the last removal both fields are cleared, and the next add runs
     /// Init again.
     /// </summary>
-    internal sealed class _DWelleDorEvents_EventProvider : _DWelleDorEvents_Event, IDisposable
+    internal sealed partial class _DWelleDorEvents_EventProvider : _DWelleDorEvents_Event, IDisposable
     {
         
         /// IConnectionPointContainer

@@ -105,7 +105,7 @@ namespace BelreVo.Interop.MelsaTor
     [System.Runtime.InteropServices.ClassInterfaceAttribute(System.Runtime.InteropServices.ClassInterfaceType.None)]
     [System.Runtime.InteropServices.TypeLibTypeAttribute(System.Runtime.InteropServices.TypeLibTypeFlags.FCanCreate)]
     [System.Runtime.InteropServices.GuidAttribute("4605C7F2-A216-4D36-9B68-669AA231C1FD")]
-    public class MenuClass : IMenu, Menu, _IMenuEvents_Event, IMenuItem, System.Collections.IEnumerable
+    public partial class MenuClass : IMenu, Menu, _IMenuEvents_Event, IMenuItem, System.Collections.IEnumerable
     {
         
         /// <summary>

@@ -366,7 +366,7 @@ namespace BelreVo.Interop.MelsaTor
     [ComSourceInterfaces("BelreVo.Interop.MelsaTor._IButtonEvents\0")]
     [Guid("19854B05-A449-4081-9EE0-4C78F3937ABB")]
     [TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class ButtonClass : IButton, Button, _IButtonEvents_Event, IMenuItem
+    public partial class ButtonClass : IButton, Button, _IButtonEvents_Event, IMenuItem
     {
         [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
         [DispId(1610743808)]

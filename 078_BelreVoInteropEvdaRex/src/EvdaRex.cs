@@ -55,7 +55,7 @@ namespace BelreVo.Interop.EvdaRex
     [ComImport, ComSourceInterfaces(typeof(_IFDFEvents)),
         Guid("7CA1482D-CE46-49EB-8BEC-63481DC21F58"), ClassInterface(ClassInterfaceType.None),
         TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class FDFClass : IFDF, FDF, _IFDFEvents_Event
+    public partial class FDFClass : IFDF, FDF, _IFDFEvents_Event
     {
         /// <summary>
         /// Each DispId has to match the native dispatch member. Renumbering one sends calls to a

@@ -4,7 +4,7 @@ namespace BelreVo.Interop.ZendeNia {
     [System.Runtime.InteropServices.ComImportAttribute()]
     [System.Runtime.InteropServices.ComSourceInterfacesAttribute("BelreVo.Interop.ZendeNia._DFDSChartEvents\0")]
     [System.Runtime.InteropServices.ClassInterfaceAttribute(System.Runtime.InteropServices.ClassInterfaceType.None)]
-    public class ALVATECChartClass : _DFDSChart, ALVATECChart, _DFDSChartEvents_Event, IFDSChart, IFDSChart2 {
+    public partial class ALVATECChartClass : _DFDSChart, ALVATECChart, _DFDSChartEvents_Event, IFDSChart, IFDSChart2 {
         
         /// <summary>
         /// ClearAll takes no arguments and returns nothing. Its effect can only be seen through

@@ -120,7 +120,7 @@ namespace BelreVo.Interop.TaldeTor
     /// ends the source-interface list that COM reads for event connection.
     /// </summary>
     [Guid("345823FE-A9F7-47E6-8086-C25ED8066950"), ClassInterface(ClassInterfaceType.None), ComSourceInterfaces("BelreVo.Interop.TaldeTor.ITaldeTorEvents\0\0"), TypeLibType(TypeLibTypeFlags.FCanCreate), ComImport]
-    public class TaldeTorCoClassClass : ITaldeTor, TaldeTorCoClass, ITaldeTorEvents_Event, ITaldeTor2
+    public partial class TaldeTorCoClassClass : ITaldeTor, TaldeTorCoClass, ITaldeTorEvents_Event, ITaldeTor2
     {
         #region ITaldeTor Members
 

@@ -31,7 +31,7 @@ namespace BelreVo.Interop.Browser
         void Browse(
                     [MarshalAsAttribute(UnmanagedType.BStr)] string url, 
                     [MarshalAsAttribute(UnmanagedType.BStr)] string postData, 
-                    BrowseType type, out
+                    BrowseType type, ref
                     bool cancel);
         [PreserveSigAttribute()]
         [DispIdAttribute(3)]
@@ -50,9 +50,9 @@ namespace BelreVo.Interop.Browser
                             [MarshalAsAttribute(UnmanagedType.BStr)] string functionName, 
                             [MarshalAsAttribute(UnmanagedType.BStr)] string namespaceName, 
                             [MarshalAsAttribute(UnmanagedType.Struct)] object arguments, 
-                            [MarshalAsAttribute(UnmanagedType.Struct)] out
+                            [MarshalAsAttribute(UnmanagedType.Struct)] ref
                             object result, 
-                            [MarshalAsAttribute(UnmanagedType.BStr)] out
+                            [MarshalAsAttribute(UnmanagedType.BStr)] ref
                             string exception);
         /// <summary>
         /// Unlike FunctionCalled, nothing comes back here. The handler answers later by invoking
@@ -160,7 +160,7 @@ namespace BelreVo.Interop.Browser
         /// </summary>
         [PreserveSigAttribute()]
         [DispIdAttribute(22)]
-        void FocusSet([InAttribute()] bool isWidget, out bool cancel);
+        void FocusSet([InAttribute()] bool isWidget, ref bool cancel);
         [PreserveSigAttribute()]
         [DispIdAttribute(23)]
         void ContentsSizeChanged([InAttribute()] int width, [InAttribute()] int height);
@@ -174,7 +174,7 @@ namespace BelreVo.Interop.Browser
         void PropertyGet(
                          [InAttribute()] [MarshalAsAttribute(UnmanagedType.BStr)] string propertyName, 
                          [InAttribute()] [MarshalAsAttribute(UnmanagedType.BStr)] string namespaceName, 
-                         [MarshalAsAttribute(UnmanagedType.Struct)] out object propertyValue);
+                         [MarshalAsAttribute(UnmanagedType.Struct)] ref object propertyValue);
         [PreserveSigAttribute()]
         [DispIdAttribute(25)]
         void PropertySet(
@@ -205,7 +205,7 @@ namespace BelreVo.Interop.Browser
         void EventGet(
                       [InAttribute()] [MarshalAsAttribute(UnmanagedType.BStr)] string eventName, 
                       [InAttribute()] [MarshalAsAttribute(UnmanagedType.BStr)] string namespaceName, 
-                      [MarshalAsAttribute(UnmanagedType.Struct)] out object eventCallback);
+                      [MarshalAsAttribute(UnmanagedType.Struct)] ref object eventCallback);
         [PreserveSigAttribute()]
         [DispIdAttribute(29)]
         void EventSet(

@@ -181,7 +181,7 @@ namespace BelreVo.Interop.Browser
     [Guid(@"9F06F4FC-3F23-4E71-89DF-93D60530F937")]
     [ClassInterface(ClassInterfaceType.None)]
     [TypeLibType(TypeLibTypeFlags.FCanCreate | TypeLibTypeFlags.FControl)]
-    public class BrowserClass : _DBrowser, Browser, _DBrowserEvents_Event
+    public partial class BrowserClass : _DBrowser, Browser, _DBrowserEvents_Event
     {
         /// <summary>
         /// Each DispId must match the dispatch ID the COM class exposes; the numbers are not

@@ -10,10 +10,18 @@ using BelreVo.Interop.FDSSettingsDLL;
 
 namespace BelreVo.Interop.OnlineComponentsAPI
 {
+    /// <summary>
+    /// Coclass interface of ConfigFileClass.
+    /// </summary>
+    [ComImport, Guid("EF43AB6E-72A7-4C51-A353-F967AB429078"), CoClass(typeof(ConfigFileClass))]
+    public interface ConfigFile : IConfigFile
+    {
+    }
+
     [Guid("EF43AB6D-72A7-4C51-A353-F967AB429078")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComVisible(true)]
-    public class ConfigFileClass
+    public class ConfigFileClass : ConfigFile
     {
         private const string CurrentConfigFile = "OnlineComponents.ini";
 
@@ -53,6 +61,31 @@ namespace BelreVo.Interop.OnlineComponentsAPI
         }
 
         /// <summary>
+        /// The GUIDs of the components the configuration names, as its sections are written.
+        /// </summary>
+        public Array GetGuids()
+        {
+            return new List<string>(_sections.Keys).ToArray();
+        }
+
+        /// <summary>
+        /// The keys of the component's section as they are written, or null when the configuration
+        /// does not name it.
+        /// </summary>
+        public Array GetKeys(string guid)
+        {
+            return Section(guid) is Dictionary<string, string> section ? new List<string>(section.Keys).ToArray() : null;
+        }
+
+        /// <summary>
+        /// The value of a key of the component's section, or an empty string when there is none.
+        /// </summary>
+        public string GetKeyValue(string guid, string key)
+        {
+            return Section(guid) is Dictionary<string, string> section && section.TryGetValue(key, out var value) ? value : string.Empty;
+        }
+
+        /// <summary>
         /// The full path of the component's file, or an empty string when the configuration does
         /// not name it.
         /// </summary>
@@ -63,6 +96,16 @@ namespace BelreVo.Interop.OnlineComponentsAPI
             if (!section.TryGetValue("PATH", out var path) || string.IsNullOrEmpty(path))
                 return string.Empty;
             return Path.IsPathRooted(path) ? path : Path.Combine(new FDSFileLocationsClass().getFileLocationsDirectory("ProgramDir"), path);
+        }
+
+        /// <summary>
+        /// The component's section, whether its GUID is written with braces or without.
+        /// </summary>
+        private Dictionary<string, string> Section(string guid)
+        {
+            if (_sections.TryGetValue(guid.Trim('{', '}'), out var section) || _sections.TryGetValue("{" + guid.Trim('{', '}') + "}", out section))
+                return section;
+            return null;
         }
     }
 }

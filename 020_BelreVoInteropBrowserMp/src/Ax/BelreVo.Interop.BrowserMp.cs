@@ -174,7 +174,7 @@ namespace BelreVo.Interop.BrowserMp.Ax {
         /// Whatever e.cancel holds once the handlers return is handed back to the native side as
         /// the cancel flag for this navigation.
         /// </summary>
-        public virtual void Browse(string url, string postData, BrowseType type, out bool cancel) {
+        public virtual void Browse(string url, string postData, BrowseType type, ref bool cancel) {
             _DBrowserEvents_BrowseEvent e = new _DBrowserEvents_BrowseEvent(url, postData, type);
             this.parent.RaiseOnBrowse(this.parent, e);
             cancel = e.cancel;
@@ -194,7 +194,7 @@ namespace BelreVo.Interop.BrowserMp.Ax {
         /// Both result and exception are read back from the event object after the handlers run; a
         /// handler that sets neither hands back the values the event object holds by default.
         /// </summary>
-        public virtual void FunctionCalled(string functionName, string namespaceName, object arguments, out object result, out string exception) {
+        public virtual void FunctionCalled(string functionName, string namespaceName, object arguments, ref object result, ref string exception) {
             _DBrowserEvents_FunctionCalledEvent e = new _DBrowserEvents_FunctionCalledEvent(functionName, namespaceName, arguments);
             this.parent.RaiseOnFunctionCalled(this.parent, e);
             result = e.result;
@@ -299,7 +299,7 @@ namespace BelreVo.Interop.BrowserMp.Ax {
         /// FocusSet starts with cancel false and nothing else sets it, so with no handler, or one
         /// that leaves it alone, false goes back to the native side.
         /// </summary>
-        public virtual void FocusSet(bool isWidget, out bool cancel) {
+        public virtual void FocusSet(bool isWidget, ref bool cancel) {
             _DBrowserEvents_FocusSetEvent e = new _DBrowserEvents_FocusSetEvent(isWidget);
             this.parent.RaiseOnFocusSet(this.parent, e);
             cancel = e.cancel;
@@ -314,7 +314,7 @@ namespace BelreVo.Interop.BrowserMp.Ax {
         /// The property value starts null, so if no handler fills it in, null is what goes back to
         /// the script.
         /// </summary>
-        public virtual void PropertyGet(string propertyName, string namespaceName, out object propertyValue) {
+        public virtual void PropertyGet(string propertyName, string namespaceName, ref object propertyValue) {
             _DBrowserEvents_PropertyGetEvent e = new _DBrowserEvents_PropertyGetEvent(propertyName, namespaceName);
             this.parent.RaiseOnPropertyGet(this.parent, e);
             propertyValue = e.propertyValue;
@@ -343,7 +343,7 @@ namespace BelreVo.Interop.BrowserMp.Ax {
         /// The callback starts null, so if no handler supplies one, null goes back to the native
         /// side.
         /// </summary>
-        public virtual void EventGet(string eventName, string namespaceName, out object eventCallback) {
+        public virtual void EventGet(string eventName, string namespaceName, ref object eventCallback) {
             _DBrowserEvents_EventGetEvent e = new _DBrowserEvents_EventGetEvent(eventName, namespaceName);
             this.parent.RaiseOnEventGet(this.parent, e);
             eventCallback = e.eventCallback;
@@ -421,7 +421,7 @@ namespace BelreVo.Interop.BrowserMp {
     [TypeLibTypeAttribute(TypeLibTypeFlags.FCanCreate | TypeLibTypeFlags.FControl)]
     [ClassInterfaceAttribute(ClassInterfaceType.None)]
     [ComImportAttribute()]
-    public class BrowserMpClass : _DBrowser, BrowserMp, _DBrowserEvents_Event {
+    public partial class BrowserMpClass : _DBrowser, BrowserMp, _DBrowserEvents_Event {
 
         [DispIdAttribute(1)]
         [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]

@@ -5,12 +5,11 @@ using System.Runtime.InteropServices;
 namespace BelreVo.Interop.OnlineComponentsAPI
 {
     /// <summary>
-    /// Local COM type equivalence declaration; dispatch identifiers select the server's methods, so
-    /// they must match it.
+    /// COM interface of the component configuration; dispatch identifiers select the server's
+    /// methods, so they must match it.
     /// </summary>
     [ComImport]
     [Guid("EF43AB6E-72A7-4C51-A353-F967AB429078")]
-    [TypeIdentifier()]
     public interface IConfigFile
     {
         [MethodImpl(MethodImplOptions.InternalCall)]

@@ -26,7 +26,19 @@ namespace BelreVo.Platform.Initializer
                 // still skip installation.
                 _installedAssemblyResolve = true;
 
-                cfg = (BelreVo.Interop.OnlineComponentsAPI.ConfigFile)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("EF43AB6D-72A7-4C51-A353-F967AB429078")));
+                var clsid = new Guid("EF43AB6D-72A7-4C51-A353-F967AB429078");
+                Type configFileType;
+                try
+                {
+                    configFileType = Marshal.GetTypeFromCLSID(clsid);
+                }
+                catch (PlatformNotSupportedException)
+                {
+                    // Where the process has no COM runtime, the program's own class of that id,
+                    // beside the interface, is made directly: no COM object.
+                    configFileType = Array.Find(typeof(BelreVo.Interop.OnlineComponentsAPI.ConfigFile).Assembly.GetTypes(), t => t.IsClass && t.GUID == clsid);
+                }
+                cfg = (BelreVo.Interop.OnlineComponentsAPI.ConfigFile)Activator.CreateInstance(configFileType);
                 cfg.LoadFromUsersCurrentConfig(true);
 
                 var guids = (string[])cfg.GetGuids();
