@@ -9,11 +9,21 @@ dotnet build Program.sln -nologo -v q -clp:ErrorsOnly -p:Configuration=Debug || 
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 
+# The program names Windows time zones ("Eastern Standard Time"); Mono finds a zone by its file
+# name under TZDIR, so the run gets a zone folder holding the system's zones and those names.
+tzdir=$(mktemp -d)
+ln -s /usr/share/zoneinfo/* "$tzdir"/
+for zone in "GMT Standard Time=Europe/London" "Eastern Standard Time=America/New_York"; do
+  ln -s "/usr/share/zoneinfo/${zone#*=}" "$tzdir/${zone%%=*}"
+done
+export TZDIR=$tzdir
+trap 'rm -rf "$tzdir"' EXIT
+
 # Windows of WinForms tests open on a virtual display.
 if [ -z "${DISPLAY:-}" ] && command -v Xvfb >/dev/null; then
   Xvfb :97 -screen 0 1280x1024x24 >/dev/null 2>&1 &
   xvfb=$!
-  trap 'kill $xvfb 2>/dev/null' EXIT
+  trap 'kill $xvfb 2>/dev/null; rm -rf "$tzdir"' EXIT
   export DISPLAY=:97
 fi
 
