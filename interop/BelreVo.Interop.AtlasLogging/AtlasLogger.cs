@@ -54,8 +54,12 @@ namespace BelreVo.Interop.AtlasLogging
         public void LogInfo(AtlasLoggingLevel level, string sourceFile, int lineNumber, string message)
         {
             Append(LogFileName, string.Format(CultureInfo.InvariantCulture, "{0} [{1}] {2}({3}): {4}",
-                Timestamp(), level, sourceFile, lineNumber, message));
+                Timestamp(), LevelNames[(int)level], sourceFile, lineNumber, message));
         }
+
+        /// <summary>One name a level, whichever of its names the caller used.</summary>
+        private static readonly string[] LevelNames =
+            { "", "AtlasLogLevelDebug", "AtlasLogLevelInfo", "AtlasLogLevelWarning", "AtlasLogLevelError" };
 
         public void LogUsage(string eventName, ref Array usageParameters)
         {
