@@ -149,7 +149,7 @@ namespace BelreVo.Platform.WelleDor
         /// <param name="hBitmap">Bitmap handle</param>
         /// <param name="Width">Bitmap width</param>
         /// <param name="Height">Bitmap height</param>
-        void Render(WelleDor.Interop.SafeHBitmap hBitmap, int Width, int Height);
+        void Render(System.Runtime.InteropServices.SafeHandle hBitmap, int Width, int Height);
 
         /// <summary>
         /// Set chart size

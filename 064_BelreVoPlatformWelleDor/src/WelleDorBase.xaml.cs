@@ -568,7 +568,7 @@ namespace BelreVo.Platform.WelleDor
                 System.Windows.Media.ImageBrush brush = new System.Windows.Media.ImageBrush() { AlignmentX = AlignmentX.Left, AlignmentY = AlignmentY.Top, Stretch = Stretch.Fill };
                 // The brush follows the host's ImageSource, so each new bitmap appears without
                 // rebuilding the visual tree.
-                brush.SetBinding(System.Windows.Media.ImageBrush.ImageSourceProperty, new System.Windows.Data.Binding("ImageSource") { Source = _host });
+                System.Windows.Data.BindingOperations.SetBinding(brush, System.Windows.Media.ImageBrush.ImageSourceProperty, new System.Windows.Data.Binding("ImageSource") { Source = _host });
                 RenderOptions.SetCachingHint(brush, CachingHint.Unspecified);
                 // NearestNeighbor with Stretch.Fill keeps pixel-aligned chart lines sharp instead
                 // of smoothing them when the size differs slightly.

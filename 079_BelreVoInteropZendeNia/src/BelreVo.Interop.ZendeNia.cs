@@ -282,6 +282,13 @@ namespace BelreVo.Interop.ZendeNia {
         GET_IF_ROOT_FLAG = 4,
         
         GET_PROPERTY_FLAG = 5,
+
+        /// <summary>
+        /// The names 044's formatter uses: the plain lookup, and the value asked for as an int.
+        /// </summary>
+        Default = GET_NO_FLAGS,
+
+        ReturnInt = 6,
     }
     
     /// <summary>

@@ -1,4 +1,5 @@
 using BelreVo.Interop.ZendeNia;
+using BelreVo.Platform.WelleDor.Formatter.Controls.Extensions;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -37,7 +38,7 @@ namespace BelreVo.Platform.WelleDor.Formatter.Controls
         /// when the cycle has fewer than 16 entries, and with white as well when it has fewer than
         /// 15. For example, a cycle of 14 gives 16 entries.
         /// </summary>
-        private static IEnumerable<ChartColorData> getColorPaletteFromChart(FDSChart chart, string attributePrefix)
+        private static IEnumerable<ChartColorData> getColorPaletteFromChart(ALVATECChart chart, string attributePrefix)
         {
             List<ChartColorData> retVal = new List<ChartColorData>();
             Converters.FDSChartColorConverter converter = new Converters.FDSChartColorConverter();
@@ -65,11 +66,11 @@ namespace BelreVo.Platform.WelleDor.Formatter.Controls
             return retVal;
         }
 
-        public static IEnumerable<ChartColorData> GetSeriesColorPaletteFromChart(FDSChart chart)
+        public static IEnumerable<ChartColorData> GetSeriesColorPaletteFromChart(ALVATECChart chart)
         {
             return getColorPaletteFromChart(chart, "SeriesColor");
         }
-        public static IEnumerable<ChartColorData> GetSeriesOutlineColorPaletteFromChart(FDSChart chart)
+        public static IEnumerable<ChartColorData> GetSeriesOutlineColorPaletteFromChart(ALVATECChart chart)
         {
             return getColorPaletteFromChart(chart, "SeriesOutlineColor");
         }

@@ -40,11 +40,11 @@ namespace BelreVo.Platform.WelleDor.Formatter.Controls.Extensions
 		{
 			return colors.Select(c => new DefinedChartColor(c));
 		}
-		public static IEnumerable<ChartColorData> GetSeriesColorPalette(this BelreVo.Interop.ZendeNia.FDSChart chart)
+		public static IEnumerable<ChartColorData> GetSeriesColorPalette(this BelreVo.Interop.ZendeNia.ALVATECChart chart)
 		{
 			return ChartColorData.GetSeriesColorPaletteFromChart(chart);
 		}
-		public static IEnumerable<ChartColorData> GetSeriesOutlineColorPalette(this BelreVo.Interop.ZendeNia.FDSChart chart)
+		public static IEnumerable<ChartColorData> GetSeriesOutlineColorPalette(this BelreVo.Interop.ZendeNia.ALVATECChart chart)
 		{
 			return ChartColorData.GetSeriesOutlineColorPaletteFromChart(chart);
 		}

@@ -1,0 +1,261 @@
+// Stand-in for the chart engine's Unicode control (WelleDorUnicode; a renderer, not rebuilt): the
+// same control as BelreVo.Interop.WelleDor, created in the process. It keeps the chart's objects,
+// their children and attributes, and draws nothing. Only the members that 064 calls.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Runtime.InteropServices;
+
+namespace BelreVo.Interop.WelleDorUnicode
+{
+    /// <summary>
+    /// Kinds of chart objects; the callers pass them through.
+    /// </summary>
+    public enum ObjectType
+    {
+    }
+
+    public enum AddFlags
+    {
+        ADD_NO_FLAGS = 0,
+    }
+
+    public enum ClearFlags
+    {
+        CLEAR_NO_FLAGS = 0,
+    }
+
+    public enum DeleteFlags
+    {
+        DELETE_NO_FLAGS = 0,
+    }
+
+    public enum GetFlags
+    {
+        GET_NO_FLAGS = 0,
+    }
+
+    public enum ActionFlags
+    {
+        ACTION_NO_FLAGS = 0,
+    }
+
+    public enum SetFlags
+    {
+        SET_NO_FLAGS = 0,
+    }
+
+    public enum ChildFlags
+    {
+        CHILD_NO_FLAGS = 0,
+    }
+
+    /// <summary>
+    /// The chart's calls; each returns nonzero on success.
+    /// </summary>
+    [Guid("4B7D2E90-1C63-4A58-9F0E-6D3A8B52C147")]
+    public interface _DWelleDor
+    {
+        void ClearAll();
+        void Refresh();
+        sbyte AddObject(string Name, ObjectType ObType, AddFlags Flags, string Label, object Data);
+        sbyte DeleteObject(string Name, DeleteFlags Flags);
+        sbyte SetAttribute(string Object, SetFlags Flags, string Attribute, object Value);
+        sbyte SetChild(string Parent, object Child, ChildFlags Flags);
+        sbyte ClearObject(string Name, ClearFlags Flags);
+        object GetAttribute(string Object, GetFlags Flags, string Attribute);
+        object ObjectAction(string Object, ActionFlags Flags, string Action, object Args);
+        sbyte UnsetChild(string Parent, object Child, ChildFlags Flags);
+        sbyte SetNamedChild(string Parent, string Name, object Child, ChildFlags Flags);
+        string Source { get; set; }
+        sbyte UnsetNamedChild(string Parent, string Name, object Child, ChildFlags Flags);
+        sbyte SetSubAttribute(string Object, SetFlags Flags, int Index, string Attribute, object Value);
+        object GetSubAttribute(string Object, GetFlags Flags, int Index, string Attribute);
+        void AboutBox();
+    }
+
+    public delegate void _DWelleDorEvents_ChartEventEventHandler(string EventName, int x, int y, object Data);
+    public delegate void _DWelleDorEvents_ClickEventHandler();
+    public delegate void _DWelleDorEvents_DblClickEventHandler();
+    public delegate void _DWelleDorEvents_KeyDownEventHandler(ref short KeyCode, short Shift);
+    public delegate void _DWelleDorEvents_KeyPressEventHandler(ref short KeyAscii);
+    public delegate void _DWelleDorEvents_KeyUpEventHandler(ref short KeyCode, short Shift);
+    public delegate void _DWelleDorEvents_MouseDownEventHandler(short Button, short Shift, int x, int y);
+    public delegate void _DWelleDorEvents_MouseUpEventHandler(short Button, short Shift, int x, int y);
+
+    public interface _DWelleDorEvents_Event
+    {
+        event _DWelleDorEvents_ChartEventEventHandler ChartEvent;
+        event _DWelleDorEvents_ClickEventHandler Click;
+        event _DWelleDorEvents_DblClickEventHandler DblClick;
+        event _DWelleDorEvents_KeyDownEventHandler KeyDown;
+        event _DWelleDorEvents_KeyPressEventHandler KeyPress;
+        event _DWelleDorEvents_KeyUpEventHandler KeyUp;
+        event _DWelleDorEvents_MouseDownEventHandler MouseDown;
+        event _DWelleDorEvents_MouseUpEventHandler MouseUp;
+    }
+
+    /// <summary>
+    /// The control: its calls and its events.
+    /// </summary>
+    public interface WelleDor : _DWelleDor, _DWelleDorEvents_Event
+    {
+    }
+
+    /// <summary>
+    /// A chart of named objects, each with a label, data, attributes and children. Nothing is
+    /// drawn, so no event is raised.
+    /// </summary>
+    [ComVisible(true), Guid("8E2C5A71-D3F4-4B06-A9E1-7C5B0D2F3A68"), ClassInterface(ClassInterfaceType.None)]
+    public class WelleDorClass : WelleDor
+    {
+        private class ChartObject
+        {
+            public ObjectType Type;
+            public string Label;
+            public object Data;
+            public readonly Dictionary<string, object> Attributes = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+            public readonly List<KeyValuePair<string, object>> Children = new List<KeyValuePair<string, object>>();
+        }
+
+        private readonly Dictionary<string, ChartObject> _objects = new Dictionary<string, ChartObject>(StringComparer.OrdinalIgnoreCase);
+        private readonly ChartObject _root = new ChartObject();
+
+        public event _DWelleDorEvents_ChartEventEventHandler ChartEvent;
+        public event _DWelleDorEvents_ClickEventHandler Click;
+        public event _DWelleDorEvents_DblClickEventHandler DblClick;
+        public event _DWelleDorEvents_KeyDownEventHandler KeyDown;
+        public event _DWelleDorEvents_KeyPressEventHandler KeyPress;
+        public event _DWelleDorEvents_KeyUpEventHandler KeyUp;
+        public event _DWelleDorEvents_MouseDownEventHandler MouseDown;
+        public event _DWelleDorEvents_MouseUpEventHandler MouseUp;
+
+        public string Source { get; set; } = string.Empty;
+
+        public void ClearAll()
+        {
+            _objects.Clear();
+            _root.Attributes.Clear();
+            _root.Children.Clear();
+        }
+
+        public void Refresh()
+        {
+        }
+
+        public void AboutBox()
+        {
+        }
+
+        public sbyte AddObject(string Name, ObjectType ObType, AddFlags Flags, string Label, object Data)
+        {
+            if (string.IsNullOrEmpty(Name) || _objects.ContainsKey(Name))
+                return 0;
+            _objects[Name] = new ChartObject { Type = ObType, Label = Label, Data = Data };
+            return 1;
+        }
+
+        /// <summary>
+        /// Names is a comma-delimited list; every object named must exist.
+        /// </summary>
+        public sbyte DeleteObject(string Name, DeleteFlags Flags)
+        {
+            var names = Names(Name);
+            if (names.Length == 0 || !names.All(_objects.ContainsKey))
+                return 0;
+            foreach (var name in names)
+            {
+                _objects.Remove(name);
+                foreach (var parent in _objects.Values.Concat(new[] { _root }))
+                    parent.Children.RemoveAll(c => string.Equals(c.Value as string, name, StringComparison.OrdinalIgnoreCase));
+            }
+            return 1;
+        }
+
+        public sbyte ClearObject(string Name, ClearFlags Flags)
+        {
+            var names = Names(Name);
+            if (names.Length == 0 || !names.All(_objects.ContainsKey))
+                return 0;
+            foreach (var name in names)
+                _objects[name].Data = null;
+            return 1;
+        }
+
+        public sbyte SetAttribute(string Object, SetFlags Flags, string Attribute, object Value)
+        {
+            var target = Find(Object);
+            if (target == null || string.IsNullOrEmpty(Attribute))
+                return 0;
+            target.Attributes[Attribute] = Value;
+            return 1;
+        }
+
+        public object GetAttribute(string Object, GetFlags Flags, string Attribute)
+        {
+            var target = Find(Object);
+            return target != null && Attribute != null && target.Attributes.TryGetValue(Attribute, out var value) ? value : null;
+        }
+
+        public sbyte SetSubAttribute(string Object, SetFlags Flags, int Index, string Attribute, object Value)
+        {
+            return SetAttribute(Object, Flags, Attribute + "[" + Index + "]", Value);
+        }
+
+        public object GetSubAttribute(string Object, GetFlags Flags, int Index, string Attribute)
+        {
+            return GetAttribute(Object, Flags, Attribute + "[" + Index + "]");
+        }
+
+        public sbyte SetChild(string Parent, object Child, ChildFlags Flags)
+        {
+            return SetNamedChild(Parent, null, Child, Flags);
+        }
+
+        public sbyte UnsetChild(string Parent, object Child, ChildFlags Flags)
+        {
+            return UnsetNamedChild(Parent, null, Child, Flags);
+        }
+
+        public sbyte SetNamedChild(string Parent, string Name, object Child, ChildFlags Flags)
+        {
+            var parent = Find(Parent);
+            if (parent == null || Child == null)
+                return 0;
+            parent.Children.Add(new KeyValuePair<string, object>(Name, Child));
+            return 1;
+        }
+
+        public sbyte UnsetNamedChild(string Parent, string Name, object Child, ChildFlags Flags)
+        {
+            var parent = Find(Parent);
+            if (parent == null)
+                return 0;
+            return (sbyte)(parent.Children.RemoveAll(c => c.Key == Name && Equals(c.Value, Child)) > 0 ? 1 : 0);
+        }
+
+        /// <summary>
+        /// The engine's actions draw the chart or read files of its own format; the stand-in draws
+        /// and reads nothing, and answers nothing.
+        /// </summary>
+        public object ObjectAction(string Object, ActionFlags Flags, string Action, object Args)
+        {
+            return null;
+        }
+
+        /// <summary>
+        /// An empty name is the chart itself.
+        /// </summary>
+        private ChartObject Find(string name)
+        {
+            if (string.IsNullOrEmpty(name))
+                return _root;
+            return _objects.TryGetValue(name, out var found) ? found : null;
+        }
+
+        private static string[] Names(string list)
+        {
+            return (list ?? string.Empty).Split(',').Select(n => n.Trim()).Where(n => n.Length > 0).ToArray();
+        }
+    }
+}
