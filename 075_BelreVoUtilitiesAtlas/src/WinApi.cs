@@ -114,6 +114,21 @@ namespace BelreVo.Utilities.Atlas
 		public static extern int AccessibleObjectFromWindow(IntPtr hwnd, uint dwObjectID, ref Guid riid, [MarshalAs(UnmanagedType.IDispatch)] ref object ppvObject);
 
 		/// <summary>
+		/// Whether the rectangle lies wholly on one of the screens.
+		/// </summary>
+		public static bool IsRectangleWithinScreenBounds(System.Drawing.Rectangle rectangle)
+		{
+			foreach (var screen in System.Windows.Forms.Screen.AllScreens)
+			{
+				if (screen.Bounds.Contains(rectangle))
+				{
+					return true;
+				}
+			}
+			return false;
+		}
+
+		/// <summary>
 		/// Whether a process of the given executable name ("name.exe") runs on this machine.
 		/// </summary>
 		public static bool IsProcessRunning(string executableName)

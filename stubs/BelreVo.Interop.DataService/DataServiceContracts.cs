@@ -58,6 +58,9 @@ namespace BelreVo.Interop.DataService
     public interface IReceiver
     {
         void CancelRequest();
+
+        /// <summary>True once the response has been handed to the callback.</summary>
+        bool IsResponseReady();
     }
 
     [Guid("8E1F6B34-C5A7-4290-9D3E-4B0A7C1F5D86")]

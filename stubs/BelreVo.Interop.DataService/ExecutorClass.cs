@@ -37,6 +37,7 @@ namespace BelreVo.Interop.DataService
                 var response = Answer((Request)request);
                 if (!receiver.Cancelled)
                     callback.OnResponseReceived(response);
+                receiver.Ready = true;
             });
             return receiver;
         }
@@ -160,6 +161,12 @@ namespace BelreVo.Interop.DataService
         private class Receiver : IReceiver
         {
             public volatile bool Cancelled;
+            public volatile bool Ready;
+
+            public bool IsResponseReady()
+            {
+                return Ready;
+            }
 
             public void CancelRequest()
             {

@@ -406,5 +406,60 @@ namespace BelreVo.Utilities.Office.Excel
       }
 
       #endregion
+
+      #region Host
+
+      /// <summary>
+      /// The Excel that the director's context holds.
+      /// </summary>
+      public static ExcelApplication GetActiveApplication()
+      {
+         return New<ExcelApplication>();
+      }
+
+      public string CurrentUserName => this.XLApp.UserName;
+
+      /// <summary>
+      /// True when the application knows dynamic arrays: its ranges have Formula2.
+      /// </summary>
+      public bool IsDynamicArrayAware
+      {
+         get
+         {
+            try
+            {
+               dynamic cell = this.XLApp.ActiveCell;
+               var unused = cell.Formula2;
+               return true;
+            }
+            catch (Exception)
+            {
+               return false;
+            }
+         }
+      }
+
+      /// <summary>
+      /// True from Excel 16 on, whose builds take the newer chart types without crashing.
+      /// </summary>
+      public bool HasNewChartCrashFix => OfficeAppInfo.ExtractMajorVersion(this.XLApp.Version) >= 16;
+
+      /// <summary>
+      /// Whether the rows or columns of the range at the address are hidden; null when it can't be read.
+      /// </summary>
+      public bool? IsRangeHidden(string address)
+      {
+         try
+         {
+            dynamic range = GetRange(address);
+            return (bool)range.EntireRow.Hidden || (bool)range.EntireColumn.Hidden;
+         }
+         catch (Exception)
+         {
+            return null;
+         }
+      }
+
+      #endregion
    }
 }

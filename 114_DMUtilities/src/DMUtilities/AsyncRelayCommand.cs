@@ -2,6 +2,7 @@ using System;
 using System.Threading.Tasks;
 using System.Windows.Input;
 using EvtaTra.Utilities;
+using QuavoTec;
 
 namespace DMUtilities
 {

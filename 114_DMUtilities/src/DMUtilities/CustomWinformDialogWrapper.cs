@@ -1,5 +1,6 @@
 using Microsoft.VisualBasic;
 using BelreVo.Utilities.Atlas;
+using QuavoTec;
 
 namespace DMUtilities
 {

@@ -1,9 +1,9 @@
 using System;
-using EvtaTra.Extensions;
 using EvtaTra.Utilities;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office;
 using BelreVo.Utilities.Office.Excel;
+using Logger = EvtaTra.Utilities.Logger;
 
 namespace DMUtilities
 {

@@ -81,7 +81,7 @@ namespace DMUtilities
             }
             catch (Exception ex)
             {
-                Logger.LogDebug(message: $"Failed to serialize {typeof(T).Name} to XML", exception: ex, includeCallStack: true);
+                Logger.LogDebug(message: $"Failed to serialize {typeof(T).Name} to XML", ex: ex);
             }
 
             return "";

@@ -1,4 +1,5 @@
 using Microsoft.VisualBasic;
+using DMUtilities;
 
 namespace QuavoTec
 {

@@ -28,6 +28,11 @@ namespace Microsoft.Office.Interop.Excel
         void Quit();
 
         bool DisplayAlerts { get; set; }
+        bool DisplayFormulaBar { get; set; }
+        XlWindowState WindowState { get; set; }
+
+        /// <summary>The user's name, the account's.</summary>
+        string UserName { get; set; }
         bool ScreenUpdating { get; set; }
         bool Interactive { get; set; }
         bool DisplayFullScreen { get; set; }
@@ -102,6 +107,9 @@ namespace Microsoft.Office.Interop.Excel
         public Range Cells => ActiveWorksheetOrFail.Cells;
         public Names Names => (ActiveBook ?? throw A1.Error("No workbook is open.")).Names;
         public bool DisplayAlerts { get; set; } = true;
+        public bool DisplayFormulaBar { get; set; } = true;
+        public XlWindowState WindowState { get; set; } = XlWindowState.xlNormal;
+        public string UserName { get; set; } = Environment.UserName;
         public bool ScreenUpdating { get; set; } = true;
         public bool Interactive { get; set; } = true;
         public bool DisplayFullScreen { get; set; }

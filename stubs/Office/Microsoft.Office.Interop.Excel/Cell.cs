@@ -15,6 +15,9 @@ namespace Microsoft.Office.Interop.Excel
         public static readonly Cell Empty = new Cell();
 
         public object Constant;
+
+        /// <summary>The cell's formats (font, fill, borders, alignment, ...) by name; null until one is set.</summary>
+        public System.Collections.Generic.Dictionary<string, object> Formats;
         public string Formula;
         public string NumberFormat = General;
 

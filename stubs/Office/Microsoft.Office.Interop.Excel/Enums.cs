@@ -24,6 +24,21 @@ namespace Microsoft.Office.Interop.Excel
     /// </summary>
     public enum XlBordersIndex
     {
+        xlDiagonalDown = 5,
+        xlDiagonalUp = 6,
+        xlEdgeLeft = 7,
+        xlEdgeTop = 8,
+        xlEdgeBottom = 9,
+        xlEdgeRight = 10,
+        xlInsideVertical = 11,
+        xlInsideHorizontal = 12
+    }
+
+    public enum XlWindowState
+    {
+        xlMaximized = -4137,
+        xlMinimized = -4140,
+        xlNormal = -4143
     }
 
     public enum XlCalculation

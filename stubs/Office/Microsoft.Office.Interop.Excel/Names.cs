@@ -17,11 +17,16 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>A name by its text or its 1-based position.</summary>
         Name Item([Optional] object Index, [Optional] object IndexLocal, [Optional] object RefersTo);
+
+        /// <summary>As Item, by the name's text.</summary>
+        Name _Default([Optional] object Index, [Optional] object IndexLocal, [Optional] object RefersTo);
     }
 
     /// <summary>A workbook's Names hold all its names, a sheet's Names those defined on the sheet.</summary>
     public class NamesClass : Names
     {
+        public Name _Default([Optional] object Index, [Optional] object IndexLocal, [Optional] object RefersTo) => Item(Index, IndexLocal, RefersTo);
+
         private readonly WorkbookClass _book;
         private readonly WorksheetClass _scope;
 

@@ -39,6 +39,26 @@ namespace Microsoft.Office.Interop.Excel
         object Select();
         object Activate();
 
+        Font Font { get; }
+        Interior Interior { get; }
+        Borders Borders { get; }
+
+        /// <summary>Characters[Start, Length] of the cell's text.</summary>
+        CharactersIndexer Characters { get; }
+
+        /// <summary>The cell's value as shown.</summary>
+        dynamic Text { get; }
+
+        /// <summary>The text-marking prefix of the cell; the stand-in stores none.</summary>
+        dynamic PrefixCharacter { get; }
+
+        dynamic WrapText { get; set; }
+        dynamic ShrinkToFit { get; set; }
+        dynamic Orientation { get; set; }
+        dynamic IndentLevel { get; set; }
+        dynamic HorizontalAlignment { get; set; }
+        dynamic VerticalAlignment { get; set; }
+
         Range EntireRow { get; }
         Range EntireColumn { get; }
         Areas Areas { get; }

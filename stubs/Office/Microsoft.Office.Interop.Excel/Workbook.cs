@@ -28,6 +28,9 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The folder the workbook was saved in; empty for one never saved.</summary>
         string Path { get; }
 
+        /// <summary>The workbook's windows; the stand-in opens none.</summary>
+        Windows Windows { get; }
+
         /// <summary>The workbook's cell styles, by name.</summary>
         Styles Styles { get; }
 
@@ -70,6 +73,7 @@ namespace Microsoft.Office.Interop.Excel
         public dynamic BuiltinDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
         public bool Saved { get; set; }
         public string Path => "";
+        public Windows Windows { get; } = new WindowsClass();
         public Styles Styles { get; } = new StylesClass();
 
         public void Save()

@@ -38,6 +38,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Removes the shape and keeps it on the application's clipboard.</summary>
         void Cut();
 
+        /// <summary>Splits a group into its shapes; a shape that is no group throws, as in Office.</summary>
+        ShapeRange Ungroup();
+
         /// <summary>Adds a copy of the shape to its slide, offset as Office does.</summary>
         ShapeRange Duplicate();
 
@@ -86,6 +89,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public OLEFormat OLEFormat => throw new COMException("This member can only be accessed for an OLE object.");
 
         internal TableClass TableObject => _table;
+
+        public ShapeRange Ungroup() => throw new COMException("This member can only be accessed for a group.");
 
         public void Cut()
         {

@@ -25,8 +25,11 @@ namespace Microsoft.Office.Interop.PowerPoint
                     _cells[row, column] = new CellClass();
         }
 
-        public Rows Rows => new RowsClass(_cells.GetLength(0));
-        public Columns Columns => new ColumnsClass(_cells.GetLength(1));
+        private RowsClass _rows;
+        private ColumnsClass _columns;
+
+        public Rows Rows => _rows ?? (_rows = new RowsClass(_cells.GetLength(0)));
+        public Columns Columns => _columns ?? (_columns = new ColumnsClass(_cells.GetLength(1)));
 
         public Cell Cell(int Row, int Column)
         {

@@ -7,7 +7,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
 using BelreVo.Utilities.Atlas;
-using static EvtaTra.Utilities.ExtensionMethods.GlobalExtensions;
+using static GlobalExtensions;
 
 namespace EvtaTra.Utilities
 {

@@ -1,5 +1,4 @@
 using System;
-using EvtaTra.BackendClasses;
 using EvtaTra.Utilities.ExtensionMethods;
 using DMUtilities.ExcelAccess.Base;
 

@@ -1,16 +1,9 @@
 using System;
 using System.Linq;
-using EvtaTra.Formatters;
 using BelreVo.Interop.DMNative;
 using DMUtilities.ExcelAccess.Base;
 using DMUtilities.ExcelAccess.ExcelDirect;
-using DMUtilities.ExcelAccess.Formatters;
-using DMUtilities.Logger;
-using DMUtilities.OnlineComponentsAPI.ApiCallResponses;
-using DMUtilities.OnlineComponentsAPI.DataServiceApi;
-using DMUtilities.Utilities;
 using Microsoft.Office.Interop.Excel;
-using Flags = DMUtilities.Utilities.Flags;
 
 namespace DMUtilities.ExcelAccess.ExcelCpp
 {

@@ -20,7 +20,7 @@ namespace DMUtilities.ExcelAccess.ExcelDirect
         {
             // ColorIndex and Color go through ParseToNullable, while LineStyle and Weight are cast
             // directly.
-            get => typeof(TypeExtensions).ParseToNullable<int>(_borders.ColorIndex);
+            get => TypeExtensions.ParseToNullable<int>(_borders.ColorIndex);
             set {
                 if (value != null) {
                     _borders.ColorIndex = (int) value;
@@ -52,7 +52,7 @@ namespace DMUtilities.ExcelAccess.ExcelDirect
 
         public double? Color
         {
-            get => typeof(TypeExtensions).ParseToNullable<double>(_borders.Color);
+            get => TypeExtensions.ParseToNullable<double>(_borders.Color);
             set
             {
                 if (value != null) {

@@ -1,5 +1,4 @@
 using System;
-using DMUtilities.Utilities;
 using BelreVo.Utilities.Office.Excel;
 using Microsoft.Office.Interop.Excel;
 using FormulaProperty = BelreVo.Interop.DMNative.FormulaProperty;
@@ -66,7 +65,7 @@ namespace DMUtilities.ExcelAccess.ExcelDirect
             {
                 // Same choice as Formula, between FormulaR1C1 and FormulaR1C12.
                 if (!_useFormula2Properties) return new SerializableRangeFormula(_range.RetrieveRangeFormula(FormulaProperty.FormulaR1C1));
-                else return new SerializableRangeFormula(_range.RetrieveRangeFormula(FormulaProperty.FormulaR1C12));
+                else return new SerializableRangeFormula(_range.RetrieveRangeFormula(FormulaProperty.Formula2R1C1));
             }
         }
 

@@ -13,6 +13,8 @@ using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.Excel;
 using Microsoft.Office.Interop.Excel;
 using Microsoft.VisualBasic;
+using DMUtilities;
+using Globals = DMUtilities.Globals;
 
 namespace EvtaTra.Utilities.ExtensionMethods;
 
@@ -614,11 +616,11 @@ public static class TypeExtensions
 		}
 	}
 
-	public static void AssertNullableEqual(object a, object b)
+	public static void AssertNullableEqual(this object a, object b)
 	{
 	}
 
-	public static void AssertNullableEqual<T>(Nullable<T> a, Nullable<T> b) where T : struct
+	public static void AssertNullableEqual<T>(this Nullable<T> a, Nullable<T> b) where T : struct
 	{
 	}
 
