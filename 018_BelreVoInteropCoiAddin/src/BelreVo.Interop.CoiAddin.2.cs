@@ -234,103 +234,102 @@ namespace BelreVo.Interop.CoiAddin
     /// Second creatable coclass, with a GUID of its own. Its members and DispIds mirror
     /// OfficeAddinImplClass one for one, so a change to one class must be made in both.
     /// </summary>
-    [ComImport]
     [ClassInterface(ClassInterfaceType.None)]
     [Guid("0B623463-D435-4E36-93A8-26DF0B1F98AF"), TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [ComSourceInterfaces("BelreVo.Interop.CoiAddin._IOfficeAddinEvents\0BelreVo.Interop.CoiAddin._IOfficeAddinMenuEvents\0\0")]
     public partial class OfficeAddinClass : IOfficeAddin, OfficeAddin, _IOfficeAddinEvents_Event, _IOfficeAddinMenuEvents_Event
     {
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(1)]
+        [DispId(1)]
         [return: MarshalAs(UnmanagedType.Interface)]
-        public virtual extern ICoiDirector GetCoiDirector();
+        public virtual partial ICoiDirector GetCoiDirector();
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(2)]
-        public virtual extern void CoiButtonClicked([In, MarshalAs(UnmanagedType.IDispatch)] object pRibbonControl, [In, Optional] bool flipVal);
+        [DispId(2)]
+        public virtual partial void CoiButtonClicked([In, MarshalAs(UnmanagedType.IDispatch)] object pRibbonControl, [In, Optional] bool flipVal);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(3)]
+        [DispId(3)]
         [return: ComAliasName("stdole.IPictureDisp")]
         [return: MarshalAs(UnmanagedType.Interface)]
-        public virtual extern stdole.IPictureDisp CoiLoadOffice12Images(
+        public virtual partial stdole.IPictureDisp CoiLoadOffice12Images(
             [In, MarshalAs(UnmanagedType.BStr)] string pImgId);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(4)]
-        public virtual extern void CoiOnRibbonLoad([In, MarshalAs(UnmanagedType.IDispatch)] object pRibbonUI);
+        [DispId(4)]
+        public virtual partial void CoiOnRibbonLoad([In, MarshalAs(UnmanagedType.IDispatch)] object pRibbonUI);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(5)]
-        public virtual extern void RepurposedCommandHandler(
+        [DispId(5)]
+        public virtual partial void RepurposedCommandHandler(
             [In, MarshalAs(UnmanagedType.IDispatch)] object pRibbonControl,
             [In, Out, MarshalAs(UnmanagedType.Struct)] ref object cancelDefault);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(6)]
-        public virtual extern int GetOfficeVersion();
+        [DispId(6)]
+        public virtual partial int GetOfficeVersion();
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020006)]
+        [DispId(0x60020006)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetDescription([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial string GetDescription([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020007)]
-        public virtual extern bool GetEnabled([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        [DispId(0x60020007)]
+        public virtual partial bool GetEnabled([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020008)]
+        [DispId(0x60020008)]
         [return: MarshalAs(UnmanagedType.Interface)]
         [return: ComAliasName("stdole.IPictureDisp")]
-        public virtual extern stdole.IPictureDisp GetImage([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial stdole.IPictureDisp GetImage([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020009)]
+        [DispId(0x60020009)]
         [return: MarshalAs(UnmanagedType.Interface)]
         [return: ComAliasName("stdole.IPictureDisp")]
-        public virtual extern stdole.IPictureDisp GetColorSwatch([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial stdole.IPictureDisp GetColorSwatch([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x6002000a)]
+        [DispId(0x6002000a)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetImageMso([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial string GetImageMso([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x6002000b)]
+        [DispId(0x6002000b)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetKeytip([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial string GetKeytip([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x6002000c)]
+        [DispId(0x6002000c)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetLabel([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial string GetLabel([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x6002000d)]
-        public virtual extern bool GetPressed([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        [DispId(0x6002000d)]
+        public virtual partial bool GetPressed([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x6002000e)]
+        [DispId(0x6002000e)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetScreentip([In, MarshalAs(UnmanagedType.IDispatch)] object pRibbonControl);
+        public virtual partial string GetScreentip([In, MarshalAs(UnmanagedType.IDispatch)] object pRibbonControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x6002000f)]
-        public virtual extern bool GetShowImage([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        [DispId(0x6002000f)]
+        public virtual partial bool GetShowImage([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020010)]
-        public virtual extern bool GetShowLabel([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        [DispId(0x60020010)]
+        public virtual partial bool GetShowLabel([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020011)]
+        [DispId(0x60020011)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetSupertip([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial string GetSupertip([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020012)]
+        [DispId(0x60020012)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetText([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial string GetText([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020013)]
+        [DispId(0x60020013)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetTitle([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial string GetTitle([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020014)]
-        public virtual extern bool GetVisible([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        [DispId(0x60020014)]
+        public virtual partial bool GetVisible([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020015)]
+        [DispId(0x60020015)]
         [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string GetContent([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
+        public virtual partial string GetContent([In, MarshalAs(UnmanagedType.IDispatch)] object pControl);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020016)]
-        public virtual extern void WordCommandEventTrigger([In, ComAliasName("BelreVo.Interop.CoiAddin.WordEventTrigger")] WordEventTrigger trigger);
+        [DispId(0x60020016)]
+        public virtual partial void WordCommandEventTrigger([In, ComAliasName("BelreVo.Interop.CoiAddin.WordEventTrigger")] WordEventTrigger trigger);
 
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020017)]
+        [DispId(0x60020017)]
         [return: MarshalAs(UnmanagedType.IDispatch)]
-        public virtual extern object GetCustomTaskPaneFactory();
+        public virtual partial object GetCustomTaskPaneFactory();
     }
 
     #endregion

@@ -59,10 +59,10 @@ namespace BelreVo.Interop.CoiAddin
 
   public partial class OfficeAddinClass
   {
-    public virtual extern event _IOfficeAddinEvents_OnCoiButtonClickedEventHandler OnCoiButtonClicked;
-    public virtual extern event _IOfficeAddinEvents_OnRepurposedCommandEventHandler OnRepurposedCommand;
-    public virtual extern event _IOfficeAddinEvents_OnWordCommandEventEventHandler OnWordCommandEvent;
-    public virtual extern event _IOfficeAddinMenuEvents_OnLoadImagesEventHandler OnLoadImages;
+    public virtual event _IOfficeAddinEvents_OnCoiButtonClickedEventHandler OnCoiButtonClicked;
+    public virtual event _IOfficeAddinEvents_OnRepurposedCommandEventHandler OnRepurposedCommand;
+    public virtual event _IOfficeAddinEvents_OnWordCommandEventEventHandler OnWordCommandEvent;
+    public virtual event _IOfficeAddinMenuEvents_OnLoadImagesEventHandler OnLoadImages;
   }
   #endregion
 }
