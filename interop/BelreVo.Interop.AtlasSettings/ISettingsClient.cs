@@ -12,9 +12,6 @@ namespace BelreVo.Interop.AtlasSettings
         void SetValue(string path, string name, string value);
         void RestoreSingleDefault(string path, string name);
         void RestoreDefaults(string path);
-        string OperationStart(string serializedStartArgs);
-        void OperationEnd(string operationId, string serializedEndArgs = null);
-        string Command(string args);
     }
 }
 
