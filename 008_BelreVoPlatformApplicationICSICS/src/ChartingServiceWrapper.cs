@@ -141,22 +141,22 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             // a start date is known.
             List<BelrevoApiWrapper.ThirdPipeRequestParameter> parameters =
                 new List<BelrevoApiWrapper.ThirdPipeRequestParameter>();
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 Format, Json));
 
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 Symbol, tsRequest.Ticker));
 
             // Only the start_time binning style is used for Charting Service
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 BinStyleKey, "start_time"));
 
             // The resolved interval id is prefixed with "PT", so an id of "5M" is sent as "PT5M".
             string bin = tsRequest.Interval.ResolvedId;
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 Bin, $"PT{bin}"));
 
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 IsOffHourKey, tsRequest.IsOffHour ? "1" : "0"));
 
             // Add FieldNames
@@ -165,7 +165,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             // the service.
             if (!string.IsNullOrEmpty(fields))
             {
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     FieldList, fields));
             }
 
@@ -187,13 +187,13 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
             if (!string.IsNullOrEmpty(startDate))
             {
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     StartDateKey, startDate));
             }
 
             if (!string.IsNullOrEmpty(endDate))
             {
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     EndDateKey, endDate));
             }
 
@@ -237,9 +237,9 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                     endTime = string.IsNullOrEmpty(marketCloseTime) ? BinEndTime : marketCloseTime + "00";
                 }
 
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     StartTimeKey, startTime));
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     EndTimeKey, endTime));
             }
             else
@@ -248,9 +248,9 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 // 000000 to 235959.
                 startTime = string.IsNullOrEmpty(startTime) ? BinStartTime : startTime;
                 endTime = string.IsNullOrEmpty(endTime) ? BinEndTime : endTime;
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     StartTimeKey, startTime));
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     EndTimeKey, endTime));
             }
 
@@ -259,16 +259,16 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             {
                 DateTime time = DateTime.UtcNow;
                 endDate = TimeSalesDateTime.FromDate(time.Year, time.Month, time.Day).GetyyyyMMdd();
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     EndDateKey, endDate));
             }
 
             // Request latest data points and reverse them to show earliest first
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 "date_sorting", "descending"));
 
             // Add Count
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 Count, FetchSizeLimit));
 
             // The returned list is consumed by GetTimeSalesResponse, which passes it straight to

@@ -2,9 +2,7 @@ using System;
 using System.Diagnostics.Contracts;
 using System.Threading;
 using System.Threading.Tasks;
-using BelreVo.Platform.Application.ICS.Core.Fetcher;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.TickerMappings;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.TickerMetadata;
 
@@ -383,7 +381,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             return t;
         }
 
-        public static Task Run(Action a, CancellationToken cancellationToken)
+        public static Task Run(this Action a, CancellationToken cancellationToken)
         {
             var t = Task.Factory.StartNew(a, cancellationToken, TaskCreationOptions.None, TaskScheduler.Default);
             // The fault handler runs only when the task faulted, because cancelled and successful

@@ -53,57 +53,57 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 			new KeyValuePair<string, FieldMetainfo>(LastDateTimeFieldName,
 				new FieldMetainfo(
 					LastDateTimeFieldName,
-					new FieldTimeSalesMetaInfo(useStartDate: false, useEndDate: true, useTimeInUTCFormat: true, usePriceInTickerCurrency: false, timeSalesDependentField: LastDateTimeFieldName),
-					new FieldIntradayMetaInfo(GenerateCuid: true, RequiresCode: false, FieldMapToFid: FIDS.FID_LAST_DATE_TIME_1)
+					new FieldTimeSalesMetaInfo(neededForRequest: false, neededForResponse: true, invalidForServer: true, failBackToSnapshot: false, resultMapToField: LastDateTimeFieldName),
+					new FieldIntradayMetaInfo(neededForRequest: true, needPrevCloseCurrConversion: false, fieldMapToFid: FIDS.LAST_TIME_1)
 				)
 			),
 			new KeyValuePair<string, FieldMetainfo>(LastDateTimeStampFieldName,
 				new FieldMetainfo(
 					LastDateTimeStampFieldName,
-					new FieldTimeSalesMetaInfo(useStartDate: false, useEndDate: true, useTimeInUTCFormat: true, usePriceInTickerCurrency: false, timeSalesDependentField: LastDateTimeStampFieldName),
-					new FieldIntradayMetaInfo(GenerateCuid: false, RequiresCode: false, FieldMapToFid: FIDS.FID_LAST_DATE_TSTAMP)
+					new FieldTimeSalesMetaInfo(neededForRequest: false, neededForResponse: true, invalidForServer: true, failBackToSnapshot: false, resultMapToField: LastDateTimeStampFieldName),
+					new FieldIntradayMetaInfo(neededForRequest: false, needPrevCloseCurrConversion: false, fieldMapToFid: FIDS.TSTAMP)
 				)
 			),
 			new KeyValuePair<string, FieldMetainfo>(LastTime1FieldName,
 				new FieldMetainfo(
 					LastTime1FieldName,
-					new FieldTimeSalesMetaInfo(useStartDate: true, useEndDate: false, useTimeInUTCFormat: false, usePriceInTickerCurrency: false, timeSalesDependentField: LastDateTimeFieldName),
-					new FieldIntradayMetaInfo(GenerateCuid: false, RequiresCode: false, FieldMapToFid: FIDS.FID_LAST_DATE_TIME_1)
+					new FieldTimeSalesMetaInfo(neededForRequest: true, neededForResponse: false, invalidForServer: false, failBackToSnapshot: false, resultMapToField: LastDateTimeFieldName),
+					new FieldIntradayMetaInfo(neededForRequest: false, needPrevCloseCurrConversion: false, fieldMapToFid: FIDS.LAST_TIME_1)
 				)
 			),
 			new KeyValuePair<string, FieldMetainfo>(LastDate1FieldName,
 				new FieldMetainfo(
 					LastDate1FieldName,
-					new FieldTimeSalesMetaInfo(useStartDate: true, useEndDate: false, useTimeInUTCFormat: false, usePriceInTickerCurrency: false, timeSalesDependentField: LastDateTimeFieldName),
-					new FieldIntradayMetaInfo(GenerateCuid: false, RequiresCode: false, FieldMapToFid: FIDS.FID_LAST_DATE_1)
+					new FieldTimeSalesMetaInfo(neededForRequest: true, neededForResponse: false, invalidForServer: false, failBackToSnapshot: false, resultMapToField: LastDateTimeFieldName),
+					new FieldIntradayMetaInfo(neededForRequest: false, needPrevCloseCurrConversion: false, fieldMapToFid: FIDS.LAST_DATE_1)
 				)
 			),
 			new KeyValuePair<string, FieldMetainfo>(TimeStampFieldName,
 				new FieldMetainfo(
 					TimeStampFieldName,
-					new FieldTimeSalesMetaInfo(useStartDate: !RegistryAccessor.Instance.UseChartingService, useEndDate: false, useTimeInUTCFormat: false, usePriceInTickerCurrency: false, timeSalesDependentField: LastDateTimeStampFieldName),
-					new FieldIntradayMetaInfo(GenerateCuid: false, RequiresCode: false, FieldMapToFid: FIDS.FID_LAST_DATE_TSTAMP)
+					new FieldTimeSalesMetaInfo(neededForRequest: !RegistryAccessor.Instance.UseChartingService, neededForResponse: false, invalidForServer: false, failBackToSnapshot: false, resultMapToField: LastDateTimeStampFieldName),
+					new FieldIntradayMetaInfo(neededForRequest: false, needPrevCloseCurrConversion: false, fieldMapToFid: FIDS.TSTAMP)
 				)
 			),
 			new KeyValuePair<string, FieldMetainfo>(Last1FieldName,
 				new FieldMetainfo(
 					Last1FieldName,
-					new FieldTimeSalesMetaInfo(useStartDate: false, useEndDate: false, useTimeInUTCFormat: false, usePriceInTickerCurrency: false, timeSalesDependentField: Last1FieldName),
-					new FieldIntradayMetaInfo(GenerateCuid: true, RequiresCode: false, FieldMapToFid: FIDS.FID_LAST_1)
+					new FieldTimeSalesMetaInfo(neededForRequest: false, neededForResponse: false, invalidForServer: false, failBackToSnapshot: false, resultMapToField: Last1FieldName),
+					new FieldIntradayMetaInfo(neededForRequest: true, needPrevCloseCurrConversion: false, fieldMapToFid: FIDS.LAST_1)
 				)
 			),
 			new KeyValuePair<string, FieldMetainfo>(IsOffHourFieldName,
 				new FieldMetainfo(
 					IsOffHourFieldName,
-					new FieldTimeSalesMetaInfo(useStartDate: true, useEndDate: false, useTimeInUTCFormat: false, usePriceInTickerCurrency: false, timeSalesDependentField: IsOffHourFieldName),
-					new FieldIntradayMetaInfo(GenerateCuid: false, RequiresCode: false, FieldMapToFid: 0) //A fake FID
+					new FieldTimeSalesMetaInfo(neededForRequest: true, neededForResponse: false, invalidForServer: false, failBackToSnapshot: false, resultMapToField: IsOffHourFieldName),
+					new FieldIntradayMetaInfo(neededForRequest: false, needPrevCloseCurrConversion: false, fieldMapToFid: 0) //A fake FID
 				)
 			),
 			new KeyValuePair<string, FieldMetainfo>(PreviousCloseFieldName,
 				new FieldMetainfo(
 					PreviousCloseFieldName,
-					new FieldTimeSalesMetaInfo(useStartDate: false, useEndDate: false, useTimeInUTCFormat: true, usePriceInTickerCurrency: true, timeSalesDependentField: PreviousCloseFieldName),
-					new FieldIntradayMetaInfo(GenerateCuid: false, RequiresCode: true, FieldMapToFid: FIDS.FID_PREV_CLOSE)
+					new FieldTimeSalesMetaInfo(neededForRequest: false, neededForResponse: false, invalidForServer: true, failBackToSnapshot: true, resultMapToField: PreviousCloseFieldName),
+					new FieldIntradayMetaInfo(neededForRequest: false, needPrevCloseCurrConversion: true, fieldMapToFid: FIDS.PREV_CLOSE)
 				)
 			)
 		};

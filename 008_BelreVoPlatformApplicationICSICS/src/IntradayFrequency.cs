@@ -53,7 +53,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
                 // Date units ignore the interval; others prefix it, e.g. interval 5 with a unit
                 // described as "m" gives "5m".
-                if (Unit == IntradayFrequencyUnit.Date)
+                if (Unit == IntradayFrequencyUnit.AllTicks)
                 {
                     _resolvedId = Unit.GetDescription();
                 }

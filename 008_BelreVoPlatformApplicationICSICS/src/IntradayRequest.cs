@@ -1,8 +1,6 @@
 using log4net;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Extensions;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday;
-using BelreVo.Platform.Application.ICS.Utilities.CachedTimeInfo;
 
 namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 {

@@ -40,7 +40,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         #region Constructor
 
         public RTAppRequest(FidsInfoServiceWrapper fidsInfoService,
-            FdfRequest requestInfo, IEnumerable<FIDS> fids, int requestId, Action<RTResult, Action> callback)
+            FdfRequest requestInfo, IEnumerable<FIDS> fids, int requestId = 0, Action<RTResult, Action> callback = null)
         {
             _requestInfo = requestInfo;
             _requestId = requestId;
@@ -61,18 +61,18 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 var fidType = fidsInfoService.GetFieldType(fid);
                 switch (fidType)
                 {
-                    case FieldType.NUMBER:
+                    case FieldType.RT_DecimalType:
                         _fidRequests.Add(fid, new RTFieldRequest<double>(fid, fidType));
                         break;
-                    case FieldType.PRICE:
+                    case FieldType.RT_PriceType:
                         _fidRequests.Add(fid, new RTPriceFieldRequest(fid, fidType));
                         break;
-                    case FieldType.TIME:
+                    case FieldType.RT_TimeType:
                         var rtTimeFieldRequest = new RTDateTimeFieldRequest(fid, fidType);
                         _fidRequests.Add(fid, rtTimeFieldRequest);
                         _timeRequests.Add(rtTimeFieldRequest);
                         break;
-                    case FieldType.DATE:
+                    case FieldType.RT_DateType:
                         var rtDateFieldRequest = new RTDateTimeFieldRequest(fid, fidType);
                         _fidRequests.Add(fid, rtDateFieldRequest);
                         _dateRequests.Add(rtDateFieldRequest);

@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         private readonly BelrevoDataFeedApiWrapper _fdf;
 
-        private readonly IAlvatecSnapshotService _snapshotService;
+        private readonly IFdsSnapshotService _snapshotService;
 
         private readonly FidsInfoServiceWrapper _fidsInfoService;
 
@@ -71,7 +71,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public event EventHandler<OneTimerTickCompletedEventArgs> OneTimerTickCompeleted;
 
-        public RTDataFetcher(IFdfWrapper fdfWrapper, IAlvatecSnapshotService snapshotService, FidsInfoServiceWrapper fidsInfoService, bool upgradeToFsByDefault)
+        public RTDataFetcher(IFdfWrapper fdfWrapper, IFdsSnapshotService snapshotService, FidsInfoServiceWrapper fidsInfoService, bool upgradeToFsByDefault)
         {
             Contract.Requires(fdfWrapper != null);
             Contract.Requires(snapshotService != null);
@@ -218,8 +218,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             var fidNumbers = new HashSet<FIDS>
             {
                 // This request must add these two fields at the start.
-                FIDS.FI_REALTIME_SYMBOL,
-                FIDS.FI_NO_REALTIME_LAST_UPDATE
+                FIDS.SYMBOL,
+                FIDS.TSTAMP
             };
 
             foreach (var fieldName in request.Fieldnames)
@@ -369,10 +369,12 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                     Monitor.Pulse(_initSychObject);
                 }
                 // Dispatcher.Run blocks until InvokeShutdown is called from Dispose, which keeps
-                // the timer firing on this thread; Dispose then joins the thread.
+                // the timer firing on this thread; Dispose then joins the thread. The thread is a
+                // background one, so a fetcher that is never disposed does not keep the process
+                // alive.
                 System.Windows.Threading.Dispatcher.Run();
             })
-            {Name = "ICS Real Time Timer Thread"};
+            {Name = "ICS Real Time Timer Thread", IsBackground = true};
             _timerThread.Start();
 
             lock (_initSychObject)

@@ -28,7 +28,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             string priceCurrency;
             // If the message has no currency field, the factor stays unset and ConvertResult keeps
             // throwing until a later message supplies it.
-            if (messageAdapter.TryGetFieldValue(FIDS.ID_PRICE_CURRENCY, out priceCurrency))
+            if (messageAdapter.TryGetFieldValue(FIDS.PRICE_CURRENCY, out priceCurrency))
             {
                 if (priceCurrency == "GBX")
                 {

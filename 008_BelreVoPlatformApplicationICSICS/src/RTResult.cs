@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             {
                 // A missing key throws KeyNotFoundException, as it does for any field that was
                 // never set.
-                return _dataResults[FIDS.FID_TIME_1];
+                return _dataResults[FIDS.LAST_TIME_1];
             }
 
             if (!FidsInfoServiceWrapper.TryGetFid(field, out var fid))

@@ -41,24 +41,24 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             base.SetExtraInfo(messageAdapter, preferOffHourFieldsIfIsOffHourMessage);
             // The offset is kept from the last message that carried it; a message without it
             // leaves the previous offset in place.
-            if (messageAdapter.TryGetFieldValue(FIDS.FID_GMT_OFFSET, out var gmtOffset))
+            if (messageAdapter.TryGetFieldValue(FIDS.GMT_OFFSET, out var gmtOffset))
             {
                 _gmtOffset = GmtOffsetFromString(gmtOffset);
             }
 
-            if (messageAdapter.ContainsField(FIDS.FID_DATE_1))
+            if (messageAdapter.ContainsField(FIDS.LAST_DATE_1))
             {
                 _latestDate =
-                    ExtractDateOrTimeFieldValueInfoFrom(FIDS.FID_DATE_1, messageAdapter,
+                    ExtractDateOrTimeFieldValueInfoFrom(FIDS.LAST_DATE_1, messageAdapter,
                         preferOffHourFieldsIfIsOffHourMessage);
             }
 
             // The time is taken as off-hour only if the date just read was off-hour, so an
             // off-hour time is never paired with a regular date.
-            if (messageAdapter.ContainsField(FIDS.FID_TIME_1))
+            if (messageAdapter.ContainsField(FIDS.LAST_TIME_1))
             {
                 _latestTime =
-                    ExtractDateOrTimeFieldValueInfoFrom(FIDS.FID_TIME_1, messageAdapter,
+                    ExtractDateOrTimeFieldValueInfoFrom(FIDS.LAST_TIME_1, messageAdapter,
                         _latestDate.IsOffHourValue);
             }
 
@@ -87,9 +87,9 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
             switch (Fid)
             {
-                case FIDS.FID_DATE_1:
+                case FIDS.LAST_DATE_1:
                     var date = ExtractDateOrTimeFieldValueInfoFrom(Fid, rtMessageAdapter, IsUsingOffHourField).Value;
-                    var time = ExtractDateOrTimeFieldValueInfoFrom(FIDS.FID_TIME_1, rtMessageAdapter,
+                    var time = ExtractDateOrTimeFieldValueInfoFrom(FIDS.LAST_TIME_1, rtMessageAdapter,
                             IsUsingOffHourField)
                         .Value;
                     // A message carrying only the date falls back to the last stored time.
@@ -99,8 +99,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                     }
 
                     return Extensions.DateTimeExtensions.DateTimeExtensions.FromDateAndTime(date, time);
-                case FIDS.FID_TIME_1:
-                    var newDate = ExtractDateOrTimeFieldValueInfoFrom(FIDS.FID_DATE_1, rtMessageAdapter,
+                case FIDS.LAST_TIME_1:
+                    var newDate = ExtractDateOrTimeFieldValueInfoFrom(FIDS.LAST_DATE_1, rtMessageAdapter,
                         IsUsingOffHourField).Value;
                     // A message carrying only the time falls back to the last stored date.
                     if (newDate == NA.Val)
@@ -126,7 +126,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             var isOffHourMessage = rtMessageAdapter.IsOffHourMessage && preferOffHourFieldsIfIsOffHourMessage;
             switch (fid)
             {
-                case FIDS.FID_DATE_1:
+                case FIDS.LAST_DATE_1:
                     var dateFid = fid;
                     // Without the regular date the off-hour date is never looked at, so an
                     // off-hour-only message yields NA.
@@ -142,7 +142,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                         return normalDateResult;
                     }
 
-                    if (!rtMessageAdapter.TryGetFieldValue(FIDS.FID_OFF_HOUR_DATE, out var dateOffHourString))
+                    if (!rtMessageAdapter.TryGetFieldValue(FIDS.LAST_UNOFF_DATE_1, out var dateOffHourString))
                     {
                         return normalDateResult;
                     }
@@ -153,7 +153,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                     return offDate < date
                         ? normalDateResult
                         : new FieldValueInfo(offDate, true);
-                case FIDS.FID_TIME_1:
+                case FIDS.LAST_TIME_1:
                     var timeFid = fid;
                     if (!rtMessageAdapter.TryGetFieldValue(timeFid, out var timeString))
                     {
@@ -167,7 +167,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                         return normalTimeResult;
                     }
 
-                    if (!rtMessageAdapter.TryGetFieldValue(FIDS.FID_OFF_HOUR_TIME, out var timeOffHourString))
+                    if (!rtMessageAdapter.TryGetFieldValue(FIDS.LAST_UNOFF_TIME_1, out var timeOffHourString))
                     {
                         return normalTimeResult;
                     }
@@ -332,7 +332,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             var isOffHourMessage = rtMessageAdapter.IsOffHourMessage && _preferOffHourFieldsIfIsOffHourMessage;
             switch (Fid)
             {
-                case FIDS.FID_CURRENCY_1:
+                case FIDS.PRICE_CURRENCY:
                     // GBX is the currency in UK exchanges that include London, Dublin, Belfast and Channel Islands
                     // Change to GBP to republish as member data
                     if (NaConvert.Convert<string>(res)
@@ -342,11 +342,11 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                     }
 
                     break;
-                case FIDS.FID_LAST:
+                case FIDS.LAST_1:
                     // The off-hour value replaces the regular one only when it is present,
                     // non-empty and not NA.
                     if (isOffHourMessage &&
-                        rtMessageAdapter.TryGetFieldValue(FIDS.FID_OFF_HOUR_LAST_PRICE,
+                        rtMessageAdapter.TryGetFieldValue(FIDS.LAST_UNOFF_1,
                             out var offHourRtResultValue) &&
                         !string.IsNullOrEmpty(offHourRtResultValue) && offHourRtResultValue != NA.Val)
                     {
@@ -354,18 +354,18 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                     }
 
                     break;
-                case FIDS.FID_NET_1:
+                case FIDS.LAST_CHG:
                     if (isOffHourMessage &&
-                        rtMessageAdapter.TryGetFieldValue(FIDS.FID_OFF_HOUR_NET_CHANGE, out var offHourNetValue) &&
+                        rtMessageAdapter.TryGetFieldValue(FIDS.LAST_UNOFF_CHG, out var offHourNetValue) &&
                         !string.IsNullOrEmpty(offHourNetValue) && offHourNetValue != NA.Val)
                     {
                         return offHourNetValue;
                     }
 
                     break;
-                case FIDS.FID_LAST_VOLUME:
+                case FIDS.LAST_VOL_1:
                     if (isOffHourMessage &&
-                        rtMessageAdapter.TryGetFieldValue(FIDS.FID_OFF_HOUR_LAST_VOLUME, out var offHourVolumeValue) &&
+                        rtMessageAdapter.TryGetFieldValue(FIDS.LAST_UNOFF_VOL_1, out var offHourVolumeValue) &&
                         !string.IsNullOrEmpty(offHourVolumeValue) && offHourVolumeValue != NA.Val)
                     {
                         return offHourVolumeValue;
@@ -423,7 +423,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         /// <param name="type">field type</param>
         /// <returns>valid or not</returns>
         protected static bool ValidData(string data, FieldType type)
-            => type != FieldType.RT_DoubleType && type != FieldType.RT_IntType ||
+            => type != FieldType.RT_DecimalType && type != FieldType.RT_IntegerType ||
                !NaConvert.Convert<double>(data).AlmostEqual(0);
 
         public virtual void CancelAdditionalRequestsNeeded()

@@ -175,18 +175,18 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 new List<BelrevoApiWrapper.ThirdPipeRequestParameter>();
 
             // Add SymbolList
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 Format, Json));
             // The ticker is sent under "Id" and the interval id is sent without any prefix, unlike
             // the charting service.
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 IdKey, tsRequest.Ticker));
 
             string interval = tsRequest.Interval.ResolvedId;
 
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 IntervalKey, interval));
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 IsOffHourKey, tsRequest.IsOffHour ? "1" : "0"));
 
             // Add FieldNames
@@ -205,7 +205,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
             if (!string.IsNullOrEmpty(tempFields))
             {
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     FieldKey, tempFields));
             }
 
@@ -221,13 +221,13 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
             if (!string.IsNullOrEmpty(startDate))
             {
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     SdKey, startDate));
             }
 
             if (!string.IsNullOrEmpty(endDate))
             {
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     EdKey, endDate));
             }
 
@@ -235,13 +235,13 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             // applies its own default.
             if (!string.IsNullOrEmpty(startTime))
             {
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     StKey, startTime));
             }
 
             if (!string.IsNullOrEmpty(endTime))
             {
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     EtKey, endTime));
             }
 
@@ -250,16 +250,16 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             {
                 DateTime time = DateTime.UtcNow;
                 endDate = TimeSalesDateTime.FromDate(time.Year, time.Month, time.Day).GetyyyyMMdd();
-                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+                parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                     EdKey, endDate));
             }
 
             // Request latest data points and reverse them to show earliest first
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 "date_sorting", "descending"));
 
             // Add FetchSize
-            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(FDS_Wrapper.ParameterType.STRING,
+            parameters.Add(new BelrevoApiWrapper.ThirdPipeRequestParameter(ParameterType_t.FDS_PARAM_TYPE_STRING,
                 FetchSize, FetchSizeLimit));
 
             return parameters;

@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public TimeSalesFetcher(ITimeSalesServerWrapper wrapper)
         {
-            Contract.Requires<ArgumentNullException>(wrapper != null);
+            Contract.Requires(wrapper != null);
             _timeSalesServerWrapper = wrapper;
         }
 
@@ -47,7 +47,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         /// </summary>
         public Task ExecuteAsync(TimeSalesGroup tsRequests)
         {
-            Contract.Requires<ArgumentNullException>(tsRequests != null);
+            Contract.Requires(tsRequests != null);
 
             // Collapses requests that differ only in field into one service query per key, so
             // several fields for one instrument and window cost a single call.
@@ -121,9 +121,9 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public FieldMetainfo(string field, FieldTimeSalesMetaInfo timeSalesMetaInfo, FieldIntradayMetaInfo intradayMetaInfo)
         {
-            Contract.Requires<ArgumentNullException>(field != null);
-            Contract.Requires<ArgumentNullException>(timeSalesMetaInfo != null);
-            Contract.Requires<ArgumentNullException>(intradayMetaInfo != null);
+            Contract.Requires(field != null);
+            Contract.Requires(timeSalesMetaInfo != null);
+            Contract.Requires(intradayMetaInfo != null);
 
             this.Field = field;
             this.TimeSalesMetaInfo = timeSalesMetaInfo;
@@ -138,7 +138,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             // Builds the meta info used for fields that have no special handling. They are not
             // forced into requests or responses, they are sent to the server, and their result is
             // stored under their own name.
-            Contract.Requires<ArgumentNullException>(!string.IsNullOrEmpty(field));
+            Contract.Requires(!string.IsNullOrEmpty(field));
 
             FieldMetainfo describer = new FieldMetainfo(
                 field,
@@ -176,7 +176,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public FieldTimeSalesMetaInfo(bool neededForRequest, bool neededForResponse, bool invalidForServer, bool failBackToSnapshot, string resultMapToField)
         {
-            Contract.Requires<ArgumentNullException>(resultMapToField != null);
+            Contract.Requires(resultMapToField != null);
 
             NeededForAllRequests = neededForRequest;
             NeededForAllResponses = neededForResponse;
@@ -247,7 +247,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
 		public void AddRequest(TimeSalesRequest request)
 		{
-            Contract.Requires<ArgumentNullException>(request != null);
+            Contract.Requires(request != null);
 
             lock (_requestsLock)
             {
@@ -262,7 +262,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public TimeSalesResponse GetResponse(TimeSalesRequest request)
         {
-            Contract.Requires<ArgumentNullException>(request != null);
+            Contract.Requires(request != null);
 
             TimeSalesResponse response;
             lock (_requestsLock)
@@ -292,8 +292,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         private void AddRequest(TimeSalesRequestKey key, string field)
         {
-            Contract.Requires<ArgumentNullException>(key != null);
-            Contract.Requires<ArgumentNullException>(field != null);
+            Contract.Requires(key != null);
+            Contract.Requires(field != null);
 
             HashSet<string> fieldsHash;
 
@@ -322,7 +322,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public void AddRequest(TimeSalesRequest request)
         {
-            Contract.Requires<ArgumentNullException>(request != null);
+            Contract.Requires(request != null);
 
             var internalRequest = new TimeSalesRequestKey(request.Ticker, request.TimeZone, request.Frequency, request.StartTime, request.EndTime);
 
@@ -349,8 +349,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public void AddResult(TimeSalesRequestKey key, TimeSalesServiceResponse response)
         {
-            Contract.Requires<ArgumentNullException>(key != null);
-            Contract.Requires<ArgumentNullException>(response != null);
+            Contract.Requires(key != null);
+            Contract.Requires(response != null);
             // Each key is added once, because ExecuteAsync starts one task per distinct key.
             Contract.Assert(!_results.ContainsKey(key));
 
@@ -505,7 +505,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         /// </summary>
         public IList<ResultData> GetResult(TimeSalesRequest request)
         {
-            Contract.Requires<ArgumentNullException>(request != null);
+            Contract.Requires(request != null);
 
             var key = new TimeSalesRequestKey(request.Ticker, request.TimeZone, request.Frequency, request.StartTime, request.EndTime);
             var field = request.Field;

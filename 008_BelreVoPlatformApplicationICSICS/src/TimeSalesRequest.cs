@@ -27,10 +27,10 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public TimeSalesRequest(string ticker, TimeZoneWrapper timezone, IntradayFrequency freq, string field, TimeSalesDateTime st, TimeSalesDateTime et)
         {
-            Contract.Requires<ArgumentNullException>(!string.IsNullOrEmpty(ticker));
-            Contract.Requires<ArgumentNullException>(timezone != null);
-            Contract.Requires<ArgumentNullException>(st != null);
-            Contract.Requires<ArgumentNullException>(et != null);
+            Contract.Requires(!string.IsNullOrEmpty(ticker));
+            Contract.Requires(timezone != null);
+            Contract.Requires(st != null);
+            Contract.Requires(et != null);
             // The visible(front - end) object is : Ticker, TimeZone, Frequency(Interval),
             // 0930 - 1030(each day)StartTime, EndTime and Field which make up of the main class information
             this.Ticker = ticker;

@@ -37,10 +37,10 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public TimeSalesRequestKey(string ticker, TimeZoneWrapper timezone, IntradayFrequency freq, TimeSalesDateTime st, TimeSalesDateTime et)
         {
-            Contract.Requires<ArgumentNullException>(!string.IsNullOrEmpty(ticker));
-            Contract.Requires<ArgumentNullException>(timezone != null);
-            Contract.Requires<ArgumentNullException>(st != null);
-            Contract.Requires<ArgumentNullException>(et != null);
+            Contract.Requires(!string.IsNullOrEmpty(ticker));
+            Contract.Requires(timezone != null);
+            Contract.Requires(st != null);
+            Contract.Requires(et != null);
 
             this.Ticker = ticker;
             this.TimeZone = timezone;

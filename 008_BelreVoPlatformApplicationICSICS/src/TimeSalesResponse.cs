@@ -16,7 +16,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public TimeSalesResponse(IEnumerable<ResultData> data)
         {
-            Contract.Requires<ArgumentNullException>(data != null);
+            Contract.Requires(data != null);
 
             this._data = data;
         }
@@ -28,7 +28,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         internal void SetResponse(IEnumerable<ResultData> data)
         {
-            Contract.Requires<ArgumentNullException>(data != null);
+            Contract.Requires(data != null);
 
             // Replaces the reference, so anyone holding the previous ResponseData enumerable keeps
             // the old data.

@@ -51,7 +51,7 @@ namespace BelreVo.Platform.Application.ICS.Core
         /// <param name="description">The description to search for.</param>
         /// <param name="result">The resulting Enum object of type T (or null if no Enum object is found).</param>
         /// <returns>True, or false if the description is not found in the Enum type.</returns>
-        public static bool TryGetEnumFromDescription<T>( Type tEnum, string description, out T result )
+        public static bool TryGetEnumFromDescription<T>( this Type tEnum, string description, out T result )
         {
             // result is set before any early return, so callers always see default(T) on failure.
             result = default(T);

@@ -733,5 +733,13 @@ namespace BelreVo.Interop.EvdaRex
         RT_Enumeration = 7,
         RT_DateType = 8,
         RT_TimeType = 9,
+        /// <summary>
+        /// Date and time in one field, such as the combined LAST_DATE_TIME_1 of the charts.
+        /// </summary>
+        DateTime = 10,
+        /// <summary>
+        /// A field the feed does not know.
+        /// </summary>
+        Error = 11,
     }
 }

@@ -122,6 +122,24 @@ namespace BelreVo.Interop.EvdaRex
         [MethodImpl(MethodImplOptions.InternalCall)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string to_string();
+        
+        /// <summary>
+        /// The state of the message: its key, whether it is the initial image or an update, and
+        /// its error and stale flags.
+        /// </summary>
+        string key { [DispId(1)] [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; }
+        string permissions { [DispId(2)] [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; }
+        string stale_reason { [DispId(3)] [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; }
+        string error_description { [DispId(4)] [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; }
+        rt_errno errno { [DispId(5)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        bool initial { [DispId(6)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        bool update { [DispId(7)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        bool stale { [DispId(8)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        bool error { [DispId(9)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        bool closed { [DispId(10)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        bool complete { [DispId(13)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        int count { [DispId(15)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        bool empty { [DispId(17)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
     }
     /// <summary>
     /// Members take implicit values 0 through 6, in the order listed, and the COM side reads them
@@ -162,6 +180,19 @@ namespace BelreVo.Interop.EvdaRex
         [MethodImpl(MethodImplOptions.InternalCall)]
         [return: MarshalAs(UnmanagedType.BStr)]
         public virtual extern string to_string();
+        public virtual extern string key { [DispId(1)] [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; }
+        public virtual extern string permissions { [DispId(2)] [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; }
+        public virtual extern string stale_reason { [DispId(3)] [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; }
+        public virtual extern string error_description { [DispId(4)] [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; }
+        public virtual extern rt_errno errno { [DispId(5)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        public virtual extern bool initial { [DispId(6)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        public virtual extern bool update { [DispId(7)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        public virtual extern bool stale { [DispId(8)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        public virtual extern bool error { [DispId(9)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        public virtual extern bool closed { [DispId(10)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        public virtual extern bool complete { [DispId(13)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        public virtual extern int count { [DispId(15)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        public virtual extern bool empty { [DispId(17)] [MethodImpl(MethodImplOptions.InternalCall)] get; }
     }
     /// <summary>
     /// Source interface for events; IsIDispatch means the server calls these by DispId 1 and 2

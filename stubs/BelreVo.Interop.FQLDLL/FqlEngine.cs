@@ -2,7 +2,9 @@
 // whose first column is DATE (yyyyMMdd) and whose other columns are the formula names it serves.
 // A formula NAME(start, end, frequency) returns that column between the two dates, one value per
 // period of the frequency (D, W, M, Q, Y: the last row of each period); NAME() returns the latest
-// value. DATE_YYYYMMDD(start, end, frequency) returns the dates of those rows. Dates are yyyyMMdd,
+// value. Items of a ticker that have no history (its name, its exchange's offset from GMT in
+// milliseconds) are the columns of stubs/data/fql/identifiers.csv, one row per ticker, and NAME()
+// returns them. DATE_YYYYMMDD(start, end, frequency) returns the dates of those rows. Dates are yyyyMMdd,
 // 0 (the latest date), NOW, or an offset from the latest date such as -1Y, -6M, -2W or -10D.
 // Session commands (PSETCAL, SFL2_RELOAD, SET_DATE_POLICY) are accepted. Statements are separated
 // by ';' and the last one gives the result. Anything else is a failed result.
@@ -60,6 +62,12 @@ namespace BelreVo.Interop.FQLDLL
                 return new Result(ResultStatus.resultStatusGood, string.Empty, new[] { new Row(0) });
             }
 
+            object item;
+            if (args.All(a => a.Length == 0) && TryGetIdentifierItem(ticker, name, out item))
+            {
+                return new Result(ResultStatus.resultStatusGood, string.Empty, new[] { new Row(item) });
+            }
+
             var table = TickerTable.Load(_dataDirectory, ticker);
             if (table == null)
             {
@@ -87,6 +95,29 @@ namespace BelreVo.Interop.FQLDLL
 
             return new Result(ResultStatus.resultStatusGood, string.Empty,
                 rows.Select(r => new Row(isDate ? (object)int.Parse(r.Date.ToString("yyyyMMdd", CultureInfo.InvariantCulture)) : r.Values[name])));
+        }
+
+        private bool TryGetIdentifierItem(string ticker, string name, out object item)
+        {
+            item = null;
+            var path = Path.Combine(_dataDirectory, "identifiers.csv");
+            if (string.IsNullOrEmpty(ticker) || !File.Exists(path))
+            {
+                return false;
+            }
+
+            var lines = File.ReadAllLines(path).Where(l => l.Trim().Length > 0).Select(l => l.Split(',')).ToList();
+            var column = Array.FindIndex(lines[0], h => h.Trim().ToUpperInvariant() == name);
+            var row = lines.Skip(1).FirstOrDefault(cells => string.Equals(cells[0].Trim(), ticker, StringComparison.OrdinalIgnoreCase));
+            if (column <= 0 || row == null)
+            {
+                return false;
+            }
+
+            double number;
+            var cell = row[column].Trim();
+            item = double.TryParse(cell, NumberStyles.Float, CultureInfo.InvariantCulture, out number) ? (object)number : cell;
+            return true;
         }
 
         private static DateTime ResolveDate(string arg, DateTime latest, DateTime whenEmpty)

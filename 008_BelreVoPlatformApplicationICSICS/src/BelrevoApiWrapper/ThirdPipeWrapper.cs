@@ -157,7 +157,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
 			var request = executor.CreateRequest ( EaServiceRequest, eaRequest.RestfulEndPoint );
 			request.HttpMethod = eaRequest.HttpMethod;
 			// Only POST and PUT send a body; other methods use the endpoint path alone.
-			if ( request.HttpMethod == HttpMethod_t.HMPOST || request.HttpMethod == HttpMethod_t.HMPUT )
+			if ( request.HttpMethod == HttpMethod_t.kHttpMethodPost || request.HttpMethod == HttpMethod_t.kHttpMethodPut )
 			{
 				request.Data = Encoding.UTF8.GetBytes ( eaRequest.SerializeRequest () ).ToArray ();
 			}
@@ -203,7 +203,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
             var request = executor.CreateRequest(TickHistoryRequest, string.Empty);
 
             // Shares the tick-history service and adds a single get_limit=ALL parameter.
-            request.SetParameter(ParameterType_t.ptSTRING, "get_limit", "ALL");
+            request.SetParameter(ParameterType_t.FDS_PARAM_TYPE_STRING, "get_limit", "ALL");
 
             var response = executor.Execute(request);
 

@@ -225,7 +225,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
                 // ProcessUpdate later fills its time-sales fields with NA values.
                 if (!validForConversion)
                 {
-                    ectx.SetRequestContext(request, rctx.With(validity: validForConversion));
+                    ectx.SetRequestContext(request, rctx.With(isRequestValid: validForConversion));
                     continue;
                 }
                 
@@ -433,19 +433,19 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
                 // NA.
                 switch (fieldType)
                 {
-                    case FieldType.FT_DATETIME:
-                    case FieldType.FT_DATE:
+                    case FieldType.DateTime:
+                    case FieldType.RT_DateType:
                     {
                         resultData = ResultData<DateTime>.NaData;
                         break;
                     }
-                    case FieldType.FT_FLOAT:
-                    case FieldType.FT_FRACTION:
+                    case FieldType.RT_DecimalType:
+                    case FieldType.RT_PriceType:
                     {
                         resultData = ResultData<double>.NaData;
                         break;
                     }
-                    case FieldType.FT_INTEGER:
+                    case FieldType.RT_IntegerType:
                     {
                         resultData = ResultData<int>.NaData;
                         break;

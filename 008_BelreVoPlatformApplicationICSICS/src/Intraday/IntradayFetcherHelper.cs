@@ -4,11 +4,9 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Linq.Expressions;
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.DataService.DataOneTime;
 using BelreVo.Interop.EvdaRex;
 using BelreVo.Interop.FDSSettingsDLL;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.TickerMetadata;
-using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Extensions;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Interop.BelreVo_API;
 
@@ -34,7 +32,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             // LAST_DATE_TSTAMP instead of LAST_DATE_TIME_1. The response is still stored under the
             // name the caller passed.
             string fieldToUse = field;
-            if (field == "LAST_DATE_TIME_1" && freq.Unit != IntradayFrequencyUnit.None)
+            if (field == "LAST_DATE_TIME_1" && freq.Unit != IntradayFrequencyUnit.AllTicks)
             {
                 fieldToUse = "LAST_DATE_TSTAMP";
             }

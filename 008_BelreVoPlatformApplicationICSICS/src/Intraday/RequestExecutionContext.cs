@@ -15,8 +15,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
         private readonly IntradayResponse _response;
         public IntradayResponse Response => _response;
 
-        private readonly RealTime.RTSnapshotRequest _snapshotRequest;
-        public RealTime.RTSnapshotRequest SnapshotRequest => _snapshotRequest;
+        private readonly RTSnapshotRequest _snapshotRequest;
+        public RTSnapshotRequest SnapshotRequest => _snapshotRequest;
 
 
         private readonly bool _isRequestValid;
@@ -26,7 +26,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
         private readonly TickerMetadata.TickerMetadata _tickerMetadata;
         public TickerMetadata.TickerMetadata TickerMetadata => _tickerMetadata;
 
-        public RequestExecutionContext(IntradayRequest request, IntradayResponse response, RealTime.RTSnapshotRequest ssRequset, TickerMetadata.TickerMetadata tickerMetadata, bool isRequestValid)
+        public RequestExecutionContext(IntradayRequest request, IntradayResponse response, RTSnapshotRequest ssRequset, TickerMetadata.TickerMetadata tickerMetadata, bool isRequestValid)
         {
             Contract.Requires(request != null);
             Contract.Requires(response != null);
@@ -45,7 +45,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
         /// Null or omitted arguments keep the current values, so this method cannot clear the
         /// snapshot request back to null.
         /// </summary>
-        public RequestExecutionContext With(IntradayRequest request = null, IntradayResponse response = null, RealTime.RTSnapshotRequest ssRequest = null, TickerMetadata.TickerMetadata tickerMetadata = null, bool? isRequestValid = null)
+        public RequestExecutionContext With(IntradayRequest request = null, IntradayResponse response = null, RTSnapshotRequest ssRequest = null, TickerMetadata.TickerMetadata tickerMetadata = null, bool? isRequestValid = null)
         {
             var actualRequest = request ?? _request;
             var actualResponse = response ?? _response;

@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.RealTime
                 FIDS fids = default(FIDS);
                 // Keys must parse back to FIDS names; unknown names fail the whole message instead
                 // of being skipped.
-                if (!kvp.Key.TryParse(ref fids))
+                if (!EnumExtensionMethods.TryParse(kvp.Key, out fids))
                 {
                     throw new System.Runtime.Serialization.SerializationException("Unable to deserialize Enum by name");
                 }

@@ -4,7 +4,6 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.SnapshotService
     using System.Collections.Generic;
     using System.Linq;
 
-    using BelreVo.Platform.Application.ICS.Core.Functional;
     using BelreVo.Platform.Application.ICS.Core.Logging;
     using BelreVo.Platform.Application.ICS.Core.Services;
     using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper;
@@ -220,17 +219,17 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.SnapshotService
                 extrapolatedFields.Add(field);
                 var fid = Fetcher_Globals.GetFidFromField(field);
                 var fieldType = fidsInfo.GetFieldType(fid);
-                if (fieldType == BelreVo.Interop.EvdaRex.FieldType.FT_PRICE)
+                if (fieldType == BelreVo.Interop.EvdaRex.FieldType.RT_PriceType)
                 {
                     extrapolatedFields.Add("LAST_TIME_1");
                     extrapolatedFields.Add("GMT_OFFSET");
                 }
-                else if (fieldType == BelreVo.Interop.EvdaRex.FieldType.FT_DATE)
+                else if (fieldType == BelreVo.Interop.EvdaRex.FieldType.RT_DateType)
                 {
                     extrapolatedFields.Add("LAST_DATE_1");
                     extrapolatedFields.Add("GMT_OFFSET");
                 }
-                else if (fieldType == BelreVo.Interop.EvdaRex.FieldType.FT_MON_CURR)
+                else if (fieldType == BelreVo.Interop.EvdaRex.FieldType.RT_DecimalType)
                 {
                     extrapolatedFields.Add("PRICE_CURRENCY");
                 }

@@ -73,8 +73,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.FxRateConve
                 _response.AppendRealTimeDataToTheEnd(new[]
                 {
                     new DateTimeFieldDataPair(
-                        ResultData<DateTime>.Create(new DateTime(1900, 1, 1), isFieldNotApplicable: false, isLimitedData: false),
-                        ResultData.Create(conversionRate, isFieldNotApplicable: false, isLimitedData: false))
+                        ResultData<DateTime>.Create(new DateTime(1900, 1, 1), createdNewBin: false, isOffHour: false),
+                        ResultData.Create(conversionRate, createdNewBin: false, isOffHour: false))
                 });
 
                 // No feed is requested for fixed rates; with no request every inject and extract
@@ -210,11 +210,11 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.FxRateConve
             Contract.Ensures(Contract.Result<IEnumerable<DateTimeFieldDataPair>>() != null);
             Contract.Ensures(Contract.Result<IEnumerable<DateTimeFieldDataPair>>().All(
                 element => element.DateTime.Value == NA.Val
-                    || element.DateTime.IsFieldNotApplicable == false));
+                    || element.DateTime.CreatedNewBin == false));
             Contract.Ensures(Contract.Result<IEnumerable<DateTimeFieldDataPair>>().All(
                 element => element.FieldData == null
                     || element.FieldData.Value == null
-                    || element.FieldData.IsFieldNotApplicable == false));
+                    || element.FieldData.CreatedNewBin == false));
 
             var data2 = new List<DateTimeFieldDataPair>();
             // Leading points with no timestamp are skipped to find where the data starts; if none
@@ -249,8 +249,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.FxRateConve
                         dataPair.DateTime,
                         ResultData.Create(
                             NaConvert.ChangeType(NA.Val, dataPair.FieldData.Value.GetType()),
-                            isFieldNotApplicable: false,
-                            isLimitedData: false)));
+                            createdNewBin: false,
+                            isOffHour: false)));
                 }
 
                 return data2;

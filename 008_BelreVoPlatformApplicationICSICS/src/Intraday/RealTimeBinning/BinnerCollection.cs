@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.DataService.DataOneTime;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.RealTimeBinning.BinnerStrategies;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.RealTimeBinning.EmptyBinFiller;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.TickerMetadata;

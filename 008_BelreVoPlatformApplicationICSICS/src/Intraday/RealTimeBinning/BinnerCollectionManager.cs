@@ -26,7 +26,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.RealTimeBin
 
             // Unbinned requests get no collection, so PopulateWithBinedResult passes their data
             // through unchanged.
-            if (ir.Frequency.Unit == IntradayFrequencyUnit.None)
+            if (ir.Frequency.Unit == IntradayFrequencyUnit.AllTicks)
             {
                 return;
             }

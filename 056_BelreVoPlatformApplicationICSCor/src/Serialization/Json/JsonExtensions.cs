@@ -16,7 +16,7 @@ namespace BelreVo.Platform.Application.ICS.Core.Serialization.Json
       /// <param name="jobject">Newtonsoft.Json.Linq.JObject object created from the parsed JSON string.</param>
       /// <returns>True if parsing is successful, false otherwise.</returns>
       /// <remarks>Exceptions that occur while parsing are eaten and not logged.</remarks>
-      public static bool TryParse(string json, out JObject jobject)
+      public static bool TryParse(this string json, out JObject jobject)
       {
           Contract.Requires(null != json);
           jobject = null;

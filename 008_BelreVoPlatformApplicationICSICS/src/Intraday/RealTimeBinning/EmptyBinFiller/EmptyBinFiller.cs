@@ -120,8 +120,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.RealTimeBin
             var gmtOffset = _timeZone.Equals(TimeZoneWrapper.UnkownTimeZone) ?
                            TimeSpan.FromMilliseconds(0) : _timeZone.GmtOffset;
             
-            var beginLocal = begin.ConvertFromUtc(gmtOffset);
-            var endLocal = end.ConvertFromUtc(gmtOffset);
+            var beginLocal = Fetcher_Globals.ConvertFromUtc(begin, gmtOffset);
+            var endLocal = Fetcher_Globals.ConvertFromUtc(end, gmtOffset);
 
             // The date check uses local time so an overnight gap yields no filler, while bucket
             // stepping below stays in UTC.

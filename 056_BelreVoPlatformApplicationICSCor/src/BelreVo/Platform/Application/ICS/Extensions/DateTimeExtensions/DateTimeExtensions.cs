@@ -276,7 +276,7 @@ namespace BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions
         /// <param name="dateTime">An alvatec chart julian decimal value</param>
         /// <param name="alvatecChartTimezone">The offset timezone to adjust result for (will be forced to UTC)</param>
         /// <returns>The converted DateTime</returns>
-        public static DateTime FromAlvatecChartJulianDecimal(double dateTime, TimeZoneInfo alvatecChartTimezone)
+        public static DateTime FromAlvatecChartJulianDecimal(this double dateTime, TimeZoneInfo alvatecChartTimezone)
         {
             // An NA input stays NA through both steps, since each returns the sentinel unchanged.
             return ConvertTimeToTimeAndSalesUtc(FromAlvatecChartJulianDecimal(dateTime), alvatecChartTimezone);
