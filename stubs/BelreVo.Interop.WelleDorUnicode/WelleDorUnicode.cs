@@ -18,6 +18,12 @@ namespace BelreVo.Interop.WelleDorUnicode
     public enum AddFlags
     {
         ADD_NO_FLAGS = 0,
+        ADD_INT_DATA = 1,
+        ADD_FLOAT_DATA = 2,
+        ADD_DATE_DATA = 3,
+        ADD_STRING_DATA = 4,
+        ADD_TIME_DATA = 7,
+        ADD_DATETIME_DATA = 8,
     }
 
     public enum ClearFlags
@@ -38,16 +44,28 @@ namespace BelreVo.Interop.WelleDorUnicode
     public enum ActionFlags
     {
         ACTION_NO_FLAGS = 0,
+        None = 0,
     }
 
     public enum SetFlags
     {
         SET_NO_FLAGS = 0,
+        SET_BATCH_FLAG = 3,
+        SET_APPBATCH_FLAG = 4,
+        SET_ROOT_BATCH_FLAG = 6,
+        SET_PROP_BATCH_FLAG = 9,
+        // The names 028's chart wrapper combines as bits; kept apart from the sequence above.
+        None = 0,
+        AppendValues = 0x100,
+        RemoveValues = 0x200,
+        AddOrAppend = 0x400,
+        FullyQualified = 0x800,
     }
 
     public enum ChildFlags
     {
         CHILD_NO_FLAGS = 0,
+        None = 0,
     }
 
     /// <summary>
