@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.Runtime.InteropServices;
 
 namespace BelreVo.Utilities.Atlas
@@ -14,7 +15,8 @@ namespace BelreVo.Utilities.Atlas
 	    /// <summary>
 	    /// Creates the COM class in-process only and returns a runtime callable wrapper; the caller
 	    /// must release it with ReleaseComObject. Where the process has no COM runtime (ole32), the
-	    /// program's own class of that id, beside the interface, is made directly: no COM object.
+	    /// program's own class of that id, beside the interface or in another loaded assembly (one that
+	    /// names the class for its id), is made directly: no COM object.
 	    /// </summary>
 	    public static T Create<T>(Guid clsid)
 	    {
@@ -27,7 +29,9 @@ namespace BelreVo.Utilities.Atlas
 	        }
 	        catch (DllNotFoundException)
 	        {
-	            return (T)Activator.CreateInstance(Array.Find(typeof(T).Assembly.GetTypes(), t => t.IsClass && t.GUID == clsid));
+	            return (T)Activator.CreateInstance(new[] { typeof(T).Assembly }.Concat(AppDomain.CurrentDomain.GetAssemblies())
+	                .Select(assembly => ClassOfId(assembly, clsid))
+	                .First(type => type != null));
 	        }
 	        // A failing HRESULT throws before any pointer needs releasing.
 	        Marshal.ThrowExceptionForHR(hresult);
@@ -43,6 +47,21 @@ namespace BelreVo.Utilities.Atlas
 	                // CoCreateInstance is released here either way.
 	                Marshal.Release(curPtr);
 	            }
+	        }
+	    }
+
+	    /// <summary>
+	    /// The assembly's public class of that id; null when it has none, or its types can't be read here.
+	    /// </summary>
+	    private static Type ClassOfId(System.Reflection.Assembly assembly, Guid clsid)
+	    {
+	        try
+	        {
+	            return Array.Find(assembly.GetExportedTypes(), t => t.IsClass && t.GUID == clsid);
+	        }
+	        catch (Exception)
+	        {
+	            return null;
 	        }
 	    }
 	}

@@ -4,6 +4,7 @@ using System.IO;
 using System.Runtime.InteropServices;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
+using BelreVo.Utilities.Atlas;
 using Extensibility;
 using Microsoft.Office.Core;
 using Microsoft.Win32;
@@ -53,6 +54,7 @@ namespace BelreVo.Interop.CoiAddin.Tests
             using (var hook = Registry.CurrentUser.CreateSubKey(@"Software\BelreVo\COI\HookKeys\Excel\Coi.NetEnvironment"))
                 hook.SetValue("Assembly", typeof(RecordingComponent).Assembly.GetName().Name);
             RecordingComponent.Received.Clear();
+            RecordingComponent.WhileHandling = null;
             _addin.OnConnection(new Microsoft.Office.Interop.Excel.Application(), ext_ConnectMode.ext_cm_Startup, _addin, ref _custom);
             _addin.CoiOnRibbonLoad(_ribbon);
         }
@@ -69,7 +71,15 @@ namespace BelreVo.Interop.CoiAddin.Tests
         /// </summary>
         private static ICoiDirectorInternal Director => new CoiDirectorClass();
 
-        private static CoiEventImplClass Event(string actionId) => new CoiEventImplClass { ActionID = actionId };
+        /// <summary>
+        /// An event made by its class id, as the parts make them (059's SubmitAction).
+        /// </summary>
+        private static ICoiEvent Event(string actionId)
+        {
+            var coiEvent = CoCreateInstanceInProc.Create<ICoiEvent2>(typeof(CoiEventImplClass).GUID);
+            coiEvent.ActionID = actionId;
+            return coiEvent;
+        }
 
         [Fact]
         public void ConnectingHandsComponentsTheDirectorAndRaisesTheirStartUpActionsUntilDisconnected()
