@@ -100,7 +100,7 @@ Partial Public Class DMCoiLib
         Try
             ' Release runs only after the event is submitted, since that call still uses vAppObj.
             ' Passing vDoNotReleaseAppObj as True keeps the caller's reference alive.
-            If Not vDoNotReleaseAppObj AndAlso IsCallerFromNativeOrLateBinding() Then
+            If Not vDoNotReleaseAppObj AndAlso TestingExtensions.IsCallerFromNativeOrLateBinding() Then
                 ComObjectReleaser.ReleaseIfNotNull(vAppObj)
             End If
         Catch ex As Exception
@@ -126,6 +126,19 @@ Partial Public Class DMCoiLib
                 vHandlerActionId = gdmActionGetCoiHandlerWD
         End Select
         Return vHandlerActionId
+    End Function
+
+    ''' <summary>
+    ''' Hands the event to the COI director of this Office process at once and returns what the
+    ''' handling component left under dmcParmRetval (Nothing when it left nothing). Without an
+    ''' event, a new one is made; its other properties carry the results back to the caller.
+    ''' </summary>
+    Public Function SubmitGeneralEvent(vAppObj As Object, vActionID As String, Optional vCoiEvent As ICoiEvent = Nothing) As Object
+        If vCoiEvent Is Nothing Then vCoiEvent = CreateObject("CoiEvent.CoiEventImpl")
+        vCoiEvent.ActionID = vActionID
+        Dim vCoiDirector As ICoiDirectorInternal = CreateObject("BelreVo.CoiDirector")
+        vCoiDirector.PostCoiEvent(vCoiEvent)
+        Return GetPropertyFromCoiEvent(vCoiEvent, dmcParmRetval)
     End Function
 
     Function CheckResource(ByRef vResource As String) As Boolean
