@@ -15,11 +15,11 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
             return calloutType switch
             {
                 OfficeCore.MsoCalloutType.msoCalloutMixed => CalloutType.Mixed,
-                OfficeCore.MsoCalloutType.msoCalloutOne => CalloutType.One,
-                OfficeCore.MsoCalloutType.msoCalloutTwo => CalloutType.Two,
-                OfficeCore.MsoCalloutType.msoCalloutThree => CalloutType.Three,
-                OfficeCore.MsoCalloutType.msoCalloutFour => CalloutType.Four,
-                _ => CalloutType.Undefined
+                OfficeCore.MsoCalloutType.msoCalloutOne => CalloutType.CalloutOne,
+                OfficeCore.MsoCalloutType.msoCalloutTwo => CalloutType.CalloutTwo,
+                OfficeCore.MsoCalloutType.msoCalloutThree => CalloutType.CalloutThree,
+                OfficeCore.MsoCalloutType.msoCalloutFour => CalloutType.CalloutFour,
+                _ => CalloutType.Unknown
             };
         }
 
@@ -31,13 +31,13 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
         {
             return msoCalloutAngleType switch
             {
-                OfficeCore.MsoCalloutAngleType.msoCalloutAngleMixed => CalloutAngleType.Mixed,
-                OfficeCore.MsoCalloutAngleType.msoCalloutAngleAutomatic => CalloutAngleType.Automatic,
-                OfficeCore.MsoCalloutAngleType.msoCalloutAngle30 => CalloutAngleType.Angle30,
-                OfficeCore.MsoCalloutAngleType.msoCalloutAngle45 => CalloutAngleType.Angle45,
-                OfficeCore.MsoCalloutAngleType.msoCalloutAngle60 => CalloutAngleType.Angle60,
-                OfficeCore.MsoCalloutAngleType.msoCalloutAngle90 => CalloutAngleType.Angle90,
-                _ => CalloutAngleType.Undefined
+                OfficeCore.MsoCalloutAngleType.msoCalloutAngleMixed => CalloutAngleType.CalloutAngleMixed,
+                OfficeCore.MsoCalloutAngleType.msoCalloutAngleAutomatic => CalloutAngleType.CalloutAngleAutomatic,
+                OfficeCore.MsoCalloutAngleType.msoCalloutAngle30 => CalloutAngleType.CalloutAngle30,
+                OfficeCore.MsoCalloutAngleType.msoCalloutAngle45 => CalloutAngleType.CalloutAngle45,
+                OfficeCore.MsoCalloutAngleType.msoCalloutAngle60 => CalloutAngleType.CalloutAngle60,
+                OfficeCore.MsoCalloutAngleType.msoCalloutAngle90 => CalloutAngleType.CalloutAngle90,
+                _ => CalloutAngleType.Unknown
             };
         }
 
@@ -49,12 +49,12 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
         {
             return calloutFormatDropType switch
             {
-                OfficeCore.MsoCalloutDropType.msoCalloutDropMixed => CalloutDropType.Mixed,
-                OfficeCore.MsoCalloutDropType.msoCalloutDropCustom => CalloutDropType.Custom,
-                OfficeCore.MsoCalloutDropType.msoCalloutDropTop => CalloutDropType.Top,
-                OfficeCore.MsoCalloutDropType.msoCalloutDropCenter => CalloutDropType.Center,
-                OfficeCore.MsoCalloutDropType.msoCalloutDropBottom => CalloutDropType.Bottom,
-                _ => CalloutDropType.Undefined
+                OfficeCore.MsoCalloutDropType.msoCalloutDropMixed => CalloutDropType.CalloutDropMixed,
+                OfficeCore.MsoCalloutDropType.msoCalloutDropCustom => CalloutDropType.CalloutDropCustom,
+                OfficeCore.MsoCalloutDropType.msoCalloutDropTop => CalloutDropType.CalloutDropTop,
+                OfficeCore.MsoCalloutDropType.msoCalloutDropCenter => CalloutDropType.CalloutDropCenter,
+                OfficeCore.MsoCalloutDropType.msoCalloutDropBottom => CalloutDropType.CalloutDropBottom,
+                _ => CalloutDropType.Unknown
             };
         }
     }

@@ -45,7 +45,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 case (Microsoft.Office.Core.XlChartType)134:
                     return ChartType.BarStacked100Ex;
                 case (Microsoft.Office.Core.XlChartType)121:
-                    return ChartType.BoxWhisker;
+                    return ChartType.Boxwhisker;
                 case Microsoft.Office.Core.XlChartType.xlBubble:
                     return ChartType.Bubble;
                 case Microsoft.Office.Core.XlChartType.xlBubble3DEffect:
@@ -241,7 +241,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 // NotSupported is distinct from None, so callers can tell an unrecognised code
                 // from the value that maps to None.
                 default:
-                    return ChartType.NotSupported;
+                    return ChartType.Unknown;
             }
         }
 
@@ -258,7 +258,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 case Microsoft.Office.Interop.PowerPoint.XlAxisType.xlValue:
                     return ChartAxisType.Value;
                 case Microsoft.Office.Interop.PowerPoint.XlAxisType.xlSeriesAxis:
-                    return ChartAxisType.Series;
+                    return ChartAxisType.SeriesAxis;
                 default:
                     return ChartAxisType.Unknown;
             }
@@ -294,16 +294,16 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
             switch (value)
             {
                 case Microsoft.Office.Interop.PowerPoint.XlCategoryType.xlAutomaticScale:
-                    return ChartCategoryType.Automatic;
+                    return ChartCategoryType.AutomaticScale;
                 
                 case Microsoft.Office.Interop.PowerPoint.XlCategoryType.xlCategoryScale:
-                    return ChartCategoryType.TextAxis;
+                    return ChartCategoryType.CategoryScale;
                 
                 case Microsoft.Office.Interop.PowerPoint.XlCategoryType.xlTimeScale:
-                    return ChartCategoryType.DateAxis;
+                    return ChartCategoryType.TimeScale;
                 
                 default:
-                    return ChartCategoryType.NotSupported;
+                    return ChartCategoryType.Unknown;
             }
         }
 
@@ -322,7 +322,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                     return ChartScaleType.Logarithmic;               
 
                 default:
-                    return ChartScaleType.NotSupported;                    
+                    return ChartScaleType.Unknown;                    
             }
         }
 
@@ -343,7 +343,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 // The corner position is reported as TopRight, so callers never see a separate
                 // Corner value.
                 case Microsoft.Office.Interop.PowerPoint.XlLegendPosition.xlLegendPositionCorner:
-                    return ChartLegendPosition.TopRight;
+                    return ChartLegendPosition.Corner;
                 
                 case Microsoft.Office.Interop.PowerPoint.XlLegendPosition.xlLegendPositionLeft:
                     return ChartLegendPosition.Left;
@@ -355,7 +355,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                     return ChartLegendPosition.Top;
                 
                 default:
-                    return ChartLegendPosition.NotSupported;                    
+                    return ChartLegendPosition.Unknown;                    
             }
         }
 
@@ -372,22 +372,22 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                     return ChartBarShape.Box;
 
                 case Microsoft.Office.Interop.PowerPoint.XlBarShape.xlConeToPoint:
-                    return ChartBarShape.Cone;
+                    return ChartBarShape.ConeToPoint;
 
                 case Microsoft.Office.Interop.PowerPoint.XlBarShape.xlConeToMax:
-                    return ChartBarShape.InverseCone;
+                    return ChartBarShape.ConeToMax;
 
                 case Microsoft.Office.Interop.PowerPoint.XlBarShape.xlCylinder:
                     return ChartBarShape.Cylinder;
 
                 case Microsoft.Office.Interop.PowerPoint.XlBarShape.xlPyramidToPoint:
-                    return ChartBarShape.Pyramid;
+                    return ChartBarShape.PyramidToPoint;
 
                 case Microsoft.Office.Interop.PowerPoint.XlBarShape.xlPyramidToMax:
-                    return ChartBarShape.InversePyramid;
+                    return ChartBarShape.PyramidToMax;
 
                 default:
-                    return ChartBarShape.NotSupported;
+                    return ChartBarShape.Unknown;
             }
         }
 

@@ -7,7 +7,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
     {
         /// <summary>
         /// Converts the Office colour type to the Extractor's colour format; every type other than
-        /// RGB and Scheme, including unknown ones, is reported as Automatic.
+        /// RGB and Scheme, including unknown ones, is reported as Unknown.
         /// </summary>
         internal static ColorFormatType ConvertColorFormatType(Microsoft.Office.Core.MsoColorType interopType)
         {
@@ -20,7 +20,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                     return ColorFormatType.Scheme;
 
                 default:
-                    return ColorFormatType.Automatic;
+                    return ColorFormatType.Unknown;
             }
         }
         /// <summary>
@@ -87,7 +87,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 // Mixed is kept apart from NotThemeColor, so a range holding several theme colours
                 // is reported differently from one holding none.
                 case (int)Microsoft.Office.Core.MsoThemeColorIndex.msoThemeColorMixed:
-                    return ColorThemeIndex.Mixed;
+                    return ColorThemeIndex.ColorMixed;
                 // Unrecognised indexes give the same result as msoNotThemeColor, so callers cannot
                 // tell the two apart.
                 default:

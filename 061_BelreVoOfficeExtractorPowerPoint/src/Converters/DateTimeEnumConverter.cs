@@ -13,7 +13,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
         /// </summary>
         /// <param name="format">The interop format</param>
         /// <returns>The extractor format</returns>
-        internal static DateTimeFormat ConvertDateTimeFormat(PpDateTimeFormat format)
+        internal static DateTimeFormat ConvertDateTimeFormat(this PpDateTimeFormat format)
         {
             // Each member is matched by name, never by numeric value, so the extractor enum keeps
             // its own numbering and a reordering of either enum does not shift the mapping.
@@ -22,51 +22,51 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 // Mixed is reported when a selection spans several formats; it is passed through
                 // as its own value rather than folded into Unknown.
                 case PpDateTimeFormat.ppDateTimeFormatMixed:
-                    return DateTimeFormat.Mixed;
+                    return DateTimeFormat.DateTimeFormatMixed;
 
                 case PpDateTimeFormat.ppDateTimeMdyy:
-                    return DateTimeFormat.Mdyy;
+                    return DateTimeFormat.DateTimeMdyy;
 
                 case PpDateTimeFormat.ppDateTimeddddMMMMddyyyy:
-                    return DateTimeFormat.DDDDMMMMddyyyy;
+                    return DateTimeFormat.DateTimeddddMMMMddyyyy;
 
                 case PpDateTimeFormat.ppDateTimedMMMMyyyy:
-                    return DateTimeFormat.DMMMMyyyy;
+                    return DateTimeFormat.DateTimedMMMMyyyy;
 
                 case PpDateTimeFormat.ppDateTimeMMMMdyyyy:
-                    return DateTimeFormat.MMMMdyyyy;
+                    return DateTimeFormat.DateTimeMMMMdyyyy;
 
                 case PpDateTimeFormat.ppDateTimedMMMyy:
-                    return DateTimeFormat.DMMMyy;
+                    return DateTimeFormat.DateTimedMMMyy;
 
                 case PpDateTimeFormat.ppDateTimeMMMMyy:
-                    return DateTimeFormat.MMMMyy;
+                    return DateTimeFormat.DateTimeMMMMyy;
 
                 case PpDateTimeFormat.ppDateTimeMMyy:
-                    return DateTimeFormat.MMyy;
+                    return DateTimeFormat.DateTimeMMyy;
 
                 case PpDateTimeFormat.ppDateTimeMMddyyHmm:
-                    return DateTimeFormat.MMddyyHmm;
+                    return DateTimeFormat.DateTimeMMddyyHmm;
 
                 case PpDateTimeFormat.ppDateTimeMMddyyhmmAMPM:
-                    return DateTimeFormat.MMddyyhmmAMPM;
+                    return DateTimeFormat.DateTimeMMddyyhmmAMPM;
 
                 case PpDateTimeFormat.ppDateTimeHmm:
-                    return DateTimeFormat.Hmm;
+                    return DateTimeFormat.DateTimeHmm;
 
                 case PpDateTimeFormat.ppDateTimeHmmss:
-                    return DateTimeFormat.Hmmss;
+                    return DateTimeFormat.DateTimeHmmss;
 
                 case PpDateTimeFormat.ppDateTimehmmAMPM:
-                    return DateTimeFormat.hmmAMPM;
+                    return DateTimeFormat.DateTimehmmAMPM;
 
                 case PpDateTimeFormat.ppDateTimehmmssAMPM:
-                    return DateTimeFormat.hmmssAMPM;
+                    return DateTimeFormat.DateTimehmmssAMPM;
 
                 // FigureOut is kept as a distinct value so callers can tell a deferred format
                 // apart from an unrecognised one.
                 case PpDateTimeFormat.ppDateTimeFigureOut:
-                    return DateTimeFormat.FigureOut;
+                    return DateTimeFormat.DateTimeFigureOut;
 
                 // Any value without a case, including one added to the interop enum later, becomes
                 // Unknown instead of throwing, so extraction continues.

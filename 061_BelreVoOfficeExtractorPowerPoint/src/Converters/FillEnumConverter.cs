@@ -158,9 +158,9 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 // The schema spells the diagonal directions out (DiagonalUpwards and
                 // DiagonalDownwards) rather than copying the interop suffixes.
                 case MsoGradientStyle.msoGradientDiagonalUp:
-                    return GradientStyleType.DiagonalUpwards;
+                    return GradientStyleType.DiagonalUp;
                 case MsoGradientStyle.msoGradientDiagonalDown:
-                    return GradientStyleType.DiagonalDownwards;
+                    return GradientStyleType.DiagonalDown;
                 case MsoGradientStyle.msoGradientFromCorner:
                     return GradientStyleType.FromCorner;
                 // FromTitle is carried through as a value of its own, not folded into FromCenter
@@ -262,16 +262,16 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
             switch (gradientColorType)
             {
                 case Microsoft.Office.Core.MsoGradientColorType.msoGradientColorMixed:
-                    return GradientColorType.Mixed;
+                    return GradientColorType.GradientColorMixed;
                 case Microsoft.Office.Core.MsoGradientColorType.msoGradientOneColor:
-                    return GradientColorType.OneColor;
+                    return GradientColorType.GradientOneColor;
                 case Microsoft.Office.Core.MsoGradientColorType.msoGradientTwoColors:
-                    return GradientColorType.TwoColors;
+                    return GradientColorType.GradientTwoColors;
                 case Microsoft.Office.Core.MsoGradientColorType.msoGradientPresetColors:
-                    return GradientColorType.PresetColors;
+                    return GradientColorType.GradientPresetColors;
                 case Microsoft.Office.Core.MsoGradientColorType.msoGradientMultiColor:
                     // The interop spells this MultiColor; the schema member is Multicolor.
-                    return GradientColorType.Multicolor;
+                    return GradientColorType.GradientMultiColor;
             }
 
             return GradientColorType.Unknown;

@@ -113,11 +113,11 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                     return LineArrowheadLength.Mixed;
                 // Short maps to Small on purpose; the schema has no Short member.
                 case MsoArrowheadLength.msoArrowheadShort:
-                    return LineArrowheadLength.Small;
+                    return LineArrowheadLength.Short;
                 case MsoArrowheadLength.msoArrowheadLengthMedium:
                     return LineArrowheadLength.Medium;
                 case MsoArrowheadLength.msoArrowheadLong:
-                    return LineArrowheadLength.Large;
+                    return LineArrowheadLength.Long;
             }
 
             return LineArrowheadLength.Unknown;

@@ -218,9 +218,9 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 case MsoAutoShapeType.msoShapeActionButtonInformation:
                     return AutoShapeType.ActionButtonInformation;
                 case MsoAutoShapeType.msoShapeActionButtonBackorPrevious:
-                    return AutoShapeType.ActionButtonBackorPrevious;
+                    return AutoShapeType.ActionButtonBackOrPrevious;
                 case MsoAutoShapeType.msoShapeActionButtonForwardorNext:
-                    return AutoShapeType.ActionButtonForwardorNext;
+                    return AutoShapeType.ActionButtonForwardOrNext;
                 case MsoAutoShapeType.msoShapeActionButtonBeginning:
                     return AutoShapeType.ActionButtonBeginning;
                 case MsoAutoShapeType.msoShapeActionButtonEnd:
@@ -320,17 +320,17 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 // FourPointStar and msoShape24pointStar becomes TwentyFourPointStar. The same
                 // pattern is used for the 6, 7, 10 and 12 point stars further down.
                 case MsoAutoShapeType.msoShape4pointStar:
-                    return AutoShapeType.FourPointStar;
+                    return AutoShapeType.Star4Point;
                 case MsoAutoShapeType.msoShape5pointStar:
-                    return AutoShapeType.FivePointStar;
+                    return AutoShapeType.Star5Point;
                 case MsoAutoShapeType.msoShape8pointStar:
-                    return AutoShapeType.EightPointStar;
+                    return AutoShapeType.Star8Point;
                 case MsoAutoShapeType.msoShape16pointStar:
-                    return AutoShapeType.SixteenPointStar;
+                    return AutoShapeType.Star16Point;
                 case MsoAutoShapeType.msoShape24pointStar:
-                    return AutoShapeType.TwentyFourPointStar;
+                    return AutoShapeType.Star24Point;
                 case MsoAutoShapeType.msoShape32pointStar:
-                    return AutoShapeType.ThirtyTwoPointStar;
+                    return AutoShapeType.Star32Point;
                 case MsoAutoShapeType.msoShapeUpRibbon:
                     return AutoShapeType.UpRibbon;
                 case MsoAutoShapeType.msoShapeDownRibbon:
@@ -382,13 +382,13 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 case MsoAutoShapeType.msoShapeLineCallout4NoBorder:
                     return AutoShapeType.LineCallout4NoBorder;
                 case MsoAutoShapeType.msoShapeLineCallout1BorderandAccentBar:
-                    return AutoShapeType.LineCallout1BorderandAccentBar;
+                    return AutoShapeType.LineCallout1BorderAndAccentBar;
                 case MsoAutoShapeType.msoShapeLineCallout2BorderandAccentBar:
-                    return AutoShapeType.LineCallout2BorderandAccentBar;
+                    return AutoShapeType.LineCallout2BorderAndAccentBar;
                 case MsoAutoShapeType.msoShapeLineCallout3BorderandAccentBar:
-                    return AutoShapeType.LineCallout3BorderandAccentBar;
+                    return AutoShapeType.LineCallout3BorderAndAccentBar;
                 case MsoAutoShapeType.msoShapeLineCallout4BorderandAccentBar:
-                    return AutoShapeType.LineCallout4BorderandAccentBar;
+                    return AutoShapeType.LineCallout4BorderAndAccentBar;
                 case MsoAutoShapeType.msoShapeLeftRightRibbon:
                     return AutoShapeType.LeftRightRibbon;
                 case MsoAutoShapeType.msoShapeDiagonalStripe:
@@ -404,13 +404,13 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
                 case MsoAutoShapeType.msoShapeDodecagon:
                     return AutoShapeType.Dodecagon;
                 case MsoAutoShapeType.msoShape6pointStar:
-                    return AutoShapeType.SixPointStar;
+                    return AutoShapeType.Star6Point;
                 case MsoAutoShapeType.msoShape7pointStar:
-                    return AutoShapeType.SevenPointStar;
+                    return AutoShapeType.Star7Point;
                 case MsoAutoShapeType.msoShape10pointStar:
-                    return AutoShapeType.TenPointStar;
+                    return AutoShapeType.Star10Point;
                 case MsoAutoShapeType.msoShape12pointStar:
-                    return AutoShapeType.TwelvePointStar;
+                    return AutoShapeType.Star12Point;
                 case MsoAutoShapeType.msoShapeRound1Rectangle:
                     return AutoShapeType.Round1Rectangle;
                 case MsoAutoShapeType.msoShapeRound2SameRectangle:
@@ -547,7 +547,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
         /// Maps the routing style of a connector line. The neutral enum has only the three routing
         /// styles, plus Mixed and Unknown.
         /// </summary>
-        internal static ConnectorType ConvertConnectorType(MsoConnectorType msoType)
+        internal static ConnectorType ConvertConnectorType(this MsoConnectorType msoType)
         {
             switch (msoType)
             {

@@ -1,8 +1,8 @@
 using Core = BelreVo.OfficeExtractor.PowerPoint.Core;
-using Interop = Microsoft.Office.Interop.PowerPoint;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
 {
+    using Interop = Microsoft.Office.Interop.PowerPoint;
     /// <summary>
     /// Maps PowerPoint interop layout values onto the extraction tool's own layout categories, so
     /// that code downstream never depends on the interop enum.

@@ -140,19 +140,19 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
             switch (msoBaselineAlignment)
             {
                 case Office.MsoBaselineAlignment.msoBaselineAlignTop:
-                    return BaselineAlignment.Top;
+                    return BaselineAlignment.BaselineAlignTop;
                 case Office.MsoBaselineAlignment.msoBaselineAlignBaseline:
-                    return BaselineAlignment.Baseline;
+                    return BaselineAlignment.BaselineAlignBaseline;
                 case Office.MsoBaselineAlignment.msoBaselineAlignCenter:
-                    return BaselineAlignment.Centered;
+                    return BaselineAlignment.BaselineAlignCenter;
                 case Office.MsoBaselineAlignment.msoBaselineAlignAuto:
-                    return BaselineAlignment.Auto;
+                    return BaselineAlignment.BaselineAlignAuto;
                 case Office.MsoBaselineAlignment.msoBaselineAlignFarEast50:
-                    return BaselineAlignment.FarEast50;
+                    return BaselineAlignment.BaselineAlignFarEast50;
                 case Office.MsoBaselineAlignment.msoBaselineAlignMixed:
-                    return BaselineAlignment.Mixed;
+                    return BaselineAlignment.BaselineAlignMixed;
                 default:
-                    return BaselineAlignment.None;
+                    return BaselineAlignment.Unknown;
             }
         }
 
@@ -166,19 +166,19 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
             switch (ppBaselineAlignment)
             {
                 case Microsoft.Office.Interop.PowerPoint.PpBaselineAlignment.ppBaselineAlignMixed:
-                    return BaselineAlignment.Mixed;
+                    return BaselineAlignment.BaselineAlignMixed;
                 case Microsoft.Office.Interop.PowerPoint.PpBaselineAlignment.ppBaselineAlignBaseline:
-                    return BaselineAlignment.Baseline;
+                    return BaselineAlignment.BaselineAlignBaseline;
                 case Microsoft.Office.Interop.PowerPoint.PpBaselineAlignment.ppBaselineAlignTop:
-                    return BaselineAlignment.Top;
+                    return BaselineAlignment.BaselineAlignTop;
                 case Microsoft.Office.Interop.PowerPoint.PpBaselineAlignment.ppBaselineAlignCenter:
-                    return BaselineAlignment.Centered;
+                    return BaselineAlignment.BaselineAlignCenter;
                 case Microsoft.Office.Interop.PowerPoint.PpBaselineAlignment.ppBaselineAlignFarEast50:
-                    return BaselineAlignment.FarEast50;
+                    return BaselineAlignment.BaselineAlignFarEast50;
                 case Microsoft.Office.Interop.PowerPoint.PpBaselineAlignment.ppBaselineAlignAuto:
-                    return BaselineAlignment.Auto;
+                    return BaselineAlignment.BaselineAlignAuto;
                 default:
-                    return BaselineAlignment.None;
+                    return BaselineAlignment.Unknown;
             }
         }
 
@@ -191,19 +191,19 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
             switch (msoBulletType)
             {
                 case Office.MsoBulletType.msoBulletPicture:
-                    return BulletType.Picture;
+                    return BulletType.BulletPicture;
                 case Office.MsoBulletType.msoBulletMixed:
-                    return BulletType.Mixed;
+                    return BulletType.BulletMixed;
                 case Office.MsoBulletType.msoBulletNumbered:
-                    return BulletType.Numbered;
+                    return BulletType.BulletNumbered;
                 case Office.MsoBulletType.msoBulletNone:
-                    return BulletType.None;
+                    return BulletType.BulletNone;
                 case Office.MsoBulletType.msoBulletUnnumbered:
-                    return BulletType.UnNumbered;
+                    return BulletType.BulletUnnumbered;
                 // Only values not listed above reach this branch. UnInitialized marks "not
                 // mapped", which stays separate from "explicitly no bullet".
                 default:
-                    return BulletType.UnInitialized;
+                    return BulletType.Unknown;
             }
         }
 
@@ -216,17 +216,17 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
             switch (ppBulletType)
             {
                 case Microsoft.Office.Interop.PowerPoint.PpBulletType.ppBulletPicture:
-                    return BulletType.Picture;
+                    return BulletType.BulletPicture;
                 case Microsoft.Office.Interop.PowerPoint.PpBulletType.ppBulletMixed:
-                    return BulletType.Mixed;
+                    return BulletType.BulletMixed;
                 case Microsoft.Office.Interop.PowerPoint.PpBulletType.ppBulletNumbered:
-                    return BulletType.Numbered;
+                    return BulletType.BulletNumbered;
                 case Microsoft.Office.Interop.PowerPoint.PpBulletType.ppBulletNone:
-                    return BulletType.None;
+                    return BulletType.BulletNone;
                 case Microsoft.Office.Interop.PowerPoint.PpBulletType.ppBulletUnnumbered:
-                    return BulletType.UnNumbered;
+                    return BulletType.BulletUnnumbered;
                 default:
-                    return BulletType.UnInitialized;
+                    return BulletType.Unknown;
             }
         }
 
@@ -588,15 +588,15 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Converters
             switch (textFrame2AutoSize)
             {
                 case Office.MsoAutoSize.msoAutoSizeMixed:
-                    return AutoSize.Mixed;
+                    return AutoSize.AutoSizeMixed;
                 case Office.MsoAutoSize.msoAutoSizeNone:
-                    return AutoSize.None;
+                    return AutoSize.AutoSizeNone;
                 case Office.MsoAutoSize.msoAutoSizeShapeToFitText:
-                    return AutoSize.ShapeToFitText;
+                    return AutoSize.AutoSizeShapeToFitText;
                 case Office.MsoAutoSize.msoAutoSizeTextToFitShape:
-                    return AutoSize.TextToFitShape;
+                    return AutoSize.AutoSizeTextToFitShape;
                 default:
-                    return AutoSize.UnInitialized;
+                    return AutoSize.Unknown;
             }
         }
     }

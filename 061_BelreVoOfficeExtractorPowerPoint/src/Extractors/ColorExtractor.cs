@@ -56,7 +56,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
         /// <summary>
         /// Extract ColorFormat properties to the POCO object
         /// </summary>
-        public static CoreColorFormat ExtractColorFormat(PowerPoint.ColorFormat interopColor)
+        public static CoreColorFormat ExtractColorFormat(this PowerPoint.ColorFormat interopColor)
         {
             // Same steps as the Office core overload below; keep the two in step when changing
             // either.
@@ -72,7 +72,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
             int? themeColorIndex = null;
             var rgb = ExtractRGBColor(interopColor);
             // Theme color is set only when type is THEME
-            if (type == ColorFormatType.THEME)
+            if (type == ColorFormatType.Scheme)
             {
                 // Read only for theme colors, so a non-theme color never gets a theme index that
                 // could be mistaken for its real source.
@@ -89,7 +89,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
         /// Office core variant of the method above, used for Font2 colors such as underline and
         /// highlight.
         /// </summary>
-        public static CoreColorFormat ExtractColorFormat(Microsoft.Office.Core.ColorFormat interopColor)
+        public static CoreColorFormat ExtractColorFormat(this Microsoft.Office.Core.ColorFormat interopColor)
         {
             if (interopColor == null)
             {
@@ -103,7 +103,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
             int? themeColorIndex = null;
             var rgb = ExtractRGBColor(interopColor);
             // Theme color is set only when type is THEME
-            if (type == ColorFormatType.THEME)
+            if (type == ColorFormatType.Scheme)
             {
                 themeColorIndex = (int?)ComSafeAccessor.TryGetAsNullable(() => interopColor.ObjectThemeColor);
             }

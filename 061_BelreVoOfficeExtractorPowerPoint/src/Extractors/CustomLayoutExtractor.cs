@@ -35,14 +35,14 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
                 customLayout.Background = FillFormatExtractor.Extract(ComSafeAccessor.TryGet(() => interopCustomLayout.Background));
             }
 
-            if (ShouldExtract(customLayoutsOptions, CustomLayoutPropertyFilterType.HeadersFooter))
+            if (ShouldExtract(customLayoutsOptions, CustomLayoutPropertyFilterType.HeadersFooters))
             {
                 customLayout.HeadersFooters = HeadersFootersExtractor.Extract(ComSafeAccessor.TryGet(() => interopCustomLayout.HeadersFooters));
             }
 
             // Shapes come last so the early return skips only the shape work and keeps the
             // background and headers already read.
-            if (!ShouldExtract(customLayoutsOptions, CustomLayoutPropertyFilterType.Shape))
+            if (!ShouldExtract(customLayoutsOptions, CustomLayoutPropertyFilterType.Shapes))
             {
                 return customLayout;
             }
@@ -60,7 +60,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
                 // a non-null name.
                 foreach (var shape in LayoutShapesFilterer.Filter(shapes, layoutName ?? string.Empty, customLayoutsOptions?.Shapes))
                 {
-                    customLayout.Shapes.Add(ShapeExtractor.Extract(shape, interopMaster, filterOptions: customLayoutsOptions?.Shapes));
+                    customLayout.Shapes.Add(ShapeExtractor.Extract(shape, interopMaster, propertiesFilter: customLayoutsOptions?.Shapes));
                 }
             }
 

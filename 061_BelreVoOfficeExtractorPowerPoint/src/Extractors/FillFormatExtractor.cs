@@ -44,7 +44,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
             // result then holds only the common properties set above.
             switch (fillType)
             {
-                case Enums.FillType.Automatic:
+                case Enums.FillType.Unknown:
                 case Enums.FillType.Background:
                 case Enums.FillType.Mixed:
                     // These values don't have additional properties
@@ -56,7 +56,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
                     returnValue.ForeColor = ColorExtractor.ExtractColorFormat(ComSafeAccessor.TryGet(() => interopFill.ForeColor));
                     break;
 
-                case Enums.FillType.TwoColor:
+                case Enums.FillType.Patterned:
                     returnValue.ForeColor = ColorExtractor.ExtractColorFormat(ComSafeAccessor.TryGet(() => interopFill.ForeColor));
                     returnValue.BackColor = ColorExtractor.ExtractColorFormat(ComSafeAccessor.TryGet(() => interopFill.BackColor));
                     returnValue.Pattern = ComSafeAccessor.TryGetAsNullable(() => interopFill.Pattern).ConvertIfHasValue(FillEnumConverter.ConvertPatternType);
@@ -72,10 +72,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
                     returnValue.GradientVariant = ComSafeAccessor.TryGetAsNullable(() => interopFill.GradientVariant);
                     break;
 
-                // Texture and Pattern share this branch, so both get the same texture-specific
-                // reads.
-                case Enums.FillType.Texture:
-                case Enums.FillType.Pattern:
+                case Enums.FillType.Textured:
                     returnValue.TextureAlignment = ComSafeAccessor.TryGetAsNullable(() => interopFill.TextureAlignment).ConvertIfHasValue(FillEnumConverter.ConvertTextureAlignment);
                     returnValue.TextureHorizontalScale = ComSafeAccessor.TryGetAsNullable(() => interopFill.TextureHorizontalScale);
                     returnValue.TextureName = ComSafeAccessor.TryGet(() => interopFill.TextureName);
@@ -131,7 +128,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
 
             switch (fillType)
             {
-                case Enums.FillType.Automatic:
+                case Enums.FillType.Unknown:
                 case Enums.FillType.Background:
                 case Enums.FillType.Mixed:
                     // These values don't have additional properties
@@ -141,7 +138,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
                     returnValue.ForeColor = ColorExtractor.ExtractColorFormat(ComSafeAccessor.TryGet(() => interopFill.ForeColor));
                     break;
 
-                case Enums.FillType.TwoColor:
+                case Enums.FillType.Patterned:
                     returnValue.ForeColor = ColorExtractor.ExtractColorFormat(ComSafeAccessor.TryGet(() => interopFill.ForeColor));
                     returnValue.BackColor = ColorExtractor.ExtractColorFormat(ComSafeAccessor.TryGet(() => interopFill.BackColor));
                     returnValue.Pattern = ComSafeAccessor.TryGetAsNullable(() => interopFill.Pattern).ConvertIfHasValue(FillEnumConverter.ConvertPatternType);
@@ -157,9 +154,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
                     returnValue.GradientVariant = ComSafeAccessor.TryGetAsNullable(() => interopFill.GradientVariant);
                     break;
 
-                // Texture and Pattern share this branch, the same as in the PowerPoint overload.
-                case Enums.FillType.Texture:
-                case Enums.FillType.Pattern:
+                case Enums.FillType.Textured:
                     returnValue.TextureAlignment = ComSafeAccessor.TryGetAsNullable(() => interopFill.TextureAlignment).ConvertIfHasValue(FillEnumConverter.ConvertTextureAlignment);
                     returnValue.TextureHorizontalScale = ComSafeAccessor.TryGetAsNullable(() => interopFill.TextureHorizontalScale);
                     returnValue.TextureName = ComSafeAccessor.TryGet(() => interopFill.TextureName);

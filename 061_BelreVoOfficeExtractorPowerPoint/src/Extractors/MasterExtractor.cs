@@ -38,7 +38,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
         {
             // With null options the expression is !null ?? false, which is false, so every part is
             // extracted when no options are given.
-            if (!options?.ShouldExtract(DesignPropertyFilterType.Font) ?? false)
+            if (!options?.ShouldExtract(DesignPropertyFilterType.FontSchema) ?? false)
             {
                 return;
             }
@@ -60,7 +60,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
 
         private static void ExtractColorScheme(Master master, Microsoft.Office.Interop.PowerPoint.Master interopMaster, DesignsFilterOptions options)
         {
-            if (!options?.ShouldExtract(DesignPropertyFilterType.Color) ?? false)
+            if (!options?.ShouldExtract(DesignPropertyFilterType.ColorSchema) ?? false)
             {
                 return;
             }
@@ -70,7 +70,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
 
         private static void ExtractTextStyles(Master master, Microsoft.Office.Interop.PowerPoint.Master interopMaster, DesignsFilterOptions options)
         {
-            if (!options?.ShouldExtract(DesignPropertyFilterType.TextStyle) ?? false)
+            if (!options?.ShouldExtract(DesignPropertyFilterType.TextStyles) ?? false)
             {
                 return;
             }
@@ -85,7 +85,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
 
         private static void ExtractCustomLayouts(Master master, Microsoft.Office.Interop.PowerPoint.Master interopMaster, DesignsFilterOptions options)
         {
-            if (!options?.ShouldExtract(DesignPropertyFilterType.CustomLayout) ?? false)
+            if (!options?.ShouldExtract(DesignPropertyFilterType.CustomLayouts) ?? false)
             {
                 return;
             }
@@ -118,7 +118,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
 
         private static void ExtractMasterShapes(Master master, Microsoft.Office.Interop.PowerPoint.Master interopMaster, DesignsFilterOptions options)
         {
-            if (!options?.ShouldExtract(DesignPropertyFilterType.Shape) ?? false)
+            if (!options?.ShouldExtract(DesignPropertyFilterType.MasterShapes) ?? false)
             {
                 return;
             }
@@ -137,7 +137,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
             // shape options.
             foreach (var shape in MasterShapesFilterer.Filter(masterShapes, options?.MasterShapes))
             {
-                master.Shapes.Add(ShapeExtractor.Extract(shape, interopMaster, filterOptions: options?.MasterShapes));
+                master.Shapes.Add(ShapeExtractor.Extract(shape, interopMaster, propertiesFilter: options?.MasterShapes));
             }
         }
     }

@@ -5,6 +5,7 @@ using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;
 using static BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Helpers.NullableConversionExtensions;
 using ReflectionFormat = BelreVo.OfficeExtractor.PowerPoint.Core.Schema.ReflectionFormat;
+using TableBackground = Microsoft.Office.Interop.PowerPoint.TableBackground;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
 {

@@ -232,7 +232,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
                 }
             }
 
-            if (ShouldExtractCell(cellFilter, TableCellPropertyFilterType.Border))
+            if (ShouldExtractCell(cellFilter, TableCellPropertyFilterType.Borders))
             {
                 var borders = ExtractCellBorders(interopCell);
                 if (borders != null)

@@ -8,6 +8,8 @@ using Microsoft.Office.Interop.PowerPoint;
 using System.Collections.Generic;
 using System.Linq;
 using TextFrame = BelreVo.OfficeExtractor.PowerPoint.Core.Schema.TextFrame;
+using Shape = Microsoft.Office.Interop.PowerPoint.Shape;
+using Master = Microsoft.Office.Interop.PowerPoint.Master;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
 {

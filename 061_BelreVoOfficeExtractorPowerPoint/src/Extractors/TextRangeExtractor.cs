@@ -188,7 +188,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
                 v.Text = ComSafeAccessor.TryGet(() => textRange.Text);
             }
 
-            if (ShouldExtractRunProp(filter, RunPropertyFilterType.Format))
+            if (ShouldExtractRunProp(filter, RunPropertyFilterType.RunFormat))
             {
                 // The run language is read only with the format section, unlike the frame
                 // language, which is always read.

@@ -6,6 +6,7 @@ using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;
 using System.Collections.Generic;
 using View = BelreVo.OfficeExtractor.PowerPoint.Core.Schema.View;
+using Slide = Microsoft.Office.Interop.PowerPoint.Slide;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors
 {

@@ -55,31 +55,31 @@ public static class OfficeExtractorLogger
     [MethodImpl(MethodImplOptions.NoInlining)]
     public static void Debug(Exception ex)
     {
-        Logger.Write(AtlasLoggingLevel.Debug, ex: ex, stackTraceLevel: DefaultStackTraceBackLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Debug, null, exception: ex, callDepthOffset: DefaultStackTraceBackLevel - 3);
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
     public static void Info(string message, Exception? ex = null)
     {
-        Logger.Write(AtlasLoggingLevel.Info, message, ex, stackTraceLevel: DefaultStackTraceBackLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Info, message, ex, callDepthOffset: DefaultStackTraceBackLevel - 3);
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
     public static void Info(Exception ex)
     {
-        Logger.Write(AtlasLoggingLevel.Info, ex: ex, stackTraceLevel: DefaultStackTraceBackLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Info, null, exception: ex, callDepthOffset: DefaultStackTraceBackLevel - 3);
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
     public static void Warn(string message, Exception? ex = null)
     {
-        Logger.Write(AtlasLoggingLevel.Warn, message, ex, stackTraceLevel: DefaultStackTraceBackLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Warn, message, ex, callDepthOffset: DefaultStackTraceBackLevel - 3);
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
     public static void Warn(Exception ex)
     {
-        Logger.Write(AtlasLoggingLevel.Warn, ex: ex, stackTraceLevel: DefaultStackTraceBackLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Warn, null, exception: ex, callDepthOffset: DefaultStackTraceBackLevel - 3);
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
@@ -87,25 +87,25 @@ public static class OfficeExtractorLogger
     {
         // The caller's level is reduced by 3 here as well; passing CallingRoutineStackFrame (4)
         // yields 1.
-        Logger.Write(AtlasLoggingLevel.Warn, message, stackTraceLevel: stackTraceLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Warn, message, callDepthOffset: stackTraceLevel - 3);
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
     public static void Error(string message, Exception? ex = null)
     {
-        Logger.Write(AtlasLoggingLevel.Error, message, ex, stackTraceLevel: DefaultStackTraceBackLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Error, message, ex, callDepthOffset: DefaultStackTraceBackLevel - 3);
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
     public static void Error(string message, int stackTraceLevel)
     {
-        Logger.Write(AtlasLoggingLevel.Error, message, stackTraceLevel: stackTraceLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Error, message, callDepthOffset: stackTraceLevel - 3);
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
     public static void Error(Exception ex)
     {
-        Logger.Write(AtlasLoggingLevel.Error, ex: ex, stackTraceLevel: DefaultStackTraceBackLevel - 3);
+        Logger.Write(AtlasLoggingLevel.Error, null, exception: ex, callDepthOffset: DefaultStackTraceBackLevel - 3);
     }
 }
 

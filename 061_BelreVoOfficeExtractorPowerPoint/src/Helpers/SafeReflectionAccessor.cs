@@ -9,7 +9,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Helpers;
 public static class SafeReflectionAccessor
 {
     public static bool TryGetPropertyValue<TSource, TResult>(
-        TSource targetObject,
+        this TSource targetObject,
         string propertyName,
         out TResult value)
     {

@@ -1,5 +1,8 @@
-// Stands in for Office (PowerPoint): a table cell, whose shape holds its text, and the class behind it.
+// Stands in for Office (PowerPoint): a table cell, whose shape holds its text and fill, with its borders; and the
+// class behind it.
+using System;
 using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
 
 namespace Microsoft.Office.Interop.PowerPoint
 {
@@ -7,6 +10,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public interface Cell
     {
         Shape Shape { get; }
+        Borders Borders { get; }
 
         /// <summary>Whether the cell is selected; the stand-in selects no cells.</summary>
         bool Selected { get; }
@@ -14,7 +18,14 @@ namespace Microsoft.Office.Interop.PowerPoint
 
     public class CellClass : Cell
     {
-        public Shape Shape { get; } = ShapeClass.ForCell();
+        internal CellClass(Func<MsoThemeColorIndex, int?> theme)
+        {
+            Shape = ShapeClass.ForCell(theme);
+            Borders = new BordersClass(theme);
+        }
+
+        public Shape Shape { get; }
+        public Borders Borders { get; }
         public bool Selected => false;
     }
 }

@@ -1,4 +1,5 @@
 // Stands in for Office (PowerPoint): a table's columns, and the class behind it.
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.PowerPoint
@@ -8,36 +9,23 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         int Count { get; }
 
-        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        /// <summary>A column by its 1-based position.</summary>
+        [IndexerName("_Default")]
         Column this[int Index] { get; }
-    }
-
-    [ComImport, Guid("f9ac16e6-243d-4692-9c96-7773701435c9")]
-    public interface Column
-    {
-        float Width { get; set; }
-    }
-
-    public class ColumnClass : Column
-    {
-        public float Width { get; set; } = 120;
     }
 
     public class ColumnsClass : Columns
     {
-        private readonly ColumnClass[] _items;
+        private readonly TableClass _table;
 
-        internal ColumnsClass(int count)
+        internal ColumnsClass(TableClass table)
         {
-            Count = count;
-            _items = new ColumnClass[count];
-            for (int i = 0; i < count; i++)
-                _items[i] = new ColumnClass();
+            _table = table;
         }
 
-        [System.Runtime.CompilerServices.IndexerName("_Default")]
-        public Column this[int Index] => Index >= 1 && Index <= Count ? _items[Index - 1] : throw new COMException("No column " + Index + ".");
+        public int Count => _table.ColumnCount;
 
-        public int Count { get; }
+        [IndexerName("_Default")]
+        public Column this[int Index] => Index >= 1 && Index <= Count ? new ColumnClass(_table, Index) : throw new COMException("The table has no column " + Index + ".");
     }
 }

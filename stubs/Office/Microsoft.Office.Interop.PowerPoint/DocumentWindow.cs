@@ -1,5 +1,6 @@
 // Stands in for Office (PowerPoint): a presentation's window and its selection, and the class behind it.
 using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
 
 namespace Microsoft.Office.Interop.PowerPoint
 {
@@ -17,6 +18,16 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>The view of the window: its Slide is the first selected slide, or the first slide.</summary>
         View View { get; }
+
+        /// <summary>msoTrue for the window of the application's active presentation.</summary>
+        MsoTriState Active { get; }
+
+        string Caption { get; }
+        float Left { get; set; }
+        float Top { get; set; }
+        float Width { get; set; }
+        float Height { get; set; }
+        PpWindowState WindowState { get; set; }
     }
 
     public class DocumentWindowClass : DocumentWindow
@@ -38,6 +49,13 @@ namespace Microsoft.Office.Interop.PowerPoint
         public PpViewType ViewType { get; set; } = PpViewType.ppViewNormal;
         public dynamic Parent => _presentation.App;
         public View View => new ViewClass(this);
+        public MsoTriState Active => _presentation.App.Active == _presentation ? MsoTriState.msoTrue : MsoTriState.msoFalse;
+        public string Caption => _presentation.Name;
+        public float Left { get; set; }
+        public float Top { get; set; }
+        public float Width { get; set; } = 960;
+        public float Height { get; set; } = 600;
+        public PpWindowState WindowState { get; set; } = PpWindowState.ppWindowNormal;
 
         private readonly PanesClass _panes = new PanesClass();
     }
@@ -46,6 +64,8 @@ namespace Microsoft.Office.Interop.PowerPoint
     public interface View
     {
         dynamic Slide { get; }
+        PpViewType Type { get; }
+        int Zoom { get; set; }
     }
 
     public class ViewClass : View
@@ -72,5 +92,8 @@ namespace Microsoft.Office.Interop.PowerPoint
                 }
             }
         }
+
+        public PpViewType Type => _window.ViewType;
+        public int Zoom { get; set; } = 100;
     }
 }

@@ -1,5 +1,8 @@
-// Stands in for Office (PowerPoint): a presentation and its slides, and the class behind it.
+// Stands in for Office (PowerPoint): a presentation: its slides, design and master, page setup, slide show settings,
+// properties and window; and the class behind it. It runs no slide show.
+using System.Linq;
 using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
 
 namespace Microsoft.Office.Interop.PowerPoint
 {
@@ -28,6 +31,24 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Names the next entry of the undo list; the stand-in keeps the last name given.</summary>
         void SetUndoText(string Text);
+
+        /// <summary>The folder the presentation was saved in; empty for one never saved.</summary>
+        string Path { get; }
+
+        Designs Designs { get; }
+        Master SlideMaster { get; }
+        Master NotesMaster { get; }
+        SlideShowSettings SlideShowSettings { get; }
+        SlideShowWindow SlideShowWindow { get; }
+        Fonts Fonts { get; }
+        ExtraColors ExtraColors { get; }
+        SectionProperties SectionProperties { get; }
+
+        /// <summary>The presentation's custom properties (a DocumentProperties).</summary>
+        dynamic CustomDocumentProperties { get; }
+
+        MsoTriState ReadOnly { get; }
+        MsoTriState Saved { get; set; }
     }
 
     [ComImport, Guid("5C8E1A37-2D49-4B06-A8F3-9E1B7C0D42A6")]
@@ -51,12 +72,42 @@ namespace Microsoft.Office.Interop.PowerPoint
         {
             App = app;
             Name = name;
+            DesignList = new DesignsClass();
+            DesignList.List.Add(new DesignClass(this, "Design 1"));
+            NotesMaster = new MasterClass(this, "Notes");
             _slides = new SlidesClass(this);
             Window = new DocumentWindowClass(this);
         }
 
         /// <summary>The presentation's one window, where its selection is.</summary>
         internal DocumentWindowClass Window { get; }
+
+        internal DesignsClass DesignList { get; }
+
+        /// <summary>The RGB value of a theme colour of the presentation's (first) design.</summary>
+        internal int? Theme(MsoThemeColorIndex color) => ((OfficeThemeClass)SlideMaster.Theme).Resolve(color);
+
+        /// <summary>The folder of the file the presentation was saved to or opened from.</summary>
+        public string Path => _fullName == null ? "" : System.IO.Path.GetDirectoryName(_fullName);
+
+        public Designs Designs => DesignList;
+        public Master SlideMaster => DesignList.List[0].SlideMaster;
+        public Master NotesMaster { get; }
+        public SlideShowSettings SlideShowSettings => new SlideShowSettingsClass(() => _slides.Count);
+        public SlideShowWindow SlideShowWindow => throw new COMException("The presentation is not running a slide show.");
+
+        /// <summary>The fonts of the text on the presentation's slides.</summary>
+        public Fonts Fonts => new FontsClass(() => _slides.List.SelectMany(s => s.Shapes.Cast<Shape>())
+            .Where(s => s.HasTextFrame == MsoTriState.msoTrue)
+            .SelectMany(s => s.TextFrame2.TextRange.get_Runs().Cast<TextRange2>().Select(r => r.Font.Name)));
+
+        public ExtraColors ExtraColors { get; } = new ExtraColorsClass();
+        public SectionProperties SectionProperties { get; } = new SectionPropertiesClass();
+        public dynamic CustomDocumentProperties { get; } = new DocumentPropertiesClass();
+        public MsoTriState ReadOnly => MsoTriState.msoFalse;
+
+        /// <summary>msoFalse until the presentation is saved, or set.</summary>
+        public MsoTriState Saved { get; set; } = MsoTriState.msoFalse;
 
         public string Name { get; private set; }
 
@@ -90,6 +141,7 @@ namespace Microsoft.Office.Interop.PowerPoint
             PresentationFile.Save(this, FileName);
             FullName = FileName;
             Name = System.IO.Path.GetFileName(FileName);
+            Saved = MsoTriState.msoTrue;
         }
 
         public void SaveCopyAs(string FileName, PpSaveAsFileType FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation, Microsoft.Office.Core.MsoTriState EmbedTrueTypeFonts = Microsoft.Office.Core.MsoTriState.msoTriStateMixed)

@@ -1,4 +1,5 @@
 // Stands in for Office (PowerPoint): a table's rows, and the class behind it.
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.PowerPoint
@@ -8,36 +9,23 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         int Count { get; }
 
-        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        /// <summary>A row by its 1-based position.</summary>
+        [IndexerName("_Default")]
         Row this[int Index] { get; }
-    }
-
-    [ComImport, Guid("80e44fa4-a150-4166-b491-1bb1a9349e38")]
-    public interface Row
-    {
-        float Height { get; set; }
-    }
-
-    public class RowClass : Row
-    {
-        public float Height { get; set; } = 40;
     }
 
     public class RowsClass : Rows
     {
-        private readonly RowClass[] _items;
+        private readonly TableClass _table;
 
-        internal RowsClass(int count)
+        internal RowsClass(TableClass table)
         {
-            Count = count;
-            _items = new RowClass[count];
-            for (int i = 0; i < count; i++)
-                _items[i] = new RowClass();
+            _table = table;
         }
 
-        [System.Runtime.CompilerServices.IndexerName("_Default")]
-        public Row this[int Index] => Index >= 1 && Index <= Count ? _items[Index - 1] : throw new COMException("No row " + Index + ".");
+        public int Count => _table.RowCount;
 
-        public int Count { get; }
+        [IndexerName("_Default")]
+        public Row this[int Index] => Index >= 1 && Index <= Count ? new RowClass(_table, Index) : throw new COMException("The table has no row " + Index + ".");
     }
 }

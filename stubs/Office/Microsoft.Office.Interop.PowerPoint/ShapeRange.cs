@@ -1,4 +1,5 @@
-// Stands in for Office (PowerPoint): a set of shapes, as a selection gives it, and the class behind it.
+// Stands in for Office (PowerPoint): a set of shapes, as a selection gives it, or a slide's or layout's background,
+// and the class behind it. Its fill and callout are those of its first shape (of a background, its fill).
 using System.Collections;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
@@ -12,15 +13,26 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         [IndexerName("_Default")]
         Shape this[object Index] { get; }
+
+        FillFormat Fill { get; }
+        CalloutFormat Callout { get; }
     }
 
     public class ShapeRangeClass : ShapeRange
     {
         private readonly ShapeClass[] _shapes;
+        private readonly FillFormat _background;
 
         internal ShapeRangeClass(ShapeClass[] shapes)
         {
             _shapes = shapes;
+        }
+
+        /// <summary>A background: no shapes, a fill.</summary>
+        internal ShapeRangeClass(FillFormat background)
+        {
+            _shapes = new ShapeClass[0];
+            _background = background;
         }
 
         public int Count => _shapes.Length;
@@ -29,6 +41,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Shape this[object Index] => Index is int position && position >= 1 && position <= Count
             ? _shapes[position - 1]
             : System.Array.Find(_shapes, s => s.Name == Index as string) ?? throw new COMException("No shape " + Index + ".");
+
+        public FillFormat Fill => _background ?? (Count > 0 ? _shapes[0].Fill : throw new COMException("The range has no shapes."));
+        public CalloutFormat Callout => Count > 0 ? _shapes[0].Callout : throw new COMException("The range has no shapes.");
 
         public IEnumerator GetEnumerator()
         {

@@ -1,4 +1,5 @@
-// Stands in for Office (PowerPoint): the shapes on a slide, and the class behind it.
+// Stands in for Office (PowerPoint): the shapes on a slide, master or layout, and the class behind it.
+using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
@@ -32,12 +33,23 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         internal readonly SlideClass Slide;
         internal readonly List<ShapeClass> List = new List<ShapeClass>();
+        private readonly Func<MsoThemeColorIndex, int?> _theme;
         private int _lastId = 1;
 
-        internal ShapesClass(SlideClass slide)
+        internal ShapesClass(SlideClass slide) : this(slide, c => slide.Slides.Presentation.Theme(c))
         {
             Slide = slide;
         }
+
+        /// <summary>The shapes of a slide, master or layout, whose theme colours theme resolves.</summary>
+        internal ShapesClass(object owner, Func<MsoThemeColorIndex, int?> theme)
+        {
+            Owner = owner;
+            _theme = theme;
+        }
+
+        /// <summary>The slide, master or layout the shapes are on.</summary>
+        internal object Owner { get; }
 
         public int Count => List.Count;
 
@@ -55,12 +67,14 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public Shape AddTextbox(MsoTextOrientation Orientation, float Left, float Top, float Width, float Height)
         {
-            return Add(MsoShapeType.msoTextBox, "TextBox", Left, Top, Width, Height, null);
+            var shape = Add(MsoShapeType.msoTextBox, MsoAutoShapeType.msoShapeRectangle, "TextBox", Left, Top, Width, Height, null);
+            shape.TextFrame2.Orientation = Orientation;
+            return shape;
         }
 
         public Shape AddShape(MsoAutoShapeType Type, float Left, float Top, float Width, float Height)
         {
-            return Add(MsoShapeType.msoAutoShape, Type.ToString().Replace("msoShape", ""), Left, Top, Width, Height, null);
+            return Add(MsoShapeType.msoAutoShape, Type, Type.ToString().Replace("msoShape", ""), Left, Top, Width, Height, null);
         }
 
         /// <summary>A table; left out, its place and size are PowerPoint's defaults for a 960 by 540 slide.</summary>
@@ -68,16 +82,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         {
             if (NumRows < 1 || NumColumns < 1)
                 throw new COMException("A table has at least one row and one column.");
-            var table = new TableClass(NumRows, NumColumns);
-            return Add(MsoShapeType.msoTable, "Table", Left < 0 ? 80 : Left, Top < 0 ? 120 : Top, Width < 0 ? 800 : Width, Height < 0 ? 40 * NumRows : Height, table);
-        }
-
-        private Shape Add(MsoShapeType type, string kind, float left, float top, float width, float height, TableClass table)
-        {
-            int id = ++_lastId;
-            var shape = new ShapeClass(this, id, kind + " " + (id - 1), type, table) { Left = left, Top = top, Width = width, Height = height };
-            List.Add(shape);
-            return shape;
+            float width = Width < 0 ? 800 : Width, height = Height < 0 ? 40 * NumRows : Height;
+            var table = new TableClass(NumRows, NumColumns, width, height, _theme);
+            return Add(MsoShapeType.msoTable, MsoAutoShapeType.msoShapeNotPrimitive, "Table", Left < 0 ? 80 : Left, Top < 0 ? 120 : Top, width, height, table);
         }
 
         public ShapeRange Range([Optional] object Index)
@@ -90,29 +97,38 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public ShapeRange Paste()
         {
-            var clipboard = Slide.Slides.Presentation.App.Clipboard;
+            var clipboard = (Slide ?? throw new COMException("Shapes are pasted on a slide.")).Slides.Presentation.App.Clipboard;
             if (clipboard == null || clipboard.Length == 0)
                 throw new COMException("The clipboard is empty.");
             return new ShapeRangeClass(clipboard.Select(AddCopy).ToArray());
         }
 
+        /// <summary>A copy of a shape: its box, text, table text and tags.</summary>
         internal ShapeClass AddCopy(ShapeClass source)
         {
             TableClass table = null;
             if (source.TableObject != null)
             {
-                table = new TableClass(source.TableObject.Rows.Count, source.TableObject.Columns.Count);
-                for (int row = 1; row <= table.Rows.Count; row++)
-                    for (int column = 1; column <= table.Columns.Count; column++)
+                table = new TableClass(source.TableObject.RowCount, source.TableObject.ColumnCount, source.Width, source.Height, _theme);
+                for (int row = 1; row <= table.RowCount; row++)
+                    for (int column = 1; column <= table.ColumnCount; column++)
                         table.Cell(row, column).Shape.TextFrame.TextRange.Text = source.TableObject.Cell(row, column).Shape.TextFrame.TextRange.Text;
             }
-            var copy = (ShapeClass)Add(source.Type, "Copy", source.Left, source.Top, source.Width, source.Height, table);
+            var copy = (ShapeClass)Add(source.Type, source.AutoShapeType, "Copy", source.Left, source.Top, source.Width, source.Height, table);
             copy.Name = source.Name;
             if (source.HasTextFrame == MsoTriState.msoTrue)
                 copy.TextFrame.TextRange.Text = source.TextFrame.TextRange.Text;
             for (int i = 1; i <= source.Tags.Count; i++)
                 copy.Tags.Add(source.Tags.Name(i), source.Tags.Value(i));
             return copy;
+        }
+
+        private Shape Add(MsoShapeType type, MsoAutoShapeType autoShapeType, string kind, float left, float top, float width, float height, TableClass table)
+        {
+            int id = ++_lastId;
+            var shape = new ShapeClass(this, id, kind + " " + (id - 1), type, autoShapeType, table, _theme) { Left = left, Top = top, Width = width, Height = height };
+            List.Add(shape);
+            return shape;
         }
 
         public IEnumerator GetEnumerator()

@@ -1,5 +1,7 @@
-// Stands in for Office (PowerPoint): a slide and its shapes, and the class behind it.
+// Stands in for Office (PowerPoint): a slide and its shapes, its layout, background, notes and headers; and the class
+// behind it.
 using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
 
 namespace Microsoft.Office.Interop.PowerPoint
 {
@@ -16,12 +18,28 @@ namespace Microsoft.Office.Interop.PowerPoint
         string Name { get; set; }
         PpSlideLayout Layout { get; set; }
         Shapes Shapes { get; }
-        dynamic Parent { get; }
+        CustomLayout CustomLayout { get; set; }
+        Design Design { get; }
+        Master Master { get; }
+
+        /// <summary>The slide's own background; it shows when the slide doesn't follow the master's.</summary>
+        ShapeRange Background { get; }
+
+        MsoTriState FollowMasterBackground { get; set; }
+        MsoTriState DisplayMasterShapes { get; set; }
+        HeadersFooters HeadersFooters { get; }
+
+        /// <summary>The slide's notes page, as a range of one slide.</summary>
+        SlideRange NotesPage { get; }
+
+        SlideShowTransition SlideShowTransition { get; }
         Tags Tags { get; }
 
         /// <summary>Writes a picture of the slide. The stand-in renders nothing: the picture is blank, of the
         /// slide's size or of the size asked for.</summary>
         void Export(string FileName, string FilterName, int ScaleWidth = 0, int ScaleHeight = 0);
+
+        dynamic Parent { get; }
         void Select();
         void Delete();
     }
@@ -34,6 +52,8 @@ namespace Microsoft.Office.Interop.PowerPoint
     public class SlideClass : Slide
     {
         internal readonly SlidesClass Slides;
+        private SlideRangeClass _notesPage;
+        private CustomLayoutClass _customLayout;
 
         internal SlideClass(SlidesClass slides, int slideId, PpSlideLayout layout)
         {
@@ -42,6 +62,9 @@ namespace Microsoft.Office.Interop.PowerPoint
             Layout = layout;
             Name = "Slide" + slideId;
             Shapes = new ShapesClass(this);
+            var background = new FillFormatClass(0, slides.Presentation.Theme);
+            background.ForeColor.ObjectThemeColor = MsoThemeColorIndex.msoThemeColorBackground1;
+            Background = new ShapeRangeClass(background);
         }
 
         public int SlideID { get; }
@@ -50,8 +73,26 @@ namespace Microsoft.Office.Interop.PowerPoint
         public string Name { get; set; }
         public PpSlideLayout Layout { get; set; }
         public Shapes Shapes { get; }
-        public dynamic Parent => Slides.Presentation;
+
+        /// <summary>The layout set on the slide, or else the master's layout for the slide's kind.</summary>
+        public CustomLayout CustomLayout
+        {
+            get => _customLayout ?? ((CustomLayoutsClass)Master.CustomLayouts).For(Layout);
+            set => _customLayout = (CustomLayoutClass)value;
+        }
+
+        public Design Design => Slides.Presentation.DesignList.List[0];
+        public Master Master => Design.SlideMaster;
+        public ShapeRange Background { get; }
+        public MsoTriState FollowMasterBackground { get; set; } = MsoTriState.msoTrue;
+        public MsoTriState DisplayMasterShapes { get; set; } = MsoTriState.msoTrue;
+        public HeadersFooters HeadersFooters { get; } = new HeadersFootersClass();
+
+        public SlideRange NotesPage => _notesPage ?? (_notesPage = new SlideRangeClass(new[] { new SlideClass(Slides, 0, PpSlideLayout.ppLayoutBlank) { Name = "Notes" + SlideID } }));
+
+        public SlideShowTransition SlideShowTransition { get; } = new SlideShowTransitionClass();
         public Tags Tags { get; } = new TagsClass();
+        public dynamic Parent => Slides.Presentation;
 
         public void Export(string FileName, string FilterName, int ScaleWidth = 0, int ScaleHeight = 0)
         {

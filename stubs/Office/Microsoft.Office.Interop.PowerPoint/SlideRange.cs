@@ -15,6 +15,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Selects the slides; the stand-in selects the first of them.</summary>
         void Select();
+
+        /// <summary>The shapes of the range's one slide.</summary>
+        Shapes Shapes { get; }
     }
 
     public class SlideRangeClass : SlideRange
@@ -38,6 +41,8 @@ namespace Microsoft.Office.Interop.PowerPoint
             if (_slides.Length > 0)
                 _slides[0].Select();
         }
+
+        public Shapes Shapes => Count == 1 ? _slides[0].Shapes : throw new COMException("The range has more than one slide.");
 
         public IEnumerator GetEnumerator()
         {

@@ -1,4 +1,5 @@
-// Stands in for Office (PowerPoint): a shape's text frame, and the class behind it.
+// Stands in for Office (PowerPoint): a shape's text frame: its text (office's TextStore), its margins and how the
+// text sits in it; and the class behind it. TextFrame2 is Office's view of the same frame.
 using System.Runtime.InteropServices;
 using Microsoft.Office.Core;
 
@@ -22,16 +23,30 @@ namespace Microsoft.Office.Interop.PowerPoint
 
     public class TextFrameClass : TextFrame
     {
-        private readonly TextRangeClass _text;
+        private readonly ShapeClass _shape;
 
         internal TextFrameClass(ShapeClass shape = null)
         {
-            _text = new TextRangeClass(shape);
+            _shape = shape;
+            Store.Origin = () => new[] { (_shape?.Left ?? 0) + MarginLeft, (_shape?.Top ?? 0) + MarginTop };
         }
 
-        public MsoTriState HasText => _text.Text.Length > 0 ? MsoTriState.msoTrue : MsoTriState.msoFalse;
-        public TextRange TextRange => _text;
-        public PpAutoSize AutoSize { get; set; } = PpAutoSize.ppAutoSizeNone;
+        /// <summary>The text of the frame.</summary>
+        public TextStore Store { get; } = new TextStore();
+
+        public MsoTriState HasText => Store.Length > 0 ? MsoTriState.msoTrue : MsoTriState.msoFalse;
+        public TextRange TextRange => new TextRangeClass(Store, 0, Store.Length);
+
+        /// <summary>PowerPoint's name of Office's MsoAutoSize (TextFrame2); one that fits text to the shape has none.</summary>
+        public PpAutoSize AutoSize
+        {
+            get => AutoSize2 == MsoAutoSize.msoAutoSizeShapeToFitText ? PpAutoSize.ppAutoSizeShapeToFitText
+                : AutoSize2 == MsoAutoSize.msoAutoSizeMixed ? PpAutoSize.ppAutoSizeMixed : PpAutoSize.ppAutoSizeNone;
+            set => AutoSize2 = value == PpAutoSize.ppAutoSizeShapeToFitText ? MsoAutoSize.msoAutoSizeShapeToFitText : MsoAutoSize.msoAutoSizeNone;
+        }
+
+        internal MsoAutoSize AutoSize2 { get; set; } = MsoAutoSize.msoAutoSizeNone;
+
         public MsoTriState WordWrap { get; set; } = MsoTriState.msoTrue;
         public MsoTextOrientation Orientation { get; set; } = MsoTextOrientation.msoTextOrientationHorizontal;
         public MsoVerticalAnchor VerticalAnchor { get; set; } = MsoVerticalAnchor.msoAnchorTop;

@@ -1,7 +1,9 @@
-// Stands in for Office (PowerPoint): the text of a text frame or a part of it, and the class behind it.
-// A part (Characters) shares its frame's text; formats are property bags.
+// Stands in for Office (PowerPoint): a range of the text of a text frame, and the class behind it: PowerPoint's
+// view of the frame's text (office's TextStore). A range counts and enumerates its characters; Runs(...) and
+// Paragraphs(...) give a range that counts its runs or paragraphs and enumerates them.
+using System;
 using System.Collections;
-using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.InteropServices;
 using Microsoft.Office.Core;
 
@@ -12,19 +14,23 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         string Text { get; set; }
 
-        /// <summary>1-based position of the first character in the frame's text.</summary>
+        /// <summary>The 1-based position of the range's first character.</summary>
         int Start { get; }
+
         int Length { get; }
         int Count { get; }
-
-        /// <summary>The box of the shape that holds the text.</summary>
         float BoundLeft { get; }
         float BoundTop { get; }
         float BoundWidth { get; }
         float BoundHeight { get; }
+        Font Font { get; }
+        ParagraphFormat ParagraphFormat { get; }
 
-        dynamic Font { get; }
-        dynamic ParagraphFormat { get; }
+        /// <summary>The runs from the 1-based Start, Length of them; -1 for all.</summary>
+        TextRange Runs(int Start = -1, int Length = -1);
+
+        /// <summary>The paragraphs from the 1-based Start, Length of them; -1 for all.</summary>
+        TextRange Paragraphs(int Start = -1, int Length = -1);
 
         /// <summary>Characters from Start (1-based) for Length; -1 means from the first, or to the end.</summary>
         TextRange Characters(int Start = -1, int Length = -1);
@@ -32,66 +38,43 @@ namespace Microsoft.Office.Interop.PowerPoint
 
     public class TextRangeClass : TextRange
     {
-        private readonly TextRangeClass _frameText;
-        private readonly ShapeClass _shape;
-        private readonly int _start;
-        private readonly int _length;
-        private string _text = "";
+        private readonly TextRange2Class _range;
 
-        internal TextRangeClass(ShapeClass shape = null)
+        /// <summary>A range of text from the 0-based start.</summary>
+        public TextRangeClass(TextStore store, int start, int length) : this(new TextRange2Class(store, start, length))
         {
-            _shape = shape;
         }
 
-        private TextRangeClass(TextRangeClass frameText, int start, int length)
+        private TextRangeClass(TextRange2Class range)
         {
-            _frameText = frameText;
-            _shape = frameText._shape;
-            _start = start;
-            _length = length;
+            _range = range;
         }
 
         public string Text
         {
-            get => _frameText == null ? _text : _frameText.Text.Substring(_start - 1, System.Math.Min(_length, System.Math.Max(0, _frameText.Text.Length - _start + 1)));
-            set
-            {
-                if (_frameText == null)
-                {
-                    _text = value ?? "";
-                    return;
-                }
-                var whole = _frameText.Text;
-                _frameText.Text = whole.Substring(0, _start - 1) + (value ?? "") + whole.Substring(System.Math.Min(whole.Length, _start - 1 + _length));
-            }
+            get => _range.Text;
+            set => _range.Text = value;
         }
 
-        public int Start => _frameText == null ? 1 : _start;
-        public int Length => Text.Length;
-        public int Count => Text.Length;
-        public float BoundLeft => _shape?.Left ?? 0;
-        public float BoundTop => _shape?.Top ?? 0;
-        public float BoundWidth => _shape?.Width ?? 0;
-        public float BoundHeight => _shape?.Height ?? 0;
-        public dynamic Font { get; } = new FormatBag();
-        public dynamic ParagraphFormat { get; } = new FormatBag();
+        public int Start => _range.Start;
+        public int Length => _range.Length;
+        public int Count => _range.Count;
+        public float BoundLeft => _range.BoundLeft;
+        public float BoundTop => _range.BoundTop;
+        public float BoundWidth => _range.BoundWidth;
+        public float BoundHeight => _range.BoundHeight;
+        public Font Font => new FontClass((Font2Class)_range.Font);
+        public ParagraphFormat ParagraphFormat => new ParagraphFormatClass((ParagraphFormat2Class)_range.ParagraphFormat);
 
-        public TextRange Characters(int Start = -1, int Length = -1)
-        {
-            var frame = _frameText ?? this;
-            int first = (Start < 1 ? 1 : Start) + (this.Start - 1);
-            int available = this.Start - 1 + Count - first + 1;
-            int length = Length < 0 ? available : System.Math.Min(Length, available);
-            return new TextRangeClass(frame, first, System.Math.Max(0, length));
-        }
+        public TextRange Runs(int Start = -1, int Length = -1) => new TextRangeClass((TextRange2Class)_range.get_Runs(Start, Length));
 
-        /// <summary>One text range a character.</summary>
+        public TextRange Paragraphs(int Start = -1, int Length = -1) => new TextRangeClass((TextRange2Class)_range[Start, Length]);
+
+        public TextRange Characters(int Start = -1, int Length = -1) => new TextRangeClass(_range.Characters(Start, Length));
+
         public IEnumerator GetEnumerator()
         {
-            var characters = new List<TextRange>();
-            for (int i = 1; i <= Count; i++)
-                characters.Add(Characters(i, 1));
-            return characters.GetEnumerator();
+            return _range.Cast<TextRange2Class>().Select(r => (TextRange)new TextRangeClass(r)).ToList().GetEnumerator();
         }
     }
 }

@@ -9,6 +9,11 @@ namespace Microsoft.Office.Core
         string Name { get; set; }
         object Value { get; set; }
         MsoDocProperties Type { get; set; }
+
+        /// <summary>The stand-in's properties hold their own values; none is linked to content.</summary>
+        bool LinkToContent { get; }
+
+        string LinkSource { get; }
         void Delete();
     }
 
@@ -27,6 +32,8 @@ namespace Microsoft.Office.Core
         public string Name { get; set; }
         public object Value { get; set; }
         public MsoDocProperties Type { get; set; }
+        public bool LinkToContent => false;
+        public string LinkSource => "";
 
         public void Delete() => _owner.List.Remove(this);
     }

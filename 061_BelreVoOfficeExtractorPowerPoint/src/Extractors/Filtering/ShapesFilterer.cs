@@ -18,7 +18,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors.Filtering
         /// <param name="slideId">The ID of the slide containing these shapes.</param>
         /// <param name="options">The extractor filter options to apply.</param>
         /// <returns>An enumerable containing only the shapes that should be extracted.</returns>
-        public static IEnumerable<Office.Shape> Filter(Office.Shapes shapes, string slideId, ExtractorFilterOptions? options)
+        public static IEnumerable<Office.Shape> Filter(this Office.Shapes shapes, string slideId, ExtractorFilterOptions? options)
         {
             // This is an iterator, so shapes are filtered only as the caller enumerates them.
             foreach (Office.Shape shape in shapes)

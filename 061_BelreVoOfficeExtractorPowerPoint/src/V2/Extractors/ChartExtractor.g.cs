@@ -4,10 +4,10 @@ using System.Linq;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.Querying;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries;
-using Core = BelreVo.OfficeExtractor.PowerPoint.Core.V2.Schema;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Extractors
 {
+    using Core = BelreVo.OfficeExtractor.PowerPoint.Core.V2.Schema;
     public static class ChartExtractor
     {
         internal static Core.Chart ExtractChart(ICachedChart cached, ChartQuery query)

@@ -3,10 +3,10 @@ using System.Linq;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.Querying;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries;
-using Core = BelreVo.OfficeExtractor.PowerPoint.Core.V2.Schema;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Extractors
 {
+    using Core = BelreVo.OfficeExtractor.PowerPoint.Core.V2.Schema;
     public static class TagsExtractor
     {
         public static IList<Core.Tag> ExtractTags(IReadOnlyList<ICachedTag> cached, TagsQuery query)

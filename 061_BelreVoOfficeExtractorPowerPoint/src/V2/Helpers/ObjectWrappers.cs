@@ -103,12 +103,12 @@ public sealed class DocumentPropertyEntry
 
         // A default type is treated as a string, so an unset type still yields a text value when
         // the raw value is not null.
-        StringValue = type == default(DocumentPropertyType) || type == DocumentPropertyType.msoPropertyTypeString
+        StringValue = type == default(DocumentPropertyType) || type == DocumentPropertyType.String
             ? (rawValue?.ToString())
             : null;
 
         FloatValue =
-            type == DocumentPropertyType.msoPropertyTypeFloat
+            type == DocumentPropertyType.Float
             ? rawValue switch
             {
                 double d => d,
@@ -121,7 +121,7 @@ public sealed class DocumentPropertyEntry
         // Convert.ToInt32 rounds fractional input, so 2.5 becomes 2 and 3.5 becomes 4, and it
         // throws when the value is outside the Int32 range.
         NumberValue =
-            type == DocumentPropertyType.msoPropertyTypeNumber
+            type == DocumentPropertyType.Number
             ? rawValue switch
             {
                 int i => i,
@@ -133,13 +133,13 @@ public sealed class DocumentPropertyEntry
         // A boolean property whose raw value is not a real bool yields null instead of being
         // converted.
         BooleanValue =
-            type == DocumentPropertyType.msoPropertyTypeBoolean
+            type == DocumentPropertyType.Boolean
             && rawValue is bool b
             ? b
             : (bool?)null;
 
         DateValue =
-            type == DocumentPropertyType.msoPropertyTypeDate
+            type == DocumentPropertyType.Date
             ? ResolveDateValue(rawValue)
             : null;
     }

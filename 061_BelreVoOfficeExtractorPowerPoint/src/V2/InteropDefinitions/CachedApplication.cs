@@ -1,6 +1,5 @@
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 {
-    using BelreVo.OfficeExtractor.PowerPoint.Core.Schema;
     using BelreVo.OfficeExtractor.PowerPoint.Core.Schema.Contracts;
     using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Wrappers;
     using Microsoft.Office.Interop.PowerPoint;

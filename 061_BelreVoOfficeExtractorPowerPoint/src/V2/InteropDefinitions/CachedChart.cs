@@ -4,7 +4,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
     using System;
     using System.Collections.Generic;
     using System.Runtime.InteropServices;
-    using global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions;
+    using global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions;
     using global::BelreVo.OfficeExtractor.PowerPoint.Core.Schema.Enums;
     using Microsoft.Office.Interop.PowerPoint;
 
@@ -102,7 +102,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
             {
                 // A null result is stored under state 2, the same state a thrown exception gets.
                 // Callers therefore cannot tell "no value" from "read failed".
-                try { this._value_ChartType = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.ChartType(this._element); this._state_ChartType = (this._value_ChartType == null ? (byte)2 : (byte)1); }
+                try { this._value_ChartType = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.ChartType(this._element); this._state_ChartType = (this._value_ChartType == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_ChartType = 2; }
                 catch (global::System.Exception) { this._state_ChartType = 2; }
             }
@@ -122,7 +122,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_ChartStyle == 0)
             {
-                try { this._value_ChartStyle = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.ChartStyle(this._element); this._state_ChartStyle = (this._value_ChartStyle == null ? (byte)2 : (byte)1); }
+                try { this._value_ChartStyle = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.ChartStyle(this._element); this._state_ChartStyle = (this._value_ChartStyle == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_ChartStyle = 2; }
                 catch (global::System.Exception) { this._state_ChartStyle = 2; }
             }
@@ -135,7 +135,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_HasTitle == 0)
             {
-                try { this._value_HasTitle = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.HasTitle(this._element); this._state_HasTitle = (this._value_HasTitle == null ? (byte)2 : (byte)1); }
+                try { this._value_HasTitle = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.HasTitle(this._element); this._state_HasTitle = (this._value_HasTitle == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_HasTitle = 2; }
                 catch (global::System.Exception) { this._state_HasTitle = 2; }
             }
@@ -148,7 +148,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_HasLegend == 0)
             {
-                try { this._value_HasLegend = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.HasLegend(this._element); this._state_HasLegend = (this._value_HasLegend == null ? (byte)2 : (byte)1); }
+                try { this._value_HasLegend = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.HasLegend(this._element); this._state_HasLegend = (this._value_HasLegend == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_HasLegend = 2; }
                 catch (global::System.Exception) { this._state_HasLegend = 2; }
             }
@@ -161,7 +161,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_HasDataTable == 0)
             {
-                try { this._value_HasDataTable = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.HasDataTable(this._element); this._state_HasDataTable = (this._value_HasDataTable == null ? (byte)2 : (byte)1); }
+                try { this._value_HasDataTable = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.HasDataTable(this._element); this._state_HasDataTable = (this._value_HasDataTable == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_HasDataTable = 2; }
                 catch (global::System.Exception) { this._state_HasDataTable = 2; }
             }
@@ -174,7 +174,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_Elevation == 0)
             {
-                try { this._value_Elevation = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.Elevation(this._element); this._state_Elevation = (this._value_Elevation == null ? (byte)2 : (byte)1); }
+                try { this._value_Elevation = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.Elevation(this._element); this._state_Elevation = (this._value_Elevation == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Elevation = 2; }
                 catch (global::System.Exception) { this._state_Elevation = 2; }
             }
@@ -187,7 +187,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_Rotation == 0)
             {
-                try { this._value_Rotation = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.Rotation(this._element); this._state_Rotation = (this._value_Rotation == null ? (byte)2 : (byte)1); }
+                try { this._value_Rotation = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.Rotation(this._element); this._state_Rotation = (this._value_Rotation == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Rotation = 2; }
                 catch (global::System.Exception) { this._state_Rotation = 2; }
             }
@@ -200,7 +200,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_Perspective == 0)
             {
-                try { this._value_Perspective = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.Perspective(this._element); this._state_Perspective = (this._value_Perspective == null ? (byte)2 : (byte)1); }
+                try { this._value_Perspective = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.Perspective(this._element); this._state_Perspective = (this._value_Perspective == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Perspective = 2; }
                 catch (global::System.Exception) { this._state_Perspective = 2; }
             }
@@ -213,7 +213,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_BarShape == 0)
             {
-                try { this._value_BarShape = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.BarShape(this._element); this._state_BarShape = (this._value_BarShape == null ? (byte)2 : (byte)1); }
+                try { this._value_BarShape = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.BarShape(this._element); this._state_BarShape = (this._value_BarShape == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_BarShape = 2; }
                 catch (global::System.Exception) { this._state_BarShape = 2; }
             }
@@ -226,7 +226,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_PlotBy == 0)
             {
-                try { this._value_PlotBy = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.PlotBy(this._element); this._state_PlotBy = (this._value_PlotBy == null ? (byte)2 : (byte)1); }
+                try { this._value_PlotBy = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.PlotBy(this._element); this._state_PlotBy = (this._value_PlotBy == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_PlotBy = 2; }
                 catch (global::System.Exception) { this._state_PlotBy = 2; }
             }
@@ -239,7 +239,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_DisplayBlanksAs == 0)
             {
-                try { this._value_DisplayBlanksAs = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.DisplayBlanksAs(this._element); this._state_DisplayBlanksAs = (this._value_DisplayBlanksAs == null ? (byte)2 : (byte)1); }
+                try { this._value_DisplayBlanksAs = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.DisplayBlanksAs(this._element); this._state_DisplayBlanksAs = (this._value_DisplayBlanksAs == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_DisplayBlanksAs = 2; }
                 catch (global::System.Exception) { this._state_DisplayBlanksAs = 2; }
             }
@@ -252,7 +252,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_ShowDataLabelsOverMaximum == 0)
             {
-                try { this._value_ShowDataLabelsOverMaximum = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.ShowDataLabelsOverMaximum(this._element); this._state_ShowDataLabelsOverMaximum = (this._value_ShowDataLabelsOverMaximum == null ? (byte)2 : (byte)1); }
+                try { this._value_ShowDataLabelsOverMaximum = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.ShowDataLabelsOverMaximum(this._element); this._state_ShowDataLabelsOverMaximum = (this._value_ShowDataLabelsOverMaximum == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_ShowDataLabelsOverMaximum = 2; }
                 catch (global::System.Exception) { this._state_ShowDataLabelsOverMaximum = 2; }
             }
@@ -265,7 +265,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_ChartGroupCount == 0)
             {
-                try { this._value_ChartGroupCount = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.ChartGroupCount(this._element); this._state_ChartGroupCount = (this._value_ChartGroupCount == null ? (byte)2 : (byte)1); }
+                try { this._value_ChartGroupCount = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.ChartGroupCount(this._element); this._state_ChartGroupCount = (this._value_ChartGroupCount == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_ChartGroupCount = 2; }
                 catch (global::System.Exception) { this._state_ChartGroupCount = 2; }
             }
@@ -282,7 +282,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_Title == 0)
             {
-                try { this._value_Title = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.Title(this._element); this._state_Title = (this._value_Title == null ? (byte)2 : (byte)1); }
+                try { this._value_Title = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.Title(this._element); this._state_Title = (this._value_Title == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Title = 2; }
                 catch (global::System.Exception) { this._state_Title = 2; }
             }
@@ -313,7 +313,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_Legend == 0)
             {
-                try { this._value_Legend = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.Legend(this._element); this._state_Legend = (this._value_Legend == null ? (byte)2 : (byte)1); }
+                try { this._value_Legend = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.Legend(this._element); this._state_Legend = (this._value_Legend == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Legend = 2; }
                 catch (global::System.Exception) { this._state_Legend = 2; }
             }
@@ -340,7 +340,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_PlotArea == 0)
             {
-                try { this._value_PlotArea = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.PlotArea(this._element); this._state_PlotArea = (this._value_PlotArea == null ? (byte)2 : (byte)1); }
+                try { this._value_PlotArea = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.PlotArea(this._element); this._state_PlotArea = (this._value_PlotArea == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_PlotArea = 2; }
                 catch (global::System.Exception) { this._state_PlotArea = 2; }
             }
@@ -367,7 +367,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_ChartArea == 0)
             {
-                try { this._value_ChartArea = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.ChartArea(this._element); this._state_ChartArea = (this._value_ChartArea == null ? (byte)2 : (byte)1); }
+                try { this._value_ChartArea = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.ChartArea(this._element); this._state_ChartArea = (this._value_ChartArea == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_ChartArea = 2; }
                 catch (global::System.Exception) { this._state_ChartArea = 2; }
             }
@@ -407,7 +407,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
                     // two entries. The list is assigned only after the whole loop finishes, so an
                     // exception thrown partway through leaves _cache_Axes null and discards the
                     // wrappers already built.
-                    try { var __items = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartDefinition.Axes(this._element); if (__items != null) { var __lst = new global::System.Collections.Generic.List<global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.CachedChartAxis>(); foreach (var __i in __items) { if (__i != null) { __lst.Add(new global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.CachedChartAxis(__i)); } } this._cache_Axes = __lst; } }
+                    try { var __items = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartDefinition.Axes(this._element); if (__items != null) { var __lst = new global::System.Collections.Generic.List<global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.CachedChartAxis>(); foreach (var __i in __items) { if (__i != null) { __lst.Add(new global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.CachedChartAxis(__i)); } } this._cache_Axes = __lst; } }
                     catch (global::System.Runtime.InteropServices.COMException) { }
                     catch (global::System.Exception) { }
                 }

@@ -3,7 +3,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 {
     using System;
     using System.Runtime.InteropServices;
-    using global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions;
+    using global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions;
     using global::BelreVo.OfficeExtractor.PowerPoint.Core.Schema.Enums;
     using Microsoft.Office.Interop.PowerPoint;
 
@@ -41,7 +41,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
             {
                 // A null result is marked state 2, the same as an exception, so TryGetTop returns
                 // false for both and the read is not repeated.
-                try { this._value_Top = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartAreaDefinition.Top(this._element); this._state_Top = (this._value_Top == null ? (byte)2 : (byte)1); }
+                try { this._value_Top = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartAreaDefinition.Top(this._element); this._state_Top = (this._value_Top == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Top = 2; }
                 catch (global::System.Exception) { this._state_Top = 2; }
             }
@@ -59,7 +59,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_Left == 0)
             {
-                try { this._value_Left = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartAreaDefinition.Left(this._element); this._state_Left = (this._value_Left == null ? (byte)2 : (byte)1); }
+                try { this._value_Left = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartAreaDefinition.Left(this._element); this._state_Left = (this._value_Left == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Left = 2; }
                 catch (global::System.Exception) { this._state_Left = 2; }
             }
@@ -72,7 +72,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_Width == 0)
             {
-                try { this._value_Width = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartAreaDefinition.Width(this._element); this._state_Width = (this._value_Width == null ? (byte)2 : (byte)1); }
+                try { this._value_Width = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartAreaDefinition.Width(this._element); this._state_Width = (this._value_Width == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Width = 2; }
                 catch (global::System.Exception) { this._state_Width = 2; }
             }
@@ -85,7 +85,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         {
             if (this._state_Height == 0)
             {
-                try { this._value_Height = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.InteropDefinitions.ChartAreaDefinition.Height(this._element); this._state_Height = (this._value_Height == null ? (byte)2 : (byte)1); }
+                try { this._value_Height = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ChartAreaDefinition.Height(this._element); this._state_Height = (this._value_Height == null ? (byte)2 : (byte)1); }
                 catch (global::System.Runtime.InteropServices.COMException) { this._state_Height = 2; }
                 catch (global::System.Exception) { this._state_Height = 2; }
             }

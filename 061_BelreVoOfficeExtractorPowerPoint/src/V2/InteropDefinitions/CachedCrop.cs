@@ -3,7 +3,6 @@ using System.Runtime.InteropServices;
 using Microsoft.Office.Core;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Utilities;
-using BelreVo.OfficeExtractor.PowerPoint.Interop;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 {

@@ -121,7 +121,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
                     _cacheBuilt_Shape = true;
                     Shape __v;
                     if (TryGetShape(out __v) && __v != null)
-                        _cache_Shape = new CachedShape(__v, ((ICachedTableRow)null), ((ICachedTableColumn)null), ((ICachedPresentation)null), ((ICachedSlide)null));
+                        _cache_Shape = new CachedShape(__v);
                 }
                 return _cache_Shape;
             }

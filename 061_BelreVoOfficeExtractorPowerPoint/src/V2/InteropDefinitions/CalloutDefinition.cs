@@ -7,7 +7,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 	using Microsoft.Office.Core;
 	using Attributes;
 	using INTEROP = Microsoft.Office.Interop.PowerPoint;
-	using Querying.Queries;
+	using V2.Querying.Queries;
 
 	/// <summary>
 	/// Each member maps one CalloutFormat property to the Callout schema. Guarded reads return null

@@ -5,7 +5,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 	using OfficeInterop.Helpers;
 	using Microsoft.Office.Core;
 	using Attributes;
-	using Querying.Queries;
+	using V2.Querying.Queries;
 
 	/// <summary>
 	/// Converts each theme colour slot to a hex string. Reads here are not wrapped in SafeAccessor.

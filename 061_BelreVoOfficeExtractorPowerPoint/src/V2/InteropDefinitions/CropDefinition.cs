@@ -3,7 +3,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 	using BelreVo.OfficeExtractor.PowerPoint.Core.V2.Schema;
 	using CORE = Microsoft.Office.Core;
 	using Attributes;
-	using Querying.Queries;
+	using V2.Querying.Queries;
 
 	/// <summary>
 	/// Maps the Office Core Crop object reached from PictureFormat.Crop. Each value is read

@@ -5,7 +5,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 	using BelreVo.OfficeExtractor.PowerPoint.Core.V2.Schema;
 	using Attributes;
 	using OfficeInterop.V2.Helpers;
-	using Querying.Queries;
+	using V2.Querying.Queries;
 
 	/// <summary>
 	/// Wraps DocumentPropertyEntry values that have already been read. No Office calls happen here.

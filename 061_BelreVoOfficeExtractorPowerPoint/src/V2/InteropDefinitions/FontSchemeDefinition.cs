@@ -5,7 +5,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 	using OfficeInterop.Helpers;
 	using Microsoft.Office.Core;
 	using Attributes;
-	using Querying.Queries;
+	using V2.Querying.Queries;
 
 	/// <summary>
 	/// Reads theme major and minor fonts for three script groups. Each lookup is guarded, so a

@@ -4,7 +4,6 @@ using PowerPointCoreHelpers = global::BelreVo.OfficeExtractor.PowerPoint.Core.Sc
 using PowerPointInterop = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop;
 using PowerPointInteropQuerying = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying;
 using PowerPointInteropQueries = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries;
-using PowerPointInteropSchema = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Schema;
 using PowerPointInteropHelpers = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Helpers;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions

@@ -5,7 +5,6 @@ using PowerPointInterop = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInter
 using PowerPointInteropInterfaces = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions;
 using PowerPointInteropQuerying = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying;
 using PowerPointInteropQueries = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries;
-using PowerPointInteropSchema = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Schema;
 using PowerPointInteropHelpers = global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Helpers;
 
 namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions

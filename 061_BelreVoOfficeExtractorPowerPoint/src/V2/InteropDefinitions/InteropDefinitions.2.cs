@@ -485,7 +485,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
             /// the C# names. Array indexes are kept even when null entries are skipped, so the
             /// names match positions in the JSON.
             /// </summary>
-            System.Collections.Generic.IEnumerable<(string Name, BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.IQueryNode Node)> BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.IQueryNode.GetChildren()
+            System.Collections.Generic.IEnumerable<(string, BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.IQueryNode)> BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.IQueryNode.GetChildren()
             {
                 if (ActivePresentation is not null) { yield return ("activePresentation", ActivePresentation); }
                 if (Presentations is not null) { yield return ("presentations", Presentations); }
@@ -698,7 +698,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
             [Newtonsoft.Json.JsonExtensionData]
             public System.Collections.Generic.Dictionary<string, Newtonsoft.Json.Linq.JToken> UnknownProperties { get; set; }
 
-            System.Collections.Generic.IEnumerable<(string Name, BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.IQueryNode Node)> BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.IQueryNode.GetChildren()
+            System.Collections.Generic.IEnumerable<(string, BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.IQueryNode)> BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.IQueryNode.GetChildren()
             {
                 if (Font is not null) { yield return ("font", Font); }
                 if (Or is not null) { for (int i = 0; i < Or.Length; i++) { if (Or[i] is not null) { yield return ($"$or[{i}]", Or[i]); } } }

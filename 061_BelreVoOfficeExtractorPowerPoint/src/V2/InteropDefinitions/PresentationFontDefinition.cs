@@ -5,7 +5,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 	using Microsoft.Office.Core;
 	using INTEROP = Microsoft.Office.Interop.PowerPoint;
 	using Attributes;
-	using Querying.Queries;
+	using V2.Querying.Queries;
 
 	/// <summary>
 	/// Maps one entry of the presentation's font list.

@@ -5,7 +5,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 	using Microsoft.Office.Core;
 	using Attributes;
 	using INTEROP = Microsoft.Office.Interop.PowerPoint;
-	using Querying.Queries;
+	using V2.Querying.Queries;
 
 	/// <summary>
 	/// Maps WordArt text effect settings. Tri-state members return null when unreadable and

@@ -3,7 +3,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 	using BelreVo.OfficeExtractor.PowerPoint.Core.V2.Schema;
 	using INTEROP = Microsoft.Office.Interop.PowerPoint;
 	using Attributes;
-	using Querying.Queries;
+	using V2.Querying.Queries;
 
 	/// <summary>
 	/// One entry per outline level of a text style. The level number comes from the indexing

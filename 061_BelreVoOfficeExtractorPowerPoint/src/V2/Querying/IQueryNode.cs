@@ -15,5 +15,5 @@ public interface IQueryNode {
     /// <summary>
     /// Gets the children.
     /// </summary>
-    IEnumerable<(string name, IQueryNode child)> GetChildren();
+    IEnumerable<(string, IQueryNode)> GetChildren();
 }

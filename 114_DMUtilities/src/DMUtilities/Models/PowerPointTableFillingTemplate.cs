@@ -4,6 +4,7 @@ using System.Linq;
 using BelreVo.Utilities.Office.PowerPoint;
 using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;
+using ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange;
 
 namespace DMUtilities.Models
 {

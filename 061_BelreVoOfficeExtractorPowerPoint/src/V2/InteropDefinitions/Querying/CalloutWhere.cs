@@ -88,7 +88,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Yields only the combinator children, each with a path such as "$or[1]" or "$not"; plain
         /// predicates are leaves and are never yielded.
         /// </summary>
-        IEnumerable<(string path, IQueryNode node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Or != null)
             {
@@ -249,7 +249,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Evaluates whether or not the given cache matches the restrictions of this query.
         /// </summary>
         /// <param name="cache">The cache of the Callout to evaluate.</param>
-        public bool Matches(global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.Querying.ICachedCallout cache)
+        public bool Matches(global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ICachedCallout cache)
         {
             if (_accent != null && !_accent.Matches(cache.Accent))
             {

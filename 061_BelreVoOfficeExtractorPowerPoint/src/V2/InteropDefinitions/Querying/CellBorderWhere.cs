@@ -48,7 +48,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Unlike the property predicates, the LineFormat subquery is a child node and is yielded
         /// first under the path "lineFormat", ahead of Or, And and Not.
         /// </summary>
-        IEnumerable<(string path, IQueryNode node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (LineFormat != null)
             {
@@ -167,7 +167,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Evaluates whether or not the given cache matches the restrictions of this query.
         /// </summary>
         /// <param name="cache">The cache of the CellBorder to evaluate.</param>
-        public bool Matches(global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.Querying.ICachedCellBorder cache)
+        public bool Matches(global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ICachedCellBorder cache)
         {
             // A missing Type is passed to the string predicate as null rather than skipped, so
             // that predicate decides how an absent type matches.

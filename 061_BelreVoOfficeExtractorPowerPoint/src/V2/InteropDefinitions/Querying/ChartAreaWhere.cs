@@ -58,7 +58,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Only Or, And and Not children are yielded; the four double predicates are leaves and
         /// never appear here.
         /// </summary>
-        IEnumerable<(string path, IQueryNode node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Or != null)
             {
@@ -188,7 +188,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Evaluates whether or not the given cache matches the restrictions of this query.
         /// </summary>
         /// <param name="cache">The cache of the ChartArea to evaluate.</param>
-        public bool Matches(global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.Querying.ICachedChartArea cache)
+        public bool Matches(global::BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions.ICachedChartArea cache)
         {
             // Property predicates are checked in declaration order and the first failure returns
             // false, before any nested query is evaluated.

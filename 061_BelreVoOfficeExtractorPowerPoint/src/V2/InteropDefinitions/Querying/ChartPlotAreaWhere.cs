@@ -50,7 +50,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		public Dictionary<string, JToken>? UnknownProperties { get; set; }
 		
 		// IQueryNode implementation
-		IEnumerable<(string path, IQueryNode child)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			// Yields only the nested logical clauses, with paths like "$or[1]"; the index keeps
 			// its place in the array even when null entries are skipped.

@@ -33,7 +33,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		public Dictionary<string, JToken>? UnknownProperties { get; set; }
 		
 		// IQueryNode implementation
-		IEnumerable<(string path, IQueryNode child)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			// Yields only non-null logical children; each path keeps its original array index.
 			if (Or != null)

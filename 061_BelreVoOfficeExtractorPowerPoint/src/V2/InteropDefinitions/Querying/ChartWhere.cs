@@ -75,7 +75,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		public Dictionary<string, JToken>? UnknownProperties { get; set; }
 		
 		// IQueryNode implementation
-		IEnumerable<(string path, IQueryNode child)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			// Each nested filter is yielded with its camelCase path, followed by the logical
 			// clauses, so a walk over the tree reaches every sub-filter. Terminal predicates are

@@ -43,7 +43,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// node can be told apart. Null entries are left out, but the indices of the remaining
         /// entries are kept.
         /// </summary>
-        IEnumerable<(string Label, IQueryNode Child)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Or != null)
             {

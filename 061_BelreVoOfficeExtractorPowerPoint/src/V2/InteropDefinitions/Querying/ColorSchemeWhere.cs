@@ -57,7 +57,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// position, for example "$and[0]". Null slots are skipped without renumbering the ones
         /// that follow.
         /// </summary>
-        IEnumerable<(string Label, IQueryNode Child)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Or != null)
             {

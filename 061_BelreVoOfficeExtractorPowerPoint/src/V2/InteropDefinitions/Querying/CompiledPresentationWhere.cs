@@ -3,7 +3,6 @@ using System.Runtime.CompilerServices;
 using BelreVo.Containers;
 using BelreVo.OfficeExtractor.PowerPoint.Core.Data;
 using BelreVo.OfficeExtractor.PowerPoint.Core.Schema.Enums;
-using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Application;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Caching;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicates;

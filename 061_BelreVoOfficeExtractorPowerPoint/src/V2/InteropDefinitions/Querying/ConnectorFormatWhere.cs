@@ -43,7 +43,7 @@ public class ConnectorFormatWhere : IQueryNode
         /// walker can report where in the tree a problem sits. Scalar predicates are not nodes and
         /// are left out.
         /// </summary>
-        IEnumerable<(string Key, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (BeginConnectedShape is not null) yield return ("beginConnectedShape", BeginConnectedShape);
             if (EndConnectedShape is not null) yield return ("endConnectedShape", EndConnectedShape);

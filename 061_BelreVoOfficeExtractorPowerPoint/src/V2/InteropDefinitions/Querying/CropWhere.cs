@@ -43,7 +43,7 @@ public class CropWhere : IQueryNode
         /// Only the logical branches are children here, since every other field is a scalar
         /// predicate. Nulls are skipped and keys keep their array positions.
         /// </summary>
-        IEnumerable<(string Key, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Or is not null)
             {

@@ -75,7 +75,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		/// This yields only non-null logical children, each named with its JSON key and array
 		/// position, for example "$or[2]". Field predicates are not reported as children.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Or != null)
 			{

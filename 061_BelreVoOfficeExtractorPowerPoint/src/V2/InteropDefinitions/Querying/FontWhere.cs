@@ -42,7 +42,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         [JsonExtensionData]
         public Dictionary<string, JToken> UnknownProperties { get; set; }
 
-        IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Fill != null) { yield return ("fill", Fill); }
             if (Glow != null) { yield return ("glow", Glow); }

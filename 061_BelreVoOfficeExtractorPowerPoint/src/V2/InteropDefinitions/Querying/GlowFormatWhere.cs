@@ -26,7 +26,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         [JsonExtensionData]
         public Dictionary<string, JToken> UnknownProperties { get; set; }
 
-        IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Color != null) { yield return ("color", Color); }
 

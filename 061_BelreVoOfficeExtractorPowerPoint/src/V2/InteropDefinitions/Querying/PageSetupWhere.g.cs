@@ -65,7 +65,7 @@ public class PageSetupWhere : IQueryNode
     public Dictionary<string, JToken>? UnknownProperties { get; set; }
 
     // IQueryNode
-    IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (Or is not null)
         {

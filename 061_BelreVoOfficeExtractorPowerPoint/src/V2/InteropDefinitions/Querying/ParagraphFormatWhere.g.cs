@@ -120,7 +120,7 @@ public class ParagraphFormatWhere : IQueryNode
     public Dictionary<string, JToken>? UnknownProperties { get; set; }
 
     // IQueryNode
-    IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (BulletFormat is not null)
         {

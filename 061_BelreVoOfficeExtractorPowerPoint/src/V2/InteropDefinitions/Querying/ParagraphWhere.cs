@@ -49,7 +49,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Child names mirror the JSON keys and array positions, e.g. "$or[1]", so a path can point
         /// at a nested node. Null array entries are skipped, while their indexes stay unchanged.
         /// </summary>
-        IEnumerable<(string name, IQueryNode? node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (ParentTextFrame != null) yield return ("parentTextFrame", ParentTextFrame);
             if (ParagraphFormat != null) yield return ("paragraphFormat", ParagraphFormat);

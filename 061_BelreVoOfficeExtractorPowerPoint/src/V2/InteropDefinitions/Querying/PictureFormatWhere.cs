@@ -50,7 +50,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Yields nested nodes with path-like names such as "$or[2]", keeping each element's
         /// original array index even when earlier elements are null and skipped.
         /// </summary>
-        IEnumerable<(string Name, IQueryNode? Value)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Crop != null)
                 yield return ("crop", Crop);

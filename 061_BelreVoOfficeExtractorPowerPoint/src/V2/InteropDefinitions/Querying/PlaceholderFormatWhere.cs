@@ -38,7 +38,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Placeholder filters have no nested non-logical node, so only $or, $and and $not children
         /// are reported. Indices reflect positions in the source array.
         /// </summary>
-        IEnumerable<(string Name, IQueryNode? Value)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Or != null)
                 for (var i = 0; i < Or.Length; i++)

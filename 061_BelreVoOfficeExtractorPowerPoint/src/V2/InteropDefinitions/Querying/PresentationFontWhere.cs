@@ -36,7 +36,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Only logical children exist here. Null array elements are skipped but keep their
         /// original index in the name.
         /// </summary>
-        IEnumerable<(string Name, IQueryNode? Value)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Or != null)
                 for (var i = 0; i < Or.Length; i++)

@@ -36,7 +36,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		/// Yields only nested query nodes, named by their JSON key; null entries in $or or $and are
 		/// skipped but keep their original position in the name, e.g. "$or[2]".
 		/// </summary>
-		IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Application != null) yield return ("application", Application);
 			if (SlideShowWindow != null) yield return ("slideShowWindow", SlideShowWindow);

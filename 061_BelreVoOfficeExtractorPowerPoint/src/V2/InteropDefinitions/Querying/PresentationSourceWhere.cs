@@ -26,7 +26,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		/// Has no nested objects, so only logic branches are yielded; null array entries are
 		/// skipped but keep their index in the name.
 		/// </summary>
-		IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Or != null) for (var i = 0; i < Or.Length; i++) { if (Or[i] != null) yield return ($"$or[{i}]", Or[i]); }
 			if (And != null) for (var i = 0; i < And.Length; i++) { if (And[i] != null) yield return ($"$and[{i}]", And[i]); }

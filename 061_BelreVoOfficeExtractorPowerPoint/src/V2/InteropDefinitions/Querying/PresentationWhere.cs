@@ -42,7 +42,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		/// in $or or $and are skipped while keeping their original index, so names such as
 		/// "$and[1]" point back to the input array.
 		/// </summary>
-		IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Source != null) yield return ("source", Source);
 			if (Runtime != null) yield return ("runtime", Runtime);

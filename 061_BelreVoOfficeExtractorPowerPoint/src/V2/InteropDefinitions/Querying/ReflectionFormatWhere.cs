@@ -4,7 +4,6 @@ using System.Runtime.CompilerServices;
 using BelreVo.Containers;
 using BelreVo.OfficeExtractor.PowerPoint.Core.Data;
 using BelreVo.OfficeExtractor.PowerPoint.Core.Schema.Enums;
-using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Application;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Caching;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicates;
@@ -35,7 +34,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		public Dictionary<string, Newtonsoft.Json.Linq.JToken> UnknownProperties { get; set; }
 
 		// Interface methods
-		IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			// Child names carry the JSON key and array position, such as "$or[1]", so a report on
 			// a child node can point back to where it sits in the query. Null array entries are

@@ -4,7 +4,6 @@ using System.Runtime.CompilerServices;
 using BelreVo.Containers;
 using BelreVo.OfficeExtractor.PowerPoint.Core.Data;
 using BelreVo.OfficeExtractor.PowerPoint.Core.Schema.Enums;
-using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Application;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Caching;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicates;
@@ -32,7 +31,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		public Dictionary<string, Newtonsoft.Json.Linq.JToken> UnknownProperties { get; set; }
 
 		// Interface methods
-		IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			// Font is reported as a child so it takes part in tree walks, while LanguageID is a
 			// predicate leaf and is not reported.

@@ -37,7 +37,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// point to the failing node. Null entries are skipped but keep their original index in the
         /// name.
         /// </summary>
-        IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Or is not null)
             {

@@ -45,7 +45,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// The fore colour is yielded first, then $or, $and and $not, so the order of reported
         /// paths follows this sequence.
         /// </summary>
-        IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (ForeColor is not null)
                 yield return ("foreColor", ForeColor);

@@ -134,7 +134,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Enumerates all children items for this node.
         /// </summary>
         /// <returns>All children.</returns>
-        IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             // Only object-valued sub-queries and logical operands are yielded as children; scalar
             // predicates such as Index or Hidden are leaves and never appear here. The names

@@ -105,7 +105,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// "$not". The index is the clause's position in the original array, so skipped null
         /// entries leave gaps in the numbering rather than shifting later labels.
         /// </summary>
-        System.Collections.Generic.IEnumerable<(string Prefix, IQueryNode Node)> IQueryNode.GetChildren()
+        System.Collections.Generic.IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (this.Or is not null)
             {

@@ -83,7 +83,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Same labelling as the settings filter: indexed "$or[i]" and "$and[i]" paths plus "$not".
         /// Null entries are omitted without renumbering the others.
         /// </summary>
-        System.Collections.Generic.IEnumerable<(string Prefix, IQueryNode Node)> IQueryNode.GetChildren()
+        System.Collections.Generic.IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (this.Or is not null)
             {

@@ -88,7 +88,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// The nested View filter is yielded first under the label "view", ahead of the $or, $and
         /// and $not clauses, so consumers see child paths in that order.
         /// </summary>
-        System.Collections.Generic.IEnumerable<(string Prefix, IQueryNode Node)> IQueryNode.GetChildren()
+        System.Collections.Generic.IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             // The view child is typed as SlideShowViewWhere, so walking below it uses that class's
             // own labels.

@@ -54,7 +54,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Enumerates all children items for this node.
         /// </summary>
         /// <returns>All children.</returns>
-        IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             // Type and Radius are leaves, so only the logical operands are reported as children.
             if (Or is not null)

@@ -66,7 +66,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Enumerates all children items for this node.
         /// </summary>
         /// <returns>All children.</returns>
-        IEnumerable<(string Name, IQueryNode Node)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             // Every object-valued member is reported with its camelCase JSON key, so a walker can
             // build paths such as "fill" or "$and[1]".

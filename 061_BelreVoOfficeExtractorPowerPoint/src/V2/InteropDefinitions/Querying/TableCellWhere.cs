@@ -77,7 +77,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		/// their original array position in the key, so "$or[2]" still names the third entry when
 		/// earlier ones are null.
 		/// </summary>
-		IEnumerable<(string key, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (ParentRow != null)
 			{

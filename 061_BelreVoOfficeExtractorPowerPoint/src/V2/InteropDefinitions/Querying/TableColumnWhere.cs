@@ -71,7 +71,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		/// not walked. Or and And keys keep the original array index even when null entries are
 		/// skipped.
 		/// </summary>
-		IEnumerable<(string key, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (ParentTable != null)
 			{

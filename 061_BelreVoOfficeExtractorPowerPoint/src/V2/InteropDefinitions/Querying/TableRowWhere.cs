@@ -70,7 +70,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
 		/// Yields non-null nested query nodes only, and predicates are excluded. Array keys keep
 		/// their original positions when null entries are skipped.
 		/// </summary>
-		IEnumerable<(string key, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (ParentTable != null)
 			{

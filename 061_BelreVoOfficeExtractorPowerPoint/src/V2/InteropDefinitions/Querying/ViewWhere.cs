@@ -40,7 +40,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Yields nested query nodes along with a path-like key such as "$or[2]". Null entries are
         /// skipped, but each index still reflects its position in the original array.
         /// </summary>
-        IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if(this.ActiveSlide != null)
             {

@@ -48,7 +48,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
         /// Enumerates the nested query nodes with their path keys. Null array entries are skipped
         /// without renumbering, so "$and[1]" always means index 1 of the JSON array.
         /// </summary>
-        IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if(this.View != null)
             {

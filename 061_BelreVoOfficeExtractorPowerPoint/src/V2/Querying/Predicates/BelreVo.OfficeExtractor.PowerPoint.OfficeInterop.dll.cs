@@ -1046,7 +1046,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
     /// Interoperability definition for <see cref="Design"/>.
     /// </summary>
     [ExcludeFromCodeCoverage]
-    [InteropDefinition(entityType: typeof(Schema.Design), queryType: typeof(DesignsQuery))]
+    [InteropDefinition(schemaType: typeof(Schema.Design), queryType: typeof(DesignsQuery))]
     public static class DesignDefinition
     {
         /// <summary>
@@ -1086,7 +1086,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
     /// Interoperability definition for <see cref="CustomLayout"/>.
     /// </summary>
     [ExcludeFromCodeCoverage]
-    [InteropDefinition(entityType: typeof(Schema.CustomLayout), queryType: typeof(CustomLayoutsQuery))]
+    [InteropDefinition(schemaType: typeof(Schema.CustomLayout), queryType: typeof(CustomLayoutsQuery))]
     public static class CustomLayoutDefinition
     {
         /// <summary>
@@ -1233,7 +1233,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.InteropDefinitions
     /// Interoperability definition for <see cref="Master"/>.
     /// </summary>
     [ExcludeFromCodeCoverage]
-    [InteropDefinition(entityType: typeof(Schema.Master), queryType: typeof(MasterQuery))]
+    [InteropDefinition(schemaType: typeof(Schema.Master), queryType: typeof(MasterQuery))]
     public static class MasterDefinition
     {
         /// <summary>

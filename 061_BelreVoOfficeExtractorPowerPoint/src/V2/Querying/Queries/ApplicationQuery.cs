@@ -30,7 +30,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Children are yielded in declaration order, with "$where" last, and each carries its JSON
 		/// name. A null member is skipped, so with nothing set the sequence is empty.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (ActivePresentation != null) yield return ("activePresentation", ActivePresentation);
 			if (Presentations != null) yield return ("presentations", Presentations);

@@ -26,7 +26,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		[JsonExtensionData]
 		public Dictionary<string, JToken> UnknownProperties { get; set; }
 
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			// Begin comes before end, then the filter. A missing connected-shape request is
 			// skipped.

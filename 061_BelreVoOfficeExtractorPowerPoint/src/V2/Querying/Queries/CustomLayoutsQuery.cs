@@ -81,7 +81,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
         /// Only object-valued branches become children; the boolean flags are read directly from
         /// this node.
         /// </summary>
-        IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+        IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
         {
             if (Background != null)
             {

@@ -36,7 +36,7 @@ public class DesignsQuery : IQueryNode
     /// Only nested query nodes are yielded; plain flags such as Name are not children, and null
     /// branches are skipped.
     /// </summary>
-    IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (SlideMaster != null)
         {

@@ -24,7 +24,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Lists only the filter, since this node has no nested child requests. With no filter set
 		/// it yields nothing.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Where != null) yield return ("$where", Where);
 		}

@@ -25,7 +25,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// <summary>
 		/// Only the filter can be a child here. A reference has no deeper request to nest.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Where != null) yield return ("$where", Where);
 		}

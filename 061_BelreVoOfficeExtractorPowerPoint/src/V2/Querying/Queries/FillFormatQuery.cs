@@ -46,7 +46,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Children come in a fixed order: foreColor, backColor, gradientStops, then "$where". Any
 		/// of them may be missing.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (ForeColor != null)
 			{

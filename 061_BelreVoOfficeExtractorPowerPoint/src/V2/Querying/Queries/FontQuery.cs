@@ -45,7 +45,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Child names are camel-cased JSON keys and must stay in step with the serializer's
 		/// naming, or traversal paths will not match the request.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Fill != null)
 			{

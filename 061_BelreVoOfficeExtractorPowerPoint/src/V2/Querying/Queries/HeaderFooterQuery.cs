@@ -24,7 +24,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// <summary>
 		/// Yields the filter alone when present and otherwise nothing.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if(Where != null)
 			{

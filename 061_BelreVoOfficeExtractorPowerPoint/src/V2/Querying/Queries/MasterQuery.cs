@@ -56,7 +56,7 @@ public class MasterQuery : IQueryNode
     /// Children come out in the order declared here, with $where always last; unset branches are
     /// skipped entirely.
     /// </summary>
-    IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (TextStyles != null)
         {

@@ -110,7 +110,7 @@ public class ParagraphFormatQuery : IQueryNode
     /// <summary>
     /// Of all the format flags, BulletFormat is the only nested child apart from the filter.
     /// </summary>
-    IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (BulletFormat != null)
         {

@@ -86,7 +86,7 @@ public class ParagraphsQuery : IQueryNode
     /// Walk order is paragraph format, default run format, runs, parent text frame, then the
     /// filter.
     /// </summary>
-    IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (ParagraphFormat != null)
         {

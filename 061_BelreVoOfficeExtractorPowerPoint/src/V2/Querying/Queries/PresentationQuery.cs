@@ -91,7 +91,7 @@ public class PresentationQuery : IQueryNode
     /// Order of the yielded children follows the property order above; a new query branch needs
     /// adding here too, or it is skipped when the children are walked.
     /// </summary>
-    IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (Source != null)
         {

@@ -61,7 +61,7 @@ public class PresentationRuntimeQuery : IQueryNode
     /// Windows, application and slide show window are the only nested nodes; the boolean flags are
     /// not children.
     /// </summary>
-    IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (Application != null)
         {

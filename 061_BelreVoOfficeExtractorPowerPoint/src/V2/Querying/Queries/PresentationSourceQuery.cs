@@ -30,7 +30,7 @@ public class PresentationSourceQuery : IQueryNode
     /// <summary>
     /// This node has no data children, so the filter is all it ever yields.
     /// </summary>
-    IEnumerable<(string Key, IQueryNode Child)> IQueryNode.GetChildren()
+    IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
     {
         if (Where != null)
         {

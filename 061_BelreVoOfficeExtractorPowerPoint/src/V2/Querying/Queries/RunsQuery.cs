@@ -43,7 +43,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Yields only the nested requests that are present, in declaration order and with "$where"
 		/// last, each under its JSON name. An empty sequence means a leaf request.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (RunFormat != null)
 			{

@@ -32,7 +32,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// <summary>
 		/// Yields foreColor and then "$where", skipping whichever is null.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (ForeColor != null)
 			{

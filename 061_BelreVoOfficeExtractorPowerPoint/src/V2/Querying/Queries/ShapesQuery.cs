@@ -141,7 +141,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// needs its own line, with the camel-case JSON name as the tuple name. Order follows
 		/// declaration, and the filter comes last.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Table != null) yield return ("table", Table);
 			if (TextFrame != null) yield return ("textFrame", TextFrame);

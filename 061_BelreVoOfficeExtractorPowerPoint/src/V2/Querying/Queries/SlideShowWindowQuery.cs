@@ -41,7 +41,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// <summary>
 		/// Yields the nested show view and then the filter, skipping whichever one is null.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (View != null) yield return ("view", View);
 			if (Where != null) yield return ("$where", Where);

@@ -66,7 +66,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Only the typed members appear as children; bool? flags never do. A child left out of
 		/// this list is silently ignored. The filter is yielded last.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Design != null) yield return ("design", Design);
 			if (CustomLayout != null) yield return ("customLayout", CustomLayout);

@@ -32,7 +32,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// <summary>
 		/// Yields each format request that is set, in declaration order, and then the filter.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Fill != null) yield return ("fill", Fill);
 			if (Picture != null) yield return ("picture", Picture);

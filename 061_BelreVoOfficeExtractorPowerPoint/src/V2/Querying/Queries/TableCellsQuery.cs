@@ -39,7 +39,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Children come out in declaration order under their JSON names, and a null member is
 		/// skipped.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Shape != null) yield return ("shape", Shape);
 			if (Borders != null) yield return ("borders", Borders);

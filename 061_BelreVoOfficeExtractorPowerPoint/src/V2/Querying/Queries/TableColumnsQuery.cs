@@ -35,7 +35,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// <summary>
 		/// Lists cells, the parent table and the filter, each only when it is set.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Cells != null) yield return ("cells", Cells);
 			if (ParentTable != null) yield return ("parentTable", ParentTable);

@@ -57,7 +57,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Each typed member needs a line here to be processed. The names are the JSON keys, and
 		/// "$where" comes last.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Background != null) yield return ("background", Background);
 			if (Style != null) yield return ("style", Style);

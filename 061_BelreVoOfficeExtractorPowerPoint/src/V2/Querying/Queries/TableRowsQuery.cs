@@ -34,7 +34,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// <summary>
 		/// Lists cells, the parent table and the filter, skipping any that are null.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (Cells != null) yield return ("cells", Cells);
 			if (ParentTable != null) yield return ("parentTable", ParentTable);

@@ -48,7 +48,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// Children keep declaration order under their camel-case JSON names. If a nested request
 		/// is not listed here, it is dropped without error. The filter is yielded last.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (TextFrameFormat != null) yield return ("textFrameFormat", TextFrameFormat);
 			if (DefaultParagraphFormat != null) yield return ("defaultParagraphFormat", DefaultParagraphFormat);

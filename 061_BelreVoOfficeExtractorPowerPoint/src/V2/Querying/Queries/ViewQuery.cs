@@ -32,7 +32,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// <summary>
 		/// The active slide is yielded before the filter. If both are null, nothing is returned.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (ActiveSlide != null) yield return ("activeSlide", ActiveSlide);
 			if (Where != null) yield return ("$where", Where);

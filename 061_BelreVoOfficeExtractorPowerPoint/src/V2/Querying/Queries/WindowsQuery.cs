@@ -45,7 +45,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries
 		/// The names must match the JSON keys, "view" and "$where", so that children line up with
 		/// the incoming request. Null members are left out.
 		/// </summary>
-		IEnumerable<(string name, IQueryNode node)> IQueryNode.GetChildren()
+		IEnumerable<(string, IQueryNode)> IQueryNode.GetChildren()
 		{
 			if (View != null) yield return ("view", View);
 			if (Where != null) yield return ("$where", Where);

@@ -1,0 +1,18 @@
+// Stands in for Office: the crop of a picture. The stand-in holds no pictures, so nothing implements it.
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Office.Core
+{
+    [ComImport, Guid("000C03D4-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    public interface Crop
+    {
+        float PictureHeight { get; set; }
+        float PictureWidth { get; set; }
+        float PictureOffsetX { get; set; }
+        float PictureOffsetY { get; set; }
+        float ShapeHeight { get; set; }
+        float ShapeWidth { get; set; }
+        float ShapeLeft { get; set; }
+        float ShapeTop { get; set; }
+    }
+}

@@ -1,0 +1,20 @@
+// Stands in for Office: a stop of a gradient fill, and the class behind it.
+using System.Runtime.InteropServices;
+
+namespace Microsoft.Office.Core
+{
+    [ComImport, Guid("000C03BF-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    public interface GradientStop : _IMsoDispObj
+    {
+        ColorFormat Color { get; }
+        float Position { get; set; }
+        float Transparency { get; set; }
+    }
+
+    public class GradientStopClass : GradientStop
+    {
+        public ColorFormat Color { get; } = new ColorFormatClass();
+        public float Position { get; set; }
+        public float Transparency { get; set; }
+    }
+}
