@@ -29,12 +29,44 @@ namespace Microsoft.Office.Core
             Value = value;
         }
 
+        private object _value;
+
         public string Name { get; set; }
-        public object Value { get; set; }
+
+        /// <summary>Office stores a property's value as its type: setting converts the value as Office does.</summary>
+        public object Value
+        {
+            get => _value;
+            set => _value = Convert(value, Type);
+        }
+
         public MsoDocProperties Type { get; set; }
         public bool LinkToContent => false;
         public string LinkSource => "";
 
         public void Delete() => _owner.List.Remove(this);
+
+        private static object Convert(object value, MsoDocProperties type)
+        {
+            if (value == null)
+            {
+                return null;
+            }
+
+            var culture = System.Globalization.CultureInfo.InvariantCulture;
+            switch (type)
+            {
+                case MsoDocProperties.msoPropertyTypeNumber:
+                    return System.Convert.ToInt32(value, culture);
+                case MsoDocProperties.msoPropertyTypeBoolean:
+                    return System.Convert.ToBoolean(value, culture);
+                case MsoDocProperties.msoPropertyTypeDate:
+                    return System.Convert.ToDateTime(value, culture);
+                case MsoDocProperties.msoPropertyTypeFloat:
+                    return System.Convert.ToDouble(value, culture);
+                default:
+                    return System.Convert.ToString(value, culture);
+            }
+        }
     }
 }

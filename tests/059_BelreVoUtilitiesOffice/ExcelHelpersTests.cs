@@ -1,0 +1,102 @@
+using System.Linq;
+using BelreVo.Utilities.Office.Excel;
+using Microsoft.Office.Interop.Excel;
+using Xunit;
+
+namespace BelreVo.Utilities.Office.Tests
+{
+    public class ExcelHelpersTests
+    {
+        private static ExcelApplication NewExcel()
+        {
+            var app = new ApplicationClass();
+            app.Workbooks.Add();
+            return new ExcelApplication(app);
+        }
+
+        [Fact]
+        public void ExcelApplication_SelectsRangesByAddressAndReportsTheActiveCell()
+        {
+            Sta.Run(() =>
+            {
+                var excel = NewExcel();
+                excel.GetRange("B2").Value = 5;
+
+                excel.SelectRangeByAddress("Sheet1!B2:C3");
+
+                var selection = (Range)excel.Selection;
+                Assert.Equal("$B$2:$C$3", selection.Address[true, true]);
+                Assert.Equal(5.0, (double)excel.ActiveCell.Value);
+                Assert.Contains("B$2", excel.ActiveCellFullAddress(true, false));
+                Assert.False(excel.IsSelectedAllCells);
+            });
+        }
+
+        [Fact]
+        public void StateSaverAndSwitches_PutTheApplicationBackAsTheyFoundIt()
+        {
+            Sta.Run(() =>
+            {
+                var excel = NewExcel();
+                excel.Calculation = XlCalculation.xlCalculationManual;
+                var saver = new ExcelStateSaver(excel);
+
+                using (new ExcelDisableUpdatingAndAlerts(excel))
+                {
+                    Assert.False(excel.ScreenUpdating);
+                    Assert.False(excel.DisplayAlerts);
+                    excel.Calculation = XlCalculation.xlCalculationAutomatic;
+                }
+
+                Assert.True(excel.ScreenUpdating);
+                Assert.True(excel.DisplayAlerts);
+                saver.RestoreSavedState(excel);
+                Assert.Equal(XlCalculation.xlCalculationManual, excel.Calculation);
+            });
+        }
+
+        private enum Mode : short
+        {
+            Off = 0,
+            On = 1
+        }
+
+        [Fact]
+        public void WorkbookProperty_KeepsAnEnumInTheWorkbookAndFallsBackToItsDefault()
+        {
+            Sta.Run(() =>
+            {
+                var excel = NewExcel();
+                var property = new WorkbookEnumProperty.WorkbookProperty<Mode>("BelreVoMode", Mode.Off);
+
+                Assert.Equal(Mode.Off, property.Get(excel));
+                property.Set(Mode.On, excel);
+                Assert.Equal(Mode.On, property.Get(excel));
+            });
+        }
+
+        [Fact]
+        public void ExcelFormula_SplitsFunctionsArgumentsOperatorsAndOperands()
+        {
+            var tokens = new ExcelFormula("=SUM(A1:B2, -3) & \"x\"").ToList();
+
+            Assert.Equal(new[] { "SUM", "A1:B2", ",", "-", "3", "", "&", "x" },
+                         tokens.Where(t => t.Type != ExcelFormulaTokenType.Whitespace).Select(t => t.Value));
+            var range = tokens.Single(t => t.Value == "A1:B2");
+            Assert.Equal(ExcelFormulaTokenSubtype.Range, range.Subtype);
+            Assert.Equal(1, range.Level);
+            Assert.Equal(ExcelFormulaTokenType.OperatorPrefix, tokens.Single(t => t.Value == "-").Type);
+            Assert.Equal(ExcelFormulaTokenSubtype.Concatenation, tokens.Single(t => t.Value == "&").Subtype);
+            Assert.Equal(ExcelFormulaTokenSubtype.Text, tokens.Last().Subtype);
+        }
+
+        [Fact]
+        public void ExcelFormula_TakesTextThatIsNoFormulaAsOneOperand()
+        {
+            var tokens = new ExcelFormula("plain text").ToList();
+
+            Assert.Single(tokens);
+            Assert.Equal(ExcelFormulaTokenSubtype.Text, tokens[0].Subtype);
+        }
+    }
+}
