@@ -116,12 +116,12 @@ namespace BelreVo.Platform.ApplicationInterface
             WithErrorLogging(() => {
                 switch (prop)
                 {
-                case ComponentProperties_t.ToolbarVisibleProperty:
-                case ComponentProperties_t.ScrollVisibleProperty:
+                case ComponentProperties_t.TOOLBAR_VISIBILITY:
+                case ComponentProperties_t.SCROLLBAR_VISIBILITY:
                     // Both visibility properties carry a bool; a value of another type throws
                     // InvalidCastException, which is logged and rethrown.
                     var toolbarVisibileProperty = (bool) val;
-                    if (prop == ComponentProperties_t.ScrollVisibleProperty)
+                    if (prop == ComponentProperties_t.SCROLLBAR_VISIBILITY)
                     {
                         m_managedObject.Set("ScrollbarVisible",toolbarVisibileProperty );
                     }
@@ -131,54 +131,54 @@ namespace BelreVo.Platform.ApplicationInterface
                     }
                     break;
 
-                case ComponentProperties_t.TitleProperty:
+                case ComponentProperties_t.TITLEBAR_NAME:
                     // A non-string title is ignored silently rather than throwing.
                     if (val is string)
                         m_managedObject.Set("Title", (string)val);
                     break;
 
-                case ComponentProperties_t.HomeExchangeProperty:
+                case ComponentProperties_t.HOME_EXCHANGE:
                     m_managedObject.HostApplicationSettings.HomeExchange = (string)val;
                     break;
 
-                case ComponentProperties_t.IsCurrencyBritishUnit:
+                case ComponentProperties_t.BRITISH_CURRENCY_USE_PENCE:
                     var isCurrencyBriitishUnit =(bool)val ;
                     // true means prices are quoted in pence, false in pounds.
                     m_managedObject.HostApplicationSettings.BritishCurrencyUnit =
-                        isCurrencyBriitishUnit ? BritishCurrencyUnit.Pence : BritishCurrencyUnit.Pound;
+                        isCurrencyBriitishUnit ? BritishCurrencyUnit.Pence : BritishCurrencyUnit.Pounds;
                     break;
 
-                case ComponentProperties_t.TimeZoneProperty:
+                case ComponentProperties_t.TIME_ZONE:
                     m_managedObject.HostApplicationSettings.SetTimeZoneFromId((string)val);
                     break;
 
-                case ComponentProperties_t.IsUsingHomeTimeZone:
+                case ComponentProperties_t.USE_LOCAL_TIME_ZONE:
                     var isUsingHomeTimeZone = (bool) val;
                     m_managedObject.HostApplicationSettings.UsingLocalTimeZone = isUsingHomeTimeZone;
                     break;
 
-                case ComponentProperties_t.IsUsingExchangeTime:
+                case ComponentProperties_t.USE_EXCHANGE_TIME:
                     var isUsingExchangeTime = (bool) val;
                     m_managedObject.HostApplicationSettings.UsingExchangeTime = isUsingExchangeTime;
                     break;
 
-                case ComponentProperties_t.PositiveColorProperty:
-                case ComponentProperties_t.NegativeColorProperty:
-                case ComponentProperties_t.FlashUptickColorProperty:
-                case ComponentProperties_t.FlashDowntickColorProperty:
+                case ComponentProperties_t.UP_COLOR:
+                case ComponentProperties_t.DOWN_COLOR:
+                case ComponentProperties_t.FLASH_UPTICK_COLOR:
+                case ComponentProperties_t.FLASH_DOWNTICK_COLOR:
                     // Colour arrives as a Win32 colour int and is converted by the settings
                     // object.
                     int color = (int)val;
                     HostApplicationSettings.ColorProperty colorProperty;
                     switch (prop)
                     {
-                        case ComponentProperties_t.PositiveColorProperty:
+                        case ComponentProperties_t.UP_COLOR:
                             colorProperty = HostApplicationSettings.ColorProperty.Up;
                             break;
-                        case ComponentProperties_t.NegativeColorProperty:
+                        case ComponentProperties_t.DOWN_COLOR:
                             colorProperty = HostApplicationSettings.ColorProperty.Down;
                             break;
-                        case ComponentProperties_t.FlashUptickColorProperty:
+                        case ComponentProperties_t.FLASH_UPTICK_COLOR:
                             colorProperty = HostApplicationSettings.ColorProperty.FlashUptick;
                             break;
                         // Only the flash-downtick case reaches this default, given the outer case
@@ -190,7 +190,7 @@ namespace BelreVo.Platform.ApplicationInterface
                     m_managedObject.HostApplicationSettings.SetColorPropertyFromWin32(colorProperty, color);
                     break;
 
-                case ComponentProperties_t.AppWindow:
+                case ComponentProperties_t.MAIN_FRAME_HANDLE:
                     // Handle comes as a 32-bit int; it is kept only if it still names a live
                     // window, otherwise the previous value stays.
                     int appHwndInt = (int)val;
@@ -201,7 +201,7 @@ namespace BelreVo.Platform.ApplicationInterface
                     }
                     break;
 
-                case ComponentProperties_t.GenesisWindow:
+                case ComponentProperties_t.PLUGINAPP_FRAME_HANDLE:
                     int pluginAppHwndInt = (int)val;
                     var pluginWindowHwnd = new IntPtr(pluginAppHwndInt);
                     if (User32.IsWindow(pluginWindowHwnd))
@@ -214,12 +214,12 @@ namespace BelreVo.Platform.ApplicationInterface
                     m_managedObject.PluginAppHwnd = IntPtr.Zero;
                     break;
 
-                case ComponentProperties_t.TypeAheadStatusInfoProperty:
+                case ComponentProperties_t.TA_PRIMARY_IDENTIFIERS_ONLY:
                     var v = (bool) val;
                     m_managedObject.HostApplicationSettings.TypeAheadPrimaryOnly = v;
                     break;
 
-                case ComponentProperties_t.DateFormatInfo:
+                case ComponentProperties_t.DATE_FORMAT:
                     var dateFormatDictionary = new ArgsMap((IArgsMap) val);
                     // All five keys must exist in the map; a missing one throws
                     // KeyNotFoundException.
@@ -231,21 +231,21 @@ namespace BelreVo.Platform.ApplicationInterface
                                                                                 (string) dateFormatDictionary["DotNetFormatString"]);
                     break;
 
-                case ComponentProperties_t.IsLockedForLayout:
+                case ComponentProperties_t.LOCKED_STATE:
                     var isLocked =(bool) val;
                     m_managedObject.IsLocked = isLocked;
                     break;
 
-                case ComponentProperties_t.NavigationMatchAllOrForAppOnly:
+                case ComponentProperties_t.NAVIGATION_MATCH_ALL:
                     m_managedObject.Set("ShouldNavigationMatchAllProperties", (bool) val);
                     break;
-                case ComponentProperties_t.NaviagationEnabled:
+                case ComponentProperties_t.NAVIGATION_ENABLED:
                     m_managedObject.Set("IsNavigationEnabled", (bool) val);
                     break;
-                case ComponentProperties_t.BroadcastMode:
+                case ComponentProperties_t.BROADCAST_MODE:
                     m_managedObject.Set("BroadcastMode", MapBroadcastMode((ComponentBroadcastMode_t) val));
                     break;
-                case ComponentProperties_t.BroadcastChannels:
+                case ComponentProperties_t.ACTIVE_CHANNELS:
                     var broadcastChannelArgsMap = new ArgsMap((IArgsMap) val);
 
                     var selectedBroadcastChannels = broadcastChannelArgsMap["Channels"] as Array;
@@ -254,10 +254,10 @@ namespace BelreVo.Platform.ApplicationInterface
                     // selection is cleared rather than left alone.
                     m_managedObject.Set("SelectedBroadcastChannels", selectedBroadcastChannels != null? selectedBroadcastChannels.Cast<string>() : new List<string>());
                     break;
-                case ComponentProperties_t.IsChannelAuditTurnedOn:
+                case ComponentProperties_t.CHANNEL_AUDIT:
                     m_managedObject.Set("IsChannelAuditTurnedOn",(bool) val);
                     break;
-                case ComponentProperties_t.Shortcuts:
+                case ComponentProperties_t.SHORTCUTS:
                     // Malformed XML throws XmlException; a document whose root is not Shortcuts
                     // leaves the shortcuts unchanged.
                     XDocument document = XDocument.Parse((string)val);
@@ -268,13 +268,13 @@ namespace BelreVo.Platform.ApplicationInterface
                         m_managedObject.Set("Shortcuts", shortcutsElement.Elements("Shortcut").Where(IsValidShortcut).Select(ConvertToShortcut).ToList());
                     }
                     break;
-                case ComponentProperties_t.PortfolioBroadcastMode:
+                case ComponentProperties_t.PORTFOLIO_BROADCAST_MODE:
                     m_managedObject.Set("PortfolioBroadcastMode", MapBroadcastMode((ComponentBroadcastMode_t) val));
                     break;
 
-                case ComponentProperties_t.DefaultFontSize:
-                case ComponentProperties_t.DefaultFontType:
-                case ComponentProperties_t.IsAppLauncher:
+                case ComponentProperties_t.HEIGHT:
+                case ComponentProperties_t.WIDTH:
+                case ComponentProperties_t.BROADCAST_MENU_ITEMS:
                     // Accepted and deliberately ignored; values not listed in the switch also fall
                     // through with no effect.
                     break;
@@ -318,21 +318,21 @@ namespace BelreVo.Platform.ApplicationInterface
         }
 
         [MethodImpl(MethodImplOptions.PreserveSig)]
-        public int Zoom(Interop.ZoomAction_t action)
+        public int Zoom(ZoomAction_t action)
         {
             try
             {
                 switch (action)
                 {
-                    case Interop.ZoomAction_t.ZoomIn:
+                    case ZoomAction_t.ZA_ZOOMIN:
                         WithErrorLogging(() => { m_managedObject.ZoomIn(); }, "Exception occured when attempting to zoom in");                        
                         return ManagedHResult.S_OK;
 
-                    case Interop.ZoomAction_t.ZoomOut:
+                    case ZoomAction_t.ZA_ZOOMOUT:
                         WithErrorLogging(() => { m_managedObject.ZoomOut(); }, "Exception occured when attempting to zoom out");
                         return ManagedHResult.S_OK;
 
-                    case Interop.ZoomAction_t.ZoomReset:
+                    case ZoomAction_t.ZA_ZOOMRESET:
                         WithErrorLogging(() => { m_managedObject.ZoomReset(); }, "Exception occured when attempting to reset zoom");
                         return ManagedHResult.S_OK;
 
@@ -402,15 +402,15 @@ namespace BelreVo.Platform.ApplicationInterface
 
         #region Helper Methods
 
-        private BroadcastMode MapBroadcastMode(Interop.ComponentBroadcastMode_t broadcastMode)
+        private BroadcastMode MapBroadcastMode(ComponentBroadcastMode_t broadcastMode)
         {
             switch (broadcastMode)
             {
-                case ComponentBroadcastMode_t.ComponentBroadcastMode_Receive:
+                case ComponentBroadcastMode_t.RECV:
                     return BroadcastMode.Receive;
-                case ComponentBroadcastMode_t.ComponentBroadcastMode_Send:
+                case ComponentBroadcastMode_t.SEND:
                     return BroadcastMode.Send;
-                case ComponentBroadcastMode_t.ComponentBroadcastMode_SendAndReceive:
+                case ComponentBroadcastMode_t.SEND_AND_RECV:
                     return BroadcastMode.SendAndReceive;
                 // Any unknown host mode maps to Off.
                 default:

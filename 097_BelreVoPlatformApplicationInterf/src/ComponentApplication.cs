@@ -729,7 +729,7 @@ namespace BelreVo.Platform.ApplicationInterface
             return default(T);
         }
 
-        internal void Set<T>(string name, T value, bool notifyHost)
+        internal void Set<T>(string name, T value, bool notifyHost = false)
         {
             // An unchanged value raises no events and no host notification.
             var old = Get<T>(name);

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
 using BelreVo.Interop.MelsaTor;
-using BelreVo.Platform.Xml.Serialization;
 using BelreVo.Platform.Xml;
 
 namespace BelreVo.Platform.ApplicationInterface
