@@ -3,7 +3,8 @@
 // the serial parameters name the file more closely: P with "section=X" reads P/X. Every answer needs
 // a signed-in user (401 otherwise); the user administration service (ALVATECAdmin) answers the
 // signed-in user's entry of ALVATECAdmin/users.json, under the key USER-SERIAL. The market data
-// services (DFSnapshot, TickHistory, TS) compute their answers from trades (MarketDataServices).
+// services (DFSnapshot, TickHistory, TS) compute their answers from trades (MarketDataServices), the
+// economic-analysis service converts formulas (EconomicAnalysisService).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -49,6 +50,16 @@ namespace BelreVo.Interop.DataService
 
             if (request.ServiceName == "ALVATECAdmin" || request.ServiceName == "FDSAdmin")
                 return UserAdministration();
+
+            if (request.ServiceName == EconomicAnalysisService.ServiceName)
+            {
+                string body, error;
+                var status = EconomicAnalysisService.Answer(request.Path, request.Data, out body, out error);
+                var response = new Response(status, status == 200 ? "OK" : "Refused", body);
+                if (error != null)
+                    response.Headers["ICS_ERROR"] = error;
+                return response;
+            }
 
             string answer;
             if (MarketDataServices.TryAnswer(DataDirectory, request.ServiceName, request.Path, request.Parameters, out answer))
@@ -143,13 +154,16 @@ namespace BelreVo.Interop.DataService
                 DataAsString = data;
             }
 
+            public readonly Dictionary<string, string> Headers = new Dictionary<string, string>();
+
             public int StatusCode { get; }
             public string StatusText { get; }
             public string DataAsString { get; }
 
             public string GetHeaderValue(string name)
             {
-                return null;
+                string value;
+                return Headers.TryGetValue(name, out value) ? value : null;
             }
 
             public bool RequestSucceeded()
