@@ -1,7 +1,8 @@
 // Stand-in for the maker's FQL formula server. Each ticker has a file stubs/data/fql/TICKER.csv
 // whose first column is DATE (yyyyMMdd) and whose other columns are the formula names it serves.
 // A formula NAME(start, end, frequency) returns that column between the two dates, one value per
-// period of the frequency (D, W, M, Q, Y: the last row of each period); NAME() returns the latest
+// period of the frequency (D, W, M, Q, Y: the last row of each period; the calendar and fiscal
+// quarters and years CQ, FQ, CY, FY are the calendar ones); NAME() returns the latest
 // value. Items of a ticker that have no history (its name, its exchange's offset from GMT in
 // milliseconds) are the columns of stubs/data/fql/identifiers.csv, one row per ticker, and NAME()
 // returns them. DATE_YYYYMMDD(start, end, frequency) returns the dates of those rows. Dates are yyyyMMdd,
@@ -159,8 +160,12 @@ namespace BelreVo.Interop.FQLDLL
             {
                 case "W": period = d => (int)(d - new DateTime(1900, 1, 1)).TotalDays / 7; break;
                 case "M": period = d => d.Year * 12 + d.Month; break;
-                case "Q": period = d => d.Year * 4 + (d.Month - 1) / 3; break;
-                case "Y": period = d => d.Year; break;
+                case "Q":
+                case "CQ":
+                case "FQ": period = d => d.Year * 4 + (d.Month - 1) / 3; break;
+                case "Y":
+                case "CY":
+                case "FY": period = d => d.Year; break;
                 default: return rows;
             }
             return rows.GroupBy(r => period(r.Date)).Select(g => g.Last()).ToList();

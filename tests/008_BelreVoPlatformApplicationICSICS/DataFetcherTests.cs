@@ -14,6 +14,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Tests
     /// stand-in formula and charting services. The real-time fetcher runs its timer on a WPF
     /// dispatcher, which Mono does not run, so the fetcher's own no-op real-time fetcher stands in.
     /// </summary>
+    [Collection("Sign-in")]
     public class DataFetcherTests : IDisposable
     {
         private readonly DataFetcher _fetcher;
@@ -155,6 +156,33 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Tests
 
             Assert.Equal(new[] { "ACME-US" }, timeSales.TimeSalesLastRequest.Keys.Select(k => k.Ticker));
             Assert.Equal(2 * sessionsOfOneExecute, sessions.SessionCount);
+        }
+
+        [Fact]
+        public void EmptyMinuteBinsAreFilledByTheRuleOfEachField()
+        {
+            var fields = new HashSet<IntradayFieldInfo>
+            {
+                new IntradayFieldInfo("LAST_1", "LAST_1", BinStrategy.Last),
+                new IntradayFieldInfo("LAST_DATE_TIME_1", "LAST_DATE_TIME_1", BinStrategy.Last),
+                new IntradayFieldInfo("HIGH_1", "HIGH_1", BinStrategy.Max),
+                new IntradayFieldInfo("LAST_VOL_1", "LAST_VOL_1", BinStrategy.Accumulative)
+            };
+            var request = new IntradayRequest("ACME-US", null, fields,
+                IntradayDateTime.FromDateTime(2023, 12, 29, 14, 30, 0), IntradayDateTime.FromDateTime(2023, 12, 29, 14, 40, 0),
+                new IntradayFrequency(IntradayFrequencyUnit.Minute, 1), true);
+            var group = new DataRequestGroup();
+            group.AddRequest(request);
+
+            _fetcher.Execute(group);
+
+            // Trades at 9:30:31 and 9:35:16 exchange time: the four minutes between them are
+            // empty bins, carried forward for the last and the highest price, NA for the volume.
+            var response = group.GetResult(request);
+            Assert.Equal(new[] { 30, 31, 32, 33, 34, 35 }, response.GetResult("LAST_DATE_TIME_1").Select(d => d.ValueAs<DateTime>().Minute));
+            Assert.Equal(new[] { 106.04, 106.04, 106.04, 106.04, 106.04, 106.08 }, response.GetResult("LAST_1").Select(d => d.ValueAs<double>()));
+            Assert.Equal(new[] { 106.04, 106.04, 106.04, 106.04, 106.04, 106.08 }, response.GetResult("HIGH_1").Select(d => d.ValueAs<double>()));
+            Assert.Equal(new double[] { 800, NA.Val, NA.Val, NA.Val, NA.Val, 3200 }, response.GetResult("LAST_VOL_1").Select(d => d.ValueAs<double>()));
         }
     }
 }

@@ -11,6 +11,7 @@ using Xunit;
 
 namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Tests
 {
+    [Collection("Sign-in")]
     public class SnapshotTests : IDisposable
     {
         public SnapshotTests()
@@ -56,6 +57,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Tests
     /// Subscriptions stream every tick up to the process's full-subscription limit and binned
     /// updates beyond it; the feed below records the option of each subscription.
     /// </summary>
+    [Collection("Sign-in")]
     public class FullSubscriptionTests : IDisposable
     {
         private class RecordingFeed : IFdfWrapper

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Xml;
 
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDorUnicode;
 
 namespace BelreVo.Platform.Application.ICS.General
 {
@@ -27,7 +27,7 @@ namespace BelreVo.Platform.Application.ICS.General
 
         private Dictionary<int, XmlNode> _leaves = new Dictionary<int, XmlNode>();
         private HashSet<int> _leavesToggleable = new HashSet<int>();
-        private Dictionary<int, Action<ALVATECChartMenuInfo>> _leafActions = new Dictionary<int, Action<ALVATECChartMenuInfo>>();
+        private Dictionary<int, Action<FDSChartMenuInfo>> _leafActions = new Dictionary<int, Action<FDSChartMenuInfo>>();
         private Dictionary<int, string> _leafToSeriesID = new Dictionary<int, string>();
         private Dictionary<int, XmlDocument> _menus = new Dictionary<int, XmlDocument>();
         private Dictionary<int, HashSet<int>> _menuLeaves = new Dictionary<int, HashSet<int>>();
@@ -67,7 +67,7 @@ namespace BelreVo.Platform.Application.ICS.General
         // METHODS
         private void OnUserMenu(object sender, UserMenuEventArgs args)
         {
-            Action<ALVATECChartMenuInfo> userAction;
+            Action<FDSChartMenuInfo> userAction;
             // Only MenuEntry leaves have an action. Clicks on system entries or unknown IDs are
             // ignored here.
             if (_leafActions.TryGetValue(args.MenuID, out userAction))
@@ -78,7 +78,7 @@ namespace BelreVo.Platform.Application.ICS.General
                 if (!_leafToSeriesID.TryGetValue(args.MenuID, out seriesID))
                     seriesID = string.Empty;
                 
-                userAction(new ALVATECChartMenuInfo(args.Plot, seriesID, args.EventArrs));
+                userAction(new FDSChartMenuInfo(args.Plot, seriesID, args.EventArrs));
             }
         }
 
@@ -216,7 +216,7 @@ namespace BelreVo.Platform.Application.ICS.General
                 XmlElement newElement = root.CreateElement("MenuItem");
                 // Ampersands are doubled, so "P&L" is sent as "P&&L". This appears to make the
                 // chart show a literal ampersand.
-                XmlTextNode textNode = root.CreateTextNode(imenuEntry.DisplayText.Replace("&", "&&"));
+                XmlText textNode = root.CreateTextNode(imenuEntry.DisplayText.Replace("&", "&&"));
                 newElement.AppendChild(textNode);
                 newElement.Attributes.Append(attrID);
                 // Checked is present only when the entry is on; an unchecked item has no Checked
@@ -249,7 +249,7 @@ namespace BelreVo.Platform.Application.ICS.General
                 attrChecked.Value = "1";
 
                 XmlElement newElement = root.CreateElement("MenuItem");
-                XmlTextNode textNode = root.CreateTextNode(NormalizeMenuEntryText(imenuEntry.DisplayText));
+                XmlText textNode = root.CreateTextNode(NormalizeMenuEntryText(imenuEntry.DisplayText));
                 newElement.AppendChild(textNode);
                 newElement.Attributes.Append(attrID);
                 if (imenuEntry.ToggleByDefault == IsToggled.On)

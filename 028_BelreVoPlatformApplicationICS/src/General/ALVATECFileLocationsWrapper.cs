@@ -2,7 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 using System.IO;
 
-using BelreVo.Interop.ALVATECSettingsDLL;
+using BelreVo.Interop.FDSSettingsDLL;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 
 namespace BelreVo.Platform.Application.ICS.General
@@ -14,8 +14,8 @@ namespace BelreVo.Platform.Application.ICS.General
     {
         #region Private Members
 
-        private static ALVATECFileLocationsClass _locations;
-        private static ALVATECFileLocationsClass Locations
+        private static FDSFileLocationsClass _locations;
+        private static FDSFileLocationsClass Locations
         {
             get
             {
@@ -24,7 +24,7 @@ namespace BelreVo.Platform.Application.ICS.General
                 {
                     try
                     {
-                        _locations = new ALVATECFileLocationsClass();
+                        _locations = new FDSFileLocationsClass();
                     }
                     catch (COMException e)
                     {

@@ -1,8 +1,6 @@
 using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.Core.Logging;
-using BelreVo.Platform.Application.ICS.Model.Metadata;
 using BelreVo.Platform.Application.ICS.Service;
-using BelreVo.Platform.Application.ICS.Service.Protocol;
 
 namespace BelreVo.Platform.Application.ICS.General
 {
@@ -17,7 +15,7 @@ namespace BelreVo.Platform.Application.ICS.General
         {
             var request = new ReadGlobalCalendarDictRequest();
             var response = ((IServiceProtocolFactory)new IcsServiceTorvozoProtocolFactory(new DefaultLoggingService())).CreateProtocol<ReadGlobalCalendarDictResponse>().Execute(request);
-            if (response.Status != TorvozoStatusCodes.Ok)
+            if (response.Status != IcsServiceStatus.Success)
             {
                 System.Windows.MessageBox.Show("Encountered an error while attempting to fetch the calendar data", "Interactive Charting", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation);
                 return;

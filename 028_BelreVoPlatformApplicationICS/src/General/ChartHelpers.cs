@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using JetBrains.Annotations;
 
 namespace BelreVo.Platform.Application.ICS.General
@@ -13,10 +13,10 @@ namespace BelreVo.Platform.Application.ICS.General
         {
             // This is an exact match against single flag values, so a value that combines a batch
             // flag with any other bit returns false.
-            return (flags == SetFlags.SF_BATCH_PRINT ||
-                    flags == SetFlags.SF_BATCH_OUTPUT ||
-                    flags == SetFlags.SF_BATCH_INCLUDE_FILE ||
-                    flags == SetFlags.SF_BATCH_SKIP_OPEN);
+            return (flags == SetFlags.SET_BATCH_FLAG ||
+                    flags == SetFlags.SET_APPBATCH_FLAG ||
+                    flags == SetFlags.SET_ROOT_BATCH_FLAG ||
+                    flags == SetFlags.SET_PROP_BATCH_FLAG);
         }
 
         /// <summary>

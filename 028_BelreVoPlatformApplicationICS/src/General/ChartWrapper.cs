@@ -13,8 +13,7 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Platform.WelleDor;
 using BelreVo.Platform.WelleDor.Interop;
-using BelreVo.Interop.ZendeNia;
-using BelreVo.Platform.Application.ICS.Data_Fetcher;
+using BelreVo.Interop.WelleDorUnicode;
 using Newtonsoft.Json;
 
 namespace BelreVo.Platform.Application.ICS.General {
@@ -31,8 +30,8 @@ namespace BelreVo.Platform.Application.ICS.General {
 
         #region Fields in Chart Wrapper
 
-        private readonly FDSChartUnicode _chart;
-        private FDSChartMenuManager _chartMenuManager;
+        private readonly WelleDorUnicode _chart;
+        private ALVATECChartMenuManager _chartMenuManager;
         private readonly IStartupTimer _timer;
         private bool _isDisposed;
 
@@ -68,11 +67,11 @@ namespace BelreVo.Platform.Application.ICS.General {
         /// The wrapper subscribes to the chart's raw events here. HandleChartEvents turns them into
         /// the typed events above.
         /// </summary>
-        public ChartWrapper(FDSChartUnicode chart, IStartupTimer timer) {
+        public ChartWrapper(WelleDorUnicode chart, IStartupTimer timer) {
             this._chart = chart;
             this._timer = timer;
 
-            _chartMenuManager = new FDSChartMenuManager(this);
+            _chartMenuManager = new ALVATECChartMenuManager(this);
             this._chart.ChartEvent += OnChartEvent;
         }
         #endregion
@@ -80,15 +79,15 @@ namespace BelreVo.Platform.Application.ICS.General {
         /// <summary>
         /// Uses StartupTimer.None when no timer is supplied.
         /// </summary>
-        public ChartWrapper(FDSChartUnicode chart)
+        public ChartWrapper(WelleDorUnicode chart)
             : this(chart, StartupTimer.None) { }
         #region Methods
 
-        public FDSChartUnicode GetUnderlyingChartObject() {
+        public WelleDorUnicode GetUnderlyingChartObject() {
             return this._chart;
         }
 
-        public FDSChartMenuManager MenuManager {
+        public ALVATECChartMenuManager MenuManager {
             get {
                 return _chartMenuManager;
             }
@@ -206,7 +205,7 @@ namespace BelreVo.Platform.Application.ICS.General {
                     return;
                 }
 
-                if (type.ModeSentToChart == EndOfLineLabelsType.Off) {
+                if (type.ModeSentToChart == EndOfLineLabelsType.None) {
                     ResetQuickLabel(seriesName);
                     return;
                 }
@@ -224,7 +223,7 @@ namespace BelreVo.Platform.Application.ICS.General {
                 // GetLabel is one of the few fds chart calls that can return a value of "", FDEF/chart 
                 // have some issues with refetching the object label (it got fractured when chart moved
                 // into pl code)
-                return this.GetAttribute<string>(attr.ObjectName, GetFlags.None, attr.AttributeName) ?? string.Empty;
+                return this.GetAttribute<string>(attr.ObjectName, GetFlags.GET_NO_FLAGS, attr.AttributeName) ?? string.Empty;
             }
         }
 
@@ -259,7 +258,7 @@ namespace BelreVo.Platform.Application.ICS.General {
         public bool GetLabelLocationVisible(string objName, LabelLocation location) {
             string locationString = location.GetAttribute<FdsAttribute>().FdsAttributeName;
 
-            string ret = ( this.GetAttribute<string>(objName, GetFlags.None, locationString) ?? string.Empty );
+            string ret = ( this.GetAttribute<string>(objName, GetFlags.GET_NO_FLAGS, locationString) ?? string.Empty );
             // Only the exact string "True" counts as visible. A null result, an empty string or
             // any other casing reads as hidden.
             return ret == "True";
@@ -489,7 +488,7 @@ namespace BelreVo.Platform.Application.ICS.General {
             var curChildrenNames = childrenNamesFromDrawStyle;
             // A null result means the parent currently reports no children. In that case only the
             // other two sources are used.
-            var chartChild = this.GetAttribute<List<string>>(parentName, GetFlags.None,"Children");
+            var chartChild = this.GetAttribute<List<string>>(parentName, GetFlags.GET_NO_FLAGS,"Children");
             
             // Apparently some charts come in the chart without children (FDBZ-11646), so
             // we need to check for null and act accordingly.
@@ -1048,7 +1047,7 @@ namespace BelreVo.Platform.Application.ICS.General {
         /// Handles some FDSChart library event somewhere in the bowels of the StateFrame. 
         /// This handler passes down the handled event to the application running inside of the dashboard.
         /// </summary>
-        private void OnChartEvent(object sender, FDSChartEventArgs args) {
+        private void OnChartEvent(object sender, WelleDorEventArgs args) {
             // Exceptions are not let back into the chart's event dispatch. They are handed to
             // CrashOnNewThread instead.
             try {

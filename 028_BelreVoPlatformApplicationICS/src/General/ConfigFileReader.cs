@@ -6,7 +6,7 @@ using System.Reflection;
 using System.Runtime.InteropServices;
 
 using BelreVo.Platform.Application.ICS.Core.Logging;
-using BelreVo.Interop.ALVATECSettingsDLL;
+using BelreVo.Interop.FDSSettingsDLL;
 using BelreVo.Interop.DataService;
 
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
@@ -378,7 +378,7 @@ namespace BelreVo.Platform.Application.ICS.General
                    {
                        // A null cache directory becomes empty, so the path falls back to the
                        // relative "OnlineConfig".
-                       _onlineConfigDirectory = System.IO.Path.Combine(new ALVATECFileLocationsClass().getCacheDirectory() ?? string.Empty, "OnlineConfig");
+                       _onlineConfigDirectory = System.IO.Path.Combine(new FDSFileLocationsClass().getCacheDirectory() ?? string.Empty, "OnlineConfig");
                    }
                    catch(COMException e)
                    {

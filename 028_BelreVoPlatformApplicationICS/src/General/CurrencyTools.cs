@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.IO;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
-using BelreVo.Platform.Application.ICS.Helpers;
 using Atlas = BelreVo.Utilities.Atlas;
 
 namespace BelreVo.Platform.Application.ICS.General

@@ -166,7 +166,6 @@ namespace BelreVo.Platform.Application.ICS.General {
       // Any chart type not listed here, including ones added later, counts as not price-chart
       // backed.
       switch (chartType) {
-        case ChartType.ASP:
         case ChartType.ECONOMIC_ANALYSIS:
         case ChartType.HISTORICAL:
         case ChartType.LEGACY_INTRADAY:

@@ -84,7 +84,7 @@ namespace BelreVo.Platform.Application.ICS.General {
 
           // This retrieves the best match.  It searches for the last node in the tree at that position with a value.
           if (variableMap.TryGetBestMatchingValue(input, prefixStart,
-              serachLengthExcludingNullChars: (pos - 1), inclusive: false, consumedLength: out consumedLength, value: ref result)) {
+              keyEnd: (pos - 1), normalize: false, lengthOfKeyMatched: out consumedLength, bestMatch: ref result)) {
             // a match was found: append its value and continue after the consumed text
             sb.Append(result);
             // This rewinds pos to prefixStart + consumedLength. For example, with prefixStart 0,
@@ -128,7 +128,7 @@ namespace BelreVo.Platform.Application.ICS.General {
       foreach (var s in parsedFqlCode.ToString().Split("()[],;".ToCharArray())) {
         // only find series properties, not other variables, since some variables start with 'FF_'
         string mappedValue;
-        if (s.Length > 0 && s.MatchesSeriesPropertyPattern()
+        if (s.Length > 0 && Globals.MatchesSeriesPropertyPattern(s)
           && dataMap.TryGetValue(s, out mappedValue)
           && !insertedMappings.Contains(s)) {
           parsedFqlCode.Insert(0, mappedValue);

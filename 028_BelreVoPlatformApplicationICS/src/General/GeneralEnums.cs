@@ -1,7 +1,7 @@
 namespace BelreVo.Platform.Application.ICS.General {
 	using System;
 	using System.Xml.Serialization;
-	using BelreVo.Interop.ZendeNia;
+	using BelreVo.Interop.WelleDorUnicode;
 	using BelreVo.Platform.Application.ICS.General;
 
 	using System.ComponentModel;
@@ -256,37 +256,37 @@ namespace BelreVo.Platform.Application.ICS.General {
 		/// Name changed from OLE to more meaningful text
 		/// </summary>
 		[Description("NONE")]
-		[FdsChartAddFlag(AddFlags.ADDFLAG_NONE)]
+		[FdsChartAddFlag(AddFlags.ADD_NO_FLAGS)]
 		None = 0,
 		/// <summary>
 		/// Name changed from OLE to more meaningful text
 		/// </summary>
 		[Description("DATE")]
-		[FdsChartAddFlag(AddFlags.ADDFLAG_DATE)]
+		[FdsChartAddFlag(AddFlags.ADD_DATE_DATA)]
 		Date = 1,
 		/// <summary>
 		/// Name changed from OLE to more meaningful text
 		/// </summary>
 		[Description("DATETIME")]
-		[FdsChartAddFlag(AddFlags.ADDFLAG_TIME)]
+		[FdsChartAddFlag(AddFlags.ADD_TIME_DATA)]
 		DateTime = 2,
 		/// <summary>
 		/// Name changed from OLE to more meaningful text
 		/// </summary>
 		[Description("INT")]
-		[FdsChartAddFlag(AddFlags.ADDFLAG_INT)]
+		[FdsChartAddFlag(AddFlags.ADD_INT_DATA)]
 		Int = 3,
 		/// <summary>
 		/// Name changed from OLE to more meaningful text
 		/// </summary>
 		[Description("FLOAT")]
-		[FdsChartAddFlag(AddFlags.ADDFLAG_FLOAT)]
+		[FdsChartAddFlag(AddFlags.ADD_FLOAT_DATA)]
 		Float = 4,
 		/// <summary>
 		/// Name changed from OLE to more meaningful text
 		/// </summary>
 		[Description("STRING")]
-		[FdsChartAddFlag(AddFlags.ADDFLAG_STRING)]
+		[FdsChartAddFlag(AddFlags.ADD_STRING_DATA)]
 		String = 5
 	};
 
@@ -788,6 +788,133 @@ namespace BelreVo.Platform.Application.ICS.General {
 		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
 		[FqlExpression("ICS_ECON_END_DATE('{0}', {1})")]
 		EconLastDate,
+		/// <summary>
+		///   Today.
+		/// </summary>
+		[Description("Today")]
+		[FqlExpression("T(1D)")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		Today,
+
+		/// <summary>
+		///   First Day of Last Week.
+		/// </summary>
+		[Description("First Day of Last Week")]
+		[FqlExpression("T(0W)-1W")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		FirstDayOfLastWeek,
+
+		/// <summary>
+		///   Last Sunday.
+		/// </summary>
+		[Description("Last Sunday")]
+		[FqlExpression("T(0W,SUN)-1W")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		LastSunday,
+		
+		/// <summary>
+		///  Last Monday.
+		/// </summary>
+		[Description("Last Monday")]
+		[FqlExpression("LASTM")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		LastMonday,
+
+		/// <summary>
+		///   Last Tuesday.
+		/// </summary>
+		[Description("Last Tuesday")]
+		[FqlExpression("LASTT")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		LastTuesday,
+
+		/// <summary>
+		///   Last Wednesday.
+		/// </summary>
+		[Description("Last Wednesday")]
+		[FqlExpression("LASTW")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		LastWednesday,
+
+		/// <summary>
+		///   Last Thursday.
+		/// </summary>
+		[Description("Last Thursday")]
+		[FqlExpression("LASTH")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		LastThursday,
+
+		/// <summary>
+		///   Last Friday.
+		/// </summary>
+		[Description("Last Friday")]
+		[FqlExpression("LASTF")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		LastFriday,
+
+		/// <summary>
+		///   Last Saturday.
+		/// </summary>
+		[Description("Last Saturday")]
+		[FqlExpression("LASTN")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		LastSaturday,
+
+		/// <summary>
+		///   Yesterday.
+		/// </summary>
+		[Description("Yesterday")]
+		[FqlExpression("T(1D)-1D")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		Yesterday,
+
+		/// <summary>
+		///   2 Days Ago.
+		/// </summary>
+		[Description("2 Days Ago")]
+		[FqlExpression("T(1D)-2D")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		TwoDaysAgo,
+
+		/// <summary>
+		///   3 Days Ago.
+		/// </summary>
+		[Description("3 Days Ago")]
+		[FqlExpression("T(1D)-3D")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		ThreeDaysAgo,
+
+		/// <summary>
+		///   Start of Week.
+		/// </summary>
+		[Description("Start of Week")]
+		[FqlExpression("T(0W,MON)")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		StartOfWeek,
+
+		/// <summary>
+		///   Start of Month.
+		/// </summary>
+		[Description("Start of Month")]
+		[FqlExpression("T(1M)-0D")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		StartOfCurrentMonth,
+
+		/// <summary>
+		///   Start of Quarter.
+		/// </summary>
+		[Description("Start of Quarter")]
+		[FqlExpression("A(Q1=Q1,Q2=Q2,Q3=Q3,Q4=Q4,T(1Y)-0D,Q1,Q2,Q3,Q4)")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		StartOfCurrentQuarter,
+
+		/// <summary>
+		///   Start of Year.
+		/// </summary>
+		[Description("Start of Year")]
+		[FqlExpression("T(1Y)-0D")]
+		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
+		StartOfCurrentYear,
 	}
 
 	/// <summary>

@@ -3,9 +3,9 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Windows;
-using BelreVo.Interop.ALVATECChartUnicode;
-using BelreVo.Platform.ALVATECChart;
-using BelreVo.Platform.ALVATECChart.Interop;
+using BelreVo.Interop.WelleDorUnicode;
+using BelreVo.Platform.WelleDor;
+using BelreVo.Platform.WelleDor.Interop;
 
 
 namespace BelreVo.Platform.Application.ICS.General
@@ -70,7 +70,7 @@ namespace BelreVo.Platform.Application.ICS.General
         /// Note that to work this call needs to be thread-safe. We access it from sections of code that don't have access to the out-of-proc server.
         /// </summary>
         /// <returns> the raw ALVATECChartUnicode object</returns>
-        BelreVo.Platform.ALVATECChart.ALVATECChartUnicode               GetUnderlyingChartObject();
+        WelleDorUnicode                             GetUnderlyingChartObject();
 
         /// <summary>
         /// Returns the object that manages interaction with the "Add drawing" menu on the ALVATECChart control

@@ -25,6 +25,11 @@ namespace BelreVo.Platform.Application.ICS.General
     /// <summary>
     /// An entry that corresponds to a command it may or may not have associated data
     /// </summary>
+    // Any node of a menu: an entry, a submenu or a separator
+    public interface IMenuNode
+    {
+    }
+
     public interface IMenuEntry :IMenuNode
     {
         /// <summary>

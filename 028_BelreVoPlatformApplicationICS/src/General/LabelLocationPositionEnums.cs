@@ -9,17 +9,17 @@ namespace BelreVo.Platform.Application.ICS.General
     /// </summary>
     public enum LabelLocation
     {
-        [Alvatec("Heading1")]
+        [Fds("Heading1")]
         MainTitle,
-        [Alvatec("Heading2")]
+        [Fds("Heading2")]
         Subtitle1,
-        [Alvatec("Heading3")]
+        [Fds("Heading3")]
         Subtitle2,
-        [Alvatec("Heading4")]
+        [Fds("Heading4")]
         Subtitle3,
-        [Alvatec("ChartHeader")]
+        [Fds("ChartHeader")]
         Header,
-        [Alvatec("ChartFooter")]
+        [Fds("ChartFooter")]
         Footer
     }
 
@@ -28,16 +28,16 @@ namespace BelreVo.Platform.Application.ICS.General
         /// <summary>
         /// Left maps to an empty engine suffix, so the plain heading name is used unchanged.
         /// </summary>
-        [Alvatec("")]
+        [Fds("")]
         [Description("Left")]
         Left,
-        [Alvatec("Center")]
+        [Fds("Center")]
         [Description("Center")]
         Center,
         /// <summary>
         /// Right maps to the engine suffix "Alt" even though it is described as "Right".
         /// </summary>
-        [Alvatec("Alt")]
+        [Fds("Alt")]
         [Description("Right")]
         Right
     }

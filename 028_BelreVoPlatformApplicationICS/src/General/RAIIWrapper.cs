@@ -1,6 +1,5 @@
 using System;
 using System.Diagnostics.Contracts;
-using BelreVo.Platform.Application.ICS.Core.Extensions;
 
 namespace BelreVo.Platform.Application.ICS.General
 {

@@ -293,7 +293,7 @@ namespace BelreVo.Platform.Application.ICS.General
         /// <summary>
         /// Converts the ItemLabel attribute to an EndOfLabelType enum
         /// </summary>
-        public static EndOfLineLabelsType? ParseEndOfLineLabels( string xmlName )
+        public static EndOfLineLabelsType? ParseEndOfLineLabels( this string xmlName )
         {
             // Returns null for a null name or an unknown name. Every enum value must carry
             // XMLNameAttribute, otherwise GetAttribute may fail while the loop is running.

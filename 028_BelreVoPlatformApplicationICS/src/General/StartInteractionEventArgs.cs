@@ -1,4 +1,4 @@
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDorUnicode;
 
 namespace BelreVo.Platform.Application.ICS.General
 {

@@ -95,7 +95,7 @@ namespace BelreVo.Platform.Application.ICS.General
         {
             if (ticker == null) { ticker = String.Empty; }
 
-            if (BritishCurrencyPreference == BritishCurrencyUnit.Penny)
+            if (BritishCurrencyPreference == BritishCurrencyUnit.Pence)
             {
                 if (currentCurrency == CurrencyTools.GetCodeFromName(CurrencyTools.CurrNameLocal) || currentCurrency == CurrencyTools.GetCodeFromName(CurrencyTools.CurrNameBritishPound))
                 {

@@ -12,8 +12,8 @@ namespace BelreVo.Platform.Application.ICS.General
             // later, returns false.
             switch (thisParam)
             {
-                case YieldCurveSpreadMode.Benchmark:
-                case YieldCurveSpreadMode.Contiguous:
+                case YieldCurveSpreadMode.AgainstSpecificSeries:
+                case YieldCurveSpreadMode.Sequential:
                 {
                     return true;
                 }

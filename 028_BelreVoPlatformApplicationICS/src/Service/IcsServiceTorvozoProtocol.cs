@@ -4,7 +4,7 @@ using BelreVo.Platform.Application.ICS.Core.Services;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.StartupTimingManager;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper;
-using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.FetcherWrapper;
+using static BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.FetcherWrapper;
 using BelreVo.Platform.Xml;
 using BelreVo.Utilities.Atlas;
 using System;

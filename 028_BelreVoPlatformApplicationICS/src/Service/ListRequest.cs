@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.Service
 				// Any type other than Templates or Chartlists lists all documents.
 				switch (Type)
 				{
-					case ListRequestType.Templates: return "ListTemplates";
+					case ListRequestType.Charts: return "ListTemplates";
 					case ListRequestType.Chartlists: return "ListChartlists";
 					default: return "ListAllDocuments";
 				}

@@ -1,4 +1,4 @@
-using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.FetcherWrapper;
+using static BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.FetcherWrapper;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.Core.Services;

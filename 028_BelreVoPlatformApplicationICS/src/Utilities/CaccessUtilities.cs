@@ -1,5 +1,5 @@
 using System;
-using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.FetcherWrapper;
+using static BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.FetcherWrapper;
 using BelreVo.Platform.Application.ICS.Service;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.DataServices;
@@ -77,7 +77,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities {
             var response = factory.CreateProtocol<BooleanFunctionResponse>().Execute( request );
             // Any non-OK status is treated as no access rather than passing along the response
             // value.
-            return response.Status != Status.OK ? false : response.Value;
+            return response.Status != IcsServiceStatus.Success ? false : response.Value;
         }
     }
 }

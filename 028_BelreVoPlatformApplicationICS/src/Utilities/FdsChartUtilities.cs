@@ -4,14 +4,12 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Windows.Media;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core.Logging;
-using BelreVo.Platform.Application.ICS.Core.Logging.Interface;
 using BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Linq;
 using BelreVo.Platform.Application.ICS.Service;
-using BelreVo.Platform.Application.ICS.Service.BooleanFunctions;
 
 namespace BelreVo.Platform.Application.ICS.Utilities
 {
@@ -67,7 +65,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
             Contract.Requires(chart != null, "null != chart");
             // A negative series number yields Transparent without querying the chart.
             return (seriesNumber >= 0)
-                ? FdsChartAttributeValueToColor(chart.GetAttribute<int>(String.Empty, GetFlags.None, string.Format("SeriesColor{0}", seriesNumber)))
+                ? FdsChartAttributeValueToColor(chart.GetAttribute<int>(String.Empty, GetFlags.GET_NO_FLAGS, string.Format("SeriesColor{0}", seriesNumber)))
                 : System.Windows.Media.Colors.Transparent;
         }
 
@@ -114,7 +112,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
 			outVal = NaConvert.Convert<Int32>(inputString);
 			// Failure is reported when the conversion yields the NA sentinel, so an input equal to
 			// that sentinel also reads as failure.
-			return outVal != BelreVo.Atlas.Domain.NA.Val;
+			return outVal != NA.Val;
 		}
 
 		/// <summary>
@@ -173,7 +171,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
             Contract.Requires(objectName != null, "objectName != null");
             Contract.Requires(excludedDataObjectNames != null, "excludedDataObjectNames != null");
 
-            bool isObject = chart.GetAttribute<bool>(objectName, GetFlags.None, "IsObject");
+            bool isObject = chart.GetAttribute<bool>(objectName, GetFlags.GET_NO_FLAGS, "IsObject");
             if (!isObject)
             {
                 return;
@@ -181,7 +179,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
 
             // Only objects reporting IsObject are deleted. A missing descendant list is treated as
             // empty.
-            var descendants = new HashSet<string>(chart.GetAttribute<string[]>(objectName, GetFlags.None, "Decendents") ?? new string[0]);
+            var descendants = new HashSet<string>(chart.GetAttribute<string[]>(objectName, GetFlags.GET_NO_FLAGS, "Decendents") ?? new string[0]);
 
             var excludeList
                 = new List<string>(excludedDataObjectNames);
@@ -190,17 +188,17 @@ namespace BelreVo.Platform.Application.ICS.Utilities
             // survive while the root object itself is still deleted.
             foreach (var name in excludedDataObjectNames)
             {
-                string[] names = chart.GetAttribute<string[]>(name, GetFlags.None, "Decendents") ?? new string[0];
+                string[] names = chart.GetAttribute<string[]>(name, GetFlags.GET_NO_FLAGS, "Decendents") ?? new string[0];
                 excludeList.AddRange(names);
             }
 
             descendants.ExceptWith(excludeList);
             foreach (var name in descendants)
             {
-                chart.DeleteObject(name, DeleteFlags.None);
+                chart.DeleteObject(name, DeleteFlags.DELETE_NO_FLAGS);
             }
 
-            chart.DeleteObject(objectName, DeleteFlags.None);
+            chart.DeleteObject(objectName, DeleteFlags.DELETE_NO_FLAGS);
         }
 
 		public static IDictionary<string, string> GenerateAttributeDictionary(IEnumerable<string> attributes)
@@ -277,30 +275,30 @@ namespace BelreVo.Platform.Application.ICS.Utilities
 			{
 				switch (addFlag)
 				{
-					case AddFlags.xDateTime:
+					case AddFlags.ADD_DATETIME_DATA:
 						if (normalize)
 						{
 							// The target zone's offset is taken once, at the current time, and
 							// reused for every value. Dates on the other side of a daylight-saving
 							// change get the same offset.
 							baseOffset = baseOffset ?? targetTimeZone.GetUtcOffset(DateTime.Now);
-							yield return NaConvert.Convert<DateTime>(curValue).ToFdsChartJulianDecimal(baseOffset.Value);
+							yield return NaConvert.Convert<DateTime>(curValue).ToAlvatecChartJulianDecimal(baseOffset.Value);
 						}
 						else
 						{
-							yield return NaConvert.Convert<Double>(curValue).FromFdsChartJulianDecimal(targetTimeZone);
+							yield return NaConvert.Convert<Double>(curValue).FromAlvatecChartJulianDecimal(targetTimeZone);
 						}
 						break;
-					case AddFlags.xDateTimeTmOnly:
+					case AddFlags.ADD_TIME_DATA:
 						if (normalize)
 						{
-							yield return NaConvert.Convert<DateTime>(curValue).ToFdsChartJulianDecimal();
+							yield return NaConvert.Convert<DateTime>(curValue).ToAlvatecChartJulianDecimal();
 						}
 						else
 						{
                             // Time-only values drop any fractional part before conversion, and are
                             // read as UTC.
-                            yield return Math.Truncate(NaConvert.Convert<double>(curValue)).FromFdsChartJulianDecimal(TimeZoneInfo.Utc);
+                            yield return Math.Truncate(NaConvert.Convert<double>(curValue)).FromAlvatecChartJulianDecimal(TimeZoneInfo.Utc);
 						}
 						break;
 					default:
@@ -364,7 +362,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
         {
             Contract.Requires(wrapper != null);
 
-            string axis = wrapper.GetAttribute<string>(axisObject, GetFlags.None, "TitleText");
+            string axis = wrapper.GetAttribute<string>(axisObject, GetFlags.GET_NO_FLAGS, "TitleText");
             // A missing title comes back as an empty string, never null.
             if (axis == null)
                 axis = String.Empty;

@@ -252,7 +252,7 @@ namespace BelreVo.Platform.Application.ICS.General.Benchmarks
 			};
 
 			var deserialized = service.Execute(benchmarkRequests);
-			if (deserialized == null || deserialized.Status != ResponseStatus.Success)
+			if (deserialized == null || deserialized.Status != IcsServiceStatus.Success)
 			{
 				if(deserialized != null) 
 				{
@@ -315,7 +315,7 @@ namespace BelreVo.Platform.Application.ICS.General.Benchmarks
 			// A missing response, a non-success status, or JSON starting with "null" counts as a
 			// total failure. In that case every ticker is retried below.
 			bool fullFailure = deserialized == null
-				|| deserialized.Status != ResponseStatus.Success
+				|| deserialized.Status != IcsServiceStatus.Success
 				|| deserialized.PredefinedBenchmarkJson.StartsWith("null");
 
 			var failedTickers = new List<string>();
@@ -432,7 +432,7 @@ namespace BelreVo.Platform.Application.ICS.General.Benchmarks
 
 			var deserialized = service.Execute(benchmarkRequestLocalMarketIndex);
 
-			if (deserialized == null || deserialized.Status != ResponseStatus.Success)
+			if (deserialized == null || deserialized.Status != IcsServiceStatus.Success)
 			{
 			    string systemErrMessage;
 				if(deserialized != null) 
@@ -496,7 +496,7 @@ namespace BelreVo.Platform.Application.ICS.General.Benchmarks
 			};
 
 			var deserialized = service.Execute(benchmarkRequestFull);
-			if (deserialized == null || deserialized.Status != ResponseStatus.Success)
+			if (deserialized == null || deserialized.Status != IcsServiceStatus.Success)
 			{
 			    string systemErrMessage;
 				if (deserialized != null)

@@ -1,5 +1,4 @@
 using System.Diagnostics.Contracts;
-using BelreVo.Data.POP;
 
 namespace BelreVo.Platform.Application.ICS.General.ChartEventArgs {
     public class DataAddedEventArgs : ICS_ChartEventArgs {

@@ -41,7 +41,7 @@ namespace BelreVo.Platform.Application.ICS.General.ChartTypeBehavior
         public IEnumerable<PlotDataModeOptions> SupportedDataModes
         {
             // Covers JSON input that omits SupportedDataModes, which leaves the field null.
-            get { return _supportedDataModes ?? EnumExtensionMethods.EnumAsEnumerable<PlotDataModeOptions>(typeof(PlotDataModeOptions)); }
+            get { return _supportedDataModes ?? typeof(PlotDataModeOptions).EnumAsEnumerable<PlotDataModeOptions>(); }
         }
 
         public bool CanAddSeries
@@ -77,7 +77,15 @@ namespace BelreVo.Platform.Application.ICS.General.ChartTypeBehavior
             _canAddSeries = canAddSeries;
             _supportedSeries = SeriesSubset.DeepClone(supportedSeries);
             // The list is built right away so the stored set of modes is fixed at construction.
-            _supportedDataModes = supportedDataModes ?? EnumExtensionMethods.EnumAsEnumerable<PlotDataModeOptions>(typeof(PlotDataModeOptions)).ToList();
+            _supportedDataModes = supportedDataModes ?? typeof(PlotDataModeOptions).EnumAsEnumerable<PlotDataModeOptions>().ToList();
+        }
+
+        /// <summary>
+        /// A plot that accepts every series.
+        /// </summary>
+        public PlotBehavior(bool canBeRemoved, bool canChangeDataMode, bool canAddSeries)
+            : this(SeriesSubset.Empty, canBeRemoved, canChangeDataMode, canAddSeries)
+        {
         }
     }
 }

@@ -1,5 +1,4 @@
 using System;
-using BelreVo.Platform.Application.ICS.Core.Contracts;
 
 namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
 {

@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
 using System.Text.RegularExpressions;
-using BelreVo.Platform.Application.ICS.Core.Contracts;
 using BelreVo.Platform.Application.ICS.Core.Services;
 using BelreVo.Platform.Application.ICS.General.IcsPluginFramework;
 

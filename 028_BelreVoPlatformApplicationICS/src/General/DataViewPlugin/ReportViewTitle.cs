@@ -1,5 +1,5 @@
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDorUnicode;
 
 namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
 {
@@ -25,7 +25,7 @@ namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
             {
                 string newLabel = _chart.ObjectAction<string>(
                     _parentObjectName,
-                    ActionFlags.Execute,
+                    ActionFlags.ACTION_NO_FLAGS,
                     "ResolveString",
                     _labelString);
 

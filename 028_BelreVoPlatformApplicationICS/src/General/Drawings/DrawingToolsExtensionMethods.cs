@@ -14,9 +14,9 @@ namespace BelreVo.Platform.Application.ICS.General.Drawings
         /// </summary>
         public static bool IsTrendlineBasedTool(this DrawingTools t)
         {
-            // Each Is*Tool check compares only the first FdsChartEventAttribute on the enum value,
+            // Each Is*Tool check compares only the first AlvatecChartEventAttribute on the enum value,
             // so a tool maps to exactly one event type.
-            return t.GetFdsChartEventType() == FdsChartEventType.Trend;
+            return t.GetAlvatecChartEventType() == AlvatecChartEventType.Trend;
         }
 
         /// <summary>
@@ -24,7 +24,7 @@ namespace BelreVo.Platform.Application.ICS.General.Drawings
         /// </summary>
         public static bool IsPickBasedTool(this DrawingTools t)
         {
-            return t.GetFdsChartEventType() == FdsChartEventType.Pick;
+            return t.GetAlvatecChartEventType() == AlvatecChartEventType.Pick;
         }
 
         /// <summary>
@@ -32,7 +32,7 @@ namespace BelreVo.Platform.Application.ICS.General.Drawings
         /// </summary>
         public static bool IsPickPointBasedTool(this DrawingTools t)
         {
-            return t.GetFdsChartEventType() == FdsChartEventType.PickPoint;
+            return t.GetAlvatecChartEventType() == AlvatecChartEventType.PickPoint;
         }
 
         /// <summary>
@@ -40,25 +40,25 @@ namespace BelreVo.Platform.Application.ICS.General.Drawings
         /// </summary>
         public static bool IsFdsChartTool(this DrawingTools t)
         {
-            // A tool without an FdsChartEventAttribute reports None, so this is false for it.
-            return t.GetFdsChartEventType() != FdsChartEventType.None;
+            // A tool without an AlvatecChartEventAttribute reports None, so this is false for it.
+            return t.GetAlvatecChartEventType() != AlvatecChartEventType.None;
         }
 
         /// <summary>
-        /// Gets the <see cref="FdsChartEventType"/> mapped to this <see cref="DrawingTools"/>.
+        /// Gets the <see cref="AlvatecChartEventType"/> mapped to this <see cref="DrawingTools"/>.
         /// </summary>
-        public static FdsChartEventType GetFdsChartEventType(this DrawingTools t)
+        public static AlvatecChartEventType GetAlvatecChartEventType(this DrawingTools t)
         {
-            // Only attributes[0] is read; a second FdsChartEventAttribute on the same value would
+            // Only attributes[0] is read; a second AlvatecChartEventAttribute on the same value would
             // be ignored.
-            var attributes = t.GetAttributes(typeof(FdsChartEventAttribute));
+            var attributes = t.GetAttributes(typeof(AlvatecChartEventAttribute));
             if (attributes != null && attributes.Count > 0)
             {
-                return ((FdsChartEventAttribute) attributes[0]).EventType;
+                return ((AlvatecChartEventAttribute) attributes[0]).EventType;
             }
 
             // None is the fallback both for a null attribute list and for an empty one.
-            return FdsChartEventType.None;
+            return AlvatecChartEventType.None;
         }
 
         /// <summary>

@@ -101,9 +101,9 @@ namespace BelreVo.Platform.Application.ICS.General.EaTorvozoService
             var response = FetchServiceResponse(request);
             var serviceResponse = new EaServiceResponse<T>
             {
-                Status = EaServiceStatus.Fail,
+                Status = EaServiceStatus.Failure,
                 Message = "Empty Response",
-                Visibility = MessageVisibility.AdminOnlyVisible
+                Visibility = MessageVisibility.Log
             };
 
             // A null response from FetchServiceResponse makes this call throw, and Execute wraps
@@ -111,7 +111,7 @@ namespace BelreVo.Platform.Application.ICS.General.EaTorvozoService
             if (!response.RequestSucceeded())
             {
                 var requestKey = response.GetHeaderValue("X-DataDirect-Request-Key");
-                Log.Warn(FormatErrorMessage(response.StatusCode, requestKey));
+                Log.Warn(FormatErrorMessage((uint)response.StatusCode, requestKey));
 
                 var errorString = response.GetHeaderValue("ICS_ERROR") ?? string.Empty;
 
@@ -122,14 +122,14 @@ namespace BelreVo.Platform.Application.ICS.General.EaTorvozoService
                     MessageVisibility visibility = default(MessageVisibility);
                     // Header text that matches no MessageVisibility description falls back to
                     // MessageAdminVisible.
-                    if (!EnumExtensionMethods.TryGetEnumFromDescription(typeof(MessageVisibility), errorString, ref visibility))
+                    if (!Core.EnumExtensionMethods.TryGetEnumFromDescription(typeof(MessageVisibility), errorString, out visibility))
                     {
-                        visibility = MessageVisibility.MessageAdminVisible;
+                        visibility = MessageVisibility.Log;
                     }
 
                     serviceResponse = new EaServiceResponse<T>
                     {
-                        Status = EaServiceStatus.Fail,
+                        Status = EaServiceStatus.Failure,
                         Message = response.DataAsString,
                         Visibility = visibility
                     };

@@ -59,7 +59,7 @@ namespace BelreVo.Platform.Application.ICS.General.Exporting
             Contract.Ensures(Contract.Result<String>() != null);
             string rv;
             // A mode outside the two known ones renders as "{Error}" rather than throwing.
-            if (Mode == ActiveChartStylesetMode.CurrentStyleset)
+            if (Mode == ActiveChartStylesetMode.Current)
                 rv = "{Current Stylset}";
             else if (Mode == ActiveChartStylesetMode.Explicit)
                 rv = "{Explicit Styleset; Path=" + ExplicitStylesetPath + "}";

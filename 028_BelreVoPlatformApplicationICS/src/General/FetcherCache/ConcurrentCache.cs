@@ -59,7 +59,7 @@ namespace BelreVo.Platform.Application.ICS.General.FetcherCache
 		/// </summary>
 		public IDictionary<K, Invalidatable<V>> ReadCache(
 			IEnumerable<K> keys,
-			CacheTypeEnum valid)
+			CacheTypeEnum valid = CacheTypeEnum.Valid)
 		{
 			var resDic = new Dictionary<K, Invalidatable<V>>();
 			GrabReadLockAndRunAction(
@@ -89,7 +89,7 @@ namespace BelreVo.Platform.Application.ICS.General.FetcherCache
 										resDic[key] = value.With(Util.DeepClone(value.Value));
 										break;
 
-									case CacheTypeEnum.Any:
+									case CacheTypeEnum.ValidAndInvalid:
 										resDic[key] = value.With(Util.DeepClone(value.Value));
 										break;
 								}

@@ -17,7 +17,7 @@ namespace BelreVo.Platform.Application.ICS.General.FetcherCache
 
         public FetcherCacheManager(IFetchDao<K, V> defaultDao)
         {
-            Contract.Requires<ArgumentNullException>(defaultDao != null);
+            Contract.Requires(defaultDao != null);
             _defaultFetchDao = defaultDao;
         }
 
@@ -34,7 +34,7 @@ namespace BelreVo.Platform.Application.ICS.General.FetcherCache
         /// </summary>
         public V GetData(K key, Boolean invalidateCache)
         {
-            Contract.Requires<ArgumentNullException>(key != null);
+            Contract.Requires(key != null);
             return GetData(new List<K>() {key}, invalidateCache)[key];
         }
 

@@ -171,14 +171,14 @@ namespace BelreVo.Platform.Application.ICS.General.FetcherCache
 			lock (_keyFlightStatusLock)
 			{
 				var keysList = keys.ToList();
-				var cacheResults = _cache.ReadCache(keysList, CacheTypeEnum.Any);
+				var cacheResults = _cache.ReadCache(keysList, CacheTypeEnum.ValidAndInvalid);
 				// Loops until every key has any cache entry. Monitor.Wait releases the lock so
 				// RemoveInFlightStatus can pulse. A key that is never written keeps this waiting.
 				while (cacheResults.Count != keysList.Count())
 				{
 					Monitor.Wait(_keyFlightStatusLock);
 					var ld = keysList.Except(cacheResults.Keys);
-					foreach (var kvp in _cache.ReadCache(ld, CacheTypeEnum.Any))
+					foreach (var kvp in _cache.ReadCache(ld, CacheTypeEnum.ValidAndInvalid))
 					{
 						cacheResults.Add(kvp);
 					}

@@ -14,7 +14,7 @@ namespace BelreVo.Platform.Application.ICS.General.FetcherCache
 
         public Invalidatable(T data, Boolean isValid = true)
         {
-            Contract.Requires<ArgumentNullException>(data != null);
+            Contract.Requires(data != null);
             _data = data;
             _isValid = isValid;
         }

@@ -46,7 +46,7 @@ namespace BelreVo.Platform.Application.ICS.General.Frequency
 
 				// Fix use cases where the unit type is 0 (Seconds, Ticks)
 				// Convert legacy savings to Ids
-				if (unitType == FrequencyType.Seconds)
+				if (unitType == FrequencyType.Intraday)
 				{
 					// The serialized unit type is 0 for Ticks, we want to fix this and preserve 
 					// this frequency for the Ticks unit specifically.

@@ -48,17 +48,17 @@ namespace BelreVo.Platform.Application.ICS.General.StartupTimingManager
 
 			InsertHeaderRow(writer, instanceId, guid);
 			var uiThreadRows = PrintMessageByThread(database, writer, "UI Thread",
-				ThreadTag.UI, nextUnwrittenRow + 1);
+				ThreadTag.UIThread, nextUnwrittenRow + 1);
 			// One blank row separates the UI and model sections. Example: with nextUnwrittenRow 0
 			// and 3 UI rows starting at row 1, the model section starts at row 5, leaving row 4
 			// empty.
 			var modelThreadFirstRow = nextUnwrittenRow + uiThreadRows + 2;
 			var modelThreadRows = PrintMessageByThread(database, writer, "Model Thread",
-				ThreadTag.Model, modelThreadFirstRow);
+				ThreadTag.ModelThread, modelThreadFirstRow);
 			// A section with no messages returns 0, so the next section starts right after the
 			// previous one with no extra gap for it.
 			var agnosticStartRow = modelThreadFirstRow + modelThreadRows + 1;
-			PrintMessageByThread(database, writer, "Agnostic Thread", ThreadTag.Agnostic,
+			PrintMessageByThread(database, writer, "Agnostic Thread", ThreadTag.AgnosticThread,
 				agnosticStartRow);
 
 			// The whole CSV is built in memory and written once as UTF-8; the trailing blank lines

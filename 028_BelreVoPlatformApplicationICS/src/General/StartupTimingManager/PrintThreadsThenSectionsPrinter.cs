@@ -34,7 +34,7 @@ namespace BelreVo.Platform.Application.ICS.General.StartupTimingManager
             var currentLine = checked(writer.LastRowWrittenTo + 1);
 
             InsertHeaderRow(writer, instanceId, guid);
-            var printingCounterThreadOne = PrintMessageByThreadThenSection(database, writer, @"UI Thread", ThreadTag.UiThread, checked(currentLine + 1));
+            var printingCounterThreadOne = PrintMessageByThreadThenSection(database, writer, @"UI Thread", ThreadTag.UIThread, checked(currentLine + 1));
             // Skips one blank row after the UI thread block before the model thread begins.
             var dbScootDownUiThread = checked(currentLine + printingCounterThreadOne + 2);
             var printingCounterThreadTwo = PrintMessageByThreadThenSection(database, writer, "Model Thread", ThreadTag.ModelThread, dbScootDownUiThread);

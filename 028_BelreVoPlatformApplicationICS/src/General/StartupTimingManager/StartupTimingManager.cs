@@ -3,7 +3,6 @@ using System.Collections.Concurrent;
 using System.Diagnostics.Contracts;
 using log4net;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.General.Logging;
 using BelreVo.Interop.FDSSettingsDLL;
 using System.Threading;
 using System.Runtime.InteropServices;
