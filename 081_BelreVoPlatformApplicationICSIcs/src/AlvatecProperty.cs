@@ -10,7 +10,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// A property stored as one "name=value" content string, optionally with a prefetch block that
     /// carries a symbol and a formula.
     /// </summary>
-    public class AlvatecProperty : IcsObject<AlvatecPropertyElement>
+    public class AlvatecProperty : IcsObject<FdsPropertyElement>
     {
         public string Name
         {
@@ -141,13 +141,13 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
             }
         }
 
-        internal AlvatecProperty(AlvatecPropertyElement XmlElement)
+        internal AlvatecProperty(FdsPropertyElement XmlElement)
             : base(XmlElement)
         {
         }
 
         public AlvatecProperty()
-            : this(new AlvatecPropertyElement())
+            : this(new FdsPropertyElement())
         {
         }
 

@@ -27,14 +27,14 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
                 StatsDisplayType statsDisplayType;
                 // A missing or unrecognised description falls back to StatsTickerValue instead of
                 // throwing.
-                if (!EnumExtensionMethods.TryGetEnumFromDescription(typeof(StatsDisplayType), display, out statsDisplayType))
-                    return StatsDisplayType.StatsTickerValue;
+                if (!Core.EnumExtensionMethods.TryGetEnumFromDescription(typeof(StatsDisplayType), display, out statsDisplayType))
+                    return StatsDisplayType.FirstSeries;
 
                 return statsDisplayType;
             }
             set
             {
-                XmlElement.StatsDisplayType = EnumExtensionMethods.GetDescription(value);
+                XmlElement.StatsDisplayType = Core.EnumExtensionMethods.GetDescription(value);
             }
         }
 
@@ -45,14 +45,14 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
                 string val = XmlElement.LabelPosition;
                 LabelPosition labelPosition;
                 // Unknown or missing label positions read as None.
-                if (!EnumExtensionMethods.TryGetEnumFromDescription(typeof(LabelPosition), val, out labelPosition))
-                    return LabelPosition.None;
+                if (!Core.EnumExtensionMethods.TryGetEnumFromDescription(typeof(LabelPosition), val, out labelPosition))
+                    return LabelPosition.Left;
 
                 return labelPosition;
             }
             set
             {
-                XmlElement.LabelPosition = EnumExtensionMethods.GetDescription(value);
+                XmlElement.LabelPosition = Core.EnumExtensionMethods.GetDescription(value);
             }
         }
     }

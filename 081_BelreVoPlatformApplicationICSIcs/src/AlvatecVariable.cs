@@ -8,7 +8,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// <summary>
     /// Template variable with its limits, its type and one or more current values.
     /// </summary>
-    public class AlvatecVariable : IcsObject<AlvatecVariableElement>
+    public class AlvatecVariable : IcsObject<FdsVariableElement>
     {
         public string Id
         {
@@ -110,13 +110,13 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
             }
         }
 
-        internal AlvatecVariable(AlvatecVariableElement XmlElement)
+        internal AlvatecVariable(FdsVariableElement XmlElement)
             : base(XmlElement)
         {
         }
 
         public AlvatecVariable()
-            : this(new AlvatecVariableElement())
+            : this(new FdsVariableElement())
         {
         }
     }

@@ -33,16 +33,16 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
             set { this.XmlElement.FdsAppAttributes = value.ToXStrings(); }
         }
         /// <summary>
-        /// Gets or sets the properties by wrapping the underlying xml properties in the wrapper FdsProperty class
+        /// Gets or sets the properties by wrapping the underlying xml properties in the wrapper AlvatecProperty class
         /// If the retrieved xml properties object is null an empty enumerable is retrieved
         /// </summary>
-        public IEnumerable<FdsProperty> Properties
+        public IEnumerable<AlvatecProperty> Properties
         {
             get
             {
                 return this.XmlElement.FdsProperties != null ?
-                    this.XmlElement.FdsProperties.Select(e => new FdsProperty(e)) :
-                    new List<FdsProperty>();
+                    this.XmlElement.FdsProperties.Select(e => new AlvatecProperty(e)) :
+                    new List<AlvatecProperty>();
             }
             set { this.XmlElement.FdsProperties = IcsObject<FdsPropertyElement>.Unwrap(value); }
         }

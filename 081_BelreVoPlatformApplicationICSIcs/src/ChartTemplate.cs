@@ -6,7 +6,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
   using System.Xml.Serialization;
   using Core;
   using General;
-  using General.Globals;
+  using static General.Globals;
   using Xml;
 
   /// <summary>
@@ -96,77 +96,25 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
       get { return XmlElement.FdsVariables.PrimaryTickers.Select(e => new PrimaryTicker(e)); }
       // Replacing the sequence swaps the whole stored list for the unwrapped elements of the given
       // items.
-      set { XmlElement.FdsVariables.PrimaryTickers = Unwrap(value); }
+      set { XmlElement.FdsVariables.PrimaryTickers = IcsObject<PrimaryTickerElement>.Unwrap(value); }
     }
 
     /// <summary>
-    /// Gets or sets the chart type (chart in a separate pane, or composite chart).
+    /// Gets or sets the chart type, stored as its description.
     /// </summary>
     /// <value>The chart type.</value>
     public ChartType ChartType
     {
       get
       {
-        // Matching is by exact description text; case or spacing differences fall through to the
-        // default below.
-        string chartType = XmlElement.ChartType.Value;
-        if (chartType == ChartType.SingleTicker.GetDescription())
-        {
-          return ChartType.SingleTicker;
-        }
-        else if (chartType == ChartType.Correlation.GetDescription())
-        {
-          return ChartType.Correlation;
-        }
-        else if (chartType == ChartType.Distribution.GetDescription())
-        {
-          return ChartType.Distribution;
-        }
-        else if (chartType == ChartType.MultipleComparison.GetDescription())
-        {
-          return ChartType.MultipleComparison;
-        }
-        else if (chartType == ChartType.MultipleSeparate.GetDescription())
-        {
-          return ChartType.MultipleSeparate;
-        }
-        else if (chartType == ChartType.DynamicRatios.GetDescription())
-        {
-          return ChartType.DynamicRatios;
-        }
-
-        // Unknown or missing chart type text reads as MultipleSeparate.
-        return ChartType.MultipleSeparate;
+        // Matching is by exact description text; unknown or missing text reads as UNKNOWN.
+        ChartType chartType;
+        return typeof(ChartType).TryGetEnumFromDescription((string)XmlElement.ChartType.Value, out chartType) ? chartType : ChartType.UNKNOWN;
       }
 
       set
       {
-        if (value == ChartType.SingleTicker)
-        {
-          XmlElement.ChartType.Value = ChartType.SingleTicker.GetDescription();
-        }
-        else if (value == ChartType.Correlation)
-        {
-          XmlElement.ChartType.Value = ChartType.Correlation.GetDescription();
-        }
-        else if (value == ChartType.Distribution)
-        {
-          XmlElement.ChartType.Value = ChartType.Distribution.GetDescription();
-        }
-        else if (value == ChartType.MultipleComparison)
-        {
-          XmlElement.ChartType.Value = ChartType.MultipleComparison.GetDescription();
-        }
-        else if (value == ChartType.DynamicRatios)
-        {
-          XmlElement.ChartType.Value = ChartType.DynamicRatios.GetDescription();
-        }
-        else
-        {
-          // Any value not listed above, including MultipleSeparate itself, is stored as
-          // MultipleSeparate, so getter and setter agree on the fallback.
-          XmlElement.ChartType.Value = ChartType.MultipleSeparate.GetDescription();
-        }
+        XmlElement.ChartType.Value = value.GetDescription();
       }
     }
 
@@ -180,10 +128,10 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
       get
       {
         // Text that does not parse to a known mode reads as Disabled.
-        var endOfLine = XmlElement.ChartEndOfLineMode.Value.ParseEndOfLineLabels();
+        var endOfLine = ((string)XmlElement.ChartEndOfLineMode.Value).ParseEndOfLineLabels();
         if (!endOfLine.HasValue)
         {
-          return EndOfLineLabelsType.Disabled;
+          return EndOfLineLabelsType.None;
         }
 
         return endOfLine.Value;
@@ -205,7 +153,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     public IEnumerable<IcsVariable> IcsVariables
     {
       get { return XmlElement.IcsVariables.Values.Select(e => new IcsVariable(e)); }
-      set { XmlElement.IcsVariables.Values = Unwrap(value); }
+      set { XmlElement.IcsVariables.Values = IcsObject<IcsVariableElement>.Unwrap(value); }
     }
 
     /// <summary>
@@ -213,10 +161,10 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// Note that you may access and modify these directly using the FdsVariable class.
     /// </summary>
     /// <value>The FDS variables.</value>
-    public IEnumerable<FdsVariable> FdsVariables
+    public IEnumerable<AlvatecVariable> FdsVariables
     {
-      get { return XmlElement.FdsVariables.Values.Select(e => new FdsVariable(e)); }
-      set { XmlElement.FdsVariables.Values = Unwrap(value); }
+      get { return XmlElement.FdsVariables.Values.Select(e => new AlvatecVariable(e)); }
+      set { XmlElement.FdsVariables.Values = IcsObject<FdsVariableElement>.Unwrap(value); }
     }
 
     /// <summary>
@@ -226,7 +174,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     public IEnumerable<SeriesDrawingTool> SeriesDrawingTools
     {
       get { return XmlElement.SeriesDrawingTools.SeriesDrawingTools.Select(e => new SeriesDrawingTool(e)); }
-      set { XmlElement.SeriesDrawingTools.SeriesDrawingTools = Unwrap(value); }
+      set { XmlElement.SeriesDrawingTools.SeriesDrawingTools = IcsObject<SeriesDrawingToolElement>.Unwrap(value); }
     }
 
     /// <summary>
@@ -247,7 +195,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     public IEnumerable<CompositeOptionsSeries> CompositeOptions
     {
       get { return XmlElement.CompositeOptions.CompositeOptionsSeries.Select(o => new CompositeOptionsSeries(o)); }
-      set { XmlElement.CompositeOptions.CompositeOptionsSeries = Unwrap(value); }
+      set { XmlElement.CompositeOptions.CompositeOptionsSeries = IcsObject<CompositeOptionsSeriesElement>.Unwrap(value); }
     }
 
     /// <summary>
@@ -294,9 +242,9 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// <summary>
     /// Information about the state of FDS statistics.
     /// </summary>
-    public FdsStatsState FdsStatsState
+    public AlvatecStatsState FdsStatsState
     {
-      get { return new FdsStatsState(XmlElement.FdsStatsState); }
+      get { return new AlvatecStatsState(XmlElement.FdsStatsState); }
       set { XmlElement.FdsStatsState = value.XmlElement; }
     }
 

@@ -33,7 +33,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
 
       set
       {
-        XmlElement.OverrideElements = Unwrap(value);
+        XmlElement.OverrideElements = IcsObject<OverrideInfoElement>.Unwrap(value);
       }
     }
 

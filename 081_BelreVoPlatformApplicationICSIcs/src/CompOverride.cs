@@ -82,7 +82,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     {
       // A missing or unrecognised label mode reads as AlwaysExpanded, unlike the chart-level mode,
       // which falls back to Disabled.
-      get { return XmlElement.EndOfLineLabels.ParseEndOfLineLabels().GetValueOrDefault(EndOfLineLabelsType.AlwaysExpanded); }
+      get { return XmlElement.EndOfLineLabels.ParseEndOfLineLabels().GetValueOrDefault(EndOfLineLabelsType.LatestValue); }
       set { XmlElement.EndOfLineLabels = value.GetAttribute<XMLNameAttribute>().Name; }
     }
 
@@ -101,7 +101,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
 
       set
       {
-        XmlElement.Attributes = Unwrap(value);
+        XmlElement.Attributes = IcsObject<SeriesAttributeElement>.Unwrap(value);
       }
     }
 
@@ -119,7 +119,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
 
       set
       {
-        XmlElement.Annotations = Unwrap(value);
+        XmlElement.Annotations = IcsObject<AnnotationElement>.Unwrap(value);
       }
     }
 

@@ -19,7 +19,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
       // the number of stored items.
       get { return XmlElement.BenchmarkItems.Where(e => e != null).Select(e => new BenchmarkItem(e)); }
       // Replacing the sequence overwrites the stored benchmark items in full.
-      set { XmlElement.BenchmarkItems = Unwrap(value); }
+      set { XmlElement.BenchmarkItems = IcsObject<BenchmarkItemElement>.Unwrap(value); }
     }
 
     /// <summary>
@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
       // Null entries are skipped here too, matching Benchmarks.
       get { return XmlElement.CompTicker.Where(e => e != null).Select(e => new CompareToTicker(e)); }
       // Overwrites the whole legacy list; kept so older templates can still be read and written.
-      set { XmlElement.CompTicker = Unwrap(value); }
+      set { XmlElement.CompTicker = IcsObject<CompareToTickerElement>.Unwrap(value); }
     }
 
     /// <summary>

@@ -38,7 +38,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
         // A missing or unknown correlation type reads as SingleTicker.
         if (!typeof(CorrelationModeType).TryGetEnumFromDescription(stringVal, out val))
         {
-          return CorrelationModeType.SingleTicker;
+          return CorrelationModeType.Automatic;
         }
 
         return val;

@@ -54,8 +54,8 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
 
             // The serializer may be shared and cached, which is why the event handler is removed
             // after use.
-            var serializer = SerializerFactory.GetSerializer(typeof(AlvatecChartTemplateElement));
-            AlvatecChartTemplateElement chartTemplateElement;
+            var serializer = SerializerFactory.GetSerializer(typeof(FdsChartTemplateElement));
+            FdsChartTemplateElement chartTemplateElement;
 
             // Deserialize the ALVATEC format Chart XML
             try
@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
                 // resolved while reading.
                 using (var reader = new XmlTextReader(new StringReader(xml)) { XmlResolver = null })
                 {
-                    chartTemplateElement = serializer.Deserialize(reader) as AlvatecChartTemplateElement;
+                    chartTemplateElement = serializer.Deserialize(reader) as FdsChartTemplateElement;
                 }
 
                 // If Deserialize throws, this line is skipped and the handler stays attached to
@@ -90,17 +90,17 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
 
             // Selects the template subclass by chart type description; unknown types fall back to
             // the base ChartTemplate.
-            if ((string)chartTemplateElement.ChartType.Value == ChartType.PriceChart.GetDescription()
-                || (string)chartTemplateElement.ChartType.Value == ChartType.IntraDayChart.GetDescription()
-                || (string)chartTemplateElement.ChartType.Value == ChartType.ScatterLineChart.GetDescription())
+            if ((string)chartTemplateElement.ChartType.Value == ChartType.PRICE.GetDescription()
+                || (string)chartTemplateElement.ChartType.Value == ChartType.LEGACY_INTRADAY.GetDescription()
+                || (string)chartTemplateElement.ChartType.Value == ChartType.HISTORICAL.GetDescription())
             {
                 chartTemplate = new PriceChartTemplate(chartTemplateElement);
             }
-            else if ((string)chartTemplateElement.ChartType.Value == ChartType.YieldSpreadChart.GetDescription())
+            else if ((string)chartTemplateElement.ChartType.Value == ChartType.SPREAD.GetDescription())
             {
                 chartTemplate = new SpreadChartTemplate(chartTemplateElement);
             }
-            else if ((string) chartTemplateElement.ChartType.Value == ChartType.YieldCurveChart.GetDescription())
+            else if ((string) chartTemplateElement.ChartType.Value == ChartType.YIELD_CURVE.GetDescription())
             {
                 chartTemplate = new YieldCurveChartTemplate(chartTemplateElement);
             }
@@ -133,8 +133,8 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
                 throw new FormatException("Could not read chart xml");
             }
 
-            var serializer = SerializerFactory.GetSerializer(typeof(AlvatecChartElement));
-            AlvatecChartElement chart;
+            var serializer = SerializerFactory.GetSerializer(typeof(FdsChartElement));
+            FdsChartElement chart;
 
             // Deserialize the ALVATEC format Chart XML
             try
@@ -143,7 +143,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
                 // applied here.
                 using (var reader = new StringReader(xml))
                 {
-                    chart = serializer.Deserialize(reader) as AlvatecChartElement;
+                    chart = serializer.Deserialize(reader) as FdsChartElement;
                 }
             }
             catch (Exception ex)

@@ -43,7 +43,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
         if (XmlElement.Annots != null && XmlElement.Annots != "")
         {
            //Using the "old" Annotations string instead
-          return Linq.Enumerable.Select(XmlElement.Annots.Split(';'), (a)=>new Annotation{AnnotationName =a, Old=true});
+          return System.Linq.Enumerable.Select(XmlElement.Annots.Split(';'), (a)=>new Annotation{AnnotationName =a, Old=true});
         }
 
         // Null means the variable has no annotations at all; callers must handle a null result.
@@ -54,7 +54,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
 
         if (XmlElement.Annotations != null)
         {
-          return Linq.Enumerable.Select(XmlElement.Annotations, (e) => new Annotation(e));
+          return System.Linq.Enumerable.Select(XmlElement.Annotations, (e) => new Annotation(e));
         }
         else
         {

@@ -6,7 +6,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
   /// <summary>
   /// Public representation of the chart Plot
   /// </summary>
-  public class Plot : IcsObject<AlvatecPlotElement>
+  public class Plot : IcsObject<FdsPlotElement>
   {
     /// <summary>
     /// The name of this Plot
@@ -70,7 +70,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// <summary>
     /// Internal constructor
     /// </summary>
-    internal Plot(AlvatecPlotElement XmlElement)
+    internal Plot(FdsPlotElement XmlElement)
       : base(XmlElement)
     { }
 
@@ -79,7 +79,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// Creates a new instance of the Plot class, containing an empty XmlElement
     /// </summary>
     public Plot() 
-      : this(new AlvatecPlotElement())
+      : this(new FdsPlotElement())
     {}
 
   }

@@ -9,12 +9,12 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
   public class PriceChartTemplate : ChartTemplate
   {
 
-    internal PriceChartTemplate(AlvatecChartTemplateElement xmlElement)
+    internal PriceChartTemplate(FdsChartTemplateElement xmlElement)
       : base(xmlElement)
     { }
 
     public PriceChartTemplate()
-      : this(new AlvatecChartTemplateElement())
+      : this(new FdsChartTemplateElement())
     { }
 
     /// <summary>
@@ -36,14 +36,14 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     public Benchmark Benchmark
     {
       // Always returns a wrapper, even when BenchmarkTicker is null.
-      get { return new Benchmark(XmlElement.AlvatecVariables.BenchmarkTicker); }
+      get { return new Benchmark(XmlElement.FdsVariables.BenchmarkTicker); }
       set
       {
         // Null clears the benchmark element instead of dereferencing the value.
         if (value == null)
-          XmlElement.AlvatecVariables.BenchmarkTicker = null;
+          XmlElement.FdsVariables.BenchmarkTicker = null;
         else
-          XmlElement.AlvatecVariables.BenchmarkTicker = value.XmlElement;
+          XmlElement.FdsVariables.BenchmarkTicker = value.XmlElement;
       }
     }
 
@@ -52,9 +52,9 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// </summary>
     public CompareToTickers CompareToTickers
     {
-      get { return new CompareToTickers(XmlElement.AlvatecVariables.CompareToTickers); }
+      get { return new CompareToTickers(XmlElement.FdsVariables.CompareToTickers); }
       // A null value throws here; there is no null check as in Benchmark.
-      set { XmlElement.AlvatecVariables.CompareToTickers = value.XmlElement; }
+      set { XmlElement.FdsVariables.CompareToTickers = value.XmlElement; }
     }
 
 

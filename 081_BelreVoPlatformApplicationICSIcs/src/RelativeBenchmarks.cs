@@ -28,7 +28,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
       {
         // Null entries are skipped; each read wraps the elements in new BenchmarkItem objects.
         return
-        Linq.Enumerable.Select(Linq.Enumerable.Where(XmlElement.Values, e => e != null), e => new BenchmarkItem(e));
+        System.Linq.Enumerable.Select(System.Linq.Enumerable.Where(XmlElement.Values, e => e != null), e => new BenchmarkItem(e));
       }
       set
       {

@@ -7,7 +7,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
   /// <summary>
   /// Public representation of a chart Series
   /// </summary>
-  public class Series : IcsObject<AlvatecSeriesElement>
+  public class Series : IcsObject<FdsSeriesElement>
   {
 
 
@@ -94,7 +94,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// <summary>
     /// Internal constructor
     /// </summary>
-    internal Series(AlvatecSeriesElement XmlElement)
+    internal Series(FdsSeriesElement XmlElement)
       : base(XmlElement)
     { }
 
@@ -103,7 +103,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// Creates a new instance of the Series class, containing an empty XmlElement
     /// </summary>
     public Series()
-      : this(new AlvatecSeriesElement())
+      : this(new FdsSeriesElement())
     { }
 
   }

@@ -9,12 +9,12 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
   /// </summary>
   public class SpreadChartTemplate : ChartTemplate
   {
-    internal SpreadChartTemplate(AlvatecChartTemplateElement xmlElement)
+    internal SpreadChartTemplate(FdsChartTemplateElement xmlElement)
       : base(xmlElement)
     { }
 
     public SpreadChartTemplate()
-      : this(new AlvatecChartTemplateElement())
+      : this(new FdsChartTemplateElement())
     { }
 
     /// <summary>
@@ -39,15 +39,15 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// </summary>
     public Benchmark Relative
     {
-      get { return new Benchmark(XmlElement.AlvatecVariables.BenchmarkTicker); }
+      get { return new Benchmark(XmlElement.FdsVariables.BenchmarkTicker); }
       set
       {
         // Null clears the benchmark element; this uses the same BenchmarkTicker storage as the
         // price chart.
         if (value == null)
-          XmlElement.AlvatecVariables.BenchmarkTicker = null;
+          XmlElement.FdsVariables.BenchmarkTicker = null;
         else
-          XmlElement.AlvatecVariables.BenchmarkTicker = value.XmlElement;
+          XmlElement.FdsVariables.BenchmarkTicker = value.XmlElement;
       }
     }
 

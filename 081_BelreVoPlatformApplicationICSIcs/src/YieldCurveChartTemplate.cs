@@ -10,12 +10,12 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
   public class YieldCurveChartTemplate : ChartTemplate
   {
 
-    internal YieldCurveChartTemplate(AlvatecChartTemplateElement xmlElement)
+    internal YieldCurveChartTemplate(FdsChartTemplateElement xmlElement)
       : base(xmlElement)
     { }
 
     public YieldCurveChartTemplate()
-      : this(new AlvatecChartTemplateElement())
+      : this(new FdsChartTemplateElement())
     { }
 
     /// <summary>
@@ -29,8 +29,8 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
     /// </summary>
     public CompareToTickers CompareToTickers
     {
-      get { return new CompareToTickers(XmlElement.AlvatecVariables.CompareToTickers); }
-      set { XmlElement.AlvatecVariables.CompareToTickers = value.XmlElement; }
+      get { return new CompareToTickers(XmlElement.FdsVariables.CompareToTickers); }
+      set { XmlElement.FdsVariables.CompareToTickers = value.XmlElement; }
     }
   }
 

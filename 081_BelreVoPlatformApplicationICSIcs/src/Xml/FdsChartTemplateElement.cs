@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Xml
 		private SeriesDrawingToolsElement seriesDrawingTools;
 		private ICSChartOptionsElement _icsChartOptions;
 		private SeriesPropertiesInfoElement seriesPropertiesInfo;
-		private FdsStatsStateElement fdsStatsState;
+		private AlvatecStatsStateElement fdsStatsState;
 
 		private DrawStyleManagersElement _drawStyleManagers;
 
@@ -227,9 +227,9 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Xml
 		/// to bind.
 		/// </summary>
 		[XmlElement("FdsStatsState")]
-		public FdsStatsStateElement FdsStatsState
+		public AlvatecStatsStateElement FdsStatsState
 		{
-			get { return fdsStatsState ?? (fdsStatsState = new FdsStatsStateElement()); }
+			get { return fdsStatsState ?? (fdsStatsState = new AlvatecStatsStateElement()); }
 			set { fdsStatsState = value; }
 		}
 		// ReSharper restore InconsistentNaming

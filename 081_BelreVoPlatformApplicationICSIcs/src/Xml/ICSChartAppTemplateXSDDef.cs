@@ -1,5 +1,4 @@
 using System.Xml.Serialization;
-using BelreVo.Platform.Application.ICS.IcsComponentLib.Serializables;
 
 namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Xml
 {
