@@ -1,6 +1,7 @@
 Imports System.Text
 Imports EvtaTra.Utilities
 Imports BelreVo.Utilities.Atlas
+Imports Logger = EvtaTra.Utilities.Logger
 Imports BelreVo.Utilities.Atlas.Settings
 Imports Newtonsoft.Json
 Imports BelreVo.Interop.OnlineComponentsAPI

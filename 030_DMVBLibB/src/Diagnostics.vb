@@ -14,6 +14,15 @@ Public Class Diagnostics
             End If
             RegBase = vRegBase
         End Sub
+
+        ''' <summary>
+        ''' Sets the flag to the switch's value when the switch is in the registry; leaves it
+        ''' otherwise.
+        ''' </summary>
+        Public Sub TryApplySetting(settingName As String, ByRef settingVariable As Boolean)
+            Dim value = Microsoft.Win32.Registry.GetValue(RegBase, settingName, Nothing)
+            If value IsNot Nothing Then settingVariable = Convert.ToBoolean(If(TypeOf value Is String, Boolean.Parse(CStr(value)), value))
+        End Sub
     End Class
 
     Private Shared _ralroMexSettings As DiagnosticReader

@@ -172,4 +172,15 @@ Public Class HotkeyCollection : Implements IEnumerable
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return _hotkeys.GetEnumerator()
     End Function
+
+    ''' <summary>
+    ''' The hot keys of one product (by Application, ignoring case) that aren't deleted.
+    ''' </summary>
+    Public Function GetHotkeysByApplication(vProductName As String) As Collection
+        Dim result As New Collection
+        For Each lHotkey In _hotkeys.Values
+            If Not lHotkey.IsDeleted AndAlso lHotkey.Application.EqualsIgnoreCase(vProductName) Then result.Add(lHotkey)
+        Next
+        Return result
+    End Function
 End Class

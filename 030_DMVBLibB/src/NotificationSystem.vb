@@ -1,5 +1,6 @@
 Imports EvtaTra.UIControls.ExtensionMethods
 Imports EvtaTra.Utilities
+Imports DMVBLibB.iFile
 Imports Newtonsoft.Json
 Imports Settings = BelreVo.Utilities.Atlas.Settings.Setting
 

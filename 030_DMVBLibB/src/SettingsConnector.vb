@@ -2,6 +2,7 @@ Imports System.IO
 Imports EvtaTra.Utilities
 Imports BelreVo.Interop.AtlasSettings
 Imports BelreVo.Utilities.Atlas
+Imports Logger = EvtaTra.Utilities.Logger
 Imports BelreVo.Utilities.Atlas.Settings
 
 ''' <summary>

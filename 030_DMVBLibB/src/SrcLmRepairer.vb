@@ -1,5 +1,6 @@
 Imports EvtaTra.Utilities
 Imports DMVBLibB.Models
+Imports DMVBLibB.iString
 
 ''' <summary>
 ''' Rewrites inconsistent fields of a link row in place.
@@ -57,7 +58,7 @@ Public Module SrcLmRepairer
             ' For non-DMS rows with a FilePathOrUrl path, FileUID is always rebuilt from FileName
             ' and Path and reported as repaired, even when the value was already the same.
             If srcLm.IsDmsFile Then Return False
-            If SrcLmUriInfo.Create(srcLm.Path).UriType <> Utilities.UriType.FilePathOrUrl Then Return False
+            If {SrcLmUriType.Other, SrcLmUriType.Invalid}.Contains(SrcLmUriInfo.Create(srcLm.Path).UriType) Then Return False
 
             srcLm.FileUID = MakeFullName(srcLm.FileName, srcLm.Path)
             Return True

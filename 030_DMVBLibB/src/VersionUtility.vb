@@ -146,7 +146,7 @@ Public NotInheritable Class VersionUtility
 
             ' If the application is not running, GetObject throws; the error is logged and Nothing
             ' is returned.
-            Return GetObject(vClass:=vApplicationLookup)
+            Return GetObject([Class]:=vApplicationLookup)
 
         Catch ex As Exception
             EvtaTra.Utilities.Logger.LogError(ex)

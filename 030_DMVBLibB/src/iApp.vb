@@ -199,9 +199,21 @@ Partial Public Class iApp
 
     Public Shared Function ShapeType(ByVal vShape As Object, Optional ByVal vDoubleCheckEmbXLS As Boolean = False, Optional ByVal vCloseAfterDoubleCheck As Boolean = True) As Integer
         ' Returns the linked-item type as its integer value.
-        Dim eLinkedItemTypeInfo As PowerPointLinkedItemTypeInfo = PowerPointLinkedItemSelection.GetLinkedItemTypeinfo(vShape)
+        Dim eLinkedItemTypeInfo = PowerPointLinkedItemSelection.GetLinkedItemTypeinfo(vShape)
         Return CInt(eLinkedItemTypeInfo.Type)
     End Function
 
 
+
+    ''' <summary>
+    ''' The title of the application's main window ("Book1 - Excel" ...), "" when it gives none.
+    ''' </summary>
+    Public Shared Function GetAppFullTitle(vApp As Object) As String
+        Try
+            Return CStr(vApp.Caption)
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return ""
+        End Try
+    End Function
 End Class

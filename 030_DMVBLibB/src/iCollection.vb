@@ -14,4 +14,8 @@ Partial Public Class iCollection
         ' NullReferenceException.
         Return gCollection.GetEnumerator
     End Function
+
+    Private Sub Class_Initialize_Renamed()
+        gCollection = New Collection
+    End Sub
 End Class

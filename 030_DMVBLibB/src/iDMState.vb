@@ -125,4 +125,31 @@ ErrorHandler:
 
 #End Region
 
+
+    Private Sub Class_Initialize_Renamed()
+        ' While the library works, it reads and writes numbers and dates the US way and its own
+        ' events are off.
+        gDefaultValues(ordDMSetting.ordRegion) = New CultureInfo(mIntl.dmLocaleNameUSA)
+        gDefaultValues(ordDMSetting.ordDMEvents) = False
+    End Sub
+
+    ''' <summary>
+    ''' Applies the default of each setting whose flag is set, keeping what it replaced.
+    ''' </summary>
+    Public Sub SaveState(ByVal vFlags As Integer)
+        If (vFlags And dmStateFlags.dmStateRegion) <> 0 Then StartSaver(ordDMSetting.ordRegion)
+        If (vFlags And dmStateFlags.dmStateDMEvents) <> 0 Then StartSaver(ordDMSetting.ordDMEvents)
+    End Sub
+
+    ''' <summary>
+    ''' Puts back what SaveState replaced, once.
+    ''' </summary>
+    Public Sub RestoreState()
+        For vSettingID As Integer = 0 To ordDMSetting.ordMAX - 1
+            If gActiveSavers(vSettingID) Then
+                gActiveSavers(vSettingID) = False
+                ApplyAppSetting(CType(vSettingID, ordDMSetting), gSavedValues(vSettingID))
+            End If
+        Next
+    End Sub
 End Class

@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices.Marshal 'this is required because some of the DLL calls use GlobalLock(); to avoid name conflict, other calls have been corrected with Kernel32. prefix
 
 Imports EvtaTra.Legacy.Office
+Imports MSOCore = Microsoft.Office.Core
 
 '****
 '** Purpose: To implement data access methods for RalroMex File Links

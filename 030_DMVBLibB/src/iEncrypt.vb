@@ -60,4 +60,35 @@ Bye:
 #End Region
 
 
+
+    Private Sub Class_Initialize_Renamed()
+        Dim crc As Integer
+        For i As Integer = 0 To 255
+            crc = i
+            For j As Integer = 0 To 7
+                crc = If((crc And 1) <> 0, (crc >> 1 And &H7FFFFFFF) Xor &HEDB88320, crc >> 1 And &H7FFFFFFF)
+            Next
+            gCRC32Table(i) = crc
+        Next
+        gCRC32Init = True
+    End Sub
+
+    ''' <summary>
+    ''' The CRC-32 of the text's characters, as eight hexadecimal digits.
+    ''' </summary>
+    Private Function CRCString(vText As String) As String
+        Dim crc As Integer = &HFFFFFFFF
+        For Each c As Char In vText
+            crc = gCRC32Table((crc Xor AscW(c)) And &HFF) Xor (crc >> 8 And &HFFFFFF)
+        Next
+        Return Hex(Not crc).PadLeft(8, "0"c)
+    End Function
+
+    ''' <summary>
+    ''' Not written: it would complete a decoder of the library's hidden strings (nothing calls
+    ''' StringDecrypt), so StringDecrypt ends in its error branch.
+    ''' </summary>
+    Private Function AssembleChars(vText As String) As String
+        Throw New NotSupportedException("Hidden strings are not decoded here.")
+    End Function
 End Class

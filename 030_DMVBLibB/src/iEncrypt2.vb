@@ -39,4 +39,18 @@ Partial Public Class iEncrypt2
         ReDim Preserve rByteArray(lUpper / 2 - 1)
     End Sub
 
+
+    ''' <summary>
+    ''' The key the link data is encoded with: its characters' bytes are applied in turn.
+    ''' </summary>
+    Public Property Key As String
+        Get
+            Return gKeyValue
+        End Get
+        Set(value As String)
+            gKeyValue = value
+            gKey = System.Text.Encoding.GetEncoding(1252).GetBytes(value)
+            gKeyLen = gKey.Length
+        End Set
+    End Property
 End Class

@@ -14,5 +14,14 @@ Public Class iEnum
         dmTrueFalseUnint_Uninit = 0
         dmTrueFalseUnint_False = 1
     End Enum
+
+    ''' <summary>
+    ''' What was done about a source file that another open file stood in for.
+    ''' </summary>
+    Public Enum dmFileLevelConflictType
+        ctNone = 0
+        ctKeepOriginalFile = 1
+        ctChangeToOpenFile = 2
+    End Enum
 #End Region
 End Class

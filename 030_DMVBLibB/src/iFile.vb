@@ -565,4 +565,62 @@ failed:
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' With vIsFileName, whether the name holds no character a file name can't; else whether the
+    ''' folder exists.
+    ''' </summary>
+    Public Shared Function PathIsValid(vPath As String, Optional vIsFileName As Boolean = False) As Boolean
+        If String.IsNullOrEmpty(vPath) Then Return False
+        If vIsFileName Then Return vPath.IndexOfAny(System.IO.Path.GetInvalidFileNameChars()) < 0
+        Return Directory.Exists(vPath)
+    End Function
+
+    Public Function StripPath(vFullName As String, Optional ByRef rFileName As String = "", Optional vReturnName As Boolean = False) As String
+        Return iString.StripPath(vFullName, rFileName, vReturnName)
+    End Function
+
+    ''' <summary>
+    ''' Whether the first file is newer than the second, or the second is missing; False when the
+    ''' first is missing.
+    ''' </summary>
+    Public Shared Function FileAMoreRecent(vFileA As String, vFileB As String) As Boolean
+        If Not File.Exists(vFileA) Then Return False
+        If Not File.Exists(vFileB) Then Return True
+        Return File.GetLastWriteTimeUtc(vFileA) > File.GetLastWriteTimeUtc(vFileB)
+    End Function
+
+    Shared Sub ReadFromBinaryFile(vFileFullName As String, ByRef rBytes() As Byte)
+        rBytes = File.ReadAllBytes(vFileFullName)
+    End Sub
+
+    Shared Sub WriteToBinaryFile(vFileFullName As String, vBytes() As Byte)
+        File.WriteAllBytes(vFileFullName, If(vBytes, New Byte() {}))
+    End Sub
+
+    Sub WriteToFile2(vFileFullName As String, vText As String, vAppend As Boolean)
+        If vAppend Then File.AppendAllText(vFileFullName, vText) Else File.WriteAllText(vFileFullName, vText)
+    End Sub
+
+    ''' <summary>
+    ''' Creates the folder and those it lies in; False when it can't.
+    ''' </summary>
+    Shared Function PreparePath(vPath As String) As Boolean
+        Try
+            If String.IsNullOrEmpty(vPath) Then Return False
+            Directory.CreateDirectory(vPath)
+            Return True
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return False
+        End Try
+    End Function
+
+    Shared Function BitTest(vValue As Integer, vBit As Integer) As Boolean
+        Return (vValue And vBit) <> 0
+    End Function
+
+    Shared Function DMInStrRev(vString As String, vFind As String) As Integer
+        Return InStrRev(vString, vFind)
+    End Function
 End Class

@@ -65,4 +65,86 @@ Partial Public Class iFileLocations
     End Function
 #End Region
 
+
+    Private Shared Function FileLocation(vName As String) As String
+        Return New BelreVo.Interop.FDSSettingsDLL.FDSFileLocationsClass().getFileLocationsDirectory(vName)
+    End Function
+
+    ''' <summary>
+    ''' A folder of the library by its iScreen constant (msfile: the user's settings files).
+    ''' </summary>
+    Default Public ReadOnly Property Item(vLocation As Integer) As String
+        Get
+            Select Case vLocation
+                Case iScreen.msfile
+                    Return SettingsPath(False)
+                Case Else
+                    Return AppDataLocation
+            End Select
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The user's data folder of the program (BelreVoDir of the file locations).
+    ''' </summary>
+    Public ReadOnly Property RalroMexRootPath As String
+        Get
+            Return FileLocation(dmRegBelreVoDir)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Where the user's settings files lie: RalroMex\Settings in the user's data folder, created
+    ''' when missing; for display, ending in a slash.
+    ''' </summary>
+    Public Function SettingsPath(Optional vForDisplay As Boolean = False) As String
+        Dim folder As String = Path.Combine(RalroMexRootPath, "RalroMex", dmSettingsFolderName)
+        Directory.CreateDirectory(folder)
+        Return If(vForDisplay, iString.FormatPath(folder, True), folder)
+    End Function
+
+    Public ReadOnly Property AppDataLocation As String Implements Interfaces.ITemplatesFileLocations.AppDataLocation
+        Get
+            Return Path.Combine(RalroMexRootPath, "RalroMex")
+        End Get
+    End Property
+
+    Public ReadOnly Property PresLinkLocalRootPath As String Implements Interfaces.ITemplatesFileLocations.PresLinkLocalRootPath
+        Get
+            Return Path.Combine(FileLocation(dmRegBelreVoCacheDir), "PresLink")
+        End Get
+    End Property
+
+    Public ReadOnly Property PresLinkLocalTemplatesPath As String Implements Interfaces.ITemplatesFileLocations.PresLinkLocalTemplatesPath
+        Get
+            Return BuildPresLinkPath(PresLinkLocalRootPath, dmTemplatesFolderName)
+        End Get
+    End Property
+
+    Public ReadOnly Property PresLinkLocalMetadataPath As String Implements Interfaces.ITemplatesFileLocations.PresLinkLocalMetadataPath
+        Get
+            Return BuildPresLinkPath(PresLinkLocalRootPath, dmMetadataFolderName)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The firm's shared PresLink folder: the PresLinkServerRoot file location (by default a
+    ''' folder of that name in the user's data folder).
+    ''' </summary>
+    Public ReadOnly Property PresLinkServerRootPath As String Implements Interfaces.ITemplatesFileLocations.PresLinkServerRootPath
+        Get
+            Return FileLocation("PresLinkServerRoot")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Where the updates of the metadata come from: the server's root.
+    ''' </summary>
+    Private Function UpdatesMetadataPath() As String
+        Return PresLinkServerRootPath
+    End Function
+
+    Private Shared Function BuildPresLinkPath(vRoot As String, vFolderName As String) As String
+        Return Path.Combine(vRoot, vFolderName)
+    End Function
 End Class

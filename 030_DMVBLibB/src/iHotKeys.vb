@@ -17,4 +17,16 @@ Public Class iHotKeys
 
         End Try
     End Function
+
+
+    ''' <summary>
+    ''' The key definitions of the user's region, read once.
+    ''' </summary>
+    Public Function GetKeys() As iKeyCollection
+        If mDOM.gKeyCollection Is Nothing Then
+            mDOM.gKeyCollection = New iKeyCollection
+            mDOM.gKeyCollection.InitKeys()
+        End If
+        Return mDOM.gKeyCollection
+    End Function
 End Class

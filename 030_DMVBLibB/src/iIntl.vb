@@ -26,7 +26,7 @@ Partial Public Class iIntl
 
 Handler:
         If Err.Number <> kERR_TYPE_MISMATCH Then _
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description, ex:=Nothing)
         ' The rethrow keeps the original number and description, so callers can test
         ' Err.Number.
         Err.Raise(Err.Number, Err.Source, Err.Description, Err.HelpFile, Err.HelpContext)
@@ -43,7 +43,7 @@ Handler:
 
 Handler:
         If Err.Number <> kERR_TYPE_MISMATCH Then _
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description, ex:=Nothing)
         Err.Raise(Err.Number, Err.Source, Err.Description, Err.HelpFile, Err.HelpContext)
 
     End Function
@@ -60,7 +60,7 @@ Handler:
 
 Handler:
         If Err.Number <> kERR_TYPE_MISMATCH Then _
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description, ex:=Nothing)
         Err.Raise(Err.Number, Err.Source, Err.Description, Err.HelpFile, Err.HelpContext)
 
     End Function
@@ -75,7 +75,7 @@ Handler:
 
 Handler:
         If Err.Number <> kERR_TYPE_MISMATCH Then _
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description, ex:=Nothing)
         Err.Raise(Err.Number, Err.Source, Err.Description, Err.HelpFile, Err.HelpContext)
 
     End Function
@@ -155,4 +155,11 @@ Handler:
 
     End Class
 
+
+    ''' <summary>
+    ''' The locale id of the user's culture, which local strings are read and written in.
+    ''' </summary>
+    Public Shared Function GetCurrentLocaleID() As Integer
+        Return System.Globalization.CultureInfo.CurrentCulture.LCID
+    End Function
 End Class

@@ -81,4 +81,34 @@ Partial Public Class iKeyCollection
 
         Return False
     End Function
+
+    ''' <summary>
+    ''' Reads the key definitions of the user's region from the settings (Keys): one Key element
+    ''' per key under the root, with Name, Mod, VKey, Excel and Admin.
+    ''' </summary>
+    Private Sub LoadKeyDefinitionsFromDatabase()
+        gKeys = New Dictionary(Of String, iKey)(StringComparer.OrdinalIgnoreCase)
+        gXML = New iXML
+        Dim keysXml As String = HotkeyData.Keys(HotkeyData.Region)
+        If String.IsNullOrEmpty(keysXml) Then
+            Logger.LogWarning("No key definitions for region " & HotkeyData.Region)
+            Return
+        End If
+        gXML.XML = keysXml
+        Dim nodes = gXML.gNodes("Key")
+        For vID As Integer = 0 To nodes.Count - 1
+            gXML.oNode = nodes(vID)
+            Dim key As iKey = CreateKeyDefinitionFromXML(vID)
+            If key IsNot Nothing AndAlso Not gKeys.ContainsKey(key.KeyName) Then gKeys.Add(key.KeyName, key)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The definition of the key by its name ("Ctrl+Shift+A" ...), Nothing when there is none.
+    ''' </summary>
+    Public Function GetKey(vKeyName As String) As iKey
+        Dim key As iKey = Nothing
+        If gKeys IsNot Nothing Then gKeys.TryGetValue(vKeyName, key)
+        Return key
+    End Function
 End Class

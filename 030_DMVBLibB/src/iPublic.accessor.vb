@@ -113,6 +113,162 @@ Partial Public Class iVBLibPublic
             Return _hotkeyMappings
         End Get
     End Property
+
+    Dim gFileLocations As iFileLocations
+
+    ' The library's parts, each made on first use (or anew when asked with vNew) and kept.
+    Public Function iXML(Optional vNew As Boolean = False) As iXML
+        If vNew OrElse gXML Is Nothing Then gXML = New iXML
+        Return gXML
+    End Function
+
+    Public Function iString(Optional vNew As Boolean = False) As iString
+        If vNew OrElse gString Is Nothing Then gString = New iString
+        Return gString
+    End Function
+
+    Public Function iConst(Optional vNew As Boolean = False) As iVBLibConst
+        If vNew OrElse gConst Is Nothing Then gConst = New iVBLibConst
+        Return gConst
+    End Function
+
+    Public Function iConst2(Optional vNew As Boolean = False) As iVBLibConst2
+        If vNew OrElse gConst2 Is Nothing Then gConst2 = New iVBLibConst2
+        Return gConst2
+    End Function
+
+    Public Function iProduct(Optional vNew As Boolean = False) As iVBLibProduct
+        If vNew OrElse gProduct Is Nothing Then gProduct = New iVBLibProduct
+        Return gProduct
+    End Function
+
+    Public Function iFile(Optional vNew As Boolean = False) As iFile
+        If vNew OrElse gFile Is Nothing Then gFile = New iFile
+        Return gFile
+    End Function
+
+    Public Function iFileLocations(Optional vNew As Boolean = False) As iFileLocations
+        If vNew OrElse gFileLocations Is Nothing Then gFileLocations = New iFileLocations
+        Return gFileLocations
+    End Function
+
+    Public Function iHotKeys(Optional vNew As Boolean = False) As iHotKeys
+        If vNew OrElse gHotKeys Is Nothing Then gHotKeys = New iHotKeys
+        Return gHotKeys
+    End Function
+
+    Public Function iStdUnits(Optional vNew As Boolean = False) As iStdUnits
+        If vNew OrElse gStdUnits Is Nothing Then gStdUnits = New iStdUnits
+        Return gStdUnits
+    End Function
+
+    Public Function iWinEnum(Optional vNew As Boolean = False) As iWinEnum
+        If vNew OrElse gWinEnum Is Nothing Then gWinEnum = New iWinEnum
+        Return gWinEnum
+    End Function
+
+    Public Function iSort(Optional vNew As Boolean = False) As iSort
+        If vNew OrElse gSort Is Nothing Then gSort = New iSort
+        Return gSort
+    End Function
+
+    Public Function iScreen(Optional vNew As Boolean = False) As iScreen
+        If vNew OrElse gScreen Is Nothing Then gScreen = New iScreen
+        Return gScreen
+    End Function
+
+    Public Function iIntl(Optional vNew As Boolean = False) As iIntl
+        If vNew OrElse gIntl Is Nothing Then gIntl = New iIntl
+        Return gIntl
+    End Function
+
+    Public Function iWinAPI(Optional vNew As Boolean = False) As iWinAPI
+        If vNew OrElse gWinAPI Is Nothing Then gWinAPI = New iWinAPI
+        Return gWinAPI
+    End Function
+
+    Public Function iEncrypt2(Optional vNew As Boolean = False) As iEncrypt2
+        If vNew OrElse gEncrypt2 Is Nothing Then gEncrypt2 = New iEncrypt2
+        Return gEncrypt2
+    End Function
+
+    Public Function iDate2(Optional vNew As Boolean = False) As iDate2
+        If vNew OrElse gDate2 Is Nothing Then gDate2 = New iDate2
+        Return gDate2
+    End Function
+
+    ''' <summary>
+    ''' Reads the hot key mappings of the user's region again.
+    ''' </summary>
+    Public Shared Sub RefreshHotKeyMappings()
+        _hotkeyMappings = HotkeyData.Mappings
+    End Sub
+
+    ''' <summary>
+    ''' Makes the hot keys take the saved mappings and key definitions anew.
+    ''' </summary>
+    Public Shared Sub ReloadHotKeyEngine()
+        RefreshHotKeyMappings()
+        mDOM.gKeyCollection?.InitKeys()
+    End Sub
+
+    ''' <summary>
+    ''' Registers a product's hot key handler under its code name, which it returns.
+    ''' </summary>
+    Public Function Subscribe(productCodeName As String, friendlyName As String, handler As DMInterfaces.IHotKeyHandler, hWnd As Integer) As String _
+        Implements DMInterfaces.IHotKeyController.Subscribe
+        Try
+            If mDOM.VBLibProducts Is Nothing Then mDOM.VBLibProducts = New Collection
+            If mDOM.VBLibProducts.Contains(productCodeName) Then mDOM.VBLibProducts.Remove(productCodeName)
+            Dim product As New iVBLibProduct With {.gCodeName = productCodeName, .HotKeysIF = handler, .HotkeyWindows = New Collection}
+            product.HotkeyWindows.Add(hWnd)
+            mDOM.VBLibProducts.Add(product, productCodeName)
+            Logger.LogInfo($"{friendlyName} subscribed to the hot keys as {productCodeName}")
+            Return productCodeName
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return ""
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Marks the hot key deleted; with shouldSaveToXml the change is saved to the user's mappings.
+    ''' </summary>
+    Public Function RemoveHotKey(hotkeyName As String, shouldSaveToXml As Boolean) As Boolean _
+        Implements DMInterfaces.IHotKeyController.RemoveHotKey
+        Try
+            Dim hotkeys As New HotkeyCollection()
+            If Not hotkeys.ContainsKey(hotkeyName) OrElse Not hotkeys.RemoveHotkey(hotkeyName) Then Return False
+            If shouldSaveToXml Then
+                HotkeyData.SaveChangedMappings(hotkeys)
+                RefreshHotKeyMappings()
+            End If
+            Return True
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return False
+        End Try
+    End Function
+
+    Public Sub SaveMacroCollectionToXml(fileFullName As String) Implements DMInterfaces.IHotKeyController.SaveMacroCollectionToXml
+        fHotKeyManager.SaveHotkeysXML(fileFullName)
+    End Sub
+
+    ''' <summary>
+    ''' The hot key manager, owned by the given window.
+    ''' </summary>
+    Public Sub ShowHotKeyManager(parentWindowHandle As Object) Implements DMInterfaces.IHotKeyController.ShowHotKeyManager
+        Try
+            Dim manager As New fHotKeyManager()
+            If parentWindowHandle IsNot Nothing Then
+                Dim helper As New System.Windows.Interop.WindowInteropHelper(manager)
+                helper.Owner = New IntPtr(CLng(parentWindowHandle))
+            End If
+            manager.ShowDialog()
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
 End Class
 
 Partial Public Class iRibCtrl
@@ -157,6 +313,16 @@ Partial Public Class iRibCtrl
             Parameter = Me.gParameter
         End Get
     End Property
+
+    ''' <summary>
+    ''' Takes a command bar control's caption, parameter, macro and group start.
+    ''' </summary>
+    Public Sub LoadFromOfficeControl(vControl As Object)
+        gCaption = CStr(vControl.Caption)
+        gParameter = CStr(vControl.Parameter)
+        gActionID = CStr(vControl.OnAction)
+        gBeginGroup = CBool(vControl.BeginGroup)
+    End Sub
 End Class
 
 ''' <summary>

@@ -290,4 +290,74 @@ Partial Public Class iRegistry
 
     End Sub
     
+
+    ''' <summary>
+    ''' Reads a value under a root (HKEY_CURRENT_USER ...) into rValue; False when the key or the
+    ''' value isn't there. With vExpand, environment variables in it are expanded.
+    ''' </summary>
+    Public Shared Function GetValueC(vHKey As IntPtr, vKey As String, vValueName As String, ByRef rValue As String, Optional vExpand As Boolean = False) As Boolean
+        Try
+            Using regKey = OpenRegistryKey(vHKey.ToInt32, vKey)
+                Dim value = regKey?.GetValue(vValueName)
+                If value Is Nothing Then Return False
+                rValue = If(vExpand, Environment.ExpandEnvironmentVariables(CStr(value)), CStr(value))
+                Return True
+            End Using
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A key under SOFTWARE\BelreVo is one of the program's settings: fdsPath gets its path in the
+    ''' settings store (FDSSettingsDLL), fdsHKey its root.
+    ''' </summary>
+    Private Shared Function GetFDSSettingValues(vHKey As Integer, vKey As String, ByRef fdsHKey As Integer, ByRef fdsPath As String) As Boolean
+        If vKey Is Nothing OrElse Not vKey.StartsWith(kFDSPath, StringComparison.OrdinalIgnoreCase) Then Return False
+        fdsHKey = vHKey
+        fdsPath = vKey.Substring(kFDSPath.Length).Trim("\"c)
+        Return True
+    End Function
+
+    Private Shared Function OpenFDSSettings(fdsPath As String, vWrite As Boolean) As BelreVo.Interop.FDSSettingsDLL.FDSSettingsClass
+        Dim settings As New BelreVo.Interop.FDSSettingsDLL.FDSSettingsClass
+        settings.open(fdsPath, BelreVo.Interop.FDSSettingsDLL.FDSSettingsConstants.FDS_RA,
+                      If(vWrite, BelreVo.Interop.FDSSettingsDLL.FDSSettingsConstants.FDS_RW, BelreVo.Interop.FDSSettingsDLL.FDSSettingsConstants.FDS_MP))
+        Return settings
+    End Function
+
+    Private Shared Sub FDSSetStringValue(fdsHKey As Integer, fdsPath As String, vValueName As String, vValue As String)
+        Dim settings = OpenFDSSettings(fdsPath, True)
+        settings.setStringValue(vValueName, vValue)
+        settings.close()
+    End Sub
+
+    Private Shared Sub FDSSetDWORDValue(fdsHKey As Integer, fdsPath As String, vValueName As String, vValue As Integer)
+        Dim settings = OpenFDSSettings(fdsPath, True)
+        settings.setDWORDValue(vValueName, vValue)
+        settings.close()
+    End Sub
+
+    Private Shared Function FDSKeyExists(fdsHKey As Integer, fdsPath As String) As Boolean
+        Dim key = kFDSPath & If(String.IsNullOrEmpty(fdsPath), "", "\" & fdsPath)
+        Using userKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(key), machineKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key)
+            Return userKey IsNot Nothing OrElse machineKey IsNot Nothing
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Writes a string value under the key of the root (vHKey), creating the key.
+    ''' </summary>
+    Public Function SetBasicRegText(ByVal vKeyName As String, ByVal vItemName As String, ByVal vValue As String, ByVal vHKey As IntPtr) As Boolean
+        Try
+            Using key = GetRegistryKeyFromHkey(vHKey.ToInt32).CreateSubKey(vKeyName)
+                key.SetValue(vItemName, vValue, Microsoft.Win32.RegistryValueKind.String)
+            End Using
+            Return True
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return False
+        End Try
+    End Function
 End Class

@@ -164,4 +164,29 @@ Public Class iScreen
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' The folder of the user's settings files, as iFileLocations gives it.
+    ''' </summary>
+    Public Const msfile As Integer = 1
+
+    ''' <summary>
+    ''' A message box with the style's buttons and icon, owned by vOwner when given. In silent mode
+    ''' nothing is shown: the answer DMMsgBoxWPF would give is logged and returned.
+    ''' </summary>
+    Public Shared Function DMMsgBox(Optional vRoutineName As String = "", Optional vPrompt As String = "",
+                                    Optional vButtons As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional vTitle As String = "",
+                                    Optional vOwner As Object = Nothing, Optional vTimeout As UInteger = 0UI) As MsgBoxResult
+        Try
+            If UIExtensions.IsGlobalMsgBoxSilentModeOn Then
+                Return CType(DMMsgBoxWPF(vRoutineName, vPrompt, vButtons, vTitle), MsgBoxResult)
+            End If
+            Dim owner As System.Windows.Forms.IWin32Window = TryCast(vOwner, System.Windows.Forms.IWin32Window)
+            If owner Is Nothing AndAlso TypeOf vOwner Is IntPtr Then owner = New WindowWrapper(CType(vOwner, IntPtr))
+            Return CType(System.Windows.Forms.MessageBox.Show(owner, vPrompt, If(String.IsNullOrEmpty(vTitle), mConst.dmPlainCaption, vTitle),
+                                                       MessageBoxButtonsFromMsgBoxStyle(vButtons), MessageIconFromButtonStyle(vButtons)), MsgBoxResult)
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Function
 End Class

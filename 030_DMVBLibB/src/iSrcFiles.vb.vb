@@ -21,4 +21,8 @@ Partial Public Class iSrcFiles
         Class_Initialize_Renamed()
     End Sub
 
+
+    Private Sub Class_Initialize_Renamed()
+        gCollection = New Collection
+    End Sub
 End Class

@@ -136,4 +136,27 @@ Partial Public Class iSrcLM
         End Try
     End Sub
 
+
+    ''' <summary>
+    ''' The FileUID to open: that of the open file which stood in for this one, when the link is
+    ''' to be updated with it; else its own.
+    ''' </summary>
+    Public ReadOnly Property FileUIDToTry As String
+        Get
+            If UpdateWithConflictPath AndAlso Not String.IsNullOrEmpty(FileUIDOfOpenConflictFile) Then Return FileUIDOfOpenConflictFile
+            Return FileUID
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The folder to open the source from, chosen as FileUIDToTry is.
+    ''' </summary>
+    Public Function PathToTry() As String
+        If UpdateWithConflictPath AndAlso Not String.IsNullOrEmpty(PathOfOpenConflictFile) Then Return PathOfOpenConflictFile
+        Return Path
+    End Function
+
+    Private Sub Class_Initialize_Renamed()
+        ChartAlignPositionRates = New List(Of Single)
+    End Sub
 End Class

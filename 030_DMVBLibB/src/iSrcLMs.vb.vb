@@ -21,4 +21,8 @@ Partial Public Class iSrcLMs
         Return gCollection.GetEnumerator
     End Function
 
+
+    Private Sub Class_Initialize_Renamed()
+        gCollection = New Collection
+    End Sub
 End Class

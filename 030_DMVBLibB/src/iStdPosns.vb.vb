@@ -11,4 +11,8 @@ Partial Public Class iStdPosns
         Class_Initialize_Renamed()
     End Sub
 
+
+    Private Sub Class_Initialize_Renamed()
+        gCollection = New Collection
+    End Sub
 End Class

@@ -17,4 +17,9 @@ Partial Public Class iStdTags
         Class_Initialize_Renamed()
     End Sub
 
+
+    Private Sub Class_Initialize_Renamed()
+        PrimaryTags = New iCollection
+        DetailTags = New iCollection
+    End Sub
 End Class

@@ -385,4 +385,127 @@ ProcError:
 
     End Function
 
+
+    ''' <summary>
+    ''' Splits "C:\a\b.xlsx" into the folder "C:\a" and the name "b.xlsx" (URLs at "/").
+    ''' </summary>
+    Public Shared Sub SplitFileFullName(vFullName As String, ByRef rPath As String, ByRef rFileName As String)
+        Dim i As Integer = If(vFullName, "").LastIndexOfAny({"\"c, "/"c})
+        rPath = If(i < 0, "", vFullName.Substring(0, i))
+        rFileName = If(i < 0, If(vFullName, ""), vFullName.Substring(i + 1))
+    End Sub
+
+    ''' <summary>
+    ''' As SplitFileFullName, for a URL: "https://host/a/b.pptx" gives "host/a" and "b.pptx" (the
+    ''' scheme stays with the caller).
+    ''' </summary>
+    Public Shared Sub SplitFullURL(vFullURL As String, ByRef rPath As String, ByRef rFileName As String)
+        Dim sp As Integer = InStr(1, vFullURL, "//")
+        SplitFileFullName(If(sp > 0, Mid(vFullURL, sp + 2), vFullURL), rPath, rFileName)
+    End Sub
+
+    ''' <summary>
+    ''' Joins a folder and a file name with the folder's own kind of slash.
+    ''' </summary>
+    Public Shared Function MakeFullName(vFileName As String, vPath As String) As String
+        If String.IsNullOrEmpty(vPath) Then Return vFileName
+        Dim slash As String = GetSlashTypeForPath(vPath)
+        Return vPath.TrimEnd("\"c, "/"c) & slash & vFileName
+    End Function
+
+    Public Shared Function DMSplit(vString As String, vDelimiter As String, Optional vLimit As Integer = -1, Optional vCompare As Integer = 0) As String()
+        Return Split(If(vString, ""), vDelimiter, vLimit, CType(vCompare, CompareMethod))
+    End Function
+
+    ''' <summary>
+    ''' Removes vCount characters from the end.
+    ''' </summary>
+    Public Shared Function Chop(vString As String, vCount As Integer) As String
+        If Len(vString) <= vCount Then Return ""
+        Return Left(vString, Len(vString) - vCount)
+    End Function
+
+    ''' <summary>
+    ''' The extension with its period, "" when there is none: "a.b.xlsx" gives ".xlsx".
+    ''' </summary>
+    Public Shared Function FileExt(vFileName As String) As String
+        Dim i As Integer = InStrRev(vFileName, ".")
+        Return If(i > 0, Mid(vFileName, i), "")
+    End Function
+
+    ''' <summary>
+    ''' The name without what follows its last vDelimiter: "a.b.xlsx" gives "a.b".
+    ''' </summary>
+    Public Shared Function StripFileExt2(vFileName As String, Optional vDelimiter As String = ".") As String
+        Dim i As Integer = InStrRev(vFileName, vDelimiter)
+        Return If(i > 0, Left(vFileName, i - 1), vFileName)
+    End Function
+
+    ''' <summary>
+    ''' Splits a name into its base and the number or extension it ends in: "Book12" gives "Book"
+    ''' and "12"; "report.v2" gives "report" and "v2".
+    ''' </summary>
+    Public Shared Sub SplitFileName2(vFileName As String, ByRef rBasename As String, ByRef rSuffix As String)
+        Dim i As Integer = InStrRev(vFileName, ".")
+        If i > 0 Then
+            rBasename = Left(vFileName, i - 1)
+            rSuffix = Mid(vFileName, i + 1)
+            Return
+        End If
+        i = Len(vFileName)
+        Do While i > 0 AndAlso Char.IsDigit(vFileName(i - 1))
+            i -= 1
+        Loop
+        rBasename = Left(vFileName, i)
+        rSuffix = Mid(vFileName, i + 1)
+    End Sub
+
+    ''' <summary>
+    ''' Cuts a string at its first null character, as Windows calls fill their buffers.
+    ''' </summary>
+    Public Function Trim0(vString As String) As String
+        Dim i As Integer = InStr(vString, vbNullChar)
+        Return If(i > 0, Left(vString, i - 1), vString)
+    End Function
+
+    Public Function DMAsc(vChar As String) As Integer
+        Return AscW(vChar)
+    End Function
+
+    Public Function DMChr(vCode As Integer) As String
+        Return ChrW(vCode)
+    End Function
+
+    ''' <summary>
+    ''' Turns each "Chr(n)" that MakeXMLFriendly wrote for a character past 127 back into it.
+    ''' </summary>
+    Public Shared Function TranslateIntoSymbol(vString As String) As String
+        If vString Is Nothing Then Return ""
+        Return Text.RegularExpressions.Regex.Replace(vString, "Chr\((\d+)\)", Function(m) ChrW(CInt(m.Groups(1).Value)))
+    End Function
+
+    ''' <summary>
+    ''' Replaces each control character that XML can't carry (tabs, line feeds and returns stay).
+    ''' </summary>
+    Public Shared Function ReplaceControlCharacters(vString As String, vReplacement As String) As String
+        Dim result As New Text.StringBuilder
+        For Each c As Char In If(vString, "")
+            result.Append(If(Char.IsControl(c) AndAlso c <> vbTab AndAlso c <> vbLf AndAlso c <> vbCr, vReplacement, c))
+        Next
+        Return result.ToString()
+    End Function
+
+    ''' <summary>
+    ''' Splits a path into its folder (rPath, with its trailing slash) and file name (rFileName);
+    ''' with vReturnName the file name is also the result, else the folder.
+    ''' </summary>
+    Public Shared Function StripPath(vFullName As String, Optional ByRef rFileName As String = "", Optional vReturnName As Boolean = False) As String
+        Dim i As Integer = If(vFullName, "").LastIndexOfAny({"\"c, "/"c})
+        rFileName = If(i < 0, If(vFullName, ""), vFullName.Substring(i + 1))
+        Dim folder As String = If(i < 0, "", vFullName.Substring(0, i + 1))
+        Return If(vReturnName, rFileName, folder)
+    End Function
+
+    Private Sub Class_Initialize_Renamed()
+    End Sub
 End Class

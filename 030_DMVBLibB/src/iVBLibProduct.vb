@@ -86,4 +86,39 @@ Partial Public Class iVBLibProduct
         End Try
     End Function
 
+
+    Private Const gcRegProductKey As String = "SOFTWARE\BelreVo\RalroMex\"
+
+    ''' <summary>
+    ''' The folder that flexible linking looks for moved sources in (RalroMex/PresLink).
+    ''' </summary>
+    Private Function FlexibleLinkingPath() As String
+        Return DefaultSettingsConnector.Instance.GetValue(OnlineSettingsConstants.PresLinkRoot, "FlexibleLinkingPath")
+    End Function
+
+    ''' <summary>
+    ''' Writes a product's value under SOFTWARE\BelreVo\RalroMex\vProduct of the root (vHKey).
+    ''' </summary>
+    Public Sub DMProductSetRegKeyValue(vValueName As String, vValue As Object, vIsNumber As Boolean, vProduct As String, vHKey As Integer)
+        Using key = iRegistry.GetRegistryKeyFromHkey(vHKey).CreateSubKey(gcRegProductKey & vProduct)
+            key.SetValue(vValueName, vValue, If(vIsNumber, Microsoft.Win32.RegistryValueKind.DWord, Microsoft.Win32.RegistryValueKind.String))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the active template in the user's PresLink settings too, where the other Office
+    ''' applications read it.
+    ''' </summary>
+    Private Sub SetRegistryActiveTemplate(vVal As String)
+        DefaultSettingsConnector.Instance.SetValue(OnlineSettingsConstants.PresLinkRoot, "ActiveTemplate", vVal)
+    End Sub
+
+    ''' <summary>
+    ''' The name of the active PresLink template (SetActiveTemplateName), "" when none was set.
+    ''' </summary>
+    Public Function ActiveTemplateName() As String
+        Using key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(gcRegProductKey & "PresLink")
+            Return CStr(If(key?.GetValue("ActiveTemplate"), ""))
+        End Using
+    End Function
 End Class

@@ -133,4 +133,29 @@ PROC_ERR:
             Return ""
         End If
     End Function
+
+    ''' <summary>
+    ''' The title of the window, "" when it has none.
+    ''' </summary>
+    Public Overridable Function GetWindowCaption(hwnd As Integer) As String
+        Dim caption As New System.Text.StringBuilder(512)
+        GetWindowText(New IntPtr(hwnd), caption, caption.Capacity)
+        Return caption.ToString()
+    End Function
+
+    Public Shared Function GetWindowCaption(hwnd As IntPtr) As String
+        Dim caption As New System.Text.StringBuilder(512)
+        GetWindowText(hwnd, caption, caption.Capacity)
+        Return caption.ToString()
+    End Function
+
+    ''' <summary>
+    ''' Brings the window to the front even when another process has the focus.
+    ''' </summary>
+    Public Shared Sub ReallySetForegroundWindow(hwnd As IntPtr)
+        If hwnd = IntPtr.Zero Then Return
+        DMUtilities.Win.SetForegroundWindow(hwnd)
+    End Sub
+
+    Private Declare Unicode Function GetWindowText Lib "user32.dll" Alias "GetWindowTextW" (ByVal hWnd As IntPtr, ByVal lpString As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
 End Class

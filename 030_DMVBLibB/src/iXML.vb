@@ -475,4 +475,36 @@ Public Class iXML
 
     End Sub
 
+
+    ''' <summary>
+    ''' The value of the attribute on the node (the cursor when Nothing); "" when there is no node
+    ''' or no such attribute.
+    ''' </summary>
+    Public Function GAttr(vAttrName As String, Optional vNode As XElement = Nothing) As String
+        If vNode Is Nothing Then vNode = _currentElement
+        If vNode Is Nothing Then Return ""
+        Dim attribute As XAttribute = vNode.Attribute(vAttrName)
+        Return If(attribute Is Nothing, "", attribute.Value)
+    End Function
+
+    ''' <summary>
+    ''' Loads the file (or, without one, the XML text) and puts the cursor on its root, which it
+    ''' returns. Nothing when it can't be read, or when the root's vendor or, with vCheckVersion,
+    ''' its XMLVersion differ from the ones asked for.
+    ''' </summary>
+    Public Function GetTopXMLNode(vFileFullName As String, Optional vXML As String = "", Optional vXMLVersion As String = "",
+                                  Optional vCheckVersion As Boolean = False, Optional vVendor As String = "") As XElement
+        ClearAll()
+        Try
+            _document = If(String.IsNullOrEmpty(vFileFullName), XDocument.Parse(vXML), XDocument.Load(vFileFullName))
+        Catch ex As System.Exception
+            EvtaTra.Utilities.Logger.LogError("Failed to read the XML of " & vFileFullName, ex)
+            Return Nothing
+        End Try
+        _root = _document.Root
+        If Not String.IsNullOrEmpty(vVendor) AndAlso GAttr(gXMLAttrVendor, _root) <> vVendor Then Return Nothing
+        If vCheckVersion AndAlso GAttr(gXMLAttrXMLVersion, _root) <> vXMLVersion Then Return Nothing
+        _currentElement = _root
+        Return _root
+    End Function
 End Class

@@ -2238,4 +2238,15 @@ Public Module mConst
     Public Const dmWarningExportingCellAsTextToPowerPointTable As String = "The selected text in Excel is being exported into a PowerPoint table. Please be advised that any future changes to the structure of this PowerPoint table can cause all Linked Text in the table to become unlinked. It Is generally safe to insert or delete rows and columns to the right of or below all existing links in the table. However, inserting or deleting rows and columns to the left of or above any existing links will cause those links to become unlinked."
     Public Const dmWarningLinkedTextInPowerPointTable As String = "changes to the structure of this PowerPoint table can cause all Linked Text in the table to become unlinked. It Is generally safe to insert or delete rows and columns to the right of or below all existing links in the table. However, inserting or deleting rows and columns to the left of or above any existing links will cause those links to become unlinked."
 #End Region
+
+    ''' <summary>
+    ''' The current product name for a name from before the renaming (GetOldApplicationName's
+    ''' reverse): "FastTrackXL" gives "Spreadsheet Tools"; any other name comes back as given.
+    ''' </summary>
+    Public Function BelreVoAppNames(vOriginalName As String) As String
+        For Each pair In MigrationApplicationNames
+            If pair.Value = vOriginalName Then Return pair.Key
+        Next
+        Return vOriginalName
+    End Function
 End Module

@@ -144,5 +144,24 @@ Public Function DMUBound(ByVal vArray As Object, Optional ByVal vDim As Integer 
         
 End Function
 
+
+''' <summary>
+''' Whether the library's own events run (iDMState turns them off while it works).
+''' </summary>
+Public GlobalEventsOn As Boolean = True
+
+''' <summary>
+''' The user's switch that turns every hot key off (RalroMex/Hotkeys/Excel DisableHotkeys).
+''' </summary>
+Public ReadOnly Property DisableHotkeys As Boolean
+    Get
+        Dim value As String = DefaultSettingsConnector.Instance.GetValue(OnlineSettingsConstants.HotkeysExcel, "DisableHotkeys")
+        Return Not String.IsNullOrEmpty(value) AndAlso CBool(value)
+    End Get
+End Property
+
+Public Function GetMsgBoxResultDescription(vResult As Object) As String
+    Return If(vResult Is Nothing, "", vResult.ToString())
+End Function
 End Module
 #End Region

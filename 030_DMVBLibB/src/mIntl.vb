@@ -158,4 +158,24 @@ Module mIntl
 #End Region
 
 #End Region
+
+    ''' <summary>
+    ''' Switches the thread to the US culture; rCurrentSetting gets the culture it had.
+    ''' </summary>
+    Public Function ApplyUSALocales2(ByRef rCurrentSetting As Object) As Boolean
+        rCurrentSetting = System.Threading.Thread.CurrentThread.CurrentCulture
+        gWasAlreadyInUsMode = IAmUS
+        If Not gWasAlreadyInUsMode Then ChangeAndLogCulture(New CultureInfo(dmLocaleNameUSA))
+        gOverrideActive = True
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Gives the thread back the culture that ApplyUSALocales2 replaced (vSavedSetting).
+    ''' </summary>
+    Public Sub ReApplyRegionalLocales2(ByVal vSavedSetting As Object)
+        Dim culture = TryCast(vSavedSetting, CultureInfo)
+        If culture IsNot Nothing AndAlso culture.Name <> System.Threading.Thread.CurrentThread.CurrentCulture.Name Then ChangeAndLogCulture(culture)
+        gOverrideActive = False
+    End Sub
 End Module

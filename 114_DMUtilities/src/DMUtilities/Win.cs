@@ -133,5 +133,77 @@ namespace DMUtilities
 
         [DllImport("oleacc.dll")]
         public static extern int AccessibleObjectFromWindow(IntPtr hwnd, uint dwObjectID, ref Guid riid, [MarshalAs(UnmanagedType.IDispatch)] ref object ppvObject);
+
+        // The registry roots and the results of the Windows calls that 030's registry, locale
+        // and window helpers name.
+        public static readonly IntPtr HKEY_CLASSES_ROOT = new IntPtr(unchecked((int)0x80000000));
+        public static readonly IntPtr HKEY_CURRENT_USER = new IntPtr(unchecked((int)0x80000001));
+        public static readonly IntPtr HKEY_LOCAL_MACHINE = new IntPtr(unchecked((int)0x80000002));
+        public static readonly IntPtr HKEY_USERS = new IntPtr(unchecked((int)0x80000003));
+        public static readonly IntPtr HKEY_CURRENT_CONFIG = new IntPtr(unchecked((int)0x80000005));
+        public const int GWL_STYLE = -16;
+        public const int E_INVALIDARG = unchecked((int)0x80070057);
+        public const int E_OUTOFMEMORY = unchecked((int)0x8007000E);
+        public const int DISP_E_BADVARTYPE = unchecked((int)0x80020008);
+        public const int DISP_E_OVERFLOW = unchecked((int)0x8002000A);
+        public const int DISP_E_TYPEMISMATCH = unchecked((int)0x80020005);
+
+        /// <summary>True for a path that names a URL scheme, e.g. "https://host/a.xlsx" (shlwapi's PathIsURL).</summary>
+        public static bool PathIsURL(string pszPath) =>
+            Uri.TryCreate(pszPath, UriKind.Absolute, out var uri) && !uri.IsFile;
+
+        /// <summary>True for a UNC path, "\\server\share..." (shlwapi's PathIsUNC).</summary>
+        public static bool PathIsUNC(string pszPath) =>
+            pszPath != null && pszPath.StartsWith(@"\\") && !pszPath.StartsWith(@"\\?\");
+
+        [DllImport("user32.dll")]
+        public static extern int LockWindowUpdate(int hWndLock);
+
+        [DllImport("user32.dll")]
+        public static extern int GetDesktopWindow();
+
+        [DllImport("user32.dll")]
+        public static extern int GetWindow(int hWnd, int wCmd);
+
+        [DllImport("user32.dll")]
+        public static extern bool SystemParametersInfo(int uiAction, int uiParam, ref RECT pvParam, int fWinIni);
+
+        [DllImport("kernel32.dll", CharSet = CharSet.Unicode)]
+        public static extern int GetUserDefaultLocaleName(System.Text.StringBuilder lpLocaleName, int cchLocaleName);
+
+        [DllImport("kernel32.dll", CharSet = CharSet.Unicode)]
+        public static extern int GetLocaleInfoEx(string lpLocaleName, int LCType, System.Text.StringBuilder lpLCData, int cchData);
+
+        [DllImport("oleaut32.dll")]
+        public static extern int VariantChangeTypeEx(ref object pvargDest, ref object pvarSrc, int lcid, int wFlags, short vt);
+
+        public enum RESOURCE_SCOPE { CONNECTED = 1, GLOBALNET = 2, REMEMBERED = 3 }
+        public enum RESOURCE_TYPE { ANY = 0, DISK = 1, PRINT = 2 }
+        public enum RESOURCE_USAGE { UNKNOWN = 0, CONNECTABLE = 1, CONTAINER = 2 }
+
+        [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
+        public struct NETRESOURCE
+        {
+            public RESOURCE_SCOPE dwScope;
+            public RESOURCE_TYPE dwType;
+            public int dwDisplayType;
+            public RESOURCE_USAGE dwUsage;
+            public string lpLocalName;
+            public string lpRemoteName;
+            public string lpComment;
+            public string lpProvider;
+        }
+
+        [DllImport("mpr.dll", CharSet = CharSet.Unicode)]
+        public static extern int WNetOpenEnum(RESOURCE_SCOPE dwScope, RESOURCE_TYPE dwType, RESOURCE_USAGE dwUsage, IntPtr lpNetResource, out IntPtr lphEnum);
+
+        [DllImport("mpr.dll", CharSet = CharSet.Unicode)]
+        public static extern int WNetEnumResource(IntPtr hEnum, ref int lpcCount, IntPtr lpBuffer, ref int lpBufferSize);
+
+        [DllImport("mpr.dll")]
+        public static extern int WNetCloseEnum(IntPtr hEnum);
+
+        /// <summary>The last Windows error of the calling thread, as the error lines log it.</summary>
+        public static string WinApiErrorInfo => "Windows error " + Marshal.GetLastWin32Error();
     }
 }

@@ -7,6 +7,8 @@ namespace EvtaTra.Models
     {
         Modeless = 0,
         Modal = 1,
+        /// <summary>Modal, as the Visual Basic forms name it.</summary>
+        VbModal = Modal,
         VariableOwnerModal = 2,
         NonBlockingModal = 3
     }
