@@ -11,6 +11,9 @@ namespace Microsoft.Office.Interop.Excel
     {
         Application Application { get; }
         Worksheet Worksheet { get; }
+
+        /// <summary>The hyperlinks of the range's cells.</summary>
+        Hyperlinks Hyperlinks { get; }
         dynamic Parent { get; }
         int Row { get; }
         int Column { get; }
@@ -122,6 +125,7 @@ namespace Microsoft.Office.Interop.Excel
 
         public Application Application => Sheet.Application;
         public Worksheet Worksheet => Sheet;
+        public Hyperlinks Hyperlinks => new HyperlinksClass(Sheet, this);
         public dynamic Parent => Sheet;
         public int Row => Row1;
         public int Column => Column1;

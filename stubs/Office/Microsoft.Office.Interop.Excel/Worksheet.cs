@@ -21,6 +21,9 @@ namespace Microsoft.Office.Interop.Excel
         Range Columns { get; }
         Names Names { get; }
         void Activate();
+
+        /// <summary>The hyperlinks of the sheet's cells.</summary>
+        Hyperlinks Hyperlinks { get; }
     }
 
     [ComImport, Guid("7DC4450D-997F-4515-9E5B-6DDB40CDBE49")]
@@ -32,6 +35,7 @@ namespace Microsoft.Office.Interop.Excel
     {
         internal readonly WorkbookClass Book;
         private readonly Dictionary<long, Cell> _cells = new Dictionary<long, Cell>();
+        internal readonly List<HyperlinkClass> HyperlinkList = new List<HyperlinkClass>();
         private string _name;
 
         internal WorksheetClass(WorkbookClass book, string name)
@@ -58,6 +62,7 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public int Index => Book.SheetList.IndexOf(this) + 1;
+        public Hyperlinks Hyperlinks => new HyperlinksClass(this);
         public dynamic Parent => Book;
         public Application Application => Book.App;
         public RangeIndexer Range => new RangeIndexer((cell1, cell2) => Resolve(cell1, cell2, null));
