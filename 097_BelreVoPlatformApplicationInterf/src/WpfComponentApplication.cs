@@ -1,0 +1,115 @@
+using System;
+using System.Collections.Generic;
+using System.Windows;
+using System.Windows.Input;
+using System.Windows.Interop;
+using System.Windows.Media;
+
+namespace BelreVo.Platform.ApplicationInterface
+{
+    /// <summary>
+    /// A component whose window is WPF: the root visual that the component creates is shown in a
+    /// child window of the host's window.
+    /// </summary>
+    public abstract class WpfComponentApplication : ComponentApplication
+    {
+        private const int WS_CHILD = 0x40000000;
+        private const int WS_VISIBLE = 0x10000000;
+        private const int WS_CLIPCHILDREN = 0x02000000;
+
+        /// <summary>
+        /// The application of each root visual that is shown.
+        /// </summary>
+        private static readonly Dictionary<Visual, WpfComponentApplication> Applications = new Dictionary<Visual, WpfComponentApplication>();
+
+        /// <summary>
+        /// Creates the component's content; called once, when the host asks for the window.
+        /// </summary>
+        protected abstract Visual CreateRootVisual();
+
+        public Visual RootVisual { get; private set; }
+
+        /// <summary>
+        /// The window that shows the root visual, once the host has asked for it.
+        /// </summary>
+        public IntPtr HostHwnd { get; private set; }
+
+        public override IHostedWindow CreateWindow(IntPtr parentHwnd)
+        {
+            RootVisual = CreateRootVisual();
+            lock (Applications)
+            {
+                Applications[RootVisual] = this;
+            }
+            var window = new HostedWindow(this, parentHwnd);
+            HostHwnd = window.GetWindow();
+            return window;
+        }
+
+        /// <summary>
+        /// The application whose root visual holds the element, or null.
+        /// </summary>
+        public static WpfComponentApplication GetApplication(DependencyObject element)
+        {
+            for (var current = element; current != null; current = (current is Visual ? VisualTreeHelper.GetParent(current) : null) ?? LogicalTreeHelper.GetParent(current))
+            {
+                lock (Applications)
+                {
+                    if (current is Visual visual && Applications.TryGetValue(visual, out var application))
+                        return application;
+                }
+            }
+            return null;
+        }
+
+        private class HostedWindow : IHostedWindow
+        {
+            private readonly HwndSource _source;
+
+            public HostedWindow(WpfComponentApplication application, IntPtr parentHwnd)
+            {
+                var root = application.RootVisual;
+                _source = new HwndSource(new HwndSourceParameters("BelreVoComponent")
+                {
+                    ParentWindow = parentHwnd,
+                    WindowStyle = WS_CHILD | WS_VISIBLE | WS_CLIPCHILDREN,
+                })
+                {
+                    RootVisual = root,
+                };
+                if (root is UIElement element)
+                {
+                    element.IsKeyboardFocusWithinChanged += (s, e) =>
+                        ((bool)e.NewValue ? Activated : Deactivated)?.Invoke(this, EventArgs.Empty);
+                }
+                _source.Disposed += (s, e) =>
+                {
+                    lock (Applications)
+                    {
+                        Applications.Remove(root);
+                    }
+                    Closed?.Invoke(this, EventArgs.Empty);
+                };
+            }
+
+            public event EventHandler Closed;
+            public event EventHandler Activated;
+            public event EventHandler Deactivated;
+
+            public void SetExtent(double width, double height)
+            {
+                User32.SetWindowPos(_source.Handle, IntPtr.Zero, 0, 0, (int)width, (int)height, User32.SWP_NOZORDER | User32.SWP_NOACTIVATE);
+            }
+
+            public bool TranslateAccelerator(MSG msg)
+            {
+                return ((IKeyboardInputSink)_source).TranslateAccelerator(ref msg, Keyboard.Modifiers);
+            }
+
+            public IntPtr GetWindow()
+            {
+                return _source.Handle;
+            }
+        }
+    }
+}
