@@ -46,6 +46,35 @@ namespace BelreVo.Interop.Environment
         }
 
         /// <summary>
+        /// The sign-in of the user this one is morphed into (an internal user working as a
+        /// client), kept in the settings Environment\MorphEmailAddress and MorphPassword; false
+        /// when the user is not morphed.
+        /// </summary>
+        public bool GetMorphSettings(out string emailAddress, out string password)
+        {
+            emailAddress = null;
+            password = null;
+            var settings = new FDSSettingsClass();
+            try
+            {
+                settings.open(EnvironmentPath, (int)FDSSettingsConstants.FDS_RA, (int)FDSSettingsConstants.FDS_MP);
+                var names = (string[])settings.getValueNames();
+                if (!System.Array.Exists(names, n => n == MorphEmailAddressName) || !System.Array.Exists(names, n => n == MorphPasswordName))
+                    return false;
+                settings.getStringValue(MorphEmailAddressName, out emailAddress, 0);
+                settings.getStringValue(MorphPasswordName, out password, 0);
+                return !string.IsNullOrEmpty(emailAddress);
+            }
+            finally
+            {
+                settings.close();
+            }
+        }
+
+        private const string MorphEmailAddressName = "MorphEmailAddress";
+        private const string MorphPasswordName = "MorphPassword";
+
+        /// <summary>
         /// Production unless the setting names another environment.
         /// </summary>
         public EnvironmentType_t ServiceEnvironment
