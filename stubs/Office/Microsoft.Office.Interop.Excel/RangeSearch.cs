@@ -41,6 +41,23 @@ namespace Microsoft.Office.Interop.Excel
             }
         }
 
+        /// <summary>
+        /// Excel 365's dynamic-array formula, which the older type library lacks (callers reach it late-bound).
+        /// The stand-in has no implicit intersection, so it is the classic formula.
+        /// </summary>
+        public dynamic Formula2
+        {
+            get => Formula;
+            set => Formula = value;
+        }
+
+        /// <summary>The dynamic-array formula in R1C1 form (late-bound, as Formula2).</summary>
+        public dynamic Formula2R1C1
+        {
+            get => FormulaR1C1;
+            set => FormulaR1C1 = value;
+        }
+
         public dynamic FormulaArray
         {
             get => Sheet.Peek(Row1, Column1).FormulaText;
