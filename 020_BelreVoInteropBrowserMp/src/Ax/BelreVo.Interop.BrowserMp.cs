@@ -673,5 +673,10 @@ namespace BelreVo.Interop.BrowserMp {
         READ_WRITE = 0,
         
         READ_ONLY = 1,
+        
+        /// <summary>
+        /// Read and written, and set back to null after every refresh of the page.
+        /// </summary>
+        ClearAfterEveryRefresh = 2,
     }
 }

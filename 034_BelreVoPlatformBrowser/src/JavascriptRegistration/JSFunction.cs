@@ -1,5 +1,6 @@
 using BelreVo.Interop.Browser;
 using BelreVo.Interop.BrowserMp;
+using PropertyAccessType = BelreVo.Interop.BrowserMp.PropertyAccessType;
 
 namespace BelreVo.Platform.Browser.JavascriptRegistration
 {

@@ -1,5 +1,6 @@
 using BelreVo.Interop.Browser;
 using BelreVo.Interop.BrowserMp;
+using PropertyAccessType = BelreVo.Interop.BrowserMp.PropertyAccessType;
 using BelreVo.Utilities.Atlas;
 using System.Collections.Generic;
 using System.Linq;

@@ -7,7 +7,8 @@ namespace BelreVo.Platform.Browser.JavascriptRegistration
    {
       public static string GetOlsonDatabaseEntry(this TimeZoneInfo timeZoneInfo)
       {
-         var olsontzMapping = TzdbDateTimeZoneSource.Default.MapTimeZoneId(timeZoneInfo);
+         // The served NodaTime maps a Windows zone id through its primary mapping.
+         TzdbDateTimeZoneSource.Default.WindowsMapping.PrimaryMapping.TryGetValue(timeZoneInfo.Id, out var olsontzMapping);
          // Normalizes an empty mapping to null so the page sees one "no mapping" value.
          return string.IsNullOrEmpty(olsontzMapping) ? null : olsontzMapping;
       }

@@ -25,9 +25,9 @@ namespace BelreVo.Platform.Browser {
             // Any DownloadStatus other than these three makes the lookup throw
             // KeyNotFoundException.
             var statusToStringDict = new Dictionary<DownloadStatus, string> {
-                { DownloadStatus.Succeeded, "succeeded"},
-                { DownloadStatus.Canceled, "canceled"},
-                { DownloadStatus.Failed, "failed"}
+                { DownloadStatus.DOWNLOAD_SUCCEEDED, "succeeded"},
+                { DownloadStatus.DOWNLOAD_CANCELED, "canceled"},
+                { DownloadStatus.DOWNLOAD_FAILED, "failed"}
             };
 
             this.Status = statusToStringDict[status];
@@ -44,9 +44,9 @@ namespace BelreVo.Platform.Browser {
             this.Filename = filename;
 
             var statusToStringDict = new Dictionary<DownloadStatus, string> {
-                { DownloadStatus.Succeeded, "succeeded"},
-                { DownloadStatus.Canceled, "canceled"},
-                { DownloadStatus.Failed, "failed"}
+                { DownloadStatus.DOWNLOAD_SUCCEEDED, "succeeded"},
+                { DownloadStatus.DOWNLOAD_CANCELED, "canceled"},
+                { DownloadStatus.DOWNLOAD_FAILED, "failed"}
             };
 
             // downloadID is 0 here; check hasID rather than comparing the id with 0.

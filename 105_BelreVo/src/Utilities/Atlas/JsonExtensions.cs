@@ -71,15 +71,15 @@ namespace BelreVo.Utilities.Atlas {
         }
 
         /// <summary>
-        /// Dictionaries and object arrays are passed to the JObject and JArray constructors as
-        /// content; other types go through JToken.FromObject serialization.
+        /// Dictionaries and object arrays, as ToObject returns them, are converted entry by entry;
+        /// other types go through JToken.FromObject serialization.
         /// </summary>
         public static JToken ToJToken(this object obj) {
             if (obj is Dictionary<string, object>) {
-                return new JObject(obj as Dictionary<string, object>);
+                return new JObject((obj as Dictionary<string, object>).Select(pair => new JProperty(pair.Key, pair.Value.ToJToken())));
             }
             if (obj is object[]) {
-                return new JArray(obj as object[]);
+                return new JArray((obj as object[]).Select(item => item.ToJToken()));
             }
             if (obj is int || obj is double || obj is string || obj is bool || obj == null) {
                 return new JValue(obj);

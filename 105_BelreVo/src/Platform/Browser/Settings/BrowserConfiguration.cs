@@ -182,11 +182,12 @@ namespace BelreVo.Platform.Browser.Settings {
                 string authMethodString = this.keyManager.GetValue(BrowserConfiguration.AUTHENTICATION_METHOD_KEY);
 
                 // Matching ignores case: "OTP" maps to OTP and "Basic" to basic; anything else,
-                // including an empty string, falls back to Kerberos.
+                // including an empty string, falls back to AUTH_NONE, where the browser adds no sign-in
+                // of its own (Kerberos).
                 switch (authMethodString.ToLower()) {
                     case "otp": return AuthType.AUTH_OTP;
                     case "basic": return AuthType.AUTH_BASIC;
-                    default: return AuthType.AUTH_KERBEROS;
+                    default: return AuthType.AUTH_NONE;
                 }
             }
         }

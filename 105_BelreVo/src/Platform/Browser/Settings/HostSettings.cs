@@ -107,7 +107,7 @@ namespace BelreVo.Platform.Browser.Settings
             {
                 // Each setting is registered as a property and given its current value at once, so
                 // scripts see a value before any change event.
-                registry.RegisterProperty(hostApplicationSetting, JSNamespace.PromisesHostSettings, PropertyAccessType.All);
+                registry.RegisterProperty(hostApplicationSetting, JSNamespace.PromisesHostSettings, PropertyAccessType.READ_WRITE);
 
                 var propertyValue = this.hostSettings.GetProperty(hostApplicationSetting);
                 this.propertyManager.Update(hostApplicationSetting, JSNamespace.PromisesHostSettings, propertyValue);

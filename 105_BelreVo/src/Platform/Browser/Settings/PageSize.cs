@@ -21,7 +21,7 @@ namespace BelreVo.Platform.Browser.Settings
             // Parsed ignoring case; an unknown name throws ArgumentException.
             var pType = (PageType)Enum.Parse(typeof(PageType), type, true);
 
-            if(pType == PageType.Custom)
+            if(pType == PageType.CUSTOM)
             {
                 System.Diagnostics.Trace.TraceError("hey, you shouldn't set this to custom. use the other constructor.");
             }
@@ -33,7 +33,7 @@ namespace BelreVo.Platform.Browser.Settings
 
         public PageSize(double length, double width)
         {
-            this.Type = PageType.Custom;
+            this.Type = PageType.CUSTOM;
 
             this.Length = length;
             this.Width = width;

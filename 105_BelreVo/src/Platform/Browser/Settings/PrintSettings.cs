@@ -48,14 +48,14 @@ namespace BelreVo.Platform.Browser.Settings
             sizeSpecified = false;
             marginsSpecified = false;
 
-            Orientation = PageOrientation.PageOrientationPortrait;
+            Orientation = PageOrientation.PORTRAIT;
             Size = null;
             Margins = null;
         }
 
         /// <summary>
         /// Matching ignores case and must use the enum member name, such as
-        /// "PageOrientationPortrait". A bad string is only logged and never thrown to the caller.
+        /// "PORTRAIT". A bad string is only logged and never thrown to the caller.
         /// </summary>
         public override void SetOrientation(string orientation)
         {
@@ -171,7 +171,7 @@ namespace BelreVo.Platform.Browser.Settings
                 printOptionsEvent.type = Size.Type;
                 // Length and width are copied only for a custom type. Named sizes keep the
                 // dimensions already on the request.
-                if (Size.Type == PageType.PageCustom)
+                if (Size.Type == PageType.CUSTOM)
                 {
                     printOptionsEvent.length = Size.Length;
                     printOptionsEvent.width = Size.Width;
