@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C03D4-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("C6811A91-1171-4303-9FDC-7AA6E4F63C2E"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface Crop
     {
         float PictureHeight { get; set; }

@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C0314-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("267CC7EC-1F55-4D45-969F-8B674986C25A"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface FillFormat : _IMsoDispObj
     {
         ColorFormat ForeColor { get; }

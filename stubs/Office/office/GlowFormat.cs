@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C03BD-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("45A3B3F8-B7A1-456E-B231-6A14315005B2"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface GlowFormat : _IMsoDispObj
     {
         float Radius { get; set; }

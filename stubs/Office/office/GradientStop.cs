@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C03BF-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("DB1177C2-6C1E-4DB6-A2CD-D9C613761679"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface GradientStop : _IMsoDispObj
     {
         ColorFormat Color { get; }

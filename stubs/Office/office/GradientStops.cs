@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C03C0-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("094031B8-EE3E-4842-9DE1-0E7180E6EDEC"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface GradientStops : _IMsoDispObj, IEnumerable
     {
         int Count { get; }

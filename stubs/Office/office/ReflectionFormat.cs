@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C03BE-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("5FC42C5D-1FC2-4FD1-845C-7EBE9AF129D2"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface ReflectionFormat : _IMsoDispObj
     {
         MsoReflectionType Type { get; set; }

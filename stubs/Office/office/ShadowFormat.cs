@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C031B-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("E738D825-BD25-417F-BFC1-B83D43C0AE49"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface ShadowFormat : _IMsoDispObj
     {
         ColorFormat ForeColor { get; }

@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C031D-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("1603ED50-02AE-4204-B64F-1D4D73A623FF"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface ShapeRange : _IMsoDispObj
     {
         FillFormat Fill { get; }

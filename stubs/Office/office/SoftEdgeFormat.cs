@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C03BC-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("C27FED57-070D-491D-A09A-F4A8A88C8B46"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface SoftEdgeFormat : _IMsoDispObj
     {
         MsoSoftEdgeType Type { get; set; }
