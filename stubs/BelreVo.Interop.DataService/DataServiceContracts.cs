@@ -10,6 +10,7 @@ namespace BelreVo.Interop.DataService
         Function = 3,
         PARM_CMDLINE = 4,
         PARAMETER_TYPE_PATH = 5,
+        Template = 6,
     }
 
     public enum HttpMethod_t
@@ -19,6 +20,8 @@ namespace BelreVo.Interop.DataService
         kHttpMethodPut,
         HTTP_GET = kHttpMethodGet,
         HTTP_PUT = kHttpMethodPut,
+        HttpGet = kHttpMethodGet,
+        HttpPost = kHttpMethodPost,
     }
 
     [Guid("F3B81E6C-2D49-4A7F-9C05-8E1A6D4B3F72")]
@@ -33,15 +36,19 @@ namespace BelreVo.Interop.DataService
         byte[] Data { get; set; }
         /// <summary>How long a sign-in dialog may wait, in seconds; 0 shows none.</summary>
         int AuthDialogTimeout { get; set; }
+        /// <summary>How long to wait for the answer, in milliseconds; 0 waits as long as the service takes.</summary>
+        uint Timeout { get; set; }
     }
 
     [Guid("6D0A4C27-8B5E-4F13-A9D6-1C7F3E8B2A40")]
     [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IResponse
     {
-        int StatusCode { get; }
+        uint StatusCode { get; }
         string StatusText { get; }
         string DataAsString { get; }
+        /// <summary>The answer's bytes (a byte[]).</summary>
+        System.Array DataAsBinary { get; }
         string GetHeaderValue(string name);
         bool RequestSucceeded();
     }

@@ -4,7 +4,9 @@
 // a signed-in user (401 otherwise); the user administration service (ALVATECAdmin) answers the
 // signed-in user's entry of ALVATECAdmin/users.json, under the key USER-SERIAL. The market data
 // services (DFSnapshot, TickHistory, TS) compute their answers from trades (MarketDataServices), the
-// economic-analysis service converts formulas (EconomicAnalysisService).
+// economic-analysis service converts formulas (EconomicAnalysisService), the template library keeps
+// each user's recently viewed templates (TemplateLibraryService). A file's answer carries its bytes
+// and, as Etag, their MD5.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -61,17 +63,24 @@ namespace BelreVo.Interop.DataService
                 return response;
             }
 
+            Response templateLibraryAnswer;
+            if (TemplateLibraryService.TryAnswer(request.ServiceName, request.Path, request.HttpMethod, request.Parameters, out templateLibraryAnswer))
+                return templateLibraryAnswer;
+
             string answer;
             if (MarketDataServices.TryAnswer(DataDirectory, request.ServiceName, request.Path, request.Parameters, out answer))
                 return new Response(200, "OK", answer);
 
-            var file = Path.Combine(DataDirectory, request.ServiceName, string.IsNullOrEmpty(request.Path) ? "index" : request.Path);
+            var file = Path.Combine(DataDirectory, request.ServiceName, string.IsNullOrEmpty(request.Path) ? "index" : Uri.UnescapeDataString(request.Path));
             string section;
             if (request.Parameters.TryGetValue("section", out section))
                 file = Path.Combine(file, section);
-            return File.Exists(file)
-                ? new Response(200, "OK", File.ReadAllText(file))
-                : new Response(404, "Not Found", string.Empty);
+            if (!File.Exists(file))
+                return new Response(404, "Not Found", string.Empty);
+            var content = new Response(200, "OK", File.ReadAllBytes(file));
+            using (var md5 = System.Security.Cryptography.MD5.Create())
+                content.Headers["Etag"] = "\"" + BitConverter.ToString(md5.ComputeHash(File.ReadAllBytes(file))).Replace("-", "").ToLowerInvariant() + "\"";
+            return content;
         }
 
         private static Response UserAdministration()
@@ -143,22 +152,32 @@ namespace BelreVo.Interop.DataService
             public byte[] Data { get; set; }
 
             public int AuthDialogTimeout { get; set; }
+
+            public uint Timeout { get; set; }
         }
 
-        private class Response : IResponse
+        internal class Response : IResponse
         {
             public Response(int statusCode, string statusText, string data)
+                : this(statusCode, statusText, System.Text.Encoding.UTF8.GetBytes(data ?? string.Empty))
             {
-                StatusCode = statusCode;
-                StatusText = statusText;
-                DataAsString = data;
             }
+
+            public Response(int statusCode, string statusText, byte[] data)
+            {
+                StatusCode = (uint)statusCode;
+                StatusText = statusText;
+                _data = data;
+            }
+
+            private readonly byte[] _data;
 
             public readonly Dictionary<string, string> Headers = new Dictionary<string, string>();
 
-            public int StatusCode { get; }
+            public uint StatusCode { get; }
             public string StatusText { get; }
-            public string DataAsString { get; }
+            public string DataAsString => System.Text.Encoding.UTF8.GetString(_data);
+            public Array DataAsBinary => _data;
 
             public string GetHeaderValue(string name)
             {
