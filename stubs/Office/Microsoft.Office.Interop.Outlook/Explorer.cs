@@ -26,7 +26,7 @@ namespace Microsoft.Office.Interop.Outlook
 
     public delegate void ExplorerEvents_10_SelectionChangeEventHandler();
 
-    [ComImport, Guid("0006300F-0000-0000-C000-000000000046")]
+    [ComImport, Guid("4F925D54-AAAA-4796-A9EA-5250605AC080")]
     public interface ExplorerEvents_10_Event
     {
         event ExplorerEvents_10_ActivateEventHandler Activate;

@@ -8,7 +8,7 @@ namespace Microsoft.Office.Interop.Outlook
 {
     public delegate void ExplorersEvents_NewExplorerEventHandler(Explorer Explorer);
 
-    [ComImport, Guid("00063078-0000-0000-C000-000000000046")]
+    [ComImport, Guid("39DBC541-A4E3-4657-A636-E7717987EBBE")]
     public interface ExplorersEvents_Event
     {
         event ExplorersEvents_NewExplorerEventHandler NewExplorer;

@@ -24,7 +24,7 @@ namespace Microsoft.Office.Interop.Outlook
 
     public delegate void InspectorEvents_10_CloseEventHandler();
 
-    [ComImport, Guid("0006302A-0000-0000-C000-000000000046")]
+    [ComImport, Guid("5A43801C-B7FA-4C93-A6B7-F7B53FCF1F8A")]
     public interface InspectorEvents_10_Event
     {
         event InspectorEvents_10_ActivateEventHandler Activate;

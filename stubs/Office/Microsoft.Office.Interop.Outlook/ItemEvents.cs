@@ -12,7 +12,7 @@ namespace Microsoft.Office.Interop.Outlook
 
     public delegate void ItemEvents_10_CloseEventHandler(ref bool Cancel);
 
-    [ComImport, Guid("0006302B-0000-0000-C000-000000000046")]
+    [ComImport, Guid("D727F2F9-6423-4DCB-8185-E02D0492FAB9")]
     public interface ItemEvents_10_Event
     {
         event ItemEvents_10_BeforeDeleteEventHandler BeforeDelete;

@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C0308-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("3C009732-045D-4225-AFA9-151CEA54F7B9"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface CommandBarControl : _IMsoDispObj
     {
         bool Enabled { get; set; }

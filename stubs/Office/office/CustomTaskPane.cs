@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C033B-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("D726DD55-3EF6-499F-918B-32F930D38EA8"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface CustomTaskPane
     {
     }

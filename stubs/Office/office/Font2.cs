@@ -8,7 +8,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C0397-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("5E3449DE-0150-4E8E-92CC-633CF9DAB77E"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface Font2 : _IMsoDispObj
     {
         string Name { get; set; }

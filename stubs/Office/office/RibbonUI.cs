@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C03A7-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("A09EB8F1-1900-40D4-9519-1FE18F2BC4C2"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface IRibbonUI
     {
         /// <summary>Makes Office call the control's callbacks again before it next shows it.</summary>

@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
 {
-    [ComImport, Guid("000C0300-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [ComImport, Guid("24E87D1E-9A48-401B-9106-BCFD1C382B2E"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface _IMsoDispObj
     {
     }
