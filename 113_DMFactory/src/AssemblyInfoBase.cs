@@ -48,7 +48,7 @@ namespace DMFactory
             string infoStr = GetAssemblyInfoString();
             if (string.IsNullOrEmpty(infoStr))
             {
-                Logger.LogError("Failed to get assembly due to empty assembly info string.", methodName: "GetAssembly");
+                Logger.LogError("Failed to get assembly due to empty assembly info string.", callerMember: "GetAssembly");
                 return null;
             }
 
@@ -61,7 +61,7 @@ namespace DMFactory
             }
             catch (Exception ex)
             {
-                Logger.LogError($"Failed to load assembly [{_assemblyName}] with info string: {infoStr}", ex, methodName: "GetAssembly");
+                Logger.LogError($"Failed to load assembly [{_assemblyName}] with info string: {infoStr}", ex, callerMember: "GetAssembly");
                 return null;
             }
             return ret;
@@ -96,7 +96,7 @@ namespace DMFactory
 
         private void LogFieldMissingMessage(string fieldName)
         {
-            Logger.LogError($"{fieldName} is empty when trying to get .net assembly info string.", methodName: "LogFieldMissingMessage");
+            Logger.LogError($"{fieldName} is empty when trying to get .net assembly info string.", callerMember: "LogFieldMissingMessage");
         }
 
     }

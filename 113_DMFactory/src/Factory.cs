@@ -30,7 +30,7 @@ namespace DMFactory
             IHotKeyController ret = Activator.CreateInstance(hkType) as IHotKeyController;
             if (ret == null)
             {
-                Logger.LogError("Failed to cast DMVBLibB.iVBLibPublic into IHotkeyController.", methodName: "GetHotKeyController");
+                Logger.LogError("Failed to cast DMVBLibB.iVBLibPublic into IHotkeyController.", callerMember: "GetHotKeyController");
                 return null;
             }
             return ret;
@@ -68,7 +68,7 @@ namespace DMFactory
                 urInstance, dmArgs) as IRedoUndoController;
             if (ret == null)
             {
-                Logger.LogError("Failed to get IRedoUndoController.", methodName: "GetUndoRedoController");
+                Logger.LogError("Failed to get IRedoUndoController.", callerMember: "GetUndoRedoController");
                 return null;
             }
             return ret;
