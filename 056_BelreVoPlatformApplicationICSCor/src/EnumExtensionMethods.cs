@@ -129,7 +129,7 @@ namespace BelreVo.Platform.Application.ICS.Core
         /// <param name="description">The description to search for.</param>
         /// <returns>The corresponding Enum value.</returns>
         /// <exception cref="System.InvalidOperationException">Thrown if the given description cannot be found in the Enum.</exception>
-        public static Enum GetEnumFromDescription(Type tEnum, string description)
+        public static Enum GetEnumFromDescription(this Type tEnum, string description)
         {
             Enum foundEnum;
 

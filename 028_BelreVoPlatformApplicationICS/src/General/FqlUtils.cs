@@ -6,7 +6,7 @@ namespace BelreVo.Platform.Application.ICS.General {
   /// <summary>
   /// Provides static FQL utility functions.
   /// </summary>
-  public class FqlUtils {
+  public static class FqlUtils {
     /// <summary>
     /// Parses out specified FQL parameters, and outputs the new FQL to get the requested data.
     /// </summary>
@@ -61,7 +61,7 @@ namespace BelreVo.Platform.Application.ICS.General {
     /// <param name="targetString">The string containing variables to be replaced.</param>
     /// <param name="variableMap">A mapping of variables to values.</param>
     /// <returns>A replaced mapped string.</returns>
-    public static string ReplaceValues(string targetString, TernarySearchTree<string> variableMap) {
+    public static string ReplaceValues(this string targetString, TernarySearchTree<string> variableMap) {
       // Greedy longest-match substitution: the text grows one character at a time while it is
       // still a prefix of some key, then the longest key with a value wins, and scanning resumes
       // right after it.
@@ -117,7 +117,7 @@ namespace BelreVo.Platform.Application.ICS.General {
     /// <param name="dataMap">Dictionary where {Key,Value} maps to {Property, DataMapValue}.</param>
     /// <param name="fqlCode">FQL containing properties and values.</param>
     /// <returns>A string where all recognized properties have been inserted.</returns>
-    public static string ParseOutDataMappings(IDictionary<string, string> dataMap, string fqlCode) {
+    public static string ParseOutDataMappings(this IDictionary<string, string> dataMap, string fqlCode) {
       // Every mapped value goes in at position 0, so the values come out in reverse order of their
       // first appearance, ahead of the original code.
       var parsedFqlCode = new StringBuilder(fqlCode);
@@ -147,7 +147,7 @@ namespace BelreVo.Platform.Application.ICS.General {
     /// <param name="fqlToAudit">FQL Formula that would be legal in DOUBLE_ARRAY x=fqlToAudit</param>
     /// <param name="index">Index of statement in array to audit</param>
     /// <returns>FQL Formula to retrieve audit link on specified index from fqlToAudit array</returns>
-    public static string GetAuditLinkFormula(string fqlToAudit, int index) {
+    public static string GetAuditLinkFormula(this string fqlToAudit, int index) {
       // Trailing semicolons are stripped so the formula can sit inside the assignment, which
       // supplies its own terminator.
       string trimmedFql = fqlToAudit.TrimEnd(new[] { ';' });
@@ -161,7 +161,7 @@ namespace BelreVo.Platform.Application.ICS.General {
     /// <param name="fqlToAudit">FQL formula that would be legal in DOUBLE_ARRAY x=fqlToAudit</param>
     /// <returns>FQL Formula to evaluate whether audit information is available for the last FQL statement
     /// in the fqlToAudit string.</returns>
-    public static string GetCanAuditFormula(string fqlToAudit) {
+    public static string GetCanAuditFormula(this string fqlToAudit) {
       // Index -1 addresses the last element of the array, which is the final statement in
       // fqlToAudit.
       string trimmedFql = fqlToAudit.TrimEnd(new[] { ';' });
@@ -173,7 +173,7 @@ namespace BelreVo.Platform.Application.ICS.General {
     /// </summary>
     /// <param name="returnedByIsav">Integer as returned by ISAV function.</param>
     /// <returns>True if it returned true, false otherwise.</returns>
-    public static bool HasIsavReturnedTrue(int returnedByIsav) {
+    public static bool HasIsavReturnedTrue(this int returnedByIsav) {
       // Only exactly 1 counts as true; 0, negative values and anything else count as false.
       return 1 == returnedByIsav;
     }

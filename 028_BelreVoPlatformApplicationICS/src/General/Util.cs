@@ -135,7 +135,7 @@ namespace BelreVo.Platform.Application.ICS.General
         /// <summary>
         /// "NAME" becomes "&lt;NAME&gt;".
         /// </summary>
-        public static String MakeTag(String str)
+        public static String MakeTag(this String str)
         {
             return TagStartChar.ToString() + str + TagEndChar.ToString();
         }
@@ -173,7 +173,7 @@ namespace BelreVo.Platform.Application.ICS.General
         }
 
         //fp logic: <transname> [<name> -] in_label <relinfo> <units> <labels> <axisname>
-        public static String GetLabelString(String in_label, Boolean includeName)
+        public static String GetLabelString(this String in_label, Boolean includeName)
         {
 
             // "Price" with includeName gives "<TRANSNAME> <NAME> - Price <RELINFO> <UNITS>
@@ -200,7 +200,7 @@ namespace BelreVo.Platform.Application.ICS.General
             return toRet.ToString();
         }
 
-        public static String GetDescFromLabel(String in_label)
+        public static String GetDescFromLabel(this String in_label)
         {
             // The predicate picks out dashes and whitespace, which is what the name separator from
             // GetLabelString leaves around the label once the tags are stripped.
@@ -208,7 +208,7 @@ namespace BelreVo.Platform.Application.ICS.General
         }
 
         // cp logic: returns str with rounding up/down applied at numDecs decimal places
-        public static String FormatDecimals(String str, int numDecs)
+        public static String FormatDecimals(this String str, int numDecs)
         {
             // Rounds half up on the digit characters themselves, with no floating point. numDecs
             // must be zero or more. "1.2345" with 2 gives "1.23", and "9.995" with 2 gives

@@ -60,7 +60,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
 
 			return returnMap;
 		}
-        public static System.Windows.Media.Color GetSeriesColor(int seriesNumber, BelreVo.Platform.Application.ICS.General.IChartWrapper chart)
+        public static System.Windows.Media.Color GetSeriesColor(this int seriesNumber, BelreVo.Platform.Application.ICS.General.IChartWrapper chart)
         {
             Contract.Requires(chart != null, "null != chart");
             // A negative series number yields Transparent without querying the chart.
@@ -201,14 +201,14 @@ namespace BelreVo.Platform.Application.ICS.Utilities
             chart.DeleteObject(objectName, DeleteFlags.DELETE_NO_FLAGS);
         }
 
-		public static IDictionary<string, string> GenerateAttributeDictionary(IEnumerable<string> attributes)
+		public static IDictionary<string, string> GenerateAttributeDictionary(this IEnumerable<string> attributes)
 		{
 			return GenerateAttributeDictionary(attributes.Select(GenerateAttributePair));
 		}
 		/// <summary>
 		/// Keys compare case-insensitively, and a later duplicate key overwrites an earlier one.
 		/// </summary>
-		public static IDictionary<string, string> GenerateAttributeDictionary(IEnumerable<KeyValuePair<string, string>> attributes)
+		public static IDictionary<string, string> GenerateAttributeDictionary(this IEnumerable<KeyValuePair<string, string>> attributes)
 		{
 			var dict = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
 			foreach (var kvp in attributes)
@@ -251,7 +251,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
 		/// <param name="addFlag">The add flag for the vector.</param>
 		/// <param name="targetTimeZone">Change date time located in the vector to this timezone following denormalization</param>
 		/// <returns>A collection where Julian Decimal doubles are converted to DateTime values.</returns>
-		public static IEnumerable<object> DenormalizeDateTimeValues(IEnumerable<object> dataVector, AddFlags addFlag, TimeZoneInfo targetTimeZone)
+		public static IEnumerable<object> DenormalizeDateTimeValues(this IEnumerable<object> dataVector, AddFlags addFlag, TimeZoneInfo targetTimeZone)
 		{
 			Contract.Requires(dataVector != null, "dataVector != null");
 			Contract.Requires(targetTimeZone != null, "targetTimeZone != null");
@@ -316,7 +316,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
 		/// <summary>
 		/// Pack 4 byte color value for use by FDSChart.
 		/// </summary>
-		public static int ColorToFdsChartAttributeValue(Color color)
+		public static int ColorToFdsChartAttributeValue(this Color color)
 		{
 			// Pack the color bytes (A is unused) into an 4-byte integer, 
 			// setting the first byte to 0 which means the color is not transparent.
@@ -340,7 +340,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
 		/// Color's A value is set to 0xFF, (not transparent) no matter what the color value's
 		/// upper byte value is.
 		/// </remarks>
-		public static Color FdsChartAttributeValueToColor(int colorAttributeValue)
+		public static Color FdsChartAttributeValueToColor(this int colorAttributeValue)
 		{
 			// Values must fit in 24 bits. Bit 24 and above would carry a non-opaque flag the chart
 			// engine uses.

@@ -12,7 +12,7 @@ namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
         /// Strips braces, brackets, parentheses, slashes, dots, commas and '=' so a path can be
         /// used as a column name, e.g. "a.b[0]" gives "ab0". A null path throws.
         /// </summary>
-        public static string FormatPathForDataColumn(string originalPath)
+        public static string FormatPathForDataColumn(this string originalPath)
         {
             // The pattern is built again on every call.
             Regex rxColumn = new Regex(@"{|}|\(|\)|\[|\]|\/|\.|\,|=");
@@ -24,7 +24,7 @@ namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
         /// A null input comes back as null. Otherwise the result is materialized into a list, so it
         /// is not re-run on each enumeration.
         /// </summary>
-        public static IEnumerable<string> FormatPathForDataColumn(IEnumerable<string> originalPaths)
+        public static IEnumerable<string> FormatPathForDataColumn(this IEnumerable<string> originalPaths)
         {
             if (originalPaths == null)
             {

@@ -72,7 +72,7 @@ namespace BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions
         /// </summary>
         /// <param name="date">String to convert</param>
         /// <returns>A DateTime for input string</returns>
-        public static DateTime FromyyyyMMddToDateTime(string date)
+        public static DateTime FromyyyyMMddToDateTime(this string date)
         {
             //NA Aware
             if (date == NA.Val) return NA.NAFromT<DateTime>();
@@ -518,7 +518,7 @@ namespace BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions
         /// <param name="dateTime">The DateTime to adjust for DST</param>
         /// <param name="timezone">The timezone to use for the DST adjustments</param>
         /// <param name="isFixedTime">Should this DateTime have DST rules applied</param>
-        public static DateTime AdjustDateTimeForTimeZone(DateTime dateTime, TimeZoneInfo timezone, bool isFixedTime)
+        public static DateTime AdjustDateTimeForTimeZone(this DateTime dateTime, TimeZoneInfo timezone, bool isFixedTime)
         {
             // Values not marked as fixed time are returned unchanged.
             if (!isFixedTime) return dateTime;
