@@ -2,7 +2,7 @@ using System.Collections.Generic;
 
 namespace BelreVo.Platform.Browser
 {
-    using static JavascriptRegistration;
+    using JavascriptRegistration;
 
     /// <summary>
     /// Accepts symbol lists with their source and notifies registered observers.

@@ -1,6 +1,6 @@
 namespace BelreVo.Platform.Browser
 {
-    using static JavascriptRegistration;
+    using JavascriptRegistration;
 
     /// <summary>
     /// Receives the active symbols after they change.

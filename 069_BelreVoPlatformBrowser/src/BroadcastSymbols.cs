@@ -3,7 +3,7 @@ using System.Collections.Generic;
 
 namespace BelreVo.Platform.Browser
 {
-    using static JavascriptRegistration;
+    using JavascriptRegistration;
 
     /// <summary>
     /// The active symbols shared through broadcast.

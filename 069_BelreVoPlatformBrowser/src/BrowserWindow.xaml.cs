@@ -20,6 +20,8 @@ using System.Windows.Threading;
 using BelreVo.Interop.AtlasLogging;
 using BelreVo.Interop.Browser;
 using BelreVo.Interop.BrowserMp;
+using BelreVo.Interop.BrowserMp.Ax;
+using AuthType = BelreVo.Interop.BrowserMp.AuthType;
 using BelreVo.Platform.ApplicationInterface;
 using BelreVo.Utilities.Atlas;
 using System.Windows.Forms.Integration;
@@ -346,7 +348,7 @@ namespace BelreVo.Platform.Browser
                     AddBrowserHandlers();
                     // When the engine gives up focus, WPF is asked to move to the previous or next
                     // tab stop, depending on the tab direction.
-                    browser.FocusTaken += (sender, e) => ((IKeyboardInputSink)wfHost).KeyboardInputSite.OnNoMoreTabStops(new TraversalRequest(e.reverse ? FocusNavigationDirection.Previous : FocusNavigationDirection.Next));
+                    browser.FocusTaken += (sender, e) => ((System.Windows.Interop.IKeyboardInputSink)wfHost).KeyboardInputSite.OnNoMoreTabStops(new TraversalRequest(e.reverse ? FocusNavigationDirection.Previous : FocusNavigationDirection.Next));
                 }
                 catch (Exception e)
                 {
@@ -548,13 +550,13 @@ namespace BelreVo.Platform.Browser
         /// </summary>
         private void SetAuthentication(AuthType authType)
         {
-            if (authType == AuthType.AUTH_TYPE_NONE)
+            if (authType == AuthType.AUTH_NONE)
             {
                 Log.Info("No authentication being made");
                 return;
             }
             object[] authData = new object[0];
-            if(authType == AuthType.AUTH_TYPE_BASIC)
+            if(authType == AuthType.AUTH_BASIC)
             {
                 authData = new object[] {config.AuthorizationHeader};
             }
@@ -609,7 +611,7 @@ namespace BelreVo.Platform.Browser
                 // A URL resolved through the broker replaces the configured authentication with
                 // the default type before loading. In that case the configured headers are not
                 // sent.
-                SetAuthentication(AuthType.AUTH_TYPE_DEFAULT);
+                SetAuthentication(AuthType.AUTH_OTP);
                 browser.LoadUrl(serviceURL, config.AppPostParam);
             }else
             {

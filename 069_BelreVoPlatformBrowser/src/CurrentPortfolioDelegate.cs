@@ -9,7 +9,13 @@ namespace BelreVo.Platform.Browser
     public enum PortfolioSource
     {
         JAVASCRIPT,
-        BROADCAST
+        BROADCAST,
+
+        /// <summary>
+        /// The names the browser window and its application give the page and the host.
+        /// </summary>
+        BROWSER = JAVASCRIPT,
+        Set = BROADCAST
     }
 
     /// <summary>

@@ -30,7 +30,7 @@ namespace BelreVo.Platform.Browser
             this.downloader = downloader;
             this.autoLaunchExtensions = autoLaunchExtensions;
             SetFileInfo(filenameFromServer, false);
-            this.downloader.GetDownloadId(ref _downloadId);
+            this.downloader.GetDownloadId(out _downloadId);
             downloadWindow = null;
 
             //Subscribe to dowload events
@@ -61,7 +61,7 @@ namespace BelreVo.Platform.Browser
         public void ReceivedData(ulong bytesDownloaded)
         {
             DownloadStatus downloadStatus = new DownloadStatus();
-            downloader.GetDownloadStatus(ref downloadStatus);
+            downloader.GetDownloadStatus(out downloadStatus);
 
             if (downloadWindow != null) downloadWindow.ReceivedData(downloadStatus, bytesDownloaded);
             UpdateDownload(downloadStatus);
@@ -287,7 +287,7 @@ namespace BelreVo.Platform.Browser
             downloader.GetBytesDownloaded(out bytesDownloaded);
 
             DownloadStatus progress = new DownloadStatus();
-            downloader.GetDownloadStatus(ref progress);
+            downloader.GetDownloadStatus(out progress);
             downloadWindow = new DownloadProgressWindow(fileSize, bytesDownloaded, downloadFileInfo.FullName, progress, openFile);
             downloadWindow.DownloadAction += this.DownloadControl;
             downloadWindow.Show();

@@ -1,6 +1,6 @@
 namespace BelreVo.Platform.Browser
 {
-    using static JavascriptRegistration;
+    using JavascriptRegistration;
 
     /// <summary>
     /// Implementations choose how a refreshed window receives the new symbols.

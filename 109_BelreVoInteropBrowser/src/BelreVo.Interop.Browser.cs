@@ -25,7 +25,17 @@ namespace BelreVo.Interop.Browser
         MENU_CAN_SELECT_ALL = 0x40,
         MENU_CAN_TRANSLATE = 0x80,
         MENU_CAN_GO_FORWARD = 0x10000000,
-        MENU_CAN_GO_BACK = 0x20000000
+        MENU_CAN_GO_BACK = 0x20000000,
+
+        /// <summary>
+        /// The names 069's context menu reads the editing bits by.
+        /// </summary>
+        MENU_CAPABILITY_UNDO = MENU_CAN_UNDO,
+        MENU_CAPABILITY_REDO = MENU_CAN_REDO,
+        MENU_CAPABILITY_CUT = MENU_CAN_CUT,
+        MENU_CAPABILITY_COPY = MENU_CAN_COPY,
+        MENU_CAPABILITY_PASTE = MENU_CAN_PASTE,
+        MENU_CAPABILITY_DELETE = MENU_CAN_DELETE
     }
 
     /// <summary>
@@ -43,7 +53,15 @@ namespace BelreVo.Interop.Browser
         MENUTYPE_EDITABLE = 0x20,
         MENUTYPE_MISSPELLED_WORD = 0x40,
         MENUTYPE_VIDEO = 0x80,
-        MENUTYPE_AUDIO = 0x100
+        MENUTYPE_AUDIO = 0x100,
+
+        /// <summary>
+        /// The names 069's context menu reads the element types by.
+        /// </summary>
+        MENU_TYPE_PAGE = MENUTYPE_PAGE,
+        MENU_TYPE_LINK = MENUTYPE_LINK,
+        MENU_TYPE_IMAGE = MENUTYPE_IMAGE,
+        MENU_TYPE_EDITABLE = MENUTYPE_EDITABLE
     }
 
     /// <summary>

@@ -17,7 +17,19 @@ namespace BelreVo.Interop.Browser
         DOWNLOAD_IN_PROGRESS,
         DOWNLOAD_SUCCEEDED,
         DOWNLOAD_FAILED,
-        DOWNLOAD_CANCELED
+        DOWNLOAD_CANCELED,
+
+        /// <summary>
+        /// The names 069's download controller and progress window read the states by.
+        /// </summary>
+        DOWNLOAD_NOT_STARTED = DOWNLOAD_PENDING,
+        DOWNLOAD_INPROGRESS = DOWNLOAD_IN_PROGRESS,
+        DOWNLOAD_CANCELLED = DOWNLOAD_CANCELED,
+        DLS_PENDING = DOWNLOAD_PENDING,
+        DLS_IN_PROGRESS = DOWNLOAD_IN_PROGRESS,
+        DLS_COMPLETE = DOWNLOAD_SUCCEEDED,
+        DLS_FAILED = DOWNLOAD_FAILED,
+        DLS_CANCELED = DOWNLOAD_CANCELED
     }
 
     /// <summary>

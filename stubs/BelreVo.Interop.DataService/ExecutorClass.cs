@@ -96,7 +96,7 @@ namespace BelreVo.Interop.DataService
         /// <summary>
         /// BELREVO_STUB_DATA names the data folder, else the first stubs/data above the running program.
         /// </summary>
-        private static string DataDirectory
+        internal static string DataDirectory
         {
             get
             {

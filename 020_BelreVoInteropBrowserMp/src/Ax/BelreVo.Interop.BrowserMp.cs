@@ -678,5 +678,12 @@ namespace BelreVo.Interop.BrowserMp {
         /// Read and written, and set back to null after every refresh of the page.
         /// </summary>
         ClearAfterEveryRefresh = 2,
+
+        /// <summary>
+        /// The names 069's dispatchers give the read-only access.
+        /// </summary>
+        Get = READ_ONLY,
+        kReadOnly = READ_ONLY,
+        PROPERTY_ACCESS_READ_ONLY = READ_ONLY,
     }
 }

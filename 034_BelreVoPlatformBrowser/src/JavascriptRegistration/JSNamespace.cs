@@ -18,6 +18,11 @@ namespace BelreVo.Platform.Browser.JavascriptRegistration
         public static readonly string ALVATECPublic = "ALVATECPublic";
 
         /// <summary>
+        /// The data object's older namespace, under which the deprecated functions still answer.
+        /// </summary>
+        public static readonly string FDS = "FDS";
+
+        /// <summary>
         /// Namespace for Workstation "promise" object.
         /// </summary>
         public static readonly string Promises = $"{ALVATEC}.promise";

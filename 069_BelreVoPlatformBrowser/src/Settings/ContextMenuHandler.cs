@@ -305,7 +305,7 @@ namespace BelreVo.Platform.Browser.Settings
                 {
                     // Runs asynchronously with no arguments; only errors thrown by the call itself
                     // are caught here.
-                    jsFunction.AsyncExecute(args: new object[] { });
+                    jsFunction.AsyncExecute(arguments: new object[] { });
                 }
                 catch (Exception e)
                 {
