@@ -13,6 +13,10 @@ namespace BelreVo.Interop.WelleDorUnicode
     /// </summary>
     public enum ObjectType
     {
+        FC_DATA = 1,
+        FC_SERIES = 2,
+        FC_PLOT = 4,
+        FC_ANNOTATION = 9,
     }
 
     public enum AddFlags
@@ -34,6 +38,7 @@ namespace BelreVo.Interop.WelleDorUnicode
     public enum DeleteFlags
     {
         DELETE_NO_FLAGS = 0,
+        DELETE_WITH_CHILD_FLAG = 1,
     }
 
     public enum GetFlags
@@ -50,9 +55,12 @@ namespace BelreVo.Interop.WelleDorUnicode
     public enum SetFlags
     {
         SET_NO_FLAGS = 0,
+        SET_APP_FLAGS = 1,
         SET_BATCH_FLAG = 3,
         SET_APPBATCH_FLAG = 4,
+        SET_ROOT_FLAG = 5,
         SET_ROOT_BATCH_FLAG = 6,
+        SET_PROPERTY_FLAG = 8,
         SET_PROP_BATCH_FLAG = 9,
         // The names 028's chart wrapper combines as bits; kept apart from the sequence above.
         None = 0,
