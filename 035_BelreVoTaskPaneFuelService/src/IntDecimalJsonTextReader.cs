@@ -12,9 +12,11 @@ namespace BelreVo.TaskPane.FuelService
     {
         public IntDecimalJsonTextReader(string s) : base(new StringReader(s)) { }
 
-        protected override void SetToken(JsonToken newToken, object value)
+        public override bool Read()
         {
-            var val = value;
+            if (!base.Read())
+                return false;
+            var val = Value;
             // Convert.ChangeType throws OverflowException for a value outside the int range, such
             // as 3000000000, so such JSON cannot be read through this reader.
             if (val is long)
@@ -23,7 +25,9 @@ namespace BelreVo.TaskPane.FuelService
             // range throw.
             if (val is double)
                 val = Convert.ChangeType(val, typeof(decimal));
-            base.SetToken(newToken, val);
+            if (val != Value)
+                SetToken(TokenType, val, false);
+            return true;
         }
     }
 

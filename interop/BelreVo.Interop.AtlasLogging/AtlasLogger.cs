@@ -33,6 +33,10 @@ namespace BelreVo.Interop.AtlasLogging
         Info = AtlasLogLevelInfo,
         Warn = AtlasLogLevelWarning,
         Error = AtlasLogLevelError,
+        ATLOG_DEBUG = AtlasLogLevelDebug,
+        ATLOG_INFO = AtlasLogLevelInfo,
+        ATLOG_WARNING = AtlasLogLevelWarning,
+        ATLOG_ERROR = AtlasLogLevelError,
     }
 
     [Guid("3E9A6C15-2B7D-4F80-8E41-D5C09B7A2F63")]

@@ -11,6 +11,7 @@ namespace BelreVo.Interop.DataService
         PARM_CMDLINE = 4,
         PARAMETER_TYPE_PATH = 5,
         Template = 6,
+        ParameterType_EXPLICIT_OVERRIDE = 7,
     }
 
     public enum HttpMethod_t
@@ -38,6 +39,21 @@ namespace BelreVo.Interop.DataService
         int AuthDialogTimeout { get; set; }
         /// <summary>How long to wait for the answer, in milliseconds; 0 waits as long as the service takes.</summary>
         uint Timeout { get; set; }
+        /// <summary>The service may answer late: it sends progress before the answer (times in milliseconds).</summary>
+        void EnableLongRunningRequest(uint waitForFirstResponseChunkSec, uint connectTimeoutSec, uint sendReceiveTimeoutSec);
+        /// <summary>Receives the progress updates of a long-running request.</summary>
+        void SetProgressCallback(IProgressCallback callback);
+        /// <summary>The answer must come from the service, never from a cache.</summary>
+        void DisallowCachedResponse();
+        /// <summary>A cached answer is used only once the service confirms it.</summary>
+        void RequireRevalidationForCachedResponse();
+    }
+
+    [Guid("A0564FE8-9217-4542-8F34-4C11F985927D")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IProgressCallback
+    {
+        void OnUpdateReceived(string progressUpdate);
     }
 
     [Guid("6D0A4C27-8B5E-4F13-A9D6-1C7F3E8B2A40")]

@@ -4,7 +4,8 @@
 // a signed-in user (401 otherwise); the user administration service (ALVATECAdmin) answers the
 // signed-in user's entry of ALVATECAdmin/users.json, under the key USER-SERIAL. The market data
 // services (DFSnapshot, TickHistory, TS) compute their answers from trades (MarketDataServices), the
-// economic-analysis service converts formulas (EconomicAnalysisService), the template library keeps
+// economic-analysis service converts formulas (EconomicAnalysisService), the sidebar's formula
+// service answers from its formula library (FuelService), the template library keeps
 // each user's recently viewed templates (TemplateLibraryService). A file's answer carries its bytes
 // and, as Etag, their MD5.
 using System;
@@ -68,6 +69,9 @@ namespace BelreVo.Interop.DataService
                 return templateLibraryAnswer;
 
             string answer;
+            if (FuelService.TryAnswer(Path.Combine(DataDirectory, FuelService.ServiceName), request.ServiceName, request.Parameters, request.Data, out answer))
+                return new Response(200, "OK", answer);
+
             if (MarketDataServices.TryAnswer(DataDirectory, request.ServiceName, request.Path, request.Parameters, out answer))
                 return new Response(200, "OK", answer);
 
@@ -154,6 +158,24 @@ namespace BelreVo.Interop.DataService
             public int AuthDialogTimeout { get; set; }
 
             public uint Timeout { get; set; }
+
+            public void EnableLongRunningRequest(uint waitForFirstResponseChunkSec, uint connectTimeoutSec, uint sendReceiveTimeoutSec)
+            {
+            }
+
+            /// <summary>The stand-in answers at once: there is no progress to report.</summary>
+            public void SetProgressCallback(IProgressCallback callback)
+            {
+            }
+
+            /// <summary>The stand-in keeps no cache: every answer comes from its data.</summary>
+            public void DisallowCachedResponse()
+            {
+            }
+
+            public void RequireRevalidationForCachedResponse()
+            {
+            }
         }
 
         internal class Response : IResponse
