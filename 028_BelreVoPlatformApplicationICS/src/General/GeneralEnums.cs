@@ -243,7 +243,34 @@ namespace BelreVo.Platform.Application.ICS.General {
 		/// Name changed from OLE to more meaningful text
 		/// </summary>
 		[Description("Economic_Analysis")]
-		ECONOMIC_ANALYSIS = 7
+		ECONOMIC_ANALYSIS = 7,
+		/// <summary>
+		/// Chart types the chart model names that this application does not create.
+		/// </summary>
+		[Description("Base_Chart")]
+		[FeatureUnavailable]
+		BaseChart = 8,
+		[Description("Estimates")]
+		[FeatureUnavailable]
+		Estimates = 9,
+		[Description("Consensus")]
+		[FeatureUnavailable]
+		Consensus = 10,
+		[Description("Eps")]
+		[FeatureUnavailable]
+		Eps = 11,
+		[Description("Aps_Implied_Valuation")]
+		[FeatureUnavailable]
+		ApsImpliedValuation = 12,
+		[Description("Rebased")]
+		[FeatureUnavailable]
+		Rebased = 13,
+		[Description("Pie_Chart")]
+		[FeatureUnavailable]
+		PieChart = 14,
+		[Description("Financial_Chart")]
+		[FeatureUnavailable]
+		FinancialChart = 15
 	};
 
 	/// <summary>
@@ -287,7 +314,13 @@ namespace BelreVo.Platform.Application.ICS.General {
 		/// </summary>
 		[Description("STRING")]
 		[FdsChartAddFlag(AddFlags.ADD_STRING_DATA)]
-		String = 5
+		String = 5,
+		/// <summary>
+		/// A value named by the members of an enum, kept as its text.
+		/// </summary>
+		[Description("ENUM")]
+		[FdsChartAddFlag(AddFlags.ADD_STRING_DATA)]
+		Enum = 6
 	};
 
 	/// <summary>
@@ -314,7 +347,20 @@ namespace BelreVo.Platform.Application.ICS.General {
 		/// Name changed from OLE to more meaningful text
 		/// </summary>
 		[Description("Hidden")]
-		HID_MODE = 3
+		HID_MODE = 3,
+		/// <summary>
+		/// Modes the chart model names that no plot or series is put in.
+		/// </summary>
+		[Description("None")]
+		None = 4,
+		[Description("Iter")]
+		Iter = 5,
+		[Description("Auto")]
+		Auto = 6,
+		[Description("Edit")]
+		Edit = 7,
+		[Description("TimeDates")]
+		DM_TIMEDATES = 8
 	};
 
 	/// <summary>

@@ -115,7 +115,39 @@ namespace BelreVo.Platform.Application.ICS.General.Drawings
         [TypeAlias("QLINES"), Description("QUADRANTLINES"), ModelProperty("QuadrantLinesOn"), CursorName("DRAW_QUADRANT_LINES"), DataAssociationTypesAttribute(DataAssociationTypes.Ticker | DataAssociationTypes.Series | DataAssociationTypes.RefersToParentSeriesData),DrawingDataClass("MovableSeriesDrawingData"), AlvatecChartEvent(AlvatecChartEventType.Pick), SupportsNonUniqueXValues(false), DisplayDescription("QuadrantLines", typeof(GeneralResources)), SerializableField]
         QuadrantLines =22,
         [TypeAlias("TLEVELS"), Description("TIRONELEVELS"), ModelProperty("TironeLevelsOn"), CursorName("DRAW_TIRONE_LEVELS"), DataAssociationTypesAttribute(DataAssociationTypes.Ticker | DataAssociationTypes.Series | DataAssociationTypes.RefersToParentSeriesData),DrawingDataClass("MovableSeriesDrawingData"), AlvatecChartEvent(AlvatecChartEventType.Pick), SupportsNonUniqueXValues(false), DisplayDescription("TironeLevels", typeof(GeneralResources)), SerializableField]
-        TironeLevels =23
+        TironeLevels =23,
+
+        /// <summary>
+        /// Tools the chart model names that this application does not offer.
+        /// </summary>
+        [Description("LINEBREAK"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        LineBreak = 24,
+        [Description("VOLATILITY"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        Volatility = 25,
+        [Description("POLYNOMIALREGRESSION"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        PolynomialRegression = 26,
+        [Description("MOVINGAVG"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        MovingAvg = 27,
+        [Description("FIBONACCICLUSTERBANDVERTICAL"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        FibonacciClusterBandVertical = 28,
+        [Description("FIBONACCICLUSTERBANDHORIZONTAL"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        FibonacciClusterBandHorizontal = 29,
+        [Description("FIBONACCILINE"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        FibonacciLine = 30,
+        [Description("REGION"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        Region = 31,
+        [Description("RECTANGLETEXT"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        RectangleText = 32,
+        [Description("FIBONACCIDAGGER"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        FibonacciDagger = 33,
+        [Description("FIBONACCIFRAME"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        FibonacciFrame = 34,
+        [Description("DRAWINGTOOLSDRAWSELECTTOOL"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        DrawingToolsDrawSelectTool = 35,
+        [Description("CUMULATIVERETURNANCHOR"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        CumulativeReturnAnchor = 36,
+        [Description("ANNOTATIONSELECTOR"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        AnnotationSelector = 37
     }
 
     /// <summary>
