@@ -196,7 +196,7 @@ namespace BelreVo.OfficeExporter
             }
             // Only the reference is released; the new workbook stays open as the active workbook
             // for the paste.
-            Marshal.ReleaseComObject(newWorkBook);
+            if (Marshal.IsComObject(newWorkBook)) Marshal.ReleaseComObject(newWorkBook);
         }
 
         /// <summary>
@@ -225,7 +225,7 @@ namespace BelreVo.OfficeExporter
             finally
             {
                 // The active workbook reference is released on both success and failure.
-                if (activeBook != null)
+                if (activeBook != null && Marshal.IsComObject(activeBook))
                 {
                     Marshal.ReleaseComObject(activeBook);
                 }

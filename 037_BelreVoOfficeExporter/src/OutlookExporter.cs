@@ -81,7 +81,7 @@ namespace BelreVo.OfficeExporter
             }
             finally
             {
-                if (mailItem != null)
+                if (mailItem != null && Marshal.IsComObject(mailItem))
                 {
                     Marshal.ReleaseComObject(mailItem);
                 }
@@ -182,7 +182,7 @@ namespace BelreVo.OfficeExporter
             }
             finally
             {
-                if (mailItem != null)
+                if (mailItem != null && Marshal.IsComObject(mailItem))
                 {
                     Marshal.ReleaseComObject(mailItem);
                 }
@@ -264,7 +264,7 @@ namespace BelreVo.OfficeExporter
             }
             finally
             {
-                if (mailItem != null)
+                if (mailItem != null && Marshal.IsComObject(mailItem))
                 {
                     Marshal.ReleaseComObject(mailItem);
                 }
@@ -381,27 +381,27 @@ namespace BelreVo.OfficeExporter
             finally
             {
                 // Every Word and inspector reference taken here is released on every path.
-                if (wordInLnShape != null)
+                if (wordInLnShape != null && Marshal.IsComObject(wordInLnShape))
                 {
                     Marshal.ReleaseComObject(wordInLnShape);
                 }
-                if (wordSel != null)
+                if (wordSel != null && Marshal.IsComObject(wordSel))
                 {
                     Marshal.ReleaseComObject(wordSel);
                 }
-                if (word != null)
+                if (word != null && Marshal.IsComObject(word))
                 {
                     Marshal.ReleaseComObject(word);
                 }
-                if (wordRng != null)
+                if (wordRng != null && Marshal.IsComObject(wordRng))
                 {
                     Marshal.ReleaseComObject(wordRng);
                 }
-                if (wordDoc != null)
+                if (wordDoc != null && Marshal.IsComObject(wordDoc))
                 {
                     Marshal.ReleaseComObject(wordDoc);
                 }
-                if (inspector != null)
+                if (inspector != null && Marshal.IsComObject(inspector))
                 {
                     Marshal.ReleaseComObject(inspector);
                 }

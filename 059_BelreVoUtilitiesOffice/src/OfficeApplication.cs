@@ -268,7 +268,7 @@ namespace BelreVo.Utilities.Office
         {
             object officeApp = null;
             // A ProgID that is not registered gives a null Type, and CreateInstance then throws.
-            ICoiDirectorInternal coiDirector = (ICoiDirectorInternal)Activator.CreateInstance(Type.GetTypeFromProgID(Constants.CoiDirectorName));
+            ICoiDirectorInternal coiDirector = (ICoiDirectorInternal)Microsoft.VisualBasic.Interaction.CreateObject(Constants.CoiDirectorName);
             if (coiDirector == null)
                 throw new ApplicationException("Could not obtain CoiDirector instance");
             // The reference to context returned from CoiDirector should
@@ -276,8 +276,8 @@ namespace BelreVo.Utilities.Office
             CoiContext context = coiDirector.Context;
             officeApp = context.Application;
             // Both are released right away, and only the application object is kept.
-            Marshal.ReleaseComObject(context);
-            Marshal.ReleaseComObject(coiDirector);
+            if (Marshal.IsComObject(context)) Marshal.ReleaseComObject(context);
+            if (Marshal.IsComObject(coiDirector)) Marshal.ReleaseComObject(coiDirector);
             // A null result is logged and returned, not thrown, so callers that pass it to the
             // constructor get its NullReferenceException.
             if (officeApp == null)

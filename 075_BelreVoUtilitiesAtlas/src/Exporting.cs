@@ -31,7 +31,11 @@ namespace BelreVo.Utilities.Atlas
             [Description("Export into a new Office (Excel, Word, ...), PDF, etc instance")]
             NewInstance = 2,
             [Description("Export into a new file")]
-            NewFile = 3
+            NewFile = 3,
+            // The names the exporters (037) and their callers give the same modes.
+            Embed = ActiveInstance,
+            Link = NewInstance,
+            SaveAs = NewFile
         }
 
         /// <summary>
@@ -47,7 +51,8 @@ namespace BelreVo.Utilities.Atlas
             [Description("Text formatted as Rtf")]
             Rtf,
             [Description("Text formatted as Plain Text")]
-            PlainText
+            PlainText,
+            HTML = Html
         }
         #endregion
 

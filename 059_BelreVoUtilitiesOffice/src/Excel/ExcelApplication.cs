@@ -1,6 +1,7 @@
 namespace BelreVo.Utilities.Office.Excel
 {
    using System;
+   using System.Collections.Generic;
    using System.Diagnostics;
    using System.Runtime.InteropServices;
    using Microsoft.Office.Interop.Excel;
@@ -349,7 +350,138 @@ namespace BelreVo.Utilities.Office.Excel
 
       #endregion
 
+      #region Workbooks
+
+      public Workbooks Workbooks => this.XLApp.Workbooks;
+
+      /// <summary>
+      /// A new workbook, made the active one; when it can't be added, null, or the error when
+      /// throwOnError is set.
+      /// </summary>
+      public Workbook AddWorkbook(bool throwOnError = true)
+      {
+         try
+         {
+            return this.XLApp.Workbooks.Add();
+         }
+         catch (Exception e)
+         {
+            OfficeLogger.Error("Failed to add a workbook.", e);
+            if (throwOnError)
+            {
+               throw;
+            }
+            return null;
+         }
+      }
+
+      /// <summary>
+      /// Closes the open workbook of that name or full name; false when none is open.
+      /// </summary>
+      public bool CloseWorkbook(string name, bool saveChanges)
+      {
+         foreach (Workbook workbook in this.XLApp.Workbooks)
+         {
+            if (string.Equals(workbook.Name, name, StringComparison.OrdinalIgnoreCase) ||
+                string.Equals(workbook.FullName, name, StringComparison.OrdinalIgnoreCase))
+            {
+               workbook.Close(saveChanges);
+               return true;
+            }
+         }
+         return false;
+      }
+
+      /// <summary>
+      /// Closes the active workbook; false when none is open.
+      /// </summary>
+      public bool CloseActiveWorkbook(bool saveChanges)
+      {
+         var workbook = this.XLApp.ActiveWorkbook;
+         if (workbook == null)
+         {
+            return false;
+         }
+         workbook.Close(saveChanges);
+         return true;
+      }
+
+      /// <summary>
+      /// Pastes the clipboard onto the active sheet at the active cell; false when that fails.
+      /// </summary>
+      public bool PasteIntoActiveCell()
+      {
+         try
+         {
+            var sheet = this.XLApp.ActiveSheet as Worksheet;
+            if (sheet == null)
+            {
+               return false;
+            }
+            sheet.Paste(this.XLApp.ActiveCell);
+            return true;
+         }
+         catch (Exception e)
+         {
+            OfficeLogger.Error("Failed to paste into the active cell.", e);
+            return false;
+         }
+      }
+
+      /// <summary>
+      /// The id of the workbook (the active one when none is given), kept in its custom property
+      /// WorkbookId; a workbook without one is given a new id.
+      /// </summary>
+      public string GetWorkbookId(Workbook workbook = null)
+      {
+         workbook = workbook ?? this.XLApp.ActiveWorkbook;
+         if (workbook == null)
+         {
+            return string.Empty;
+         }
+
+         var properties = (Microsoft.Office.Core.DocumentProperties)workbook.CustomDocumentProperties;
+         foreach (Microsoft.Office.Core.DocumentProperty property in properties)
+         {
+            if (property.Name == WorkbookIdProperty)
+            {
+               return Convert.ToString(property.Value);
+            }
+         }
+
+         var id = Guid.NewGuid().ToString();
+         properties.Add(WorkbookIdProperty, false, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, id);
+         return id;
+      }
+
+      private const string WorkbookIdProperty = "WorkbookId";
+
+      #endregion
+
       #region Sheets
+
+      /// <summary>
+      /// The sheets of the active workbook, worksheets and chart sheets; null when none is open.
+      /// </summary>
+      public Sheets SheetsInActiveWorkbook => this.XLApp.ActiveWorkbook?.Sheets;
+
+      /// <summary>
+      /// The worksheets among the sheets, chart sheets left out.
+      /// </summary>
+      public static IEnumerable<Worksheet> GetWorksheets(Sheets sheets)
+      {
+         if (sheets == null)
+         {
+            yield break;
+         }
+         foreach (var sheet in sheets)
+         {
+            if (sheet is Worksheet worksheet)
+            {
+               yield return worksheet;
+            }
+         }
+      }
 
       public static void SelectSheets(Sheets sheets)
       {
@@ -415,6 +547,31 @@ namespace BelreVo.Utilities.Office.Excel
       public static ExcelApplication GetActiveApplication()
       {
          return New<ExcelApplication>();
+      }
+
+      /// <summary>
+      /// A new Excel, started for the caller: its LaunchedProgrammatically is true, so the caller
+      /// knows to quit it when done.
+      /// </summary>
+      public static ExcelApplication StartNewExcelInstance()
+      {
+         return new ExcelApplication(new Application()) { LaunchedProgrammatically = true };
+      }
+
+      /// <summary>
+      /// True when this wrapper started the Excel it holds (StartNewExcelInstance).
+      /// </summary>
+      public bool LaunchedProgrammatically { get; private set; }
+
+      public bool Visible
+      {
+         get { return this.XLApp.Visible; }
+         set { this.XLApp.Visible = value; }
+      }
+
+      public void Quit()
+      {
+         this.XLApp.Quit();
       }
 
       public string CurrentUserName => this.XLApp.UserName;

@@ -58,7 +58,7 @@ namespace BelreVo.Utilities.Office.Outlook
         public static OutlookApplication StartNewOutlookInstance()
         {
             var outlookApp =
-                new OutlookApplication((Microsoft.Office.Interop.Outlook.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046"))))
+                new OutlookApplication(new Microsoft.Office.Interop.Outlook.Application())
                 {
                     LaunchedProgrammatically = true
                 };
@@ -217,7 +217,7 @@ namespace BelreVo.Utilities.Office.Outlook
             }
             finally
             {
-                if (inspector != null)
+                if (inspector != null && System.Runtime.InteropServices.Marshal.IsComObject(inspector))
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(inspector);
             }
         }
@@ -297,7 +297,7 @@ namespace BelreVo.Utilities.Office.Outlook
                 OutlookApp.Quit();
                 // Quit is called before the release. OfficeApp is then set to null, so AppIsValid
                 // reports false afterwards.
-                if (OutlookApp != null)
+                if (OutlookApp != null && System.Runtime.InteropServices.Marshal.IsComObject(OutlookApp))
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(OutlookApp);
                 OfficeApp = null;
             }
@@ -326,7 +326,7 @@ namespace BelreVo.Utilities.Office.Outlook
             }
             finally
             {
-                if (attachments != null)
+                if (attachments != null && System.Runtime.InteropServices.Marshal.IsComObject(attachments))
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(attachments);
             }
         }

@@ -72,6 +72,13 @@ namespace Microsoft.Office.Interop.Excel
         xlWorkbookNormal = -4143
     }
 
+    public enum XlSaveConflictResolution
+    {
+        xlUserResolution = 1,
+        xlLocalSessionChanges = 2,
+        xlOtherSessionChanges = 3
+    }
+
     public enum XlFindLookIn
     {
         xlFormulas = -4123,

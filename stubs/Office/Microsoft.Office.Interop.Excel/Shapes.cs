@@ -1,4 +1,5 @@
-// Stands in for Office (Excel): a sheet's drawing objects.
+// Stands in for Office (Excel): a sheet's drawing objects, and the class behind it.
+using System.Collections.Generic;
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Excel
@@ -10,5 +11,33 @@ namespace Microsoft.Office.Interop.Excel
 
         [System.Runtime.CompilerServices.IndexerName("_Default")]
         Shape this[object Index] { get; }
+    }
+
+    public class ShapesClass : Shapes
+    {
+        private readonly List<ShapeClass> _shapes;
+
+        internal ShapesClass(List<ShapeClass> shapes)
+        {
+            _shapes = shapes;
+        }
+
+        public int Count => _shapes.Count;
+
+        /// <summary>A shape by its 1-based position or its name.</summary>
+        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        public Shape this[object Index]
+        {
+            get
+            {
+                object index = A1.Given(Index);
+                ShapeClass shape = index is string name
+                    ? _shapes.Find(s => s.Name == name)
+                    : A1.ToInt(index, 0) is int position && position >= 1 && position <= _shapes.Count ? _shapes[position - 1] : null;
+                return shape ?? throw A1.Error("The item with the specified name wasn't found.");
+            }
+        }
+
+        public System.Collections.IEnumerator GetEnumerator() => _shapes.ToArray().GetEnumerator();
     }
 }

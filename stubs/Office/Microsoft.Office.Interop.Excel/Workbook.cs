@@ -35,6 +35,14 @@ namespace Microsoft.Office.Interop.Excel
         Styles Styles { get; }
 
         void Save();
+
+        /// <summary>Saves the workbook under the file name, which it takes as its name; the stand-in writes
+        /// each sheet's cells and pictures as lines of text.</summary>
+        void SaveAs([Optional] object Filename, [Optional] object FileFormat, [Optional] object Password, [Optional] object WriteResPassword,
+            [Optional] object ReadOnlyRecommended, [Optional] object CreateBackup, [Optional] object AccessMode,
+            [Optional] object ConflictResolution, [Optional] object AddToMru, [Optional] object TextCodepage, [Optional] object TextVisualLayout,
+            [Optional] object Local);
+
         void Activate();
         void Close([Optional] object SaveChanges, [Optional] object Filename, [Optional] object RouteWorkbook);
     }
@@ -53,16 +61,19 @@ namespace Microsoft.Office.Interop.Excel
         internal WorkbookClass(ApplicationClass app, string name)
         {
             App = app;
-            Name = name;
+            _name = name;
             SheetList.Add(ActiveSheetObject = new WorksheetClass(this, "Sheet1"));
         }
 
         internal WorksheetClass ActiveSheetObject { get; private set; }
 
-        public string Name { get; }
+        private string _name;
+        private string _path = "";
+
+        public string Name => _name;
 
         /// <summary>A workbook that was never saved has no path: its full name is its name.</summary>
-        public string FullName => Name;
+        public string FullName => _path.Length == 0 ? _name : System.IO.Path.Combine(_path, _name);
 
         public Application Application => App;
         public Sheets Worksheets => new SheetsClass(this);
@@ -72,12 +83,32 @@ namespace Microsoft.Office.Interop.Excel
         public dynamic CustomDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
         public dynamic BuiltinDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
         public bool Saved { get; set; }
-        public string Path => "";
+        public string Path => _path;
         public Windows Windows { get; } = new WindowsClass();
         public Styles Styles { get; } = new StylesClass();
 
         public void Save()
         {
+            Saved = true;
+        }
+
+        public void SaveAs([Optional] object Filename, [Optional] object FileFormat, [Optional] object Password, [Optional] object WriteResPassword,
+            [Optional] object ReadOnlyRecommended, [Optional] object CreateBackup, [Optional] object AccessMode,
+            [Optional] object ConflictResolution, [Optional] object AddToMru, [Optional] object TextCodepage, [Optional] object TextVisualLayout,
+            [Optional] object Local)
+        {
+            string file = System.IO.Path.GetFullPath(Convert.ToString(A1.Given(Filename)) ?? throw A1.Error("SaveAs method of Workbook class failed: no file name."));
+            var lines = new List<string>();
+            foreach (var sheet in SheetList)
+            {
+                foreach (var (row, column) in sheet.UsedCells())
+                    lines.Add(sheet.Name + "!" + A1.ColumnName(column) + row + "\t" + sheet.Peek(row, column).FormulaText);
+                foreach (ShapeClass shape in sheet.ShapeList)
+                    lines.Add(sheet.Name + "!" + shape.Name);
+            }
+            System.IO.File.WriteAllLines(file, lines);
+            _path = System.IO.Path.GetDirectoryName(file);
+            _name = System.IO.Path.GetFileName(file);
             Saved = true;
         }
 

@@ -16,7 +16,8 @@ namespace Microsoft.Office.Interop.Excel
         [IndexerName("_Default")]
         Workbook this[object Index] { get; }
 
-        /// <summary>A new, empty workbook with one sheet, made the active one.</summary>
+        /// <summary>A new workbook with one sheet, made the active one; from a template file, it is named
+        /// after the template ("Report1" of Report.xlsx), as Excel names it.</summary>
         Workbook Add([Optional] object Template);
     }
 
@@ -25,6 +26,7 @@ namespace Microsoft.Office.Interop.Excel
         private readonly ApplicationClass _app;
         internal readonly List<WorkbookClass> Books = new List<WorkbookClass>();
         private int _made;
+        private readonly Dictionary<string, int> _madeFromTemplate = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase);
 
         internal WorkbooksClass(ApplicationClass app)
         {
@@ -48,7 +50,17 @@ namespace Microsoft.Office.Interop.Excel
 
         public Workbook Add([Optional] object Template)
         {
-            var book = new WorkbookClass(_app, "Book" + ++_made);
+            string name = "Book" + ++_made;
+            if (A1.Given(Template) is string template)
+            {
+                if (!System.IO.File.Exists(template))
+                    throw A1.Error("Sorry, we couldn't find " + template + ".");
+                string stem = System.IO.Path.GetFileNameWithoutExtension(template.Replace('\\', '/'));
+                _madeFromTemplate.TryGetValue(stem, out int made);
+                name = stem + (_madeFromTemplate[stem] = made + 1);
+                _made--;
+            }
+            var book = new WorkbookClass(_app, name);
             Books.Add(book);
             book.Activate();
             return book;

@@ -24,6 +24,13 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>The hyperlinks of the sheet's cells.</summary>
         Hyperlinks Hyperlinks { get; }
+
+        /// <summary>The sheet's drawing objects: the pictures pasted on it.</summary>
+        Shapes Shapes { get; }
+
+        /// <summary>Pastes the clipboard's picture at the destination (the selection when left out) as a
+        /// picture shape; with nothing to paste, it fails as Excel does.</summary>
+        void Paste([Optional] object Destination, [Optional] object Link);
     }
 
     [ComImport, Guid("7DC4450D-997F-4515-9E5B-6DDB40CDBE49")]
@@ -36,6 +43,8 @@ namespace Microsoft.Office.Interop.Excel
         internal readonly WorkbookClass Book;
         private readonly Dictionary<long, Cell> _cells = new Dictionary<long, Cell>();
         internal readonly List<HyperlinkClass> HyperlinkList = new List<HyperlinkClass>();
+        internal readonly List<ShapeClass> ShapeList = new List<ShapeClass>();
+        private int _shapesMade;
         private string _name;
 
         internal WorksheetClass(WorkbookClass book, string name)
@@ -70,6 +79,16 @@ namespace Microsoft.Office.Interop.Excel
         public Range Rows => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns, RangeUnit.Rows);
         public Range Columns => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns, RangeUnit.Columns);
         public Names Names => new NamesClass(Book, this);
+        public Shapes Shapes => new ShapesClass(ShapeList);
+
+        public void Paste([Optional] object Destination, [Optional] object Link)
+        {
+            var image = System.Windows.Forms.Clipboard.GetImage();
+            if (image == null)
+                throw A1.Error("Paste method of Worksheet class failed: the clipboard holds no picture.");
+            var at = A1.Given(Destination) as RangeClass ?? SelectedRange;
+            ShapeList.Add(new ShapeClass(++_shapesMade, "Picture " + _shapesMade, Microsoft.Office.Core.MsoShapeType.msoPicture, at, image.Width, image.Height));
+        }
 
         public void Activate()
         {

@@ -104,6 +104,22 @@ namespace Microsoft.Office.Interop.Outlook
         olModuleCalendar = 1
     }
 
+    public enum OlBodyFormat
+    {
+        olFormatUnspecified = 0,
+        olFormatPlain = 1,
+        olFormatHTML = 2,
+        olFormatRichText = 3
+    }
+
+    public enum OlEditorType
+    {
+        olEditorText = 1,
+        olEditorHTML = 2,
+        olEditorRTF = 3,
+        olEditorWord = 4
+    }
+
     public enum OlMeetingRecipientType
     {
         olOrganizer = 0,

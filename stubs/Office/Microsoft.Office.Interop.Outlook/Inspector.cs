@@ -16,8 +16,14 @@ namespace Microsoft.Office.Interop.Outlook
 
         Microsoft.Office.Core.CommandBars CommandBars { get; }
 
-        /// <summary>The Word document that edits the item's body; the stand-in edits bodies as text, so there is none.</summary>
+        /// <summary>The Word document that edits the item's body (a Microsoft.Office.Interop.Word.Document),
+        /// made when first asked, with the body's text; pictures put in it stay in it.</summary>
         dynamic WordEditor { get; }
+
+        /// <summary>True: the stand-in edits every item in Word, as Outlook does since 2007.</summary>
+        bool IsWordMail();
+
+        OlEditorType EditorType { get; }
     }
 
     public delegate void InspectorEvents_10_ActivateEventHandler();
@@ -59,7 +65,23 @@ namespace Microsoft.Office.Interop.Outlook
         }
 
         public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBarsClass();
-        public dynamic WordEditor => null;
+        private Microsoft.Office.Interop.Word.Document _wordEditor;
+
+        public dynamic WordEditor
+        {
+            get
+            {
+                if (_wordEditor == null)
+                {
+                    _wordEditor = new Microsoft.Office.Interop.Word.ApplicationClass().Documents.Add();
+                    _wordEditor.Content.Text = CurrentItem is MailItemClass mail ? mail.Body : ((AppointmentItemClass)CurrentItem).Body;
+                }
+                return _wordEditor;
+            }
+        }
+
+        public bool IsWordMail() => true;
+        public OlEditorType EditorType => OlEditorType.olEditorWord;
 
         private InspectorEvents_10_ActivateEventHandler _activate;
         private InspectorEvents_10_CloseEventHandler _close;

@@ -16,6 +16,7 @@ namespace Microsoft.Office.Interop.Outlook
         string Subject { get; set; }
         string Body { get; set; }
         string HTMLBody { get; set; }
+        OlBodyFormat BodyFormat { get; set; }
         string To { get; set; }
         dynamic Parent { get; }
         NameSpace Session { get; }
@@ -68,6 +69,7 @@ namespace Microsoft.Office.Interop.Outlook
         public string Subject { get; set; } = "";
         public string Body { get; set; } = "";
         public string HTMLBody { get; set; } = "";
+        public OlBodyFormat BodyFormat { get; set; } = OlBodyFormat.olFormatHTML;
         public string To { get; set; } = "";
         public dynamic Parent => State.Folder;
         public NameSpace Session => State.Session;

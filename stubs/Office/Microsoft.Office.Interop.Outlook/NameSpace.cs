@@ -30,6 +30,9 @@ namespace Microsoft.Office.Interop.Outlook
         Store DefaultStore { get; }
 
         Accounts Accounts { get; }
+
+        /// <summary>Logs on to the profile; the stand-in's one local profile is always logged on.</summary>
+        void Logon([Optional] object Profile, [Optional] object Password, [Optional] object ShowDialog, [Optional] object NewSession);
     }
 
     [ComImport, Guid("B324B8B0-24C8-458B-8DDB-9B248772B4DC")]
@@ -97,6 +100,10 @@ namespace Microsoft.Office.Interop.Outlook
         private StoreClass _store;
 
         public Accounts Accounts { get; } = new AccountsClass();
+
+        public void Logon([Optional] object Profile, [Optional] object Password, [Optional] object ShowDialog, [Optional] object NewSession)
+        {
+        }
 
         public dynamic GetItemFromID(string EntryIDItem, [Optional] object EntryIDStore)
         {

@@ -13,6 +13,9 @@ namespace Microsoft.Office.Interop.Word
         Document ActiveDocument { get; }
         void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
 
+        /// <summary>The active document's selection; with no document open, this throws as Word does.</summary>
+        Selection Selection { get; }
+
         /// <summary>The active document's window; with no document open, this throws as Word does.</summary>
         Window ActiveWindow { get; }
 
@@ -57,6 +60,7 @@ namespace Microsoft.Office.Interop.Word
         private readonly dynamic _webOptions = new Microsoft.Office.Core.FormatBag();
         private string _caption;
 
+        public Selection Selection => ActiveWindow.Selection;
         public Window ActiveWindow => (Active ?? throw new COMException("This command is not available because no document is open.")).Window;
         public Windows Windows => new WindowsClass(_documents.List.ConvertAll(d => d.Window).ToArray());
 

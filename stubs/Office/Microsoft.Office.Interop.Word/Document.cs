@@ -71,13 +71,16 @@ namespace Microsoft.Office.Interop.Word
         public string FullName => Name;
 
         public Application Application => _app;
-        public Range Content => new RangeClass(Text, "\r", 0, Text.Length + 1);
+        public Range Content => new RangeClass(Text, "\r", 0, Text.Length + 1, this);
+
+        /// <summary>The pictures in the text, each at its character position.</summary>
+        internal readonly System.Collections.Generic.List<InlineShapeClass> Pictures = new System.Collections.Generic.List<InlineShapeClass>();
 
         public Range Range([Optional] ref object Start, [Optional] ref object End)
         {
             int start = Start == null || Start is Missing ? 0 : Convert.ToInt32(Start);
             int end = End == null || End is Missing ? Text.Length + 1 : Convert.ToInt32(End);
-            return new RangeClass(Text, "\r", start, end);
+            return new RangeClass(Text, "\r", start, end, this);
         }
 
         public Tables Tables { get; }

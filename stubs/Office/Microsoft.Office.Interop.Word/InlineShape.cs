@@ -11,4 +11,31 @@ namespace Microsoft.Office.Interop.Word
         OLEFormat OLEFormat { get; }
         Range Range { get; }
     }
+
+    /// <summary>A picture in a document's text.</summary>
+    public class InlineShapeClass : InlineShape
+    {
+        private readonly DocumentClass _document;
+
+        internal InlineShapeClass(DocumentClass document, int position, string fileName)
+        {
+            _document = document;
+            Position = position;
+            AlternativeText = System.IO.Path.GetFileName(fileName);
+        }
+
+        internal int Position { get; }
+
+        public WdInlineShapeType Type => WdInlineShapeType.wdInlineShapePicture;
+        public string AlternativeText { get; set; }
+        public OLEFormat OLEFormat => throw new COMException("This shape is a picture, no OLE object.");
+        public Range Range
+        {
+            get
+            {
+                object start = Position, end = Position + 1;
+                return _document.Range(ref start, ref end);
+            }
+        }
+    }
 }

@@ -11,5 +11,7 @@ namespace Microsoft.Office.Interop.Word
 
         [IndexerName("_Default")]
         InlineShape this[int Index] { get; }
+
+        InlineShape AddPicture(string FileName, [Optional] object LinkToFile, [Optional] object SaveWithDocument, [Optional] object Range);
     }
 }

@@ -23,6 +23,9 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>The floating shapes anchored in the range; the stand-in's documents hold none.</summary>
         ShapeRange ShapeRange { get; }
 
+        /// <summary>The pictures in the range; a table cell's text holds none.</summary>
+        InlineShapes InlineShapes { get; }
+
         /// <summary>True when the range spans the same characters of the same text.</summary>
         bool IsEqual(Range Range);
     }
@@ -35,10 +38,12 @@ namespace Microsoft.Office.Interop.Word
     {
         private readonly StringBuilder _content;
         private readonly string _endMark;
+        private readonly DocumentClass _document;
         private int _start, _end;
 
-        internal RangeClass(StringBuilder content, string endMark, int start, int end)
+        internal RangeClass(StringBuilder content, string endMark, int start, int end, DocumentClass document = null)
         {
+            _document = document;
             if (start < 0 || end < start || end > content.Length + endMark.Length)
                 throw new COMException("The range " + start + " to " + end + " is outside the text.");
             _content = content;
@@ -75,6 +80,8 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public InformationIndexer Information => new InformationIndexer();
+
+        public InlineShapes InlineShapes => new InlineShapesClass(_document, _start, _end);
 
         public ShapeRange ShapeRange => throw new COMException("The range holds no shapes.");
 

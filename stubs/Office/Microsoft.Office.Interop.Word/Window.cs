@@ -112,7 +112,7 @@ namespace Microsoft.Office.Interop.Word
             }
         }
         public Document Document => _document;
-        public InlineShapes InlineShapes { get; } = new InlineShapesClass();
+        public InlineShapes InlineShapes => new InlineShapesClass(_document, Start, End);
         public ShapeRange ShapeRange => throw new COMException("Nothing floating is selected.");
 
         public void SetRange(int Start, int End)
@@ -124,14 +124,39 @@ namespace Microsoft.Office.Interop.Word
         }
     }
 
-    /// <summary>The stand-in's documents hold text only: no inline shapes.</summary>
+    /// <summary>The pictures of a document between two character positions; a table cell's text holds none.</summary>
     public class InlineShapesClass : InlineShapes
     {
-        public int Count => 0;
+        private readonly DocumentClass _document;
+        private readonly int _start, _end;
+
+        internal InlineShapesClass(DocumentClass document, int start, int end)
+        {
+            _document = document;
+            _start = start;
+            _end = end;
+        }
+
+        private InlineShapeClass[] Shapes => _document?.Pictures.FindAll(p => p.Position >= _start && p.Position <= _end).ToArray() ?? new InlineShapeClass[0];
+
+        public int Count => Shapes.Length;
 
         [IndexerName("_Default")]
-        public InlineShape this[int Index] => throw new COMException("No inline shape " + Index + ".");
+        public InlineShape this[int Index] => Index >= 1 && Index <= Count ? Shapes[Index - 1] : throw new COMException("No inline shape " + Index + ".");
 
-        public IEnumerator GetEnumerator() => new InlineShape[0].GetEnumerator();
+        public IEnumerator GetEnumerator() => Shapes.GetEnumerator();
+
+        /// <summary>Puts the picture of the file at the start of the range (the given one, else these
+        /// shapes'); the stand-in keeps the file's name, linked or not, and draws nothing.</summary>
+        public InlineShape AddPicture(string FileName, [Optional] object LinkToFile, [Optional] object SaveWithDocument, [Optional] object Range)
+        {
+            if (_document == null)
+                throw new COMException("A picture can't be put here.");
+            if (!System.IO.File.Exists(FileName))
+                throw new COMException("Word can't find the file " + FileName + ".");
+            var picture = new InlineShapeClass(_document, Range is Range at ? at.Start : _start, FileName);
+            _document.Pictures.Add(picture);
+            return picture;
+        }
     }
 }
