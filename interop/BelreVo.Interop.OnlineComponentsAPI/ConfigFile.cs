@@ -1,7 +1,9 @@
 // The program's configuration of its online components (OnlineComponentsAPI), written from its
 // callers. The user's current configuration is the file OnlineComponents.ini in the BelreVo folder
 // of FDSFileLocations: a section per component GUID, whose PATH names the component's file,
-// relative to the program's folder unless it is absolute.
+// relative to the program's folder unless it is absolute. The section [HEADER] describes the
+// configuration itself (VERSION, FRAMEWORKVERSION). The updater puts a configuration that it has
+// downloaded and not yet applied beside it, as PendingUpgrade.ini.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -24,6 +26,8 @@ namespace BelreVo.Interop.OnlineComponentsAPI
     public class ConfigFileClass : ConfigFile
     {
         private const string CurrentConfigFile = "OnlineComponents.ini";
+        private const string PendingUpgradeConfigFile = "PendingUpgrade.ini";
+        private const string HeaderSection = "HEADER";
 
         private readonly Dictionary<string, Dictionary<string, string>> _sections =
             new Dictionary<string, Dictionary<string, string>>(StringComparer.OrdinalIgnoreCase);
@@ -34,8 +38,30 @@ namespace BelreVo.Interop.OnlineComponentsAPI
         /// </summary>
         public void LoadFromUsersCurrentConfig(bool mustExist)
         {
+            Load(CurrentConfigFile, mustExist);
+        }
+
+        /// <summary>
+        /// Reads the configuration that the updater downloaded and has not applied yet; throws
+        /// FileNotFoundException when there is none.
+        /// </summary>
+        public void LoadPendingUpgradeConfig()
+        {
+            Load(PendingUpgradeConfigFile, true);
+        }
+
+        /// <summary>
+        /// A value of the configuration's header, or an empty string when it has none.
+        /// </summary>
+        public string GetHeaderKeyValue(string key)
+        {
+            return GetKeyValue(HeaderSection, key);
+        }
+
+        private void Load(string fileName, bool mustExist)
+        {
             _sections.Clear();
-            var file = Path.Combine(new FDSFileLocationsClass().getFileLocationsDirectory("BelreVoDir"), CurrentConfigFile);
+            var file = Path.Combine(new FDSFileLocationsClass().getFileLocationsDirectory("BelreVoDir"), fileName);
             if (!File.Exists(file))
             {
                 if (mustExist)
