@@ -19,9 +19,9 @@ using Newtonsoft.Json.Linq;
 
 namespace BelreVo.Platform.Dialogs
 {
-    internal sealed class BrowserControlViewModel : ViewModelBase, IDisposable
+    internal sealed class BrowserControlViewModel : GalaSoft.MvvmLight.ViewModelBase, IDisposable
     {
-        private readonly BrowserWindow _browserWindow;
+        private readonly BelreVo.Platform.Browser.BrowserWindow _browserWindow;
         private readonly DefaultErrorPage _errorPageTemplate;
         private readonly Timer _showTimeoutTimer;
 
@@ -73,7 +73,7 @@ namespace BelreVo.Platform.Dialogs
             PropertyChanged += BrowserControlViewModel_PropertyChanged;
             _errorPageTemplate = new DefaultErrorPage();
 
-            _browserWindow = new BrowserWindow();
+            _browserWindow = new BelreVo.Platform.Browser.BrowserWindow();
             BrowserVisual = _browserWindow;
             RegisterBrowserEventHandlers();
 
@@ -761,9 +761,9 @@ namespace BelreVo.Platform.Dialogs
                 browserConfiguration: new BrowserConfiguration(appState),
                 browserState: new CombinedBrowserStateDecorator(appState),
                 customConfiguration: new CustomConfiguration(appState),
-                applicationInterface: new BrowserApplicationInterface(),
+                browserApp: new BrowserApplicationInterface(),
                 navigationProperties: new NullNavigationProperties(),
-                applicationDirtyState: new NullApplicationDirtyState()
+                dirtyState: new NullApplicationDirtyState()
             );
 
             AfterSettingsLoadedButBeforeUrlLoaded();

@@ -26,7 +26,7 @@ namespace BelreVo.Platform.Dialogs.JavaScriptUtilities
             ((FunctionRegistry)this._registry).RegisterFunction(functionName, this._namespace, function);
         }
 
-        public void RegisterProperty(string propertyName, PropertyAccessType accessType)
+        public void RegisterProperty(string propertyName, PropertyAccessType accessType = PropertyAccessType.READ_WRITE)
         {
             ((PropertyRegistry)this._registry).RegisterProperty(propertyName, this._namespace, accessType);
         }
@@ -50,7 +50,7 @@ namespace BelreVo.Platform.Dialogs.JavaScriptUtilities
         /// Every wrapper created by this factory uses the window's jsPromiseRegistry and this
         /// factory's namespace.
         /// </summary>
-        public JsRegistryWrapper Create(BrowserWindow window)
+        public JsRegistryWrapper Create(BelreVo.Platform.Browser.BrowserWindow window)
         {
             return new JsRegistryWrapper(window.jsPromiseRegistry, this._namespace);
         }

@@ -680,10 +680,11 @@ namespace BelreVo.Interop.BrowserMp {
         ClearAfterEveryRefresh = 2,
 
         /// <summary>
-        /// The names 069's dispatchers give the read-only access.
+        /// The names 069's dispatchers and 014's dialog give the read-only access.
         /// </summary>
         Get = READ_ONLY,
         kReadOnly = READ_ONLY,
         PROPERTY_ACCESS_READ_ONLY = READ_ONLY,
+        ereadonly = READ_ONLY,
     }
 }
