@@ -15,7 +15,7 @@ public class HtmlDialogBase : StandardOleMarshalObject, IHtmlDialog6
     /// <summary>
     /// BelreVo.Platform.Dialogs.HtmlDialog member
     /// </summary>
-    private HtmlDialog _dialog;
+    private BelreVo.Platform.Dialogs.HtmlDialog _dialog;
     
     /// <summary>
     /// Dispatcher on which this object was created.
@@ -144,7 +144,7 @@ public class HtmlDialogBase : StandardOleMarshalObject, IHtmlDialog6
 
         // A fresh dialog is built on every show call. Property changes made after a show call do
         // not reach a window that is already open.
-        _dialog = new HtmlDialog
+        _dialog = new BelreVo.Platform.Dialogs.HtmlDialog
         {
             Owner = Owner,
             Argument = Argument,
