@@ -12,6 +12,8 @@ namespace BelreVo.Interop.DataService
         PARAMETER_TYPE_PATH = 5,
         Template = 6,
         ParameterType_EXPLICIT_OVERRIDE = 7,
+        URL = 8,
+        ParameterType_PATH_PARAM = PARAMETER_TYPE_PATH,
     }
 
     public enum HttpMethod_t
@@ -23,6 +25,11 @@ namespace BelreVo.Interop.DataService
         HTTP_PUT = kHttpMethodPut,
         HttpGet = kHttpMethodGet,
         HttpPost = kHttpMethodPost,
+        GET = kHttpMethodGet,
+        POST = kHttpMethodPost,
+        PUT = kHttpMethodPut,
+        HttpMethod_GET = kHttpMethodGet,
+        HttpMethod_PUT = kHttpMethodPut,
     }
 
     [Guid("F3B81E6C-2D49-4A7F-9C05-8E1A6D4B3F72")]

@@ -6,7 +6,9 @@
 // services (DFSnapshot, TickHistory, TS) compute their answers from trades (MarketDataServices), the
 // economic-analysis service converts formulas (EconomicAnalysisService), the sidebar's formula
 // service answers from its formula library (FuelService), the template library keeps
-// each user's recently viewed templates (TemplateLibraryService). A file's answer carries its bytes
+// each user's recently viewed templates (TemplateLibraryService), the Vault keeps each user's files,
+// urls and tags (VaultService), the user settings service its layers of settings
+// (UserSettingsService). A file's answer carries its bytes
 // and, as Etag, their MD5.
 using System;
 using System.Collections.Generic;
@@ -63,6 +65,12 @@ namespace BelreVo.Interop.DataService
                     response.Headers["ICS_ERROR"] = error;
                 return response;
             }
+
+            if (request.ServiceName == VaultService.ServiceName)
+                return VaultService.Answer(request.Path, request.HttpMethod, request.Parameters, request.Headers, request.Data);
+
+            if (request.ServiceName == UserSettingsService.ServiceName)
+                return UserSettingsService.Answer(DataDirectory, request.Path, request.HttpMethod, request.Parameters, request.Data);
 
             Response templateLibraryAnswer;
             if (TemplateLibraryService.TryAnswer(request.ServiceName, request.Path, request.HttpMethod, request.Parameters, out templateLibraryAnswer))
@@ -257,6 +265,13 @@ namespace BelreVo.Interop.DataService
         public bool LogOn()
         {
             return StandInSignIn.IsSignedIn;
+        }
+
+        /// <summary>
+        /// The stand-in's sign-in needs no window of the main thread.
+        /// </summary>
+        public void InitializeOnMainThread()
+        {
         }
     }
 }
