@@ -73,8 +73,9 @@ namespace HotkeyManager {
                 new ConfirmationDialogWindow() {
                     Title = "Confirmation",
                     Content = content,
-                    DialogType = DialogMode.OkayCancel,
-                    DialogThemeType = DialogThemeMode.BelreVoDark,
+                    // 090 names the okay/cancel dialog Active and its dark theme Carbon.
+                    DialogType = DialogMode.Active,
+                    DialogThemeType = DialogThemeMode.Carbon,
                     CommandBindings = {
                         new CommandBinding(ConfirmationDialogWindow.CancelCommand, OnCloseOrCancel),
                         new CommandBinding(ConfirmationDialogWindow.OkayCommand, OnOkay)

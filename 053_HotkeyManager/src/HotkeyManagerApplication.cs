@@ -137,7 +137,7 @@ namespace HotkeyManager {
         public override void Load() {
             var customKeyActionBindingGroupsJsonString = default(string);
             this.State.Read("CustomKeyActionBindings", 
-                ref customKeyActionBindingGroupsJsonString);
+                out customKeyActionBindingGroupsJsonString);
 
             // Custom bindings are read from "CustomKeyActionBindings", while saves go to
             // "NewCustomKeyActionBindings"; the host decides how the two relate.
@@ -145,14 +145,14 @@ namespace HotkeyManager {
 
             var defaultKeyActionBindingGroupsJsonString = default(string);
             this.State.Read("DefaultKeyActionBindings", 
-                ref defaultKeyActionBindingGroupsJsonString);
+                out defaultKeyActionBindingGroupsJsonString);
 
             var groups = this.LoadKeyActionBindingGroups(customKeyActionBindings, 
                 defaultKeyActionBindingGroupsJsonString);
 
             var availableKeyActionsJsonString = default(string);
             this.State.Read("AvailableKeyActions",
-                ref availableKeyActionsJsonString);
+                out availableKeyActionsJsonString);
 
             var availableKeyActions = this.LoadAvailableKeyActions(availableKeyActionsJsonString);
 
