@@ -149,7 +149,7 @@ namespace BelraFen
         {
             if (syncState == SyncState.ServerIsNewer)
             {
-                var updatedSection = Store.GetSection(layer, path, pageIfNotFound: false);
+                var updatedSection = Store.GetSection(layer, path, promptToLogIn: false);
                 result.WasUpdated = true;
                 switch (layer)
                 {
@@ -234,7 +234,7 @@ namespace BelraFen
                 // null result.
                 var customizations = GetCustomizationsFromStore(credentials);
                 var pathForDefaultGroup = new SettingsPath(credentials, customizations.GroupName);
-                var defaults = Store.GetSection(SettingsLayer.ResolvedDefault, pathForDefaultGroup, pageIfNotFound: true);
+                var defaults = Store.GetSection(SettingsLayer.ResolvedDefault, pathForDefaultGroup, promptToLogIn: true);
                 var combined = new CombinedSettingList(defaults, customizations, credentials);
 
                 Log.Info(String.Format(
@@ -255,7 +255,7 @@ namespace BelraFen
             try
             {
                 var path = new SettingsPath(credentials, null);
-                var customizations = Store.GetSection(SettingsLayer.UserCustomization, path, pageIfNotFound: true);
+                var customizations = Store.GetSection(SettingsLayer.UserCustomization, path, promptToLogIn: true);
                 Log.Info("Settings retrieved from server, last modified: " + customizations.Timestamp);
                 return customizations;
             }
@@ -309,7 +309,7 @@ namespace BelraFen
             var store = Config.SettingsService;
             switch (store)
             {
-                case Config.Service.Sample:
+                case Config.Service.Mock:
                     return SampleData.Instance();
                 case Config.Service.UserSettings:
                     return new Online();

@@ -63,12 +63,12 @@ namespace BelraFen
             {
                 if (promptToLogIn) SystemEvents.OnServiceCallWithLogin("FdsAdmin request made with login enabled.");
 
-                var binding = new FdsAdminService()
+                var binding = new AlvatecAdminService()
                 {
                     ShouldPreventResync = !promptToLogIn
                 };
                 var validData = new TimeSpan(0);
-                var timeoutSecs = Config.FdsAdminTimeout;
+                var timeoutSecs = Config.AlvatecAdminTimeout;
                 var cancelToken = new System.Threading.CancellationTokenSource(System.TimeSpan.FromSeconds(timeoutSecs));
                 var fdsAdminTask = binding.GetUserInfoAsync(cancelToken.Token, validData);
                 

@@ -2,6 +2,7 @@ namespace BelraFen {
 
     using BelreVo.Utilities.Atlas;
     using BelreVo.Utilities.Atlas.Settings;
+    using BelraFen.Contracts;
 
     using System;
     using System.Collections.Generic;

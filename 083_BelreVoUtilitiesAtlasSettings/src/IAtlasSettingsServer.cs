@@ -102,6 +102,9 @@ namespace BelreVo.Utilities.Atlas.Settings
 
         #region Server timings
         ServerSideStartup = 3,
+        ClrStartup = 5,
+        AtlasSettingsServerPreLaunch = 6,
+        AtlasSettingsServerRunning = 7,
         #endregion
 
         #region Bootstrapper timings
