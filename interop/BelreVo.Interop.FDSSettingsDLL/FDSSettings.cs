@@ -35,6 +35,7 @@ namespace BelreVo.Interop.FDSSettingsDLL
         void getStringValue(string name, out string value, int expandType);
         void setDWORDValue(string name, int value);
         void setStringValue(string name, string value);
+        void deleteSubKey(string name);
     }
 
     [Guid("6A1E2C47-93B5-4D08-A1F6-C8E4B27D5A91")]
@@ -96,6 +97,14 @@ namespace BelreVo.Interop.FDSSettingsDLL
         public void setStringValue(string name, string value)
         {
             Writable().SetValue(name, value, RegistryValueKind.String);
+        }
+
+        /// <summary>
+        /// Deletes the key name below the open key, with all it holds; a missing key is no error.
+        /// </summary>
+        public void deleteSubKey(string name)
+        {
+            Writable().DeleteSubKeyTree(name, false);
         }
 
         private RegistryKey[] Keys()
