@@ -40,6 +40,23 @@ namespace BelreVo.Interop.BelreVo_API
         object PeekFENDEMEX(string request);
     }
 
+    [Guid("A35F7C20-8E14-4B9D-B6A1-C2F09E83D547")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IBelreVo
+    {
+        /// <summary>
+        /// Connects to the workstation; fails when it is not running.
+        /// </summary>
+        void GetOnline();
+    }
+
+    /// <summary>
+    /// The workstation API as its callers hold it.
+    /// </summary>
+    public interface BelreVo_API : IBelreVo2
+    {
+    }
+
     [Guid("4E8A1C63-D27B-4F90-A5C3-6B9E0D2F7A18")]
     [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IBelreVoAPIInternal
@@ -50,7 +67,7 @@ namespace BelreVo.Interop.BelreVo_API
     [Guid("D9C5F2A8-1B47-4E63-8F0A-27E6B3D91C54")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComVisible(true)]
-    public class BelreVo_APIClass : IBelreVo4, IBelreVo2, IBelreVoAPIInternal
+    public class BelreVo_APIClass : BelreVo_API, IBelreVo4, IBelreVo, IBelreVoAPIInternal
     {
         private const string WorkstationProcess = "fendemex32";
         private const int NotConnected = unchecked((int)0x80040201);
