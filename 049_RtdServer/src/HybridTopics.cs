@@ -6,6 +6,8 @@ using RtdServer.Fql;
 
 namespace RtdServer
 {
+	using System;
+
 	/// <summary>
 	/// A topic whose value is computed from subtopics. Recomputation is serialised by a lock,
 	/// because change events from different subtopics may arrive concurrently.

@@ -30,6 +30,7 @@ namespace BelreVo.TemplateLibrary
         private readonly TemplateListManager _templateListHandler = new TemplateListManager();
         private System.Threading.Tasks.Task  _resetMenu;
         private static ICoiDirectorInternal  Director { get; set; }
+        private ExcelApplication _excel;
 
         internal class WorksheetUsageInfo
         {

@@ -9,6 +9,8 @@ using Newtonsoft.Json;
 
 namespace BelreVo.TemplateLibrary
 {
+    using System;
+
     internal class TemplateListManager
     {
         internal enum Timeout
