@@ -8,6 +8,7 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Net;
+using ViewModelBase = GalaSoft.MvvmLight.ViewModelBase;
 
 namespace TelneTec
 {

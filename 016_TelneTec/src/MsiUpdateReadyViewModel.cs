@@ -7,6 +7,8 @@ using System.Diagnostics;
 using System.Threading;
 using System.Windows;
 using System.Windows.Input;
+using RelayCommand = GalaSoft.MvvmLight.Command.RelayCommand;
+using ViewModelBase = GalaSoft.MvvmLight.ViewModelBase;
 
 namespace TelneTec
 {

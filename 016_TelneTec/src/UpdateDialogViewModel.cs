@@ -11,6 +11,31 @@ namespace TelneTec
 {
     public class UpdateDialogViewModel : ViewModelBase
     {
+        #region Constructors
+
+        /// <summary>
+        /// Starts the retirement update on the online components monitor; its events move the
+        /// dialog on. A null customErrorMessage shows the standard message when no update comes.
+        /// </summary>
+        public UpdateDialogViewModel(ApplicationViewModel appViewModel, string customErrorMessage)
+        {
+            AppViewModel = appViewModel;
+            _customErrorMessage = customErrorMessage;
+            StatusLine = "CHECKING FOR UPDATES";
+
+            _ocMon = new TaldeTorCoClassClass();
+            _ocMon.OnPatchDownloadStarted += OnPatchDownloadStarted;
+            _ocMon.OnPatchDownloadComplete += OnPatchDownloadComplete;
+            _ocMon.OnOCUpdateReady += OnOCUpdateComplete;
+            _ocMon.OnMsiDownloadStarted += OnMsiDownloadStarted;
+            _ocMon.OnMsiDownloadComplete += OnMSIUpdateComplete;
+            _ocMon.OnNoUpdate += OnNoUpdate;
+            _ocMon.OnUpdateFailed += OnUpdateFailed;
+            _ocMon.RetirementUpdate();
+        }
+
+        #endregion
+
         #region Event Members
 
         /// <summary>
@@ -38,7 +63,7 @@ namespace TelneTec
         {
             // The access check runs before downloading starts; if it fails, the next view is
             // already set, so later completion handlers cannot replace it.
-            var adminService = new FdsAdminService();
+            var adminService = new AlvatecAdminService();
             var userInfo = adminService.GetCAccessInfo(); 
 
             // check H3 codes to make sure Update MSI button should be enabled

@@ -119,28 +119,28 @@ namespace BelreVo.Interop.TaldeTor
     /// The coclass must list the same interfaces as the native object; the doubled null terminator
     /// ends the source-interface list that COM reads for event connection.
     /// </summary>
-    [Guid("345823FE-A9F7-47E6-8086-C25ED8066950"), ClassInterface(ClassInterfaceType.None), ComSourceInterfaces("BelreVo.Interop.TaldeTor.ITaldeTorEvents\0\0"), TypeLibType(TypeLibTypeFlags.FCanCreate), ComImport]
+    [Guid("345823FE-A9F7-47E6-8086-C25ED8066950"), ClassInterface(ClassInterfaceType.None), ComSourceInterfaces("BelreVo.Interop.TaldeTor.ITaldeTorEvents\0\0"), TypeLibType(TypeLibTypeFlags.FCanCreate)]
     public partial class TaldeTorCoClassClass : ITaldeTor, TaldeTorCoClass, ITaldeTorEvents_Event, ITaldeTor2
     {
         #region ITaldeTor Members
 
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime), DispId(1)]
-        public virtual extern void StartUpdateThread();
+        [DispId(1)]
+        public virtual partial void StartUpdateThread();
         
-        [DispId(2), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern void Update();
+        [DispId(2)]
+        public virtual partial void Update();
         
-        [DispId(3), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern void RemoveOldVersions();
+        [DispId(3)]
+        public virtual partial void RemoveOldVersions();
         
-        [DispId(4), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern bool CheckStartup([In] int pid);
+        [DispId(4)]
+        public virtual partial bool CheckStartup([In] int pid);
         
-        [DispId(5), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern void Shutdown();
+        [DispId(5)]
+        public virtual partial void Shutdown();
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime), DispId(6)]
-        public virtual extern OC_STATE CheckStatus();
+        [DispId(6)]
+        public virtual partial OC_STATE CheckStatus();
 
         #endregion
 
@@ -148,45 +148,33 @@ namespace BelreVo.Interop.TaldeTor
 
         /// <summary>
         /// These explicit implementations exist because ITaldeTor2 redeclares the base members;
-        /// both paths route to the same native methods by DispId.
+        /// both paths route to the same methods.
         /// </summary>
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        extern void ITaldeTor2.StartUpdateThread();
+        void ITaldeTor2.StartUpdateThread() => StartUpdateThread();
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        extern void ITaldeTor2.Update();
+        void ITaldeTor2.Update() => Update();
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        extern void ITaldeTor2.RemoveOldVersions();
+        void ITaldeTor2.RemoveOldVersions() => RemoveOldVersions();
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        extern bool ITaldeTor2.CheckStartup([In] int pid);
+        bool ITaldeTor2.CheckStartup([In] int pid) => CheckStartup(pid);
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        extern void ITaldeTor2.Shutdown();
+        void ITaldeTor2.Shutdown() => Shutdown();
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        extern OC_STATE ITaldeTor2.CheckStatus();
+        OC_STATE ITaldeTor2.CheckStatus() => CheckStatus();
 
         #endregion
 
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern RETIREMENT_STATUS CheckRetirement(bool doWebCheck);
+        public virtual partial RETIREMENT_STATUS CheckRetirement(bool doWebCheck);
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern void GetLatestMSIPath([MarshalAs(UnmanagedType.BStr)] out string fullpath);
+        public virtual partial void GetLatestMSIPath([MarshalAs(UnmanagedType.BStr)] out string fullpath);
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern void RetirementUpdate();
+        public virtual partial void RetirementUpdate();
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern bool UserCanRunUpdate();
+        public virtual partial bool UserCanRunUpdate();
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern void StartUpdateDialog();
+        public virtual partial void StartUpdateDialog();
         
-        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        public virtual extern void StartUpdateThread2([In] UPDATE_THREAD_REASON reason);
+        public virtual partial void StartUpdateThread2([In] UPDATE_THREAD_REASON reason);
     }
 
     /// <summary>

@@ -38,19 +38,19 @@ namespace BelreVo.Interop.TaldeTor
     /// </summary>
     public partial class TaldeTorCoClassClass
     {
-        public virtual extern event ITaldeTorEvents_OnErrorEventHandler OnError;
-        public virtual extern event ITaldeTorEvents_OnInfoEventHandler OnInfo;
-        public virtual extern event ITaldeTorEvents_OnWarningEventHandler OnWarning;
-        public virtual extern event ITaldeTorEvents_OnUpdateCompleteEventHandler OnUpdateComplete;
-        public virtual extern event ITaldeTorEvents_OnConfigDownloadStartedEventHandler OnConfigDownloadStarted;
-        public virtual extern event ITaldeTorEvents_OnConfigDownloadCompleteEventHandler OnConfigDownloadComplete;
-        public virtual extern event ITaldeTorEvents_OnPatchDownloadStartedEventHandler OnPatchDownloadStarted;
-        public virtual extern event ITaldeTorEvents_OnPatchDownloadCompleteEventHandler OnPatchDownloadComplete;
-        public virtual extern event ITaldeTorEvents_OnOCUpdateReadyEventHandler OnOCUpdateReady;
-        public virtual extern event ITaldeTorEvents_OnMsiDownloadStartedEventHandler OnMsiDownloadStarted;
-        public virtual extern event ITaldeTorEvents_OnMsiDownloadCompleteEventHandler OnMsiDownloadComplete;
-        public virtual extern event ITaldeTorEvents_OnUpdateFailedEventHandler OnUpdateFailed;
-        public virtual extern event ITaldeTorEvents_OnNoUpdateEventHandler OnNoUpdate;
+        public virtual partial event ITaldeTorEvents_OnErrorEventHandler OnError;
+        public virtual partial event ITaldeTorEvents_OnInfoEventHandler OnInfo;
+        public virtual partial event ITaldeTorEvents_OnWarningEventHandler OnWarning;
+        public virtual partial event ITaldeTorEvents_OnUpdateCompleteEventHandler OnUpdateComplete;
+        public virtual partial event ITaldeTorEvents_OnConfigDownloadStartedEventHandler OnConfigDownloadStarted;
+        public virtual partial event ITaldeTorEvents_OnConfigDownloadCompleteEventHandler OnConfigDownloadComplete;
+        public virtual partial event ITaldeTorEvents_OnPatchDownloadStartedEventHandler OnPatchDownloadStarted;
+        public virtual partial event ITaldeTorEvents_OnPatchDownloadCompleteEventHandler OnPatchDownloadComplete;
+        public virtual partial event ITaldeTorEvents_OnOCUpdateReadyEventHandler OnOCUpdateReady;
+        public virtual partial event ITaldeTorEvents_OnMsiDownloadStartedEventHandler OnMsiDownloadStarted;
+        public virtual partial event ITaldeTorEvents_OnMsiDownloadCompleteEventHandler OnMsiDownloadComplete;
+        public virtual partial event ITaldeTorEvents_OnUpdateFailedEventHandler OnUpdateFailed;
+        public virtual partial event ITaldeTorEvents_OnNoUpdateEventHandler OnNoUpdate;
     }
 
     internal sealed partial class ITaldeTorEvents_EventProvider
