@@ -14,6 +14,7 @@ namespace BelreVo.Interop.DataService
         ParameterType_EXPLICIT_OVERRIDE = 7,
         URL = 8,
         ParameterType_PATH_PARAM = PARAMETER_TYPE_PATH,
+        paramURI = URL,
     }
 
     public enum HttpMethod_t
@@ -21,6 +22,15 @@ namespace BelreVo.Interop.DataService
         kHttpMethodGet,
         kHttpMethodPost,
         kHttpMethodPut,
+        kHttpMethodDelete,
+        /// <summary>The service's own method for the path.</summary>
+        kHttpMethodDefault,
+        HTTP_DEFAULT = kHttpMethodDefault,
+        HTTP_POST = kHttpMethodPost,
+        HTTP_DELETE = kHttpMethodDelete,
+        httpGet = kHttpMethodGet,
+        httpPost = kHttpMethodPost,
+        HttpMethod_Get = kHttpMethodGet,
         HTTP_GET = kHttpMethodGet,
         HTTP_PUT = kHttpMethodPut,
         HttpGet = kHttpMethodGet,
@@ -40,6 +50,11 @@ namespace BelreVo.Interop.DataService
         void SetRawParameters(ParameterType_t type, string parameters);
         void SetHeader(string name, string value);
         void SetParameter(ParameterType_t type, string name, string value);
+        string ServiceName { get; }
+        /// <summary>The path of the resource on the service.</summary>
+        string ResourceLocation { get; }
+        /// <summary>The headers set, as a string[n, 2] of names and values.</summary>
+        System.Array GetHeaders();
         HttpMethod_t HttpMethod { get; set; }
         byte[] Data { get; set; }
         /// <summary>How long a sign-in dialog may wait, in seconds; 0 shows none.</summary>

@@ -125,8 +125,9 @@ namespace BelreVo.Interop.DataService
 
         private class Request : IRequest
         {
-            public readonly string ServiceName;
-            public readonly string Path;
+            public string ServiceName { get; }
+            public string Path { get; }
+            public string ResourceLocation => Path;
             public readonly Dictionary<string, string> Parameters = new Dictionary<string, string>();
             public readonly Dictionary<string, string> Headers = new Dictionary<string, string>();
 
@@ -157,6 +158,19 @@ namespace BelreVo.Interop.DataService
             public void SetParameter(ParameterType_t type, string name, string value)
             {
                 Parameters[name] = value;
+            }
+
+            public Array GetHeaders()
+            {
+                var headers = new string[Headers.Count, 2];
+                int row = 0;
+                foreach (var header in Headers)
+                {
+                    headers[row, 0] = header.Key;
+                    headers[row, 1] = header.Value;
+                    row++;
+                }
+                return headers;
             }
 
             public HttpMethod_t HttpMethod { get; set; }
