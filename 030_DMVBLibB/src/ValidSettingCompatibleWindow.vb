@@ -24,13 +24,13 @@ Public Class ValidSettingCompatibleWindow
 
             ' Display different alert messages based on the current status of AtlasSettings
             Select Case serverStatus
-                Case BelreVo.Utilities.Atlas.Settings.ServerStatus.TIMEOUT
+                Case BelreVo.Utilities.Atlas.Settings.ServerStatus.RunningButNotInitialized
                     Logger.LogError("BelraFen took too long to launch")
                     'Ideally, we should log a warning here
                     BelreVo.Utilities.Atlas.CustomDialog.ShowKnowledgeBaseDialog(3005, "")
                     Return
 
-                Case BelreVo.Utilities.Atlas.Settings.ServerStatus.NOT_AVAILABLE
+                Case BelreVo.Utilities.Atlas.Settings.ServerStatus.EndpointNotFound
                     Logger.LogError("BelraFen not available")
                     'Ideally, we should log a warning here
                     BelreVo.Utilities.Atlas.CustomDialog.ShowKnowledgeBaseDialog(3004, "")

@@ -1,5 +1,6 @@
 Imports BrataRex
 Imports DMInterfaces.iEnum
+Imports DMVBLibB.iEnum
 Imports DMInterfaces.iXprbtn
 Imports DMVBLibB_NET
 Imports EvtaTra.UIControls.VBCompatibleControls

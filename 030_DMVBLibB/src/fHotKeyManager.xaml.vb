@@ -235,7 +235,7 @@ please_dont_fire_us:
 
             ' With no HotKey nodes the range is 0 To -1, so nothing is added and True is still
             ' returned as an empty result.
-            For index = 0 To mDOM.oXML.oNodes.Length - 1
+            For index = 0 To mDOM.oXML.oNodes.Count - 1
 
                 mDOM.oXML.oNode = mDOM.oXML.oNodes(index)
 
@@ -283,7 +283,7 @@ please_dont_fire_us:
 
     End Function
 
-    Private Sub RestoreDefaultsAndPrepareDefaultHotkeys()
+    Private Sub RestoreDefaultsAndPrepareDefaultHotkeys() Handles QAbtnDefaults.Click
         Try
             ' The flag is set before the restore is attempted, so the engine still reloads on
             ' close even if RestoreDefaults throws.
@@ -320,9 +320,69 @@ please_dont_fire_us:
         End Try
     End Sub
 
-    Private Sub DisplayPrintView()
+    Private Sub DisplayPrintView() Handles QAbtnDisplay.Click
         QAbtnOk_Click()
         iVBLibPublic.DisplayHotKeyPrint()
     End Sub
 
+
+    ''' <summary>
+    ''' Shows the hot keys of the user's region as the settings hold them.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        gOriginalRegion = HotkeyData.Region
+        gCurrentRegion = gOriginalRegion
+        DefaultHotkeys = New HotkeyCollection()
+        LoadUIHotkeyData()
+        DisabledHotkeyCheckbox()
+        _originalDisableHotkeys = gDisableHotkeys
+        UpdateSelectedItemEnableState()
+        AddHandler Loaded, AddressOf OnWindowLoaded
+        AddHandler Closing, AddressOf FormClosing
+    End Sub
+
+    Private Shared Function CreateCaseInsensitiveDictionary(Of T)() As Dictionary(Of String, T)
+        Return New Dictionary(Of String, T)(StringComparer.OrdinalIgnoreCase)
+    End Function
+
+    ''' <summary>
+    ''' A hot key can be added for the selected action unless the hot keys are locked.
+    ''' </summary>
+    Private Sub UpdateSelectedItemEnableState()
+        QAbtnAdd.Enabled = Not gDisableHotkeys AndAlso QAlstHotKeys.SelectedItem IsNot Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Saves the changed mappings and the lock, then closes.
+    ''' </summary>
+    Private Sub QAbtnOk_Click() Handles QAbtnOk.Click
+        Try
+            StagingHotkeys.CalculateDifferences(DefaultHotkeys)
+            HotkeyData.SaveChangedMappings(StagingHotkeys)
+            If gDisableHotkeys <> _originalDisableHotkeys Then HotkeyData.SaveDisableHotkeysState(gDisableHotkeys)
+            _keyReloadNeeded = True
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+        Close()
+    End Sub
+
+    ''' <summary>
+    ''' The hot key file: a BelreVo Data root holding HotKeys, one HotKey (Name: the action,
+    ''' HotKey: the key) per hot key that isn't deleted, as LoadHotkeysXML reads it.
+    ''' </summary>
+    Private Shared Sub BuildHotkeyXML()
+        mDOM.oXML.ClearAll()
+        mDOM.oXML.DMHeader(mConst.dmProductNamesHotKeys, "", gMacroWithActionIDVersion)
+        mDOM.oXML.OElem("HotKeys")
+        For Each lHotkey In New HotkeyCollection().Values
+            If lHotkey.IsDeleted Then Continue For
+            mDOM.oXML.OElem("HotKey")
+            mDOM.oXML.Attr("Name", lHotkey.PermanentName)
+            mDOM.oXML.Attr("HotKey", lHotkey.HotKey)
+            mDOM.oXML.CElem("HotKey")
+        Next
+        mDOM.oXML.CElem("HotKeys")
+    End Sub
 End Class

@@ -61,7 +61,7 @@ Partial Public Class iDMState : Inherits DisposableBase
 
     Private Sub StartSaver(ByVal vSettingID As ordDMSetting)
         On Error GoTo ErrorHandler
-        Dim lCurrentSetting As CultureInfo
+        Dim lCurrentSetting As Object
         Dim lDefault As Object
 
         lCurrentSetting = System.Globalization.CultureInfo.CurrentCulture

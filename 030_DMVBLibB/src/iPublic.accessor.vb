@@ -269,6 +269,24 @@ Partial Public Class iVBLibPublic
             Logger.LogError(ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The print view of the hot keys: a list of each key and its action in the user's settings
+    ''' folder (HotKeys.txt), opened with the program that shows text files.
+    ''' </summary>
+    Public Shared Sub DisplayHotKeyPrint()
+        Try
+            Dim lines = From lHotkey In New HotkeyCollection().Values
+                        Where Not lHotkey.IsDeleted
+                        Order By lHotkey.FriendlyName
+                        Select lHotkey.HotKey & vbTab & lHotkey.FriendlyName
+            Dim printFile = IO.Path.Combine(mDOM.oFileLocations.SettingsPath(False), "HotKeys.txt")
+            IO.File.WriteAllLines(printFile, lines)
+            Process.Start(printFile)
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
 End Class
 
 Partial Public Class iRibCtrl

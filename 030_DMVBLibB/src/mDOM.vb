@@ -14,22 +14,22 @@ Public HotKeysProduct As iVBLibProduct
 
 Public oDocProp As iDocProp
 Public oEncrypt As iEncrypt
-Public oFile As iFile
+Public oFile As New iFile
 Public oGUID As iGUID
 Public oHTTP As iHTTP
 Public oRegistry As iRegistry
 Public oScreen As iScreen
 Public oSort As iSort
-Public oString As iString
+Public oString As New iString
 Public oWinAPI As iWinAPI
-Public oXML As iXML
+Public oXML As New iXML
 Public oStdUnits As iStdUnits
 
-Public oFileLocations As iFileLocations
+Public oFileLocations As New iFileLocations
 Public oDate As iDate
 Public oSort2 As iSort2
 Public oString2 As iString2
-Public oDate2 As iDate2
+Public oDate2 As New iDate2
 
 Public oRibCtrl As iRibCtrl
 Public oRibMenu As iRibMenu

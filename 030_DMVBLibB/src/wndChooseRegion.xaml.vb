@@ -34,4 +34,15 @@ Partial Public Class fChooseRegion
             QAcmbRegions.Text = If(allRegions.Contains(vRegion), vRegion, "US")
         End If
     End Sub
+
+    Private Sub QAbtnOK_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        Region_Renamed = QAcmbRegions.Text
+        Cancelled = False
+        Close()
+    End Sub
+
+    Private Sub QAbtnCancel_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        Cancelled = True
+        Close()
+    End Sub
 End Class
