@@ -1,8 +1,10 @@
 // The program's workstation API (BelreVo_API), written from its callers. It speaks to the
-// workstation program (FENDEMEX) running on this machine; where none runs, it is offline.
+// workstation program (FENDEMEX) running on this machine; where none runs, it is offline. The
+// workstation's formulas are answered by the formula service (FQLDLL).
 using System.Diagnostics;
 using System.Linq;
 using System.Runtime.InteropServices;
+using BelreVo.Interop.FQLDLL;
 
 namespace BelreVo.Interop.BelreVo_API
 {
@@ -44,10 +46,20 @@ namespace BelreVo.Interop.BelreVo_API
     [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IBelreVo
     {
+        bool IsOnline { get; }
+
         /// <summary>
         /// Connects to the workstation; fails when it is not running.
         /// </summary>
         void GetOnline();
+
+        object RunApplication(string application, ref object[] arguments);
+
+        /// <summary>
+        /// Evaluates a formula (FQL) for a ticker: one value, or an array when the formula gives
+        /// several; null when it fails, with the reason in errors.
+        /// </summary>
+        object FetchData(string ticker, string formula, ref object[] errors);
     }
 
     /// <summary>
@@ -106,6 +118,26 @@ namespace BelreVo.Interop.BelreVo_API
         {
             GetOnline();
             return null;
+        }
+
+        /// <summary>
+        /// The workstation evaluates formulas on the formula service (FQLDLL).
+        /// </summary>
+        public object FetchData(string ticker, string formula, ref object[] errors)
+        {
+            GetOnline();
+            var request = new RequestListClass();
+            request.Add(ticker, formula);
+            var client = new Client();
+            client.SetAppName(_productName);
+            var result = client.Fetch(request).get_Item(0);
+            if (result.Status != ResultStatus.resultStatusGood)
+            {
+                errors = new object[] { result.Message };
+                return null;
+            }
+            var values = result.Cast<IRow>().Select(row => row[row.Count - 1]).ToArray();
+            return values.Length == 1 ? values[0] : values;
         }
 
         public void PokeFENDEMEX(string command)

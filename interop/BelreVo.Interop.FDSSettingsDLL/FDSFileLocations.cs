@@ -8,10 +8,20 @@ using System.Runtime.InteropServices;
 
 namespace BelreVo.Interop.FDSSettingsDLL
 {
+    /// <summary>
+    /// The file locations as their callers hold them.
+    /// </summary>
+    public interface FDSFileLocations
+    {
+        string getFileLocationsDirectory(string name);
+        string getCacheDirectory();
+        string getLogsDirectory();
+    }
+
     [Guid("0D5B7E92-3C41-4A6F-B8D2-71F9E6A3C584")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComVisible(true)]
-    public class FDSFileLocationsClass
+    public class FDSFileLocationsClass : FDSFileLocations
     {
         private const string FileLocationsPath = "FileLocations";
 
