@@ -3,6 +3,9 @@ namespace BelreVo.Interop.WelleDor
 	public enum ActionFlags
 	{
 		ACTION_NO_FLAGS = 0,
+		actNone = ACTION_NO_FLAGS,
+		/// <summary>The action runs in the control itself, not on the server.</summary>
+		CLIENTSIDE = 1,
 	}
 	public enum AddFlags
 	{
@@ -17,6 +20,10 @@ namespace BelreVo.Interop.WelleDor
 		ADD_DATETIME_DATA = 8,
 		ADD_KML_DATA = 9,
 		ADD_INTRADAY_DATA = 10,
+		NONE = ADD_NO_FLAGS,
+		/// <summary>Data added for both value axes, or for the second only.</summary>
+		ADDDATA_BOTH = 0x100,
+		ADDDATA_AXIS2 = 0x200,
 	}
 	public enum AttachPosition
 	{
@@ -136,6 +143,7 @@ namespace BelreVo.Interop.WelleDor
 	public enum ChildFlags
 	{
 		CHILD_NO_FLAGS = 0,
+		NONE = CHILD_NO_FLAGS,
 	}
 	public enum ClearFlags
 	{
@@ -173,6 +181,8 @@ namespace BelreVo.Interop.WelleDor
 		/// </summary>
 		DELETE_NO_FLAGS = 0,
 		DELETE_WITH_CHILD_FLAG = 1,
+		/// <summary>Deletes the object's captions with it.</summary>
+		DELETE_CAPOBJ = 2,
 	}
     public enum DrawStyle
     {

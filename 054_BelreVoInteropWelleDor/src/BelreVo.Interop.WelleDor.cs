@@ -132,6 +132,9 @@ namespace BelreVo.Interop.WelleDor
 		FC_HEADING,
 		FC_AXIS,
 		FC_AXIS_STYLE,
+		DATA = FC_DATA,
+		SERIES = FC_SERIES,
+		LAYER = FC_LAYER,
 	}
 
 	public enum OutlierStyle

@@ -113,6 +113,220 @@ namespace BelreVo.Utilities.Atlas
 		[DllImport("oleacc.dll")]
 		public static extern int AccessibleObjectFromWindow(IntPtr hwnd, uint dwObjectID, ref Guid riid, [MarshalAs(UnmanagedType.IDispatch)] ref object ppvObject);
 
+		// Windows' window placement, styles and messages, as the task pane docks, pops out and
+		// highlights its windows.
+
+		public const int GWL_STYLE = -16;
+		public const int GWL_HWNDPARENT = -8;
+		public static readonly IntPtr HWND_TOP = IntPtr.Zero;
+		public const int ASFW_ANY = -1;
+
+		public const int WM_CREATE = 0x0001;
+		public const int WM_DESTROY = 0x0002;
+		public const int WM_ENABLE = 0x000A;
+		public const int WM_PAINT = 0x000F;
+		public const int WM_WINDOWPOSCHANGING = 0x0046;
+		public const int WM_WINDOWPOSCHANGED = 0x0047;
+		public const int WM_TIMER = 0x0113;
+		public const int WM_LBUTTONDOWN = 0x0201;
+		public const int WM_PARENTNOTIFY = 0x0210;
+		public const int WM_USER = 0x0400;
+		public const int WA_ACTIVE = 1;
+		public const int WA_CLICKACTIVE = 2;
+		public const uint SWP_SHOWWINDOW = 0x0040;
+		public const uint SWP_HIDEWINDOW = 0x0080;
+
+		[Flags]
+		public enum SetWindowPosFlags : uint
+		{
+			SWP_NOSIZE = 0x0001,
+			SWP_NOMOVE = 0x0002,
+			SWP_NOZORDER = 0x0004,
+			SWP_NOACTIVATE = 0x0010,
+		}
+
+		[Flags]
+		public enum WindowPosFlags : uint
+		{
+			DoNotChangeSize = 0x0001,
+			DoNotChangePosition = 0x0002,
+			DoNotActivate = 0x0010,
+			ShowWindow = 0x0040,
+			HideWindow = 0x0080,
+		}
+
+		public enum ShowWindowCmd
+		{
+			SW_HIDE = 0,
+			Hide = SW_HIDE,
+			SW_SHOWNOACTIVATE = 4,
+			ShowNoActivate = SW_SHOWNOACTIVATE,
+			SW_RESTORE = 9,
+		}
+
+		[Flags]
+		public enum RedrawWindowFlags : uint
+		{
+			RDW_INVALIDATE = 0x0001,
+			Invalidate = RDW_INVALIDATE,
+			RDW_ALLCHILDREN = 0x0080,
+			AllChildren = RDW_ALLCHILDREN,
+		}
+
+		[Flags]
+		public enum WindowStyles : uint
+		{
+			WS_CHILD = 0x40000000,
+			WS_POPUP = 0x80000000,
+		}
+
+		[Flags]
+		public enum WindowStylesEx : uint
+		{
+			WS_EX_LEFT = 0x00000000,
+			WS_EX_TRANSPARENT = 0x00000020,
+			WS_EX_TOOLWINDOW = 0x00000080,
+			WS_EX_LAYERED = 0x00080000,
+			WS_EX_NOACTIVATE = 0x08000000,
+		}
+
+		[Flags]
+		public enum LayeredWindowAttributes : uint
+		{
+			LWA_COLORKEY = 0x1,
+			LWA_ALPHA = 0x2,
+		}
+
+		public enum LayeredWindowMode : uint
+		{
+			LWA_ALPHA = 0x2,
+		}
+
+		[StructLayout(LayoutKind.Sequential)]
+		public struct RECT
+		{
+			public int Left;
+			public int Top;
+			public int Right;
+			public int Bottom;
+
+			public int Width => Right - Left;
+			public int Height => Bottom - Top;
+		}
+
+		[StructLayout(LayoutKind.Sequential)]
+		public struct WindowPos
+		{
+			public IntPtr hwnd;
+			public IntPtr hwndInsertAfter;
+			public int x;
+			public int y;
+			public int cx;
+			public int cy;
+			public uint flags;
+		}
+
+		/// <summary>
+		/// A colour as Windows keeps it: 0x00BBGGRR.
+		/// </summary>
+		[StructLayout(LayoutKind.Sequential)]
+		public struct COLORREF
+		{
+			public uint dwValue;
+
+			public COLORREF(System.Drawing.Color color)
+			{
+				dwValue = color.R | ((uint)color.G << 8) | ((uint)color.B << 16);
+			}
+		}
+
+		[DllImport("user32.dll", SetLastError = true)]
+		public static extern bool GetWindowRect(IntPtr hWnd, ref RECT lpRect);
+
+		/// <summary>
+		/// The window's bounds on the screen.
+		/// </summary>
+		public static RECT GetWindowRect(IntPtr hWnd)
+		{
+			var rect = new RECT();
+			GetWindowRect(hWnd, ref rect);
+			return rect;
+		}
+
+		[DllImport("user32.dll", EntryPoint = "GetClientRect")]
+		private static extern bool GetClientRectNative(IntPtr hWnd, ref RECT lpRect);
+
+		public static RECT GetClientRect(IntPtr hWnd)
+		{
+			var rect = new RECT();
+			GetClientRectNative(hWnd, ref rect);
+			return rect;
+		}
+
+		[DllImport("user32.dll")]
+		public static extern bool ScreenToClient(IntPtr hWnd, ref System.Drawing.Point lpPoint);
+
+		/// <summary>
+		/// Both corners of a rectangle in screen coordinates, made client coordinates of the window.
+		/// </summary>
+		public static void ScreenToClient(IntPtr hWnd, ref RECT rect)
+		{
+			var topLeft = new System.Drawing.Point(rect.Left, rect.Top);
+			var bottomRight = new System.Drawing.Point(rect.Right, rect.Bottom);
+			ScreenToClient(hWnd, ref topLeft);
+			ScreenToClient(hWnd, ref bottomRight);
+			rect = new RECT { Left = topLeft.X, Top = topLeft.Y, Right = bottomRight.X, Bottom = bottomRight.Y };
+		}
+
+		[DllImport("user32.dll")]
+		public static extern bool ClientToScreen(this IntPtr hWnd, ref System.Drawing.Point lpPoint);
+
+		[DllImport("user32.dll")]
+		public static extern bool ShowWindow(IntPtr hWnd, ShowWindowCmd nCmdShow);
+
+		[DllImport("user32.dll", SetLastError = true)]
+		public static extern bool SetWindowPos(IntPtr hWnd, IntPtr hWndInsertAfter, int X, int Y, int cx, int cy, uint uFlags);
+
+		[DllImport("user32.dll", EntryPoint = "SetWindowLongPtrW")]
+		public static extern IntPtr SetWindowLongPtr(HandleRef hWnd, int nIndex, IntPtr dwNewLong);
+
+		[DllImport("user32.dll")]
+		public static extern bool RedrawWindow(IntPtr hWnd, IntPtr lprcUpdate, IntPtr hrgnUpdate, RedrawWindowFlags flags);
+
+		[DllImport("user32.dll", SetLastError = true)]
+		public static extern bool MoveWindow(IntPtr hWnd, int X, int Y, int nWidth, int nHeight, bool bRepaint);
+
+		[DllImport("user32.dll")]
+		public static extern bool SetLayeredWindowAttributes(IntPtr hwnd, uint crKey, byte bAlpha, uint dwFlags);
+
+		[DllImport("user32.dll")]
+		public static extern int GetScrollPos(IntPtr hWnd, System.Windows.Forms.Orientation nBar);
+
+		[DllImport("user32.dll")]
+		public static extern IntPtr SetTimer(IntPtr hWnd, IntPtr nIDEvent, uint uElapse, IntPtr lpTimerFunc);
+
+		[DllImport("user32.dll", SetLastError = true)]
+		public static extern IntPtr SetParent(IntPtr hWndChild, IntPtr hWndNewParent);
+
+		[DllImport("user32.dll")]
+		public static extern bool IsIconic(IntPtr hWnd);
+
+		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
+		private static extern int GetWindowText(IntPtr hWnd, System.Text.StringBuilder lpString, int nMaxCount);
+
+		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
+		private static extern int GetWindowTextLength(IntPtr hWnd);
+
+		/// <summary>
+		/// The window's caption.
+		/// </summary>
+		public static string GetWindowTitle(IntPtr hWnd)
+		{
+			var title = new System.Text.StringBuilder(GetWindowTextLength(hWnd) + 1);
+			GetWindowText(hWnd, title, title.Capacity);
+			return title.ToString();
+		}
+
 		/// <summary>
 		/// Whether the rectangle lies wholly on one of the screens.
 		/// </summary>
