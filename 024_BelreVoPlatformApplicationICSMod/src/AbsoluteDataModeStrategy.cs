@@ -1,5 +1,5 @@
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -38,7 +38,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 return manager.SelectedAbsoluteDrawStyle;
             }
 
-            return new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.LineType);
+            return new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_LINE);
         }
     }
 }

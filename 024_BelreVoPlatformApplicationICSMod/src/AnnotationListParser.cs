@@ -273,7 +273,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // Research-note annotations also get the custom fields from the IRN service as
                 // filters, each named "FQL_" plus the upper-cased code, so a code "abc" becomes
                 // filter "FQL_ABC".
-                string irnCustomFields = IcsService.FetchIrnCustomFieldsProtocol.getIrnCustomFields();
+                string irnCustomFields = General.IcsService.FetchIrnCustomFieldsProtocol.getIrnCustomFields();
                 if (irnCustomFields != null)
                 {
                   // A null result is skipped, but text that is not a JSON array throws here and is

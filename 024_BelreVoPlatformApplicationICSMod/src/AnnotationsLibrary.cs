@@ -1,4 +1,4 @@
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Services;
 using BelreVo.Platform.Application.ICS.General;

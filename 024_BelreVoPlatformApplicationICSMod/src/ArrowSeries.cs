@@ -1,4 +1,4 @@
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using System;
 using System.Collections.Generic;
@@ -13,7 +13,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     {
         private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(
             LineDrawStyleCategory.Instance,
-            DrawStyle.DsDsaArrow);
+            DrawStyle.FC_DRAW_ARROW);
 
         #region Constructors
 

@@ -5,13 +5,10 @@ using System.Text;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
-using BelreVo.Platform.Application.ICS.Model.Drawings.Consts;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects;
-using BelreVo.Platform.Application.ICS.Model.Util;
-using BelreVo.Interop.ZendeNia;
-using Option = BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.ObjectOption;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -208,7 +205,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		/// </summary>
 		private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(
 		   LineDrawStyleCategory.Instance,
-		   DrawStyle.CHART_DRAWSTYLE_LINE);
+		   DrawStyle.FC_DRAW_LINE);
 
 		/// <summary>
 		/// Used for standard deviation bands <see cref="Option.TEXT"/>

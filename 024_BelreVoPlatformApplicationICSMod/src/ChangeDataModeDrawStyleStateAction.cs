@@ -1,4 +1,4 @@
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Model.DrawStyles;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;

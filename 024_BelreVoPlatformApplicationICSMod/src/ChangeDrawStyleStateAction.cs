@@ -35,15 +35,15 @@ namespace BelreVo.Platform.Application.ICS.Model
 			// this action is entered.
 			switch(manager.DataModeWrapper.DataMode)
 			{
-				case DataMode.Absolute:
+				case DataMode.ABS_MODE:
 					manager.SelectedAbsoluteDrawStyle = _targetDrawStyle;
 					break;
 
-				case DataMode.Index:
+				case DataMode.IND_MODE:
 					manager.SelectedIndexDrawStyle = _targetDrawStyle;
 					break;
 
-				case DataMode.Relative:
+				case DataMode.REL_MODE:
 					manager.SelectedRelativeDrawStyle = _targetDrawStyle;
 					break;
 			}

@@ -30,7 +30,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // Uses the local-currency marker with an empty ticker and the normal British unit, the
             // same as a plain ticker added with no currency choice.
-            return new ChartCurrencyResolver(new CurrencyInfo(General.CurrencyTools.CurrNameLocal), BritishCurrencyUnit.Normal, string.Empty, cache);
+            return new ChartCurrencyResolver(new CurrencyInfo(General.CurrencyTools.CurrNameLocal), BritishCurrencyUnit.Pounds, string.Empty, cache);
         }
 
         #endregion

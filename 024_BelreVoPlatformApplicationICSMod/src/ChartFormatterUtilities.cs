@@ -1,4 +1,4 @@
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
@@ -158,7 +158,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     {
                         // We use the special case "ICS_ATTRIBUTE_DEFAULTED" value here, because we want to skip over this
                         // attribute until ICS gets a chance to explicitly set it.
-                        if (fdsChart.GetAttribute<bool>(series.name, GetFlags.Series, FdsChartConstants.SeriesColor))
+                        if (fdsChart.GetAttribute<bool>(series.name, GetFlags.GET_NO_FLAGS, FdsChartConstants.SeriesColor))
                         {
                             // When the engine reports the color as defaulted, the marker value
                             // stands in so the color is skipped until ICS sets it explicitly.

@@ -1,4 +1,4 @@
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 
@@ -14,7 +14,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// A single shared draw style is used by every circle, both at construction and as the
         /// active style.
         /// </summary>
-        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.DrawstyleRightObliqueQuestionMarkEnd);
+        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_ELLIPSE);
 
         #region Initialization
 

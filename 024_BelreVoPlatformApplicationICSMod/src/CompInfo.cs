@@ -53,11 +53,11 @@ namespace BelreVo.Platform.Application.ICS.Model
             CurrencyCode = CurrencyInfo.Default; // default to NAC
             Frequency = null; // default set to empty, series with no frequency set to default frequency
             DrawStyle = null; // default set to empty, chart will reference series' draw style
-            AxisType = AxisType.AutoDefinedAxis; // default to auto-defined axis
+            AxisType = AxisType.AXIS_AUTO; // default to auto-defined axis
             SeriesAttributes.Clear();
             AnnotationInfoList.Clear();
             SeriesDrawingDataList.Clear();
-            EndOfLineLabels = EndOfLineLabelsType.UseLastDataPoint;
+            EndOfLineLabels = EndOfLineLabelsType.LatestValue;
             ColorSetting = new SolidColorSetting(true);
         }
 

@@ -181,8 +181,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                     ci,
                     EndOfLineLabelsType.None, // Set to none we'll default when the user choose default
                     isFromAddCompProperties
-                        ? ICS_Factories.SeriesNameOption.CompanyName
-                        : ICS_Factories.SeriesNameOption.UserSpecifiedName);
+                        ? ICS_Factories.SeriesNameOption.EnsureUniqueName
+                        : ICS_Factories.SeriesNameOption.None);
 
                 // The CompInfo is registered before InitDataMode, so the comp already counts as
                 // being on the chart while it initializes.

@@ -225,7 +225,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			DateTime tryparse;
 			if (TryParseAbsoluteDate(dateExpression, out tryparse, format))
 			{
-				_dateEnum = ContextRelativeDateEnum.FixedDate;
+				_dateEnum = ContextRelativeDateEnum.Absolute;
 				// The display text follows the culture's short date pattern. Two fixed dates built
 				// under different cultures can therefore compare unequal.
 				_prettyDateString = tryparse.ToString(format.ShortDatePattern);
@@ -261,7 +261,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			DateType dateType = dateExpression.GetDateType();
 			// Only cyclic and relative values are allowed here. Fixed dates must use the string or
 			// DateTime constructors.
-			if (dateType != DateType.Cyclic && dateType != DateType.Relative)
+			if (dateType != DateType.Contextual && dateType != DateType.Relative)
 			{
 				throw new InvalidEnumArgumentException();
 			}
@@ -278,7 +278,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
 		public ContextRelativeDate(DateTime dateExpression, DateTimeFormatInfo format, TimeSpan? time = null)
 		{
-			_dateEnum = ContextRelativeDateEnum.FixedDate;
+			_dateEnum = ContextRelativeDateEnum.Absolute;
 			_prettyDateString = dateExpression.ToString(format.ShortDatePattern);
 			_fqlCompliantString = dateExpression.ToString(FQLStringDateFormat);
 			_time = time ?? UnusedTimeSentinalValue;

@@ -30,27 +30,27 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public ContextRelativeDate GetResolvedCRD()
         {
-            if (ContextRelativeDateEnum.STARTDATE == _contextRelativeDate.DateEnum)
+            if (ContextRelativeDateEnum.ChartStartDate == _contextRelativeDate.DateEnum)
             {
                 // The chart's own start and end dates are returned as they are, so they always
                 // follow the chart's current state.
                 return _chart.State.StartDate;
             }
 
-            if (ContextRelativeDateEnum.ENDDATE == _contextRelativeDate.DateEnum)
+            if (ContextRelativeDateEnum.ChartEndDate == _contextRelativeDate.DateEnum)
             {
                 return _chart.State.EndDate;
             }
 
-            if (ContextRelativeDateEnum.ECONSERIESENDDATE == _contextRelativeDate.DateEnum ||
-                ContextRelativeDateEnum.RECENTECONDATE == _contextRelativeDate.DateEnum)
+            if (ContextRelativeDateEnum.EconLastDate == _contextRelativeDate.DateEnum ||
+                ContextRelativeDateEnum.EconFirstDate == _contextRelativeDate.DateEnum)
             {
                 // Economic dates depend only on the enum value, not on the chart.
                 return new ContextRelativeDate(_dateResolutionService.GetResolvedEconDate(_contextRelativeDate.DateEnum), null);
             }
 
-            if (ContextRelativeDateEnum.LATESTFILINGDATE == _contextRelativeDate.DateEnum ||
-                ContextRelativeDateEnum.LATESTPERIODENDINGDATE == _contextRelativeDate.DateEnum)
+            if (ContextRelativeDateEnum.FirstTradingRecord == _contextRelativeDate.DateEnum ||
+                ContextRelativeDateEnum.LastTradingRecord == _contextRelativeDate.DateEnum)
             {
                 // The value read here is the primary ticker, not a date. It is the key into the
                 // trading record cache.
@@ -66,7 +66,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // TODAY instead of an empty date.
                 if (string.IsNullOrEmpty(matchedTradeDate) || matchedTradeDate == NA.Val)
                 {
-                    return new ContextRelativeDate(ContextRelativeDateEnum.TODAY);
+                    return new ContextRelativeDate(ContextRelativeDateEnum.Latest);
                 }
 
                 return new ContextRelativeDate(matchedTradeDate);

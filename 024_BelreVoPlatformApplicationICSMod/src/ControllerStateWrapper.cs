@@ -18,6 +18,7 @@ using System.ComponentModel.Composition;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using static BelreVo.Platform.Application.ICS.General.Globals;
+using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -171,8 +172,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             // These strings are the series library file's on/off form of split adjustment. "SPLIT"
             // maps to no adjustment and "UNSPLIT" to split adjustment. The setter relies on this
             // mapping to write values back.
-            SplitAdjustmentMapping.Add("SPLIT", SplitAdjustmentOptions.AdjustNone);
-            SplitAdjustmentMapping.Add("UNSPLIT", SplitAdjustmentOptions.AdjustSplitsOnly); //Note for conversions, Unsplit means split adjust
+            SplitAdjustmentMapping.Add("SPLIT", SplitAdjustmentOptions.Unsplit);
+            SplitAdjustmentMapping.Add("UNSPLIT", SplitAdjustmentOptions.SplitAdjusted); //Note for conversions, Unsplit means split adjust
         }
 
         /// <summary>
@@ -243,14 +244,14 @@ namespace BelreVo.Platform.Application.ICS.Model
             DefaultStochOcilD = 3;
             DefaultWilliamsR = 14;
             DefaultDTE = 100;
-            DefaultSplitAdjustment = SplitAdjustmentOptions.AdjustNone; //note for conversions:  Default should be SPLIT actually, i.e. off
+            DefaultSplitAdjustment = SplitAdjustmentOptions.Unsplit; //note for conversions:  Default should be SPLIT actually, i.e. off
             DefaultDrawstyle = 22;
             DefaultSeriesColors = false;
             DefaultShowGap = true;    // no land area years before series data begins
                                       //Note for conversions: The default value of this needs to maintain whatever the current value is, I think it defaults to on, but not sure
             DefaultSpinoff = true;
-            DefaultCrosshairsMarkerStyle = CrosshairsMarkerStyle.Trackball;
-            DefaultZoomType = ZoomType.Plot;
+            DefaultCrosshairsMarkerStyle = CrosshairsMarkerStyle.TRACKBALL;
+            DefaultZoomType = ZoomType.ZoomPlot;
             DefaultCrosshair = true;
             DefaultSnapToSeries = true;
             DefaultShowOnAxisCrosshairLabels = true;
@@ -370,7 +371,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // Settings levels differ between properties. Panel, tab and workspace layout keys
                 // use CheetahUser, while most preferences use Localuser. Some setters pass no
                 // level at all.
-                _controllerState.SetBool(StateKeys.DoesUserWantTopPanelOpen, value, SettingsLevel_t.CheetahUser);
+                _controllerState.SetBool(StateKeys.DoesUserWantTopPanelOpen, value, SettingsLevel_t.WS_LEVEL);
             }
         }
 
@@ -382,7 +383,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 State.TryGetBool(StateKeys.EmbedFontForPdfExporting, ref embedFont);
                 return embedFont;
             }
-            set { State.SetBool(StateKeys.EmbedFontForPdfExporting, value, SettingsLevel_t.Localuser); }
+            set { State.SetBool(StateKeys.EmbedFontForPdfExporting, value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -403,7 +404,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             set
             {
-                _controllerState.SetBool("ICS$SHOW_TOP_TOOLBAR", value, SettingsLevel_t.CheetahUser); //cheetah user-studyview
+                _controllerState.SetBool("ICS$SHOW_TOP_TOOLBAR", value, SettingsLevel_t.WS_LEVEL); //cheetah user-studyview
             }
         }
 
@@ -425,7 +426,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             set
             {
-                _controllerState.SetBool("ShowGraphsInTab", value, SettingsLevel_t.Localuser); //cheetah both
+                _controllerState.SetBool("ShowGraphsInTab", value, SettingsLevel_t.APP_LEVEL); //cheetah both
             }
         }
 
@@ -445,7 +446,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetInt("DataViewSize", ref dataViewSize);
                 return dataViewSize;
             }
-            set { _controllerState.SetInt("DataViewSize", value, SettingsLevel_t.CheetahUser); }
+            set { _controllerState.SetInt("DataViewSize", value, SettingsLevel_t.WS_LEVEL); }
         }
 
         /// <summary>
@@ -464,7 +465,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool("DataViewOpen", ref dataViewOpen);
                 return dataViewOpen;
             }
-            set { _controllerState.SetBool("DataViewOpen", value, SettingsLevel_t.CheetahUser); }
+            set { _controllerState.SetBool("DataViewOpen", value, SettingsLevel_t.WS_LEVEL); }
         }
 
         /// <summary>
@@ -514,7 +515,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool("SHOW_GAP", ref showGap);
                 return showGap;
             }
-            set { _controllerState.SetBool("SHOW_GAP", value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool("SHOW_GAP", value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -533,7 +534,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool(StateKeys.PeriodButtonResetsEndDateToLatest, ref showGap);
                 return showGap;
             }
-            set { _controllerState.SetBool(StateKeys.PeriodButtonResetsEndDateToLatest, value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool(StateKeys.PeriodButtonResetsEndDateToLatest, value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -552,7 +553,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool("ICS$SERIES_COLORS_FLAG", ref seriesColors);
                 return seriesColors;
             }
-            set { _controllerState.SetBool("ICS$SERIES_COLORS_FLAG", value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool("ICS$SERIES_COLORS_FLAG", value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -571,7 +572,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetInt("ICS$PRICE_DRAWSTYLE", ref plotType);
                 return plotType;
             }
-            set { _controllerState.SetInt("ICS$PRICE_DRAWSTYLE", value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetInt("ICS$PRICE_DRAWSTYLE", value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -1041,11 +1042,11 @@ namespace BelreVo.Platform.Application.ICS.Model
                     if (isTrackball)
                     {
                         // There are two ways of knowing a trackball is being used
-                        crosshairMarkerStyle = CrosshairsMarkerStyle.Trackball;
+                        crosshairMarkerStyle = CrosshairsMarkerStyle.TRACKBALL;
                     }
                     else if (isPointer)
                     {
-                        crosshairMarkerStyle = CrosshairsMarkerStyle.Pointer;
+                        crosshairMarkerStyle = CrosshairsMarkerStyle.MOUSE_POINTER;
                     }
                 }
                 return crosshairMarkerStyle;
@@ -1056,12 +1057,12 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // unchanged.
                 switch (value)
                 {
-                    case CrosshairsMarkerStyle.Trackball:
+                    case CrosshairsMarkerStyle.TRACKBALL:
                         _controllerState.SetBool("ICS$TRACKBALL_SETTING", true);
                         _controllerState.SetBool("ICS$MOUSE_POINTER_SETTING", false);
                         break;
 
-                    case CrosshairsMarkerStyle.Pointer:
+                    case CrosshairsMarkerStyle.MOUSE_POINTER:
                         _controllerState.SetBool("ICS$TRACKBALL_SETTING", false);
                         _controllerState.SetBool("ICS$MOUSE_POINTER_SETTING", true);
                         break;
@@ -1082,7 +1083,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             set
             {
-                _controllerState.SetBool(StateKeys.IsCrosshairActive, value, SettingsLevel_t.CheetahUser); //cheetah user-studyview
+                _controllerState.SetBool(StateKeys.IsCrosshairActive, value, SettingsLevel_t.WS_LEVEL); //cheetah user-studyview
             }
         }
 
@@ -1102,7 +1103,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool("ICS$CROSSHAIR_SETTING", ref crosshair); //cheetah both-studyview
                 return crosshair;
             }
-            set { _controllerState.SetBool("ICS$CROSSHAIR_SETTING", value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool("ICS$CROSSHAIR_SETTING", value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -1121,7 +1122,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool("ICS$SNAP_TO_SERIES_SETTING", ref snapToSeries);
                 return snapToSeries;
             }
-            set { _controllerState.SetBool("ICS$SNAP_TO_SERIES_SETTING", value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool("ICS$SNAP_TO_SERIES_SETTING", value, SettingsLevel_t.APP_LEVEL); }
         }
 
         public bool EffectiveSetSnapMouseToSeries
@@ -1159,7 +1160,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool(StateKeys.ShowOnAxisCrosshairLabels, ref showOnAxisCrosshairLabels); //cheetah both-studyview
                 return showOnAxisCrosshairLabels;
             }
-            set { _controllerState.SetBool(StateKeys.ShowOnAxisCrosshairLabels, value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool(StateKeys.ShowOnAxisCrosshairLabels, value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -1180,7 +1181,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             set
             {
-                _controllerState.SetBool(StateKeys.ShowCrosshairTooltip, value, SettingsLevel_t.Localuser);
+                _controllerState.SetBool(StateKeys.ShowCrosshairTooltip, value, SettingsLevel_t.APP_LEVEL);
             }
         }
 
@@ -1200,7 +1201,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool("ICS$SNAP_DRAWING_TOOLS_TO_SERIES", ref snapDrawingToolsToSeries); 
                 return snapDrawingToolsToSeries;
             }
-            set { _controllerState.SetBool("ICS$SNAP_DRAWING_TOOLS_TO_SERIES", value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool("ICS$SNAP_DRAWING_TOOLS_TO_SERIES", value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -1220,15 +1221,15 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // A missing key, or any text other than exactly "TOOL" or "PLOT", gives
                 // DefaultZoomType.
                 if (zoomType == null) { return DefaultZoomType; }
-                if (zoomType == "TOOL") { return ZoomType.Tool; } // CHEETAH_IGNORE_DUPLICATES
-                if (zoomType == "PLOT") { return ZoomType.Plot; }
+                if (zoomType == "TOOL") { return ZoomType.ZoomTool; } // CHEETAH_IGNORE_DUPLICATES
+                if (zoomType == "PLOT") { return ZoomType.ZoomPlot; }
                 return DefaultZoomType;
             }
             set
             {
                 // Every value other than Tool is stored as "PLOT".
-                string zoomType = value == ZoomType.Tool ? "TOOL" : "PLOT"; // CHEETAH_IGNORE_DUPLICATES
-                _controllerState.SetString(StateKeys.ZoomType, zoomType, SettingsLevel_t.Localuser);
+                string zoomType = value == ZoomType.ZoomTool ? "TOOL" : "PLOT"; // CHEETAH_IGNORE_DUPLICATES
+                _controllerState.SetString(StateKeys.ZoomType, zoomType, SettingsLevel_t.APP_LEVEL);
             }
         }
 
@@ -1272,7 +1273,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 // TabState holds one JSON string for all tabs, with "{}" as the empty default.
                 // Writing it replaces every tab's persisted state at once.
-                _controllerState.SetString(StateKeys.TabStateKey, value, SettingsLevel_t.CheetahUser);
+                _controllerState.SetString(StateKeys.TabStateKey, value, SettingsLevel_t.WS_LEVEL);
             }
         }
 
@@ -1294,7 +1295,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             set
             {
-                _controllerState.SetBool("ICS$OPEN_LHP_BY_DEFAULT", value, SettingsLevel_t.Localuser);
+                _controllerState.SetBool("ICS$OPEN_LHP_BY_DEFAULT", value, SettingsLevel_t.APP_LEVEL);
             }
         }
 
@@ -1317,7 +1318,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             set
             {
-                _controllerState.SetBool(StateKeys.LefthandPaneOpen, value, SettingsLevel_t.CheetahUser);
+                _controllerState.SetBool(StateKeys.LefthandPaneOpen, value, SettingsLevel_t.WS_LEVEL);
             }
         }
 
@@ -1332,7 +1333,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             set
             {
-                _controllerState.SetString(StateKeys.OpenedLeftHandPaneId, value, SettingsLevel_t.CheetahUser);
+                _controllerState.SetString(StateKeys.OpenedLeftHandPaneId, value, SettingsLevel_t.WS_LEVEL);
             }
         }
 
@@ -1416,8 +1417,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (FilePathInfo.Empty != styleset)
             {
                 var newBatchOptions = DefaultBatchPreferences.BatchOptions
-                                        .With(styleset: styleset);
-                var newBatchPreferences = DefaultBatchPreferences.With(options: newBatchOptions);
+                                        .With(stylesetGuiFilePath: styleset);
+                var newBatchPreferences = DefaultBatchPreferences.With(batchOptions: newBatchOptions);
                 return newBatchPreferences;
             }
 
@@ -1441,7 +1442,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool("ICS$PROMPT_TO_SAVE", ref promptToSave); //cheetah both-iat
                 return promptToSave;
             }
-            set { _controllerState.SetBool("ICS$PROMPT_TO_SAVE", value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool("ICS$PROMPT_TO_SAVE", value, SettingsLevel_t.APP_LEVEL); }
         }
 
         /// <summary>
@@ -1460,7 +1461,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _controllerState.TryGetBool("ICS$PROMP_TO_DELETE_CHARTLIST", ref promptToDeleteChartlist); //cheetah both-iat
                 return promptToDeleteChartlist;
             }
-            set { _controllerState.SetBool("ICS$PROMP_TO_DELETE_CHARTLIST", value, SettingsLevel_t.Localuser); }
+            set { _controllerState.SetBool("ICS$PROMP_TO_DELETE_CHARTLIST", value, SettingsLevel_t.APP_LEVEL); }
         }
 
         private FilePathInfo TryGetFilePathInfo(string jsonStringStateKey, string rawStringStateKey)
@@ -1491,7 +1492,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {
                     // This is not set, so if the json couldn't be found, we check the raw keys.
                     // Note on conversions:  Whoever refactors this should be sure that analysis of all of these keys is done thoroughly, and reworked as needed.
-                    if (!GuiPath.TryParseFilePathInfo(rawString, ref stringFilePathInfo))
+                    if (!GuiPath.TryParseFilePathInfo(rawString, out stringFilePathInfo))
                     {
                         stringFilePathInfo = FilePathInfo.Empty;
                     }
@@ -1553,7 +1554,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             set
             {
                 var stylesetString = JsonConvert.SerializeObject(value);
-                _controllerState.SetString(StateKeys.WorkspaceStylesetAsJsonString, stylesetString, SettingsLevel_t.CheetahUser);
+                _controllerState.SetString(StateKeys.WorkspaceStylesetAsJsonString, stylesetString, SettingsLevel_t.WS_LEVEL);
             }
         }
 
@@ -1668,7 +1669,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // The template counts only if it parses as an .ICS_CHART path and that path is not
                 // empty. Otherwise the next source is tried.
                 if (_controllerState.TryGetString("ICS_WS_CURRENT_TEMPLATE", ref lastUsedChart) &&
-                        GuiPath.TryParseFilePathInfo(lastUsedChart, ".ICS_CHART", ref lastUsedChartPathInfo) &&
+                        GuiPath.TryParseFilePathInfo(lastUsedChart, ".ICS_CHART", out lastUsedChartPathInfo) &&
                         !FilePathInfo.IsPathEmpty(lastUsedChartPathInfo))
                 {
                     return SetAndReturnInitialChartDocument(new ChartDocument(new DocumentInfo(lastUsedChartPathInfo)));
@@ -1683,7 +1684,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 var cheetahDefaultChart = string.Empty;
                 FilePathInfo cheetahDefaultChartPathInfo = FilePathInfo.Empty;
                 if (_controllerState.TryGetString("ICS$DEFAULT_CHART", ref cheetahDefaultChart) &&
-                        GuiPath.TryParseFilePathInfo(cheetahDefaultChart, ".ICS_CHART", ref cheetahDefaultChartPathInfo) &&
+                        GuiPath.TryParseFilePathInfo(cheetahDefaultChart, ".ICS_CHART", out cheetahDefaultChartPathInfo) &&
                         !FilePathInfo.IsPathEmpty(cheetahDefaultChartPathInfo))
                 {
                     return SetAndReturnInitialChartDocument(new ChartDocument(new DocumentInfo(cheetahDefaultChartPathInfo)));
@@ -1714,7 +1715,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // Removing the key only at CheetahUser level leaves any copy stored at other levels.
             // The cached document of this instance is not cleared either.
-            State.RemoveStateKey("ICS$INITIAL_CHART_DOCUMENT", SettingsLevel_t.CheetahUser);
+            State.RemoveStateKey("ICS$INITIAL_CHART_DOCUMENT", SettingsLevel_t.WS_LEVEL);
         }
 
         /// <summary>
@@ -1740,7 +1741,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     FilePathInfo lastUsedChartListPathInfo = FilePathInfo.Empty;
                     // A stored value that does not parse as an .ICS_CL path falls through to the
                     // user default rather than returning Empty.
-                    if (GuiPath.TryParseFilePathInfo(lastUsedChartListPath, ".ICS_CL", ref lastUsedChartListPathInfo))
+                    if (GuiPath.TryParseFilePathInfo(lastUsedChartListPath, ".ICS_CL", out lastUsedChartListPathInfo))
                     {
                         return lastUsedChartListPathInfo;
                     }
@@ -1755,7 +1756,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         return FilePathInfo.Empty;
                     }
                     FilePathInfo cheetahDefaultChartListPathInfo = FilePathInfo.Empty;
-                    if (GuiPath.TryParseFilePathInfo(usrDefaultChartlistPath, ".ICS_CL", ref cheetahDefaultChartListPathInfo))
+                    if (GuiPath.TryParseFilePathInfo(usrDefaultChartlistPath, ".ICS_CL", out cheetahDefaultChartListPathInfo))
                     {
                         return cheetahDefaultChartListPathInfo;
                     }
@@ -1785,7 +1786,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     // empty or all-separator string gives null, which becomes an empty string.
                     if(GuiPath.TryParseFilePathInfo(recentlyChangedChartlists.Split(new[] { "||" }, count: 10,
                             options: StringSplitOptions.RemoveEmptyEntries)
-                            .LastOrDefault() ?? string.Empty, ".ICS_CL", ref lastRecentlyChangedChartlistoutput))
+                            .LastOrDefault() ?? string.Empty, ".ICS_CL", out lastRecentlyChangedChartlistoutput))
                     {
                         return lastRecentlyChangedChartlistoutput;
                     }
@@ -1797,7 +1798,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // An empty path is stored as the VIEWALL_CHARTLIST sentinel, which the getter
                 // turns back into FilePathInfo.Empty.
                 var chartlistPath = FilePathInfo.IsPathEmpty(value) ? "VIEWALL_CHARTLIST" : value.ToString();
-                this.State.SetString("ICS$DEFAULT_CHARTLIST", chartlistPath, SettingsLevel_t.Localuser);
+                this.State.SetString("ICS$DEFAULT_CHARTLIST", chartlistPath, SettingsLevel_t.APP_LEVEL);
                 // As with InitialChartDocument, the application state is saved at once so the
                 // default chartlist survives a restart.
                 var manager = (IStateManager)new StateManager();
@@ -1945,7 +1946,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public ActiveChartStylesetInfo DefaultActiveChartStyleset
         {
-            get { return new ActiveChartStylesetInfo(ActiveChartStylesetMode.UseSavedStyleset, Styleset); }
+            get { return new ActiveChartStylesetInfo(ActiveChartStylesetMode.Explicit, Styleset); }
         }
 
         public ActiveChartStylesetInfo ActiveChartStyleset

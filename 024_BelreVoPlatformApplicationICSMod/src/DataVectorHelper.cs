@@ -85,12 +85,12 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             if (objectType == typeof (double) || objectType == typeof (float))
             {
-                return DataType.DecimalNumber;
+                return DataType.Float;
             }
 
             if (objectType == typeof (int) || objectType == typeof (long))
             {
-                return DataType.WholeNumber;
+                return DataType.Int;
             }
 
             if (objectType == typeof (string))
@@ -99,14 +99,14 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             // Any other type, including decimal, short and null, maps to Undefined.
-            return DataType.Undefined;
+            return DataType.None;
         }
 
         /// <summary>
         ///     Convenience method used to tell if there is any data to plot at all, we don't
         ///     plot if the lists are empty or all NA
         /// </summary>
-        public static bool IsNaList(IEnumerable<object> list)
+        public static bool IsNaList(this IEnumerable<object> list)
         {
             Contract.Requires(list != null);
             // An empty list is not treated as NA here, so callers have to check for emptiness

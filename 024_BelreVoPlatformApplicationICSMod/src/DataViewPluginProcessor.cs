@@ -306,7 +306,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 series.UserHasHiddenSeries = !showArgs.Visible;
             }
 
-            _chart.RaiseChartEvent(new RefreshFDSChart());
+            _chart.RaiseChartEvent(new RefreshALVATECChart());
         }
 
         private static bool IsReportViewOnlyData(ICS_Data data, ICS_Series dataParent)

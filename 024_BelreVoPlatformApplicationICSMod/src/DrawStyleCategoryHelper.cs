@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -70,7 +70,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		/// </summary>
 		/// <param name="role">The main role to test for inclusion in a valid color role.</param>
 		/// <returns>True if the role passed in is a member of one of this category's Color Roles else false.</returns>
-		public static bool IsColorRole(string role)
+		public static bool IsColorRole(this string role)
 		{
             if (string.IsNullOrWhiteSpace(role))
             {

@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.Model.DrawStyles;
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -30,22 +30,6 @@ namespace BelreVo.Platform.Application.ICS.Model
         string OffHourColorRole { get; }
         string ActualEstimatesColorRole { get; }
         ISet<DrawStyle> CompatibleFdsChartDrawStyles { get; }
-    }
-
-    /// <summary>
-    /// Holds a separate selected draw style for the absolute, index and relative modes.
-    /// </summary>
-    public interface IDrawStyleManager
-    {
-        IcsDrawStyle SelectedAbsoluteDrawStyle { get; set; }
-        IcsDrawStyle SelectedIndexDrawStyle { get; set; }
-        IcsDrawStyle SelectedRelativeDrawStyle { get; set; }
-        bool FailBackToSingleDimension { get; set; }
-        bool SerializationMode { get; set; }
-        DataModeWrapper DataModeWrapper { get; set; }
-        void ChangeDrawStyleState(IDrawStyleStateAction stateAction);
-        IcsDrawStyle GetEffectiveDrawStyle();
-        DrawStyleManagerInfo GetSerializationObject();
     }
 
     public interface IDrawStyleStateAction

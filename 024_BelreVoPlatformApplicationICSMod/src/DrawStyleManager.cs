@@ -1,6 +1,6 @@
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using System.Text;
 using BelreVo.Platform.Application.ICS.Model.DrawStyles;
 using System;
@@ -107,19 +107,19 @@ namespace BelreVo.Platform.Application.ICS.Model
 			// DataModeWrapper must be set before this call; a null wrapper throws here.
 			switch(DataModeWrapper.DataMode)
 			{
-				case BelreVo.Platform.Application.ICS.General.DataMode.Absolute:
+				case BelreVo.Platform.Application.ICS.General.DataMode.ABS_MODE:
 					return AbsoluteDataModeStrategy.Instance.GetDrawStyle(this);
 					
-				case BelreVo.Platform.Application.ICS.General.DataMode.Index:
+				case BelreVo.Platform.Application.ICS.General.DataMode.IND_MODE:
 					return IndexDataModeStrategy.Instance.GetDrawStyle(this);
 					
-				case BelreVo.Platform.Application.ICS.General.DataMode.Relative:
+				case BelreVo.Platform.Application.ICS.General.DataMode.REL_MODE:
 					return RelativeDataModeStrategy.Instance.GetDrawStyle(this);
 					
 				default:
 					// Unrecognised data modes get a style built from -1 rather than an exception,
 					// so callers must handle that result.
-					return IcsDrawStyleHelpers.CreateDrawStyle((BelreVo.Interop.ZendeNia.DrawStyle)(-1));
+					return IcsDrawStyleHelpers.CreateDrawStyle((BelreVo.Interop.WelleDor.DrawStyle)(-1));
 			}
 		}
 

@@ -1,5 +1,5 @@
 using System;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -97,13 +97,13 @@ namespace BelreVo.Platform.Application.ICS.Model
 			// The absolute style is the given one, but index and relative always start as a plain
 			// line.
 			manager.SelectedAbsoluteDrawStyle = _initialDrawStyle;
-			manager.SelectedIndexDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.Line);
-			manager.SelectedRelativeDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.Line);
+			manager.SelectedIndexDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_LINE);
+			manager.SelectedRelativeDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_LINE);
 			manager.FailBackToSingleDimension = false;
 			manager.SerializationMode = false;
 			// Initialization always starts in absolute mode with serialization off, whatever the
 			// state was before.
-			manager.DataModeWrapper = new DrawStyles.DataModeWrapper(BelreVo.Platform.Application.ICS.General.DataMode.Absolute);
+			manager.DataModeWrapper = new DrawStyles.DataModeWrapper(BelreVo.Platform.Application.ICS.General.DataMode.ABS_MODE);
 		}
 		#endregion
 

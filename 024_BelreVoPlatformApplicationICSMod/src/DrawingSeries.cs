@@ -4,14 +4,12 @@ namespace BelreVo.Platform.Application.ICS.Model {
   using System.Diagnostics.Contracts;
   using System.Linq;
 
-  using BelreVo.Interop.ZendeNia;
-  using BelreVo.Platform.Application.ICS.CachedFQLEvaluationService;
+  using BelreVo.Interop.WelleDorUnicode;
   using BelreVo.Platform.Application.ICS.Core;
   using BelreVo.Platform.Application.ICS.Core.IEnumerableExtensions;
   using BelreVo.Platform.Application.ICS.Core.Logging;
   using BelreVo.Platform.Application.ICS.General;
   using BelreVo.Platform.Application.ICS.General.Drawings;
-  using BelreVo.Platform.Application.ICS.General.Measurements;
   using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
   using BelreVo.Platform.Application.ICS.Model.Axis;
   using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
@@ -20,10 +18,8 @@ namespace BelreVo.Platform.Application.ICS.Model {
   using BelreVo.Platform.Application.ICS.Model.SeriesColorSettings;
   using BelreVo.Platform.Application.ICS.Utilities;
 
-  using Defaults = BelreVo.Platform.Application.ICS.General.Defaults;
   using FdsChartUtilities = BelreVo.Platform.Application.ICS.Utilities.FdsChartUtilities;
-  using HiddenSeriesData = BelreVo.Platform.Application.ICS.ChartLayerShared.HiddenSeriesData;
-  using StockFQLBroker = BelreVo.Platform.Application.ICS.CachedFQLEvaluationService.StockFQLBroker;
+  using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
 
   public abstract class DrawingSeries : ICS_Series {
     public const string CrosshairsDrawMarker = "CrosshairsDrawMarker";
@@ -153,9 +149,9 @@ namespace BelreVo.Platform.Application.ICS.Model {
 
       // The tooltip is written straight to the chart object. Repainting is optional so callers
       // that batch changes can pass false and refresh once.
-      this._state.GetChart().SetAttribute(this.Name, SetFlags.sfNone, FdsChartConstants.TooltipText, this._tooltip);
+      this._state.GetChart().SetAttribute(this.Name, SetFlags.SET_NO_FLAGS, FdsChartConstants.TooltipText, this._tooltip);
       if (refreshChart) {
-        this._state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+        this._state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
       }
     }
 
@@ -228,12 +224,12 @@ namespace BelreVo.Platform.Application.ICS.Model {
 
     private void ApplyConfigurationOptionsAttributesToFdsChart() {
       var generated =
-        _state.ServiceProvider.GetServiceOrThrow<IDrawingToolConfigurationOptionService>().GenerateFdsChartAttributesFromOptions(
+        _state.ServiceProvider.GetServiceOrThrow<IDrawingToolConfigurationOptionService>().GenerateAlvatecChartAttributesFromOptions(
             this.DrawingData.ToolType, this.DrawingData.GetConfigurationOptions());
       // The generated attributes update the existing chart object and include series-based
       // properties.
       this._state.GetChart().SetAttributes(
-        this.Name, SetFlags.sfSetSeriesBasedProperties | SetFlags.sfUpdateListIfExists, generated);
+        this.Name, SetFlags.SET_PROPERTY_FLAG | SetFlags.SET_NO_FLAGS, generated);
 
       // No refresh here; the tooltip is set along with the other attributes without a repaint of
       // its own.
@@ -291,7 +287,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
     private General.Drawings.DrawingTools DrawingToolType {
       get {
         // Without DrawingData the tool type reads as None instead of throwing.
-        return this.DrawingData != null ? this.DrawingData.ToolType : General.Drawings.DrawingTools.None;
+        return this.DrawingData != null ? this.DrawingData.ToolType : General.Drawings.DrawingTools.Unknown;
       }
     }
 
@@ -305,7 +301,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
     }
 
     public virtual bool IsSeriesBasedTool() {
-      return this.SeriesBasedToolType() != SeriesDrawingToolType.None;
+      return this.SeriesBasedToolType() != SeriesDrawingToolType.NotSeries;
     }
 
     public virtual bool IsPlotBasedTool() {
@@ -356,7 +352,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
 
       // The series is asked for its own XML. A null answer is logged, and malformed XML is
       // ignored, so in both cases ExtraAttributes stays as it was.
-      string chartXml = _state.GetChart().ObjectAction<string>(this.Name, ActionFlags.afACTION, "GetXMLSnippit", null);
+      string chartXml = _state.GetChart().ObjectAction<string>(this.Name, ActionFlags.ACTION_NO_FLAGS, "GetXMLSnippit", null);
       if (chartXml == null) {
         AtlasLogger.Info(string.Format("The chart failed to give XML when requested for the series '{0}'", this.Name));
         return;
@@ -393,7 +389,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
       // in DrawingData are left as they are.
       var unmanagedAttrs =
         _state.ServiceProvider.GetServiceOrThrow<IDrawingToolConfigurationOptionService>()
-          .GenerateOptionsFromFdsChartAttributes(this.DrawingToolType, updatedAttrs, this.DrawingData.GetConfigurationOptions())
+          .GenerateOptionsFromAlvatecChartAttributes(this.DrawingToolType, updatedAttrs, this.DrawingData.GetConfigurationOptions())
           .Where(opt => opt.Descriptor.Id == "UnmanagedAttributes")
           .FirstOrDefault();
 
@@ -555,8 +551,8 @@ namespace BelreVo.Platform.Application.ICS.Model {
     /// <param name="label">A title that could be displayed with a legend</param>
     /// <param name="drawStyle">The draw style to display the tool with</param>
     /// <param name="xAxis">The x axis for the drawing.</param>
-    protected DrawingSeries(ICS_State state, BaseDrawingData drawingData, IDataGroup dataGroup, string seriesId, string seriesName, IList<string> attrs, string label, IcsDrawStyle drawStyle, IXAxis xAxis)
-      : base(state, dataGroup, LineDrawStyle.Create(), seriesId, label, attrs, xAxis) {
+    protected DrawingSeries(ICS_State state, BaseDrawingData drawingData, IDataGroup dataGroup, string seriesId, string seriesName, IList<string> attrs, string label, IcsDrawStyle drawStyle, IXAxis xAxis = null)
+      : base(state, dataGroup, null, seriesId, attrs, label, EndOfLineLabelsType.None, new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_LINE), xAxis) {
       Contract.Requires(seriesName != null);
 
       // DrawingData is stored before the virtual calls below, because overrides run before the
@@ -569,14 +565,13 @@ namespace BelreVo.Platform.Application.ICS.Model {
 
       // The requested draw style goes to the chart as an attribute, while the base is always built
       // with a line style.
-      this.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Draw_Style, drawStyle.Name);
+      this.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.DrawStyle, ((int)drawStyle.FdsChartDrawStyle).ToString());
 
       // set some attribute on the back end.
       this.AddOrRemovePlotModeTransdformationIfNeeded();
 
       // Applied default drawing ICS attributes for both math and series based.
       this.ApplyDefaultDrawingSeriesAttributes();
-      this.ApplyDefaultTransform();
     }
   }
 
@@ -714,6 +709,11 @@ namespace BelreVo.Platform.Application.ICS.Model {
     /// Nothing here :)
     /// </summary>
     internal override void EnsureActivatedDataAreOnFdsChartAndUpdated() {}
+
+    protected SeriesDrawingSeries(ICS_State state, BaseDrawingData drawingData, ICS_Series parentSeries, IcsDrawStyle drawStyle)
+      : this(state, drawingData, DataGroupTransitionScaffolding.CreateEmptyDataGroupDoNotUse(), string.Empty, drawingData.Name, null, string.Empty, drawStyle, parentSeries.XAxis) {
+      ParentSeries = parentSeries;
+    }
 
     protected SeriesDrawingSeries(
       ICS_State state, BaseDrawingData drawingData, IDataGroup dataGroup,

@@ -13,7 +13,6 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Xml.Serialization;
 using BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions;
-using BelreVo.Platform.Application.ICS.General.Extensions;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
 using log4net;
 
@@ -32,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public TrendlineData(TrendlineData trendData) : base(trendData)
         {
-            ToolType = DrawingTools.TrendlinePlus;
+            ToolType = DrawingTools.Trendlines;
             IsStretched = trendData.IsStretched;
             Slope = trendData.Slope;
             IsIntraday = trendData.IsIntraday;
@@ -43,7 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public TrendlineData()
         {
-            ToolType = DrawingTools.TrendlinePlus;
+            ToolType = DrawingTools.Trendlines;
             _versionNumbers.Add(VersionKey, VersionNum);
         }
 
@@ -104,7 +103,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// Hides the base key so that each type registers its own version entry under the tool's
         /// description.
         /// </summary>
-        public new static string VersionKey => DrawingTools.TrendlinePlus.GetDescription();
+        public new static string VersionKey => DrawingTools.Trendlines.GetDescription();
 
         public new static int VersionNum => 2;
 
@@ -261,7 +260,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public FibonacciArcData()
         {
-            ToolType = DrawingTools.FibonacciArcs;
+            ToolType = DrawingTools.FibonacciArc;
         }
 
         #endregion
@@ -277,7 +276,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public FibonacciTimeData()
         {
-            ToolType = DrawingTools.FibonacciTimeZones;
+            ToolType = DrawingTools.FibonacciTime;
         }
 
         #endregion
@@ -324,7 +323,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public PriceChangeToolData()
         {
-            ToolType = DrawingTools.PriceChange;
+            ToolType = DrawingTools.PriceChangeTool;
         }
 
         #endregion
@@ -447,8 +446,8 @@ namespace BelreVo.Platform.Application.ICS.Model
         [JsonProperty("DATE")]
         private double Date
         {
-            get => NaConvert.Convert<double>(UtcDateTime.ToFdsChartJulianDecimal());
-            set => UtcDateTime = DateTimeExtensions.UtcFromFdsChartJulianDecimal(value);
+            get => NaConvert.Convert<double>(UtcDateTime.ToAlvatecChartJulianDecimal());
+            set => UtcDateTime = DateTimeExtensions.UtcFromAlvatecChartJulianDecimal(value);
         }
 
         [JsonProperty("VALUE")]
@@ -495,7 +494,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 var date = _configurationOptions.GetById(UtcDateTimeId);
                 if (date == null)
                 {
-                    return DateTimeExtensions.UtcFromFdsChartJulianDecimal(0.0);
+                    return DateTimeExtensions.UtcFromAlvatecChartJulianDecimal(0.0);
                 }
 
                 if (date.Value is DataPointComponent<DateTime> comp)
@@ -503,7 +502,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     return comp.Value;
                 }
 
-                return DateTimeExtensions.UtcFromFdsChartJulianDecimal(0.0);
+                return DateTimeExtensions.UtcFromAlvatecChartJulianDecimal(0.0);
             }
             set
             {

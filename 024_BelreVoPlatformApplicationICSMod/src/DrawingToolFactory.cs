@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
@@ -209,7 +209,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 case DrawingTools.Median:
                     data = CreateMedianDataFromChartData(plotName, seriesName);
                     break;
-                case DrawingTools.Regression:
+                case DrawingTools.RegressionLine:
                     data = CreateRegressionDataFromChartData(plotName, seriesName);
                     break;
                 case DrawingTools.QuadrantLines:
@@ -274,7 +274,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public static BaseDrawingData CreateRegressionDataFromChartData(string plotName, string seriesName)
         {
             BaseDrawingData newData = CreateSeriesData(plotName, seriesName);
-            newData.ToolType = DrawingTools.Regression;
+            newData.ToolType = DrawingTools.RegressionLine;
             return newData;
         }
 

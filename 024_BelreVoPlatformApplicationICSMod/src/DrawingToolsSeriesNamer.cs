@@ -48,19 +48,19 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             switch (tool)
             {
-                case DrawingTools.Trend:
+                case DrawingTools.Trendlines:
                     return "DT-Trend";
-                case DrawingTools.HRef:
+                case DrawingTools.HorizontalReferenceLine:
                     return "DT-HRef";
-                case DrawingTools.VRef:
+                case DrawingTools.VerticalReferenceLine:
                     return "DT-VRef";
-                case DrawingTools.FibRet:
+                case DrawingTools.FibonacciRetracements:
                     return "DT-FibRet";
-                case DrawingTools.FibArc:
+                case DrawingTools.FibonacciArc:
                     return "DT-FibArc";
-                case DrawingTools.FibFan:
+                case DrawingTools.FibonacciFan:
                     return "DT-FibFan";
-                case DrawingTools.FibTime:
+                case DrawingTools.FibonacciTime:
                     return "DT-FibTime";
                 case DrawingTools.GannFan:
                     return "DT-GannFan";
@@ -93,31 +93,31 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public static bool IsDrawingName(string name)
         {
-            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.Trend)))
+            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.Trendlines)))
             {
                 return true;
             }
-            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.HRef)))
+            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.HorizontalReferenceLine)))
             {
                 return true;
             }
-            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.VRef)))
+            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.VerticalReferenceLine)))
             {
                 return true;
             }
-            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.FibRet)))
+            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.FibonacciRetracements)))
             {
                 return true;
             }
-            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.FibArc)))
+            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.FibonacciArc)))
             {
                 return true;
             }
-            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.FibFan)))
+            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.FibonacciFan)))
             {
                 return true;
             }
-            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.FibTime)))
+            if (name.Contains(GetDrawingSeriesBaseName(DrawingTools.FibonacciTime)))
             {
                 return true;
             }

@@ -1,6 +1,6 @@
 using System;
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 
 
 namespace BelreVo.Platform.Application.ICS.Model

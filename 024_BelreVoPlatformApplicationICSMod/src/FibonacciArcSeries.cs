@@ -4,7 +4,7 @@ using System.Collections;
 using System.Diagnostics.Contracts;
 
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.General;
 
 using FDPL = BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
@@ -58,7 +58,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         #region Public Methods and Properties
 
         private static readonly IcsDrawStyle InternalDrawStyle =
-            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FibonacciArc);
+            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_FIBARC);
 
         /// <summary>
         /// The drawing comes from the user's points alone, so there is nothing to request.

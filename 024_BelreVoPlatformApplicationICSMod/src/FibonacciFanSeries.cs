@@ -4,10 +4,9 @@ using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 
 using FDPL = BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using DataType = BelreVo.Interop.ZendeNia.DataType;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -64,7 +63,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         #region Public Methods and Properties
 
         private static readonly IcsDrawStyle InternalDrawStyle =
-            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FibonacciFan);
+            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_FIBFAN);
 
         /// <summary>
         /// Fans need no fetched data; both update calls are no-ops.

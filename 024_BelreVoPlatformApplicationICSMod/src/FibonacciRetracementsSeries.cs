@@ -3,7 +3,7 @@ using System.Collections;
 using System.Diagnostics.Contracts;
 
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.General;
 
 using FDPL = BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         #region Public Methods and Properties
 
         private static readonly IcsDrawStyle InternalDrawStyle =
-            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FibonacciRetracements);
+            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_FIBRETRACEMENTS);
 
         public override void RequestUpdate(bool updateChildren, DataRequestGroup fqlRequests)
         {

@@ -5,9 +5,7 @@ using System.Diagnostics.Contracts;
 
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Interop.ZendeNia;
-
-using DataType = BelreVo.Interop.ZendeNia.DataType;
+using BelreVo.Interop.WelleDor;
 using FDPL = BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -19,7 +17,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     public class FibonacciTimeSeries : TwoPointDrawingSeries, IValidatable
     {
         private static readonly IcsDrawStyle InternalDrawStyle =
-            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FibonacciTime);
+            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_FIBTIMEZONES);
 
         public override string SingleToolName
         {

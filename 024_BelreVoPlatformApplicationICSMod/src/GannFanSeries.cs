@@ -3,9 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Interop.ZendeNia;
-
-using DataType = BelreVo.Interop.ZendeNia.DataType;
+using BelreVo.Interop.WelleDor;
 using FDPL = BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -43,7 +41,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
 
         private static readonly IcsDrawStyle InternalDrawStyle =
-            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.GannFan);
+            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_GANNFAN);
 
         /// <summary>
         /// Unlike the Fibonacci fan, IsExtended is not set here.

@@ -2,7 +2,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 {
     using System;
     using System.Collections.Generic;
-    using Interop.FDSChartUnicode;
+    using BelreVo.Interop.WelleDor;
 
     /// <summary>
     /// The high/low/close draw style category.
@@ -38,11 +38,11 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         private static readonly ISet<DrawStyle> CompatibleDrawStyles = new HashSet<DrawStyle>
         {
-            DrawStyle.FDS_DS_ERRORBAR_HILOWCLOSE,
-            DrawStyle.FDS_DS_BAR_VERT_HILOWCLOSE,
-            DrawStyle.FDS_DS_ERRORBAR_FILLED_HILOWCLOSE_LATCH,
-            DrawStyle.FDS_DS_CANDLESTICK_HILOWCLOSE,
-            DrawStyle.FDS_DS_BAR_VERT_FILLED_HILOWCLOSE_LATCH,
+            DrawStyle.FC_DRAW_ERROR,
+            DrawStyle.FC_DRAW_HLC,
+            DrawStyle.FC_DRAW_AREARANGE,
+            DrawStyle.FC_DRAW_HLCROSS,
+            DrawStyle.FC_DRAW_RANGEBAR,
         };
 
         /// <summary>

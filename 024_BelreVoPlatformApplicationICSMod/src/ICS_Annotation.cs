@@ -1,4 +1,4 @@
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
@@ -181,7 +181,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         private void setTextColor()
         {
-            m_pState.GetChart().SetAttribute(seriesName, SetFlags.ATTRIBUTE_LAST, "SeriesMarkerFontColor", selectedAnnot.TextColorAsInt);
+            m_pState.GetChart().SetAttribute(seriesName, SetFlags.SET_NO_FLAGS, "SeriesMarkerFontColor", selectedAnnot.TextColorAsInt);
         }
 
         private void setTextSize()
@@ -189,35 +189,35 @@ namespace BelreVo.Platform.Application.ICS.Model
             // The font height is relative: the delta is added to the current value, so each call
             // to Update grows it again. For example, 10 with a delta of 2 becomes 12, then 14 on
             // the next update.
-            int f_Old = m_pState.GetChart().GetAttribute<int>(seriesName, GetFlags.ATTRIBUTE_FIRST, "SeriesMarkerFontHeight");
-            m_pState.GetChart().SetAttribute(seriesName, SetFlags.ATTRIBUTE_LAST, "SeriesMarkerFontHeight", f_Old + selectedAnnot.TextDeltaSize);
+            int f_Old = m_pState.GetChart().GetAttribute<int>(seriesName, GetFlags.GET_NO_FLAGS, "SeriesMarkerFontHeight");
+            m_pState.GetChart().SetAttribute(seriesName, SetFlags.SET_NO_FLAGS, "SeriesMarkerFontHeight", f_Old + selectedAnnot.TextDeltaSize);
         }
 
         private void setText()
         {
-            m_pState.GetChart().SetAttribute(seriesName, SetFlags.ATTRIBUTE_LAST, "SeriesMarkerText", selectedAnnot.Text);
+            m_pState.GetChart().SetAttribute(seriesName, SetFlags.SET_NO_FLAGS, "SeriesMarkerText", selectedAnnot.Text);
         }
 
         private void setColor()
         {
-            m_pState.GetChart().SetAttribute(seriesName, SetFlags.ATTRIBUTE_LAST, "SeriesColor", selectedAnnot.ColorAsInt);
+            m_pState.GetChart().SetAttribute(seriesName, SetFlags.SET_NO_FLAGS, "SeriesColor", selectedAnnot.ColorAsInt);
         }
 
         private void setSize()
         {
-            int f_Old = m_pState.GetChart().GetAttribute<int>(seriesName, GetFlags.ATTRIBUTE_FIRST, "SeriesMarkerSize");
+            int f_Old = m_pState.GetChart().GetAttribute<int>(seriesName, GetFlags.GET_NO_FLAGS, "SeriesMarkerSize");
 
             // A delta of zero leaves the size unchanged. Otherwise it is added to the current
             // size, just as for the font height.
             if (selectedAnnot.MarkerDeltaSize != 0)
             {
-                m_pState.GetChart().SetAttribute(seriesName, SetFlags.ATTRIBUTE_LAST, "SeriesMarkerSize", f_Old + selectedAnnot.MarkerDeltaSize);
+                m_pState.GetChart().SetAttribute(seriesName, SetFlags.SET_NO_FLAGS, "SeriesMarkerSize", f_Old + selectedAnnot.MarkerDeltaSize);
             }
         }
 
         private void setMarkerType()
         {
-            m_pState.GetChart().SetAttribute(seriesName, SetFlags.ATTRIBUTE_LAST, "SeriesMarkerStyle", selectedAnnot.MarkerType);
+            m_pState.GetChart().SetAttribute(seriesName, SetFlags.SET_NO_FLAGS, "SeriesMarkerStyle", selectedAnnot.MarkerType);
         }
 
         /// <summary>
@@ -240,7 +240,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             string unique_id_mangled = name.ToUpper(CultureInfo.InvariantCulture) + "_0:" + SecurityElement.Escape(selectedAnnot.Filter) + ":" + SecurityElement.Escape(string.Join(",", selectedAnnot.Arguments.ToArray()));
-            string author_action = m_pState.GetChart().ObjectAction<string>(unique_id_mangled, ActionFlags.NONE, "GetObjectXML", "");
+            string author_action = m_pState.GetChart().ObjectAction<string>(unique_id_mangled, ActionFlags.ACTION_NO_FLAGS, "GetObjectXML", "");
 
             // If there is no object XML, the annotation is treated as absent and nothing is
             // deleted. This also skips the deletion of the added series.
@@ -265,13 +265,13 @@ namespace BelreVo.Platform.Application.ICS.Model
             for (int idx = 0; idx < xml_action.Count; ++idx)
             {
                 string unique_id_mangled_action = name.ToUpper(CultureInfo.InvariantCulture) + "_Action" + idx.ToString() + ":" + SecurityElement.Escape(selectedAnnot.Filter) + ":" + SecurityElement.Escape(string.Join(",", selectedAnnot.Arguments.ToArray()));
-                m_pState.GetChart().DeleteObject(unique_id_mangled_action, DeleteFlags.SUBOBJECT_ONLY);
+                m_pState.GetChart().DeleteObject(unique_id_mangled_action, DeleteFlags.DELETE_NO_FLAGS);
             }
 
             foreach (var added_series in m_added_series)
             {
                 string yAxisName = createUniqueName(added_series);
-                m_pState.GetChart().DeleteObject(yAxisName, DeleteFlags.CASCADE_DELETE);
+                m_pState.GetChart().DeleteObject(yAxisName, DeleteFlags.DELETE_WITH_CHILD_FLAG);
             }
 
             // The shared "FC_" object is removed only when this is the last annotation of this
@@ -279,11 +279,11 @@ namespace BelreVo.Platform.Application.ICS.Model
             // this point.
             if (m_pState.GetIcsChart().GetAnnotationList().SelectMany(a => a.Value).Where(a => a.AnnotID == this.AnnotID).Count() == 1)
             {
-                m_pState.GetChart().DeleteObject("FC_" + this.m_sAnnotName, DeleteFlags.CASCADE_DELETE);
+                m_pState.GetChart().DeleteObject("FC_" + this.m_sAnnotName, DeleteFlags.DELETE_WITH_CHILD_FLAG);
             }
 
-            m_pState.GetChart().DeleteObject(name, DeleteFlags.CASCADE_DELETE);
-            m_pState.GetChart().DeleteObject(this.seriesName, DeleteFlags.CASCADE_DELETE);
+            m_pState.GetChart().DeleteObject(name, DeleteFlags.DELETE_WITH_CHILD_FLAG);
+            m_pState.GetChart().DeleteObject(this.seriesName, DeleteFlags.DELETE_WITH_CHILD_FLAG);
 
             // The list is cleared so that a later RemoveMeFromChart call does not try to delete
             // the same series twice.
@@ -321,7 +321,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (!string.IsNullOrEmpty(annotString))
             {
                 // Turn off AxisResetOnDataChange to prevent scale change while we make changes
-                m_pState.GetChart().SetAttribute(m_sParentPlot, SetFlags.ATTRIBUTE_LAST, "AxisResetOnDataChange", "false");
+                m_pState.GetChart().SetAttribute(m_sParentPlot, SetFlags.SET_NO_FLAGS, "AxisResetOnDataChange", "false");
 
                 XmlDocument xml = new XmlDocument();
                 try
@@ -426,10 +426,10 @@ namespace BelreVo.Platform.Application.ICS.Model
                 XmlTextWriter tx = new XmlTextWriter(sw);
                 xml.WriteTo(tx);
                 annotString = sw.ToString();
-                m_pState.GetChart().ObjectAction("", ActionFlags.NONE, "SetXMLSnippit", annotString);
+                m_pState.GetChart().ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "SetXMLSnippit", annotString);
 
                 // Turn back on AxisResetOnDataChange
-                m_pState.GetChart().SetAttribute(m_sParentPlot, SetFlags.ATTRIBUTE_LAST, "AxisResetOnDataChange", "true");
+                m_pState.GetChart().SetAttribute(m_sParentPlot, SetFlags.SET_NO_FLAGS, "AxisResetOnDataChange", "true");
 
                 m_pState.GetStyleset().UpdateCrosshairsTooltip();
             }
@@ -516,20 +516,20 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 m_pState.GetChart().ObjectAction(
                     "",
-                    ActionFlags.NONE,
+                    ActionFlags.ACTION_NO_FLAGS,
                     "SetXMLSnippit",
                     annotString);
 
                 // The background style is cleared before the style-section attributes are applied.
                 m_pState.GetChart().SetAttribute(
                         seriesName,
-                        SetFlags.CASCADE | SetFlags.NO_UPDATE,
+                        SetFlags.SET_NO_FLAGS | SetFlags.SET_NO_FLAGS,
                         "SeriesBGStyle",
                         string.Empty); // Old styleset has it set to white, which causes the annots to be white
 
                 m_pState.GetChart().SetAttributes(
                     seriesName,
-                    SetFlags.ATTRIBUTE_FIRST | SetFlags.ATTRIBUTE_LAST,
+                    SetFlags.SET_NO_FLAGS | SetFlags.SET_NO_FLAGS,
                     plotAnnotationStyle);
             }
         }

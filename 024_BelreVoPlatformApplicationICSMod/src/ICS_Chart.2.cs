@@ -1,56 +1,25 @@
-using ActiveDocumentLib;
-using BelreVo.Data.AssetManagement.AssetServices.Proxies;
-using BelreVo.Data.ShardClient;
-using BelreVo.Datatypes;
-using BelreVo.Interop.DialogProvider;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Interop.EvdaRex;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
-using BelreVo.Platform.Application.ICS.Core.Security.Authorization;
 using BelreVo.Platform.Application.ICS.Core.Services;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.General.Globals;
+using static BelreVo.Platform.Application.ICS.General.Globals;
 using BelreVo.Platform.Application.ICS.General.IcsPluginFramework;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.IO;
-using BelreVo.Platform.Application.ICS.Model.AccessObjects;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Attribute;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Attribute.SetAttribute;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.CydaDexSeries;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.FieldData;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.FieldData.FdsStatsRetrieval;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.FieldData.FQLRetrieval;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.FieldData.FqlFilteringService;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.FieldData.FqlFilteringService.CompSeriesFilter;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.FieldData.TickerFilteringService;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Impl;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.SeriesMetadataRetrieval;
-using BelreVo.Platform.Application.ICS.Model.ChartTypes.BarChart;
-using BelreVo.Platform.Application.ICS.Model.ChartTypes.MultiplePanels;
-using BelreVo.Platform.Application.ICS.Model.ChartTypes.MultiplePanels.SharedY;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes.PriceChart;
-using BelreVo.Platform.Application.ICS.Model.Cloud;
-using BelreVo.Platform.Application.ICS.Model.DataViewPluginProcessing;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.HorizontalZoom;
 using BelreVo.Platform.Application.ICS.Model.Logging;
-using BelreVo.Platform.Application.ICS.Model.Mqs;
-using BelreVo.Platform.Application.ICS.Model.Period;
-using BelreVo.Platform.Application.ICS.Model.Plots;
 using BelreVo.Platform.Application.ICS.Model.Property;
 using BelreVo.Platform.Application.ICS.Model.Resources;
 using BelreVo.Platform.Application.ICS.Model.Services;
-using BelreVo.Platform.Application.ICS.Security.Groups;
 using BelreVo.Platform.Application.ICS.Utilities;
-using BelreVo.Platform.Application.Logging.Services;
-using BelreVo.Platform.Serialization.Json;
-using BelreVo.Serializer.TS;
-using BelreVo.Serializer.TS.CSharpSerializer;
-using BelreVo.Utilities.Atlas.Web.Services;
 using GalaSoft.MvvmLight.Messaging;
 using Newtonsoft.Json;
 using System;
@@ -60,6 +29,7 @@ using System.Globalization;
 using System.Linq;
 using System.Windows;
 using System.Windows.Media;
+using LoggingConstants = BelreVo.Platform.Application.ICS.Model.Logging.LoggingConstants;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -100,7 +70,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             this._zoomPlot.AddCollectionDependency(this, PlotsPropertyName);
             this._isZoomPlotSelector = plot => plot == this.ZoomPlot;
             this._fdsStatsSeriesPropertyInfo = CreateProperty<FdsStatsSeriesFdsChartPropertyInfo>(FDSStatsPropertyName, seriesProperties.FDSStatsSeriesPropertyInfo);
-            _statsDisplayMode = CreateProperty<StatsDisplayType>(StatsDisplayModePropertyName, StatsDisplayType.Values);
+            _statsDisplayMode = CreateProperty<StatsDisplayType>(StatsDisplayModePropertyName, StatsDisplayType.None);
             _StartDate = base.BindProperty<ContextRelativeDate>(StartDatePropertyName, this._periodManager, StartDatePropertyName);
             _EndDate = base.BindProperty<ContextRelativeDate>(EndDatePropertyName, this._periodManager, EndDatePropertyName);
             this._calendar = this.CreateProperty<string>(CalendarPropertyName, "FIVEDAY");
@@ -113,9 +83,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             _doesUserWantTopPanelOpen = CreateProperty(DoesUserWantTopPanelOpenPropertyName, StateWrapper.DoesUserWantTopPanelOpen);
             _canOpenTopPanel = CreateProperty(CanTopPanelOpenPropertyName, false);
             // The top panel is enabled only when the user wants it open, it can open, and the
-            // chart type does not use the top panel as a plugin. The dependencies below recompute
-            // it when any of these three inputs change.
-            _isTopPanelEnabled = ComputeProperty(TopPanelEnabledPropertyName, () => DoesUserWantTopPanelOpen && CanOpenTopPanel && ChartTypeBehavior != BelreVo.Platform.Application.ICS.General.ChartTypeBehavior.ChartBehavior.TopPanelPlugin);
+            // chart type has a top panel plugin. The dependencies below recompute it when any of
+            // these three inputs change.
+            _isTopPanelEnabled = ComputeProperty(TopPanelEnabledPropertyName, () => DoesUserWantTopPanelOpen && CanOpenTopPanel && ChartTypeBehavior.TopPanelPlugin != BelreVo.Platform.Application.ICS.General.TopPanelPlugins.None);
             _isTopPanelEnabled.AddDependency(this, DoesUserWantTopPanelOpenPropertyName);
             _isTopPanelEnabled.AddDependency(this, CanTopPanelOpenPropertyName);
             _isTopPanelEnabled.AddDependency(this, ChartTypeBehaviorPropertyName);
@@ -135,13 +105,13 @@ namespace BelreVo.Platform.Application.ICS.Model
             _currency.ValueChanged += OnCurrencyChanged;
             _isRightPanelPluginEnabled = CreateProperty(RightPanelPluginEnabledPropertyName, StateWrapper.DataViewOpen);
             _chartDocumentInfo = CreateProperty(ChartDocumentInfoPropertyName, docInfo);
-            _isEmpty = TransformProperty(IsEmptyPropertyName, this, ChartDocumentInfoPropertyName, d => FilePathInfo.IsPathEmpty(d.GuiFilePathInfo));
+            _isEmpty = TransformProperty<DocumentInfo, bool>(IsEmptyPropertyName, this, ChartDocumentInfoPropertyName, d => FilePathInfo.IsPathEmpty(d.GuiFilePathInfo));
 
             var chartDefaultStyles = _state.GetChartDefaultStyles();
             var seriesQuickLabel = chartDefaultStyles.ContainsKey("SeriesQuickLabel")
                 && chartDefaultStyles["SeriesQuickLabel"].Equals("TRUE", StringComparison.OrdinalIgnoreCase);
 
-            _endOfLineLabelsMode = CreateProperty(EndOfLineLabelsModePropertyName, seriesQuickLabel ? EndOfLineLabelsType.Symbol : EndOfLineLabelsType.None);
+            _endOfLineLabelsMode = CreateProperty(EndOfLineLabelsModePropertyName, seriesQuickLabel ? EndOfLineLabelsType.Identifier : EndOfLineLabelsType.None);
             _endOfLineLabelsMode.ValueChanged += OnEndOfLineLabelsModeChange;
 
             _labelPos = CreateProperty(LabelPosPropertyName, LabelPosition.Right);
@@ -270,7 +240,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 // As LocalToday uses a date for the end date to calculate the range backwards this date needs to be requested on the "live" daily calendar.
                 // CD and PD LocalToday requests calculate their start date using <lookback> * <freqency unit> from the end date and are set on FIVEDAY calendar.
-                if (this.Frequency.Type == FrequencyType.Hist_LocalToday)
+                if (this.Frequency.Type == FrequencyType.Historical)
                 {
                     this.HistoricalModeCalendar = _calendar.Value;
                 }
@@ -456,8 +426,8 @@ namespace BelreVo.Platform.Application.ICS.Model
         private RAIIWrapper FdsChartChannelIdCriticalSectionWrapper()
         {
             return new RAIIWrapper(
-                preAction: UpdateChartChannelId,
-                postAction: UpdateFdschartChartChannelId);
+                onConstruction: UpdateChartChannelId,
+                onDispose: UpdateFdschartChartChannelId);
         }
 
         internal void BuildChart()
@@ -548,7 +518,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var guiChart = _state.GetChart();
             // All user attributes gathered above are pushed to the GUI chart in one call.
             // Attribute changes made after this point are not sent by BuildChart.
-            guiChart.SetAttributes("", SetFlags.SetFlagsCombineWithParent, this.ObjectAttributes.GetUserAttributes());
+            guiChart.SetAttributes("", SetFlags.SET_NO_FLAGS, this.ObjectAttributes.GetUserAttributes());
 
             // The chart is flagged as built before ValidatePeriod, because the period manager also
             // initializes the chart and checks that the state is valid.
@@ -563,7 +533,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             if (callRefresh)
             {
-                RaiseChartEvent(new RefreshFDSChart());
+                RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 
@@ -618,7 +588,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         }
 
                         plot.RequestUpdate(true, fqlRequests);
-                        _state.GetChart().SetAttributes(plot.Name, SetFlags.SetFlagsCombineWithParent, plot.ObjectAttributes.GetUserAttributes());
+                        _state.GetChart().SetAttributes(plot.Name, SetFlags.SET_NO_FLAGS, plot.ObjectAttributes.GetUserAttributes());
                     }
                 }
 
@@ -678,7 +648,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 if (forceRefresh)
                 {
-                    RaiseChartEvent(new RefreshFDSChart());
+                    RaiseChartEvent(new RefreshALVATECChart());
                 }
             });
             logMan = loggingService.GetLogger(LoggingConstants.SyvarelStartupLoggingKey);
@@ -716,7 +686,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             this.RequestAttributePropertyUpdate(fqlRequests, true);
             this._state.DataFetcher.Execute(fqlRequests);
             this.ProcessAttributePropertyUpdate(fqlRequests, true);
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
         public virtual void ClearChart()
@@ -745,7 +715,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             this.ObjectAttributes.ClearUserAttributes();
             this._state.GetStyleset().UpdateCrosshairsTooltip();
             m_bChartIsBuilt = false;
-            _state.GetChart().ObjectAction("", ActionFlags.Nobody, "ResetAttrAuto", "");
+            _state.GetChart().ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "ResetAttrAuto", "");
 
             // The event is raised last, so listeners see a chart that is already fully empty.
             RaiseSeriesCollectionUpdated();

@@ -13,7 +13,7 @@ using System;
 using System.ComponentModel;
 using System.Windows;
 using System.Xml.Serialization;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
@@ -39,10 +39,10 @@ namespace BelreVo.Platform.Application.ICS.Model
             foreach (ICS_Series series in SeriesObjects)
             {
                 string key = series.Name;
-                int currentValue = _state.GetChart().GetAttribute<int>(key, GetFlags.DEFAULT, "InteractivityMode");
+                int currentValue = _state.GetChart().GetAttribute<int>(key, GetFlags.GET_NO_FLAGS, "InteractivityMode");
                 previousInteractivityModes[key] = currentValue;
 				// change the interactivity mode to remove tooltips
-                _state.GetChart().SetAttribute(key, SetFlags.DEFAULT, "InteractivityMode", "1");
+                _state.GetChart().SetAttribute(key, SetFlags.SET_NO_FLAGS, "InteractivityMode", "1");
             }
         }
 
@@ -55,7 +55,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             foreach (var keyValuePair in previousInteractivityModes)
             {
 				// re-apply the saved interactivity mode per series
-                _state.GetChart().SetAttribute(keyValuePair.Key, SetFlags.DEFAULT, "InteractivityMode", keyValuePair.Value);
+                _state.GetChart().SetAttribute(keyValuePair.Key, SetFlags.SET_NO_FLAGS, "InteractivityMode", keyValuePair.Value);
             }
         }
 
@@ -70,9 +70,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Return Last date of Econ Data When Chart Type is Econ Data
             string lastDateString = null;
 
-            if (ChartTypeBehaviorKey == ChartType.EconData.GetDescription())
+            if (ChartTypeBehaviorKey == ChartType.ECONOMIC_ANALYSIS.GetDescription())
             {
-                lastDateString = _state.ServiceProvider.GetServiceOrThrow<IDateResolutionService>().GetResolvedEconDate(ContextRelativeDateEnum.LAST_DATE);
+                lastDateString = _state.ServiceProvider.GetServiceOrThrow<IDateResolutionService>().GetResolvedEconDate(ContextRelativeDateEnum.EconLastDate);
             }
             else if (!string.IsNullOrEmpty(identifier))
             {
@@ -82,7 +82,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // A missing or NA last date falls back to the system date, so an identifier with no
             // trading records still gets an end date.
             if (string.IsNullOrEmpty(lastDateString) || lastDateString == NA.Val)
-                return new ContextRelativeDate(ContextRelativeDateEnum.SYS_DATE);
+                return new ContextRelativeDate(ContextRelativeDateEnum.Today);
 
             return new ContextRelativeDate(lastDateString);
         }
@@ -93,9 +93,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             // If chart type is econ data, resolve using econ data
             string firstDateString = null;
 
-            if (ChartTypeBehaviorKey == ChartType.EconData.GetDescription())
+            if (ChartTypeBehaviorKey == ChartType.ECONOMIC_ANALYSIS.GetDescription())
             {
-                firstDateString = _state.ServiceProvider.GetServiceOrThrow<IDateResolutionService>().GetResolvedEconDate(ContextRelativeDateEnum.FIRST_DATE);
+                firstDateString = _state.ServiceProvider.GetServiceOrThrow<IDateResolutionService>().GetResolvedEconDate(ContextRelativeDateEnum.EconFirstDate);
             }
             else if (!string.IsNullOrEmpty(identifier))
             {
@@ -104,7 +104,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // A missing or NA first date falls back to EARLIEST_AVAIL instead of a calendar date.
             if (string.IsNullOrEmpty(firstDateString) || firstDateString == NA.Val)
-                return new ContextRelativeDate(ContextRelativeDateEnum.EARLIEST_AVAIL);
+                return new ContextRelativeDate(ContextRelativeDateEnum.FirstTradingRecord);
 
             return new ContextRelativeDate(firstDateString);
         }
@@ -121,10 +121,10 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         protected void EnsureChartPeriodAndAutoFrequencyForCRD()
         {
-            if (EndDate.DateType == DateType.ContextRelativeDateLastTradingRecord)
+            if (EndDate.DateType == DateType.Contextual)
                 SetStateEndDate(ResolveLastTradingRecordDate());
 
-            if (StartDate.DateType == DateType.ContextRelativeDateLastTradingRecord)
+            if (StartDate.DateType == DateType.Contextual)
                 SetStateStartDate(ResolveFirstTradingRecordDate());
 
             RecalculateAutoFrequency();
@@ -143,7 +143,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             StartDate = sd;
             var dateToRefer = sd;
 
-            if (StartDate.DateType == DateType.ContextRelativeDateLastTradingRecord)
+            if (StartDate.DateType == DateType.Contextual)
                 dateToRefer = ResolveFirstTradingRecordDate();
 
             SetStateStartDate(dateToRefer);
@@ -154,7 +154,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Start dates that do not match a known period name fall back to the YTD period.
             if (!Globals.PeriodStartDateToData.TryGetValue(sd.GetFqlCompliantString(), out periodData))
             {
-                periodData = Globals.PeriodDataDictionary[Period.YTD];
+                periodData = Globals.PeriodDataDictionary[Period.Ytd];
             }
 
             SetPeriodName(periodData.Period);
@@ -165,7 +165,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             PeriodData periodData = null;
             // Unknown periods are shown under the YTD display name.
             if (!Globals.PeriodDataDictionary.TryGetValue(period, out periodData))
-                periodData = Globals.PeriodDataDictionary[Period.YTD];
+                periodData = Globals.PeriodDataDictionary[Period.Ytd];
             _state.SetGlobalVariable("varPERIOD_NAME", periodData.DisplayName);
         }
 
@@ -180,9 +180,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             // related with a calendar day, we "translate" it to the first actual data point day for the 
             // tradingRecordKey identifier to take decide which frequency fits better.
             // Calling the autofrequency from the state machine constructor, the attributes are already resolved (like EarliestAvail)
-            var adjustedStartDate = StartDate.DateEnum == ContextRelativeDateEnum.FIRST_TRADING_RECORD ? ResolveFirstTradingRecordDate() : StartDate;
+            var adjustedStartDate = StartDate.DateEnum == ContextRelativeDateEnum.FirstTradingRecord ? ResolveFirstTradingRecordDate() : StartDate;
 
-            var adjustedEndDate = EndDate.DateEnum == ContextRelativeDateEnum.LAST_TRADING_RECORD ? ResolveLastTradingRecordDate() : EndDate;
+            var adjustedEndDate = EndDate.DateEnum == ContextRelativeDateEnum.LastTradingRecord ? ResolveLastTradingRecordDate() : EndDate;
 
             FrequencySetting autoFreq = _state.ServiceProvider
                 .GetServiceOrThrow<IFrequencyService>()
@@ -206,8 +206,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // Only earliest-available and calendar-relative starts depend on the end date, so they
             // are the only start dates adjusted again here.
-            if (StartDate.DateType == DateType.ContextRelativeDateEarliestAvail ||
-                StartDate.DateType == DateType.CalendarDateRelative)
+            if (StartDate.DateType == DateType.Contextual ||
+                StartDate.DateType == DateType.Relative)
             {
                 ContextRelativeDate adjustedStartDate = AdjustGivenDate(StartDate);
                 if (!adjustedStartDate.Equals(_state.AdjustedStartDate))
@@ -235,7 +235,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             ContextRelativeDate dateToRefer = ed;
             EndDate = ed;
 
-            if (EndDate.DateType == DateType.ContextRelativeDateLastTradingRecord)
+            if (EndDate.DateType == DateType.Contextual)
                 dateToRefer = ResolveLastTradingRecordDate();
 
             SetStateEndDate(dateToRefer);
@@ -270,12 +270,12 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             string zoomEnabled = enabled ? "True" : "False";
 
-            _state.GetChart().SetAttribute(string.Empty, SetFlags.VALIDATE, "HorizontalZoom", enabled);
-            _state.GetChart().SetAttribute(string.Empty, SetFlags.VALIDATE, "Cursor", enabled ? "DRAW_ZOOM" : "");
+            _state.GetChart().SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS, "HorizontalZoom", enabled);
+            _state.GetChart().SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS, "Cursor", enabled ? "DRAW_ZOOM" : "");
             ObjectAttributes.ChangeStyleAttribute(FdsChartConstants.HorizontalZoom, zoomEnabled);
             ObjectAttributes.ChangeStyleAttribute(FdsChartConstants.Cursor, enabled ? "DRAW_ZOOM" : "");
 
-            if (wantRefresh) RaiseChartEvent(new RefreshFDSChart());
+            if (wantRefresh) RaiseChartEvent(new RefreshALVATECChart());
         }
         /// <summary>
         /// The X axis queried for the zoom extents belongs to the first plot, so the extents follow
@@ -291,7 +291,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 .Append(Plots[0].Name)
                 .Append("_X_AXIS")
                 .ToString();
-            List<string> zoomDates = _state.GetChart().ObjectAction<string[]>(xAxis, ActionFlags.DEFAULT, "QueryZoomExtents", "").ToList();
+            List<string> zoomDates = _state.GetChart().ObjectAction<string[]>(xAxis, ActionFlags.ACTION_NO_FLAGS, "QueryZoomExtents", "").ToList();
             if (zoomDates == null || zoomDates.Count < 3) return;
             // QueryZoomExtents is expected to return start, end and a flag; fewer than three
             // entries means there is nothing to act on, and an unparsable flag also stops the
@@ -328,8 +328,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                 TimeZoneInfo zoomTimeZone = Frequency.IsIntraday() ? _state.ServiceProvider.GetServiceOrThrow<IHostSettingsService>().TimeZone : TimeZoneInfo.Utc;
                 // Intraday charts convert in the host time zone so that time-of-day boundaries
                 // line up; end-of-day charts convert in UTC.
-                zoomStartDate = DateTimeExtensions.FromFdsChartJulianDecimal(zoomStartCal, zoomTimeZone);
-                zoomEndDate = DateTimeExtensions.FromFdsChartJulianDecimal(zoomEndCal, zoomTimeZone);
+                zoomStartDate = DateTimeExtensions.FromAlvatecChartJulianDecimal(zoomStartCal, zoomTimeZone);
+                zoomEndDate = DateTimeExtensions.FromAlvatecChartJulianDecimal(zoomEndCal, zoomTimeZone);
             }
 
             if (zoomStartDate == NA.Val || zoomEndDate == NA.Val)
@@ -395,7 +395,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             RequestAttributePropertyUpdate(batch, true);
             _state.DataFetcher.Execute(batch);
             ProcessAttributePropertyUpdate(batch, true);
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
         }
         private bool TryGetFirstTreatAsIndexSeriesOnChart(out ICS_Series series)
         {
@@ -467,7 +467,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 if (m_bOverriddenlXLabel)
                 {
                     plot.ObjectAttributes.ChangeBuildAttribute("XLabel", "true");
-                    _state.GetChart().SetAttribute(plot.Name, SetFlags.DEFAULT, "XLabel", "true");
+                    _state.GetChart().SetAttribute(plot.Name, SetFlags.SET_NO_FLAGS, "XLabel", "true");
                 }
                 else
                 {
@@ -475,7 +475,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     AdjustZoomPlot();
                 }
             }
-            if (StatsDisplayMode == StatsDisplayType.AllStatsAtRight)
+            if (StatsDisplayMode == StatsDisplayType.AllSeries)
             {
                 List<ChartAttribute> batchAttrs = new List<ChartAttribute>();
                 plot.SetFdsStats(LabelPos, ref batchAttrs);
@@ -490,7 +490,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 RequestAttributePropertyUpdate(batch, true);
                 _state.DataFetcher.Execute(batch);
                 ProcessAttributePropertyUpdate(batch, true);
-                RaiseChartEvent(new RefreshFDSChart());
+                RaiseChartEvent(new RefreshALVATECChart());
             }
 
             RaiseSeriesCollectionUpdated();
@@ -588,7 +588,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // then add them all at once to the fds chart
             properties.RaiseRemovePropertiesFromFdsChart(attributes);
 
-            if (StatsDisplayMode == StatsDisplayType.AllStatsAtRight)
+            if (StatsDisplayMode == StatsDisplayType.AllSeries)
             {
                 List<ChartAttribute> batchAttrs = new List<ChartAttribute>();
                 foreach (ICS_Plot plot in Plots)
@@ -599,7 +599,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             // Keep the chart from attempting to resize before the plot has been fully removed...
-            _state.GetChart().SetAttribute(string.Empty, SetFlags.DEFAULT, "ResizeEnabled", "false");
+            _state.GetChart().SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS, "ResizeEnabled", "false");
             // Remove the plot from dictionary of annotations
             if (m_mAnnotations.TryGetValue(plotName, out List<ICS_Annotation> plotAnnotations))
             {
@@ -617,7 +617,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
 			// Remove the Plot
-            _state.GetChart().DeleteObject(plotName, DeleteFlags.CHILDREN);
+            _state.GetChart().DeleteObject(plotName, DeleteFlags.DELETE_WITH_CHILD_FLAG);
 
             if (bLastPlotClear) 
             {
@@ -660,7 +660,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 }
             }
 
-            if (StatsDisplayMode == StatsDisplayType.AllStatsAtRight)
+            if (StatsDisplayMode == StatsDisplayType.AllSeries)
             {
                 List<ChartAttribute> batchAttrs = new List<ChartAttribute>();
                 foreach (ICS_Plot plot in Plots)
@@ -669,7 +669,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 }
                 _state.GetChart().SetBatchAttributes(batchAttrs);
             }
-            _state.GetChart().SetAttribute(string.Empty, SetFlags.DEFAULT, "ResizeEnabled", "true");
+            _state.GetChart().SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS, "ResizeEnabled", "true");
             _state.GetStyleset().UpdateCrosshairsTooltip();
 
             // Deleting the plot at index 0 raises PrimaryPlotDeleted, since the primary plot is
@@ -680,7 +680,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             SetCanOpenTopPanel();
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
         private void RaisePrimaryPlotDeleted()
@@ -695,7 +695,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         internal virtual void ObliterateAllPlots()
         {
             // Keep the chart from attempting to resize before the plot has been fully removed...
-            _state.GetChart().SetAttribute(string.Empty, SetFlags.DEFAULT, "ResizeEnabled", "false");
+            _state.GetChart().SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS, "ResizeEnabled", "false");
 
             // Plots are removed from the end, so every pass works on the current last item, and
             // the loop runs until the list is empty.
@@ -710,7 +710,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     series.RemoveMyselfFromFdsChart();
                 }
 
-                _state.GetChart().DeleteObject(plotName, DeleteFlags.CHILDREN);
+                _state.GetChart().DeleteObject(plotName, DeleteFlags.DELETE_WITH_CHILD_FLAG);
                 _plots.Remove(plot);
                 plot.OnRemovedFromIcsChart();
 
@@ -723,8 +723,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             // ClearAll runs only after every plot and its counters are removed; resizing is
             // enabled again only after that.
             _state.GetChart().ClearAll();
-            _state.GetChart().SetAttribute(string.Empty, SetFlags.DEFAULT, "ResizeEnabled", "true");
-            RaiseChartEvent(new RefreshFDSChart());
+            _state.GetChart().SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS, "ResizeEnabled", "true");
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
         /// <summary>
@@ -748,7 +748,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             ICS_Plot copyPlot;
 
-            if (StatsDisplayMode == StatsDisplayType.AllStatsAtRight)
+            if (StatsDisplayMode == StatsDisplayType.AllSeries)
             {
                 List<ChartAttribute> batchAttrs = new List<ChartAttribute>();
                 foreach (ICS_Plot plotToRemoveStatsOn in Plots)
@@ -838,7 +838,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 if (m_bOverriddenlXLabel)
                 {
                     newPlot.ObjectAttributes.ChangeBuildAttribute("XLabel", "true");
-                    _state.GetChart().SetAttribute(newPlot.Name, SetFlags.DEFAULT, "XLabel", "true");
+                    _state.GetChart().SetAttribute(newPlot.Name, SetFlags.SET_NO_FLAGS, "XLabel", "true");
                 }
                 else
                 {
@@ -865,7 +865,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 }
             }
             
-            if( StatsDisplayMode == StatsDisplayType.AllStatsAtRight )
+            if( StatsDisplayMode == StatsDisplayType.AllSeries )
             {
                 List<ChartAttribute> batchAttrs = new List<ChartAttribute>();
                 foreach (ICS_Plot plot in Plots)
@@ -910,7 +910,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 foreach (ICS_Plot plot in Plots)
                 {
                     plot.ObjectAttributes.ChangeBuildAttribute("XLabel", "false");
-                    _state.GetChart().SetAttribute(plot.Name, SetFlags.DEFAULT, "XLabel", "false");
+                    _state.GetChart().SetAttribute(plot.Name, SetFlags.SET_NO_FLAGS, "XLabel", "false");
                 }
                 // Only the last visible plot that is not the zoom plot shows the X label, so one
                 // label sits under the stacked plots.
@@ -918,7 +918,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 if (lastVisiblePlotForXLabel != null)
                 {
                     lastVisiblePlotForXLabel.ObjectAttributes.ChangeBuildAttribute("XLabel", "true");
-                    _state.GetChart().SetAttribute(lastVisiblePlotForXLabel.Name, SetFlags.DEFAULT, "XLabel", "true");
+                    _state.GetChart().SetAttribute(lastVisiblePlotForXLabel.Name, SetFlags.SET_NO_FLAGS, "XLabel", "true");
                 }
             }
         }

@@ -7,13 +7,12 @@ using System.Diagnostics.Contracts;
 using System.Dynamic;
 using System.Linq;
 using System.Text;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Interop.EvdaRex;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
 using BelreVo.Platform.Application.ICS.General.EaTorvozoService;
-using BelreVo.Platform.Application.ICS.General.Enums;
 using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.EconAnalysis;
@@ -36,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public ContextRelativeDate AdjustGivenDate(ContextRelativeDate date)
         {
-            return (EndDate.DateEnum == ContextRelativeDateEnum.Now
+            return (EndDate.DateEnum == ContextRelativeDateEnum.Latest
             && DateParsingUtilities.TryRebaseRelativeDateToNow(date, out ContextRelativeDate dateRelativeToNow))
                 ? dateRelativeToNow
                 : date;
@@ -70,7 +69,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 seriesNum = _state.GetNextSeriesNumber(plotName, seriesGroup.getSeriesId());
             }
             var retVal = AddSeriesGroup(seriesGroup, plotName, extraAttrs, seriesNum);
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
             return retVal;
         }
 
@@ -246,8 +245,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                             string.Empty, // xBucket
                             dataItem.NeedsTicker,
                             dataItem.SupportsFiscal,
-                            dataType: DataType.Timeseries,
-                            factoryType: DataType.Equation
+                            xType: DataType.Date,
+                            type: DataType.Float
                         );
 
                     definition.DefaultFrequency = frequency.ResolvedId;
@@ -327,7 +326,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             ProcessAttributePropertyUpdate(fqlRequests, true);
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
         /// <summary>
@@ -337,7 +336,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public ICS_Series AddSLSeries(string plotName, string FqlCode, FrequencySetting freq,
             string label, bool needsTicker, bool supportsFiscal, bool forceRefresh, IXAxis xAxis,
-            string colorThreshold = "", EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.Default)
+            string colorThreshold = "", EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.None)
         {
             DataRequestGroup fqlRequests = new DataRequestGroup();
             ICS_Series newSeries = RequestAddSLSeries(plotName, FqlCode, freq, label, needsTicker, fqlRequests, supportsFiscal, CurrencyInfo.Default, xAxis, endOfLineLabels);
@@ -349,7 +348,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public virtual ICS_Series RequestAddSLSeries(string plotName, string FqlCode, FrequencySetting freq,
             string label, bool needsTicker, DataRequestGroup fqlRequests, bool supportsFiscal, CurrencyInfo currency, IXAxis xAxis,
-            EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.Default)
+            EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.None)
         {
             ICS_Series newSeries = RequestAddSLSeriesHelper(plotName, FqlCode, freq, label, needsTicker, supportsFiscal, currency, xAxis, endOfLineLabels);
             newSeries.RequestUpdate(true, fqlRequests: fqlRequests);
@@ -365,7 +364,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 newParent.DoAxisDetermination(newSeries);
             }
-            if (StatsDisplayMode == StatsDisplayType.Advanced)
+            if (StatsDisplayMode == StatsDisplayType.AllSeries)
             {
                 var manualDataItem = new List<ChartAttribute>();
                 newSeries.SetFdsStats(ref manualDataItem);
@@ -373,8 +372,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             newSeries.AddMyselfToChart();
             // newParent is dereferenced here without a null check, although the axis step above
             // allows null.
-            _state.GetChart().SetAttributes(newParent.Name, SetFlags.SetValue, newParent.ObjectAttributes.GetUserAttributes());
-            _state.GetChart().SetChild(newParent.Name, newSeries.Name, ChildFlags.ChildValue);
+            _state.GetChart().SetAttributes(newParent.Name, SetFlags.SET_NO_FLAGS, newParent.ObjectAttributes.GetUserAttributes());
+            _state.GetChart().SetChild(newParent.Name, newSeries.Name, ChildFlags.CHILD_NO_FLAGS);
             _state.GetStyleset().UpdateCrosshairsTooltip();
             RaiseSeriesCollectionUpdated();
         }
@@ -429,12 +428,12 @@ namespace BelreVo.Platform.Application.ICS.Model
             // copied to the duplicate.
             if (FrequencySetting.Automatic != origFreq) // self is the default
             {
-                UpdateIndividualFreq(origSeries.Name, origFreq);
+                UpdateIndividualFreq(origSeries.Name, origFreq, false, false);
             }
 
             origSeries.SetAxis(axis);
             _state.GetStyleset().UpdateCrosshairsTooltip();
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
             return origSeries;
         }
 
@@ -453,7 +452,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             Contract.Requires(series != null, "series != null");
             DrawingSeries newDrawingSeries;
 
-            if (series.DrawingData.ToolType == DrawingTools.Trendline)
+            if (series.DrawingData.ToolType == DrawingTools.Trendlines)
             {
                 series.UpdateCustomAttributes();
 
@@ -467,7 +466,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     trendlineData.SecondValue
                 };
 
-                var axis = _state.GetChart().ObjectAction<string>(series.Name, ActionFlags.ActionValue,
+                var axis = _state.GetChart().ObjectAction<string>(series.Name, ActionFlags.ACTION_NO_FLAGS,
                     "QueryAxisBinding",
                     "2");
                 // The end values are shifted on the series' axis by the -.1 factor, so the copy is
@@ -581,8 +580,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                     string threshMin = new StringBuilder("Y").Append(axis).Append(FdsChartConstants.ThreshMin).ToString();
                     parentPlot.ObjectAttributes.RemoveStyleAttribute(threshMax);
                     parentPlot.ObjectAttributes.RemoveStyleAttribute(threshMin);
-                    _state.GetChart().SetAttribute(plotName, SetFlags.SetChromeValue, threshMax, "");
-                    _state.GetChart().SetAttribute(plotName, SetFlags.SetChromeValue, threshMin, "");
+                    _state.GetChart().SetAttribute(plotName, SetFlags.SET_NO_FLAGS, threshMax, "");
+                    _state.GetChart().SetAttribute(plotName, SetFlags.SET_NO_FLAGS, threshMin, "");
                 }
             }
 
@@ -623,7 +622,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 pLib.SeriesProperties.RemoveSeries(s);
             }
 
-            var clearedPropertyList = s.ClearAllAttributesProperties();
+            var clearedPropertyList = s.ClearAllAttributesProperties(true);
             pLib.RaiseRemovePropertiesFromFdsChart(clearedPropertyList);
 
             RemoveSeriesAnnotations(seriesName, removeAnnotations);
@@ -727,7 +726,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     ProcessAttributePropertyUpdate(fqlRequests, true);
                 }
 
-                RaiseChartEvent(new RefreshFDSChart());
+                RaiseChartEvent(new RefreshALVATECChart());
             }
             RaiseSeriesCollectionUpdated();
         }
@@ -758,7 +757,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {
                     var customAnnotList = annotList.Select(a => a.AnnotLabel).ToList();
 
-                    _state.GetChart().UnsetChildren(seriesName, customAnnotList, ChildFlags.ChildValue);
+                    _state.GetChart().UnsetChildren(seriesName, customAnnotList, ChildFlags.CHILD_NO_FLAGS);
                 }
                 if (m_mAnnotations.TryGetValue(seriesName, out fullAnnotationList))
                 {
@@ -847,10 +846,10 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             DataRequestGroup fqlRequests = new DataRequestGroup();
             ObjectAttributes.ChangeBuildAttribute(attributeName, text);
-            RequestAttributePropsUpdate(fqlRequests);
+            RequestAttributePropsUpdate(fqlRequests, false);
             _state.DataFetcher.Execute(fqlRequests);
-            ProcessAttributePropsUpdate(fqlRequests);
-            RaiseChartEvent(new RefreshFDSChart());
+            ProcessAttributePropsUpdate(fqlRequests, false);
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
         private void HandleTitleTextChangedForPlot(ICS_Plot plot, string attributeName, string text)
@@ -859,10 +858,10 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             DataRequestGroup fqlRequests = new DataRequestGroup();
             plot.ObjectAttributes.ChangeUserAttribute(attributeName, text);
-            plot.RequestAttributePropsUpdate(fqlRequests);
+            plot.RequestAttributePropsUpdate(fqlRequests, false);
             _state.DataFetcher.Execute(fqlRequests);
-            plot.ProcessAttributePropsUpdate(fqlRequests);
-            RaiseChartEvent(new RefreshFDSChart());
+            plot.ProcessAttributePropsUpdate(fqlRequests, false);
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
         /// <summary>
@@ -902,7 +901,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public void AddAnnotation(SelectedAnnotation annot, string parentName)
         {
-            AddAnnotation(annot, parentName, true);
+            AddAnnotation(annot, parentName, true, true);
         }
     }
 }

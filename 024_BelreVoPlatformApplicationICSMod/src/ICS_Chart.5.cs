@@ -5,26 +5,18 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Text;
 using System.Windows.Controls;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.Drawings;
-using BelreVo.Platform.Application.ICS.General.Indicators;
 using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
-using BelreVo.Platform.Application.ICS.IcsCore;
-using BelreVo.Platform.Application.ICS.Model.Annotations;
 using BelreVo.Platform.Application.ICS.Model.Axis;
-using BelreVo.Platform.Application.ICS.Model.Comparisons;
 using BelreVo.Platform.Application.ICS.Model.Documents;
-using BelreVo.Platform.Application.ICS.Model.GUI.Timeline;
-using BelreVo.Platform.Application.ICS.Model.Indicators.GUI;
-using BelreVo.Platform.Application.ICS.Model.Labels;
 using BelreVo.Platform.Application.ICS.Model.Logging;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
-using BelreVo.Platform.Application.ICS.Model.Series;
 using log4net;
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -124,7 +116,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             if (forceRefresh)
             {
-                RaiseChartEvent(new RefreshFDSChart());
+                RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 
@@ -166,7 +158,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // Only annotations with an empty Filter raise the menu-changed event.
                 if (annotation.Filter == "")
                 {
-                    RaiseChartEvent(new AnnotationMenuChangedArgs(parentName, AnnotationMenuChangedArgs.Operation.ADD, annotationObj.AnnotID));
+                    RaiseChartEvent(new AnnotationMenuChangedArgs(parentName, AnnotationMenuChangedArgs.Operation.Add, annotationObj.AnnotID));
                 }
             }
 
@@ -213,7 +205,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                                 m_mAnnotations.Remove(parentName);
                             }
                         }
-                        RaiseChartEvent(new AnnotationMenuChangedArgs(parentName, AnnotationMenuChangedArgs.Operation.REMOVE, annotation.AnnotID));
+                        RaiseChartEvent(new AnnotationMenuChangedArgs(parentName, AnnotationMenuChangedArgs.Operation.Remove, annotation.AnnotID));
                         break;
                     }
                 }
@@ -227,7 +219,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             if (forceRefresh)
             {
-                RaiseChartEvent(new RefreshFDSChart());
+                RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 
@@ -320,7 +312,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             if (forceRefresh)
             {
-                RaiseChartEvent(new RefreshFDSChart());
+                RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 
@@ -353,7 +345,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             var chartWrapper = _state.GetChart();
-            chartWrapper.SetAttributes(string.Empty, SetFlags.style_set, this.ObjectAttributes.GetStyleAttributes());
+            chartWrapper.SetAttributes(string.Empty, SetFlags.SET_NO_FLAGS, this.ObjectAttributes.GetStyleAttributes());
             _beenStylized = true;
         }
 
@@ -364,7 +356,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             ObjectAttributes.ClearStyleAttributes();
 
             var chart = _state.GetChart();
-            chart.ObjectAction(string.Empty, ActionFlags.default_flag, FdsChartConstants.ResetAttrDefault, string.Empty);
+            chart.ObjectAction(string.Empty, ActionFlags.ACTION_NO_FLAGS, FdsChartConstants.ResetAttrDefault, string.Empty);
 
             _beenStylized = false;
             _state.ClearDefaultStylesets();
@@ -372,7 +364,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public void DoIndicatorsChange()
         {
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
         public void DoCrosshairSnapSeriesNaming()
@@ -381,7 +373,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // the attribute is left unchanged.
             foreach (var firstSeries in this.Plots.SelectMany(plot => plot.Series.Where(series => series != null)))
             {
-                this._state.GetChart().SetAttribute("", SetFlags.object_set, "CrosshairsSnapToSeries", firstSeries.Name);
+                this._state.GetChart().SetAttribute("", SetFlags.SET_NO_FLAGS, "CrosshairsSnapToSeries", firstSeries.Name);
                 return;
             }
         }
@@ -467,7 +459,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // the other paths.
             if (forceRefresh)
             {
-                RaiseChartEvent(new RefreshFDSChart());
+                RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 
@@ -485,7 +477,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 UpdateIndividualFreq(series.Name, newFreq, doGridColRemoval, false);
             }
 
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
 
@@ -603,7 +595,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (TryGetPlot(seriesNameFromClick, out plot) && GetDrawingToolsManager().IsDrawingToolActive(DrawingTools.Zoom))
             {
                 this._state.GetChart().ObjectAction(new StringBuilder("FC_").Append(seriesNameFromClick).Append("_X_AXIS").ToString(),
-                                        ActionFlags.default_flag, "DoZoomOut", "");
+                                        ActionFlags.ACTION_NO_FLAGS, "DoZoomOut", "");
                 this.HandleZoomUpdate();
             }
 
@@ -679,7 +671,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 string actualAttributeValue;
                 if (targetSeries.ObjectAttributes.TryGetAttributeValue(attributeName, out actualAttributeValue))
                 {
-                    chartWrapper.SetAttribute(tempSeriesName, SetFlags.default_set, attributeName, actualAttributeValue);
+                    chartWrapper.SetAttribute(tempSeriesName, SetFlags.SET_NO_FLAGS, attributeName, actualAttributeValue);
                 }
             }
             return true;
@@ -722,9 +714,9 @@ namespace BelreVo.Platform.Application.ICS.Model
                 }
             }
 
-            if (newAxis != AxisType.None)
+            if (newAxis != AxisType.AXIS_AUTO)
             {
-                if (newAxis == AxisType.Both)
+                if (newAxis == AxisType.AXIS_BOTH)
                 {
                     this._state.AddedUserBothAxis(plot.Name);
                     // A count of 1 means this is the plot's first user-chosen Both axis; series
@@ -741,7 +733,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         }
                     }
                 }
-                else if (series.GetAxis() == (int)AxisType.Both)
+                else if (series.GetAxis() == (int)AxisType.AXIS_BOTH)
                 {
                     this._state.RemovedUserBothAxis(plot.Name);
                     // When the last user-chosen Both axis on the plot is removed, series whose
@@ -789,28 +781,28 @@ namespace BelreVo.Platform.Application.ICS.Model
                     // if we aren't changing the series, and we are in the right plot, and this series is visible
                     if ((targetSeries.Name != seriesName) &&
                         (plot.Name == seriesPlot.Name) &&
-                        (_state.GetChart().GetAttribute<object>(targetSeries.Name, GetFlags.default_get, "Visible") != null))
+                        (_state.GetChart().GetAttribute<object>(targetSeries.Name, GetFlags.GET_NO_FLAGS, "Visible") != null))
                     {
                         // OnYAxis is either "Y" or "Y" followed by a number. The plain "Y" and the
                         // numbered Right axis are both mapped according to PrimaryYAxisPosition,
                         // so a series keeps its physical side when the primary axis is on the
                         // left.
-                        string axis = _state.GetChart().GetAttribute<string>(targetSeries.Name, GetFlags.default_get, "OnYAxis");
+                        string axis = _state.GetChart().GetAttribute<string>(targetSeries.Name, GetFlags.GET_NO_FLAGS, "OnYAxis");
                         int nAxis = 0;
                         if (axis == "Y")
                         {
                             // The visible series in the same plot are pinned to their current
                             // physical axis as user-chosen, so the axis change does not move them.
-                            nAxis = (_state.GetIcsChart().PrimaryYAxisPosition == YAxisPosition.LeftYAxis ? (int)AxisType.Right : (int)AxisType.Left);
+                            nAxis = (_state.GetIcsChart().PrimaryYAxisPosition == YAxisPosition.Left ? (int)AxisType.AXIS_RIGHT : (int)AxisType.AXIS_LEFT);
                         }
                         else
                         {
                             axis = axis.Substring(1, axis.Length - 1);
                             // If parsing fails, nAxis is left at 0.
                             Int32.TryParse(axis, out nAxis);
-                            if (nAxis == (int)AxisType.Right)
+                            if (nAxis == (int)AxisType.AXIS_RIGHT)
                             {
-                                nAxis = (_state.GetIcsChart().PrimaryYAxisPosition == YAxisPosition.LeftYAxis ? (int)AxisType.Left : (int)AxisType.Right);
+                                nAxis = (_state.GetIcsChart().PrimaryYAxisPosition == YAxisPosition.Left ? (int)AxisType.AXIS_LEFT : (int)AxisType.AXIS_RIGHT);
                             }
                         }
 
@@ -827,7 +819,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             else
             {
-                if (series.GetAxis() == (int)AxisType.Both)
+                if (series.GetAxis() == (int)AxisType.AXIS_BOTH)
                 {
                     this._state.RemovedUserBothAxis(plot.Name);
                     if (this._state.UserBothAxesPresent(plot.Name) == 0)
@@ -881,11 +873,11 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                         // Left is the default when the placement is empty or is not a number;
                         // parsed values beyond Right become Center.
-                        int nAxis = (int)BelreVo.Platform.Application.ICS.General.AxisType.Left;
+                        int nAxis = (int)BelreVo.Platform.Application.ICS.General.AxisType.AXIS_LEFT;
                         if (!String.IsNullOrEmpty(axisPlace) && Int32.TryParse(axisPlace, out nAxis))
                         {
-                            if (nAxis > (int)BelreVo.Platform.Application.ICS.General.AxisType.Right)
-                                nAxis = (int)BelreVo.Platform.Application.ICS.General.AxisType.Center;
+                            if (nAxis > (int)BelreVo.Platform.Application.ICS.General.AxisType.AXIS_RIGHT)
+                                nAxis = (int)BelreVo.Platform.Application.ICS.General.AxisType.AXIS_BOTH;
                         }
 
                         series.SetAxis(nAxis, false, false);
@@ -901,13 +893,13 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Two-point drawings on other plots are notified, because they may be pinned to the
             // series whose axis just changed.
             var drawingSeriesOnOtherPlots = GetAllSeries().OfType<TwoPointDrawingSeries>()
-                    .Where(dd => this.GetSeries(dd.Name).GetParent()?.Name != plot.Name);
-            foreach (var drawingData in drawingSeriesOnOtherPlots.Select(dd => (TwoPointTickerBasedDrawingData)dd))
+                    .Where(dd => (this.GetSeries(dd.Name).Parent as ICS_Plot)?.Name != plot.Name);
+            foreach (var drawingData in drawingSeriesOnOtherPlots.Select(dd => (TwoPointTickerBasedDrawingData)dd.DrawingData))
             {
                 ((TwoPointDrawingSeries)this.GetSeries(drawingData.Name)).OnPinnedSeriesChangedAxis();
             }
 
-            this.RaiseChartEvent(new RefreshFDSChart());
+            this.RaiseChartEvent(new RefreshALVATECChart());
         }
 
         public AlternatingBackgroundData AlternatingBackground
@@ -978,7 +970,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             if (wantRefresh)
             {
-                RaiseChartEvent(new RefreshFDSChart());
+                RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 
@@ -986,7 +978,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             bool snapMouseToSeries = this._state.Wrapper.EffectiveSetSnapMouseToSeries;
             this.ObjectAttributes.ChangeUserAttribute("SnapMouseToSeries", snapMouseToSeries.ToString());
-            this._state.GetChart().SetAttribute("", SetFlags.default_set, "SnapMouseToSeries", snapMouseToSeries.ToString());
+            this._state.GetChart().SetAttribute("", SetFlags.SET_NO_FLAGS, "SnapMouseToSeries", snapMouseToSeries.ToString());
         }
 
         public DrawingToolsManager GetDrawingToolsManager()

@@ -17,9 +17,9 @@ using BelreVo.Platform.Application.ICS.Model.Property;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
 using BelreVo.Platform.Application.ICS.Model.TechnicalParameters;
 using GalaSoft.MvvmLight.Messaging;
-using ActionFlags = BelreVo.Interop.ZendeNia.ActionFlags;
-using ChildFlags = BelreVo.Interop.ZendeNia.ChildFlags;
-using SetFlags = BelreVo.Interop.ZendeNia.SetFlags;
+using ActionFlags = BelreVo.Interop.WelleDorUnicode.ActionFlags;
+using ChildFlags = BelreVo.Interop.WelleDorUnicode.ChildFlags;
+using SetFlags = BelreVo.Interop.WelleDorUnicode.SetFlags;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -232,7 +232,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                             }
                         }
 
-                        if (StatsDisplayMode == StatsDisplayType.FdsStyle)
+                        if (StatsDisplayMode == StatsDisplayType.FirstSeries)
                         {
                             var localFdsStatsAttribute = new List<ChartAttribute>();
                             newSeries.SetFdsStats(ref localFdsStatsAttribute);
@@ -351,8 +351,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                     series.AddMyselfToChart();
                     // The plot's user attributes are pushed again for each series so the native
                     // chart matches the model once the child is attached.
-                    _state.GetChart().SetAttributes(actualPlotName, SetFlags.SplitRawString | SetFlags.SetBuildand, plotForSeriesGroup.ObjectAttributes.GetUserAttributes());
-                    _state.GetChart().SetChild(actualPlotName, series.Name, ChildFlags.SideEffect);
+                    _state.GetChart().SetAttributes(actualPlotName, SetFlags.SET_NO_FLAGS | SetFlags.SET_BATCH_FLAG, plotForSeriesGroup.ObjectAttributes.GetUserAttributes());
+                    _state.GetChart().SetChild(actualPlotName, series.Name, ChildFlags.CHILD_NO_FLAGS);
                     AddCompToSeries(series, IDManager.NonPrimaryGraphedIdentifiers.ToList());
                 }
 
@@ -450,7 +450,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// before it asks for its color index, and its non-null, not-yet-known data items are
         /// registered.
         /// </summary>
-        internal virtual ICS_Series RequestAddSLSeriesHelper(String plotName, String FqlCode, FrequencySetting freq, String label, bool needsTicker, bool supportsFiscal, CurrencyInfo currency, IXAxis xAxis, EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.Auto)
+        internal virtual ICS_Series RequestAddSLSeriesHelper(String plotName, String FqlCode, FrequencySetting freq, String label, bool needsTicker, bool supportsFiscal, CurrencyInfo currency, IXAxis xAxis, EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.None)
         {
             ICS_Plot plotWithSeries;
             if (!TryGetPlot(plotName, out plotWithSeries))
@@ -523,13 +523,13 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             switch(ChartTypeBehavior.SizePlotsType)
             {
-                case SizePlotType.AllPlotSizeEqually:
+                case SizePlotType.EquallySizePlots:
                     Sizer.SizeAllPlotsEqually();
                     break;
-                case SizePlotType.FirstPlotUpTo65:
+                case SizePlotType.TopSizePlot65:
                     Sizer.TopSizePlot65();
                     break;
-                case SizePlotType.PlotCountDependentSize:
+                case SizePlotType.Default:
                 default:
                     Sizer.SizePlotsBasedOnPlotCount();
                     break;
@@ -544,7 +544,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var Sizer = new PlotCollectionSizer(Plots, _isZoomPlotSelector, _state.GetChart());
 
             Sizer.SizeAllPlotsEqually();
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
         }
 
         #region ID Accessors 
@@ -741,7 +741,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 ob.ProcessAttributePropsUpdate(fqlRequests, false);
             }
 
-            RaiseChartEvent(new RefreshFDSChart());
+            RaiseChartEvent(new RefreshALVATECChart());
         }
         
         /// <summary>
@@ -847,7 +847,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             prop.ProcessUpdate(this, fql);
 
-            return _state.GetChart().ObjectAction<string>("", ActionFlags.None, "ResolveString", prop.CurrentValue);
+            return _state.GetChart().ObjectAction<string>("", ActionFlags.ACTION_NO_FLAGS, "ResolveString", prop.CurrentValue);
         }
 
         #region Event Methods
@@ -919,7 +919,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // original keys are kept so the interactions can be restored afterwards.
             TurnOffSeriesInteractions(ref origKeys);
 
-            _state.GetChart().ObjectAction("", ActionFlags.None, "InsertXMLTemplate", GetTemplate(true, ChartingFeatureCollection.Empty));
+            _state.GetChart().ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "InsertXMLTemplate", GetTemplate(true, ChartingFeatureCollection.Empty));
             _state.GetChart().CopyToClipboard(ChartClipboardFormat.ActiveChart);
 
             TurnOnSeriesInteractions(origKeys);

@@ -2,9 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Data;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
@@ -34,26 +33,26 @@ namespace BelreVo.Platform.Application.ICS.Model
 				{
 					break;
 				}
-				case StatsDisplayType.ALVATECStats:
+				case StatsDisplayType.FirstSeries:
 				{
 					foreach (var plot in Plots)
 					{
-						plot.RemoveAlvatecStats(LabelPos, ref attributes);
+						plot.RemoveFdsStats(LabelPos, ref attributes);
 					}
 
 					break;
 				}
-				case StatsDisplayType.Legend:
+				case StatsDisplayType.AllSeries:
 				{
 					// The per-series removal runs only when no chart-level stats legend was
 					// removed.
-					if (!RemoveChartAlvatecStatsLegend(ref attributes))
+					if (!RemoveChartFdsStatsLegend(ref attributes))
 					{
 						foreach (var plot in Plots)
 						{
 							foreach (var series in plot.Series)
 							{
-								series.RemoveAlvatecStats(ref attributes);
+								series.RemoveFdsStats(ref attributes);
 							}
 						}
 					}
@@ -72,26 +71,26 @@ namespace BelreVo.Platform.Application.ICS.Model
 				{
 					break;
 				}
-				case StatsDisplayType.ALVATECStats:
+				case StatsDisplayType.FirstSeries:
 				{
 					foreach (var plot in Plots)
 					{
-						plot.SetAlvatecStats(LabelPos, ref attributes);
+						plot.SetFdsStats(LabelPos, ref attributes);
 					}
 
 					break;
 				}
-				case StatsDisplayType.Legend:
+				case StatsDisplayType.AllSeries:
 				{
 					// Per-series stats are set only when the chart-level stats legend could not be
 					// set.
-					if (!SetChartAlvatecStatsLegend(ref attributes))
+					if (!SetChartFdsStatsLegend(ref attributes))
 					{
 						foreach (var plot in Plots)
 						{
 							foreach (var series in plot.Series)
 							{
-								series.SetAlvatecStats(ref attributes);
+								series.SetFdsStats(ref attributes);
 							}
 						}
 					}
@@ -114,7 +113,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		{
 			// Position only matters for the ALVATECStats mode. Other modes ignore label position
 			// changes.
-			if (this.StatsDisplayMode != StatsDisplayType.ALVATECStats)
+			if (this.StatsDisplayMode != StatsDisplayType.FirstSeries)
 			{
 				return;
 			}
@@ -129,8 +128,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 			{
 				// Remove at the old position before setting at the new one, so the stats are
 				// placed at the new location only.
-				plot.RemoveAlvatecStats(oldPos, ref attributes);
-				plot.SetAlvatecStats(newPos, ref attributes);
+				plot.RemoveFdsStats(oldPos, ref attributes);
+				plot.SetFdsStats(newPos, ref attributes);
 			}
 
 			this._state.GetChart().SetBatchAttributes(attributes);
@@ -171,14 +170,14 @@ namespace BelreVo.Platform.Application.ICS.Model
 					var compSeriesNumber = compSeries.GetNextSeriesNumber(plot.Name);
 					compSeries.SetSeriesAutoColorIndex(compSeriesNumber);
 					plot.AddChild(compSeries);
-					_state.GetChart().SetChild(plot.Name, compSeries.Name, ChildFlags.SetChildNoRender);
+					_state.GetChart().SetChild(plot.Name, compSeries.Name, ChildFlags.CHILD_NO_FLAGS);
 					_state.GetChart().SetAttributes(
 						compSeries.Name,
-						SetFlags.SetNoRender | SetFlags.SetAllowOverride,
+						SetFlags.SET_BATCH_FLAG | SetFlags.SET_NO_FLAGS,
 						compSeries.ObjectAttributes.GetBuildAttributes());
 					_state.GetChart().SetAttributes(
 						compSeries.Name,
-						SetFlags.SetNoRender | SetFlags.SetAllowOverride,
+						SetFlags.SET_BATCH_FLAG | SetFlags.SET_NO_FLAGS,
 						compSeries.ObjectAttributes.GetUserAttributes());
 
 					// Only add comp data that is not null and not already present
@@ -199,7 +198,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 				}
 			}
 
-			if (plot.EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexOnComp)
+			if (plot.EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexComps)
 			{
 				// If adding comparisons in Index On Comp mode the primary series will be updated in the update fql request (BottomUp or FetchFql)
 				// it would be wasteful to redraw the entire chart in index mode only for the ticker to change to some number just before data is received
@@ -335,7 +334,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			}
 
 			// This runs even when no comps were removed, whenever the plot is in IndexOnComp mode.
-			if (plot.EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexOnComp)
+			if (plot.EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexComps)
 			{
 				// If removing comparisons in Index On Comp mode the primary series will be updated in the update fql request (BottomUp or FetchFql)
 				// it would be wasteful to redraw the entire chart in index mode only for the ticker to change  just before data is received
@@ -399,7 +398,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			// Snapshot the comps before deleting objects from the chart.
 			foreach (ICS_CompSeries comp in this.SeriesObjects.SelectMany(s => s.GetComps()).ToList())
 			{
-				this._state.GetChart().DeleteObject(comp.Name, DeleteFlags.Child);
+				this._state.GetChart().DeleteObject(comp.Name, DeleteFlags.DELETE_WITH_CHILD_FLAG);
 				comp.RemoveCompDrawingToolsFromChart();
 			}
 		}
@@ -546,7 +545,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		/// </summary>
 		/// <param name="property"> The property for which to enumerate references objects. </param>
 		/// <param name="countChildren"> Whether children should also be counted. </param>
-		internal List<ICS_Object> GetPropertyReferencedObjects(AlvatecChartProperty property, bool countChildren)
+		internal List<ICS_Object> GetPropertyReferencedObjects(FdsChartProperty property, bool countChildren)
 		{
 			var objectReferenceList = new List<ICS_Object>();
 
@@ -664,7 +663,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			{
 				var seriesName = alvatecChartSeries.Name;
 				ICS_Series series = this.GetSeries(seriesName);
-				if (series?.IsManagingAlvatecChartDataInUI == true && this.IsAlvatecChartSeriesMissingPrimaryChildren(alvatecChartSeries))
+				if (series?.IsManagingFdsChartDataInUI == true && this.IsAlvatecChartSeriesMissingPrimaryChildren(alvatecChartSeries))
 				{
 					this.Update();
 					return true;
@@ -687,7 +686,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 				var seriesName = alvatecChartSeries.Name;
 				ICS_Series series = this.GetSeries(seriesName);
 
-				if (series?.IsManagingAlvatecChartDataInUI == true && this.IsAlvatecChartSeriesMissingPrimaryChildren(alvatecChartSeries))
+				if (series?.IsManagingFdsChartDataInUI == true && this.IsAlvatecChartSeriesMissingPrimaryChildren(alvatecChartSeries))
 				{
 					IcsDrawStyle drawStyle = series.ActiveDrawStyle;
 
@@ -706,7 +705,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
 					// The primary series gets the draw style children plus its unknown objects.
 					// Series sharing its data get only the draw style children.
-					this.CorrectAlvatecChartSeriesChildren(alvatecChartSeries, drawStyleChildrenInOrder.Union(series.UnknownAlvatecChartObjects).ToList());
+					this.CorrectAlvatecChartSeriesChildren(alvatecChartSeries, drawStyleChildrenInOrder.Union(series.UnknownFdsChartObjects).ToList());
 
 					foreach (var otherSeriesParent in series.GetChildSeriesNamesSharingData())
 					{
@@ -762,8 +761,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 			// null past the end. An empty id also counts as missing.
 			return
 				// missing x or y
-				string.IsNullOrEmpty(childIds.ElementAtOrDefault(AlvatecChartConstants.IndexOfSeriesXDimension)) ||
-				string.IsNullOrEmpty(childIds.ElementAtOrDefault(AlvatecChartConstants.IndexOfSeriesYDimension));
+				string.IsNullOrEmpty(childIds.ElementAtOrDefault(FdsChartConstants.IndexOfSeriesXDimension)) ||
+				string.IsNullOrEmpty(childIds.ElementAtOrDefault(FdsChartConstants.IndexOfSeriesYDimension));
 		}
 
 		private void CorrectAlvatecChartSeriesChildren(Series alvatecChartSeries, IList<string> expectedSeriesChildren)

@@ -104,7 +104,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // The top panel counts as open only when the user wants it, it can be opened, and the
             // chart type has a top panel plugin.
-            return (DoesUserWantTopPanelOpen && CanOpenTopPanel && ChartTypeBehavior.TopPanelPlugin != TopPanelPluginType.None);
+            return (DoesUserWantTopPanelOpen && CanOpenTopPanel && ChartTypeBehavior.TopPanelPlugin != BelreVo.Platform.Application.ICS.General.TopPanelPlugins.None);
         }
 
         #endregion

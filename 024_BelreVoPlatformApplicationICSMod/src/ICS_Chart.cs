@@ -198,22 +198,6 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         #region FIELD SIZE
 
-        /// <summary>
-        /// Enum to define which icsData[] of object DataFetch.cs takes each data request    
-        /// </summary>
-        internal enum IcsDataList
-        {
-            Xvalues = 0,
-            y1Values = 1,
-            y2Values = 2,
-            averageValues = 3,
-            standdevplusvalues = 4,
-            standdevminusvalues = 5,
-            varianceplusvalues = 6,
-            varianaceminusvalues = 7,
-            yieldPriceValues = 8,
-            yieldPriceCouponValues = 9
-        }
 
         #endregion
 
@@ -323,8 +307,6 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
         }
 
-        // Chart type behavior
-        internal ChartBehavior ChartTypeBehavior { get; set; }
 
         public virtual string AlignmentAxisDescription()
         {
@@ -360,7 +342,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             // The zoom plot is created without taking over identifiers from other plots.
-            ICS_Plot zoomPlot = AddNewPlot("Zoom Plot", transferIdentifiers: false);
+            ICS_Plot zoomPlot = AddNewPlot("Zoom Plot", forceRefresh: false);
             
             return zoomPlot;
         }
@@ -762,7 +744,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // Daily frequency supports only the local calendar. Switching to Daily always forces
             // Calendar to "LOCAL".
-            if (args.NewValue.Type == FrequencyType.Daily)
+            if (args.NewValue.Type == FrequencyType.Historical)
             {
                 //The Daily frequency only supports the Local Calendar. When user switch to Daily from an older frequency, we need to switch to the Local Calendar
                 Calendar = "LOCAL";

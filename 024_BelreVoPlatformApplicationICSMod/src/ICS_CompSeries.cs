@@ -8,7 +8,6 @@ using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.IEnumerableExtensions;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.General.FetcherCache.CurrencyConversion;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
 using BelreVo.Platform.Application.ICS.General.TradingRecord;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
@@ -16,10 +15,11 @@ using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
-using BelreVo.Platform.Application.ICS.Model.DrawingObjects;
 using BelreVo.Platform.Application.ICS.Model.TechnicalParameters;
 using BelreVo.Platform.Application.ICS.Utilities;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
+using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
+using YAxisPosition = BelreVo.Platform.Application.ICS.Model.Axis.YAxisPosition;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -56,7 +56,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         #region Constructors
 
         public ICS_CompSeries(ICS_State state, DataGroup dataGroup, string ticker, SeriesInfo seriesInfo, string name,
-        FrequencySetting freq, ICS_Series primarySeries, bool createData, CompInfo compInfo, IcsDrawStyle drawStyle, EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.LABELS_ON)
+        FrequencySetting freq, ICS_Series primarySeries, bool createData, CompInfo compInfo, IcsDrawStyle drawStyle, EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.LatestValue)
             : base(state, dataGroup, seriesInfo, name, null, string.Empty, endOfLineLabels, drawStyle)
         {
             ValidatePrimarySeries(primarySeries);
@@ -69,7 +69,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             Ticker = ticker;
             DescriptionFormatString = primarySeries.DescriptionFormatString;
-            LabelFormatString = GetCheckedAndFormattedLabel(primarySeries.LabelFormatString, m_seriesInfo.Behavior, PrimarySeries, _state.GetIcsChart().StatsDisplayMode == StatsDisplayType.STATS_DISPLAY_PER_SECURITY);
+            LabelFormatString = GetCheckedAndFormattedLabel(primarySeries.LabelFormatString, m_seriesInfo.Behavior, PrimarySeries, _state.GetIcsChart().StatsDisplayMode == StatsDisplayType.AllSeries);
             ObjectAttributes = new CompSeriesAttributesManager(state, this);
 
             _isSynchronizedWithPrimary = CreateProperty<bool>(IsSynchronizedWithPrimaryPropertyName, CompInfo.HasDefaultSettings);
@@ -178,13 +178,13 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             if (original is DataItemDefinition)
             {
-                return (original as DataItemDefinition).With(fql: fql);
+                return (original as DataItemDefinition).With(fqlDataItem: fql);
             }
             else if (original is CalculationDataItemDefinition)
             {
                 var originalCalc = (original as CalculationDataItemDefinition);
                 var originalHist = originalCalc.Historical;
-                return originalCalc.With(historical: new CalculationHistoricalDefinition(originalHist.TransformedDefinition.With(fql: fql), originalHist.NonTransformedDefinitions));
+                return originalCalc.With(historical: new CalculationHistoricalDefinition(originalHist.TransformedDefinition.With(fqlDataItem: fql), originalHist.NonTransformedDefinitions));
             }
             else if (original is YieldCurveSpreadDataItemDefinition)
             {
@@ -286,18 +286,18 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             switch (dataMode)
             {
-                case DataMode.DATA_MODE_RELATIVE:
+                case DataMode.REL_MODE:
                     RelativeFromParent(string.Empty);
                     SetAxisBasedOnSyncState();
                     break;
-                case DataMode.DATA_MODE_INDEX:
+                case DataMode.IND_MODE:
                     IndexFromParent(string.Empty);
                     SetAxisBasedOnSyncState();
                     break;
-                case DataMode.DATA_MODE_ABSOLUTE:
+                case DataMode.ABS_MODE:
                     AbsoluteFromParent();
                     break;
-                case DataMode.DATA_MODE_HIDE:
+                case DataMode.HID_MODE:
                     HideFromParent();
                     break;
                 default:
@@ -320,7 +320,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 // Calls base.SetAxis rather than this class's override, so restoring the saved
                 // axis does not call OverrideCompInfo and rewrite CompInfo.
-                ChangeAxisSelectionType(CompInfo.AxisType != FdsChartAxisType.FDSAxisAuto);
+                ChangeAxisSelectionType(CompInfo.AxisType != AxisType.AXIS_AUTO);
                 base.SetAxis((int)CompInfo.AxisType);
             }
         }
@@ -439,7 +439,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             Contract.Requires(!string.IsNullOrEmpty(idName));
 
             m_sIDName = idName;
-            LabelFormatString = GetCheckedAndFormattedLabel(LabelFormatString, m_seriesInfo.Behavior, PrimarySeries, _state.GetIcsChart().StatsDisplayMode == StatsDisplayType.STATS_DISPLAY_PER_SECURITY);
+            LabelFormatString = GetCheckedAndFormattedLabel(LabelFormatString, m_seriesInfo.Behavior, PrimarySeries, _state.GetIcsChart().StatsDisplayMode == StatsDisplayType.AllSeries);
             foreach (var data in DataGroup.DataSet)
             {
                 if (data != null)
@@ -447,7 +447,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     var newLabel = data.Descriptor.Definition.DataItemId;
                     data.Y.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Label, newLabel);
                     data.Y.Label = newLabel;
-                    _state.GetChart().SetAttributes(data.Y.Name, SetFlags.SET_BUILD | SetFlags.SET_USER, data.Y.ObjectAttributes.GetUserAttributes());
+                    _state.GetChart().SetAttributes(data.Y.Name, SetFlags.SET_BATCH_FLAG | SetFlags.SET_APP_FLAGS, data.Y.ObjectAttributes.GetUserAttributes());
                 }
             }
 
@@ -678,7 +678,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         #endregion
 
-        public override bool SupportsVariablePeriodFrequency()
+        public bool SupportsVariablePeriodFrequency()
         {
             return false;
         }
@@ -699,8 +699,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             ResyncToParentHelper();
 
-            _state.GetChart().SetAttributes(Name, SetFlags.SET_BUILD | SetFlags.SET_USER, ObjectAttributes.GetBuildAttributes());
-            _state.GetChart().SetAttributes(Name, SetFlags.SET_BUILD | SetFlags.SET_USER, ObjectAttributes.GetUserAttributes());
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_BATCH_FLAG | SetFlags.SET_APP_FLAGS, ObjectAttributes.GetBuildAttributes());
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_BATCH_FLAG | SetFlags.SET_APP_FLAGS, ObjectAttributes.GetUserAttributes());
         }
 
         /// <summary>
@@ -754,7 +754,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 SetCurrencyFromParent(PrimarySeries.CurrencyResolver.GetCurrencyInfo());
             }
-            LabelFormatString = GetCheckedAndFormattedLabel(PrimarySeries.LabelFormatString, m_seriesInfo.Behavior, PrimarySeries, _state.GetIcsChart().StatsDisplayMode == StatsDisplayType.STATS_DISPLAY_PER_SECURITY);
+            LabelFormatString = GetCheckedAndFormattedLabel(PrimarySeries.LabelFormatString, m_seriesInfo.Behavior, PrimarySeries, _state.GetIcsChart().StatsDisplayMode == StatsDisplayType.AllSeries);
         }
 
         private void InitAlwaysSyncedProperties()
@@ -971,7 +971,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 CompInfo.AnnotationInfoList.Clear();
                 foreach (var annot in annotations)
                 {
-                    _state.GetIcsChart().AddAnnotationToChart(annot, Name, colorOverride: true);
+                    _state.GetIcsChart().AddAnnotationToChart(annot, Name, addToMap: true);
                 }
             }
         }
@@ -1093,15 +1093,15 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             else
             {
-                if (_state.GetIcsChart().PrimaryYAxisPosition == Primary_Y_Axis_Position.PRIMARY_Y_AXIS_POSITION_RIGHT)
+                if (_state.GetIcsChart().PrimaryYAxisPosition == YAxisPosition.Right)
                 {
-                    if ((int)DLLEnums.FdsChartAxisId.FDSAxisLeft == axis)
+                    if ((int)AxisType.AXIS_LEFT == axis)
                     {
-                        axis = (int)DLLEnums.FdsChartAxisId.FDSAxisRight;
+                        axis = (int)AxisType.AXIS_RIGHT;
                     }
                     else
                     {
-                        axis = (int)DLLEnums.FdsChartAxisId.FDSAxisLeft;
+                        axis = (int)AxisType.AXIS_LEFT;
                     }
                 }
                 SetAutoAxis(axis);
@@ -1136,7 +1136,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (!State.GetIcsChart().ChartTypeBehavior.SupportsMultiDimensionalComps
                && DrawStyleCategoryHelper.GetDrawStyleCategoryFromFdsChartDrawStyle(drawStyle.FdsChartDrawStyle).YDimensions > 1)
             {
-                newDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FDS_LINE);
+                newDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_LINE);
             }
 
             return newDrawStyle;

@@ -16,7 +16,6 @@ using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 using BelreVo.Platform.Application.ICS.Model.FormulaMetadata;
-using BelreVo.Platform.Application.ICS.Model.MyContracts;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
 using BelreVo.Platform.Application.ICS.Model.Property;
 using BelreVo.Platform.Application.ICS.Model.SeriesMathandTransforms;
@@ -31,7 +30,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// Produces names such as "X:ID(name)" and "Y:ID(name)" from the data item id and series
         /// name. AreXYReversed depends on this prefix.
         /// </summary>
-        public static AlvatecChartDataNameInfo GenerateAlvatecChartDataNames(string seriesName, IDataItemDefinition definition)
+        public static FdsChartDataNameInfo GenerateAlvatecChartDataNames(string seriesName, IDataItemDefinition definition)
         {
             Contract.Requires(!string.IsNullOrEmpty(seriesName));
             Contract.Requires(definition != null);
@@ -41,13 +40,13 @@ namespace BelreVo.Platform.Application.ICS.Model
             string beforeX = string.Format("X:{0}", identifier);
             string beforeY = string.Format("Y:{0}", identifier);
 
-            var alvatecChartDataNames = new AlvatecChartDataNameInfo(beforeX, beforeY);
+            var alvatecChartDataNames = new FdsChartDataNameInfo(beforeX, beforeY);
             return alvatecChartDataNames;
         }
 
         private readonly WeakAwareEvent<DataPointsChangedEventArgs> _dataPointsChanged = new WeakAwareEvent<DataPointsChangedEventArgs>();
 
-        private readonly AlvatecChartDataNameInfo _alvatecChartObjectNames;
+        private readonly FdsChartDataNameInfo _alvatecChartObjectNames;
         protected bool _showInGrid = true;
         private ICS_Series _seriesParent;
         private IDataSourceManager _dataSourceManager;
@@ -146,7 +145,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             string iValue;
 
             if ((string.IsNullOrEmpty(label))
-                 && (attributeDictionary.TryGetValue(AlvatecChartConstants.Label, out iValue)))
+                 && (attributeDictionary.TryGetValue(FdsChartConstants.Label, out iValue)))
             {
                 return iValue;
             }
@@ -194,7 +193,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public ICS_Data(ICS_State state,
             DataSourceDescriptor descriptor,
-            AlvatecChartDataNameInfo alvatecChartObjectNames,
+            FdsChartDataNameInfo alvatecChartObjectNames,
             FqlDataItemDefinitions originalFql,
             bool isTransformable, IXAxis xAxis = null, string relativeBaseFql = "")
             : base(state)
@@ -223,8 +222,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // The label is written back as a user attribute, so it exists even when it came from
             // the label text rather than from the attributes.
-            X.ObjectAttributes.ChangeUserAttribute(AlvatecChartConstants.Label, X.Label);
-            Y.ObjectAttributes.ChangeUserAttribute(AlvatecChartConstants.Label, Y.Label);
+            X.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Label, X.Label);
+            Y.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Label, Y.Label);
 
             IDataSourceManagerFactory factory = _state.GetDataSourceManagerFactory();
             DataSourceManager = factory.CreateDataSourceManager(this, definitionFromDescriptor);
@@ -241,7 +240,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// value, and the frequency is copied after construction.
         /// </summary>
         public ICS_Data With(ICS_State state = null, DataSourceDescriptor descriptor = null,
-            AlvatecChartDataNameInfo alvatecChartObjectNames = null, FqlDataItemDefinitions originalFql = null,
+            FdsChartDataNameInfo alvatecChartObjectNames = null, FqlDataItemDefinitions originalFql = null,
             bool? isTransformable = null, IXAxis xAxis = null)
         {
             // The new object builds its own data source manager in the constructor, so no manager
@@ -378,7 +377,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             _seriesTransformations = transformations;
 
             // It's important that this override the previous DelegateFormula
-            _transformedFqlCode = _transformedFqlCode.With(y: _transformedFqlCode.Y.With(formulaCode: string.Empty));
+            _transformedFqlCode = _transformedFqlCode.With(y: _transformedFqlCode.Y.With(fqlcode: string.Empty));
 
             FormulaMetadataCacheManager.QueueFetchJob(new FormulaDescriptor(transformations, GetAbsDefinition().FqlDataItem.Y.FqlCode), false);
             DataSourceManager.SetSeriesTransformations(transformations);
@@ -724,7 +723,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 seriesScopedVariables, icsChart.GetDataMapping(true), icsChart.FillEmptyBins, colorParameters);
         }
 
-        private void RequestLabelUpdates(AlvatecChartInfo chartInfo, DataRequestGroup fqlRequests, DataSourceParameter para)
+        private void RequestLabelUpdates(FdsChartInfo chartInfo, DataRequestGroup fqlRequests, DataSourceParameter para)
         {
             X.Label = ChartBasicObjects.Data.Utilities.ResolveFqlFAndSubstituteVaribles(para.Variables, chartInfo.XLabel.Label);
             Y.Label = ChartBasicObjects.Data.Utilities.ResolveFqlFAndSubstituteVaribles(para.Variables, chartInfo.YLabel.Label);
@@ -752,7 +751,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 if (fqlRequests.TryGetResult(GenerateFqlLabelRequest(Descriptor.ChartInfo.XLabel), out xResult))
                 {
                     string result = xResult.FirstOrDefault() as string ?? String.Empty;
-                    X.ObjectAttributes.ChangeUserAttribute(AlvatecChartConstants.Label, result);
+                    X.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Label, result);
                     X.Label = result;
                 }
             }
@@ -762,7 +761,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 if (fqlRequests.TryGetResult(GenerateFqlLabelRequest(Descriptor.ChartInfo.YLabel), out yResult))
                 {
                     string result = yResult.FirstOrDefault() as string ?? String.Empty;
-                    Y.ObjectAttributes.ChangeUserAttribute(AlvatecChartConstants.Label, result);
+                    Y.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Label, result);
                     Y.Label = result;
                 }
             }
@@ -875,8 +874,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 
 
         #region ALVATECChart Api Wrapper functions
-        public BelreVo.Interop.ALVATECChartUnicode.AddFlags XFlags { get { return _dataBucket.DataTypes.X.GetAttribute<AlvatecChartAddFlagAttribute>().Flag; } }
-        public BelreVo.Interop.ALVATECChartUnicode.AddFlags YFlags { get { return _dataBucket.DataTypes.Y.GetAttribute<AlvatecChartAddFlagAttribute>().Flag; } }
+        public BelreVo.Interop.WelleDorUnicode.AddFlags XFlags { get { return _dataBucket.DataTypes.X.GetAttribute<FdsChartAddFlagAttribute>().Flag; } }
+        public BelreVo.Interop.WelleDorUnicode.AddFlags YFlags { get { return _dataBucket.DataTypes.Y.GetAttribute<FdsChartAddFlagAttribute>().Flag; } }
 
         #endregion
 
@@ -982,7 +981,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // When the chart utility has no mapping for the resolved id, this falls back to
             // Frequency.ResolvedId. Note that it uses the property's id, not the id resolved
             // above, so an Automatic setting falls back to the Automatic id.
-            string ret = AlvatecChartUtilities.GetAlvatecChartFrequency(freq.ResolvedId);
+            string ret = FdsChartUtilities.GetFdsChartFrequency(freq.ResolvedId);
             if (!string.IsNullOrEmpty(ret))
             {
                 return ret;
@@ -1228,7 +1227,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             return removedAttributes;
         }
 
-        internal List<ICS_Object> GetPropertyReferencedObjects(AlvatecChartProperty property)
+        internal List<ICS_Object> GetPropertyReferencedObjects(FdsChartProperty property)
         {
             var obj = new List<ICS_Object>();
             if (Y.ObjectAttributes.IsPropertyReferenced(property) || X.ObjectAttributes.IsPropertyReferenced(property))
@@ -1293,8 +1292,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             Frequency = newFreq;
             // Both dimensions receive the same resolved value. The resolution runs once per
             // dimension.
-            Y.ObjectAttributes.ChangeUserAttribute(AlvatecChartConstants.Frequency, ResolveFrequencyForAlvatecChart());
-            X.ObjectAttributes.ChangeUserAttribute(AlvatecChartConstants.Frequency, ResolveFrequencyForAlvatecChart());
+            Y.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Frequency, ResolveFrequencyForAlvatecChart());
+            X.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Frequency, ResolveFrequencyForAlvatecChart());
         }
 
         public void Dispose()

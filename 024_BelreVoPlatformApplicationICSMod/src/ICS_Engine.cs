@@ -11,26 +11,21 @@ using BelreVo.Platform.Application.ICS.Core.Logging;
 
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
-using BelreVo.Platform.Application.ICS.General.Globals;
+using static BelreVo.Platform.Application.ICS.General.Globals;
 using BelreVo.Platform.Application.ICS.General.IcsPluginFramework;
-using BelreVo.Platform.Application.ICS.General.IcsPluginFramework.LanguageConstructs;
 using BelreVo.Platform.Application.ICS.General.Utilities;
 
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 
 using BelreVo.Platform.Application.ICS.IO;
 
-using BelreVo.Platform.Application.ICS.Model.ChartEvents;
-using BelreVo.Platform.Application.ICS.Model.CurrencyDatasource.DataSource;
 using BelreVo.Platform.Application.ICS.Model.DocumentsManager;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
 
 using BelreVo.Platform.Application.ICS.Model.HorizontalZoom;
-using BelreVo.Platform.Application.ICS.Model.Instance;
 using BelreVo.Platform.Application.ICS.Model.Logging;
 
-using BelreVo.Platform.Application.ICS.Model.Properties.Categories;
 
 using BelreVo.Platform.Application.ICS.Model.Property;
 
@@ -41,6 +36,7 @@ using BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers;
 using ApplicationOptionsInfo = BelreVo.Platform.Application.ICS.General.ApplicationOptionsInfo;
 using BritishCurrencyUnit = BelreVo.Platform.ApplicationInterface.BritishCurrencyUnit;
 using UserFdsChartPropertyCategory = BelreVo.Platform.Application.ICS.Model.Property.UserFdsChartPropertyCategory;
+using LoggingConstants = BelreVo.Platform.Application.ICS.Model.Logging.LoggingConstants;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -213,7 +209,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
       // A blank price chart is created at construction, so every later member can call
       // GetIcsChart() without a null check. This holds only while construction succeeds.
-      CreateChartObject(DocumentInfo.Empty, ChartType.PriceChart);
+      CreateChartObject(DocumentInfo.Empty, ChartType.PRICE);
 
       m_pState.SetStyleset(new ICS_Styleset(m_pState, "CHANGEME APP NAME"));
       // These setters forward to the current chart, so they must run after CreateChartObject has
@@ -306,7 +302,7 @@ namespace BelreVo.Platform.Application.ICS.Model
       var chartTypeConversion = (ChartType) m_pState.GetIcsChart().GetChartType();
       if (chartTypeConversion.IsPriceChartBacked())
       {
-        chartTypeConversion = ChartType.PriceChart;
+        chartTypeConversion = ChartType.PRICE;
       }
       m_ChartStateMap[chartTypeConversion] = state;
     }
@@ -315,7 +311,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     {
       if (chartType.IsPriceChartBacked())
       {
-        chartType = ChartType.PriceChart;
+        chartType = ChartType.PRICE;
       }
       IChartStateSnapshot state;
       // This returns null when no snapshot has been stored yet for the type, for example on the
@@ -332,7 +328,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     private void CreateChartObject(DocumentInfo docInfo, ChartType type)
     {
       bool chartTypeChanged = true;
-      var oldType = ChartType.Unknown;
+      var oldType = ChartType.UNKNOWN;
 
       if (m_pState.GetIcsChart() != null)
       {
@@ -341,7 +337,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         // does not count as a type change.
         if (type.IsPriceChartBacked())
         {
-          type = ChartType.PriceChart;
+          type = ChartType.PRICE;
         }
         if (type == oldType)
         {
@@ -352,7 +348,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         if (!m_bInitialGuiConstructed)
         {
           m_bInitialGuiConstructed = true;
-          oldType = ChartType.Unknown;
+          oldType = ChartType.UNKNOWN;
 
           chartTypeChanged = true;
         }
@@ -364,7 +360,7 @@ namespace BelreVo.Platform.Application.ICS.Model
       }
 
       //Price Types, Custom Info Type
-      if (type.IsPriceChartBacked() || type== ChartType.CustomInfo || type == ChartType.NavChart)
+      if (type.IsPriceChartBacked() || type== ChartType.SPREAD || type == ChartType.YIELD_CURVE)
       {
         m_pState.SetIcsChart(ICS_Factories.CreateChartObject(m_pState, docInfo, type, m_PluginDispatcher));
         _CurrentChart.Value = m_pState.GetIcsChart();
@@ -373,7 +369,7 @@ namespace BelreVo.Platform.Application.ICS.Model
       {
         // On this fallback path _CurrentChart is not reassigned, so CurrentChart can still refer
         // to the previous chart object.
-        m_pState.SetIcsChart(ICS_Factories.CreateChartObject(m_pState, docInfo, ChartType.PriceChart, m_PluginDispatcher));
+        m_pState.SetIcsChart(ICS_Factories.CreateChartObject(m_pState, docInfo, ChartType.PRICE, m_PluginDispatcher));
         var warningMessage = string.Format("Attempted to create a chart of invalid type: '{0}' Creating a price chart instead", type);
         AtlasLogger.Warn(warningMessage);
       }
@@ -492,7 +488,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         GetDrawingToolsInterface().AddDrawingTools(drawingTools, features);
         m_pState.GetStyleset().DoCrosshairStyling();
       }
-      m_pState.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+      m_pState.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
     }
 
     /// <summary>
@@ -531,17 +527,17 @@ namespace BelreVo.Platform.Application.ICS.Model
     {
       // The zoom mode is switched only when some zoom is already active, so a chart with no zoom
       // stays that way.
-      if (CurrentChart.ZoomPlotEnabled || GetDrawingToolsInterface().IsDrawingToolActive(DrawingTools.ZOOM_DRAGZOOM))
+      if (CurrentChart.ZoomPlotEnabled || GetDrawingToolsInterface().IsDrawingToolActive(DrawingTools.Zoom))
       {
         if (m_pState.Wrapper.ZoomType == ZoomType.ZoomPlot)
         {
-          GetDrawingToolsInterface().DeactivateDrawingTool(DrawingTools.ZOOM_DRAGZOOM);
+          GetDrawingToolsInterface().DeactivateDrawingTool(DrawingTools.Zoom);
           CurrentChart.EnableZoomPlot();
         }
         else
         {
           CurrentChart.DisableZoomPlot();
-          GetDrawingToolsInterface().ActivateDrawingTool(DrawingTools.ZOOM_DRAGZOOM);
+          GetDrawingToolsInterface().ActivateDrawingTool(DrawingTools.Zoom);
         }
       }
     }
@@ -731,7 +727,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     {
       Contract.Requires(chartDocument != null);
       // No log entry is written for an Unknown document type or an empty behavior key.
-      if (chartDocument.ChartType != ChartType.Unknown && CurrentChart != null &&
+      if (chartDocument.ChartType != ChartType.UNKNOWN && CurrentChart != null &&
         CurrentChart.ChartTypeBehaviorKey != string.Empty)
       {
         if (

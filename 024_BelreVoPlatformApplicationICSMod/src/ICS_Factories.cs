@@ -1,14 +1,8 @@
-using ICS_ChartTemplateLib;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.LoggerExtensions;
-using BelreVo.Platform.Application.ICS.Data;
-using BelreVo.Platform.Application.ICS.Data.ICSTxModel;
-using BelreVo.Platform.Application.ICS.Data.ICSTxModel.Series;
-using BelreVo.Platform.Application.ICS.Data.ICSTxModel.Documents;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
 using BelreVo.Platform.Application.ICS.General.IcsPluginFramework;
-using BelreVo.Platform.Application.ICS.Model.Annotations;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
@@ -17,9 +11,7 @@ using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.Model.HorizontalZoom;
-using BelreVo.Platform.Application.ICS.Model.Primitives;
 using BelreVo.Platform.Application.ICS.Model.Property;
-using BelreVo.Platform.Application.ICS.Model.Series;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Platform.WelleDor;
@@ -29,9 +21,7 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Windows;
-using ICS_ChartTemplateLib.FDSCharts;
-using BelreVo.Interop.ZendeNia;
-using ICS_ChartTemplateLib.Core;
+using BelreVo.Interop.WelleDor;
 using FdsChartUtilities = BelreVo.Platform.Application.ICS.Utilities.FdsChartUtilities;
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -63,7 +53,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public static ICS_Data CreateDataObject(ICS_State state, DataSourceDescriptor descriptor, string parentName,FqlDataItemDefinitions originalFql, IXAxis xAxis, bool isTransformable)
         {
-            FdsChartDataNameInfo fdsChartDataNames = ICS_Data.GenerateFdsChartDataNames(parentName, descriptor.Definition);
+            FdsChartDataNameInfo fdsChartDataNames = ICS_Data.GenerateAlvatecChartDataNames(parentName, descriptor.Definition);
             return CreateDataObject(state, descriptor, fdsChartDataNames, originalFql, xAxis, isTransformable);
         }
 
@@ -144,7 +134,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             SeriesDrawingData foundDrawingData = null;
-            DrawingTools toolType = DrawingTools.None;
+            DrawingTools toolType = DrawingTools.Unknown;
             if (drawings != null)
             {
                 // The loop does not stop at the first match. If several drawings share the series
@@ -189,13 +179,13 @@ namespace BelreVo.Platform.Application.ICS.Model
                     case DrawingTools.Average:
                         newSeries = new AverageSeries(state, dataGroup, seriesInfo.getSeriesId(), drawingName, daAttrs, label, foundDrawingData, xAxis);
                         break;
-                    case DrawingTools.StdDev:
+                    case DrawingTools.StandardDeviation:
                         newSeries = new StandardDeviationSeries(state, dataGroup, seriesInfo.getSeriesId(), drawingName, daAttrs, label, foundDrawingData, xAxis);
                         break;
                     case DrawingTools.Median:
                         newSeries = new MedianSeries(state, dataGroup, seriesInfo.getSeriesId(), drawingName, daAttrs, label, foundDrawingData, xAxis);
                         break;
-                    case DrawingTools.Regress:
+                    case DrawingTools.RegressionLine:
                         newSeries = new RegressionSeries(state, dataGroup, seriesInfo.getSeriesId(), drawingName, daAttrs, label, foundDrawingData, xAxis);
                         break;
                     case DrawingTools.QuadrantLines:
@@ -214,7 +204,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         }
                         newSeries = new TironeLevelsSeries(state, dataGroup, seriesInfo.getSeriesId(), drawingName, daAttrs, label, movableSeriesDrawingDataTL, xAxis);
                         break;
-                    case DrawingTools.Text:
+                    case DrawingTools.TextBox:
                         var seriesTextBoxDrawingData = foundDrawingData as SeriesTextBoxDrawingData;
                         if (seriesTextBoxDrawingData == null)
                         {
@@ -345,7 +335,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                                                       IList<string> daAttrs, IList<ICS_Data> daChildren,
                                                       string label, bool createData, IList<SeriesDrawingData> drawings,
                                                       IXAxis xAxis,
-                                                      EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.NotSet,
+                                                      EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.None,
                                                       SeriesNameOption seriesNameOption = SeriesNameOption.EnsureUniqueName,
                                                       IDrawStyleManager drawStyleManager = null)
         {
@@ -361,14 +351,14 @@ namespace BelreVo.Platform.Application.ICS.Model
         public static ICS_Series CreateSLSeriesObject(ICS_State state, string seriesName, string FqlCode,
                                                       FrequencySetting freq, bool needsTicker, string label,
                                                       bool supportsFiscal, IXAxis xAxis,
-                                                      EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.NotSet)
+                                                      EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.None)
         {
             var seriesInfo =
                 new SeriesInfo(state.ServiceProvider.GetServiceOrThrow<ISeriesLibrary>().CreateDateValueSeries(
                     "ICS Series", label, FqlCode, String.Empty,
                     needsTicker,
                     supportsFiscal,
-                    DataType.Number, DataType.Date, null));
+                    DataType.Float, DataType.Date, null));
 
             // The hard cast holds because the series library creates a date-value series, which
             // goes down the linear branch.
@@ -400,7 +390,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public static ICS_CompSeries CreateCompSeriesObject(ICS_State state, string name, string compTicker, SeriesInfo seriesInfo,
                                                                   FrequencySetting freq, ICS_Series primarySeries, CompInfo compInfo, 
-                                                                  EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.NotSet,
+                                                                  EndOfLineLabelsType endOfLineLabels = EndOfLineLabelsType.None,
                                                                   SeriesNameOption seriesNameOption = SeriesNameOption.EnsureUniqueName)
         {
             bool alwaysMakeNewUniqueSeriesName = seriesNameOption == SeriesNameOption.AlwaysGenerateName;
@@ -471,7 +461,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             sourceSeries.ObjectAttributes.CopyAttributesTo(newSeries.ObjectAttributes);
             
             var label = newSeries.Label;
-            if (state.GetIcsChart().StatsDisplayMode == StatsDisplayType.Hover)
+            if (state.GetIcsChart().StatsDisplayMode == StatsDisplayType.None)
             {
                 newSeries.LabelFormatString = label + Util.MakeTag("FDS_STATS");
             }
@@ -494,19 +484,19 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Set Absolute, Relative or Index... (only if not defaults)
             switch (sourceSeries.GetMode())
             {
-                case DataMode.Absolute:
+                case DataMode.ABS_MODE:
                     newSeries.Absolute(false);
                     break;
 
-                case DataMode.Index:
+                case DataMode.IND_MODE:
                     newSeries.Index(string.Empty, false);
                     break;
 
-                case DataMode.Relative:
+                case DataMode.REL_MODE:
                     newSeries.Relative(String.Empty, false, false);
                     break;
 
-                case DataMode.Hide:
+                case DataMode.HID_MODE:
                     if (!newSeries.GetHide())
                     {
                         newSeries.Hide(); //need to call hide so that the hidden property gets set correctly
@@ -580,38 +570,38 @@ namespace BelreVo.Platform.Application.ICS.Model
             SeriesNameGenerator.GenerateAndInjectUniqueDrawingToolFdsChartSeriesName(state, state.GetIcsChart(), drawingData, false);
             switch (drawingData.ToolType)
             {
-                case DrawingTools.Trendline:
+                case DrawingTools.Trendlines:
                     {
                         var maker = new ValidatableDrawingSeriesHelperFactory<TrendlineSeries, TrendlineData>((s, d) => new TrendlineSeries(s, d));
                         series = maker.CreateDrawingSeries(state, drawingData as TrendlineData);
                         break;
                     }
-                case DrawingTools.VerticalLine:
-                case DrawingTools.HorizontalLine:
+                case DrawingTools.VerticalReferenceLine:
+                case DrawingTools.HorizontalReferenceLine:
                     {
                         var maker = new DrawingSeriesHelperFactory<ReferenceLineSeries, SinglePointTickerBasedDrawingData>((s, d) => new ReferenceLineSeries(s, d));
                         series = maker.CreateDrawingSeries(state, drawingData as SinglePointTickerBasedDrawingData);
                         break;
                     }
-                case DrawingTools.FibonRetracements:
+                case DrawingTools.FibonacciRetracements:
                     {
                         var maker = new ValidatableDrawingSeriesHelperFactory<FibonacciRetracementsSeries, FibonacciRetracementsData>((s, d) => new FibonacciRetracementsSeries(s, d));
                         series = maker.CreateDrawingSeries(state, drawingData as FibonacciRetracementsData);
                         break;
                     }
-                case DrawingTools.FibonArcs:
+                case DrawingTools.FibonacciArc:
                     {
                         var maker = new ValidatableDrawingSeriesHelperFactory<FibonacciArcSeries, FibonacciArcData>((s, d) => new FibonacciArcSeries(s, d));
                         series = maker.CreateDrawingSeries(state, drawingData as FibonacciArcData);
                         break;
                     }
-                case DrawingTools.FibonTimeZones:
+                case DrawingTools.FibonacciTime:
                     {
                         var maker = new ValidatableDrawingSeriesHelperFactory<FibonacciTimeSeries, FibonacciTimeData>((s, d) => new FibonacciTimeSeries(s, d));                       
                         series = maker.CreateDrawingSeries(state, drawingData as FibonacciTimeData);
                         break;
                     }
-                case DrawingTools.FibonFans:
+                case DrawingTools.FibonacciFan:
                     {
                         var maker = new ValidatableDrawingSeriesHelperFactory<FibonacciFanSeries, FibonacciFanData>((s, d) => new FibonacciFanSeries(s, d));
                         series = maker.CreateDrawingSeries(state, drawingData as FibonacciFanData);
@@ -623,13 +613,13 @@ namespace BelreVo.Platform.Application.ICS.Model
                         series = maker.CreateDrawingSeries(state, drawingData as GannFanData);
                         break;
                     }
-                case DrawingTools.PriceChange:
+                case DrawingTools.PriceChangeTool:
                     {
                         var maker = new ValidatableDrawingSeriesHelperFactory<PriceChangeToolSeries, PriceChangeToolData>((s, d) => new PriceChangeToolSeries(s, d));
                         series = maker.CreateDrawingSeries(state, drawingData as PriceChangeToolData);
                         break;
                     }
-                case DrawingTools.Text:
+                case DrawingTools.TextBox:
                     {
                         var maker = new DrawingSeriesHelperFactory<TextBoxSeries, TextBoxData>((s, d) => new TextBoxSeries(s, d));
                         series = maker.CreateDrawingSeries(state, drawingData as TextBoxData);
@@ -717,7 +707,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             DrawingSeries series = null;
             switch (seriesDrawingData.ToolType)
             {
-                case DrawingTools.StdDev:
+                case DrawingTools.StandardDeviation:
                     series = new StandardDeviationSeries(state, seriesDrawingData, parentSeries);
                     break;
                 case DrawingTools.Average:
@@ -726,7 +716,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 case DrawingTools.Median:
                     series = new MedianSeries(state, seriesDrawingData, parentSeries);
                     break;
-                case DrawingTools.Regress:
+                case DrawingTools.RegressionLine:
                     series = new RegressionSeries(state, seriesDrawingData, parentSeries);                  
                     break;
                 case DrawingTools.QuadrantLines:
@@ -743,7 +733,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         series = new TironeLevelsSeries(state, movableSeriesDrawingDataTL, parentSeries);
                     }
                     break;
-                case DrawingTools.Text:
+                case DrawingTools.TextBox:
                     // Text tools are named a second time. A fresh name is forced when the current
                     // one is not a drawing-tool name.
                     SeriesNameGenerator.GenerateAndInjectUniqueDrawingToolFdsChartSeriesName(state, state.GetIcsChart(), seriesDrawingData, !DrawingToolsSeriesNamer.IsDrawingName(seriesDrawingData.Name));
@@ -869,7 +859,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             attributes.Remove(FdsChartConstants.DrawStyle);
-            return new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FdsChartLine);
+            return new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_LINE);
         }
 
         private static bool TryExtractDrawStyleFromAttributes(IDictionary<string, string> attributes, out IcsDrawStyle icsDrawStyle)
@@ -916,7 +906,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             if (icsDrawStyle==null)
             {
-                icsDrawStyle = new IcsDrawStyle(OpenHighLowCloseDrawStyleCategory.Instance, DrawStyle.FdsChartOpenHighLowClose);
+                icsDrawStyle = new IcsDrawStyle(OpenHighLowCloseDrawStyleCategory.Instance, DrawStyle.FC_DRAW_OHLC);
             }
 
             attributes.Remove(FdsChartConstants.DrawStyle);
@@ -970,17 +960,17 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             switch (type)
             {
-                case ChartType.PriceChart:
-                case ChartType.ClassicChart:
-                case ChartType.CsvClassicChart:
+                case ChartType.PRICE:
+                case ChartType.HISTORICAL:
+                case ChartType.ECONOMIC_ANALYSIS:
                     chart = new ICS_PriceChart(state, docInfo, daAttrs, label, dispatcher);
                     break;
 
-                case ChartType.SpreadChart:
+                case ChartType.SPREAD:
                     chart = new ICS_SpreadChart(state, docInfo, daAttrs, label, dispatcher);
                     break;
 
-                case ChartType.YieldCurve:
+                case ChartType.YIELD_CURVE:
                     chart = new YieldCurveChart(state, docInfo, daAttrs, label, dispatcher);
                     break;
 

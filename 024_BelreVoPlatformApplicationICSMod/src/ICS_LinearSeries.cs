@@ -1,11 +1,8 @@
 using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.General.FetcherCache.Econ;
 using BelreVo.Platform.Application.ICS.Model;
-using BelreVo.Platform.Application.ICS.Model.AttributesModel;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
-using BelreVo.Platform.Application.ICS.Model.Connectivity;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.DrawStyles;
 

@@ -8,6 +8,7 @@ using System.Linq;
 using System.Text;
 using System.Xml;
 using BelreVo.Platform.Application.ICS.Core;
+using BelreVo.Platform.Application.ICS.Core.IEnumerableExtensions;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
@@ -27,6 +28,8 @@ using BelreVo.Platform.Application.ICS.Utilities;
 
 using GalaSoft.MvvmLight.Messaging;
 using log4net;
+using SeriesBehavior = BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series.SeriesBehavior;
+using BelreVo.Interop.WelleDorUnicode;
 
 namespace BelreVo.Platform.Application.ICS.Model {
     public class ICS_Plot : ICS_Object, ISingleDimensionAttributes {
@@ -473,7 +476,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             var freqForXBin = this.ChartParent.Frequency.IsTickFrequency() ? FdsChartConstants.False : FdsChartConstants.True;
             ObjectAttributes.ChangeUserAttribute(FdsChartConstants.XBin, freqForXBin);
 
-            _state.GetChart().SetAttributes(Name, SetFlags.None | SetFlags.UserAttributes, this.ObjectAttributes.GetUserAttributes());
+            _state.GetChart().SetAttributes(Name, SetFlags.None | SetFlags.SET_APP_FLAGS, this.ObjectAttributes.GetUserAttributes());
             ProcessAttributePropsUpdate(fqlRequests, false);
         }
 
@@ -567,7 +570,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                     {
                         // For an indexed or relative series in the group, axes 1 and 2 are swapped
                         // before being returned; axes above 2 come back unchanged.
-                        if (series.GetMode() == DataMode.Indexed || series.GetMode() == DataMode.Relative)
+                        if (series.GetMode() == DataMode.IND_MODE || series.GetMode() == DataMode.REL_MODE)
                         {
                             if (axis == 1)
                                 return "2";
@@ -605,7 +608,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
         public void DoAxisDetermination(ICS_Series series) {
             // When the user has asked for both axes on this plot, that choice overrides automatic
             // placement.
-            if (_state.UserBothAxesPresent(Name) != AxisPlacement.None) {
+            if (_state.UserBothAxesPresent(Name) != 0) {
                 series.TempChangeAxisToBoth();
                 return;
             }
@@ -670,7 +673,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 ObjectAttributes.ChangeStyleAttribute(item.Key, item.Value);
             }
 
-            _state.GetChart().SetAttributes(Name, SetFlags.ImmediateMode | SetFlags.StyleAttributes, this.ObjectAttributes.GetStyleAttributes());
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_NO_FLAGS, this.ObjectAttributes.GetStyleAttributes());
 
         }
 
@@ -685,11 +688,11 @@ namespace BelreVo.Platform.Application.ICS.Model {
             foreach (var item in _state.GetPlotDefaultStyles()) {
                 ObjectAttributes.ChangeStyleAttribute(item.Key, item.Value);
             }
-            _state.GetChart().SetAttributes(Name, SetFlags.ImmediateMode | SetFlags.StyleAttributes, this.ObjectAttributes.GetStyleAttributes());
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_NO_FLAGS, this.ObjectAttributes.GetStyleAttributes());
         }
 
         public void AddMyselfToChart() {
-            _state.GetChart().AddObject(Name, ObjectType.Plot, AddFlags.None, Label);
+            _state.GetChart().AddObject(Name, ObjectType.FC_PLOT, AddFlags.ADD_NO_FLAGS, Label);
             // The children are set before styling and before the build and user attributes are
             // sent.
             IList<string> children = new List<string>(GetChildrenNames(true));
@@ -698,9 +701,9 @@ namespace BelreVo.Platform.Application.ICS.Model {
             }
 
             StylizeMe();
-            _state.GetChart().SetAttributes(Name, SetFlags.ImmediateMode | SetFlags.UserAttributes, this.ObjectAttributes.GetBuildAttributes());
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_APP_FLAGS, this.ObjectAttributes.GetBuildAttributes());
 
-            _state.GetChart().SetAttributes(Name, SetFlags.ImmediateMode | SetFlags.UserAttributes, this.ObjectAttributes.GetUserAttributes());
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_APP_FLAGS, this.ObjectAttributes.GetUserAttributes());
             // Copying the value from the application state means the setter check always passes.
             AxisCrosshairLabelsEnabled = _state.Wrapper.ShowOnAxisCrosshairLabels;
         }
@@ -711,7 +714,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             get {
                 // Any selection other than Default is the plot's own; Default falls back to the
                 // price chart's default plot. Non-price charts throw.
-                if (DataModeInfo.DataModeSelection != PlotDataModeOptions.Default) {
+                if (DataModeInfo.DataModeSelection != PlotDataModeOptions.ChartDefault) {
                     return DataModeInfo;
                 }
                 var parent = Parent as ICS_PriceChart;
@@ -727,7 +730,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             get {
                 //we just have to check that this plot is defauling to chart datamode not that it's
                 // index over comps because no matter what the effective datamode is not default
-                if (DataModeInfo.DataModeSelection != PlotDataModeOptions.Default) {
+                if (DataModeInfo.DataModeSelection != PlotDataModeOptions.ChartDefault) {
                     return _mode;
                 }
                 var parent = Parent as ICS_PriceChart;
@@ -744,7 +747,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
         internal double EffectiveCalculatedIndexValue {
             
             get {
-                if (DataModeInfo.DataModeSelection != PlotDataModeOptions.Default) {
+                if (DataModeInfo.DataModeSelection != PlotDataModeOptions.ChartDefault) {
                     // A calculated value that is not NA wins over the configured index value.
                     if (!(_calculationIndexValue == NA.Val)) {
                         return _calculationIndexValue;
@@ -769,7 +772,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             }
             // A plot with its own explicit mode is left alone unless it is the chart's default
             // plot.
-            if (DataModeInfo.DataModeSelection != PlotDataModeOptions.Default && parent.DefaultPlot != this ) {
+            if (DataModeInfo.DataModeSelection != PlotDataModeOptions.ChartDefault && parent.DefaultPlot != this ) {
                 return;
             }
             Index(forTemplate);
@@ -789,7 +792,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             // Unlike the indexed and relative paths, a template request always makes the plot
             // absolute.
             if (!forTemplate && 
-                DataModeInfo.DataModeSelection != PlotDataModeOptions.Default && 
+                DataModeInfo.DataModeSelection != PlotDataModeOptions.ChartDefault && 
                 parent.DefaultPlot != this ) {
                 return;
             }
@@ -819,7 +822,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             if (parent == null) {
                 throw new InvalidOperationException("Relative Mode only applies to plots of price charts");
             }
-            if (DataModeInfo.DataModeSelection != PlotDataModeOptions.Default && parent.DefaultPlot != this ) {
+            if (DataModeInfo.DataModeSelection != PlotDataModeOptions.ChartDefault && parent.DefaultPlot != this ) {
                 return;
             }
             Relative(bypassRevertToLineForRelative, forTemplate);
@@ -830,15 +833,15 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 throw new InvalidOperationException("Datamode only applies to plots of price charts");
             }
             switch (DataModeInfo.DataModeSelection) {
-                case PlotDataModeOptions.Default:
+                case PlotDataModeOptions.ChartDefault:
                     switch (mode) {
-                        case DataMode.Indexed:
+                        case DataMode.IND_MODE:
                             Index(forTemplate);
                             break;
-                        case DataMode.Absolute:
+                        case DataMode.ABS_MODE:
                             Absolute(forTemplate);
                             break;
-                        case DataMode.Relative:
+                        case DataMode.REL_MODE:
                             // Passes forTemplate in the bypassRevertToLine position, with false as
                             // forTemplate.
                             Relative(forTemplate, false);
@@ -856,7 +859,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 case PlotDataModeOptions.Absolute:
                     Absolute(forTemplate);
                     break;
-                case PlotDataModeOptions.IndexOverComps:
+                case PlotDataModeOptions.IndexComps:
                     IndexOnComps(forTemplate);
                     break;
                 default:
@@ -872,13 +875,13 @@ namespace BelreVo.Platform.Application.ICS.Model {
             // Only re-runs the mode that was last applied; the stored data mode settings are not
             // read again.
             switch (_mode) {
-                case DataMode.Relative:
+                case DataMode.REL_MODE:
                     Relative(bypassRevertToLine: false, forTemplate: false);
                     break;
-                case DataMode.Indexed:
+                case DataMode.IND_MODE:
                     Index(false);
                     break;
-                case DataMode.Absolute:
+                case DataMode.ABS_MODE:
                     Absolute(false);
                     break;
             }
@@ -891,8 +894,8 @@ namespace BelreVo.Platform.Application.ICS.Model {
         public bool ApplyIndexModeForIndexOnCompMode() {
             // Short-circuit: IndexOnComps runs only when the effective selection is index over
             // comps and the plot is not already in the target mode.
-            return EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexOverComps &&
-                   _mode != DataMode.Indexed &&   //don't want to bother the chart if nothing needs to be done
+            return EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexComps &&
+                   _mode != DataMode.IND_MODE &&   //don't want to bother the chart if nothing needs to be done
                    IndexOnComps();
         }
 
@@ -901,8 +904,8 @@ namespace BelreVo.Platform.Application.ICS.Model {
         ///     apply the current datamode is accurate and called the respective setup method.
         /// </summary>
         public bool ApplyAbsoluteModeForIndexOnCompMode() {
-            return EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexOverComps &&
-                   _mode != DataMode.Absolute &&    //don't want to bother the chart if nothing needs to be done
+            return EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexComps &&
+                   _mode != DataMode.ABS_MODE &&    //don't want to bother the chart if nothing needs to be done
                    IndexOnComps();
         }
 
@@ -931,12 +934,12 @@ namespace BelreVo.Platform.Application.ICS.Model {
             }
             // Plots that follow the chart default get their index value through the default plot,
             // so they make no request of their own.
-            if (DataModeInfo.DataModeSelection == PlotDataModeOptions.Default && parent.DefaultPlot != this) {
+            if (DataModeInfo.DataModeSelection == PlotDataModeOptions.ChartDefault && parent.DefaultPlot != this) {
                 return;
             }
 
             switch (DataModeInfo.IndexInfo.ValueType) {
-                case IndexValueType.CustomValue:
+                case IndexValueType.Value:
                     break;
                 case IndexValueType.CustomIdentifier:
                 case IndexValueType.PrimaryIdentifier:
@@ -952,7 +955,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             }
             //kick off a metadata request so we get the company name for the index
             //(this is a bit scrappy, it uses the metadata for the relative BM.. could be confusing)
-            if (this._mode == DataMode.Relative && !String.IsNullOrEmpty(this.EffectiveDataModeInfo.RelativeInfo.CustomTicker)) {
+            if (this._mode == DataMode.REL_MODE && !String.IsNullOrEmpty(this.EffectiveDataModeInfo.RelativeInfo.CustomTicker)) {
                 _state.ServiceProvider.GetServiceOrThrow<TickerMetadataCache>().QueueTickerMetadataFetchJob(this.EffectiveDataModeInfo.RelativeInfo.CustomTicker);
             }
         }
@@ -965,7 +968,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             }
 
             switch (EffectiveDataModeInfo.IndexInfo.ValueType) {
-                case IndexValueType.CustomValue:
+                case IndexValueType.Value:
                     return EffectiveDataModeInfo.IndexInfo.Value.ToString(CultureInfo.InvariantCulture);
                 case IndexValueType.CustomIdentifier:
                 case IndexValueType.PrimaryIdentifier:
@@ -991,12 +994,12 @@ namespace BelreVo.Platform.Application.ICS.Model {
             if (parent == null) {
                 throw new InvalidOperationException("Datamode only applies to plots of price charts");
             }
-            if (DataModeInfo.DataModeSelection == PlotDataModeOptions.Default && parent.DefaultPlot != this) {
+            if (DataModeInfo.DataModeSelection == PlotDataModeOptions.ChartDefault && parent.DefaultPlot != this) {
                 return;
             }
             var value = IndexInfo.DefaultIndexValue();
             switch (DataModeInfo.IndexInfo.ValueType) {
-                case IndexValueType.CustomValue:
+                case IndexValueType.Value:
                     if (parent.DefaultPlot == this) {
                         double parsedValue;
                         // Both branches of this conditional give the configured index value, so
@@ -1031,9 +1034,9 @@ namespace BelreVo.Platform.Application.ICS.Model {
 
         public bool IsPlotUsingCustomTickerIndex() {
             return 
-            (EffectiveDataMode == DataMode.Indexed && (EffectiveDataModeInfo.IndexInfo.ValueType != IndexValueType.CustomValue)) ||
-            (EffectiveDataMode == DataMode.Relative && EffectiveDataModeInfo.RelativeInfo.ValueType == RelativeValueType.UseIndexValueAndDate
-                && (EffectiveDataModeInfo.IndexInfo.ValueType != IndexValueType.CustomValue));
+            (EffectiveDataMode == DataMode.IND_MODE && (EffectiveDataModeInfo.IndexInfo.ValueType != IndexValueType.Value)) ||
+            (EffectiveDataMode == DataMode.REL_MODE && EffectiveDataModeInfo.RelativeInfo.ValueType == RelativeValueType.UseIndexValueAndDate
+                && (EffectiveDataModeInfo.IndexInfo.ValueType != IndexValueType.Value));
         }
 
         public void SetDataMode(PlotDataModeInfo plotDataModeInfo, bool bypassRevertToLineForRelative = false) {
@@ -1049,10 +1052,10 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 if (PlotDataModeInfo.GetDataModeFromPlotDataModeOptions(plotDataModeInfo.DataModeSelection, out mode)) {
                     parent.SetDataMode(mode, bypassRevertToLineForRelative);
                 } else {
-                    if (plotDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexOverComps) {
+                    if (plotDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexComps) {
                         // Index over comps has no direct mode, so for the default plot it becomes
                         // indexed or absolute depending on whether there are indexable comps.
-                        parent.SetDataMode(HasCompAndIndexable() ? DataMode.Indexed : DataMode.Absolute, bypassRevertToLineForRelative);
+                        parent.SetDataMode(HasCompAndIndexable() ? DataMode.IND_MODE : DataMode.ABS_MODE, bypassRevertToLineForRelative);
                         return;
                     }
                     throw new InvalidOperationException("cannot set plot one to default it must have a real datamode");
@@ -1071,7 +1074,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
         private void Index(bool forTemplate = false) {
             // The mode is set before the relative ID is applied, because RelativeIdActive reads
             // it.
-            _mode = DataMode.Indexed;
+            _mode = DataMode.IND_MODE;
 
             ApplyRelativeBenchmarkRelativeId();
 
@@ -1092,7 +1095,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 } else {
                     // Series that are neither indexed nor hidden are put back to absolute if they
                     // were left indexed or relative.
-                    if (series.GetMode() == DataMode.Indexed || series.GetMode() == DataMode.Relative) {
+                    if (series.GetMode() == DataMode.IND_MODE || series.GetMode() == DataMode.REL_MODE) {
                         series.Absolute(forTemplate);
                     }
                     if (!series.GetAxisSelectionType()) {
@@ -1108,7 +1111,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
         }
 
         private void Relative(bool bypassRevertToLine = false, bool forTemplate = false) {
-            _mode = DataMode.Relative;
+            _mode = DataMode.REL_MODE;
 
             ApplyRelativeBenchmarkRelativeId();
 
@@ -1126,7 +1129,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 } else if (series.GetHide()) {
                     series.Hide();
                 } else {
-                    if (series.GetMode() == DataMode.Relative || series.GetMode() == DataMode.Indexed) {
+                    if (series.GetMode() == DataMode.REL_MODE || series.GetMode() == DataMode.IND_MODE) {
                         series.Absolute(forTemplate);
                     }
                     if (!series.GetAxisSelectionType()) {
@@ -1157,20 +1160,20 @@ namespace BelreVo.Platform.Application.ICS.Model {
             // Index over comps means indexed when some primary series has comps and can be
             // indexed, and absolute otherwise.
             if (HasCompAndIndexable()) {
-                if (_mode != DataMode.Indexed) {
+                if (_mode != DataMode.IND_MODE) {
                     needEmit = true;
                 }
                 Index(forTemplate);
                 if (this == parent.DefaultPlot) {
-                    parent.SetDataMode(DataMode.Indexed, forTemplate);
+                    parent.SetDataMode(DataMode.IND_MODE, forTemplate);
                 }
             } else {
-                if (_mode != DataMode.Absolute) {
+                if (_mode != DataMode.ABS_MODE) {
                     needEmit = true;
                 }
                 Absolute(forTemplate);
                 if (this == parent.DefaultPlot) {
-                    parent.SetDataMode(DataMode.Absolute, forTemplate);
+                    parent.SetDataMode(DataMode.ABS_MODE, forTemplate);
                 }
             }
             // True only when the mode actually changed, so callers can skip telling the chart when
@@ -1180,7 +1183,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
 
         private bool RelativeIdActive() {
             // The relative ID stays set while the top panel is enabled, even in absolute mode.
-            return _mode == DataMode.Relative || _state.GetIcsChart().IsTopPanelEnabled;
+            return _mode == DataMode.REL_MODE || _state.GetIcsChart().IsTopPanelEnabled;
         }
 
         private void ApplyRelativeBenchmarkRelativeId() {
@@ -1192,7 +1195,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
         }
 
         private void Absolute(bool forTemplate = false) {
-            _mode = DataMode.Absolute;
+            _mode = DataMode.ABS_MODE;
             ApplyRelativeBenchmarkRelativeId();
 
             foreach (var series in GetPrimarySeriesList()){
@@ -1233,7 +1236,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             // above, before this point.
             attributeChanges.Add(yRef.Append("=").Append(refValue.ToString()).ToString());
             attributeChanges.Add(yRefLine.Append("=true").ToString());
-            _state.GetChart().SetAttributes(Name, SetFlags.ImmediateMode | SetFlags.UserAttributes, attributeChanges);
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_APP_FLAGS, attributeChanges);
         }
 
         /// <summary>
@@ -1246,7 +1249,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             //this means we have to iterate through the series inside us to check
             //if we are or not.
             foreach (var series in GetAllChildSeries()) {
-                if (series.GetMode() == DataMode.Indexed || series.GetMode() == DataMode.Relative) {
+                if (series.GetMode() == DataMode.IND_MODE || series.GetMode() == DataMode.REL_MODE) {
                     return;
                 }
             }
@@ -1262,7 +1265,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             ObjectAttributes.ChangeUserAttribute(yRef.ToString(), "0");
             IList<string> attributeChanges = new List<string>();
             attributeChanges.Add(yRef.Append("=0").ToString());
-            _state.GetChart().SetAttributes(Name, SetFlags.ImmediateMode | SetFlags.UserAttributes, attributeChanges);
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_APP_FLAGS, attributeChanges);
         }
 
         #endregion
@@ -1325,10 +1328,10 @@ namespace BelreVo.Platform.Application.ICS.Model {
             bool updateRefLine = false;
             foreach (var series in GetAllChildSeries())
             {
-                if (series.GetMode() == DataMode.Indexed) {
+                if (series.GetMode() == DataMode.IND_MODE) {
                     series.Index(Name, false);
                     updateRefLine = true;
-                } else if (series.GetMode() == DataMode.Relative) {
+                } else if (series.GetMode() == DataMode.REL_MODE) {
                     if (EffectiveDataModeInfo.RelativeInfo.ValueType == RelativeValueType.UseIndexValueAndDate) {
                         updateRefLine = true;
                     }
@@ -1440,7 +1443,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 foreach (var seriesInGroup in series) {
                     seriesInGroup.SeriesGroup = null;
                 }
-                series.Clear();
+                originalSeriesGroup.Clear();
             }
 
 
@@ -1451,9 +1454,9 @@ namespace BelreVo.Platform.Application.ICS.Model {
 
             // Style attributes are sent first, then build attributes, then user attributes; the
             // later sets are applied over the earlier ones.
-            _state.GetChart().SetAttributes(newSeries.Name, SetFlags.ImmediateMode | SetFlags.UserAttributes, newSeries.ObjectAttributes.GetStyleAttributes());
-            _state.GetChart().SetAttributes(newSeries.Name, SetFlags.ImmediateMode | SetFlags.UserAttributes, newSeries.ObjectAttributes.GetBuildAttributes());
-            _state.GetChart().SetAttributes(newSeries.Name, SetFlags.ImmediateMode | SetFlags.UserAttributes, newSeries.ObjectAttributes.GetUserAttributes());
+            _state.GetChart().SetAttributes(newSeries.Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_APP_FLAGS, newSeries.ObjectAttributes.GetStyleAttributes());
+            _state.GetChart().SetAttributes(newSeries.Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_APP_FLAGS, newSeries.ObjectAttributes.GetBuildAttributes());
+            _state.GetChart().SetAttributes(newSeries.Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_APP_FLAGS, newSeries.ObjectAttributes.GetUserAttributes());
         }
 
         protected virtual bool SupportsFdsStats { get { return true; } }
@@ -1681,7 +1684,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             }
 
             if (internalOnly == false) {
-                var chartChildren = _state.GetChart().GetAttribute<List<string>>(Name, GetFlags.None, FdsChartConstants.Children);
+                var chartChildren = _state.GetChart().GetAttribute<List<string>>(Name, GetFlags.GET_NO_FLAGS, FdsChartConstants.Children);
                 if (chartChildren != null) {
                     children.AddRange(chartChildren);
                 }

@@ -7,7 +7,7 @@ using System.Diagnostics;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Text;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
@@ -15,11 +15,9 @@ using DrawingTools = BelreVo.Platform.Application.ICS.General.Drawings.DrawingTo
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General.FetcherCache;
 
-using BelreVo.Platform.Application.ICS.General.IdentifierResolution;
 
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
 using BelreVo.Platform.Application.ICS.General.IcsPluginFramework;
-using BelreVo.Platform.Application.ICS.General.MetadataService;
 
 
 using BelreVo.Platform.Application.ICS.Model.Axis;
@@ -197,7 +195,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public override ChartType GetChartType()
         {
-            return ChartType.PriceChart;
+            return ChartType.PRICE;
         }
 
         protected override void OnHomeExchangeChanged()
@@ -322,7 +320,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var symbolService = _state.ServiceProvider.GetService<Services.ISymbolService>();
             if (symbolService != null)
             {
-                SetPrimaryIdentifiersState(symbolService.GetImportIdentfiers(ChartType.PriceChart), false);
+                SetPrimaryIdentifiersState(symbolService.GetImportIdentfiers(ChartType.PRICE), false);
             }
 
             ChangeChartTypeBehavior("Historical");
@@ -391,7 +389,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             RaiseSeriesCollectionUpdated();
             SetCanOpenTopPanel();
 
-            _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+            _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
 
             return true;
         }
@@ -443,17 +441,17 @@ namespace BelreVo.Platform.Application.ICS.Model
                     // Relative, and any other value gives AbsOnCompMode.
                     switch (legacyDataMode)
                     {
-                        case DataMode.Indexed:
-                            dataModeOptions = setIndexValAsMax ? PlotDataModeOptions.IndexOnCompMode : PlotDataModeOptions.Index;
+                        case DataMode.IND_MODE:
+                            dataModeOptions = setIndexValAsMax ? PlotDataModeOptions.IndexComps : PlotDataModeOptions.Index;
                             break;
-                        case DataMode.Absolute:
-                            dataModeOptions = setIndexValAsMax ? PlotDataModeOptions.AbsOnCompMode : PlotDataModeOptions.IndexOnCompMode;
+                        case DataMode.ABS_MODE:
+                            dataModeOptions = setIndexValAsMax ? PlotDataModeOptions.Absolute : PlotDataModeOptions.IndexComps;
                             break;
-                        case DataMode.Relative:
+                        case DataMode.REL_MODE:
                             dataModeOptions = PlotDataModeOptions.Relative;
                             break;
                         default:
-                            dataModeOptions = PlotDataModeOptions.AbsOnCompMode;
+                            dataModeOptions = PlotDataModeOptions.Absolute;
                             break;
                     }
                     var indexValueType = IndexValueType.Value;
@@ -484,7 +482,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     if (dateMode == "START" || string.IsNullOrEmpty(dateMode))
                     {
                         indexInfo = IndexInfo.CreateIndexInfo(indexValueType, indexValue,
-                            new ContextRelativeDate(ContextRelativeDateEnum.Fixed),
+                            new ContextRelativeDate(ContextRelativeDateEnum.Absolute),
                             templatizer.IndexTicker
                             );
                     }
@@ -528,7 +526,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     {
                         if (plot != DefaultPlot)
                         {
-                            plot.SetDataMode(PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.Abs, indexInfo, relInfo), false);
+                            plot.SetDataMode(PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.Absolute, indexInfo, relInfo), false);
                         }
                     }
                 }
@@ -550,7 +548,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public override void ClearChart()
         {
             _state.SetGlobalVariable("varREL_PASS_ID", "FALSE");
-            SetDataMode(DataMode.Absolute);
+            SetDataMode(DataMode.ABS_MODE);
             base.ClearChart();
         }
 
@@ -563,7 +561,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // The native chart XML is captured before any annotations or comps are removed. It is
             // written back at the end, so the chart on screen returns to its state before the
             // template was requested.
-            string NativeFDSChartData = _state.GetChart().ObjectAction<string>(String.Empty, ActionFlags.Get, "GetXMLString", String.Empty);
+            string NativeFDSChartData = _state.GetChart().ObjectAction<string>(String.Empty, ActionFlags.ACTION_NO_FLAGS, "GetXMLString", String.Empty);
 
             // An empty native XML returns at once, before anything on the chart is changed, so
             // there is nothing to restore.
@@ -575,7 +573,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // again right after, so the template XML has no annotations in it.
                 RemoveAllAnnotations(false, false);
 
-                xmlout = _state.GetChart().ObjectAction<string>(String.Empty, ActionFlags.Get, "GetXMLString", String.Empty);
+                xmlout = _state.GetChart().ObjectAction<string>(String.Empty, ActionFlags.ACTION_NO_FLAGS, "GetXMLString", String.Empty);
                 // Returning here leaves annotations removed and the native XML not restored.
                 if (string.IsNullOrEmpty(xmlout)) return string.Empty;
 
@@ -590,19 +588,19 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // Comparison series are taken out of the native chart so they are not saved as
                 // ordinary series. GetTemplateImpl adds them back through AddCompsToChart once the
                 // template has been built.
-                RemoveCompsFromFdsChart();      // we will re-add the derived comparison series correctly (as additional plot series per plot) on future commands
+                RemoveCompsFromAlvatecChart();      // we will re-add the derived comparison series correctly (as additional plot series per plot) on future commands
                 // The XML is read inside serialization mode, and disposing the handle always calls
                 // ExitSerializationMode. That rebuilds axes and plots for the current DataMode
                 // even if the read returns early.
                 using (new SerializationModeDisposableHandle(this))
                 {
-                    xmlout = _state.GetChart().ObjectAction<string>(String.Empty, ActionFlags.Get, "GetXMLString", String.Empty);
+                    xmlout = _state.GetChart().ObjectAction<string>(String.Empty, ActionFlags.ACTION_NO_FLAGS, "GetXMLString", String.Empty);
                     // The early return still exits serialization mode through the using block.
                     // Annotations stay removed, the removed comps are not re-added here, and the
                     // native XML is not restored.
                     if (string.IsNullOrEmpty(xmlout)) return string.Empty;
 
-                    xmlout = CorrectFdsChartXmlWithMissingFdsChartSeriesChildren(xmlout);
+                    xmlout = CorrectAlvatecChartXmlWithMissingAlvatecChartSeriesChildren(xmlout);
                 }
 
                 var group = new DataRequestGroup();
@@ -612,9 +610,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             // restore chart to correct state
-            if (!UpdateWhenFdsChartXmlRequiresCorrectionDueToMissingFdsChartSeriesChildren(NativeFDSChartData))
+            if (!UpdateWhenAlvatecChartXmlRequiresCorrectionDueToMissingAlvatecChartSeriesChildren(NativeFDSChartData))
             {
-                _state.GetChart().ObjectAction(String.Empty, ActionFlags.Get, "SetXMLString", NativeFDSChartData);
+                _state.GetChart().ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, "SetXMLString", NativeFDSChartData);
                 _state.ServiceProvider.GetServiceOrThrow<ISliderStable>().RefreshAllSliders();
                 _state.GetChart().Refresh();
                 RaiseReplaceAllDataPoints();
@@ -650,7 +648,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // ICS can't handle deleting multiple items together, instead
             // we'll order them here based on object order in the charts object array
-            var selectedObj = _state.GetChart().ObjectAction<string[]>(String.Empty, ActionFlags.Get, "GetSelectedObjectList", String.Empty);
+            var selectedObj = _state.GetChart().ObjectAction<string[]>(String.Empty, ActionFlags.ACTION_NO_FLAGS, "GetSelectedObjectList", String.Empty);
             // Only the first selected object is handled. The object name is the text after the
             // last ':'. An ID with no colon, or one ending in ':', gives an empty name.
             string objectId = selectedObj.ToList().FirstOrDefault() ?? string.Empty;
@@ -791,15 +789,15 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             QueueUpdateDrawings();
 
-            if (mode == DataMode.Indexed)
+            if (mode == DataMode.IND_MODE)
             {
                 MakeAllIndexed(forTemplate);
             }
-            else if (mode == DataMode.Relative)
+            else if (mode == DataMode.REL_MODE)
             {
                 MakeAllRelative(bypassRevertToLineForRelative);
             }
-            else if (mode == DataMode.Absolute)
+            else if (mode == DataMode.ABS_MODE)
             {
                 MakeAllAbsolute(false);
             }
@@ -876,14 +874,14 @@ namespace BelreVo.Platform.Application.ICS.Model
         private void UpdateDefaultPlot(ICS_Plot oldDefaultPlot)
         {
             // Make it so that the new default plot is synchronized with the data settings of the chart
-            if (DefaultPlot.DataModeInfo.DataModeSelection == PlotDataModeOptions.Abs)
+            if (DefaultPlot.DataModeInfo.DataModeSelection == PlotDataModeOptions.Absolute)
             {
                 DefaultPlot.SetDataMode(oldDefaultPlot.DataModeInfo, false);
                 return;
             }
             foreach (var plot in Plots)
             {
-                if (plot.DataModeInfo.DataModeSelection == PlotDataModeOptions.Abs)
+                if (plot.DataModeInfo.DataModeSelection == PlotDataModeOptions.Absolute)
                 {
                     plot.SetDataMode(oldDefaultPlot.DataModeInfo, false);
                 }
@@ -925,7 +923,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             if (forceRefresh)
             {
-                _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+                _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 
@@ -963,7 +961,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             base.RemoveSeries(seriesName, plotName, forceRefresh, removeAnnotations, doSeriesRenumbering);
 
             // Reset indexation
-            if (plot.EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexOnCompMode)
+            if (plot.EffectiveDataModeInfo.DataModeSelection == PlotDataModeOptions.IndexComps)
             {
                 plot.ApplyAbsoluteModeForIndexOnCompMode();
             }
@@ -1095,16 +1093,16 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             var chartDataMode = parentPlot.EffectiveDataMode;
             // MODE
-            if (chartDataMode == DataMode.Indexed && newSeries.GetIndex())
+            if (chartDataMode == DataMode.IND_MODE && newSeries.GetIndex())
             {
                 newSeries.Index(parentPlot.Name, false);
             }
-            else if (chartDataMode == DataMode.Relative && newSeries.GetRelative())
+            else if (chartDataMode == DataMode.REL_MODE && newSeries.GetRelative())
             {
                 newSeries.Relative(parentPlot.Name, false, false);
             }
 
-            if (chartDataMode == DataMode.Indexed || chartDataMode == DataMode.Relative)
+            if (chartDataMode == DataMode.IND_MODE || chartDataMode == DataMode.REL_MODE)
             {
                 if (newSeries.GetHide())
                 {
@@ -1122,7 +1120,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public override void SetCurrency(CurrencyInfo currencyCode)
         {
             // The resolver is rebuilt only when it reports that the currency should change.
-            if (!CurrencyResolver.ShouldCurrencyBeChanged(CurrencyResolver, currencyCode)) return;
+            if (!Model.CurrencyResolver.ShouldCurrencyBeChanged(CurrencyResolver, currencyCode)) return;
 
             CurrencyResolver = new ChartCurrencyResolver(currencyCode, _state.BritishCurrencySetting, PrimaryActiveIdentifier,
                 _state.ServiceProvider.GetServiceOrThrow<TickerMetadataCache>()
@@ -1211,7 +1209,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             // Only Relative mode needs a benchmark, unless OverrideNeedsBenchmark fixes the
             // current value.
-            bool needsBM = DataMode == DataMode.Relative;
+            bool needsBM = DataMode == DataMode.REL_MODE;
             NeedsBenchmark = needsBM;
         }
 
@@ -1351,7 +1349,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 // A reset that removes tickers is logged at error level along with the full add
                 // and remove lists. The removals still go ahead.
-                if (e.RemovalType == TickersChangedRemovalType.TickerReset)
+                if (e.RemovalType == TickersChangedRemovalType.None)
                 {
                     Log.Error("OnCompTickersChanged");
                     foreach (var x in tickersToAdd)

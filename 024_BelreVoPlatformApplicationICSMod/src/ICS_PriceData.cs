@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 var descriptorIntraday = descriptorDefinition.IntradayDataItem;
 
                 var factoryForDataSourceManager = _state.GetDataSourceManagerFactory();
-                var definition = new DataItemDefinition(descriptor.Definition.DataItemId, sdnsFql, sdnsRealTime, descriptorIntraday, descriptor.Definition.Types);
+                var definition = new DataItemDefinition(descriptor.Definition.DataItemId, sdnsFql, sdnsRealTime, descriptorIntraday, descriptor.Definition.Types, true);
 
                 DataSourceManager = factoryForDataSourceManager.CreateDataSourceManager(this, definition);
             }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Events;
 using BelreVo.Platform.Application.ICS.Core.Interfaces;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
@@ -36,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     new List<string>(),
                     null,
                     initValue,
-                    true, XAxis: XAxis);
+                    true, null, xAxis: XAxis);
 
                 // The handler is attached before the axis is set and before the series is added,
                 // so those changes are also raised to this plot.

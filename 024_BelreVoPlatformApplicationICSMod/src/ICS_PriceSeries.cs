@@ -4,7 +4,6 @@ using System.Text;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Platform.Application.ICS.Model.AttributesModel;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
 using log4net;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
@@ -29,6 +28,13 @@ namespace BelreVo.Platform.Application.ICS.Model
 		private bool _copyAbsoluteDrawStyle;
 
 		public override bool IsDoubleClickable { get { return true; } }
+
+		internal ICS_PriceSeries(ICS_State state, IDataGroup dataGroup, string seriesName, IList<string> daAttrs,
+			string label, SeriesInfo seriesInfo, IDrawStyleManager drawStyleManager, EndOfLineLabelsType endOfLineLabels)
+			: base(state, dataGroup, seriesInfo, seriesName, daAttrs, label, endOfLineLabels, drawStyleManager.GetEffectiveDrawStyle())
+		{
+			_drawStyleManager = drawStyleManager;
+		}
 		
 		// Index
 		// --------------------------------------------------------------
@@ -53,7 +59,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			// The manager must be told the new data mode before the effective style is read,
 			// otherwise the old mode's style is applied.
 			_drawStyleManager.ChangeDrawStyleState(
-				new ChangeDataModeDrawStyleStateAction(new DataModeWrapper(DataMode.Index)));
+				new ChangeDataModeDrawStyleStateAction(new DataModeWrapper(DataMode.IND_MODE)));
 
 			// Make sure the ICS_Series objects that were parsed after the initial DrawStyleProperty parse get updated.
 			base.ChangeDrawStyle(_drawStyleManager.GetEffectiveDrawStyle());
@@ -145,7 +151,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
 			_drawStyleManager.ChangeDrawStyleState(
 				new ChangeDataModeDrawStyleStateAction(
-					new DataModeWrapper(DataMode.Relative, relativeValueType)));
+					new DataModeWrapper(DataMode.REL_MODE, relativeValueType)));
 
 			// Restore happens only when the caller bypasses the revert to line, the absolute style
 			// needs more than one Y dimension, and the series has already been in relative once.
@@ -178,7 +184,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             base.Absolute(forTemplate);
             _drawStyleManager.ChangeDrawStyleState(
 				new ChangeDataModeDrawStyleStateAction(
-					new DataModeWrapper(DataMode.Absolute)));
+					new DataModeWrapper(DataMode.ABS_MODE)));
 			base.ChangeDrawStyle(_drawStyleManager.GetEffectiveDrawStyle());
 			UpdateTooltip();
 			// This does not need to be in the base class because the base class does not have the capability
@@ -301,7 +307,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			StringBuilder tooltip = new StringBuilder();
 
 			// Add company name and ticker (if “comparison mode”)
-			if (m_Mode == DataMode.Absolute)
+			if (m_Mode == DataMode.ABS_MODE)
 			{
 				// Company and ticker header appears only when comparisons exist.
 				if (CompsManager.CompCount > 0)
@@ -337,7 +343,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 					{
 						// Always true here, as the enclosing branch already requires absolute
 						// mode.
-						if (m_Mode == DataMode.Absolute)
+						if (m_Mode == DataMode.ABS_MODE)
 						{
 							tooltip = new StringBuilder(_tooltip);
 							tooltip.Append(

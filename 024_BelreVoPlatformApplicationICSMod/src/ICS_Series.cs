@@ -9,10 +9,9 @@ using System.Linq;
 using System.Text;
 using System.Windows.Media;
 using System.Xml;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.ConvertableToProperty.Transformers;
 using BelreVo.Platform.Application.ICS.Core.IEnumerableExtensions;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
@@ -36,7 +35,6 @@ using BelreVo.Platform.Application.ICS.Model.HorizontalZoom;
 using BelreVo.Platform.Application.ICS.Model.Logging;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
 using BelreVo.Platform.Application.ICS.Model.Property;
-using BelreVo.Platform.Application.ICS.Model.Properties;
 using BelreVo.Platform.Application.ICS.Model.SeriesColorSettings;
 using BelreVo.Platform.Application.ICS.Model.SeriesMathandTransforms;
 using BelreVo.Platform.Application.ICS.Model.Services;
@@ -46,6 +44,7 @@ using BelreVo.Platform.ApplicationInterface;
 using log4net;
 using ChartTypeSeriesBehavior = BelreVo.Platform.Application.ICS.General.ChartTypeBehavior.SeriesBehavior;
 using SeriesBehavior = BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series.SeriesBehavior;
+using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -973,7 +972,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // The Hide data mode makes the series invisible no matter what the user's own
             // visibility setting is.
-            return this.m_Mode == DataMode.Hide;
+            return this.m_Mode == DataMode.HID_MODE;
              
         }
 
@@ -1035,7 +1034,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     string customValue = String.Empty;
                     if (isCustom)
                     {
-                        ObjectAttributes.TryGetAttributeValue(SeriesQuickLabelAttribute.LabelFormat.GetFdsAttribute(), out customValue);
+                        ObjectAttributes.TryGetAttributeValue(SeriesQuickLabelAttribute.Text.GetFdsAttribute(), out customValue);
                     }
 
                     LogUsageUtilities.TryLogAsJsonValue(LoggingConstants.UsageLogging, "SetSeriesEOLLabel",
@@ -1448,7 +1447,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // indicator, then adding a subseries such as a low indicator. see TFS 399540
             if (forceRefresh)
             {
-                this._state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+                this._state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 
@@ -1492,7 +1491,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             SeriesAutoColorIndex = seriesColorNumber;
             
             // Ensure the updated series color number is also applied to FDS Chart
-            _state.GetChart().SetAttribute(this.Name, SetFlags.SetNone,
+            _state.GetChart().SetAttribute(this.Name, SetFlags.SET_NO_FLAGS,
                 FdsChartConstants.SeriesNumber, seriesColorNumber);
 
             // If any of the parent series has drawing tools, set the series color number as well.
@@ -1526,7 +1525,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 { string.Format("OnYAxis=Y{0}", axisNumberString) }
             };
 
-            _state.GetChart().SetAttributes(this.Name, SetFlags.SetUserAttributes, seriesDefaultStyles);
+            _state.GetChart().SetAttributes(this.Name, SetFlags.SET_APP_FLAGS, seriesDefaultStyles);
         }
 
         /// <summary>
@@ -1568,7 +1567,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 ObjectAttributes.ChangeStyleAttribute(kvp.Key, kvp.Value);
             }
 
-            _state.GetChart().SetAttributes(this.Name, SetFlags.SetStyleAttributes, this.ObjectAttributes.GetStyleAttributes());
+            _state.GetChart().SetAttributes(this.Name, SetFlags.SET_NO_FLAGS, this.ObjectAttributes.GetStyleAttributes());
         }
 
         private void StylizeMeDefault()
@@ -1581,7 +1580,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 ObjectAttributes.ChangeStyleAttribute(kvp.Key, kvp.Value);
             }
 
-            _state.GetChart().SetAttributes(this.Name, SetFlags.SetStyleAttributes, this.ObjectAttributes.GetStyleAttributes());
+            _state.GetChart().SetAttributes(this.Name, SetFlags.SET_NO_FLAGS, this.ObjectAttributes.GetStyleAttributes());
         }
         #endregion Series specific attribs
 
@@ -1659,7 +1658,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         internal virtual SeriesMenuInfo GetMenuInfo()
         {
-            var supportsAddSeries = _state.GetIcsChart().GetChartType() != ChartType.YieldCurve;
+            var supportsAddSeries = _state.GetIcsChart().GetChartType() != ChartType.YIELD_CURVE;
 
             return new SeriesMenuInfo
              {
@@ -1708,16 +1707,16 @@ namespace BelreVo.Platform.Application.ICS.Model
             var selectedAxis = (AxisType)this.AxisNum;
             if (IsAutoAxis)
             {
-                selectedAxis = AxisType.Auto; //auto is labeled with 0
+                selectedAxis = AxisType.AXIS_AUTO; //auto is labeled with 0
             }
-            else if (this._state.GetIcsChart().PrimaryYAxisPosition == PrimaryYAxisPosition.Right)
+            else if (this._state.GetIcsChart().PrimaryYAxisPosition == YAxisPosition.Right)
             {
                 if (this.AxisNum == 1 || this.AxisNum == 2) // if Y or Y2
                 {
-                    if (selectedAxis == AxisType.Y)
-                        selectedAxis = AxisType.Y2;
-                    else if (selectedAxis == AxisType.Y2)
-                        selectedAxis = AxisType.Y;
+                    if (selectedAxis == AxisType.AXIS_RIGHT)
+                        selectedAxis = AxisType.AXIS_LEFT;
+                    else if (selectedAxis == AxisType.AXIS_LEFT)
+                        selectedAxis = AxisType.AXIS_RIGHT;
                 }
             }
 
@@ -1733,7 +1732,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // styles, custom attributes, the PostAdd label event, then build and user attributes
             // are re-applied so they win over styles, and finally the series number and
             // properties.
-            _state.GetChart().AddObject(Name, ObjectType.Series, AddFlags.AddNone, this.Label);
+            _state.GetChart().AddObject(Name, ObjectType.FC_SERIES, AddFlags.ADD_NO_FLAGS, this.Label);
 
             // Assigns the data attributes
             this.EnsureActivatedDataAreOnFdsChartAndUpdated();
@@ -1748,7 +1747,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             _state.GetChart().SetAttributes(
                 this.Name, 
-                SetFlags.SetBuildAttributes | SetFlags.SetUserAttributes,
+                SetFlags.SET_BATCH_FLAG | SetFlags.SET_APP_FLAGS,
                 fqlIndependentAttributes);
             
 
@@ -1759,10 +1758,10 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             PostAdd();
 
-            _state.GetChart().SetAttributes(this.Name, SetFlags.SetUserAttributes,
+            _state.GetChart().SetAttributes(this.Name, SetFlags.SET_APP_FLAGS,
                 ObjectAttributes.GetBuildAttributes());
 
-            _state.GetChart().SetAttributes(this.Name, SetFlags.SetUserAttributes,
+            _state.GetChart().SetAttributes(this.Name, SetFlags.SET_APP_FLAGS,
                 ObjectAttributes.GetUserAttributes());
             
             SetExplicitlyModeledAttributesToChart();
@@ -1797,7 +1796,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             if (!allowCustomDeletion)
             {
-                chart.DeleteObject(this.Name, DeleteFlags.DeleteRecursively);
+                chart.DeleteObject(this.Name, DeleteFlags.DELETE_WITH_CHILD_FLAG);
             }
         }
 
@@ -1844,7 +1843,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public virtual bool GetSupportsCurrency()
         {
             var realTimeCurrencyNotSupported = _state.ServiceProvider.GetServiceOrThrow<TickerMetadataCache>()
-                .GetMetadata(Ticker).SupportsRtFxConversion == FxConversionType.NotSupported;
+                .GetMetadata(Ticker).SupportsRtFxConversion == FxConversionType.DoesNotSupportConversion;
             if (realTimeCurrencyNotSupported)
             {
                 return false;
@@ -1971,22 +1970,22 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // Absolute mode is never replaced by Hide here. Leaving Hide restores the parent
             // plot's effective mode, and the parent is assumed to be an ICS_Plot.
-            if (value && this.m_Mode != DataMode.Absolute) // Hide Series
+            if (value && this.m_Mode != DataMode.ABS_MODE) // Hide Series
             {
-                this.m_Mode = DataMode.Hide;
+                this.m_Mode = DataMode.HID_MODE;
             }
-            else if (this.m_Mode == DataMode.Hide && !value) // Restore Previous Mode
+            else if (this.m_Mode == DataMode.HID_MODE && !value) // Restore Previous Mode
             {
                 var parent = Parent as ICS_Plot;
                 switch (parent.EffectiveDataMode)
                 {
-                    case DataMode.Index:
+                    case DataMode.IND_MODE:
                         this.Index(parent.Name, false);
                         break;
-                    case DataMode.Relative:
+                    case DataMode.REL_MODE:
                         this.Relative(parent.Name, false, false);
                         break;
-                    case DataMode.Absolute:
+                    case DataMode.ABS_MODE:
                     default:
                         this.Absolute(false);
                         break;
@@ -2159,7 +2158,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // A missing Y data causes a logged return before the hide check, so a series flagged
             // as hidden with no data is not hidden.
-            var transformableData = GetTransformableData(DataMode.Index);
+            var transformableData = GetTransformableData(DataMode.IND_MODE);
 
             if (!transformableData.Any())
             {
@@ -2174,10 +2173,10 @@ namespace BelreVo.Platform.Application.ICS.Model
                 return;
             }
 
-            m_Mode = DataMode.Index;
+            m_Mode = DataMode.IND_MODE;
             
             m_sTransName = "(INDEX)";
-            _state.GetChart().SetAttribute(Name, SetFlags.SetBuildAttributes, "TRANSNAME", m_sTransName);
+            _state.GetChart().SetAttribute(Name, SetFlags.SET_BATCH_FLAG, "TRANSNAME", m_sTransName);
             UpdateRelativeInfo();
 
             // this is a workaround for the case of modifying the series after its data has been retrieved - this will happen
@@ -2227,7 +2226,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// <param name="forTemplate"></param>
         public virtual void Relative(string plotName, bool bypassRevertToLine = false, bool forTemplate = false)
         {
-            var dataToTransform = GetTransformableData(DataMode.Relative);
+            var dataToTransform = GetTransformableData(DataMode.REL_MODE);
 
             if (!dataToTransform.Any())
             {
@@ -2242,9 +2241,9 @@ namespace BelreVo.Platform.Application.ICS.Model
                 return;
             }
 
-            m_Mode = DataMode.Relative;
+            m_Mode = DataMode.REL_MODE;
             m_sTransName = "";
-            _state.GetChart().SetAttribute(this.Name, SetFlags.SetBuildAttributes, "TRANSNAME", m_sTransName);
+            _state.GetChart().SetAttribute(this.Name, SetFlags.SET_BATCH_FLAG, "TRANSNAME", m_sTransName);
             UpdateRelativeInfo();
 
             // this is a workaround for the case of modifying the series after its data has been retrieved - this will happen
@@ -2312,13 +2311,13 @@ namespace BelreVo.Platform.Application.ICS.Model
         public virtual void Absolute(bool forTemplate = false)
         {
             // An Absolute Applied Comp is putting itself into absolute mode. Let its parent tell it to do that.
-            if (this.m_Mode == DataMode.Absolute)
+            if (this.m_Mode == DataMode.ABS_MODE)
             {
                 CompsManager.AbsoluteFromParent(forTemplate);
                 return;
             }
 
-            var transformableData = GetTransformableData(DataMode.Absolute);
+            var transformableData = GetTransformableData(DataMode.ABS_MODE);
 
             if (!transformableData.Any())
             {
@@ -2326,9 +2325,9 @@ namespace BelreVo.Platform.Application.ICS.Model
                 return;
             }
 
-            m_Mode = DataMode.Absolute;
+            m_Mode = DataMode.ABS_MODE;
             m_sTransName = "";
-            _state.GetChart().SetAttribute(this.Name, SetFlags.SetBuildAttributes, "TRANSNAME", m_sTransName);
+            _state.GetChart().SetAttribute(this.Name, SetFlags.SET_BATCH_FLAG, "TRANSNAME", m_sTransName);
             UpdateRelativeInfo();
 
             // this is a workaround for the case of modifying the series after its data has been retrieved - this will happen
@@ -2358,9 +2357,9 @@ namespace BelreVo.Platform.Application.ICS.Model
         public virtual void Hide()
         {
             // if the series is already being hidden, we don't need to change the transform
-            if (this.m_Mode == DataMode.Hide) return;
+            if (this.m_Mode == DataMode.HID_MODE) return;
 
-            m_Mode = DataMode.Hide;
+            m_Mode = DataMode.HID_MODE;
             CompsManager.HideFromParent();
         }
 
@@ -2432,7 +2431,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 LabelFormatString = string.Format(m_seriesInfo.Behavior.MultipleIdentifierLabelMask, Label);
                 ObjectAttributes.ChangeUserAttribute(LabelPropertyName, Label);
-                _state.GetChart().SetAttribute(this.Name, SetFlags.SetNone, LabelPropertyName, Label);
+                _state.GetChart().SetAttribute(this.Name, SetFlags.SET_NO_FLAGS, LabelPropertyName, Label);
             }
 
             UpdateTooltip();
@@ -2476,7 +2475,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 LabelFormatString = _singleIdentifierLabel;
                 _singleIdentifierLabel = null;
                 ObjectAttributes.ChangeUserAttribute(LabelPropertyName, Label);
-                _state.GetChart().SetAttribute(this.Name, SetFlags.SetNone, LabelPropertyName, Label); 
+                _state.GetChart().SetAttribute(this.Name, SetFlags.SET_NO_FLAGS, LabelPropertyName, Label); 
             }
 
             UpdateTooltip();
@@ -2603,7 +2602,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Y3 is an FDS chart value for "both" and is set in raw form; ResetAxisFromBoth
             // reapplies AxisNum.
             ObjectAttributes.ChangeUserAttribute("OnYAxis", "Y3");
-            _state.GetChart().SetAttribute(this.Name, SetFlags.SetNone, "OnYAxis", "Y3");
+            _state.GetChart().SetAttribute(this.Name, SetFlags.SET_NO_FLAGS, "OnYAxis", "Y3");
         }
 
         /// <summary>
@@ -2625,7 +2624,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public void SetTransName(string transName)
         {
             m_sTransName = transName;
-            _state.GetChart().SetAttribute(this.Name, SetFlags.SetBuildAttributes, "TRANSNAME", m_sTransName);
+            _state.GetChart().SetAttribute(this.Name, SetFlags.SET_BATCH_FLAG, "TRANSNAME", m_sTransName);
         }
 
         public string GetTransName()
@@ -2706,15 +2705,15 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             var ticker = this._state.ServiceProvider.GetServiceOrThrow<TickerMetadataCache>().GetMetadata(GetRelativeTicker()).CompanyName;
 
-            if (m_Mode == DataMode.Relative)
+            if (m_Mode == DataMode.REL_MODE)
             {
                 m_sRelInfo = "Relative to " + ticker;
-                _state.GetChart().SetAttribute(this.Name, SetFlags.SetBuildAttributes, "RELINFO", m_sRelInfo);
+                _state.GetChart().SetAttribute(this.Name, SetFlags.SET_BATCH_FLAG, "RELINFO", m_sRelInfo);
             }
             else
             {
                 m_sRelInfo = "";
-                _state.GetChart().SetAttribute(this.Name, SetFlags.SetBuildAttributes, "RELINFO", m_sRelInfo);
+                _state.GetChart().SetAttribute(this.Name, SetFlags.SET_BATCH_FLAG, "RELINFO", m_sRelInfo);
             }
 
             CompsManager.UpdateRelativeInfoFromParent();
@@ -3191,10 +3190,10 @@ namespace BelreVo.Platform.Application.ICS.Model
             // since we are undercommitted to the date_axis term
             var xType = xInfo.getSeriesId() == "Date"
                 ? DataType.Date
-                : DataType.Double;
+                : DataType.Float;
             var yType = yInfo.getSeriesId() == "Date"
                 ? DataType.Date
-                : DataType.Double;
+                : DataType.Float;
 
             var xFieldName = xDataItem.RealTimeDataItem.X.RealTimeField;
             var yFieldName = yDataItem.RealTimeDataItem.Y.RealTimeField;
@@ -3341,7 +3340,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         internal void ClearStyles()
         {
             ObjectAttributes.ClearStyleAttributes();
-            _state.GetChart().ObjectAction(Name, ActionFlags.ActionNone, FdsChartConstants.ResetAttrDefault, string.Empty);
+            _state.GetChart().ObjectAction(Name, ActionFlags.ACTION_NO_FLAGS, FdsChartConstants.ResetAttrDefault, string.Empty);
             _beenStylized = false;
         }
 
@@ -3357,7 +3356,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Absolute mode always transforms every dimension. Relative with divide or a
             // non-NORMAL calc method transforms every dimension too; otherwise the transform is
             // single-dimension. A series with no parent plot is treated as single-dimension.
-            if (newDataMode == DataMode.Absolute)
+            if (newDataMode == DataMode.ABS_MODE)
             {
                 return false;
             }
@@ -3368,7 +3367,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 return true;
             }
 
-            if (newDataMode == DataMode.Relative)
+            if (newDataMode == DataMode.REL_MODE)
             {
                 if (m_seriesInfo.getDivide())
                 {
@@ -3506,8 +3505,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             this._supportsIntradayFrequencies = new Lazy<bool>(() => SeriesBehavior.SupportsIntradayMode());
 
-            _dataMode = CreateProperty(DataModePropertyName, DataMode.Absolute);
-            m_Mode = DataMode.Absolute;
+            _dataMode = CreateProperty(DataModePropertyName, DataMode.ABS_MODE);
+            m_Mode = DataMode.ABS_MODE;
             _colorSetting = CreateProperty(ColorSettingPropertyName, (ISeriesColorSetting) new SolidColorSetting(true, default(Color)));
 
             this.XAxis = xAxis ?? NoopAxis.Instance;
@@ -3547,15 +3546,14 @@ namespace BelreVo.Platform.Application.ICS.Model
             this.ObjectAttributes.ChangeUserAttribute(FdsChartConstants.Label, GetLegendLabel());
 
             _description = CreateProperty(DescriptionPropertyName, string.Empty);
-            // info is dereferenced here, before the null check below, so a null info throws at
-            // this point rather than returning early.
-            DescriptionFormatString = info.getShortName();
             #endregion
 
             if (info == null)
             {
                 return;
             }
+
+            DescriptionFormatString = info.getShortName();
 
             m_originalSeriesInfo = info;
             _type = m_originalSeriesInfo.getSeriesId();
@@ -3745,9 +3743,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Additional econ properties;
             _sourceFrequencies = CreateProperty<IList<FrequencyUnit>>(SourceFrequenciesPropertyName, new List<FrequencyUnit>());
 
-            _conversionMethod = CreateProperty(ConversionmethodPropertyName, ConversionMethods.STANDARD);
-            _distributionMethod = CreateProperty(DistributionMethodPropertyName, DistributionMethods.Adjusted);
-            _naHandlingMethod = CreateProperty(NAHandlingMethodPropertyName, NAHandling.Adjusted);
+            _conversionMethod = CreateProperty(ConversionmethodPropertyName, ConversionMethods.None);
+            _distributionMethod = CreateProperty(DistributionMethodPropertyName, DistributionMethods.Even);
+            _naHandlingMethod = CreateProperty(NAHandlingMethodPropertyName, NAHandling.CarryForward);
             _mnemonic = CreateProperty(MnemonicPropertyName, string.Empty);
 
             #endregion
@@ -3770,7 +3768,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var mnemonicResponse = response.ResponseData.First();
             foreach (string freq in mnemonicResponse.SourceFrequencies)
             {
-                _sourceFrequencies.Value.Add(FrequencyUnit.GetOrCreate(freq, FrequencyType.Calendar));
+                _sourceFrequencies.Value.Add(FrequencyUnit.GetOrCreate(freq, FrequencyType.Historical));
             }
 
             if (mnemonicResponse.Mnemonic != null)
@@ -3791,7 +3789,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             NAHandling naHandling = default(NAHandling);
-            if (EnumExtensionMethods.TryParse(mnemonicResponse.NaHandling, ref naHandling))
+            if (EnumExtensionMethods.TryParse(mnemonicResponse.NaHandling, out naHandling))
             {
                 _naHandlingMethod.Value = naHandling;
             }
@@ -3978,7 +3976,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         private void SetExplicitlyModeledAttributesToChart()
         {
-            _state.GetChart().SetAttribute(Name, SetFlags.SetNone, FdsChartConstants.SeriesNumber, this.SeriesAutoColorIndex);
+            _state.GetChart().SetAttribute(Name, SetFlags.SET_NO_FLAGS, FdsChartConstants.SeriesNumber, this.SeriesAutoColorIndex);
         }
 
         private PlotBehavior GetParentPlotBehavior()
@@ -4011,13 +4009,13 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // Each Wrap call builds a new delegate, so this removal may not match the handler
                 // that was added earlier.
                 oldParent.OnSeriesCollectionChange -=
-                    WeakEventHandler.Wrap(this, (_, __) => OnSiblingsChanged());
+                    WeakEventHandler.Wrap(this, new EventHandler((_, __) => OnSiblingsChanged()));
             }
 
             if (e.NewValue != null)
             {
                 newParent.OnSeriesCollectionChange +=
-                    WeakEventHandler.Wrap(this, (_, __) => OnSiblingsChanged());
+                    WeakEventHandler.Wrap(this, new EventHandler((_, __) => OnSiblingsChanged()));
             }
             _seriesNumber.Recompute();
             UpdateChartTypeOptions();
@@ -4125,42 +4123,42 @@ namespace BelreVo.Platform.Application.ICS.Model
             // side. The side is flipped again when the primary axis is on the right, because
             // SetUserAxis swaps the axes afterwards.
             if (GetFullyResolvedFrequency().Type != FrequencyType.Intraday && // Intraday supports overlap
-                (DataMode.Index == this.m_Mode || DataMode.Relative == this.m_Mode)) //if CHART_TYPE is Index or Relative
+                (DataMode.IND_MODE == this.m_Mode || DataMode.REL_MODE == this.m_Mode)) //if CHART_TYPE is Index or Relative
             {
                 ContextRelativeDate indexDate;
                 GetIndexDate(out indexDate);
-                if (ContextRelativeDateEnum.FixedDate == indexDate.DateEnum || "0/-1/0" == indexDate.GetFqlCompliantString())
+                if (ContextRelativeDateEnum.Absolute == indexDate.DateEnum || "0/-1/0" == indexDate.GetFqlCompliantString())
                 {
-                    if (PrimaryYAxisPosition.Right != _state.GetIcsChart().PrimaryYAxisPosition)
+                    if (YAxisPosition.Right != _state.GetIcsChart().PrimaryYAxisPosition)
                     {
-                        SetUserAxis((int)AxisType.Y2, /*rawFdsChartValue*/false);
+                        SetUserAxis((int)AxisType.AXIS_LEFT, /*rawFdsChartValue*/false);
                     } 
                     else 
                     {
-                        SetUserAxis((int)AxisType.Y, /*rawFdsChartValue*/false);
+                        SetUserAxis((int)AxisType.AXIS_RIGHT, /*rawFdsChartValue*/false);
                     }
                 } 
                 else
                 {
-                    if (PrimaryYAxisPosition.Right != _state.GetIcsChart().PrimaryYAxisPosition) 
+                    if (YAxisPosition.Right != _state.GetIcsChart().PrimaryYAxisPosition) 
                     {
-                        SetUserAxis((int)AxisType.Y, /*rawFdsChartValue*/false);
+                        SetUserAxis((int)AxisType.AXIS_RIGHT, /*rawFdsChartValue*/false);
                     } 
                     else 
                     {
-                        SetUserAxis((int)AxisType.Y2, /*rawFdsChartValue*/false);
+                        SetUserAxis((int)AxisType.AXIS_LEFT, /*rawFdsChartValue*/false);
                     }
                 }
             }
             else //CHART_TYPE set to NORMAL
             {
-                if (PrimaryYAxisPosition.Right != _state.GetIcsChart().PrimaryYAxisPosition) 
+                if (YAxisPosition.Right != _state.GetIcsChart().PrimaryYAxisPosition) 
                 {
                     SetUserAxis(axisNum, /*rawFdsChartValue*/false);
                 }
                 else
                 {
-                    var otherAxisNum = ((int)AxisType.Y == axisNum) ? (int)AxisType.Y2 : (int)AxisType.Y;
+                    var otherAxisNum = ((int)AxisType.AXIS_RIGHT == axisNum) ? (int)AxisType.AXIS_LEFT : (int)AxisType.AXIS_RIGHT;
                     SetUserAxis(otherAxisNum, /*rawFdsChartValue*/false);
                 }
             }
@@ -4171,12 +4169,12 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (AxisNum != 1)
             {
                 this.ObjectAttributes.ChangeUserAttribute("OnYAxis", string.Format("Y{0}", AxisNum));
-                _state.GetChart().SetAttribute(Name, SetFlags.SetNone, "OnYAxis", string.Format("Y{0}", AxisNum));
+                _state.GetChart().SetAttribute(Name, SetFlags.SET_NO_FLAGS, "OnYAxis", string.Format("Y{0}", AxisNum));
             }
             else
             {
                 this.ObjectAttributes.ChangeUserAttribute("OnYAxis", "Y");
-                _state.GetChart().SetAttribute(Name, SetFlags.SetNone, "OnYAxis", "Y");
+                _state.GetChart().SetAttribute(Name, SetFlags.SET_NO_FLAGS, "OnYAxis", "Y");
             }
 
             _state.GetIcsChart().RaiseChartEvent(new SeriesAxisChangedEventArgs(Name));
@@ -4189,15 +4187,15 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // Values from the chart itself are passed through as they are; model values are
             // mirrored for a right-hand primary axis.
-            if (_state.GetIcsChart().PrimaryYAxisPosition == PrimaryYAxisPosition.Right && !rawFdsChartValue)
+            if (_state.GetIcsChart().PrimaryYAxisPosition == YAxisPosition.Right && !rawFdsChartValue)
             {
-                if (axis == (int)AxisType.Y)
+                if (axis == (int)AxisType.AXIS_RIGHT)
                 {
-                    axis = (int)AxisType.Y2;
+                    axis = (int)AxisType.AXIS_LEFT;
                 }
-                else if (axis == (int)AxisType.Y2)
+                else if (axis == (int)AxisType.AXIS_LEFT)
                 {
-                    axis = (int)AxisType.Y;
+                    axis = (int)AxisType.AXIS_RIGHT;
                 }
             }
 
@@ -4216,7 +4214,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         protected string GetLegendLabel()
         {
             // Yield Curve series have blank labels; they use the Description as the name
-            if (_state.GetIcsChart().GetChartType() == ChartType.YieldCurve)
+            if (_state.GetIcsChart().GetChartType() == ChartType.YIELD_CURVE)
             {
                 return ICS_SpreadChart.GetDefaultLabel();
             }
@@ -4233,7 +4231,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // Spread series on yield-curve charts ask for a series number with an extra argument
             // of 1.
-            if (_state.GetIcsChart().GetChartType() == ChartType.YieldCurve
+            if (_state.GetIcsChart().GetChartType() == ChartType.YIELD_CURVE
                 && this.Description == "Spread")
             {
                 return _state.GetNextSeriesNumber(parentName, this.Name, 1);

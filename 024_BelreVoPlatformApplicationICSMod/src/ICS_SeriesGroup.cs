@@ -51,6 +51,14 @@ namespace BelreVo.Platform.Application.ICS.Model
       GroupTechnicalParameter = groupTechParams;
     }
 
+    /// <summary>
+    /// Empties the group. The series keep their SeriesGroup; callers detach them first.
+    /// </summary>
+    public void Clear()
+    {
+      this._Series.Clear();
+    }
+
     public void Add(ICS_Series series)
     {
       if (series == null)

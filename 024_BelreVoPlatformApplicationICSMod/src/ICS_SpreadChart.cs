@@ -8,7 +8,7 @@ using BelreVo.Platform.Application.ICS.Model.ChartTypes.SpreadChart;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
@@ -123,7 +123,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _idManager,
                 SpreadChartIdentifierManager.RelativeBenchmarksPropertyName);
 
-            _SpreadOption = CreateProperty(SpreadOptionPropertyName, SpreadOption.YTM);
+            _SpreadOption = CreateProperty(SpreadOptionPropertyName, SpreadOption.YieldMaturity);
 
             // The global variable must match the initial option because the yield FQL reads
             // VARYIELD.
@@ -167,7 +167,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public override ChartType GetChartType()
         {
-            return ChartType.Spread;
+            return ChartType.SPREAD;
         }
 
         public override IChartStateSnapshot GetChartStateSnapshot()
@@ -245,7 +245,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             RequestPrimSeries(string.Empty, fqlRequests, true);
             ProcessAllPrimSeriesAfterIndex(0, fqlRequests, true);
 
-            GetDrawingToolsManager().DeactivateDrawingTool(DrawingTools.Crosshair);
+            GetDrawingToolsManager().DeactivateDrawingTool(DrawingTools.Crosshairs);
 
             SetZoomEnabled(false);
 
@@ -254,16 +254,16 @@ namespace BelreVo.Platform.Application.ICS.Model
             ISymbolService symbolService = _state.ServiceProvider.GetService<ISymbolService>();
             if (symbolService != null)
             {
-                SetPrimaryIdentifiersState(symbolService.GetImportIdentfiers(ChartType.Spread),false);
+                SetPrimaryIdentifiersState(symbolService.GetImportIdentfiers(ChartType.SPREAD),false);
             }
 
             ChangeChartTypeBehavior(spreadChartBehaviorKey);
 
             //size plots 
-            _state.GetChart().SetAttribute(string.Empty, SetFlags.Silent, "ResizeEnabled", "False");
+            _state.GetChart().SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS, "ResizeEnabled", "False");
             SizePlots();
-            _state.GetChart().SetAttribute(string.Empty, SetFlags.Silent, "ResizeEnabled", "True");
-            _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+            _state.GetChart().SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS, "ResizeEnabled", "True");
+            _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
         }
 
         public override bool LoadTemplate(string xml_in, IChartStateSnapshot state, ChartingFeatureCollection chartingFeatureCollection, bool isPrototypeTemplate = false)
@@ -309,7 +309,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             ChangeChartTypeBehavior(spreadChartBehaviorKey);
 
             // Added to refresh PropertiesArea.
-            _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+            _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
             
             loadSuccess = true;
 
@@ -352,7 +352,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             string xmlWithAnnotationsGrabbedCorrectly = string.Empty;
             // The current XML is captured first so the chart can be restored after annotations and
             // extra series are stripped for the template.
-            string xmlWithSeriesMessedUp = _state.GetChart().ObjectAction<string>(string.Empty, ActionFlags.Undefined, "GetXMLString", string.Empty);
+            string xmlWithSeriesMessedUp = _state.GetChart().ObjectAction<string>(string.Empty, ActionFlags.ACTION_NO_FLAGS, "GetXMLString", string.Empty);
             if(String.IsNullOrEmpty(xmlWithSeriesMessedUp))
             {
                 return string.Empty;
@@ -361,7 +361,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (wantValidAG)
             {
                 RemoveAllAnnotations(false, false);
-                xmlWithAnnotationsGrabbedCorrectly = _state.GetChart().ObjectAction<string>(string.Empty, ActionFlags.Undefined, "GetXMLString", string.Empty);
+                xmlWithAnnotationsGrabbedCorrectly = _state.GetChart().ObjectAction<string>(string.Empty, ActionFlags.ACTION_NO_FLAGS, "GetXMLString", string.Empty);
                 if(String.IsNullOrEmpty(xmlWithAnnotationsGrabbedCorrectly))
                 {
                     return string.Empty;
@@ -380,17 +380,17 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {
                     ClearSeriesForTemplate();
                 }                
-                _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
-                xmlWithAnnotationsGrabbedCorrectly = _state.GetChart().ObjectAction<string>(string.Empty, ActionFlags.Undefined, "GetXMLString", string.Empty);
+                _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
+                xmlWithAnnotationsGrabbedCorrectly = _state.GetChart().ObjectAction<string>(string.Empty, ActionFlags.ACTION_NO_FLAGS, "GetXMLString", string.Empty);
                 
                 if(String.IsNullOrEmpty(xmlWithAnnotationsGrabbedCorrectly))
                 {
                     return string.Empty;
                 }
 
-                xmlWithAnnotationsGrabbedCorrectly = CorrectFdsChartXmlWithMissingFdsChartSeriesChildren(xmlWithAnnotationsGrabbedCorrectly);
+                xmlWithAnnotationsGrabbedCorrectly = CorrectAlvatecChartXmlWithMissingAlvatecChartSeriesChildren(xmlWithAnnotationsGrabbedCorrectly);
 
-                _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+                _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
 
                 DataRequestGroup requests = new DataRequestGroup();
                 RequestAnnotationUpdate(requests, false);
@@ -401,10 +401,10 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // The captured XML is written back only when no missing-children correction already
             // updated the chart.
-            if (!UpdateWhenFdsChartXmlRequiresCorrectionDueToMissingFdsChartSeriesChildren(xmlWithSeriesMessedUp))
+            if (!UpdateWhenAlvatecChartXmlRequiresCorrectionDueToMissingAlvatecChartSeriesChildren(xmlWithSeriesMessedUp))
             {
-                _state.GetChart().ObjectAction(string.Empty, ActionFlags.Undefined, "SetXMLString", xmlWithSeriesMessedUp);
-                _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+                _state.GetChart().ObjectAction(string.Empty, ActionFlags.ACTION_NO_FLAGS, "SetXMLString", xmlWithSeriesMessedUp);
+                _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
                 RaiseReplaceAllDataPoints();
             }
 
@@ -427,7 +427,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public override bool HandleDeleteKey()
         {
             // Get the currently selected object
-            List<string> selection = _state.GetChart().ObjectAction<string[]>(string.Empty, ActionFlags.Undefined, "GetSelectedObjectList", string.Empty).ToList();
+            List<string> selection = _state.GetChart().ObjectAction<string[]>(string.Empty, ActionFlags.ACTION_NO_FLAGS, "GetSelectedObjectList", string.Empty).ToList();
             string selected = selection.FirstOrDefault() ?? string.Empty;
 
             string seriesName=string.Empty;
@@ -497,7 +497,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     string ticker = s.GetTicker();
                     RemovePrims(new string[] { ticker });
                     //Remove series called from RemovePrims() destroys the existing token selection state.hence calling refresh here. 
-                    _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+                    _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
                     return;
                 }
             }
@@ -510,7 +510,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // still here, lets let the base class handle and hope for the best...
             base.RemoveSeries(seriesName, forceUpdate, removeGroup);
             //Remove series called in base.RemoveSeries() destroys the existing token selection state.hence calling refresh here.
-            _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+            _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
 
         }
 
@@ -786,28 +786,28 @@ namespace BelreVo.Platform.Application.ICS.Model
             // to prevent them from getting saved to the template
             for (int i = 1; i < m_Plot1SpreadSeries.Count; ++i)
             {
-                _state.GetChart().DeleteObject(m_Plot1SpreadSeries[i].Name, DeleteFlags.DelSilent);
+                _state.GetChart().DeleteObject(m_Plot1SpreadSeries[i].Name, DeleteFlags.DELETE_NO_FLAGS);
 
                 // Remove the SL series's associated drawings
                 foreach (SeriesDrawingData d in m_Plot1SpreadSeries[i].GetDrawingTools())
                 {
                     if (d != null)
                     {
-                        _state.GetChart().DeleteObject(d.Name, DeleteFlags.DelSilent);
+                        _state.GetChart().DeleteObject(d.Name, DeleteFlags.DELETE_NO_FLAGS);
                     }
                 }
             }
 
             for (int i = 1; i < m_Plot2YieldSeries.Count; ++i)
             {
-                _state.GetChart().DeleteObject(m_Plot2YieldSeries[i].Name, DeleteFlags.DelSilent);
+                _state.GetChart().DeleteObject(m_Plot2YieldSeries[i].Name, DeleteFlags.DELETE_NO_FLAGS);
 
                 // Remove the SL series's associated drawings
                 foreach (SeriesDrawingData d in m_Plot2YieldSeries[i].GetDrawingTools())
                 {
                     if (d != null)
                     {
-                        _state.GetChart().DeleteObject(d.Name, DeleteFlags.DelSilent);
+                        _state.GetChart().DeleteObject(d.Name, DeleteFlags.DELETE_NO_FLAGS);
                     }
                 }
             }
@@ -847,8 +847,8 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             switch (option)
             {
-                case SpreadOption.YTM: { return "YTM"; }
-                case SpreadOption.YTW: { return "YTW"; }
+                case SpreadOption.YieldMaturity: { return "YTM"; }
+                case SpreadOption.YieldWorst: { return "YTW"; }
                 default: { return string.Empty; }
             }
         }

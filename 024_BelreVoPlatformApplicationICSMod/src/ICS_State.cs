@@ -136,7 +136,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             _stateWrapper = new ControllerStateWrapper(_stateImpl, seriesLibrary.StateKeyDictionary);
             _seriesCollection = new SeriesCollection(_stateImpl, seriesLibrary);
             _dataFetcher = dataFetcher;
-            BritishCurrencySetting = BritishCurrencyUnit.NoneSelected;
+            BritishCurrencySetting = BritishCurrencyUnit.Pounds;
             _dataSourceManagerFactory = new DataSourceManagerFactory(this);
 
             // Every known name starts out empty, so GetVariable and GetVarList see it before

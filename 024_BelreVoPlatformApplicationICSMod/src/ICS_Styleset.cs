@@ -6,39 +6,17 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Xml;
-using BelreVo.Platform.Application.ICS.Annotations;
-using BelreVo.Platform.Application.ICS.AnnotationTools;
-using BelreVo.Platform.Application.ICS.Annotations.Annotations;
-using BelreVo.Platform.Application.ICS.CommentBox;
-using BelreVo.Platform.Application.ICS.DataFetcher;
-using BelreVo.Platform.Application.ICS.Events;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Axis;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Annotations;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Annotations.Annotations;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.DataView;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
-using BelreVo.Platform.Application.ICS.Model.Drawings.DrawStyle;
-using BelreVo.Platform.Application.ICS.Model.Drawings.ToolFactorySupport;
-using BelreVo.Platform.Application.ICS.Templates;
 using BelreVo.Platform.Application.ICS.Utilities;
 
-using BelreVo.Interop.ZendeNia;
-using BelreVo.Platform.Application.ICS.Core.CommonObjects;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core.Logging;
-using BelreVo.Platform.Application.ICS.Model.BackgroundSeriesCalculations.DailyCalculationSeries;
-using BelreVo.Platform.Application.ICS.Model.Plot.Data;
-using DrawingType = BelreVo.Platform.Application.ICS.Model.AnnotationProcessors.Annotation.DrawingType;
-using BelreVo.Platform.Application.ICS.Model.Undo;
-using BelreVo.Platform.Application.ICS.Model.GroupSymbolPickers;
 using System.Collections.Concurrent;
-using BelreVo.Platform.Application.ICS.Model.AnalyticsCalculations;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataImages;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.XmlExporter;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -110,7 +88,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 _state.GetIcsChart().StylizeMe(true);
                 DoCrosshairStyling();
             }
-            _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+            _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
         }
 
         /// <summary>
@@ -142,7 +120,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             StoreDefaults(node.ChildNodes, defs);
             defs["SeriesColorCycle"] = "16";
-            _state.GetChart().SetAttributes("", SetFlags.ChartSet, defs);
+            _state.GetChart().SetAttributes("", SetFlags.SET_ROOT_FLAG, defs);
         }
 
         /// <summary>
@@ -218,8 +196,8 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public void DoCrosshairStyling()
         {
-            bool point = _state.Wrapper.CrosshairMarkerStyle == CrosshairsMarkerStyle.POINTER;
-            bool track = _state.Wrapper.CrosshairMarkerStyle ==  CrosshairsMarkerStyle.TRACK;
+            bool point = _state.Wrapper.CrosshairMarkerStyle == CrosshairsMarkerStyle.MOUSE_POINTER;
+            bool track = _state.Wrapper.CrosshairMarkerStyle ==  CrosshairsMarkerStyle.TRACKBALL;
             bool cross = _state.Wrapper.Crosshair;
             bool snap = _state.Wrapper.SnapToSeries;
             bool enabled = _state.Wrapper.IsCrosshairActive;
@@ -229,12 +207,12 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public void ClearCrosshairsTooltip()
         {
-            _state.GetChart().SetAttribute<string>("", SetFlags.SeriesSet, "CrosshairsTooltipText", "");
+            _state.GetChart().SetAttribute<string>("", SetFlags.SET_NO_FLAGS, "CrosshairsTooltipText", "");
         }
 
         public void UpdateCrosshairsTooltip()
         {
-            _state.GetChart().SetAttribute<string>("", SetFlags.SeriesSet, "CrosshairsTooltipText", GenerateCrosshairsTooltip());
+            _state.GetChart().SetAttribute<string>("", SetFlags.SET_NO_FLAGS, "CrosshairsTooltipText", GenerateCrosshairsTooltip());
         }
 
         #endregion Styling
@@ -351,14 +329,14 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 // All chart-level attributes are written in one call, before the per-plot
                 // settings.
-                _state.GetChart().SetAttributes("", SetFlags.ChartSet, cs);
+                _state.GetChart().SetAttributes("", SetFlags.SET_ROOT_FLAG, cs);
 
                 foreach (var p in _state.GetIcsChart().GetPlotList())
                 {
                     string plotName = p.Name;
-                    _state.GetChart().SetAttribute<string>(plotName, SetFlags.SeriesSet, "CrosshairsDrawOnPlot=", (on ? trueString : falseString));
+                    _state.GetChart().SetAttribute<string>(plotName, SetFlags.SET_NO_FLAGS, "CrosshairsDrawOnPlot=", (on ? trueString : falseString));
                 }
-                _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+                _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
             }
         }
 

@@ -4,13 +4,13 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Xml;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.General.Globals;
+using static BelreVo.Platform.Application.ICS.General.Globals;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
 using log4net;
 using ChartData = BelreVo.Platform.Application.ICS.IcsChartTemplateLib.ChartData;
-using FdsChartUnicode = BelreVo.Interop.ZendeNia;
+using FdsChartUnicode = BelreVo.Interop.WelleDorUnicode;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -28,6 +28,26 @@ namespace BelreVo.Platform.Application.ICS.Model
         protected ChartingFeatureCollection _chartingFeatureCollection;
 
         private TTemplate m_ChartTemplate;
+
+        /// <summary>
+        /// The template, parsed from <see cref="TemplateXml"/> on first use. XML of another chart
+        /// type than <typeparamref name="TTemplate"/> fails with a FormatException.
+        /// </summary>
+        protected TTemplate ChartTemplate
+        {
+            get
+            {
+                if (m_ChartTemplate == null)
+                {
+                    m_ChartTemplate = IcsParser.Instance.ParseTemplate(TemplateXml) as TTemplate;
+                    if (m_ChartTemplate == null)
+                    {
+                        throw new FormatException("The template is not a " + typeof(TTemplate).Name + ".");
+                    }
+                }
+                return m_ChartTemplate;
+            }
+        }
 
         /// <summary>
         /// Derived templatizers build the chart from the parsed template here; annotation series
@@ -148,11 +168,11 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             string parentName = annotName.Substring(0, textIndex);
-            m_pState.GetChart().AddObject(annotName, FdsChartUnicode.ObjectType.TEXT_ANNOTATION, 0, "", new List<object>());
+            m_pState.GetChart().AddObject(annotName, FdsChartUnicode.ObjectType.FC_ANNOTATION, 0, "", new List<object>());
             // Attributes and children can only be set after AddObject has created the object under
             // this name.
-            m_pState.GetChart().SetAttributes(annotName, FdsChartUnicode.SetFlags.SET_UPDATE_STOP, annot.Attrs);
-            m_pState.GetChart().SetChildren(annotName, annot.Children, FdsChartUnicode.ChildFlags.APPEND);
+            m_pState.GetChart().SetAttributes(annotName, FdsChartUnicode.SetFlags.SET_NO_FLAGS, annot.Attrs);
+            m_pState.GetChart().SetChildren(annotName, annot.Children, FdsChartUnicode.ChildFlags.CHILD_NO_FLAGS);
 
             // A series parent records the annotation as an unknown element; otherwise a plot with
             // that name receives it as a child; if neither exists the object stays on the chart
@@ -199,7 +219,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             m_pState.GetChart().SetChildren(parentName,
                 names,
-                FdsChartUnicode.ChildFlags.APPEND);
+                FdsChartUnicode.ChildFlags.CHILD_NO_FLAGS);
         }
 
         /// <summary>

@@ -9,6 +9,7 @@ using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using System.Globalization;
 using BelreVo.Platform.Application.ICS.Utilities;
+using BelreVo.Platform.Application.ICS.General;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -44,7 +45,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     true,//ensure unique
                     null,
                     XAxis,
-                    EndOfLineLabelsType.Default);
+                    EndOfLineLabelsType.None);
                 defaultSeries.PropertyChanged += OnSeriesEvent;
 
                 string defaultAxisAssignment = GetAxisPlacement(info.AxisGroup, defaultSeries);
@@ -118,8 +119,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                         {
                             ObjectAttributes.ChangeStyleAttribute(tMax, thresholdMax.ToString());
                             ObjectAttributes.ChangeStyleAttribute(tMin, "0.0");
-                            _state.GetChart().SetAttribute(Name, BelreVo.Interop.ZendeNia.SetFlags.SF_LAYOUT, tMax, thresholdMax);
-                            _state.GetChart().SetAttribute(Name, BelreVo.Interop.ZendeNia.SetFlags.SF_LAYOUT, tMin, 0);
+                            _state.GetChart().SetAttribute(Name, BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS, tMax, thresholdMax);
+                            _state.GetChart().SetAttribute(Name, BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS, tMin, 0);
                         }
                     }
                     else
@@ -128,8 +129,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                         ObjectAttributes.RemoveStyleAttribute(tMin);
                         // An empty value both at layout and at session level removes any earlier
                         // clipping on this axis.
-                        _state.GetChart().SetAttribute(Name, BelreVo.Interop.ZendeNia.SetFlags.SF_LAYOUT | BelreVo.Interop.ZendeNia.SetFlags.SF_SESSION, tMax, "");
-                        _state.GetChart().SetAttribute(Name, BelreVo.Interop.ZendeNia.SetFlags.SF_LAYOUT | BelreVo.Interop.ZendeNia.SetFlags.SF_SESSION, tMin, "");
+                        _state.GetChart().SetAttribute(Name, BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS | BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS, tMax, "");
+                        _state.GetChart().SetAttribute(Name, BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS | BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS, tMin, "");
                     }
                 }
             }

@@ -1,6 +1,5 @@
 using BelreVo.Platform.Application.ICS.General;
 using System;
-using BelreVo.Platform.Application.ICS.Model.AttributesModel;
 using log4net;
 using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;

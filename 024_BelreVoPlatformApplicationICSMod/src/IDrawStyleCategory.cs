@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -27,7 +27,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public abstract string PrimaryRole { get; }
 
-        public abstract ISet<DrawStyle> CompatibleAlvatecChartDrawStyles { get; }
+        public abstract ISet<DrawStyle> CompatibleFdsChartDrawStyles { get; }
 
         public bool Equals(IDrawStyleCategory other)
         {
@@ -42,7 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (GetType() != other.GetType())
                 return false;
 
-            return CompatibleAlvatecChartDrawStyles.SetEquals(other.CompatibleAlvatecChartDrawStyles)
+            return CompatibleFdsChartDrawStyles.SetEquals(other.CompatibleFdsChartDrawStyles)
                    && PrimaryRole.Equals(other.PrimaryRole, StringComparison.Ordinal)
                    && Roles.SetEquals(other.Roles)
                    && Type.Equals(other.Type, StringComparison.Ordinal)
@@ -162,13 +162,13 @@ namespace BelreVo.Platform.Application.ICS.Model
             Contract.Requires(roleToDataMap != null);
             // The list starts with a fixed number of empty slots, so slots with no data stay empty
             // strings, not null.
-            IList<string> listOfChildren = GenerateListOfEmptyStrings(AlvatecChartConstants.SizeOfSeriesChildrenArray);
+            IList<string> listOfChildren = GenerateListOfEmptyStrings(FdsChartConstants.SizeOfSeriesChildrenArray);
 
             // The indexer throws KeyNotFoundException if the map has no entry for the primary
             // role. Callers must always supply it.
             AlvatecChartObjectNamePair primaryData = roleToDataMap[@this.PrimaryRole];
-            listOfChildren[AlvatecChartConstants.IndexOfSeriesXDimension] = primaryData.XName;
-            listOfChildren[AlvatecChartConstants.IndexOfSeriesYDimension] = primaryData.YName;
+            listOfChildren[FdsChartConstants.IndexOfSeriesXDimension] = primaryData.XName;
+            listOfChildren[FdsChartConstants.IndexOfSeriesYDimension] = primaryData.YName;
 
             AddLabelAndColorDataToList(roleToDataMap, @this, listOfChildren);
 
@@ -200,8 +200,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (roleToDataMap.TryGetValue(drawStyleCategory.LabelRole, out labelData))
             {
                 // Only the Y name of the label data is used. Its X object is not a child.
-                ExpandListIfNecesary(AlvatecChartConstants.IndexOfSeriesLabelChild, listOfChildren);
-                listOfChildren[AlvatecChartConstants.IndexOfSeriesLabelChild] = labelData.YName;
+                ExpandListIfNecesary(FdsChartConstants.IndexOfSeriesLabelChild, listOfChildren);
+                listOfChildren[FdsChartConstants.IndexOfSeriesLabelChild] = labelData.YName;
             }
 
             // Only one color child slot exists. The loop stops at the first color role found in
@@ -211,8 +211,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                 AlvatecChartObjectNamePair colorData;
                 if (roleToDataMap.TryGetValue(colorRole, out colorData))
                 {
-                    ExpandListIfNecesary(AlvatecChartConstants.IndexOfSeriesColorChild, listOfChildren);
-                    listOfChildren[AlvatecChartConstants.IndexOfSeriesColorChild] = colorData.YName;
+                    ExpandListIfNecesary(FdsChartConstants.IndexOfSeriesColorChild, listOfChildren);
+                    listOfChildren[FdsChartConstants.IndexOfSeriesColorChild] = colorData.YName;
                     break;
                 }
             }

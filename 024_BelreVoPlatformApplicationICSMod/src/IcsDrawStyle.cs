@@ -2,7 +2,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 {
     using System;
     using System.Diagnostics.Contracts;
-    using Interop.FDSChartUnicode;
+    using BelreVo.Interop.WelleDor;
 
     /// <summary>
     /// The ICS draw style.

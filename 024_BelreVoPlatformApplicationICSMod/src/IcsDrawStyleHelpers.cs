@@ -3,7 +3,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     using System;
     using System.Collections.Generic;
     using Core.LoggerExtensions;
-    using Interop.FDSChartUnicode;
+    using BelreVo.Interop.WelleDor;
     using log4net;
 
     /// <summary>
@@ -34,7 +34,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// <param name="drawStyle">The draw style to process.</param>
         /// <param name="primarySeries">The primary series on which to apply the changes.</param>
         /// <returns>A transaction ticket based on the <paramref name="drawStyle"/>.</returns>
-        public static DrawStyleTransactionTicket GetDrawStyleTransactionTicket(IcsDrawStyle drawStyle, ICS_Series primarySeries)
+        public static DrawStyleTransactionTicket GetDrawStyleTransactionTicket(this IcsDrawStyle drawStyle, ICS_Series primarySeries)
         {
             DrawStyleTransactionTicket ticket;
             if (TryGetDrawStyleTransactionTicket(drawStyle, primarySeries, out ticket) == false)
@@ -58,7 +58,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// <param name="primarySeries">The primary series that will be applied the draw style.</param>
         /// <param name="ticket">The ticket.</param>
         /// <returns>True if it could create one, false otherwise.</returns>
-        public static bool TryGetDrawStyleTransactionTicket(IcsDrawStyle drawStyle, ICS_Series primarySeries, out DrawStyleTransactionTicket ticket)
+        public static bool TryGetDrawStyleTransactionTicket(this IcsDrawStyle drawStyle, ICS_Series primarySeries, out DrawStyleTransactionTicket ticket)
         {
             // Tries in order: the requested category, then unknown, then line; the first series
             // role map that fits wins.
@@ -75,7 +75,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             // If we did not get a ticket for unknown, there may be other close roles we can candidate for line draw style category commands.
-            DrawStyle fallBackFdsChartDrawStyle = DrawStyle.FDS_DS_UNKNOWN;
+            DrawStyle fallBackFdsChartDrawStyle = DrawStyle.FC_DRAW_NONE;
             // Keeps the requested chart style only when it already maps to unknown; otherwise the
             // line attempt uses FDS_DS_UNKNOWN.
             if (UnknownDrawStyleCategory.Instance == DrawStyleCategoryHelper.GetDrawStyleCategoryFromFdsChartDrawStyle(drawStyle.FdsChartDrawStyle))

@@ -1,7 +1,7 @@
 namespace BelreVo.Platform.Application.ICS.Model
 {
     using System;
-    using Interop.FDSChartUnicode;
+    using BelreVo.Interop.WelleDor;
     using Newtonsoft.Json;
 
     /// <summary>

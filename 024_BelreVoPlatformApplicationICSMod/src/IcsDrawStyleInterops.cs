@@ -1,6 +1,6 @@
 namespace BelreVo.Platform.Application.ICS.Model
 {
-    using Interop.FDSChartUnicode;
+    using BelreVo.Interop.WelleDor;
 
     /// <summary>
     /// Interoperability functions to and from FDS-Chart and FDS Data Service to ICS functionality.

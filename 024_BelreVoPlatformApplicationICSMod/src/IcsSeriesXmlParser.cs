@@ -8,7 +8,6 @@ using System.Xml.Serialization;
 using System.Xml.XPath;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Platform.Application.ICS.Model.AbstractBasicObjects.DrawStyle;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
@@ -237,7 +236,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             public IntradayDataItemDefinition Intraday { get; internal set; }
 
-            public DataType Type { get { return _type ?? DataType.Undefined; } set { _type = value; } }
+            public DataType Type { get { return _type ?? DataType.None; } set { _type = value; } }
 
             public DataSourceLabelInfo Label { get; internal set; }
 
@@ -1230,7 +1229,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         new FqlDataItemDefinitions(DateSource.Fql, new FqlDataItemDefinition(fql, cacheTime ?? TimeSpan.MaxValue)),
                         new RealTimeDataItemDefinitions(DateSource.RealTime, new RealTimeDataItemDefinition(fieldName)),
                         IntradayDataItemDefinitions.Empty,
-                        new DataTypes(DateSource.Type, DataType.Double),
+                        new DataTypes(DateSource.Type, DataType.Float),
                         needsTicker,
                         isFiscal,
                         true,
@@ -1581,7 +1580,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // case-sensitive.
             if (binStrategyAttr == null || !Enum.TryParse(binStrategyAttr.Value, out binStrategy))
             {
-                binStrategy = BinStrategy.RoundDown;
+                binStrategy = BinStrategy.First;
             }
 
             return new IntradayDataItemDefinition(

@@ -8,6 +8,7 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.FetcherCache;
 using BelreVo.Platform.Application.ICS.Utilities;
 using TickerMetadata = BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
+using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -167,7 +168,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 // Stays NA when the FX support text matches no enum description, including when it
                 // is null.
-                var fxConversionType = TickerMetadata.FxConversionType.NA;
+                var fxConversionType = TickerMetadata.FxConversionType.DoesNotSupportConversion;
                 System.Enum fxValue;
                 if(EnumExtensionMethods.TryGetEnumFromDescription(typeof(TickerMetadata.FxConversionType),
                   fxConversion, out fxValue))

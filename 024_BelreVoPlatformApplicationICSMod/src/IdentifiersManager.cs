@@ -9,7 +9,6 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Services;
 
-using static BelreVo.Platform.Application.ICS.Core.ContractHelper;
 
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -149,7 +148,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// <param name="ids">Identifiers to include on the <see cref="SelectionInterface"/></param>
         /// <param name="selectionInterface">The interface that interact with identifiers</param>
         public IdentifiersManager( IEnumerable<string> ids, IMidaTia selectionInterface )
-            : this( new IdentifiersState( ids ), selectionInterface )
+            : this( new IdentifiersState( ids, ids ), selectionInterface )
         {}
 
         /// <summary>

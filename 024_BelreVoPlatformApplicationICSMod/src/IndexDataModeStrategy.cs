@@ -1,5 +1,5 @@
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -36,7 +36,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 return manager.SelectedIndexDrawStyle;
             }
 
-            return new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.LineType);
+            return new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_LINE);
         }
     }
 }

@@ -1,5 +1,4 @@
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Date;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
 using System;
@@ -199,7 +198,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 CalculationDefinition calDef = new CalculationDefinition("NoOp");
                 // The first mode has no base formula for the calculation. Both modes get new but
                 // equal calculation sources built from the same intraday and NoOp definitions.
-                IntradayDefinition intraDef = new IntradayDefinition(new RealTimeDefinition(field, BinStrategy.Sum), null);
+                IntradayDefinition intraDef = new IntradayDefinition(new RealTimeDefinition(field, BinStrategy.Accumulative), null);
                 FdsChartPropertyPerModeDataSourceDefinition perMode1 = new FdsChartPropertyPerModeDataSourceDefinition(baseSourceDef, new CalculationSourceDefinition(null, intraDef, calDef), variableMapping);
                 FdsChartPropertyPerModeDataSourceDefinition perMode2 = new FdsChartPropertyPerModeDataSourceDefinition(baseSourceDef, new CalculationSourceDefinition(null, intraDef, calDef), variableMapping);
                 FdsChartDataSourceDefinition sourceDef = new FdsChartDataSourceDefinition(FdsChartPropertyIdType.PrimaryId, string.Empty, perMode1, perMode2);
@@ -223,12 +222,12 @@ namespace BelreVo.Platform.Application.ICS.Model
                 CalculationDefinition calDef = new CalculationDefinition("Max");
                 Dictionary<string, string> variableMapping = GenerateVariableMapping(FdsChartPropertyResultType.PeriodHigh, field);
                 FdsChartPropertyPerModeDataSourceDefinition perMode1 = new FdsChartPropertyPerModeDataSourceDefinition(
-                    baseSourceDef, new CalculationSourceDefinition(baseSourceDef, new IntradayDefinition(new RealTimeDefinition(field, BinStrategy.Sum), null), calDef), variableMapping);
+                    baseSourceDef, new CalculationSourceDefinition(baseSourceDef, new IntradayDefinition(new RealTimeDefinition(field, BinStrategy.Accumulative), null), calDef), variableMapping);
                 FdsChartPropertyPerModeDataSourceDefinition perMode2 = new FdsChartPropertyPerModeDataSourceDefinition(
                     baseSourceDef, new CalculationSourceDefinition(
                         null, 
                         new IntradayDefinition(
-                            new RealTimeDefinition("LAST_1", BinStrategy.RecentTick), 
+                            new RealTimeDefinition("LAST_1", BinStrategy.Last), 
                             new TimeSalesDefinition(field)),
                         calDef), 
                     variableMapping);
@@ -251,7 +250,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // The base price formula uses the label's cache time, while the stitching base in
                 // GenerateStitchingDefinition always uses TimeSpan.MaxValue.
                 FqlDefinition fqlBaseDef = new FqlDefinition(baseFormula, cacheTime, false, string.Empty);
-                RealTimeDefinition rtDef = new RealTimeDefinition(field, BinStrategy.Sum);
+                RealTimeDefinition rtDef = new RealTimeDefinition(field, BinStrategy.Accumulative);
                 Dictionary<string, string> variableMapping = GenerateVariableMapping(FdsChartPropertyResultType.PeriodPercentageChange, field);
                 CalculationDefinition calDef = new CalculationDefinition("PercentageChange");
                 FdsChartPropertyPerModeDataSourceDefinition perMode1 = new FdsChartPropertyPerModeDataSourceDefinition(
@@ -293,7 +292,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     cacheTime,
                     false,
                     string.Empty);
-                RealTimeDefinition rtDef = new RealTimeDefinition("LAST_1", BinStrategy.Sum);
+                RealTimeDefinition rtDef = new RealTimeDefinition("LAST_1", BinStrategy.Accumulative);
                 // The cumulative return base formula is fixed here and not read from the file; the
                 // VAR-prefixed names in it are filled in through the variable mapping built below.
                 FqlDefinition cumRetDef = new FqlDefinition(
@@ -357,7 +356,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 return new CalculationSourceDefinition(
                     string.IsNullOrEmpty(baseFormula) ? null : new FqlDefinition(baseFormula, TimeSpan.MaxValue, false, ""),
-                    new IntradayDefinition(new RealTimeDefinition(fieldName, BinStrategy.Sum), null),
+                    new IntradayDefinition(new RealTimeDefinition(fieldName, BinStrategy.Accumulative), null),
                     GenerateTransformationDef(labelType));
             }
 
@@ -437,7 +436,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     case FdsChartPropertyResultType.PercentagePriceChange:
                     case FdsChartPropertyResultType.PeriodPercentageChange:
                         return FdsChartPropertyResultType.Decimal;
-                    case FdsChartPropertyResultType.FDSChart:
+                    case FdsChartPropertyResultType.ALVATECChart:
                         return FdsChartPropertyResultType.String;
                     default:
                         // The switch covers every name in the result type map, so only an enum
@@ -527,7 +526,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {"Time", FdsChartPropertyResultType.Time},
                 {"String", FdsChartPropertyResultType.String},
                 {"Integer", FdsChartPropertyResultType.Integer},
-                {"FDSChart", FdsChartPropertyResultType.FDSChart},
+                {"FDSChart", FdsChartPropertyResultType.ALVATECChart},
                 {"PriceChange", FdsChartPropertyResultType.PriceChange},
                 {"PercentagePriceChange", FdsChartPropertyResultType.PercentagePriceChange},
                 {"PeriodPercentageChange", FdsChartPropertyResultType.PeriodPercentageChange},

@@ -14,8 +14,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.General;
-    using BelreVo.Platform.ALVATECChart;
-    using BelreVo.Platform.ALVATECChart.Interop;
+    using BelreVo.Platform.WelleDor;
+    using BelreVo.Platform.WelleDor.Interop;
 
     /// <summary>
     /// A <see cref="IChartWrapper"/> that queues up commands and runs them lazily.
@@ -32,7 +32,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         private readonly ChartWrapper _chart;
         private readonly ICoordinator _coordinator;
         private readonly IStartupTimer _timer;
-        private readonly AlvatecChartDebuggerService _alvatecChartDebuggerService;
+        private readonly FdsChartDebuggerService _alvatecChartDebuggerService;
 
         private const string TimerSectionToken = "Lazy Chart Wrapper Section";
 
@@ -66,7 +66,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         private bool _isDisposed;
 
-        public AlvatecChartDebuggerService DebuggerService
+        public FdsChartDebuggerService DebuggerService
         {
             get { return _alvatecChartDebuggerService; }
         }
@@ -77,7 +77,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// <param name="chart">The underlying chart to wrap.</param>
         /// <param name="coord">The thread coordinator used for lazily initializing the chart.</param>
         [ImportingConstructor]
-        public LazyChartWrapper(ALVATECChartUnicode chart, ICoordinator coord, IStartupTimer timer)
+        public LazyChartWrapper(WelleDorUnicode chart, ICoordinator coord, IStartupTimer timer)
         {
             if (chart == null)
             {
@@ -94,14 +94,14 @@ namespace BelreVo.Platform.Application.ICS.Model
             _chart = new ChartWrapper(chart, timer);
             _coordinator = coord;
             _timer = timer;
-            _alvatecChartDebuggerService = new AlvatecChartDebuggerService();
+            _alvatecChartDebuggerService = new FdsChartDebuggerService();
             ConnectEvents();
         }
 
         /// <summary>
         /// Uses StartupTimer.None so the timing scopes still have a timer object to call.
         /// </summary>
-        public LazyChartWrapper(ALVATECChartUnicode chart, ICoordinator coord)
+        public LazyChartWrapper(WelleDorUnicode chart, ICoordinator coord)
             : this(chart, coord, StartupTimer.None)
         {
         }
@@ -598,7 +598,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         #endregion
 
         /// <inheritdoc />
-        public ALVATECChartUnicode GetUnderlyingChartObject()
+        public WelleDorUnicode GetUnderlyingChartObject()
         {
             return _chart.GetUnderlyingChartObject();
         }
@@ -615,13 +615,25 @@ namespace BelreVo.Platform.Application.ICS.Model
         #region IChart implementation
 
         /// <inheritdoc />
+        public void ClearAll()
+        {
+            RunIfUI(() => { _chart.ClearAll(); });
+        }
+
+        /// <inheritdoc />
+        public void Refresh()
+        {
+            RunIfUI(() => { _chart.Refresh(); });
+        }
+
+        /// <inheritdoc />
         public void ForceSynchronousRefresh()
         {
             RunIfUI(() => { _chart.ForceSynchronousRefresh(); });
         }
 
         /// <inheritdoc />
-        public void AddObject<T>(string objectName, BelreVo.Interop.ALVATECChartUnicode.ObjectType objectType, BelreVo.Interop.ALVATECChartUnicode.AddFlags flags, string objectLabel, IEnumerable<T> data)
+        public void AddObject<T>(string objectName, BelreVo.Interop.WelleDorUnicode.ObjectType objectType, BelreVo.Interop.WelleDorUnicode.AddFlags flags, string objectLabel, IEnumerable<T> data)
         {
             // The data is copied now because the action may run later on another thread. Caller
             // changes to the sequence after this call therefore have no effect. Null stays null.
@@ -630,31 +642,31 @@ namespace BelreVo.Platform.Application.ICS.Model
         }
 
         /// <inheritdoc />
-        public void AddObject(string objectName, BelreVo.Interop.ALVATECChartUnicode.ObjectType objectType, BelreVo.Interop.ALVATECChartUnicode.AddFlags flags, string objectLabel)
+        public void AddObject(string objectName, BelreVo.Interop.WelleDorUnicode.ObjectType objectType, BelreVo.Interop.WelleDorUnicode.AddFlags flags, string objectLabel)
         {
             RunIfUI(() => { _chart.AddObject(objectName, objectType, flags, objectLabel); });
         }
 
         /// <inheritdoc />
-        public void DeleteObject(string objectName, BelreVo.Interop.ALVATECChartUnicode.DeleteFlags flags)
+        public void DeleteObject(string objectName, BelreVo.Interop.WelleDorUnicode.DeleteFlags flags)
         {
             RunIfUI(() => { _chart.DeleteObject(objectName, flags); });
         }
         
         /// <inheritdoc />
-        public void ClearObject(string objectName, BelreVo.Interop.ALVATECChartUnicode.ClearFlags flags)
+        public void ClearObject(string objectName, BelreVo.Interop.WelleDorUnicode.ClearFlags flags)
         {
             RunIfUI(() => { _chart.ClearObject(objectName, flags); });
         }
 
         /// <inheritdoc />
-        public void SetChild(string parentName, string childName, BelreVo.Interop.ALVATECChartUnicode.ChildFlags flags)
+        public void SetChild(string parentName, string childName, BelreVo.Interop.WelleDorUnicode.ChildFlags flags)
         {
             RunIfUI(() => { _chart.SetChild(parentName, childName, flags); });
         }
 
         /// <inheritdoc />
-        public void SetChildren(string parentName, IEnumerable<string> childrenNames, BelreVo.Interop.ALVATECChartUnicode.ChildFlags flags)
+        public void SetChildren(string parentName, IEnumerable<string> childrenNames, BelreVo.Interop.WelleDorUnicode.ChildFlags flags)
         {
             // The names are copied now for the same reason as in AddObject: the action may run
             // later. Null stays null.
@@ -672,20 +684,20 @@ namespace BelreVo.Platform.Application.ICS.Model
 
 
         /// <inheritdoc />
-        public void UnsetChild(string parentName, string childName, BelreVo.Interop.ALVATECChartUnicode.ChildFlags flags)
+        public void UnsetChild(string parentName, string childName, BelreVo.Interop.WelleDorUnicode.ChildFlags flags)
         {
             RunIfUI(() => { _chart.UnsetChild(parentName, childName, flags); });
         }
 
         /// <inheritdoc />
-        public void UnsetChildren(string parentName, IEnumerable<string> childrenNames, BelreVo.Interop.ALVATECChartUnicode.ChildFlags flags)
+        public void UnsetChildren(string parentName, IEnumerable<string> childrenNames, BelreVo.Interop.WelleDorUnicode.ChildFlags flags)
         {
             childrenNames = childrenNames == null ? null : childrenNames.ToArray();
             RunIfUI(() => { _chart.UnsetChildren(parentName, childrenNames, flags); });
         }
 
         /// <inheritdoc />
-        public void SetAttribute<T>(string objectName, BelreVo.Interop.ALVATECChartUnicode.SetFlags flags, string attributeName, T attributeValue)
+        public void SetAttribute<T>(string objectName, BelreVo.Interop.WelleDorUnicode.SetFlags flags, string attributeName, T attributeValue)
         {
             RunIfUI(() =>
             {
@@ -696,14 +708,14 @@ namespace BelreVo.Platform.Application.ICS.Model
         }
 
         /// <inheritdoc />
-        public void SetAttributes(string objectName, BelreVo.Interop.ALVATECChartUnicode.SetFlags flags, IEnumerable<string> attributeNameValues)
+        public void SetAttributes(string objectName, BelreVo.Interop.WelleDorUnicode.SetFlags flags, IEnumerable<string> attributeNameValues)
         {
             attributeNameValues = attributeNameValues == null ? null : attributeNameValues.ToArray();
             RunIfUI(() => { _chart.SetAttributes(objectName, flags, attributeNameValues); });
         }
 
         /// <inheritdoc />
-        public void SetAttributes(string objectName, BelreVo.Interop.ALVATECChartUnicode.SetFlags flags, IEnumerable<KeyValuePair<string, string>> attributeNameValues)
+        public void SetAttributes(string objectName, BelreVo.Interop.WelleDorUnicode.SetFlags flags, IEnumerable<KeyValuePair<string, string>> attributeNameValues)
         {
             attributeNameValues = attributeNameValues == null ? null : attributeNameValues.ToArray();
             RunIfUI(() =>
@@ -726,7 +738,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         }
 
         /// <inheritdoc />
-        public void ObjectAction(string objectName, BelreVo.Interop.ALVATECChartUnicode.ActionFlags flags, string objectAction, object arg)
+        public void ObjectAction(string objectName, BelreVo.Interop.WelleDorUnicode.ActionFlags flags, string objectAction, object arg)
         {
             // arg is captured by reference, with no copy, so its state at drain time is what the
             // chart receives.
@@ -831,7 +843,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         }
 
         /// <inheritdoc />
-        public T GetAttribute<T>(string objectName, BelreVo.Interop.ALVATECChartUnicode.GetFlags flags, string attributeName)
+        public T GetAttribute<T>(string objectName, BelreVo.Interop.WelleDorUnicode.GetFlags flags, string attributeName)
         {
             DebugLogSyncPoint("GetAttribute", string.Format("Object: {0} \t Attribute: {1}", objectName, attributeName));
 
@@ -839,7 +851,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         }
 
         /// <inheritdoc />
-        public T ObjectAction<T>(string objectName, BelreVo.Interop.ALVATECChartUnicode.ActionFlags flags, string objectAction, object arg)
+        public T ObjectAction<T>(string objectName, BelreVo.Interop.WelleDorUnicode.ActionFlags flags, string objectAction, object arg)
         {
             DebugLogSyncPoint("ObjectAction", string.Format("Object: {0} \t Action: {1}", objectName, objectAction));
 

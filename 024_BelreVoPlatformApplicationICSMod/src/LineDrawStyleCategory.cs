@@ -2,7 +2,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 {
     using System.Collections.Generic;
     using BelreVo.Utilities.Atlas;
-    using Interop.FDSChartUnicode;
+    using BelreVo.Interop.WelleDor;
 
     /// <summary>
     /// A line draw style category; determines whether or not a draw style qualifies to be a line draw style category.

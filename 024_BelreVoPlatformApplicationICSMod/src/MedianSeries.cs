@@ -2,13 +2,12 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Text;
-using BelreVo.Interop.Atlas.TDA;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.Axis;
-using static BelreVo.Platform.Application.ICS.Core.ContractHelper;
+using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
 
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -29,7 +28,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     "DIMENSION=\"0\">\">\">\" type=\"FLOAT\" format=\"#.2F\">\">";
 
         private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(
-            LineDrawStyleCategory.Instance, DrawStyle.DS_MEDIAN);
+            LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_HORIZONTAL);
 
         public MedianSeries(ICS_State state, SeriesDrawingData drawingData, ICS_Series parentSeries)
             : base(state, drawingData, parentSeries, InternalDrawStyle)
@@ -43,7 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // be picked.
             List<string> daAttrs = new List<string>(new string[]{
                                 "InLegend=False",
-                                string.Format("DrawStyle={0}", (int)DrawStyle.DS_MEDIAN),
+                                string.Format("DrawStyle={0}", (int)DrawStyle.FC_DRAW_HORIZONTAL),
                                 "AdjustAxes=True",
                                 "SysPickable=False",
                                 "RegressionFormulaInterceptIsMin=True",
@@ -146,7 +145,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // Requires ParentSeries, so this must run only after the tool has been attached to a
             // series.
-            _state.GetChart().SetChildren(Name, regressionChildren, ChildFlags.None);
+            _state.GetChart().SetChildren(Name, regressionChildren, ChildFlags.CHILD_NO_FLAGS);
 
             // The tooltip is refreshed after the children are set, because its text depends on the
             // parent.

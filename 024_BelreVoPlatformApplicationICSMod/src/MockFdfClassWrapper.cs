@@ -118,7 +118,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
 
             lock (_tickIndexLock) {
                 switch (_tickMode) {
-                    case MockTickMode.Random:
+                    case MockTickMode.DefaultValues:
                         feeds.ForEach(feed => {
                             lastPumpedRealTimeMessage = new MockRTMessage(feed.Ticker, _fieldInfo);
                             RaiseTickMessage(feed, lastPumpedRealTimeMessage);

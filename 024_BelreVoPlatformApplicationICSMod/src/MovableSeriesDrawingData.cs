@@ -104,13 +104,13 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 // The UTC date is converted to the chart's Julian decimal form, and NaConvert maps
                 // the value to a double.
-                return NaConvert.Convert<double>(UtcFirstPointDateTime.ToFdsChartJulianDecimal());
+                return NaConvert.Convert<double>(UtcFirstPointDateTime.ToAlvatecChartJulianDecimal());
             }
             private set
             {
                 // The private setter is used by JSON deserialization and by the upgrade helper. It
                 // writes through to UtcFirstPointDateTime, so it creates or replaces the option.
-                UtcFirstPointDateTime = value.UtcFromFdsChartJulianDecimal();
+                UtcFirstPointDateTime = value.UtcFromAlvatecChartJulianDecimal();
             }
         }
 
@@ -119,11 +119,11 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             get
             {
-                return NaConvert.Convert<double>(UtcLastPointDateTime.ToFdsChartJulianDecimal());
+                return NaConvert.Convert<double>(UtcLastPointDateTime.ToAlvatecChartJulianDecimal());
             }
             private set
             {
-                UtcLastPointDateTime = value.UtcFromFdsChartJulianDecimal();
+                UtcLastPointDateTime = value.UtcFromAlvatecChartJulianDecimal();
             }
         }
 
@@ -137,7 +137,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 if (configurationOption == null)
                 {
-                    return 0D.UtcFromFdsChartJulianDecimal();
+                    return 0D.UtcFromAlvatecChartJulianDecimal();
                 }
                 var pointComponent = configurationOption.Value as DataPointComponent<DateTime>;
 
@@ -145,7 +145,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {
                     return pointComponent.Value;
                 }
-                return 0D.UtcFromFdsChartJulianDecimal();
+                return 0D.UtcFromAlvatecChartJulianDecimal();
             }
             set
             {
@@ -167,7 +167,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 if (configurationOption == null)
                 {
-                    return 0D.UtcFromFdsChartJulianDecimal();
+                    return 0D.UtcFromAlvatecChartJulianDecimal();
                 }
                 var pointComponent = configurationOption.Value as DataPointComponent<DateTime>;
 
@@ -175,7 +175,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {
                     return pointComponent.Value;
                 }
-                return 0D.UtcFromFdsChartJulianDecimal();
+                return 0D.UtcFromAlvatecChartJulianDecimal();
             }
             set
             {

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
@@ -48,8 +48,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             // get index values from chart. We request these each time to avoid sync issues with the chart.
-            var startIndex = _state.GetChart().GetAttribute<double>(Name, GetFlags.gaDatumXVal, StartDatapoint);
-            var endIndex = _state.GetChart().GetAttribute<double>(Name, GetFlags.gaDatumXVal, EndDatapoint);
+            var startIndex = _state.GetChart().GetAttribute<double>(Name, GetFlags.GET_NO_FLAGS, StartDatapoint);
+            var endIndex = _state.GetChart().GetAttribute<double>(Name, GetFlags.GET_NO_FLAGS, EndDatapoint);
             // Daily and longer frequencies are treated as UTC; only intraday charts use the host
             // time zone to turn chart values back into dates.
             var currentChartTimezone = TimeZoneInfo.Utc;
@@ -170,7 +170,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             };
 
             // saMoveable is set here, so the chart lets the user drag this series.
-            _state.GetChart().SetAttributes(Name, SetFlags.saPropName | SetFlags.saMoveable, data);
+            _state.GetChart().SetAttributes(Name, SetFlags.SET_PROPERTY_FLAG | SetFlags.SET_NO_FLAGS, data);
         }
 
         /// <summary>
@@ -196,7 +196,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 defaultDataSource.Y.Name,
                 };
 
-            _state.GetChart().SetChildren(Name, childSeriesList, ChildFlags.gcAllChildren);
+            _state.GetChart().SetChildren(Name, childSeriesList, ChildFlags.CHILD_NO_FLAGS);
 
             // drawing series do not require any data, so we will just update style here.
             UpdateTooltip(false);

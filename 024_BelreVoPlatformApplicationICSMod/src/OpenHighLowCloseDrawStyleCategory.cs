@@ -2,7 +2,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 {
     using System.Collections.Generic;
     using BelreVo.Utilities.Atlas;
-    using Interop.FDSChartUnicode;
+    using BelreVo.Interop.WelleDor;
     
     /// <summary>
     /// The open/high/low/close draw style category.

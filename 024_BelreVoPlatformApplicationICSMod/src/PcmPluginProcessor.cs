@@ -1,4 +1,4 @@
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
@@ -18,6 +18,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
+using ValueType = BelreVo.Platform.Application.ICS.General.PcmPlugin.ValueType;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -152,7 +153,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 || string.IsNullOrEmpty(_priceChartInterface.PrimaryActiveIdentifier))
                 return;
 
-            _priceChartInterface.GetDrawingToolsManager().DeactivateDrawingTool(DrawingTools.SimpleMovingAverage);
+            _priceChartInterface.GetDrawingToolsManager().DeactivateDrawingTool(DrawingTools.Average);
             PcmEnabled = true;
             _priceChartInterface.OverrideNeedsBenchmark = true;
             _priceChartInterface.NeedsBenchmark = true;
@@ -312,7 +313,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 benchmarkTicker = _priceChartInterface.PcmPlot.RelativeBenchmark;
             }
-            setupArgs.IsBenchmarkSeriesVisible = dataMode == DataMode.RELATIVE
+            setupArgs.IsBenchmarkSeriesVisible = dataMode == DataMode.REL_MODE
                 && benchmarkTicker != null && _priceChartInterface.IDManager.DoesComparisonBenchmarkExist(benchmarkTicker);
             setupArgs.PcmMode = pcmMode;
             setupArgs.Primary = new SetupPcmViewEventArgs.PcmPrimarySeriesData(
@@ -433,7 +434,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                     var dates = sliderDates;
                     // Table mode finds hi/low dates per series, so each row shows its own
                     // extremes. Chart mode uses the primary's range for all rows.
-                    if (pcmMode == PcmMode.TABLE)
+                    if (pcmMode == PcmMode.ABS_MUTLI)
                     {
                         if (useHiLowDates)
                         {
@@ -461,13 +462,13 @@ namespace BelreVo.Platform.Application.ICS.Model
                 string primaryComp = _priceChartInterface.Plots.First().RelativeBenchmark;
 
                 var dataSourceDescriptor = new DataSourceDescriptor(_state.GetSeriesCollection().getPriceSeries().Behavior.PrimaryDataSourceReference.DataSource.Definition, FdsChartInfo.Empty);
-                _benchmarkData = ICS_Factories.CreateDataObject(_state, dataSourceDescriptor, "PCM DATA, NOT A TARGET FDSCHART DATA", NoopAxis.Instance, isRelative: true);
+                _benchmarkData = ICS_Factories.CreateDataObject(_state, dataSourceDescriptor, "PCM DATA, NOT A TARGET FDSCHART DATA", NoopAxis.Instance, isTransformable: true);
                 _benchmarkData.SetTicker(primaryComp);
                 _benchmarkData.UpdateIndividualFrequency(resolvedFrequency);
                 _benchmarkData.RequestUpdate(false, queueObject);
 
                 var returnDataSourceDescriptor = new DataSourceDescriptor(_state.GetSeriesCollection().getTotalReturnSeries().Behavior.PrimaryDataSourceReference.DataSource.Definition, FdsChartInfo.Empty);
-                returnData = ICS_Factories.CreateDataObject(_state, returnDataSourceDescriptor, "PCM DATA, NOT A TARGET FDSCHART DATA", NoopAxis.Instance, isRelative: true);
+                returnData = ICS_Factories.CreateDataObject(_state, returnDataSourceDescriptor, "PCM DATA, NOT A TARGET FDSCHART DATA", NoopAxis.Instance, isTransformable: true);
                 returnData.SetTicker(primaryComp);
                 returnData.UpdateIndividualFrequency(resolvedFrequency);
                 returnData.RequestUpdate(false, queueObject);
@@ -511,7 +512,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 if (seriesData != null)
                 {
                     var dates = sliderDates;
-                    if (pcmMode == PcmMode.TABLE)
+                    if (pcmMode == PcmMode.ABS_MUTLI)
                     {
                         if (useHiLowDates)
                         {
@@ -537,14 +538,14 @@ namespace BelreVo.Platform.Application.ICS.Model
             var fakeData = new PcmSeriesData(_priceChartInterface.Plots.First().RelativeBenchmark, _benchmarkData, _priceChartInterface, _state);
             fakeData.ReturnDataVector = _returnDataVector;
 
-            var priceChangeBenchmark = GetChangeValue(fakeData, dates2, SeriesDataType.Close);
-            var totalReturnChangeBenchmark = GetChangeValue(fakeData, dates2, SeriesDataType.Return);
+            var priceChangeBenchmark = GetChangeValue(fakeData, dates2, SeriesDataType.CLOSE_PRICE);
+            var totalReturnChangeBenchmark = GetChangeValue(fakeData, dates2, SeriesDataType.TOTAL_RETURN);
             PointPair<double> compValue = null;
             // The benchmark's begin and end closes are sent only in price mode with comparison
             // identifiers, and only once benchmark data exists.
-            if (dataMode == DataMode.PRICE && HasComparisonIDs() && _benchmarkData != null)
+            if (dataMode == DataMode.ABS_MODE && HasComparisonIDs() && _benchmarkData != null)
             {
-                compValue = GetPointPair<double>(fakeData, dates2, SeriesDataType.Close);
+                compValue = GetPointPair<double>(fakeData, dates2, SeriesDataType.CLOSE_PRICE);
             }
 
             preliminaryPointsEventArgs = new PcmProcessorEventArgs();
@@ -665,64 +666,64 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (seriesData == null || dates == null)
                 return new List<PcmPoint>();
             var returnVal = new List<PcmPoint>();
-            if (pcmMode == PcmMode.TABLE)
+            if (pcmMode == PcmMode.ABS_MUTLI)
             {
                 if (seriesData.HighDataVector != null)
                 {
-                    returnVal.Add(GetPointInRange<double>(seriesData, dates, ValueType.Max, SeriesDataType.High));
+                    returnVal.Add(GetPointInRange<double>(seriesData, dates, ValueType.HIGH, SeriesDataType.HIGH_PRICE));
                 }
 
                 if (seriesData.LowDataVector != null)
                 {
-                    returnVal.Add(GetPointInRange<double>(seriesData, dates, ValueType.Min, SeriesDataType.Low));
+                    returnVal.Add(GetPointInRange<double>(seriesData, dates, ValueType.LOW, SeriesDataType.LOW_PRICE));
                 }
 
                 if (seriesData.CloseDataVector != null)
                 {
-                    returnVal.Add(GetPointInRange<double>(seriesData, dates, ValueType.Avg, SeriesDataType.Close));
-                    returnVal.Add(GetChangeValue(seriesData, dates, SeriesDataType.Close));
+                    returnVal.Add(GetPointInRange<double>(seriesData, dates, ValueType.AVERAGE, SeriesDataType.CLOSE_PRICE));
+                    returnVal.Add(GetChangeValue(seriesData, dates, SeriesDataType.CLOSE_PRICE));
                 }
 
                 if (seriesData.VolumeDataVector != null)
                 {
                     // Volume range statistics are computed as float. Chart mode reads volume as
                     // double pairs.
-                    returnVal.Add(GetPointInRange<float>(seriesData, dates, ValueType.Max, SeriesDataType.Volume));
-                    returnVal.Add(GetPointInRange<float>(seriesData, dates, ValueType.Min, SeriesDataType.Volume));
-                    returnVal.Add(GetPointInRange<float>(seriesData, dates, ValueType.Avg, SeriesDataType.Volume));
+                    returnVal.Add(GetPointInRange<float>(seriesData, dates, ValueType.HIGH, SeriesDataType.VOLUME));
+                    returnVal.Add(GetPointInRange<float>(seriesData, dates, ValueType.LOW, SeriesDataType.VOLUME));
+                    returnVal.Add(GetPointInRange<float>(seriesData, dates, ValueType.AVERAGE, SeriesDataType.VOLUME));
                 }
 
                 if (seriesData.ReturnDataVector != null)
                 {
-                    returnVal.Add(GetChangeValue(seriesData, dates, SeriesDataType.Return));
+                    returnVal.Add(GetChangeValue(seriesData, dates, SeriesDataType.TOTAL_RETURN));
                 }
             }
             else
             {
                 if (seriesData.HighDataVector != null)
                 {
-                    returnVal.Add(GetPointPair<double>(seriesData, dates, SeriesDataType.High));
+                    returnVal.Add(GetPointPair<double>(seriesData, dates, SeriesDataType.HIGH_PRICE));
                 }
 
                 if (seriesData.LowDataVector != null)
                 {
-                    returnVal.Add(GetPointPair<double>(seriesData, dates, SeriesDataType.Low));
+                    returnVal.Add(GetPointPair<double>(seriesData, dates, SeriesDataType.LOW_PRICE));
                 }
 
                 if (seriesData.CloseDataVector != null)
                 {
-                    returnVal.Add(GetPointPair<double>(seriesData, dates, SeriesDataType.Close));
-                    returnVal.Add(GetChangeValue(seriesData, dates, SeriesDataType.Close));
+                    returnVal.Add(GetPointPair<double>(seriesData, dates, SeriesDataType.CLOSE_PRICE));
+                    returnVal.Add(GetChangeValue(seriesData, dates, SeriesDataType.CLOSE_PRICE));
                 }
 
                 if (seriesData.VolumeDataVector != null)
                 {
-                    returnVal.Add(GetPointPair<double>(seriesData, dates, SeriesDataType.Volume));
+                    returnVal.Add(GetPointPair<double>(seriesData, dates, SeriesDataType.VOLUME));
                 }
 
                 if (seriesData.ReturnDataVector != null)
                 {
-                    returnVal.Add(GetChangeValue(seriesData, dates, SeriesDataType.Return));
+                    returnVal.Add(GetChangeValue(seriesData, dates, SeriesDataType.TOTAL_RETURN));
                 }
             }
             return returnVal;
@@ -750,19 +751,19 @@ namespace BelreVo.Platform.Application.ICS.Model
             returnVal.BeginPoint.ValueDate = dates.beginDate;
             returnVal.EndPoint.ValueDate = dates.endDate;
             IList<DataPoint> dataVector;
-            if (seriesDataType == SeriesDataType.High)
+            if (seriesDataType == SeriesDataType.HIGH_PRICE)
             {
                 dataVector = seriesData.HighDataVector;
             }
-            else if (seriesDataType == SeriesDataType.Low)
+            else if (seriesDataType == SeriesDataType.LOW_PRICE)
             {
                 dataVector = seriesData.LowDataVector;
             }
-            else if (seriesDataType == SeriesDataType.Close)
+            else if (seriesDataType == SeriesDataType.CLOSE_PRICE)
             {
                 dataVector = seriesData.CloseDataVector;
             }
-            else if (seriesDataType == SeriesDataType.Volume)
+            else if (seriesDataType == SeriesDataType.VOLUME)
             {
                 dataVector = seriesData.VolumeDataVector;
             }
@@ -817,7 +818,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             IList<DataPoint> dataVector = seriesData.CloseDataVector;
-            if (seriesDataType == SeriesDataType.High)
+            if (seriesDataType == SeriesDataType.HIGH_PRICE)
             {
                 // Highs or lows that are empty or all NA fall back to closes.
                 if (seriesData.HighDataVector.Count > 0 && !seriesData.HighDataVector.IsNaList())
@@ -825,18 +826,18 @@ namespace BelreVo.Platform.Application.ICS.Model
                     dataVector = seriesData.HighDataVector;
                 }
             }
-            else if (seriesDataType == SeriesDataType.Low)
+            else if (seriesDataType == SeriesDataType.LOW_PRICE)
             {
                 if (seriesData.LowDataVector.Count > 0 && !seriesData.LowDataVector.IsNaList())
                 {
                     dataVector = seriesData.LowDataVector;
                 }
             }
-            else if (seriesDataType == SeriesDataType.Close)
+            else if (seriesDataType == SeriesDataType.CLOSE_PRICE)
             {
                 dataVector = seriesData.CloseDataVector;
             }
-            else if (seriesDataType == SeriesDataType.Volume)
+            else if (seriesDataType == SeriesDataType.VOLUME)
             {
                 dataVector = seriesData.VolumeDataVector;
             }
@@ -903,19 +904,19 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             int endIndex = 0;
             T neededVal = default(T);
-            if (valueType == ValueType.Max)
+            if (valueType == ValueType.HIGH)
             {
                 neededVal = valuesInRange.Max();
                 // IndexOf returns the first occurrence within the range. Adding beginDateIndex
                 // further down turns it into an index on the full date vector.
                 endIndex = valuesInRange.IndexOf(neededVal);
             }
-            else if (valueType == ValueType.Min)
+            else if (valueType == ValueType.LOW)
             {
                 neededVal = valuesInRange.Min();
                 endIndex = valuesInRange.IndexOf(neededVal);
             }
-            else if (valueType == ValueType.Avg)
+            else if (valueType == ValueType.AVERAGE)
             {
                 // The divisor equals the range length taken above, so this is a plain mean of
                 // those items. Example: four closes of 10, 12, 14 and 16 average to 13. When the
@@ -966,7 +967,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             TickersChangedRemovalType removalType;
             removalType = TickersChangedRemovalType.None;
             if (_priceChartInterface.PcmPlot.EffectiveDataModeInfo.DataModeSelection
-                == PlotDataModeOptions.RELATIVE)
+                == PlotDataModeOptions.Relative)
             {
                 removalType = TickersChangedRemovalType.TickerRemoval;
             }
@@ -998,11 +999,11 @@ namespace BelreVo.Platform.Application.ICS.Model
             returnVal.IdName = seriesData.IdName;
             returnVal.DataType = seriesDataType;
             double value;
-            if (seriesDataType == SeriesDataType.Close)
+            if (seriesDataType == SeriesDataType.CLOSE_PRICE)
             {
                 value = GetPercentChange(seriesData.CloseDataVector, dates.beginDateIndex, dates.endDateIndex, seriesData.IndexValue);
             }
-            else if (seriesDataType == SeriesDataType.Return)
+            else if (seriesDataType == SeriesDataType.TOTAL_RETURN)
             {
                 value = GetPercentChange(seriesData.ReturnDataVector, dates.beginDateIndex, dates.endDateIndex, seriesData.IndexValue);
             }
@@ -1032,7 +1033,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 ticker = _priceChartInterface.PcmPlot.RelativeBenchmark;
             }
 
-            if (_priceChartInterface.DataMode == DataMode.RELATIVE)
+            if (_priceChartInterface.DataMode == DataMode.REL_MODE)
             {
                 if (!string.IsNullOrEmpty(ticker))
                 {
@@ -1095,7 +1096,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             bool construct = false;
             ICS_PriceSeries series = seriesData.Series as ICS_PriceSeries;
-            if (series != null && series.ActiveDrawStyle.FdsChartDrawStyle == DrawStyle.LINE_GRAPH)
+            if (series != null && series.ActiveDrawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAW_LINE)
             {
                 construct = true; //LineGraph
             }
@@ -1245,7 +1246,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (chart.ZoomPlotEnabled)
             {
                 var zoomPositionType = chart.ZoomPlot.ZoomExtents.ZoomExtentBegin.Position.Type;
-                if (zoomPositionType == DataType.Date || zoomPositionType == DataType.Barnum)
+                if (zoomPositionType == DataType.Date || zoomPositionType == DataType.Int)
                 {
                     return
                         first

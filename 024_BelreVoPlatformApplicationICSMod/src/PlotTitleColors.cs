@@ -10,6 +10,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     using BelreVo.Platform.Application.ICS.Utilities;
     using Newtonsoft.Json;
     using Newtonsoft.Json.Linq;
+    using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
     /// <summary>
     /// Per-title colour choices for the main title and three subtitles. Opt-in serialization writes
@@ -30,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         public static readonly IEnumerable<LabelLocation> PlotLabelLocations = new[]
         {
-            LabelLocation.Main,      LabelLocation.SubTitle1, LabelLocation.SubTitle2, LabelLocation.SubTitle3
+            LabelLocation.MainTitle,      LabelLocation.Subtitle1, LabelLocation.Subtitle2, LabelLocation.Subtitle3
         };
 
         /// <summary>
@@ -40,13 +41,13 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             switch (titleLocation)
             {
-                case LabelLocation.Main:
+                case LabelLocation.MainTitle:
                     return _mainTitleColors;
-                case LabelLocation.SubTitle1:
+                case LabelLocation.Subtitle1:
                     return _subTitle1Colors;
-                case LabelLocation.SubTitle2:
+                case LabelLocation.Subtitle2:
                     return _subTitle2Colors;
-                case LabelLocation.SubTitle3:
+                case LabelLocation.Subtitle3:
                     return _subTitle3Colors;
                 default:
                     throw new ArgumentOutOfRangeException();
@@ -70,14 +71,14 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             Contract.Requires(colorMappings != null);
 
-            _mainTitleColors = colorMappings.ContainsKey(LabelLocation.Main)
-                ? colorMappings[LabelLocation.Main] : new FollowStyleset();
-            _subTitle1Colors = colorMappings.ContainsKey(LabelLocation.SubTitle1)
-                ? colorMappings[LabelLocation.SubTitle1] : new FollowStyleset();
-            _subTitle2Colors = colorMappings.ContainsKey(LabelLocation.SubTitle2)
-                ? colorMappings[LabelLocation.SubTitle2] : new FollowStyleset();
-            _subTitle3Colors = colorMappings.ContainsKey(LabelLocation.SubTitle3)
-                ? colorMappings[LabelLocation.SubTitle3] : new FollowStyleset();
+            _mainTitleColors = colorMappings.ContainsKey(LabelLocation.MainTitle)
+                ? colorMappings[LabelLocation.MainTitle] : new FollowStyleset();
+            _subTitle1Colors = colorMappings.ContainsKey(LabelLocation.Subtitle1)
+                ? colorMappings[LabelLocation.Subtitle1] : new FollowStyleset();
+            _subTitle2Colors = colorMappings.ContainsKey(LabelLocation.Subtitle2)
+                ? colorMappings[LabelLocation.Subtitle2] : new FollowStyleset();
+            _subTitle3Colors = colorMappings.ContainsKey(LabelLocation.Subtitle3)
+                ? colorMappings[LabelLocation.Subtitle3] : new FollowStyleset();
         }
 
         /// <summary>
@@ -85,10 +86,10 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public static PlotTitleColors Default = new PlotTitleColors(new Dictionary<LabelLocation, TitleColorOption>
             {
-                { LabelLocation.Main, FollowStyleset.Default },
-                { LabelLocation.SubTitle1, FollowStyleset.Default },
-                { LabelLocation.SubTitle2, FollowStyleset.Default },
-                { LabelLocation.SubTitle3, FollowStyleset.Default },
+                { LabelLocation.MainTitle, FollowStyleset.Default },
+                { LabelLocation.Subtitle1, FollowStyleset.Default },
+                { LabelLocation.Subtitle2, FollowStyleset.Default },
+                { LabelLocation.Subtitle3, FollowStyleset.Default },
             });
     }
 
@@ -204,10 +205,10 @@ namespace BelreVo.Platform.Application.ICS.Model
             var subTitle2ColorToken = jsonObject["SubTitle2Colors"];
             var subTitle3ColorToken = jsonObject["SubTitle3Colors"];
             var tokenList = new Dictionary<LabelLocation, JToken>() {
-                {LabelLocation.Main, mainColorToken },
-                {LabelLocation.SubTitle1, subTitle1ColorToken },
-                {LabelLocation.SubTitle2, subTitle2ColorToken },
-                {LabelLocation.SubTitle3, subTitle3ColorToken },
+                {LabelLocation.MainTitle, mainColorToken },
+                {LabelLocation.Subtitle1, subTitle1ColorToken },
+                {LabelLocation.Subtitle2, subTitle2ColorToken },
+                {LabelLocation.Subtitle3, subTitle3ColorToken },
             };
 
             IDictionary<LabelLocation, TitleColorOption> colorMappings = new Dictionary<LabelLocation, TitleColorOption>();

@@ -84,12 +84,12 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 // Unlike the movable tool, the date type set through SetDateDataType is not used
                 // when storing this point.
-                return Point.UtcFromFdsChartJulianDecimal();
+                return Point.UtcFromAlvatecChartJulianDecimal();
             }
             set
             {
                 // NaConvert maps the value to a double before it is stored.
-                Point = NaConvert.Convert<double>(value.ToFdsChartJulianDecimal());
+                Point = NaConvert.Convert<double>(value.ToAlvatecChartJulianDecimal());
             }
         }
 

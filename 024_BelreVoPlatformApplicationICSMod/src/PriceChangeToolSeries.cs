@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Platform.Application.ICS.General.DOM;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -121,7 +121,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		/// The drawstyle to use when drawing the Change
 		/// </summary>
 		private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(
-			LineDrawStyleCategory.Instance, BelreVo.Interop.ZendeNia.DrawStyle.XT_LN_ARROWHEAD);
+			LineDrawStyleCategory.Instance, BelreVo.Interop.WelleDor.DrawStyle.FC_DRAW_PRICE_CHANGE);
 
 		/// <summary>
 		/// The drawstyle to use when drawing the Change

@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
@@ -17,7 +17,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     /// </summary>
     public class QuadrantLinesSeries : MovableSeriesDrawingSeries
     {
-        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.TextNumericDataPointItem);
+        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_QUADRANTLINES);
 
         #region constructors
 
@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var defaultSeriesAttrs = new List<string>
             {
                 "InLegend=False",
-                $"DrawStyle={(int)InternalDrawStyle.DrawStyle}",
+                $"DrawStyle={(int)InternalDrawStyle.FdsChartDrawStyle}",
                 "AdjustAxes=True",
                 "SysPickable=False",
                 "SeriesFGStyle=0",

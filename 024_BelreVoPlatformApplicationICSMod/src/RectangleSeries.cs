@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
@@ -8,7 +8,6 @@ using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Utilities;
-using BelreVo.Platform.DataStorage;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -17,7 +16,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     /// </summary>
     public class RectangleSeries : TwoPointDrawingSeries, IValidatable
     {
-        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.ImageDrawMode_DrawExceptTransparentColor);
+        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_RECT);
 
         #region constructors
 

@@ -4,14 +4,13 @@ using System.Diagnostics.Contracts;
 using System.Globalization;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Events;
 using BelreVo.Platform.Application.ICS.Utilities;
-using BelreVo.Platform.DataStorage;
 using BelreVo.Platform.Application.ICS.General;
+using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.General.Drawings;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
-using BelreVo.Platform.Application.ICS.Utilities.SwitchCaseMatching;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -58,11 +57,11 @@ namespace BelreVo.Platform.Application.ICS.Model
             // placed by value and use a numeric style.
             if (drawingData.ToolType == DrawingTools.VerticalReferenceLine)
             {
-                detectedStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.LineOnlyDataPointItem);
+                detectedStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_VERTICAL);
             }
             else
             {
-                detectedStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.NumericOnlyDataPointItem);
+                detectedStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_HORIZONTAL);
             }
 
             return detectedStyle;
@@ -165,16 +164,16 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 var seriesQuickLabelAttributes = new Dictionary<string, string>()
                 {
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelTextAttribute), "<FDSLastY>" },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelBoxLocationAttribute), "3" },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelFontFormatAttribute), "3" },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelTextFollowsSeriesColor), FdsChartConstants.True },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelFontHeight), "6" },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelFontWidthHint), "5" },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelFontBold), FdsChartConstants.False },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelFontItalic), FdsChartConstants.True },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelFontUnderlined), FdsChartConstants.True },
-                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FdsChartSeriesQuickLabelFontHeightHint), "2" }
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.Text), "<FDSLastY>" },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.RightPositionModifier), "3" },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.LeftPositionModifier), "3" },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.FollowsSeriesColor), FdsChartConstants.True },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.TextBoxDisplayStyle), "6" },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.TextBoxFGStyle), "5" },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.UsesTextBox), FdsChartConstants.False },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.TextBoxBGColorFollowsSeries), FdsChartConstants.True },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.MaximumColorContrast), FdsChartConstants.True },
+                    { SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.Position), "2" }
             };
                 attrs.AddRange(FdsChartUtilities.GenerateAttributeList(seriesQuickLabelAttributes));
             }
@@ -200,16 +199,16 @@ namespace BelreVo.Platform.Application.ICS.Model
             // A date/value series with empty FQL tickers and the Abstract type is made so the
             // single point is supplied locally and never fetched.
             var seriesBehavior = seriesLibrary.CreateDateValueSeries(
-                    seriesId: dataSeries.getSeriesId(),
+                    id: dataSeries.getSeriesId(),
                     "Value",
-                    fqlDateErdsTicker: string.Empty,
-                    fqlValueErdsTicker: string.Empty,
-                    supportsIntraday: false,
-                    displayScaleFactor: false,
-                    dataType: DataType.Abstract,
-                    dateDataType: drawingData.GetDateDataType(),
-                    dataDescriptorAttributes: dataDescriptorAttributes,
-                    pointDescriptorAttributes: dataDescriptorAttributes);
+                    formula: string.Empty,
+                    rtField: string.Empty,
+                    needsTicker: false,
+                    supportsFiscalFrequencies: false,
+                    type: DataType.None,
+                    xType: drawingData.GetDateDataType(),
+                    xAttrs: dataDescriptorAttributes,
+                    yAttrs: dataDescriptorAttributes);
 
 
             var dataObject = ICS_Factories.CreateDataObject(
@@ -318,7 +317,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // The tooltip is refreshed before the data point is pushed, and both happen only after
             // a successful change.
-            UpdateTooltip(wantClientRequests: true);
+            UpdateTooltip(refreshChart: true);
             ApplyConfigurationOptionsDataToFdsChart();
 
             return true;

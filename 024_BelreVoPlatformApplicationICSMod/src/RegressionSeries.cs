@@ -1,13 +1,14 @@
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
+using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -16,7 +17,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     /// </summary>
     public class RegressionSeries : SeriesDrawingSeries
     {
-        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.TextRegressionFormulaItem);
+        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_RAFFREGRESSION);
 
         #region constructors
 
@@ -30,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var defaultSeriesAttrs = new List<string>
             {
                 "InLegend=False",
-                $"DrawStyle={(int)InternalDrawStyle.DrawStyle}",
+                $"DrawStyle={(int)InternalDrawStyle.FdsChartDrawStyle}",
                 "AdjustAxes=True",
                 "SysPickable=False",
                 "RegressionFormulaInterceptIsMin=True",
@@ -102,11 +103,11 @@ namespace BelreVo.Platform.Application.ICS.Model
             // draws from the parent's own data.
             var children = new List<string> { string.Empty, parentDataSource.X.Name, parentDataSource.Y.Name };
             var chart = _state.GetChart();
-            chart.SetChildren(Name, children, ChildFlags.None);
+            chart.SetChildren(Name, children, ChildFlags.CHILD_NO_FLAGS);
 
             // Client requests are off because the parent data is already there and nothing has to
             // be fetched.
-            UpdateTooltip(wantClientRequests: false);
+            UpdateTooltip(refreshChart: false);
         }
         #endregion
     }

@@ -1,6 +1,6 @@
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 
 
 
@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			}
 
 			// Not supported, but we have to supply something so use line instead.
-			return IcsDrawStyleHelpers.CreateDrawStyle(DrawStyle.Line);
+			return IcsDrawStyleHelpers.CreateDrawStyle(DrawStyle.FC_DRAW_LINE);
 		}
 		
 		/// <summary>

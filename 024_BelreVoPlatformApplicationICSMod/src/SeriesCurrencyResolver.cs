@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // The empty ticker is never used for fetching while defaulted, because FetchCurrency
             // asks the chart instead.
-            return new SeriesCurrencyResolver(CurrencyInfo.Default, BritishCurrencyUnit.Normal, string.Empty, chart, cache);
+            return new SeriesCurrencyResolver(CurrencyInfo.Default, BritishCurrencyUnit.Pounds, string.Empty, chart, cache);
         }
 
         #endregion

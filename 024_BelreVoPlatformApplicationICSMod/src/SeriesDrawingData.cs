@@ -16,6 +16,7 @@ using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
 using BelreVo.Platform.Application.ICS.Utilities;
 using log4net;
 using Newtonsoft.Json.Linq;
+using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {

@@ -20,7 +20,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Text is set before ToolType, but the Text setter always tags the option with
             // SeriesTextbox, so the order does not affect the descriptor.
             Text = "Double-click to edit text.\nRight-click to edit options.";
-            ToolType = DrawingTools.SeriesTextbox;
+            ToolType = DrawingTools.SeriesTextBox;
             // This adds a third version entry after the base-layer entries, using this type's own
             // key.
             _versionNumbers.Add(VersionKey, VersionNum);
@@ -69,7 +69,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             // The key comes from the tool enum's description, so renaming that description changes
             // the key used in saved data.
-            get { return DrawingTools.SeriesTextbox.GetDescription(); }
+            get { return DrawingTools.SeriesTextBox.GetDescription(); }
         }
 
         public static new int VersionNum
@@ -106,7 +106,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 var pointData = DataPointComponentFactory.CreateDataPointComponent(value, DataType.String);
                 var newLinePointOption =
                     new ConfigurationOption<DataPointComponent>(
-                        new ConfigurationOptionDescriptor(TextContentId, DrawingTools.SeriesTextbox, ConfigurationOptionType.DataPointComponent),
+                        new ConfigurationOptionDescriptor(TextContentId, DrawingTools.SeriesTextBox, ConfigurationOptionType.DataPointComponent),
                         pointData);
                 _configurationOptions.AddOrUpdate(newLinePointOption);
             }

@@ -8,10 +8,11 @@ namespace BelreVo.Platform.Application.ICS.Model
   using ChartBasicObjects.Data;
   using Core;
   using Extensions.DateTimeExtensions;
-  using BelreVo.Interop.ZendeNia;
+  using BelreVo.Interop.WelleDorUnicode;
   using General;
   using ICS_Data_Fetcher;
   using Utilities;
+  using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
 
   /// <summary>
   /// Text annotation drawn at one point of a parent series; it owns three chart data children named
@@ -20,7 +21,7 @@ namespace BelreVo.Platform.Application.ICS.Model
   public class SeriesTextBoxSeries : SeriesDrawingSeries, ITextChanged
   {
     private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(
-      LineDrawStyleCategory.Instance, DrawStyle.None);
+      LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_NONE);
 
     private static readonly log4net.ILog Log = log4net.LogManager.GetLogger(typeof(SeriesTextBoxSeries));
 
@@ -148,7 +149,7 @@ namespace BelreVo.Platform.Application.ICS.Model
       // This will be the data point we attach to.
       int index = -1;
 
-      if ((dataType == DataType.DATE) || (dataType == DataType.DATETIME))
+      if ((dataType == DataType.Date) || (dataType == DataType.DateTime))
       {
         var point = textBoxData.UtcPointDateTime;
         index = parentDateData.IndexOf(point);
@@ -176,8 +177,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 
       _state.GetChart().AddObject(
           textDataChildName,
-          ObjectType.Data,
-          AddFlags.NotSerializable,
+          ObjectType.FC_DATA,
+          AddFlags.ADD_NO_FLAGS,
           "Text",
           new List<string>
             {
@@ -192,7 +193,7 @@ namespace BelreVo.Platform.Application.ICS.Model
       {
         var dateTime = textBoxData.UtcPointDateTime;
         var timeZone = (_state.ServiceProvider.GetServiceOrThrow<Services.IHostSettingsService>()).TimeZone;
-        newPointX = dateTime.ToFdsChartJulianDecimal(timeZone);
+        newPointX = dateTime.ToAlvatecChartJulianDecimal(timeZone);
       }
 
       var xData = new List<object>();
@@ -201,7 +202,7 @@ namespace BelreVo.Platform.Application.ICS.Model
       var xDataChildName = Name + "_2";
       _state.GetChart().AddObject(
           xDataChildName,
-          ObjectType.Data,
+          ObjectType.FC_DATA,
           dataType.GetAttribute<FdsChartAddFlagAttribute>().Flag,
           parentData.X.Name,
           xData);
@@ -213,13 +214,13 @@ namespace BelreVo.Platform.Application.ICS.Model
       var yDataChildName = Name + "_3";
       _state.GetChart().AddObject(
           yDataChildName,
-          ObjectType.Data,
-          AddFlags.NotManaged,
+          ObjectType.FC_DATA,
+          AddFlags.ADD_NO_FLAGS,
           parentData.Y.Name,
           newYData);
 
       _state.GetChart().ObjectAction(
-          string.Empty, ActionFlags.NONE, "InitializeAnnotation",
+          string.Empty, ActionFlags.ACTION_NO_FLAGS, "InitializeAnnotation",
           new List<string>
             {
               ParentSeries.Name, //text data series name, EX. "AAPL (MEX)_1"
@@ -230,22 +231,22 @@ namespace BelreVo.Platform.Application.ICS.Model
             });
       // All three children get the default drawing frequency attribute.
       _state.GetChart().SetAttribute(
-          textDataChildName, SetFlags.NONE,
+          textDataChildName, SetFlags.SET_NO_FLAGS,
           DrawingSeries.FdsChartDefaultFrequencyAttribute.Key,
           DrawingSeries.FdsChartDefaultFrequencyAttribute.Value);
       _state.GetChart().SetAttribute(
-          xDataChildName, SetFlags.NONE,
+          xDataChildName, SetFlags.SET_NO_FLAGS,
           DrawingSeries.FdsChartDefaultFrequencyAttribute.Key,
           DrawingSeries.FdsChartDefaultFrequencyAttribute.Value);
       _state.GetChart().SetAttribute(
-          yDataChildName, SetFlags.NONE,
+          yDataChildName, SetFlags.SET_NO_FLAGS,
           DrawingSeries.FdsChartDefaultFrequencyAttribute.Key,
           DrawingSeries.FdsChartDefaultFrequencyAttribute.Value);
 
       // Set the arrow color to be the same as the series value color.
-      var seriesValueColor = _state.GetChart().GetAttribute<int>(Name, GetFlags.NONE, "SeriesValueFGColor");
+      var seriesValueColor = _state.GetChart().GetAttribute<int>(Name, GetFlags.GET_NO_FLAGS, "SeriesValueFGColor");
       _state.GetChart().SetAttribute(
-          Name, SetFlags.NONE, "SeriesValueArrowFGColor", seriesValueColor);
+          Name, SetFlags.SET_NO_FLAGS, "SeriesValueArrowFGColor", seriesValueColor);
     }
 
     /// <summary>
@@ -263,8 +264,8 @@ namespace BelreVo.Platform.Application.ICS.Model
     public void RemoveMyselfFromChart()
     {
       // The child link to the parent is removed before the object is deleted.
-      _state.GetChart().UnsetChild(ParentSeries.Name, Name, ChildFlags.NONE);
-      _state.GetChart().DeleteObject(Name, DeleteFlags.IgnoreNonNativeManaged);
+      _state.GetChart().UnsetChild(ParentSeries.Name, Name, ChildFlags.CHILD_NO_FLAGS);
+      _state.GetChart().DeleteObject(Name, DeleteFlags.DELETE_NO_FLAGS);
     }
 
     internal override General.SeriesMenuInfo GetMenuInfo()
@@ -294,7 +295,7 @@ namespace BelreVo.Platform.Application.ICS.Model
       // Replaces only the last value of the text child, so text edits show without rebuilding the
       // annotation.
       _state.GetChart().ObjectAction(
-        textDataChildName, ActionFlags.NONE, FdsChartConstants.ReplaceLastObjectAction, 
+        textDataChildName, ActionFlags.ACTION_NO_FLAGS, FdsChartConstants.ReplaceLastObjectAction, 
         GetTextBoxData().Text);
     }
 

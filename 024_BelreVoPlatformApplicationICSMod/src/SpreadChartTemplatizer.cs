@@ -1,16 +1,11 @@
 using System.Linq;
 using BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
-using BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Charts;
-using BelreVo.Platform.Application.ICS.IcsChartTemplateLib.DataModel;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Xml;
-using BelreVo.Platform.Application.ICS.Model.AnnotationProcessors.Annotation;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Annotations;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
-using BelreVo.Platform.Application.ICS.Model.Drawings.ToolFactorySupport;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Platform.ApplicationInterface;

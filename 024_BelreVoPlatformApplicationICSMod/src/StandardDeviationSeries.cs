@@ -2,24 +2,17 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Axis;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
-using BelreVo.Platform.Application.ICS.Model.Drawings.ToolFactorySupport;
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.DrawStyle;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Platform.Application.ICS.Core.Logging;
-using BelreVo.Platform.Application.ICS.Model.Plot.Data;
 
-using DrawStyle = BelreVo.Interop.ZendeNia.DrawStyle;
-using ChildFlags = BelreVo.Interop.ZendeNia.ChildFlags;
-using BelreVo.Platform.Application.ICS.Model.Drawings.DrawStyle;
-using BelreVo.Platform.Application.ICS.IcsChartTemplateLib.DataModel;
+using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
+using ChildFlags = BelreVo.Interop.WelleDorUnicode.ChildFlags;
 using ArrayList = System.Collections.ArrayList;
-using DrawingConfigurationSection = BelreVo.Platform.Application.ICS.Model.Drawings.DrawStyle.DrawingConfigurationSection;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -46,7 +39,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // helper series out of the legend and out of picking.
             var attributeList = new List<string> 
                                 { "InLegend=False",
-                                  "DrawStyle=" + (int)DrawStyle.RegressionDrawStyle,
+                                  "DrawStyle=" + (int)DrawStyle.FC_DRAW_REGRESSION,
                                   "AdjustAxes=True",
                                   "SysPickable=False",
                                   "RegressionFormulaInterceptsMin=True",
@@ -65,7 +58,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // The axis selection type is set before SetAxis, so the axis is applied under the
             // parent's selection type. autoAdjust lets the axis take in the band extremes.
             ChangeAxisSelectionType(parentSeries.GetAxisSelectionType());
-            SetAxis(parentSeries.GetAxis(), initOnly: false, autoAdjust: true);
+            SetAxis(parentSeries.GetAxis(), forceRefresh: false, rawFdsChartValue: true);
         }
 
         /// <summary>
@@ -152,13 +145,13 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Slot 0 is left empty. Slots 1 and 2 are the parent's X and Y data names, which gives
             // the regression its inputs.
             IList<string> stddevChildren = new List<string> { string.Empty, parentSeriesPrimaryDataSource.X.Name, parentSeriesPrimaryDataSource.Y.Name };
-            _state.GetChart().SetChildren(Name, stddevChildren, ChildFlags.Default);
+            _state.GetChart().SetChildren(Name, stddevChildren, ChildFlags.CHILD_NO_FLAGS);
 
             // Errors are not logged here because the tooltip can be regenerated later.
-            UpdateTooltip(logError: false);
+            UpdateTooltip(refreshChart: false);
         }
 
         private static readonly IcsDrawStyle InternalDrawStyle =
-            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.RegressionDrawStyle);
+            new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_REGRESSION);
     }
 }

@@ -4,7 +4,6 @@ using System.Linq;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Platform.ApplicationInterface;
-using BelreVo.Platform.ApplicationInterface.DataTypes.FileAPI;
 using SettingsLevel_t = BelreVo.Platform.Application.ICS.General.Globals.SettingsLevel_t;
 
 namespace BelreVo.Platform.Application.ICS.Model
@@ -36,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         private class Globals
         {
             // The order in which to evaluate state type when trying to get an attribute
-            public static SettingsLevel_t[] stateTypeEvalOrder = { SettingsLevel_t.SETTINGS_LEVEL_WORKBOOK, SettingsLevel_t.SETTINGS_LEVEL_APPLICATION };
+            public static SettingsLevel_t[] stateTypeEvalOrder = { SettingsLevel_t.WS_LEVEL, SettingsLevel_t.APP_LEVEL };
         }
 
         public State()
@@ -62,7 +61,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
         }
 
-        public void SetBool(string key, bool value, SettingsLevel_t stateType)
+        public void SetBool(string key, bool value, SettingsLevel_t stateType = SettingsLevel_t.WS_LEVEL)
         {
             StateUpdated();
             lock (_stateLock)
@@ -97,7 +96,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             return false;
         }
 
-        public void SetInt(string key, int value, SettingsLevel_t stateType)
+        public void SetInt(string key, int value, SettingsLevel_t stateType = SettingsLevel_t.WS_LEVEL)
         {
             StateUpdated();
             lock (_stateLock)
@@ -133,7 +132,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             return false;
         }
 
-        public void SetString(string key, string value, SettingsLevel_t stateType)
+        public void SetString(string key, string value, SettingsLevel_t stateType = SettingsLevel_t.WS_LEVEL)
         {
             StateUpdated();
             lock (_stateLock)
@@ -279,9 +278,9 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             switch (stateType)
             {
-                case SettingsLevel_t.SETTINGS_LEVEL_APPLICATION:
+                case SettingsLevel_t.APP_LEVEL:
                     return m_appState;
-                case SettingsLevel_t.SETTINGS_LEVEL_WORKBOOK:
+                case SettingsLevel_t.WS_LEVEL:
                     return m_workspaceState;
                 default:
                     return null;

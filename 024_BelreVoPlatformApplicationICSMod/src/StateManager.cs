@@ -1,6 +1,5 @@
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.General.Range;
 using BelreVo.Platform.Application.ICS.Service;
 using BelreVo.Platform.ApplicationInterface;
 using Newtonsoft.Json;
@@ -28,7 +27,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             try
             {
-                state.SetState(settingsJson, SettingsLevel_t.SETTINGS_LEVEL_FACTORY_DEFAULT);
+                state.SetState(settingsJson, SettingsLevel_t.APP_LEVEL);
             }
             catch (Exception e)
             {
@@ -66,7 +65,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 stateObjectJsons.Add(workspaceStateJson);
             try
             {
-                return state.SetStates(stateObjectJsons.AsReadOnly(), SettingsLevel_t.SETTINGS_LEVEL_WORKSPACE);
+                return state.SetStates(stateObjectJsons.AsReadOnly(), SettingsLevel_t.WS_LEVEL);
             }
             catch (Exception e)
             {
@@ -99,7 +98,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (workspaceState == null)
                 return false;
 
-            var settingsJson = state.GetSerialzedState(SettingsLevel_t.SETTINGS_LEVEL_WORKSPACE);
+            var settingsJson = state.GetSerialzedState(SettingsLevel_t.WS_LEVEL);
             // An empty serialization leaves the previously saved AppState untouched.
             if (!string.IsNullOrEmpty(settingsJson))
                 workspaceState.Write(appStateKey, settingsJson.Trim());
@@ -173,7 +172,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var response = protocol.Execute(request);
             // Any status other than success yields no overlay, and the saved workspace state
             // stands alone.
-            if (response.Status != IcsServiceStatus.SERVICE_STATUS_SUCCESS)
+            if (response.Status != IcsServiceStatus.Success)
                 return false;
             workspaceStateJson = response.WorkspaceJsonState;
             return true;
@@ -227,7 +226,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 return;
 
             // Save all settings as an application state to the back-end.
-            var settingsJson = state.GetSerialzedState(SettingsLevel_t.SETTINGS_LEVEL_FACTORY_DEFAULT);
+            var settingsJson = state.GetSerialzedState(SettingsLevel_t.APP_LEVEL);
 
             var request = new SaveSettingsRequest();
             request.JsonSettings = settingsJson;
@@ -241,7 +240,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // Local settings are replaced only after the back end confirms, so a failed save
             // leaves them as they were.
-            if (response.Status == IcsServiceStatus.SERVICE_STATUS_SUCCESS)
+            if (response.Status == IcsServiceStatus.Success)
                 StaticResourceManager.Instance.AppSettingsJson = settingsJson;
         }
 
@@ -272,7 +271,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             // Only an explicit failure status is reported. Any other non-success status passes
             // silently.
-            if (IcsServiceStatus.SERVICE_STATUS_FAILURE != response.Status)
+            if (IcsServiceStatus.Failure != response.Status)
                 return;
 
             DisplayErrorMessage(response.Message);

@@ -202,7 +202,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             using (startupTimer.CreateSnapshotScopeGuard("Super Client Info"))
             {
-                return CaccessUtilities.HasSuperClientAccess(CaccessType.ClientGeneral);
+                return CaccessUtilities.HasSuperClientAccess();
             }
         }
 
@@ -276,11 +276,11 @@ namespace BelreVo.Platform.Application.ICS.Model
             // These three start loading on a background thread during construction; the others
             // stay idle until FireSecondaryPayloads or their first read.
             _seriesLibraryXml = new AsynchronousLazy<string>(() => InitFunctionWrapper(InitSeriesLibraryXml, startupTimer),
-                shouldLoadInitializationThread: true);
+                initializeImmediately: true);
             _labelsXmlParser = new AsynchronousLazy<string>(() => InitFunctionWrapper(InitLabelsXmlParser, startupTimer),
-                shouldLoadInitializationThread: true);
+                initializeImmediately: true);
             _startupPayload = new AsynchronousLazy<StartupPayload>(() =>InitFunctionWrapper(OffboxFetchStartupPayload, startupTimer),
-                shouldLoadInitializationThread: true);
+                initializeImmediately: true);
             _userSupportsSuperClientAccess = new AsynchronousLazy<bool>(() => InitFunctionWrapper(InitUserSupportsSuperClientAccess, startupTimer));
             _annotationListParser = new AsynchronousLazy<AnnotationListParser>(() => InitFunctionWrapper(InitAnnotationListParser, startupTimer));
             _benchmarkMenus = new AsynchronousLazy<BenchmarkMenus>(() => InitFunctionWrapper(InitBenchmarkMenus, startupTimer));

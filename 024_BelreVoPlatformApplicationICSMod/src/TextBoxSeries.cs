@@ -8,7 +8,7 @@ using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using System.Diagnostics.Contracts;
-using FdsChartUnicode = BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -25,7 +25,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// Casting -1 gives a draw style that is not a named member of the enum; the series is
         /// internal and is not drawn as a line.
         /// </summary>
-        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, (FdsChartUnicode.DrawStyle)(-1));
+        private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance, (DrawStyle)(-1));
 
         /// <summary>
         /// Textboxes
@@ -226,7 +226,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             ISeriesLibrary library = _state.ServiceProvider.GetServiceOrThrow<ISeriesLibrary>();
             SeriesBehavior sb = library.CreateDateValueSeries(LabelPropertyName, "Annotation text", String.Empty, String.Empty, false, false,
                     General.DataType.String, tbData.GetDateDataType(), freqAttrs, freqAndFillOverrides);
-            FdsChartDataNameInfo idName = ICS_Data.GenerateFdsChartDataNames(this.Name, sb.PrimaryDataSourceReference.DataSource.Definition);
+            FdsChartDataNameInfo idName = ICS_Data.GenerateAlvatecChartDataNames(this.Name, sb.PrimaryDataSourceReference.DataSource.Definition);
             idName = idName.With(null, annotationText);
 
             ICS_Data icsLabelData = ICS_Factories.CreateDataObject(_state, sb.PrimaryDataSourceReference.DataSource, idName, this.XAxis, false);

@@ -5,7 +5,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
     using BelreVo.Platform.Application.ICS.Model.Axis;
     using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
-    using ICS_Core.PlatformWrappers.Serialization;
+    using BelreVo.Interop.WelleDor;
 
     /// <summary>
     /// Levels tool attached to a parent security series; it reports itself as ticker based and as a
@@ -14,7 +14,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     public class TironeLevelsSeries : MovableSeriesDrawingSeries
     {
         private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(
-            LineDrawStyleCategory.Instance, FDSChartUnicode.DrawStyle.VerticalLinePinPlaceHolder);
+            LineDrawStyleCategory.Instance, BelreVo.Interop.WelleDor.DrawStyle.FC_DRAW_VERTICAL);
 
         public TironeLevelsSeries(
             ICS_State state,
@@ -27,7 +27,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             List<string> daAttrs = new List<string>
             {
                 "InLegend=False",
-                $"DrawStyle={FDSChartUnicode.DrawStyle.IndexOnBase}",
+                $"DrawStyle={BelreVo.Interop.WelleDor.DrawStyle.FC_DRAW_TIRONELEVELS}",
                 "AdjustAxes=True",
                 "SysPickable=False",
                 "SeriesFGStyle=0",

@@ -7,7 +7,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     using BelreVo.Interop;
     using BelreVo.Platform.Application.ICS.General;
     using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-    using ICS_Core.PlatformWrappers.Serialization;
+    using BelreVo.Interop.WelleDor;
 
     /// <summary>
     /// Two-point line whose tooltip shows the dates, values, total growth and annualized growth
@@ -19,7 +19,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public const string GrowthRateLabel = "Growth Rate";
 
         private static readonly IcsDrawStyle InternalDrawStyle = new IcsDrawStyle(LineDrawStyleCategory.Instance,
-            FDSChartUnicode.DrawStyle.Trendline);
+            BelreVo.Interop.WelleDor.DrawStyle.FC_DRAW_TRENDLINE);
 
         /// <summary>
         /// ExtendLine is driven by IsStretched through ToggleDataExtended, so it is kept out of

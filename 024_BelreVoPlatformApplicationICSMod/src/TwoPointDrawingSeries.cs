@@ -9,16 +9,12 @@ namespace BelreVo.Platform.Application.ICS.Model
     using System.Linq;
 
     using BelreVo.Platform.Application.ICS.Utilities;
-    using BelreVo.Platform.Application.ICS.Model.Conversions;
-    using BelreVo.Platform.Application.ICS.Model.Decorators;
-    using BelreVo.Platform.Application.ICS.Model.Modifiers;
     using Model.ChartBasicObjects.Data;
     using Model.ChartBasicObjects.Series;
-    using Model.Renderers;
     using Model.Services;
     using Drawings;
     using Drawings.ConfigurationOptions;
-    using BelreVo.Interop.ZendeNia;
+    using BelreVo.Interop.WelleDorUnicode;
 
     /// <summary>
     /// Represents a <see cref="DrawingSeries"/> that is described by two points.
@@ -88,7 +84,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // we still need to create dummy data so that Chart can plot the draw tools in the correct scale
             var series = _state.ServiceProvider.GetServiceOrThrow<ISeriesLibrary>()
                 .CreateDateValueSeries(dateSeries.getSeriesId(), "Value", string.Empty, string.Empty, false, false,
-                       DataType.Number, tickerData.GetDateDataType(), Attributes.GetAttrsAsDictionary(xAttrs),
+                       DataType.Float, tickerData.GetDateDataType(), Attributes.GetAttrsAsDictionary(xAttrs),
                        Attributes.GetAttrsAsDictionary(GetValueAttributes()));
 
             // The data object is bound to the series' primary data source, the same source
@@ -171,7 +167,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
 
             // Query x axis value
-            var x = _state.GetChart().GetAttribute<List<object>>(primaryData.X.Name, GetFlags.GF_DEFAULT,
+            var x = _state.GetChart().GetAttribute<List<object>>(primaryData.X.Name, GetFlags.GET_NO_FLAGS,
                 "Value");
 
             // Both dates are read by index 0 and 1 below, so fewer than two x values would leave
@@ -197,7 +193,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var xVals = x.DenormalizeDateTimeValues(flag, zone).Select(value => value.Convert<DateTime>()).ToList();
 
             // Query y axis value
-            var y = _state.GetChart().GetAttribute<List<object>>(primaryData.Y.Name, GetFlags.GF_DEFAULT,
+            var y = _state.GetChart().GetAttribute<List<object>>(primaryData.Y.Name, GetFlags.GET_NO_FLAGS,
                 "Value");
 
             // Only y is checked against two entries; the loop below indexes xVals by y's count, so
@@ -261,7 +257,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             ApplyConfigurationOptionsAttributesToFdsChart(chartOptions);
             // A refresh is raised because the changed options would otherwise not be drawn until
             // the chart refreshes for some other reason.
-            _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+            _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
         }
 
         /// <summary>
@@ -328,7 +324,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 // The stored values are pushed back onto the chart's y data so the chart move does
                 // not shift a pinned tool's prices; UpdateModel then reads them back in.
-                _state.GetChart().ObjectAction(icsData.Y.Name, ActionFlags.AF_DEFAULT, "Replace", pinnedVal);
+                _state.GetChart().ObjectAction(icsData.Y.Name, ActionFlags.ACTION_NO_FLAGS, "Replace", pinnedVal);
             }
 
             UpdateModel();
@@ -374,9 +370,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             var tickerData = (TwoPointTickerBasedDrawingData)DrawingData;
 
             // Only fix the axis if this series actually needs to be moved  if the axis is different than the pinned axis.
-            var thisAxis = _state.GetChart().ObjectAction<string>(tickerData.PinnedSeries, ActionFlags.AF_DEFAULT,
+            var thisAxis = _state.GetChart().ObjectAction<string>(tickerData.PinnedSeries, ActionFlags.ACTION_NO_FLAGS,
                                                                   "QueryAxisBinding", "2");
-            var thatAxis = _state.GetChart().ObjectAction<string>(Name, ActionFlags.AF_DEFAULT,
+            var thatAxis = _state.GetChart().ObjectAction<string>(Name, ActionFlags.ACTION_NO_FLAGS,
                                                                   "QueryAxisBinding", "2");
             // Nothing is done when both series are already bound to the same axis, so repeat calls
             // cause no refresh or translation.
@@ -390,11 +386,11 @@ namespace BelreVo.Platform.Application.ICS.Model
                 chart.ForceSynchronousRefresh();
                 // The synchronous refresh has to run before the translate, as the comment above
                 // explains; reordering them lets the translation move the data.
-                chart.ObjectAction(Name, ActionFlags.AF_DEFAULT, "TranslateToAxis", thisAxis);
+                chart.ObjectAction(Name, ActionFlags.ACTION_NO_FLAGS, "TranslateToAxis", thisAxis);
 
                 // Make sure this series is on the same side as the pinned series
-                chart.SetAttribute(Name, SetFlags.XA_DEFAULT, "OnYAxis",
-                    chart.GetAttribute<string>(tickerData.PinnedSeries, GetFlags.GF_DEFAULT, "OnYAxis"));
+                chart.SetAttribute(Name, SetFlags.SET_NO_FLAGS, "OnYAxis",
+                    chart.GetAttribute<string>(tickerData.PinnedSeries, GetFlags.GET_NO_FLAGS, "OnYAxis"));
             }
         }
 

@@ -131,10 +131,10 @@ namespace BelreVo.Platform.Application.ICS.Model {
             get {
                 // NaConvert turns the conversion result into a plain double for JSON; an unset
                 // point reads as the Julian zero date.
-                return NaConvert.Convert<double>( UtcFirstDateTime.ToFdsChartJulianDecimal() );
+                return NaConvert.Convert<double>( UtcFirstDateTime.ToAlvatecChartJulianDecimal() );
             }
             protected set {
-                UtcFirstDateTime = value.UtcFromFdsChartJulianDecimal();
+                UtcFirstDateTime = value.UtcFromAlvatecChartJulianDecimal();
             }
         }
 
@@ -145,10 +145,10 @@ namespace BelreVo.Platform.Application.ICS.Model {
         [JsonProperty( "SECONDDATE" )]
         public virtual double SecondDate {
             get {
-                return NaConvert.Convert<double>( UtcSecondDateTime.ToFdsChartJulianDecimal() );
+                return NaConvert.Convert<double>( UtcSecondDateTime.ToAlvatecChartJulianDecimal() );
             }
             protected set {
-                UtcSecondDateTime = value.UtcFromFdsChartJulianDecimal();
+                UtcSecondDateTime = value.UtcFromAlvatecChartJulianDecimal();
             }
         }
 
@@ -177,7 +177,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 return dataPoint != null ? dataPoint.Value : 0;
             }
             set {
-                var y = DataPointComponentFactory.CreateDataPointComponent( value, DataType.Double );
+                var y = DataPointComponentFactory.CreateDataPointComponent( value, DataType.Float );
                 // The current first date is read back and stored with the new value, because
                 // AddOrUpdate replaces the whole point.
                 var result = new DataPointWithDataTypes( DataPointComponentFactory.CreateDataPointComponent( UtcFirstDateTime, GetDateDataType() ), y );
@@ -209,7 +209,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 return dataPoint != null ? dataPoint.Value : 0;
             }
             set {
-                var y = DataPointComponentFactory.CreateDataPointComponent( value, DataType.Double );
+                var y = DataPointComponentFactory.CreateDataPointComponent( value, DataType.Float );
                 // Same pairing as FirstValue: keeps the stored second date while replacing the
                 // value.
                 var result = new DataPointWithDataTypes( DataPointComponentFactory.CreateDataPointComponent( UtcSecondDateTime, GetDateDataType() ), y );
@@ -237,22 +237,22 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 if( fetchResult == null ) {
                     // With no stored point the date reads as the Julian zero date, not
                     // DateTime.MinValue.
-                    return 0d.UtcFromFdsChartJulianDecimal();
+                    return 0d.UtcFromAlvatecChartJulianDecimal();
                 }
 
                 var value = fetchResult.Value as DataPointWithDataTypes;
                 if( value == null ) {
-                    return 0d.UtcFromFdsChartJulianDecimal();
+                    return 0d.UtcFromAlvatecChartJulianDecimal();
                 }
 
                 var dataPoint = value.X as DataPointComponent<DateTime>;
 
-			    return dataPoint != null ? dataPoint.Value : 0d.UtcFromFdsChartJulianDecimal();
+			    return dataPoint != null ? dataPoint.Value : 0d.UtcFromAlvatecChartJulianDecimal();
             }
             set {
                 var x = DataPointComponentFactory.CreateDataPointComponent( value, GetDateDataType() );
                 // Reads the current value first so replacing the option does not reset it to 0.
-                var y = DataPointComponentFactory.CreateDataPointComponent( FirstValue, DataType.Double );
+                var y = DataPointComponentFactory.CreateDataPointComponent( FirstValue, DataType.Float );
                 var result = new DataPointWithDataTypes( x, y );
                 var option = new ConfigurationOption<DataPointWithDataTypes>( new ConfigurationOptionDescriptor( FirstPointId, ToolType, ConfigurationOptionType.DataPointComponentWithDataTypes ), result );
                 _configurationOptions.AddOrUpdate( option );
@@ -267,16 +267,16 @@ namespace BelreVo.Platform.Application.ICS.Model {
             get {
                 var fetchResult = _configurationOptions.GetById( SecondPointId );
                 if( fetchResult == null ) {
-                    return 0d.UtcFromFdsChartJulianDecimal();
+                    return 0d.UtcFromAlvatecChartJulianDecimal();
                 }
 
                 var value = fetchResult.Value as DataPointWithDataTypes;
                 if( value == null ) {
-                    return 0d.UtcFromFdsChartJulianDecimal();
+                    return 0d.UtcFromAlvatecChartJulianDecimal();
                 }
 
                 var dataPoint = value.X as DataPointComponent<DateTime>;
-			    return dataPoint != null ? dataPoint.Value : 0d.UtcFromFdsChartJulianDecimal();
+			    return dataPoint != null ? dataPoint.Value : 0d.UtcFromAlvatecChartJulianDecimal();
             }
             set {
                 // The date is stored with the current date data type, so calling SetDateDataType
@@ -284,7 +284,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 var x = DataPointComponentFactory.CreateDataPointComponent( value, GetDateDataType() );
                 // Preserves the stored second value, which would otherwise be lost when the option
                 // is replaced.
-                var y = DataPointComponentFactory.CreateDataPointComponent( SecondValue, DataType.Double );
+                var y = DataPointComponentFactory.CreateDataPointComponent( SecondValue, DataType.Float );
                 var result = new DataPointWithDataTypes( x, y );
                 var option = new ConfigurationOption<DataPointWithDataTypes>( new ConfigurationOptionDescriptor( SecondPointId, ToolType, ConfigurationOptionType.DataPointComponentWithDataTypes ), result );
                 _configurationOptions.AddOrUpdate( option );

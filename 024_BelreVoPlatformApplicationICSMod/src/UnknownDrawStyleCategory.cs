@@ -3,7 +3,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     using System;
     using System.Collections.Generic;
     using System.Linq;
-    using Interop.FDSChartUnicode;
+    using BelreVo.Interop.WelleDor;
 
     /// <summary>
     /// Unknown draw style category.

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model;
@@ -12,6 +13,7 @@ using BelreVo.Platform.Application.ICS.Model.Property;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Platform.Application.ICS.Core;
 using Newtonsoft.Json;
+using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
 
 namespace BelreVo.Platform.Application.ICS.Model
 {
@@ -50,10 +52,10 @@ namespace BelreVo.Platform.Application.ICS.Model
                    seriesName,
                    daAttrs,
                    DefaultNoParentTitle,
-                   EndOfLineLabelsType.FloatingLabelWithCurrencyAndValue,
+                   EndOfLineLabelsType.LatestValueOnAxis,
                    new IcsDrawStyle(
                        LineDrawStyleCategory.Instance,
-                       BelreVo.Interop.ZendeNia.DrawStyle.DRAWSTYLE_LINE_SOLID | BelreVo.Interop.ZendeNia.DrawStyle.DRAWSTYLE_INCLUDE),
+                       BelreVo.Interop.WelleDor.DrawStyle.FC_DRAW_LINE | BelreVo.Interop.WelleDor.DrawStyle.FC_DRAW_LINE),
                    null,
                    null)
         {
@@ -65,7 +67,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // fixed number.
             _perShareDenominator = CreateProperty(PerShareDenominatorPropertyName, PerShareDenominatorInfo.CreateParentBasedDenominator());
             _lastDatePrice = CreateProperty(LastDatePricePropertyName, 0.0);
-            _perShareDenominatorValue = CreateProperty(PerShareDenominatorValuePropertyName, NA.Val);
+            _perShareDenominatorValue = CreateProperty<double>(PerShareDenominatorValuePropertyName, NA.Val);
             _parentSeriesShortName = CreateProperty(ParentSeriesShortNamePropertyName, string.Empty);
 
             InitSeries();
@@ -76,7 +78,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             var squared = new Dictionary<string, string>(SeriesQuickLabelsData.LastValueOnAxisLabelType);
             // Copies the shared last-value label settings and overrides one entry, so the shared
             // dictionary itself is left unchanged.
-            squared[SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.AvePercentPeriod1)] = "3";
+            squared[SeriesQuickLabelsEnumExtensionMethods.GetFdsAttribute(SeriesQuickLabelAttribute.Position)] = "3";
          
             foreach (var attr in squared)
             {
@@ -282,7 +284,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public void ApplyAuxilarySerializationInfo(ValuationLineInfo info)
         {
-            Contracts.Requires(info != null, "null != info");
+            Contract.Requires(info != null, "null != info");
 
             this.SetParentSeries(info.ParentPlotNumber, info.ParentSeriesNumber);
             this.PerShareDenominator = info.DenominatorInfo;
@@ -321,7 +323,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             ObjectAttributes.ChangeUserAttribute("TooltipText", _tooltip);
             // The tooltip is written both to the stored attributes and to the live chart object,
             // so it is kept in saved state and also shown right away.
-            State.GetChart().SetAttribute(Name, default(BelreVo.Interop.ZendeNia.SetFlags),
+            State.GetChart().SetAttribute(Name, default(BelreVo.Interop.WelleDorUnicode.SetFlags),
                 "TooltipText", _tooltip);
         }
 
@@ -354,7 +356,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 state,
                 seriesLevelParentName,
                 behavior,
-                NoopAxis.Instance);
+                NoopAxis.Instance, true);
         }
 
         public override void SetFdsStats(ref List<ChartAttribute> attrs)
@@ -394,7 +396,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             LabelFormatString = GetDisplayTitle();
             ObjectAttributes.ChangeUserAttribute(LabelPropertyName, GetLegendLabel());
             this.State.GetChart().SetAttribute<string>(this.Name,
-                default(BelreVo.Interop.ZendeNia.SetFlags),
+                default(BelreVo.Interop.WelleDorUnicode.SetFlags),
                 LabelPropertyName,
                 this.Label);
             // Re-anchoring runs after the price update so the denominator and line match the

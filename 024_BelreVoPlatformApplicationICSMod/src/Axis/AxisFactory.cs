@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.General.Axis;
-using BelreVo.Platform.Application.ICS.ICS_Save;
 using JetBrains.Annotations;
 using System.Diagnostics.Contracts;
 
@@ -16,6 +15,18 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
             var axis = GetOrCreate(axisInfo.AxisType, axisInfo.AxisIdentifier);
 
             return axis;
+        }
+
+        /// <summary>
+        /// A new axis of the type under the next unused identifier; the NoOp axis is the shared
+        /// one with identifier 0, so new axes of other types are numbered from 1.
+        /// </summary>
+        [NotNull]
+        public IXAxis GetOrCreate(XAxisType type)
+        {
+            return type == XAxisType.NoOp
+                ? GetOrCreate(type, 0)
+                : GetOrCreate(type, Math.Max(_nextAxisId, 1));
         }
 
         /// <summary>
@@ -43,7 +54,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
 
             // Tracks one past the highest id seen; checked makes ulong.MaxValue throw
             // OverflowException instead of wrapping to zero.
-            if (axisId > _nextAxisId)
+            if (axisId >= _nextAxisId)
             {
                 _nextAxisId = checked(axisId + 1);
             }
@@ -55,7 +66,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
         {
             switch (type)
             {
-                case XAxisType.Default:
+                case XAxisType.NoOp:
                     return NoopAxis.Create();
 
                 case XAxisType.Tenor:
@@ -66,6 +77,6 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
         }
 
         private ulong _nextAxisId;
-        private readonly IDictionary<ulong, IXAxis> _axes;
+        private readonly IDictionary<ulong, IXAxis> _axes = new Dictionary<ulong, IXAxis>();
     }
 }

@@ -16,7 +16,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
         /// </summary>
         public static NoopAxis Instance = new NoopAxis(0);
 
-        private NoopAxis(ulong axisId) : base(axisId, XAxisType.Default)
+        private NoopAxis(ulong axisId) : base(axisId, XAxisType.NoOp)
         {
         }
 

@@ -1,10 +1,11 @@
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Utilities;
 using JetBrains.Annotations;
 using Newtonsoft.Json;
+using Pure = System.Diagnostics.Contracts.PureAttribute;
 
 namespace BelreVo.Platform.Application.ICS.Model.Axis
 {
@@ -12,11 +13,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
     public class PrimaryYAxisFeature : IChartingFeatureData
     {
         public static ChartingFeatureDescriptor Descriptor => new ChartingFeatureDescriptor(
-            name: "Primary Y Axis",
+            featureIdentifier: "Primary Y Axis",
             description: "Set the default Y axis position",
-            year: 2013,
-            month: 6,
-            suffix: "A");
+            releasedMajorVersion: 2013,
+            releasedMinorVersion: 6,
+            releasedLetterVersion: "A");
 
         ChartingFeatureDescriptor IChartingFeatureData.Descriptor => Descriptor;
 

@@ -1,14 +1,11 @@
 using System;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.ColorTable;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Axis;
 using BelreVo.Platform.Application.ICS.General.Frequency;
-using BelreVo.Platform.Application.ICS.General.WeekdayOptions;
-using BelreVo.Platform.Application.ICS.Infrastructure.Statistics;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.Services;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using Newtonsoft.Json;
 
 namespace BelreVo.Platform.Application.ICS.Model.Axis

@@ -1,5 +1,6 @@
 using System.Diagnostics.Contracts;
-using AxisPosition = BelreVo.Interop.ZendeNia.AxisPosition;
+using AxisPosition = BelreVo.Interop.WelleDor.AxisPosition;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model.Axis
 {
@@ -12,11 +13,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
         {
             switch (@this)
             {
-                case YAxisPosition.Right: return AxisPosition.PositionRight;
-                case YAxisPosition.Left: return AxisPosition.PositionLeft;
-                case YAxisPosition.Baseline: return AxisPosition.AtBaseline;
-                case YAxisPosition.Both: return AxisPosition.PositionBoth;
-                case YAxisPosition.Hidden: return AxisPosition.PositionInvisible;
+                case YAxisPosition.Right: return AxisPosition.FC_AXIS_ALTERNATE;
+                case YAxisPosition.Left: return AxisPosition.FC_AXIS_NORMAL;
+                case YAxisPosition.Baseline: return AxisPosition.FC_AXIS_MIDDLE;
+                case YAxisPosition.Both: return AxisPosition.FC_AXIS_BOTH;
+                case YAxisPosition.Hidden: return AxisPosition.FC_AXIS_HIDDEN;
             }
 
             return null;
@@ -29,11 +30,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
         {
             switch (@this)
             {
-                case AxisPosition.PositionRight: return YAxisPosition.Right;
-                case AxisPosition.PositionLeft: return YAxisPosition.Left;
-                case AxisPosition.AtBaseline: return YAxisPosition.Baseline;
-                case AxisPosition.PositionBoth: return YAxisPosition.Both;
-                case AxisPosition.PositionInvisible: return YAxisPosition.Hidden;
+                case AxisPosition.FC_AXIS_ALTERNATE: return YAxisPosition.Right;
+                case AxisPosition.FC_AXIS_NORMAL: return YAxisPosition.Left;
+                case AxisPosition.FC_AXIS_MIDDLE: return YAxisPosition.Baseline;
+                case AxisPosition.FC_AXIS_BOTH: return YAxisPosition.Both;
+                case AxisPosition.FC_AXIS_HIDDEN: return YAxisPosition.Hidden;
             }
 
             return null;

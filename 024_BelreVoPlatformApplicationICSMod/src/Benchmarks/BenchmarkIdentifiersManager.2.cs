@@ -1,12 +1,10 @@
-using BelreVo.Platform.Application.ICS.Core.ColorTable;
 using BelreVo.Platform.Application.ICS.General.Benchmarks;
-using BelreVo.Platform.Application.ICS.Model.Attributes;
+using static BelreVo.Platform.Application.ICS.Model.Attributes;
 using log4net;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Attribute;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Attribute.StantardAttributes;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.General;

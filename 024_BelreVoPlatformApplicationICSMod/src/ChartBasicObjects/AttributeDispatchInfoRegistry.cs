@@ -103,7 +103,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects {
                     new AttributeDispatchInfo<ICS_Plot>(
                         banFromAttrManagerFuncArgs =>
                             banFromAttrManagerFuncArgs.Target.ChartParent.ChartTypeBehavior.SupportedFrequencyType ==
-                            FrequencyType.None,
+                            FrequencyType.Historical,
                         null));
             }
 
@@ -274,7 +274,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects {
                 string attributeValue = args.AttributeValue;
                 ICS_Series target = args.Target;
 
-                AxisType axisType = AxisType.Y;
+                AxisType axisType = AxisType.AXIS_RIGHT;
 
                 // Values that are not one of the AxisIndex constants return false and leave the
                 // series axis unchanged.
@@ -288,22 +288,22 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects {
             /// on the false path as well.
             /// </summary>
             static bool GetAxisEnumFromOnYAxisValue(string onYAxisValue, out AxisType axisEntry) {
-                axisEntry = AxisType.Y;
+                axisEntry = AxisType.AXIS_RIGHT;
                 switch (onYAxisValue) {
                     case AxisIndex.Y:
-                        axisEntry = AxisType.X;
+                        axisEntry = AxisType.AXIS_RIGHT;
                         return true;
                     case AxisIndex.Y1:
-                        axisEntry = AxisType.Y;
+                        axisEntry = AxisType.AXIS_RIGHT;
                         return true;
                     case AxisIndex.Y2:
-                        axisEntry = AxisType.Y2;
+                        axisEntry = AxisType.AXIS_LEFT;
                         return true;
                     case AxisIndex.Y3:
-                        axisEntry = AxisType.Y3;
+                        axisEntry = AxisType.AXIS_BOTH;
                         return true;
                     case AxisIndex.Y4:
-                        axisEntry = AxisType.Y4;
+                        axisEntry = AxisType.AXIS_HIDDEN;
                         return true;
                     default:
                         return false;
@@ -341,7 +341,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects {
                     attEndOfLineLabelsAreEnabled &&
                     (!target.EndOfLineLabelsMode.ModeSentToChart.HasDynamicPosition() ||
                      !string.Equals(
-                         SeriesQuickLabelAttribute.Index.GetFdsAttribute(),
+                         SeriesQuickLabelAttribute.Position.GetFdsAttribute(),
                          argsAttributeName,
                          StringComparison.OrdinalIgnoreCase)));
 

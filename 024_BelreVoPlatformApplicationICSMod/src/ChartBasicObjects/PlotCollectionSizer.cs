@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Extensions.FloatExtensions;
 using BelreVo.Platform.Application.ICS.General;
 

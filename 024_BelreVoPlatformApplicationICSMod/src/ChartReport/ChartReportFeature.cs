@@ -18,8 +18,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartReport
 			{
 				return new ChartingFeatureDescriptor(
 					featureIdentifier: "ReportViewFeature",
-					featureDescription: "stores the decimal data of chart's report view",
-					major: 2013, minor: 6, letter: "A");
+					description: "stores the decimal data of chart's report view",
+					releasedMajorVersion: 2013, releasedMinorVersion: 6, releasedLetterVersion: "A");
 			}
 		}
 

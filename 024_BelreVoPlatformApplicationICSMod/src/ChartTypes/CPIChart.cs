@@ -1,12 +1,8 @@
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Chart;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Serialization;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series.Renderer;
 using Microsoft.Win32;
 using Newtonsoft.Json;
-using DataSource = BelreVo.Platform.Application.ICS.General.DataSource;
 // ReSharper disable InconsistentNaming
 
 namespace BelreVo.Platform.Application.ICS.Model.ChartTypes

@@ -105,18 +105,18 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes
 		{
 			// Absolute maps to PerformanceNormal; for an unhandled option the result is still
 			// PerformanceNormal but the method returns false.
-			dataMode = DataMode.PerformanceNormal;
+			dataMode = DataMode.ABS_MODE;
 			bool didSet = true;
 			switch (plotDataModeOptions)
 			{
 				case PlotDataModeOptions.Index:
-					dataMode = DataMode.Index;
+					dataMode = DataMode.IND_MODE;
 					break;
 				case PlotDataModeOptions.Absolute:
-					dataMode = DataMode.PerformanceNormal;
+					dataMode = DataMode.ABS_MODE;
 					break;
 				case PlotDataModeOptions.Relative:
-					dataMode = DataMode.Relative;
+					dataMode = DataMode.REL_MODE;
 					break;
 				default:
 					didSet = false;
@@ -212,7 +212,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes
 			{
 				ValueType = IndexValueType.Value,
 				Value = IndexInfo.DefaultIndexValue(),
-				_date = new ContextRelativeDate(ContextRelativeDateEnum.SetContextStartDate),
+				_date = new ContextRelativeDate(ContextRelativeDateEnum.ChartStartDate),
 				CustomTicker = string.Empty
 			};
 		}
@@ -235,7 +235,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes
 		public ContextRelativeDate GetFqlCompliantStartDate(ICS_State state)
 		{
 			ContextRelativeDate result;
-			if (_date.DateEnum == ContextRelativeDateEnum.SetContextStartDate)
+			if (_date.DateEnum == ContextRelativeDateEnum.ChartStartDate)
 			{
 				result = state.StartDate;
 			}

@@ -136,7 +136,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
                 var intradayFrequency = _args[IntradayCalculationFrequencyName];
                 return intradayFrequency.Equals(SeriesFrequency)
                     ? FrequencySetting.Blank
-                    : FrequencySetting.GetOrCreate(FrequencyUnit.GetOrCreate(intradayFrequency, FrequencyType.Time), 1);
+                    : FrequencySetting.GetOrCreate(FrequencyUnit.GetOrCreate(intradayFrequency, FrequencyType.Intraday), 1);
             } 
         }
 

@@ -20,7 +20,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
         [JsonProperty("DataItemId")]
         private readonly string _dataItemId;
         /// <summary>
-        /// Every constructor sets this to NotChecked.
+        /// Every constructor sets this to DataItemDefinition.
         /// </summary>
         [JsonProperty("DataItemDefinitionType"), JsonConverter(typeof(EnumTypeDescriptionJsonConverter<DataItemDefinitionType>))]
         private readonly DataItemDefinitionType _definitionType;
@@ -115,7 +115,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
             Contract.Requires<ArgumentNullException>(intradayDataItem != null);
             Contract.Requires<ArgumentNullException>(types != null);
             
-            this._definitionType = DataItemDefinitionType.NotChecked;
+            this._definitionType = DataItemDefinitionType.DataItemDefinition;
             this._dataItemId = dataItemId;
             this._fqlDataItem = fqlDataItem;
             this.RealTimeDataItem = realTimeDataItem;

@@ -1,9 +1,5 @@
 using System.Collections.Concurrent;
 using System.Collections.Generic;
-using ICSData.DataItems;
-using ICSData.Services;
-using BelreVo.Platform.Application.ICS.Model.IcsDataRecord;
-using BelreVo.Platform.IcsAppBase.Logging;
 using log4net;
 using Newtonsoft.Json;
 using BelreVo.Platform.Application.ICS.General;

@@ -15,7 +15,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
     /// </summary>
     private static readonly IntradayDataItemDefinition _empty = new IntradayDataItemDefinition(
             new TimeSalesDataItemDefinition(string.Empty),
-            new RealTimeDataItemDefinition(string.Empty, BinStrategy.Default));
+            new RealTimeDataItemDefinition(string.Empty, BinStrategy.Last));
 
     [JsonPropertyAttribute("TimeSalesDataItem")]
         public readonly TimeSalesDataItemDefinition TimeSalesDataItem;
@@ -38,7 +38,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
     /// strategy.
     /// </summary>
     public IntradayDataItemDefinition(string tsField, string rtField)
-      : this(new TimeSalesDataItemDefinition(tsField), new RealTimeDataItemDefinition(rtField, BinStrategy.Default))
+      : this(new TimeSalesDataItemDefinition(tsField), new RealTimeDataItemDefinition(rtField, BinStrategy.Last))
     { }
 
     public IntradayDataItemDefinition With(

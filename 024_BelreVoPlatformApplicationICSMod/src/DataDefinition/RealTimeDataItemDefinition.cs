@@ -23,7 +23,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
         private readonly BinStrategy _binStrategy;
 
         [JsonConstructor]
-        public RealTimeDataItemDefinition(string realTimeField, BinStrategy binStrategy = BinStrategy.Default)
+        public RealTimeDataItemDefinition(string realTimeField, BinStrategy binStrategy = BinStrategy.Last)
         {
             Contract.Requires(realTimeField != null);
 
@@ -52,7 +52,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
       return new RealTimeDataItemDefinition(realTimeField ?? RealTimeField, binStrategy ?? BinStrategy);
     }
 
-    private static RealTimeDataItemDefinition _empty = new RealTimeDataItemDefinition(string.Empty, BinStrategy.Default);
+    private static RealTimeDataItemDefinition _empty = new RealTimeDataItemDefinition(string.Empty, BinStrategy.Last);
 
     public static RealTimeDataItemDefinition Empty
     {

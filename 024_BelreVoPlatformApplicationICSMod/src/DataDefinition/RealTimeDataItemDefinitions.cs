@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
     /// Both axes get BinStrategy.Default.
     /// </summary>
     public RealTimeDataItemDefinitions(string xfield, string yfield)
-      : this(new RealTimeDataItemDefinition(xfield, BinStrategy.Default), new RealTimeDataItemDefinition(yfield, BinStrategy.Default))
+      : this(new RealTimeDataItemDefinition(xfield, BinStrategy.Last), new RealTimeDataItemDefinition(yfield, BinStrategy.Last))
     { }
 
         public bool IsValid

@@ -76,7 +76,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentInfoCache
 
             // Only children of folders already in memory are expanded, and only those children
             // present in either cache layer are followed.
-            foreach (var content in _cache.ReadCache(paths, CacheTypeEnum.Memory).Values)
+            foreach (var content in _cache.ReadCache(paths, CacheTypeEnum.Valid).Values)
             {
 
                 var foldersInFolder = content.Value.Folders.

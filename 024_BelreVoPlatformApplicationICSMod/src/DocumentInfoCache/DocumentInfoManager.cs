@@ -98,7 +98,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentInfoCache
 
         #region Methods
 
-        public void QueueFoldersFetchJobs(IEnumerable<FilePathInfo> paths, bool invalidCache, bool invalidChildren)
+        public void QueueFoldersFetchJobs(IEnumerable<FilePathInfo> paths, bool invalidCache, bool invalidChildren = false)
         {
             Contract.Requires(paths != null, "paths != null");
             _fetcherCacheMan.QueueFetchJobs(paths, invalidCache, invalidChildren);
@@ -139,7 +139,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentInfoCache
 
             var request = new ListRequest();
             request.Directory = path;
-            request.Type = ListRequestType.All;
+            request.Type = ListRequestType.ChartsChartlists;
 
             // Both branches send the same request and differ only in the protocol factory. Any
             // status other than Success falls through and returns null.

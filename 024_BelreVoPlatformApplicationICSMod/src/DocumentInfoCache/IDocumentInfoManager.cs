@@ -1,6 +1,4 @@
-using BelreVo.Platform.Application.ICS.General.Threading;
 using BelreVo.Platform.Application.ICS.IO;
-using BelreVo.Platform.IcsAppBase.CrossCutting;
 using log4net;
 using System;
 using System.Collections.Concurrent;
@@ -21,7 +19,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentInfoCache
         /// The two flags choose whether cached entries for the paths, and separately for their
         /// children, are discarded before the fetch.
         /// </summary>
-        void QueueFoldersFetchJobs(IEnumerable<FilePathInfo> paths, bool invalidCache, bool invalidChildren);
+        void QueueFoldersFetchJobs(IEnumerable<FilePathInfo> paths, bool invalidCache, bool invalidChildren = false);
 
         /// <summary>
         /// Passing true for invalidateCache forces a fresh read in place of the cached contents.

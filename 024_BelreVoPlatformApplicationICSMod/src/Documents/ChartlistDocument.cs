@@ -1,32 +1,20 @@
 #region
 
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using system = System;
 using System.Windows;
-using BelreVo.Platform.IcsAppBase.CrossCutting;
+using BelreVo.Platform.Application.ICS.Batching;
+using BelreVo.Platform.Application.ICS.Exporting;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Contracts;
-using BelreVo.Platform.Application.ICS.General.Document;
-using BelreVo.Platform.Application.ICS.General.Jobs;
 using BelreVo.Platform.Application.ICS.IO;
 using Newtonsoft.Json;
-using IDataSource = BelreVo.Platform.Contracts.IDataSource;
-using IDynamicDataSource = BelreVo.Platform.Contracts.IDynamicDataSource;
-using Chart = BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Chart.Chart;
-using IFormatProvider = BelreVo.Platform.Contracts.IFormatProvider;
-using IServiceProvider = BelreVo.Platform.Contracts.IServiceProvider;
-using IValueProvider = BelreVo.Platform.Contracts.IValueProvider;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Chart;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
-using BelreVo.Platform.Application.ICS.Model.Documents.Tabsets;
 using BelreVo.Platform.Application.ICS.Model.Serialization;
 using BelreVo.Platform.Application.ICS.Model.Services;
-using IServiceProperty = BelreVo.Platform.Contracts.IServiceProperty;
-using ICSData.Services;
 using log4net;
-using BelreVo.Platform.Application.ICS.General.Search;
 
 #endregion
 
@@ -127,5 +115,129 @@ namespace BelreVo.Platform.Application.ICS.Model.Documents
         bool RenameDocument(ChartlistDocument doc, FilePathInfo newPath);
 
         ChartlistDocument GetChartlistDocument(DocumentInfo docInfo);
+    }
+}
+
+namespace BelreVo.Platform.Application.ICS.Model.Documents
+{
+    /// <summary>
+    /// A chart list or a group of it: an ordered list of charts and groups.
+    /// </summary>
+    [JsonObject(MemberSerialization.OptIn)]
+    public abstract class ChartlistItemsWithChildren
+    {
+        private IEnumerable<ChartlistInternalItem> _children = new List<ChartlistInternalItem>();
+
+        [JsonProperty("Children")]
+        [JsonConverter(typeof(ChartlistInternalItemListJsonConverter))]
+        public IEnumerable<ChartlistInternalItem> Children
+        {
+            get { return _children; }
+            set { _children = value ?? new List<ChartlistInternalItem>(); }
+        }
+    }
+
+    /// <summary>
+    /// A named group of charts inside a chart list.
+    /// </summary>
+    [JsonObject(MemberSerialization.OptIn)]
+    public class ChartlistInternalGroup : ChartlistItemsWithChildren, ChartlistInternalItem
+    {
+        public ChartlistInternalGroup(string name)
+        {
+            SerializedNameInFile = name;
+        }
+
+        [JsonProperty("SerializeName")]
+        public string SerializedNameInFile { get; set; }
+    }
+
+    /// <summary>
+    /// A chart of a chart list, stored under its GUI file path.
+    /// </summary>
+    [JsonObject(MemberSerialization.OptIn)]
+    public class ChartlistInternalChart : ChartlistInternalItem
+    {
+        public ChartlistInternalChart()
+        {
+        }
+
+        public ChartlistInternalChart(FilePathInfo guiFilePathInfo)
+        {
+            SerializedNameInFile = guiFilePathInfo.ToString();
+        }
+
+        [JsonProperty("SerializeName")]
+        public string SerializedNameInFile { get; set; }
+
+        /// <summary>
+        /// The chart file the item names; empty when the name is no GUI path.
+        /// </summary>
+        public FilePathInfo GuiFilePathInfo
+        {
+            get
+            {
+                FilePathInfo path;
+                return GuiPath.TryParseFilePathInfo(SerializedNameInFile ?? string.Empty, ".ICS_CHART", out path) ? path : FilePathInfo.Empty;
+            }
+        }
+    }
+
+    /// <summary>
+    /// A chart list document: its charts and groups, with the batch and export options used to
+    /// print or export them.
+    /// </summary>
+    [JsonObject(MemberSerialization.OptIn)]
+    public class ChartlistDocument : ChartlistItemsWithChildren
+    {
+        private DocumentInfo _documentInfo = DocumentInfo.Empty;
+
+        public static ChartlistDocument Empty => new ChartlistDocument(DocumentInfo.Empty);
+
+        public ChartlistDocument(DocumentInfo docInfo)
+        {
+            DocumentInfo = docInfo;
+        }
+
+        public DocumentInfo DocumentInfo
+        {
+            get { return _documentInfo; }
+            set { _documentInfo = value ?? DocumentInfo.Empty; }
+        }
+
+        [JsonProperty("BatchOptions")]
+        public BatchOptions BatchOptions { get; set; } = new BatchOptions();
+
+        [JsonProperty("ExportOptions")]
+        public ExportOptions ExportOptions { get; set; } = new ExportOptions();
+
+        [JsonProperty("FormatVersion")]
+        public int FormatVersion
+        {
+            get { return 1; }
+        }
+
+        /// <summary>
+        /// Drops every chart and group.
+        /// </summary>
+        public void ClearDocument()
+        {
+            Children = new List<ChartlistInternalItem>();
+        }
+
+        public static IEnumerable<FilePathInfo> ExtractChartFilePathsInOrder(ChartlistDocument document)
+        {
+            return ChartlistDocumentChartFileVisitor.ExtractChartFilePaths(document);
+        }
+
+        public static ChartlistDocument FromJson(string json)
+        {
+            return JsonConvert.DeserializeObject<ChartlistDocument>(json) ?? Empty;
+        }
+
+        public static string ToJson(ChartlistDocument document, Formatting formatting)
+        {
+            return JsonConvert.SerializeObject(document, formatting);
+        }
     }
 }

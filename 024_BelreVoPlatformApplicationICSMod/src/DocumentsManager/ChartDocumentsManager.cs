@@ -13,7 +13,7 @@ using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.Core.Services;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
-using BelreVo.Platform.Application.ICS.General.Globals;
+using static BelreVo.Platform.Application.ICS.General.Globals;
 using BelreVo.Platform.Application.ICS.Model.DocumentInfoCache;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Logging;
@@ -25,6 +25,7 @@ using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Service;
 using BelreVo.Utilities.Atlas;
 using Newtonsoft.Json;
+using LoggingConstants = BelreVo.Platform.Application.ICS.Model.Logging.LoggingConstants;
 
 namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
 {
@@ -54,7 +55,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
             _openedDocument = new OrderedDictionary<FilePathInfo, DocumentInfo>(new FilePathInfoEqualityComparer());
             _newPathBlacklist = new HashSet<FilePathInfo>();
             // The cache, and the configured capacity it reads, is only created on first use.
-            _documentCacheLazy = new Lazy<ChartDocumentStore>(() =>
+            _documentCacheLazy = new System.Lazy<ChartDocumentStore>(() =>
                 new ChartDocumentStore(srm.ConfigInfo.DocumentCacheCapacity)
             );
         }
@@ -130,7 +131,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
         /// Stores information of opened documents
         /// </summary>
         private readonly OrderedDictionary<FilePathInfo, DocumentInfo> _openedDocument;
-        private readonly Lazy<ChartDocumentStore> _documentCacheLazy;
+        private readonly System.Lazy<ChartDocumentStore> _documentCacheLazy;
 
         /// <summary>
         /// Paths that must not be used for new untitled documents
@@ -726,7 +727,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
                 var fetchTemplateRequest = new FetchTemplateRequest(filePathInfo, tabPath.WorkingPath);
                 var fetchTemplateResponse = fetchTemplateProtocol.Execute(fetchTemplateRequest);
 
-                if (fetchTemplateResponse.Status == IcsServiceStatus.OK)
+                if (fetchTemplateResponse.Status == IcsServiceStatus.Success)
                 {
                     DocumentInfo documentInfo;
                     // Reusing the stored DocumentInfo keeps the same instance for an already open
@@ -770,7 +771,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
                     ChartType chartType = default(ChartType);
                     // TryParse with ignore case true. On failure chartType is left alone and
                     // chartDoc keeps UNKNOWN.
-                    bool result = fetchTemplateResponse.ChartType.TryParse(true, ref chartType);
+                    bool result = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods.TryParse(fetchTemplateResponse.ChartType, true, out chartType);
                     if (result)
                     {
                         chartDoc.ChartType = chartType;
@@ -846,7 +847,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
             var saveChartDocumentsResponse = saveChartDocumentsProtocol.Execute(saveChartDocumentsRequest);
 
             // soap exception, directory not found, no write permissions, ...
-            if (saveChartDocumentsResponse.Status != IcsServiceStatus.OK)
+            if (saveChartDocumentsResponse.Status != IcsServiceStatus.Success)
             {
                 if (errorBuilder.Length > 0)
                 {

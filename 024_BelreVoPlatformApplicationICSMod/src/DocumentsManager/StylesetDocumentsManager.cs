@@ -156,12 +156,12 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
                         );
                     }
                     break;
-                case IcsServiceStatus.Error:
+                case IcsServiceStatus.Failure:
                     // A null Message still gives an InvalidOperationException, just without a
                     // message.
                     error = response.Exception ?? new InvalidOperationException(response.Message);
                     break;
-                case IcsServiceStatus.Cancelled:
+                case IcsServiceStatus.Cancel:
                     break;
                 default:
                     // Any status other than these three throws instead of being reported through

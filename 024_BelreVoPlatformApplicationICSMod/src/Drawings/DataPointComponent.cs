@@ -1,6 +1,6 @@
 using System;
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Serialization;
@@ -133,7 +133,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             switch (type)
             {
-                case DataType.Invalid:
+                case DataType.None:
                 case DataType.String:
                     return CreateDataPointComponent(NaConvert.Convert<string>(value), DataType.String);
                 case DataType.Date:
@@ -155,7 +155,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         /// </summary>
         public static DataPointComponent CreateDataPointComponent(object value, AddFlags type)
         {
-            var dataType = DataType.Invalid;
+            var dataType = DataType.None;
 
             foreach (var enumValue in typeof(DataType).EnumAsEnumerable<DataType>())
             {

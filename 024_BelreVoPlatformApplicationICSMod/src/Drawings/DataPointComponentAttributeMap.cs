@@ -7,6 +7,21 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
     public class DataPointComponentAttributeMap : ConfigurationOptionAttributeMap<DataPointComponent>
     {
         /// <summary>
+        /// The option's default is <paramref name="defaultValue"/> under <paramref name="descriptor"/>;
+        /// <paramref name="pointComponentAttributeName"/> is the one attribute the map claims.
+        /// </summary>
+        public DataPointComponentAttributeMap(
+            string pointComponentAttributeName,
+            ConfigurationOptionDescriptor descriptor,
+            ConfigurationOptionClassificationDescriptor classificationDescriptor,
+            DataPointComponent defaultValue)
+            : base(new ConfigurationOption<DataPointComponent>(descriptor, defaultValue), classificationDescriptor)
+        {
+            Contract.Requires(pointComponentAttributeName != null);
+            _pointComponentAttributeName = pointComponentAttributeName;
+        }
+
+        /// <summary>
         /// Mapped attributes are removed from the caller's dictionary so they count as handled, but
         /// no option is ever built from them; the result is always null.
         /// </summary>
@@ -33,6 +48,6 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             return new List<string> { _pointComponentAttributeName };
         }
 
-        private string _pointComponentAttributeName;
+        private readonly string _pointComponentAttributeName;
     }
 }

@@ -22,6 +22,20 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         /// </summary>
         private readonly IDrawingToolConfigurationOptionService _configurationOptionService;
 
+        /// <summary>
+        /// Attributes of <paramref name="drawingSeries"/> are turned into its tool's options by
+        /// <paramref name="configurationOptionService"/>; like a series' manager, no attribute is
+        /// dispatched to a modelled property.
+        /// </summary>
+        public DrawingSeriesAttributesManager(ICS_State state, DrawingSeries drawingSeries, IDrawingToolConfigurationOptionService configurationOptionService)
+            : base(state, drawingSeries, new ChartBasicObjects.Attribute.AttributeDispatcher<ICS_Series>(
+                drawingSeries, new Dictionary<string, ChartBasicObjects.Attribute.AttributeDispatchInfo<ICS_Series>>()))
+        {
+            Contract.Requires(configurationOptionService != null);
+            _drawingSeries = drawingSeries;
+            _configurationOptionService = configurationOptionService;
+        }
+
         #region Attribute Operations
 
         /// <summary>
@@ -61,7 +75,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
 
             // The current options are passed in so that attributes missing from userAttrs keep
             // their present values instead of falling back to defaults.
-            IEnumerable<ConfigurationOption> options = _configurationOptionService.GenerateOptionsFromFdsChartAttributes(_drawingSeries.DrawingData.ToolType, userAttrs, _drawingSeries.GetConfigurationOptions());
+            IEnumerable<ConfigurationOption> options = _configurationOptionService.GenerateOptionsFromAlvatecChartAttributes(_drawingSeries.DrawingData.ToolType, userAttrs, _drawingSeries.GetConfigurationOptions());
 
             _drawingSeries.ApplyConfigurationOptions(options);
         }
@@ -104,7 +118,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             // The attributes are regenerated from the options on every call, so each lookup
             // reflects the latest option changes but costs a full conversion.
-            var attributes = _configurationOptionService.GenerateFdsChartAttributesFromOptions(_drawingSeries.DrawingData.ToolType, _drawingSeries.DrawingData.GetConfigurationOptions());
+            var attributes = _configurationOptionService.GenerateAlvatecChartAttributesFromOptions(_drawingSeries.DrawingData.ToolType, _drawingSeries.DrawingData.GetConfigurationOptions());
 
             return attributes.TryGetValue(attrName, out attrValue);
         }
@@ -122,7 +136,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         /// </summary>
         public override IList<String> GetUserAttributes()
         {
-            var attributes = _configurationOptionService.GenerateFdsChartAttributesFromOptions(_drawingSeries.DrawingData.ToolType, _drawingSeries.DrawingData.GetConfigurationOptions());
+            var attributes = _configurationOptionService.GenerateAlvatecChartAttributesFromOptions(_drawingSeries.DrawingData.ToolType, _drawingSeries.DrawingData.GetConfigurationOptions());
             // The attribute list is rebuilt from the options on each call, so it always matches
             // the drawing's current state.
             return FdsChartUtilities.GenerateAttributeList(attributes).ToList();

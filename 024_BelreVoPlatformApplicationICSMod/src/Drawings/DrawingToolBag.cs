@@ -6,9 +6,7 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
-using BelreVo.Platform.Application.ICS.Model.Juncture;
-using BelreVo.Platform.Application.ICS.Model.Series;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 
 namespace BelreVo.Platform.Application.ICS.Model.Drawings
 {
@@ -163,10 +161,10 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             else
             {
                 var plot = (ICS_Plot)drawingSeries.Parent;
-                _icsChartWrapper.Chart.RemoveSeries(drawingToolName, plot.Name, normalRemove: true, series: true, clearDeleteFlag: true);
+                _icsChartWrapper.Chart.RemoveSeries(drawingToolName, plot.Name);
             }
 
-            _icsChartWrapper.Chart.RaiseChartEvent(new RefreshFDSChart());
+            _icsChartWrapper.Chart.RaiseChartEvent(new RefreshALVATECChart());
         }
 
         public void RemoveAllTickerBasedToolsWithType(DrawingTools tool)
@@ -177,7 +175,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             {
                 foreach (var drawingTool in _chartScopedTools)
                 {
-                    _icsChartWrapper.Chart.RemoveSeries(drawingTool.Name, drawingTool.Parent, normalRemove: false, series: true, clearDeleteFlag: false);
+                    _icsChartWrapper.Chart.RemoveSeries(drawingTool.Name, drawingTool.Parent);
                 }
                 _chartScopedTools.Clear();
             }
@@ -200,7 +198,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
                             tools.Remove(drawingDescriptor);
                         }
 
-                        _icsChartWrapper.Chart.RemoveSeries(drawingDescriptor.Name, drawingDescriptor.Parent, normalRemove: false, series: true, clearDeleteFlag: false);
+                        _icsChartWrapper.Chart.RemoveSeries(drawingDescriptor.Name, drawingDescriptor.Parent);
                     }
                 }
             }
@@ -217,7 +215,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             foreach (var series in drawingSeries)
             {
                 String parentName = series.DrawingData.Parent;
-                _icsChartWrapper.Chart.RemoveSeries(series.Name, parentName, normalRemove: false, series: true, clearDeleteFlag: false);
+                _icsChartWrapper.Chart.RemoveSeries(series.Name, parentName);
             }
 
             _tickerTools.Clear();
@@ -358,17 +356,17 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             {
                 plot.AddChild(newDrawingSeries);
 
-                var childNames = plot.GetChildrenNames();
+                var childNames = plot.GetChildrenNames(true);
                 childNames.Add(newDrawingSeries.Name);
                 // The plot's child list is pushed to the chart wrapper, which then includes the
                 // new series.
-                _fdsChartWrapper.SetChildren(plot.Name, childNames, ChildFlags.None);
+                _fdsChartWrapper.SetChildren(plot.Name, childNames, ChildFlags.CHILD_NO_FLAGS);
             }
 
-            _icsChartWrapper.Chart.RaiseChartEvent(new RefreshFDSChart());
+            _icsChartWrapper.Chart.RaiseChartEvent(new RefreshALVATECChart());
 
             //Emit startinteraction event if its a line or rectangle
-            if ((tool.ToolType == DrawingTools.TrendLine) || (tool.ToolType == DrawingTools.Rectangle))
+            if ((tool.ToolType == DrawingTools.Trendlines) || (tool.ToolType == DrawingTools.Rectangle))
             {
                 _icsChartWrapper.Chart.RaiseChartEvent(new StartInteractionEventArgs(newDrawingSeries.Name));
             }
@@ -533,9 +531,9 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
                         {
                             plot.AddChild(drawingSeries);
 
-                            var childNames = plot.GetChildrenNames();
+                            var childNames = plot.GetChildrenNames(true);
                             childNames.Add(drawingSeries.Name);
-                            _fdsChartWrapper.SetChildren(plot.Name, childNames, ChildFlags.None);
+                            _fdsChartWrapper.SetChildren(plot.Name, childNames, ChildFlags.CHILD_NO_FLAGS);
                         }
                     }
 
@@ -548,7 +546,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
                 
                 if (refresh)
                 {
-                    _icsChartWrapper.Chart.RaiseChartEvent(new RefreshFDSChart());
+                    _icsChartWrapper.Chart.RaiseChartEvent(new RefreshALVATECChart());
                 }
             }
 
@@ -571,10 +569,10 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             // daily or intraday chart. Any other frequency type hides them.
             switch (_icsChartWrapper.GetRelevantFrequency().Type)
             {
-                case FrequencyType.Daily:
-                    return dateTimeAwareTool.GetDateDataType() == DataType.Daily;
+                case FrequencyType.Historical:
+                    return dateTimeAwareTool.GetDateDataType() == DataType.Date;
                 case FrequencyType.Intraday:
-                    return dateTimeAwareTool.GetDateDataType() == DataType.Intraday;
+                    return dateTimeAwareTool.GetDateDataType() == DataType.DateTime;
             }
 
             return false;

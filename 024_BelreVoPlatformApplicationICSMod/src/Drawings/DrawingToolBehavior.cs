@@ -18,7 +18,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings {
 
         public DataAssociationTypes DataAssociations { get; set; }
 
-        public FdsChartEventType ChartEventType { get; set; }
+        public AlvatecChartEventType ChartEventType { get; set; }
 
         public string PropertyName { get; set; }
 
@@ -39,7 +39,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings {
         /// <summary>
         /// HasFlag needs every bit of SeriesDependentSeries to be set, not just some of them.
         /// </summary>
-        public bool RefersToPrimarySeriesData { get { return DataAssociations.HasFlag(DataAssociationTypes.SeriesDependentSeries); } }
+        public bool RefersToPrimarySeriesData { get { return DataAssociations.HasFlag(DataAssociationTypes.RefersToParentSeriesData); } }
         #endregion Properties
 
 

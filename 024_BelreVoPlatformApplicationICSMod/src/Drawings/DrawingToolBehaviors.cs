@@ -15,7 +15,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings {
             foreach (DrawingTools t in Enum.GetValues(typeof(DrawingTools))) {
                 var drawingBehavior = new DrawingToolBehavior();
                 drawingBehavior.PropertyName = t.GetPropertyName();
-                drawingBehavior.ChartEventType = t.GetFdsChartEventType();
+                drawingBehavior.ChartEventType = t.GetAlvatecChartEventType();
                 drawingBehavior.IsSupported = t.IsFeatureAvailable();
                 var dataAssociations = t.GetDataAssociationTypes();
                 // A null data association from the metadata is stored as None.
@@ -34,7 +34,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings {
         /// <summary>
         /// Throws KeyNotFoundException for a value that is not defined in the enum.
         /// </summary>
-        public static DrawingToolBehavior GetBehavior(DrawingTools tool) {
+        public static DrawingToolBehavior GetBehavior(this DrawingTools tool) {
             return _drawingBehaviorsByType[tool];
         }
 

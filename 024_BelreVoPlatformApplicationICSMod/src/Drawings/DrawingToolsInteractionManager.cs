@@ -1,6 +1,6 @@
 namespace BelreVo.Platform.Application.ICS.Model.Drawings
 {
-    using BelreVo.Interop.ZendeNia;
+    using BelreVo.Interop.WelleDorUnicode;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.General;
     using BelreVo.Platform.Application.ICS.General.Drawings;
@@ -91,7 +91,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             // Tools with a chart event type are tracked only through ActiveChartTool. Crosshair
             // and zoom keep their own state, and any other tool is never active.
-            if (DrawingToolBehaviors.GetBehavior(tool).ChartEventType != FdsChartEventType.None)
+            if (DrawingToolBehaviors.GetBehavior(tool).ChartEventType != AlvatecChartEventType.None)
             {
                 return ActiveChartTool != null && tool == ActiveChartTool.Value;
             }
@@ -99,7 +99,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             {
                 switch (tool)
                 {
-                    case DrawingTools.Crosshair:
+                    case DrawingTools.Crosshairs:
                         return IsCrosshairActive;
                     case DrawingTools.Zoom:
                         return IsZoomActive();
@@ -466,8 +466,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
                 // set crosshair enabled attribute seperately as catastrophe ensues otherwise
                 if (_controllerStateWrapper.IsCrosshairActive)
                 {
-                    _fdsChartWrapper.SetAttribute(String.Empty, SetFlags.SetChartObject, "CrosshairsEnabled", "True");
-                    _icsChartWrapper.Chart.RaiseChartEvent(new RefreshFDSChart());
+                    _fdsChartWrapper.SetAttribute(String.Empty, SetFlags.SET_ROOT_FLAG, "CrosshairsEnabled", "True");
+                    _icsChartWrapper.Chart.RaiseChartEvent(new RefreshALVATECChart());
                 }
             }
 
@@ -480,7 +480,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         /// </summary>
         private DataType GetDateDataType()
         {
-            return IsChartIntraday() ? DataType.Intraday : DataType.Historical;
+            return IsChartIntraday() ? DataType.DateTime : DataType.Date;
         }
 
         public void PostDrawingToolProcess()
@@ -539,15 +539,15 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         private void PushExpectedCancel(DrawingTools tool)
         {
             var behavior = DrawingToolBehaviors.GetBehavior(tool);
-            if (behavior.ChartEventType == FdsChartEventType.Trendline)
+            if (behavior.ChartEventType == AlvatecChartEventType.Trend)
             {
                 _expectedCancels.Push("DRAGMODE_TREND");
             }
-            else if (behavior.ChartEventType == FdsChartEventType.Pick)
+            else if (behavior.ChartEventType == AlvatecChartEventType.Pick)
             {
                 _expectedCancels.Push("DRAGMODE_PICK");
             }
-            else if (behavior.ChartEventType == FdsChartEventType.PickPoint)
+            else if (behavior.ChartEventType == AlvatecChartEventType.PickPoint)
             {
                 _expectedCancels.Push("DRAGMODE_PICKPOINT");
             }
@@ -558,17 +558,17 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             // Pushes the expected cancel before sending CancelMode, so the cancel that the chart
             // fires back is recognised and ignored.
             var behavior = DrawingToolBehaviors.GetBehavior(tool);
-            if (behavior.ChartEventType == FdsChartEventType.Trendline)
+            if (behavior.ChartEventType == AlvatecChartEventType.Trend)
             {
                 _expectedCancels.Push("DRAGMODE_TREND");
                 SwitchToTrendlineMode(false, string.Empty, false);
             }
-            else if (behavior.ChartEventType == FdsChartEventType.Pick)
+            else if (behavior.ChartEventType == AlvatecChartEventType.Pick)
             {
                 _expectedCancels.Push("DRAGMODE_PICK");
                 SwitchToPickMode(false, string.Empty);
             }
-            else if (behavior.ChartEventType == FdsChartEventType.PickPoint)
+            else if (behavior.ChartEventType == AlvatecChartEventType.PickPoint)
             {
                 _expectedCancels.Push("DRAGMODE_PICKPOINT");
                 SwitchToPickPointMode(false, string.Empty);
@@ -578,15 +578,15 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         private void ActivateChart(DrawingTools tool)
         {
             var behavior = DrawingToolBehaviors.GetBehavior(tool);
-            if (behavior.ChartEventType == FdsChartEventType.Trendline)
+            if (behavior.ChartEventType == AlvatecChartEventType.Trend)
             {
                 SwitchToTrendlineMode(true, behavior.CursorName, behavior.DrawAsRect);
             }
-            else if (behavior.ChartEventType == FdsChartEventType.Pick)
+            else if (behavior.ChartEventType == AlvatecChartEventType.Pick)
             {
                 SwitchToPickMode(true, behavior.CursorName);
             }
-            else if (behavior.ChartEventType == FdsChartEventType.PickPoint)
+            else if (behavior.ChartEventType == AlvatecChartEventType.PickPoint)
             {
                 SwitchToPickPointMode(true, behavior.CursorName);
             }
@@ -596,11 +596,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             if (pick)
             {
-                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ChartObject, "SYS_PICK", cursorName);
+                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, "SYS_PICK", cursorName);
             }
             else
             {
-                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.None, "CancelMode", String.Empty);
+                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, "CancelMode", String.Empty);
             }
         }
 
@@ -609,11 +609,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             if (trend)
             {
                 // Box tools use the same trendline drag mode, but with the box command.
-                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.None, drawAsRect ? "SYS_DRAWBOX" : "SYS_TRENDLINE", cursorName);
+                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, drawAsRect ? "SYS_DRAWBOX" : "SYS_TRENDLINE", cursorName);
             }
             else
             {
-                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.None, "CancelMode", String.Empty);
+                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, "CancelMode", String.Empty);
             }
         }
 
@@ -621,11 +621,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             if (pickPoint)
             {
-                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.None, "SYS_PICKPOINT", cursorName);
+                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, "SYS_PICKPOINT", cursorName);
             }
             else
             {
-                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.None, "CancelMode", String.Empty);
+                _fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, "CancelMode", String.Empty);
             }
         }
 
@@ -697,7 +697,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             // Unzoom is sent only when turning zoom off, which resets the chart to its full range.
             if (!IsZoomActive())
             {
-                this._fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.None, "MENU", "SYS_UNZOOM");
+                this._fdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, "MENU", "SYS_UNZOOM");
             }
 
             _icsChartWrapper.Chart.SetZoomEnabled(activate);
@@ -746,7 +746,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         private void ActivateDrawingToolsCustomBody(DrawingTools tool, bool activate)
         {
             var behavior = DrawingToolBehaviors.GetBehavior(tool);
-            if (behavior.ChartEventType != FdsChartEventType.None)
+            if (behavior.ChartEventType != AlvatecChartEventType.None)
             {
                 if (activate)
                 {
@@ -759,7 +759,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
                     ActiveChartTool = null;
                 } 
             }
-            else if(tool == DrawingTools.Crosshair)
+            else if(tool == DrawingTools.Crosshairs)
             {
                 if (activate)
                 {
@@ -810,11 +810,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             {
                 // Crosshairs are switched off explicitly here, and tooltips are restored, without
                 // redrawing. The refresh below does the redraw.
-                this._fdsChartWrapper.SetAttributes(String.Empty, SetFlags.SetNoRedraw,
+                this._fdsChartWrapper.SetAttributes(String.Empty, SetFlags.SET_BATCH_FLAG,
                                                     new Dictionary<string, string>() { { "CrosshairsEnabled", "false" }, { "ToolTips", "true" } });
 
                 // Refreshes ICS chart to ensure tooltip is removed
-                _icsChartWrapper.Chart.RaiseChartEvent(new RefreshFDSChart());
+                _icsChartWrapper.Chart.RaiseChartEvent(new RefreshALVATECChart());
             }
             else
             {
@@ -825,7 +825,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             // Snap mode is reapplied after every crosshair toggle.
             _icsChartWrapper.Chart.SetDrawingToolsSnapMode();
 
-            OnToolActivationStateChanged(DrawingTools.Crosshair, activate);
+            OnToolActivationStateChanged(DrawingTools.Crosshairs, activate);
         }
 
         /// <summary>

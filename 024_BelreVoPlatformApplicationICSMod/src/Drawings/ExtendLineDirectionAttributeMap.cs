@@ -162,7 +162,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             if (attributeKeyValues.TryGetValue(extendDirectionKey, out attributeValue))
             {
                 var extendValue = false;
-                FdsChartUtilities.TryParseTemplateBool(attributeValue, out extendValue);
+                FdsChartUtilities.TryParseTemplateBool(attributeValue, ref extendValue);
                 attributesFoundWithValue[extendDirectionKey] = extendValue;
             }
         }

@@ -48,9 +48,9 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         /// </summary>
         public static readonly Dictionary<DrawingTools, IEnumerable<double>> DefaultFibonacciLevelsPerTool = new Dictionary<DrawingTools, IEnumerable<double>>
         {
-            { DrawingTools.Retracement, _defaultFibonacciRetracementLevels },
-            { DrawingTools.ChartArcs, _defaultFibonacciArcLevels },
-            { DrawingTools.ChartFans, _defaultFibonacciFanLevels }
+            { DrawingTools.FibonacciRetracements, _defaultFibonacciRetracementLevels },
+            { DrawingTools.FibonacciArc, _defaultFibonacciArcLevels },
+            { DrawingTools.FibonacciFan, _defaultFibonacciFanLevels }
         };
 
         /// <summary>

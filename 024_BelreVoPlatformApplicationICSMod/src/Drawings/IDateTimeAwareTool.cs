@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
 using BelreVo.Platform.Application.ICS.Model.Documents;
-using Library = BelreVo.Platform.Application.ICS.Model.PerquencyToolset.Library;
 using log4net;
 
 namespace BelreVo.Platform.Application.ICS.Model.Drawings

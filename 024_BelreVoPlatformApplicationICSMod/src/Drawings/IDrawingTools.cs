@@ -1,10 +1,8 @@
-using BelreVo.Platform.Contracts;
 using System;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
-using BelreVo.Platform.Application.ICS.Model.Drawings.DrawingsSerializationProxies;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 
 namespace BelreVo.Platform.Application.ICS.Model.Drawings
@@ -53,7 +51,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         /// <summary>
         /// Routes a chart event to the drawing tools. T is limited to EventArgs types.
         /// </summary>
-        void ApplyAlvatecChartEvent<T>(T evtArgs) where T : EventArgs;
+        void ApplyFdsChartEvent<T>(T evtArgs) where T : EventArgs;
 
         Boolean HasActiveTool();
     }

@@ -140,7 +140,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             }
             ConfigurationOption<SeriesColorInfo> colorOption =
                 _lineColorAttributeMap.GetConfigurationOption(attributeKeyValues,
-                    currentValue: currentColorValue);
+                    currentOptionValue: currentColorValue);
             
             SeriesColorInfo lineColor = null;
             if (colorOption != null)

@@ -105,7 +105,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             SeriesLineOptionsInfo baseOption = currentOptionValue ?? DefaultValue;
 
             ConfigurationOption<SeriesColorInfo> colorOption =
-                _lineColorAttributeMap.GetConfigurationOption(attributeKeyValues, currentValue: baseOption.LineColor);
+                _lineColorAttributeMap.GetConfigurationOption(attributeKeyValues, currentOptionValue: baseOption.LineColor);
             
             SeriesColorInfo lineColor = null;
             if (colorOption != null)

@@ -58,7 +58,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             // The primary attribute is appended after the union, so it may appear twice in the
             // result; callers should not rely on the list being distinct.
-            return _attributeMapping.Values.Union(_alwaysExplicitlySetAttributes).Append(_primaryAttribute);
+            return System.Linq.Enumerable.Append(_attributeMapping.Values.Union(_alwaysExplicitlySetAttributes), _primaryAttribute);
         }
 
         private void SetAttributeKeyValueCollection(IEnumerable<KeyValuePair<SeriesColorMode, string>> attributeMap)

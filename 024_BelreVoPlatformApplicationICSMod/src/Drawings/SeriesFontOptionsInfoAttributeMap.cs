@@ -7,7 +7,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
     using System.Linq;
     using System.Windows.Media;
     using ConfigurationOptions;
-    using BelreVo.Interop.ZendeNia;
+    using BelreVo.Interop.WelleDor;
     using Utilities;
 
     /// <summary>

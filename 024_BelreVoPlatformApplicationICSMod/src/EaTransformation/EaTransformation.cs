@@ -114,7 +114,7 @@ namespace BelreVo.Platform.Application.ICS.Model.EaTransformation
         public EaTransformationDialogResponse(IEnumerable<EaTransformationSeries> series)
         {
             _series = series;
-            Status = IcsServiceStatus.Succeeded;
+            Status = IcsServiceStatus.Success;
         }
 
         #endregion
@@ -130,7 +130,7 @@ namespace BelreVo.Platform.Application.ICS.Model.EaTransformation
             // Even a cancelled reply carries an empty series list, never null.
             return new EaTransformationDialogResponse(new List<EaTransformationSeries>())
             {
-                Status = IcsServiceStatus.Cancelled
+                Status = IcsServiceStatus.Cancel
             };
         }
 
@@ -144,7 +144,7 @@ namespace BelreVo.Platform.Application.ICS.Model.EaTransformation
             // without a null check.
             return new EaTransformationDialogResponse(new List<EaTransformationSeries>())
             {
-                Status = IcsServiceStatus.Failed
+                Status = IcsServiceStatus.Failure
             };
         }
 

@@ -3,7 +3,7 @@ namespace BelreVo.Platform.Application.ICS.Model.FdsChart {
     using System.Collections.Generic;
     using System.Diagnostics.Contracts;
     using System.Linq;
-    using BelreVo.Interop.ZendeNia;
+    using BelreVo.Interop.WelleDorUnicode;
 
     /// <summary>
     /// Gives the parameters used to call various Add*DataObject methods on <see cref="FDSChartCtrl"/>.

@@ -263,7 +263,7 @@ namespace BelreVo.Platform.Application.ICS.Model.FormulaMetadata
             relativeTickerValue,
             "CHART_PLOT_MODE",
             trimmedFql,
-            DataMode.NORMAL.GetNameForFqlVariable(),
+            DataMode.ABS_MODE.GetNameForFqlVariable(),
             indexValue,
             indexDateValue,
             relativeMethodValue,

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Plot;
@@ -9,6 +9,7 @@ using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Core;
+using AxisType = BelreVo.Platform.Application.ICS.General.AxisType;
 
 namespace BelreVo.Platform.Application.ICS.Model.HorizontalZoom
 {
@@ -91,10 +92,10 @@ namespace BelreVo.Platform.Application.ICS.Model.HorizontalZoom
             _type = "Zoom Plot";
 
             // set up the _zoomExtents
-            var beginValue = DataPointComponentFactory.CreateDataPointComponent(0d, DataType.D_FLOAT);
+            var beginValue = DataPointComponentFactory.CreateDataPointComponent(0d, DataType.Float);
             // Placeholder extents of 0 to 100000 with neither edge stuck. Deserialization or later
             // updates replace them.
-            var endValue = DataPointComponentFactory.CreateDataPointComponent(100000d, DataType.D_FLOAT);
+            var endValue = DataPointComponentFactory.CreateDataPointComponent(100000d, DataType.Float);
             _zoomExtents = CreateProperty(ZoomExtentsPropertyName, new ZoomExtents(new BeginZoomExtent(beginValue, false), new EndZoomExtent(endValue, false)));
         }
 
@@ -206,14 +207,14 @@ namespace BelreVo.Platform.Application.ICS.Model.HorizontalZoom
         {
             MirrorSeries.Removable = false;
             MirrorSeries.SetCompare(false);
-            MirrorSeries.SetSeriesEndOfLineLabelsMode(EndOfLineLabelsType.NONE);
+            MirrorSeries.SetSeriesEndOfLineLabelsMode(EndOfLineLabelsType.None);
             MirrorSeries.ClearAnnotationInfo();
             MirrorSeries.SupportsAnnotations = false;
-            MirrorSeries.ChangeDrawStyle(new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.DRAW_LINE));
+            MirrorSeries.ChangeDrawStyle(new IcsDrawStyle(LineDrawStyleCategory.Instance, DrawStyle.FC_DRAW_LINE));
             // SetAxisHack is called only when an axis is currently selected, which avoids
             // redundant changes.
-            if (MirrorSeries.SelectedAxis != AxisType.NONE)
-                MirrorSeries.SetAxisHack(AxisType.NONE);
+            if (MirrorSeries.SelectedAxis != AxisType.AXIS_AUTO)
+                MirrorSeries.SetAxisHack(AxisType.AXIS_AUTO);
         }
 
         private void SyncPropertiesToMaster()

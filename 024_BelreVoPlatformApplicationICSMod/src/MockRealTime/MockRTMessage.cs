@@ -80,20 +80,20 @@ namespace BelreVo.Platform.Application.ICS.Model.MockRealTime {
 
             var fieldType = _fieldsInfo.GetFieldType((FIDS)fid);
             switch (fieldType) {
-                case FieldType.None: return string.Empty;
-                case FieldType.Char: return "X";
-                case FieldType.String: return "default string";
-                case FieldType.Int32: return "12";
-                case FieldType.Double: return "224.422";
-                case FieldType.Float: return "11.11";
+                case FieldType.RT_NullType: return string.Empty;
+                case FieldType.RT_CharType: return "X";
+                case FieldType.RT_StringType: return "default string";
+                case FieldType.RT_IntegerType: return "12";
+                case FieldType.RT_PriceType: return "224.422";
+                case FieldType.RT_DecimalType: return "11.11";
                 // Date fields yield null rather than an empty string, so callers reading them must
                 // handle null.
-                case FieldType.Date: return null;
-                case FieldType.Time: return "0";
+                case FieldType.RT_DateType: return null;
+                case FieldType.RT_TimeType: return "0";
                 // UDate and UTime use the current UTC clock, so these two values differ between
                 // calls, unlike the fixed samples above.
-                case FieldType.UDate: return DateTime.UtcNow.ToyyyyMMdd();
-                case FieldType.UTime: return DateTime.UtcNow.ToHHmmssfff();
+                case FieldType.DateTime: return DateTime.UtcNow.ToyyyyMMdd();
+                case FieldType.Error: return DateTime.UtcNow.ToHHmmssfff();
                 // Any field type without a case here throws instead of returning a value.
                 default: throw new ArgumentOutOfRangeException("type");
             }

@@ -101,7 +101,7 @@ namespace BelreVo.Platform.Application.ICS.Model.OnlineFileSystem
             {
                 TemplateXml = workstationFileContent;
                 DrawingJson = string.Empty;
-                ChartType = BelreVo.Platform.Application.ICS.General.ChartType.Line.GetDescription();
+                ChartType = BelreVo.Platform.Application.ICS.General.ChartType.HISTORICAL.GetDescription();
                 ChartingFeatureCollection = string.Empty;
                 Owner = string.Empty;
                 LastWriteTimeUtc = DateTime.UtcNow.ToString("u");

@@ -3,14 +3,10 @@ using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
-using ICSData.DataItems;
 using log4net;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
-using BelreVo.Platform.Application.ICS.Model.IcsDataRecord;
-using ICSData.Services;
-using BelreVo.Platform.Application.ICS.Data.Vectors;
 
 namespace BelreVo.Platform.Application.ICS.Model.PcmHelpers
 {

@@ -9,14 +9,10 @@ using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
-using BelreVo.Platform.Application.ICS.Model.Services.DataSelection;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Chart;
-using BelreVo.Platform.Application.ICS.ICS_Chart_Fetcher;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Model.Services.SeriesSelection;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
-using BelreVo.Platform.Application.ICS.CommonUtilities;
+using BelreVo.Interop.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Model.PcmHelpers
 {
@@ -100,7 +96,7 @@ namespace BelreVo.Platform.Application.ICS.Model.PcmHelpers
             var dateArgs = _state.GetSeriesCollection().getDateSeries().getArgs();
             var seriesArgs = seriesInfo.getArgs();
 
-            var descriptor = new AlvatecChartInfo(
+            var descriptor = new FdsChartInfo(
                                     DataSourceLabelInfo.Empty,
                                     DataSourceLabelInfo.Empty,
                                     Attributes.GetAttrsAsDictionary(dateArgs), 
@@ -241,7 +237,7 @@ namespace BelreVo.Platform.Application.ICS.Model.PcmHelpers
 
                 // style the default series
                 // General information style data should match existing defaults from PerformanceChartToChartMetadataConverter
-                _pcmVolumeSeries.ChangeDrawStyle(new IcsDrawStyle(LineDrawStyleCategory.Instance, BelreVo.Interop.ALVATECChartUnicode.DrawStyle.DrawNegativeBars));
+                _pcmVolumeSeries.ChangeDrawStyle(new IcsDrawStyle(LineDrawStyleCategory.Instance, BelreVo.Interop.WelleDor.DrawStyle.FC_DRAW_BARS));
 
                 // set frequency
                 _pcmVolumeSeries.Frequency = dataOwner.SeriesFrequencySetting;
@@ -516,7 +512,7 @@ namespace BelreVo.Platform.Application.ICS.Model.PcmHelpers
             // High, low and volume are fetched only for a backed series in price mode with no
             // comparison identifiers.
             return (Series != null && 
-                _priceChart.DataMode == BelreVo.Platform.Application.ICS.General.DataMode.Price && 
+                _priceChart.DataMode == BelreVo.Platform.Application.ICS.General.DataMode.ABS_MODE && 
                 ! this.HasComparisonIDs());
         }
 
@@ -544,7 +540,7 @@ namespace BelreVo.Platform.Application.ICS.Model.PcmHelpers
 
             // Total return is fetched in price mode even when comparisons suppress high, low and
             // volume.
-            if (_priceChart.DataMode == BelreVo.Platform.Application.ICS.General.DataMode.Price)
+            if (_priceChart.DataMode == BelreVo.Platform.Application.ICS.General.DataMode.ABS_MODE)
             {
                 _returnData = _dataFactory.GetOrCreateReturnData(this);
                 if (_returnData.NeedsUpdate())
@@ -574,7 +570,7 @@ namespace BelreVo.Platform.Application.ICS.Model.PcmHelpers
 
             // The data mode is rechecked so a mode change between queueing and processing skips
             // the return update.
-            if (_returnData != null && _returnData.NeedsUpdate() && _priceChart.DataMode == BelreVo.Platform.Application.ICS.General.DataMode.Price)
+            if (_returnData != null && _returnData.NeedsUpdate() && _priceChart.DataMode == BelreVo.Platform.Application.ICS.General.DataMode.ABS_MODE)
             {
                 _returnData.UpdateData(fqlRequests);
             }

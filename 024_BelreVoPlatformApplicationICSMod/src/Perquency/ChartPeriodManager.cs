@@ -74,7 +74,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Perquency
                 autoSetting = GetCorrectedFrequency( autoSetting );
             }
 
-            if ( autoSetting.Type == FrequencyType.EndOfDay )
+            if ( autoSetting.Type == FrequencyType.Historical )
             {
                 return _freqLimits.ResolveEndOfDayAutoFrequencyFromDates( StartDate, EndDate );
             }

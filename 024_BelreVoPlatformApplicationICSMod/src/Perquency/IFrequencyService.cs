@@ -1,7 +1,6 @@
 using System;
 using System.Linq;
 using System.Threading.Tasks;
-using BelreVo.Platform.IcsAppBase.Logging;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.Frequency;

@@ -27,19 +27,19 @@ namespace BelreVo.Platform.Application.ICS.Model.Perquency
             IntradayFrequencyUnit unit;
             if (setting.FreqUnit == FrequencyUnit.Ticks)
             {
-                unit = IntradayFrequencyUnit.Ticks;
+                unit = IntradayFrequencyUnit.AllTicks;
             }
             else if (setting.FreqUnit == FrequencyUnit.Seconds)
             {
-                unit = IntradayFrequencyUnit.Seconds;
+                unit = IntradayFrequencyUnit.Second;
             }
             else if (setting.FreqUnit == FrequencyUnit.Minutes)
             {
-                unit = IntradayFrequencyUnit.Minutes;
+                unit = IntradayFrequencyUnit.Minute;
             }
             else if (setting.FreqUnit == FrequencyUnit.Hours)
             {
-                unit = IntradayFrequencyUnit.Hours;
+                unit = IntradayFrequencyUnit.Hour;
             }
             else
             {

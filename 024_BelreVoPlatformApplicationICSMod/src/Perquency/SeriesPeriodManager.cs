@@ -11,7 +11,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Perquency
     {
         public SeriesPeriodManager( IServiceProvider services, ICS_Chart chart )
             : base( chart, FrequencySetting.ChartFrequency, 
-            new ContextRelativeDate( ContextRelativeDateEnum.MinusMaxSeriesPeriod ),
+            new ContextRelativeDate( ContextRelativeDateEnum.ChartStartDate ),
             new ContextRelativeDate( ContextRelativeDateEnum.Today ),
             services )
         {

@@ -1,7 +1,5 @@
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Categories;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
-using BelreVo.Platform.IcsAppBase.Logging;
 
 namespace BelreVo.Platform.Application.ICS.Model.Property
 {
@@ -9,7 +7,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
     /// The source a property category belongs to, such as vendor-supplied, template, user or
     /// series.
     /// </summary>
-    public enum AlvatecChartPropertyCategoryType
+    public enum FdsChartPropertyCategoryType
     {
         BelreVo,
         Template,

@@ -2,7 +2,6 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
-using BelreVo.Platform.Application.ICS.Model.Property.Formula.Exceptions;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;

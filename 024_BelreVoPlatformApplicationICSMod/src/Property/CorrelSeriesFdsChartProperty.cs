@@ -29,16 +29,16 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
             string mappingBaseName;
             switch (_correlationPropertyInfo.CorrelationMode)
             {
-                case CorrelationModeType.FirstIDAgainsstRest:
+                case CorrelationModeType.First2IDs:
                     mappingBaseName = SeriesHelpers.GetNextIDSeriesMappingBaseName(_parentSeries);
                     break;
-                case CorrelationModeType.AllVsFirstID:
+                case CorrelationModeType.First2Series:
                     mappingBaseName = SeriesHelpers.GetNextSeriesMappingBaseName(_parentSeries);
                     break;
                 // In Auto mode, a non-comp series that has comps uses the next-ID mapping, as
                 // FirstIDAgainsstRest does. Any other series uses the next-series mapping, as
                 // AllVsFirstID does.
-                case CorrelationModeType.Auto:
+                case CorrelationModeType.Automatic:
                     if (!(_parentSeries is ICS_CompSeries) && _parentSeries.GetComps().Any())
                     {
                         // do IRA

@@ -14,7 +14,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
         public CorrelSeriesFdsChartPropertyInfo(ICS_State state, FdsChartPropertyDefinition def, bool editable) : base(state, def, editable)
         {
             // New correlation properties start in Auto mode.
-            _correlationMode = CreateProperty(CorrelationModePropertyName, CorrelationModeType.Auto);
+            _correlationMode = CreateProperty(CorrelationModePropertyName, CorrelationModeType.Automatic);
         }
 
         public CorrelationModeType CorrelationMode

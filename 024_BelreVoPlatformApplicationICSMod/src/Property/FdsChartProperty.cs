@@ -5,14 +5,10 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.LargeSplitview;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.SingleDimension;
-using BelreVo.Platform.Application.ICS.Model.Interfaces;
 using BelreVo.Platform.Application.ICS.Model.Property.DataSources;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Platform.Application.ICS.Preferences;
 using BelreVo.Platform.Application.ICS.Utilities;
 using System;
 using System.Collections.Generic;
@@ -244,7 +240,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
             IInitialSourceDefinition initialDefIntraday = this._definition.SourceDefinition.IntradayDefinition.InitialDefinition.With(args.NewValue);
             FdsChartPropertyPerModeDataSourceDefinition EOD = this._definition.SourceDefinition.EndOfDayDefinition.With(initialDefEOD);
             FdsChartPropertyPerModeDataSourceDefinition Intraday = this._definition.SourceDefinition.IntradayDefinition.With(initialDefIntraday);
-            this._definition = this._definition.With(sourceDef: this._definition.SourceDefinition.With(endOfDayDef: EOD, intradayDef: Intraday));
+            this._definition = this._definition.With(sourceDefinition: this._definition.SourceDefinition.With(endOfDay: EOD, intraday: Intraday));
             DataSourceManager = new DataSourceManager(this._definition.SourceDefinition, this._state.ServiceProvider);
             Update();
         }
@@ -294,7 +290,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
 
         private void OnIdTypeChanged(object sender, ValueChangedEventArgs<FdsChartPropertyIdType> args)
         {
-            this._definition = this._definition.With(sourceDef: this._definition.SourceDefinition.With(id: args.NewValue));
+            this._definition = this._definition.With(sourceDefinition: this._definition.SourceDefinition.With(id: args.NewValue));
             DataSourceManager = new DataSourceManager(this._definition.SourceDefinition, this._state.ServiceProvider);
             Update();
         }
@@ -315,7 +311,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
 
         private void OnCustomIdChanged(object sender, ValueChangedEventArgs<string> args)
         {
-            this._definition = this._definition.With(sourceDef: this._definition.SourceDefinition.With(customId: args.NewValue));
+            this._definition = this._definition.With(sourceDefinition: this._definition.SourceDefinition.With(customId: args.NewValue));
             DataSourceManager = new DataSourceManager(this._definition.SourceDefinition, this._state.ServiceProvider);
             Update();
         }
@@ -591,9 +587,9 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
             // _definition keeps the old one.
             var EODdef = Definition.SourceDefinition.EndOfDayDefinition;
             var Intradef = Definition.SourceDefinition.IntradayDefinition;
-            EODdef = EODdef.With(initialDef: EODdef.InitialDefinition.With(this.Formula));
-            Intradef = Intradef.With(initialDef: Intradef.InitialDefinition.With(this.Formula));
-            var x = Definition.SourceDefinition.With(endOfDayDef: EODdef, intradayDef: Intradef);
+            EODdef = EODdef.With(backedDefinition: EODdef.InitialDefinition.With(this.Formula));
+            Intradef = Intradef.With(backedDefinition: Intradef.InitialDefinition.With(this.Formula));
+            var x = Definition.SourceDefinition.With(endOfDay: EODdef, intraday: Intradef);
             this.ParseChildren();
             this.DataSourceManager = new DataSourceManager(x, this._state.ServiceProvider);
         }

@@ -20,7 +20,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
         public const string CorrelationPropertyName = "CORREL";
         public const string RSquaredPropertyName = "R-SQUARED";
 
-        private FrequencyType _type = FrequencyType.Day;
+        private FrequencyType _type = FrequencyType.Historical;
         private IEnumerable<SeriesFdsChartPropertyInfo> _allSeriesPropertyInfo;
         private StatsDisplayType _mode;
 
@@ -77,7 +77,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
         {
             // Correlation stats (CORREL, R-SQUARED) are shown only in CurrentAndSpot mode on daily
             // frequency. Every other mode or frequency combination drops them.
-            if (_mode == StatsDisplayType.CurrentAndSpot && _type == FrequencyType.Day)
+            if (_mode == StatsDisplayType.AllSeries && _type == FrequencyType.Historical)
             {
                 // Display Correl and R-squared
                 CustomStats = _allSeriesPropertyInfo.Where(spi => spi.IsStat);

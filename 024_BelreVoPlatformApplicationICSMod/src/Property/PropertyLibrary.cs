@@ -1,9 +1,6 @@
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource.SourceInfo.Param;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource.SourceInfo.Provider;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource.SourceInfo.Source;
 using BelreVo.Platform.Application.ICS.Model.Property;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
 using BelreVo.Platform.Application.ICS.Model.Services;

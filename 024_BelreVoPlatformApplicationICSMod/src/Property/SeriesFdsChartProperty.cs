@@ -2,10 +2,7 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource.SourceInfo.Param;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource.SourceInfo.Source;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
-using BelreVo.Platform.Application.ICS.Model.Property.Definition.Source;
 using BelreVo.Platform.Application.ICS.Utilities;
 using System;
 using System.Collections.Generic;
@@ -24,6 +21,17 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
     {
         protected readonly ICS_Series _parentSeries;
         protected readonly SeriesFdsChartPropertyInfo _propertyInfo;
+
+        /// <summary>
+        /// A property of one series: its definition is the shared info's, in the Series category.
+        /// </summary>
+        internal SeriesFdsChartProperty(ICS_State state, ICS_Series series, SeriesFdsChartPropertyInfo spi)
+            : base(state, spi.Label, FdsChartPropertyCategoryType.Series)
+        {
+            _parentSeries = series;
+            _propertyInfo = spi;
+        }
+
         public string UndecoratedName
         {
             get { return _name.Value; }

@@ -1,6 +1,5 @@
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
-using BelreVo.Platform.Application.ICS.Model.Property.Definition.Source;
 using System.Diagnostics.Contracts;
 
 namespace BelreVo.Platform.Application.ICS.Model.Property

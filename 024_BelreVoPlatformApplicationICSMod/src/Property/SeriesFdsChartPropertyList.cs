@@ -71,7 +71,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
 
             // A suffix match alone can hit a property of another series, or a shorter name, so the
             // full decorated name is compared afterwards.
-            if (!_propsByReversedUndecoratedName.TryGetBestMatchingValue(decoratedName.StrReverse(), out foundProperty))
+            if (!_propsByReversedUndecoratedName.TryGetBestMatchingValue(decoratedName.StrReverse(), ref foundProperty))
             {
                 return false;
             }
@@ -84,7 +84,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
         {
             SeriesFdsChartProperty foundProperty = null;
 
-            if (_propsByReversedUndecoratedName.TryGetBestMatchingValue(decoratedName.StrReverse(), out foundProperty) && foundProperty.Name == decoratedName)
+            if (_propsByReversedUndecoratedName.TryGetBestMatchingValue(decoratedName.StrReverse(), ref foundProperty) && foundProperty.Name == decoratedName)
             {
                 return foundProperty;
             }

@@ -146,14 +146,14 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
         {
             _property = property;
 
-            _boundName = BindProperty( "BoundName", _property, FdsChartProperty.NamePropertyName );
+            _boundName = BindProperty<string>( "BoundName", _property, FdsChartProperty.NamePropertyName );
             // Null from the model becomes an empty string, so Name starts non-null.
             _name = CreateProperty( FdsChartProperty.NamePropertyName, ( _boundName.Value ?? string.Empty ) );
-            _formula = BindProperty( FdsChartProperty.FormulaPropertyName, _property );
-            _categoryType = BindProperty( FdsChartProperty.CategoryTypePropertyName, _property );
-            _idType = BindProperty( FdsChartProperty.IdTypePropertyName, _property );
-            _customId = BindProperty( FdsChartProperty.CustomIdPropertyName, _property );
-            _hideFromPropertyLibrary = BindProperty( FdsChartProperty.HidePropertyName, _property );
+            _formula = BindProperty<string>( FdsChartProperty.FormulaPropertyName, _property );
+            _categoryType = BindProperty<FdsChartPropertyCategoryType>( FdsChartProperty.CategoryTypePropertyName, _property );
+            _idType = BindProperty<FdsChartPropertyIdType>( FdsChartProperty.IdTypePropertyName, _property );
+            _customId = BindProperty<string>( FdsChartProperty.CustomIdPropertyName, _property );
+            _hideFromPropertyLibrary = BindProperty<bool>( FdsChartProperty.HidePropertyName, _property );
 
             // Starts false until initialization completes and dig sets it.
             _isDeletable = CreateProperty( "IsDeletable", false );

@@ -1,10 +1,7 @@
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Chart;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
-using BelreVo.Platform.Application.ICS.Model.ChartTypes.Axis;
-using BelreVo.Platform.Application.ICS.Model.ChartTypes.Line;
 using BelreVo.Platform.Application.ICS.Model.Property;
 using BelreVo.Platform.Application.ICS.Model.TechnicalParameters;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
@@ -47,21 +44,21 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
 
         SeriesTechnicalParameterManagerProxy GetSeriesTechnicalParameterManagerProxy(SeriesTechnicalParameterManager technicalParameterManager);
 
-        AlvatecChartPropertyProxy GetPropertyProxy(AlvatecChartProperty prop);
+        FdsChartPropertyProxy GetPropertyProxy(FdsChartProperty prop);
 
-        AlvatecChartPropertyCategoryProxy GetPropertyCategoryProxy(BaseAlvatecChartPropertyCategory category);
+        FdsChartPropertyCategoryProxy GetPropertyCategoryProxy(BaseFdsChartPropertyCategory category);
 
-        SeriesPropertiesCollectionProxy GetSeriesPropertiesCollectionProxy(SeriesAlvatecChartPropertyList seriesProps);
+        SeriesPropertiesCollectionProxy GetSeriesPropertiesCollectionProxy(SeriesFdsChartPropertyList seriesProps);
 
-        AlvatecChartPropertyLibraryProxy GetPropertyLibraryProxy(PropertyLibrary library);
+        FdsChartPropertyLibraryProxy GetPropertyLibraryProxy(PropertyLibrary library);
 
         SeriesGroupProxy GetSeriesGroupProxy(ICS_SeriesGroup seriesGroup);
 
-        SeriesAlvatecChartPropertyInfoProxy GetSeriesPropertyInfoProxy(SeriesAlvatecChartPropertyInfo info);
+        SeriesFdsChartPropertyInfoProxy GetSeriesPropertyInfoProxy(SeriesFdsChartPropertyInfo info);
 
-        ALVATECStatsSeriesPropertyInfoProxy GetALVATECStatsSeriesPropertyProxy(AlvatecStatsSeriesAlvatecChartPropertyInfo info);
+        FDSStatsSeriesPropertyInfoProxy GetFDSStatsSeriesPropertyProxy(FdsStatsSeriesFdsChartPropertyInfo info);
 
-        CorrelSeriesPropertyInfoProxy GetCorrelSeriespropertyProxy(CorrelSeriesAlvatecChartPropertyInfo info);
+        CorrelSeriesPropertyInfoProxy GetCorrelSeriespropertyProxy(CorrelSeriesFdsChartPropertyInfo info);
 
         DrawingToolManagerProxy GetDrawingToolManagerProxy(DrawingToolsManager drawingToolsManager);
     }

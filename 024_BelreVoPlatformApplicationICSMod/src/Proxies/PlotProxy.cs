@@ -14,8 +14,9 @@ using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
 using BelreVo.Platform.Application.ICS.Model.Logging;
-using BelreVo.Platform.Application.ICS.Model.Logging.UsageLogging;
+using static BelreVo.Platform.Application.ICS.Model.Logging.UsageLogging;
 using BelreVo.Platform.Application.ICS.Model.Services;
+using SeriesBehavior = BelreVo.Platform.Application.ICS.General.ChartTypeBehavior.SeriesBehavior;
 
 namespace BelreVo.Platform.Application.ICS.Model.Proxies
 {
@@ -443,7 +444,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
 
         public Task<ModelProxy> AddSeriesAsync(string seriesId)
         {
-            return AddSeriesAsync(seriesId, new ContextRelativeDate(ContextRelativeDateEnum.PostContextStart, null), new ContextRelativeDate(ContextRelativeDateEnum.PostContextEnd, null));
+            return AddSeriesAsync(seriesId, new ContextRelativeDate(ContextRelativeDateEnum.ChartStartDate, null), new ContextRelativeDate(ContextRelativeDateEnum.ChartEndDate, null));
         }
 
         public Task<ModelProxy> AddSeriesAsync(string seriesId, ContextRelativeDate seriesStartDate, ContextRelativeDate seriesEndDate)
@@ -454,7 +455,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
 
             // The chart, the plot and the series id must all allow adding before anything is
             // scheduled; the yield curve overload skips these checks.
-            ChartTypeContract.Requires(_plot.Parent.ChartTypeBehavior.CanAddSeries);
+            ChartTypeContract.Requires(_plot.ChartParent.ChartTypeBehavior.CanAddSeries);
             ChartTypeContract.Requires(ChartTypeBehavior.CanAddSeries);
             ChartTypeContract.Requires(ChartTypeBehavior.SupportedSeries.IsValidSeriesId(seriesId));
 
@@ -466,7 +467,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
         public Task<ModelProxy> AddYieldCurveSeriesAsync(ContextRelativeDate curveDate)
         {
             // Default end date is to set the end element of the series to be the latest date as plotted.
-            return AddSeriesAsyncImpl("Yield Curve", curveDate, new ContextRelativeDate(ContextRelativeDateEnum.PostContextEnd, null));
+            return AddSeriesAsyncImpl("Yield Curve", curveDate, new ContextRelativeDate(ContextRelativeDateEnum.ChartEndDate, null));
         }
 
         protected Task<ModelProxy> AddSeriesAsyncImpl(string seriesId, ContextRelativeDate seriesStartDate, ContextRelativeDate seriesEndDate)
@@ -501,7 +502,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
                             s.SetEndDate(seriesEndDate);
                         }
                     }
-                    _plot.Parent.Update();
+                    _plot.ChartParent.Update();
 
                     LogUsageUtilities.TryLogAsJsonValue(LoggingConstants.UsageLogging,"DefaultSeriesAdded",
                         () => new
@@ -544,7 +545,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
 
             return ChartDirtyActionOnModelThread(() =>
             {
-                _plot.Parent.RemoveSeries(seriesName, true, false);
+                _plot.ChartParent.RemoveSeries(seriesName, true, false);
             });
         }
 
@@ -564,7 +565,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
 
             return ChartDirtyActionOnModelThread(() =>
             {
-                _plot.Parent.RemoveSeries(seriesName, true, true);
+                _plot.ChartParent.RemoveSeries(seriesName, true, true);
             });
         }
         #endregion Adding and Removing Series
@@ -652,7 +653,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
                     plot.HandleOutliers();
                 }
 
-                var chart = _plot.Parent;
+                var chart = _plot.ChartParent;
                 chart.Update();
                 // Drawings are updated after the chart update, so they work with the replaced
                 // series.
@@ -694,11 +695,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
             // listeners get a new value and the old value is not altered.
             var set = new HashSet<int>(AnnotationMenuInfo);
 
-            if (args.Op == AnnotationMenuChangedArgs.Operation.AnnotationAdded)
+            if (args.Op == AnnotationMenuChangedArgs.Operation.Add)
             {
                 set.Add(args.SelectedAnnot);
             }
-            else if (args.Op == AnnotationMenuChangedArgs.Operation.AnnotationRemoved)
+            else if (args.Op == AnnotationMenuChangedArgs.Operation.Remove)
             {
                 set.Remove(args.SelectedAnnot);
             }

@@ -7,7 +7,7 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.Model.Benchmarks;
 using BelreVo.Platform.Application.ICS.Model.Logging;
-using BelreVo.Platform.Application.ICS.Model.Logging.UsageLogging;
+using static BelreVo.Platform.Application.ICS.Model.Logging.UsageLogging;
 using ChartTypeContract = BelreVo.Platform.Application.ICS.General.ChartTypeBehavior.ChartTypeContract;
 
 namespace BelreVo.Platform.Application.ICS.Model.Proxies
@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
             _priceChart = chart;
             // The displayed currency comes from the resolver's DisplayCurrency, so it tracks the
             // Currency property rather than holding its own copy.
-            _currency = TransformProperty(nameof(_priceChart.Currency), _priceChart, curr => curr.DisplayCurrency);
+            _currency = TransformProperty<ChartCurrencyResolver, string>(ICS_Chart.CurrencyPropertyName, _priceChart, curr => curr.DisplayCurrency);
             _primaryIdentifiersState = BindProperty<IdentifiersState>(nameof(_priceChart.PrimaryIdentifiersState), _priceChart);
             _primaryActiveIdentifier = BindProperty<string>(nameof(_priceChart.PrimaryActiveIdentifier), _priceChart);
             _dataMode = BindProperty<DataMode>(ICS_PriceChart.DataModePropertyName, _priceChart);
@@ -52,7 +52,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
                 OnRecomputeBenchmarksNeeded();
             };
             _supportsCurrency = BindProperty<bool>(nameof(_priceChart.SupportsCurrency), _priceChart);
-            _pcmPlot = TransformProperty(nameof(_priceChart.PcmPlot), _priceChart, plot => plot == null ? null : proxyFactory.GetPlotProxy(plot));
+            _pcmPlot = TransformProperty<ICS_Plot, PlotProxy>(nameof(_priceChart.PcmPlot), _priceChart, plot => plot == null ? null : proxyFactory.GetPlotProxy(plot));
 
             // The first benchmark computation is scheduled on the model thread, because
             // OnRecomputeBenchmarksNeeded checks model access and would fail if run from the

@@ -4,12 +4,6 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.General.LayeredTechnicalParameters;
-using BelreVo.Platform.Chart.Fds2.ImportedAdapters;
-using BelreVo.Platform.Chart.Fds2.ImportedAnalytics.Technical;
-using BelreVo.Platform.Chart.Fds2.ImportedDataEntities;
-using BelreVo.Platform.Chart.Fds2.ImportedEnumeration;
-using BelreVo.Platform.Chart.Fds2.ImportedServices;
 
 namespace BelreVo.Platform.Application.ICS.Model.Proxies
 {

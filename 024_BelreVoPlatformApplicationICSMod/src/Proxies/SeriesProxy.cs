@@ -4,7 +4,7 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.ComponentModel;
+using BelreVo.Platform.Application.ICS.Core.IEnumerableExtensions;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.Utilities;
@@ -512,13 +512,13 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
             
             _series = series;
 
-            _parent = TransformProperty(
+            _parent = TransformProperty<ICS_Object, ModelProxy>(
                 ParentPropertyName,
                 _series,
                 ParentToProxy,
                 "Parent");
 
-            _seriesAutoColorIndex = BindProperty(
+            _seriesAutoColorIndex = BindProperty<int>(
                 SeriesAutoColorIndexPropertyName,
                 _series,
                 SeriesAutoColorIndexPropertyName);
@@ -527,64 +527,64 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
             // reflected.
             _name = series.Name;
 
-            _colorSetting = BindProperty(
+            _colorSetting = BindProperty<ISeriesColorSetting>(
                 "ColorSetting",
                _series);
 
-            _seriesNumber = BindProperty(
+            _seriesNumber = BindProperty<int>(
                 SeriesNumberPropertyName,
                 _series,
                 ICS_Series.SeriesNumberPropertyName);
 
-            _plotNumber = BindProperty(
+            _plotNumber = BindProperty<int>(
                 "PlotNumber",
                 _series);
 
-            _description = BindProperty(
+            _description = BindProperty<string>(
                 DescriptionPropertyName,
                 _series,
                 ICS_Series.DescriptionPropertyName);
 
-            _label = BindProperty(
+            _label = BindProperty<string>(
                 LabelPropertyName,
                 _series,
                 "Label");
 
-            _axisNum = BindProperty(
+            _axisNum = BindProperty<int>(
                 "AxisNum",
                 _series);
 
-            _axis = BindProperty(
+            _axis = BindProperty<AxisType>(
                 ICS_Series.AxisPropertyName,
                 _series);
 
-            _isSeriesVisible = BindProperty(
+            _isSeriesVisible = BindProperty<bool>(
                 "IsSeriesVisible",
                 _series);
 
-            _frequency = BindProperty(
+            _frequency = BindProperty<FrequencySetting>(
                 FrequencyPropertyName,
                 _series,
                 "Frequency");
 
-            _supportedColorSettingTypes = BindProperty(
+            _supportedColorSettingTypes = BindProperty<IEnumerable<ColorSettingType>>(
                 "SupportedColorSettingTypes", _series);
 
             // Dates are exposed as ContextRelativeDate taken from the resolver's Date, not the
             // resolver itself.
-            _startDate = TransformProperty(
+            _startDate = TransformProperty<ContextRelativeDateResolver, ContextRelativeDate>(
                 "StartDate",
                 _series, date => date.Date);
 
-            _endDate = TransformProperty(
+            _endDate = TransformProperty<ContextRelativeDateResolver, ContextRelativeDate>(
                 "EndDate",
                 _series, date => date.Date);
 
-            _sourceFrequencies = BindProperty(ICS_Series.SourceFrequenciesPropertyName, series);
+            _sourceFrequencies = BindProperty<IList<FrequencyUnit>>(ICS_Series.SourceFrequenciesPropertyName, series);
 
-            _distributionMethod = BindProperty(ICS_Series.DistributionMethodPropertyName, series);
-            _conversionMethod = BindProperty(ICS_Series.ConversionmethodPropertyName, series);
-            _naHandlingMethod = BindProperty(ICS_Series.NAHandlingMethodPropertyName, series);
+            _distributionMethod = BindProperty<DistributionMethods>(ICS_Series.DistributionMethodPropertyName, series);
+            _conversionMethod = BindProperty<ConversionMethods>(ICS_Series.ConversionmethodPropertyName, series);
+            _naHandlingMethod = BindProperty<NAHandling>(ICS_Series.NAHandlingMethodPropertyName, series);
 
             SeriesTechnicalParameterManager = proxyFactory.GetSeriesTechnicalParameterManagerProxy(series.TechnicalParametersManager);
 
@@ -592,43 +592,43 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
             // resolver's CurrencyInfo instead.
             _currency = TransformProperty("Currency", _series, (SeriesCurrencyResolver serCur) => serCur.DisplayCurrency);
 
-            _compositeWeightings = BindProperty("CompositeWeightings", _series);
-            _compositeReturns = BindProperty("CompositeReturns", _series);
+            _compositeWeightings = BindProperty<CompositeWeightingOptions>("CompositeWeightings", _series);
+            _compositeReturns = BindProperty<CompositeReturnsOptions>("CompositeReturns", _series);
 
 
-            _userCanModifyDataModeSettings = BindProperty("UserCanModifyDataModeSettings", _series);
+            _userCanModifyDataModeSettings = BindProperty<bool>("UserCanModifyDataModeSettings", _series);
 
-            _chartTypeOptions = BindProperty("ChartTypeBehavior", _series);
+            _chartTypeOptions = BindProperty<SeriesBehavior>("ChartTypeBehavior", _series);
 
-            _ticker = BindProperty(ICS_Series.SeriesTickerPropertyName, _series);
+            _ticker = BindProperty<string>(ICS_Series.SeriesTickerPropertyName, _series);
 
-            _seriesGroup = TransformProperty(
+            _seriesGroup = TransformProperty<ICS_SeriesGroup, SeriesGroupProxy>(
                 SeriesGroupPropertyName,
                 _series,
                 SeriesGroupToProxy,
                 "SeriesGroup");
 
-            _isComparable = BindProperty(
+            _isComparable = BindProperty<bool>(
                 IsComparablePropertyName,
                 _series,
                 ICS_Series.IsComparablePropertyName);
 
-            _isIndexable = BindProperty(
+            _isIndexable = BindProperty<bool>(
                 IsIndexablePropertyName,
                 _series,
                 ICS_Series.IsIndexablePropertyName);
 
-            _isRelable = BindProperty(
+            _isRelable = BindProperty<bool>(
                 IsRelablePropertyName,
                 _series,
                 ICS_Series.IsRelablePropertyName);
 
-            _isHideInRelAndInd = BindProperty(
+            _isHideInRelAndInd = BindProperty<bool>(
                 IsHideInRelAndIndPropertyName,
                 _series,
                 ICS_Series.IsHideInRelAndIndPropertyName);
 
-            _endOfLineLabels = BindProperty(
+            _endOfLineLabels = BindProperty<SeriesEndOfLineLabelsMode>(
                 ICS_Series.EndOfLineLabelsModePropertyName,
                 _series);
 
@@ -640,7 +640,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
             _annotationMenuInfo = CreateProperty(AnnotationMenuInfoPropertyName, new HashSet<int>());
             SyncAnnotationMenuInfoAsync();
 
-            _seriesMenuInfo = BindProperty(
+            _seriesMenuInfo = BindProperty<SeriesMenuInfo>(
                 SeriesMenuInfoPropertyName,
                 _series,
                 "SeriesMenuInfo");

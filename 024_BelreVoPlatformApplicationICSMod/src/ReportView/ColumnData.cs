@@ -16,7 +16,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// Default is only a field initializer; the constructor always overwrites it with the
         /// selected parent axis.
         /// </summary>
-        private readonly AxisType _axisType = AxisType.Series;
+        private readonly AxisType _axisType = AxisType.AXIS_AUTO;
 
         private readonly IList<CellData> _cellData;
 

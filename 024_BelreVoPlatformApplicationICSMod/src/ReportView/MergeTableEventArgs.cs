@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
             _hasIntradayData = TableHelpers.HasIntradayData(chart);
             // Only a first guess; it is replaced by the X axis type of the first valid series
             // found below.
-            _xAxisType = TableHelpers.HasTenorAxis(chart) ? XAxisType.AbsoluteTenor : XAxisType.Date;
+            _xAxisType = TableHelpers.HasTenorAxis(chart) ? XAxisType.Tenor : XAxisType.NoOp;
 
             ICS_Series series = null;
             ICS_Data primaryIcsData = null;

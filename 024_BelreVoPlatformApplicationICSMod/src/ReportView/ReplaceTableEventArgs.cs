@@ -46,7 +46,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
             _columns = new List<ColumnData>();
 
             _hasIntradayData = TableHelpers.HasIntradayData(chart);
-            _xAxisType = TableHelpers.HasTenorAxis(chart) ? XAxisType.AbsoluteTenor : XAxisType.Date;
+            _xAxisType = TableHelpers.HasTenorAxis(chart) ? XAxisType.Tenor : XAxisType.NoOp;
             _datesColumnTitle = GetMasterColumnTitle(chart);
 
             // The capacity is only a hint; series without primary data add no buckets.

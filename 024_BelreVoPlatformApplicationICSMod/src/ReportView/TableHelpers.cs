@@ -60,7 +60,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         {
             // Throws if a series has no X axis; true as soon as one series uses an absolute tenor
             // axis.
-            return chart.SeriesObjects.Any(ser => ser.XAxis.AxisType == XAxisType.AbsoluteTenor);
+            return chart.SeriesObjects.Any(ser => ser.XAxis.AxisType == XAxisType.Tenor);
         }
 
         /// <summary>
@@ -74,7 +74,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// </summary>
         /// <param name="data">the data to be tested</param>
         /// <returns>true if its valid</returns>
-        public static bool IsDataValidForDataGrid(ICS_Data data)
+        public static bool IsDataValidForDataGrid(this ICS_Data data)
         {
             // A null input is never valid, so callers can pass FirstOrDefault results straight in.
             if (null == data)

@@ -1,9 +1,6 @@
-using BelreVo.Platform.Contracts;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.IO;
-using BelreVo.Platform.IcsAppBase.Logging;
 using log4net;
-using BelreVo.Platform.Application.ICS.General.Threading;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using System.Diagnostics.Contracts;
 using System.ComponentModel;

@@ -25,7 +25,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL
         /// </summary>
         /// <param name="state"></param>
         /// <param name="chartType"></param>
-        public SyvarelDirectives(IApplicationState state, ILogInfoManager logInfoManager, ChartType chartType = ChartType.Unknown)
+        public SyvarelDirectives(IApplicationState state, ILogInfoManager logInfoManager, ChartType chartType = ChartType.UNKNOWN)
         {
             // Only state is required; logInfoManager is passed on to the generator without a
             // check.

@@ -29,26 +29,26 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
             if (key == null)
             {
                 // Legacy support for 2.72 and older files, treats all of the data item definitions as default
-                dataItemDefinitionType = DataItemDefinitionType.Default;
+                dataItemDefinitionType = DataItemDefinitionType.DataItemDefinition;
             }
             else
             {
                 // The description must match a DataItemDefinitionType description, or the
                 // conversion helper decides what happens.
-                dataItemDefinitionType = (DataItemDefinitionType)((string)key.Value).GetEnumFromDescription(typeof(DataItemDefinitionType));
+                dataItemDefinitionType = (DataItemDefinitionType)typeof(DataItemDefinitionType).GetEnumFromDescription((string)key.Value);
             }
 
-            if (dataItemDefinitionType == DataItemDefinitionType.Default)
+            if (dataItemDefinitionType == DataItemDefinitionType.DataItemDefinition)
             {
                 return j.ToObject<DataItemDefinition>();
             }
 
-            if (dataItemDefinitionType == DataItemDefinitionType.Calculation)
+            if (dataItemDefinitionType == DataItemDefinitionType.CalculationDataItemDefinition)
             {
                 return j.ToObject<CalculationDataItemDefinition>();
             }
 
-            if (dataItemDefinitionType == DataItemDefinitionType.Custom)
+            if (dataItemDefinitionType == DataItemDefinitionType.CustomDataItemDefinition)
             {
                 // Custom definitions are resolved through "CustomType" in the custom data source
                 // store; only the yield curve spread type can be read.

@@ -5,6 +5,7 @@ using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.General.Serialization;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
+using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
 namespace BelreVo.Platform.Application.ICS.Model.Serialization
 {
@@ -43,7 +44,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
             // not load back.
             switch (dpc.Type)
             {
-                case General.DataType.Double:
+                case General.DataType.Float:
                 case General.DataType.Int:
                 case General.DataType.String:
                 case General.DataType.Enum:
@@ -54,7 +55,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
                 case General.DataType.DateTime:
                 // Dates are stored as a JSON string that itself contains a UTC-serialized date, so
                 // ReadJson must first read a string and then deserialize it again.
-                case General.DataType.DateContextRelative:
+                case General.DataType.Date:
                     {
                         // serialize DateTime using UTC
                         writer.WriteValue(JsonConvert.SerializeObject(dpc.Value, new DateTimeUtcJsonConverter()));
@@ -102,7 +103,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
                         return null;
                     }
                 case General.DataType.DateTime:
-                case General.DataType.DateContextRelative:
+                case General.DataType.Date:
                 {
                         // The inner string is parsed with the same UTC converter used when
                         // writing, so the stored instant round-trips unchanged.
@@ -113,7 +114,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
                 {
                     return DataPointComponentFactory.CreateDataPointComponent(valueToken.Value<int>(), dataType);
                 }
-                case General.DataType.Double:
+                case General.DataType.Float:
                 {
                     return DataPointComponentFactory.CreateDataPointComponent(valueToken.Value<double>(), dataType);
                 }

@@ -4,6 +4,7 @@ using Newtonsoft.Json.Linq;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
+using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
 namespace BelreVo.Platform.Application.ICS.Model.Serialization
 {
@@ -70,7 +71,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
             parsedX = parsedX == DataType.None ? DataType.Date : parsedX;
 
             // For backward-compatibility, if we get "none" then we assume the older value and map to "Number"
-            parsedY = parsedY == DataType.None ? DataType.Number : parsedY;
+            parsedY = parsedY == DataType.None ? DataType.Float : parsedY;
 
             return new DataTypes(parsedX, parsedY);
         }

@@ -1,5 +1,5 @@
 using System;
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDor;
 using Newtonsoft.Json;
 
 namespace BelreVo.Platform.Application.ICS.Model.Serialization
@@ -40,13 +40,13 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
             var s = Default;
             switch (pos)
             {
-                case FCPosition.LeftPosition:
+                case FCPosition.FC_POSITION_LEFT:
                     s = Left;
                     break;
-                case FCPosition.RightPosition:
+                case FCPosition.FC_POSITION_RIGHT:
                     s = Right;
                     break;
-                case FCPosition.CenterPosition:
+                case FCPosition.FC_POSITION_CENTER:
                     s = Center;
                     break;
             }
@@ -74,13 +74,13 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
             switch (s)
             {
                 case Left:
-                    return FCPosition.LeftPosition;
+                    return FCPosition.FC_POSITION_LEFT;
                 case Right:
-                    return FCPosition.RightPosition;
+                    return FCPosition.FC_POSITION_RIGHT;
                 case Center:
-                    return FCPosition.CenterPosition;
+                    return FCPosition.FC_POSITION_CENTER;
             }
-            return FCPosition.Default;
+            return FCPosition.FC_POSITION_DEFAULT;
         }        
     }               
 }

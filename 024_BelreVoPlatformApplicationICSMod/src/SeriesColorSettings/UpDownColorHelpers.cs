@@ -1,5 +1,5 @@
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.General;
 
 namespace BelreVo.Platform.Application.ICS.Model.SeriesColorSettings {
@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SeriesColorSettings {
 			bool isValid;
 			if (!series.IsPriceSeries && !series.IsVolumeSeries) {
 				isValid = true;
-			} else if (series.ActiveDrawStyle.FdsChartDrawStyle == DrawStyle.FdscHiLo) {
+			} else if (series.ActiveDrawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAW_HLC) {
 
 				isValid = false;
 			} else if (series.GetMode() != DataMode.DM_TIMEDATES) {

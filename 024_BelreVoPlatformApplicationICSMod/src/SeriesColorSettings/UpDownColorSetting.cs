@@ -1,5 +1,5 @@
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using JetBrains.Annotations;
 
@@ -36,7 +36,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SeriesColorSettings {
 		{
 			// For the colored-close style all three slots receive the down color, so up and
 			// neutral are not used here.
-			if (seriesDrawStyle.FdsChartDrawStyle == DrawStyle.FdscColoredClose)
+			if (seriesDrawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAW_CANDLE)
 			{
 				return ColorParameters.CreateUpDownParameters(DownColor, DownColor, DownColor);
 			}

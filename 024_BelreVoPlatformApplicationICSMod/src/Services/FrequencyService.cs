@@ -55,7 +55,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
             if (dateRange.TimeSpan == TimeSpan.MaxValue) // Whole of Record.
                 return false;
 
-            return FrequencyLimits.TryGetMinimumValidFrequency(dateRange, ref setting);
+            return FrequencyLimits.TryGetMinimumValidFrequency(dateRange, out setting);
         }
 
         /// <see cref="IFrequencyService.IsFrequencyValid" />
@@ -74,7 +74,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
             Contract.Requires(chartBehavior != null);
 
             // Fundamentals do not support intraday freqs or automatic.
-            if (chartBehavior.SupportedFrequencyType == FrequencyType.EndOfDay)
+            if (chartBehavior.SupportedFrequencyType == FrequencyType.Historical)
                 return true;
 
             // Automatic is valid only for ranges longer than 20 days; AutomaticIntraday is valid
@@ -88,7 +88,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
 
             // Intraday frequencies that cannot span date rollovers fail on any range crossing a
             // day; the others are limited by their maximum period.
-            if (frequency.Type == FrequencyType.EndOfDay)
+            if (frequency.Type == FrequencyType.Historical)
                 return true;
 
             // Can't do multi-day periods on an intraday freqs and keep the whole period as act vs interpolated.
@@ -172,7 +172,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
             if (failbackFreq.IsAutomatic())
             {
                 // Handle fundamental charts.
-                if (chartBehavior.SupportedFrequencyType == FrequencyType.EndOfDay ||
+                if (chartBehavior.SupportedFrequencyType == FrequencyType.Historical ||
                     dateRange.Value.TimeSpan > TimeSpan.FromDays(AutoIntradayCutoffDayCount))
                 {
                     // Automatic failback resolves to end of day when the chart only supports end
@@ -245,7 +245,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
 
             // End of day and automatic frequencies have no period limit, shown as
             // TimeSpan.MaxValue.
-            if (FrequencyType.EndOfDay == frequency.Type || frequency.IsAutomatic())
+            if (FrequencyType.Historical == frequency.Type || frequency.IsAutomatic())
                 return TimeSpan.MaxValue;
 
             return FrequencyLimits.GetMaximumPeriod(frequency);
@@ -285,7 +285,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
             // Most common relative case (2Y - NOW)
             if (
                 Util.TryComputeFrequencyFromDates(startDate.GetFqlCompliantString(), endDate.GetFqlCompliantString(),
-                                                  ref resolvedFrequency))
+                                                  out resolvedFrequency))
             {
                 return resolvedFrequency;
             }

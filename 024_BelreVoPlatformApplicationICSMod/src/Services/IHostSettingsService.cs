@@ -2,7 +2,6 @@ using System;
 using System.Windows.Media;
 using BelreVo.Platform.ApplicationInterface;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.IcsAppBase.Logging;
 
 namespace BelreVo.Platform.Application.ICS.Model.Services
 {

@@ -13,14 +13,14 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
         /// <summary>
         /// Async BelreVo Labels
         /// </summary>
-        Task<IEnumerable<AlvatecChartPropertyDefinition>> FetchBelreVoLabelsAsync();
+        Task<IEnumerable<FdsChartPropertyDefinition>> FetchBelreVoLabelsAsync();
 
         /// <summary>
         /// Unlike FetchUserLabelsAsync, these results are read-only sequences.
         /// </summary>
-        Task<IEnumerable<AlvatecChartPropertyDefinition>> FetchSeriesLabelsAsync();
+        Task<IEnumerable<FdsChartPropertyDefinition>> FetchSeriesLabelsAsync();
 
-        Task<IList<AlvatecChartPropertyDefinition>> FetchUserLabelsAsync();
+        Task<IList<FdsChartPropertyDefinition>> FetchUserLabelsAsync();
 
         /// <summary>
         /// The labels are passed already serialized as one string.

@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Chart;
 using BelreVo.Platform.Application.ICS.Model.Sliders;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
@@ -41,7 +40,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
             string rtField,
             bool needsTicker,
             bool supportsFiscalFrequencies,
-            DataType type = DataType.Motion,
+            DataType type = DataType.Float,
             DataType xType = DataType.Date,
             IDictionary<string, string> xAttrs = null,
             IDictionary<string, string> yAttrs = null);

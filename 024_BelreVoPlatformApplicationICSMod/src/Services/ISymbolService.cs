@@ -1,17 +1,11 @@
-using BelreVo.Platform.Performance;
 using System.Collections;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
-using BelreVo.Platform.IcsAppBase.CrossCutting;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
-using BelreVo.Platform.IcsAppBase.Scheduler;
-using BelreVo.Platform.IcsAppBase.System;
 using Newtonsoft.Json.Linq;
-using BelreVo.Platform.IcsAppBase.Logging;
 using Newtonsoft.Json;
-using BelreVo.Platform.IcsAppBase.Proxies;
 using log4net;
 
 namespace BelreVo.Platform.Application.ICS.Model.Services

@@ -3,14 +3,7 @@
 using System.Collections.Concurrent;
 using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.Model.PerquencyToolset;
 using BelreVo.Platform.Application.ICS.Model.Sliders;
-using BelreVo.Platform.BelreVoWidgets;
-using BelreVo.Platform.IcsAppBase.CrossCutting;
-using BelreVo.Platform.IcsAppBase.Logging;
-using BelreVo.Platform.IcsAppBase.Proxies;
-using BelreVo.Platform.IcsAppBase.System;
-using BelreVo.Platform.IdentifierResolution.Common.Parsing;
 using log4net;
 
 #endregion

@@ -8,6 +8,7 @@ using System.Collections.Generic;
 using System.ComponentModel.Composition;
 using System.Diagnostics.Contracts;
 using System.Linq;
+using LoggingConstants = BelreVo.Platform.Application.ICS.Model.Logging.LoggingConstants;
 
 namespace BelreVo.Platform.Application.ICS.Model.Services
 {

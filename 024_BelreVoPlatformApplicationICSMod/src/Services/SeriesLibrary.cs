@@ -145,7 +145,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
             string rtField,
             bool needsTicker,
             bool supportsFiscalFrequencies,
-            DataType type = DataType.Decimal,
+            DataType type = DataType.Float,
             DataType xType = DataType.Date,
             IDictionary<string, string> xAttrs = null,
             IDictionary<string, string> yAttrs = null)
@@ -174,7 +174,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
             var clonedYAttributes = new Dictionary<string, string>();
 
             // Add Y Attributes
-            if (type == DataType.Decimal)
+            if (type == DataType.Float)
             {
                 ((ICollection<KeyValuePair<string, string>>)clonedYAttributes).Add(Globals.FdsChartDefaultValueDataFormatAttribute);
             }

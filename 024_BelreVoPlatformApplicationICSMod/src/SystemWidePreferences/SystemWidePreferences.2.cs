@@ -1,19 +1,14 @@
 #region
 
 using System.Collections.ObjectModel;
-using ICSData.Services;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Globalization;
-using Application.General;
-using Application.General.Resource;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.IcsAppBase.Logging;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
-using BelreVo.Platform.Application.ICS.Model.Documents.Tabsets;
 using System.Collections.Concurrent;
 using log4net;
 

@@ -2,7 +2,7 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
-using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.FetcherWrapper;
+using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Interop.DataService;
 using Newtonsoft.Json;
 using System;

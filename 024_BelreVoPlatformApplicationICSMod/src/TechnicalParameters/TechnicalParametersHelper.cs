@@ -42,7 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TechnicalParameters
 		/// <param name="logger">The logger.</param>
 		/// <param name="seriesID">The series identifier.</param>
 		/// <returns></returns>
-		public static bool CheckTechnicalParameters(TechnicalParametersDefinition tParams, ControllerStateWrapper wrapper, IMessenger messenger, ILog logger, string seriesID)
+		public static bool CheckTechnicalParameters(this TechnicalParametersDefinition tParams, ControllerStateWrapper wrapper, IMessenger messenger, ILog logger, string seriesID)
 		{
 			Contract.Requires(tParams != null);
 			Contract.Requires(wrapper != null);

@@ -5,10 +5,9 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
     using System.Linq;
     using System.Xml;
 
-    using BelreVo.Platform.Application.ICS.ChartBasicObjects.Base;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.General;
-    using BelreVo.Platform.Application.ICS.General.Globals;
+    using static BelreVo.Platform.Application.ICS.General.Globals;
     using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
     using BelreVo.Platform.Application.ICS.Model.Axis;
     using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects;
@@ -18,7 +17,6 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
     using BelreVo.Platform.Application.ICS.Model.Documents;
     using BelreVo.Platform.Application.ICS.Model.DataDefinition;
     using BelreVo.Platform.Application.ICS.Model.Drawings;
-    using BelreVo.Platform.Application.ICS.Model.ICSChartState;
     using BelreVo.Platform.Application.ICS.Model.Perquency;
     using BelreVo.Platform.Application.ICS.Model.Property;
     using BelreVo.Platform.Application.ICS.Model.Property.Definition;
@@ -32,6 +30,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
     using Newtonsoft.Json;
 
     using ForEach = BelreVo.Platform.Application.ICS.IcsChartTemplateLib.ForEach;
+    using ChartDocument = BelreVo.Platform.Application.ICS.IcsChartTemplateLib.ChartDocument;
 
     public abstract class ChartExtractorBase<T> where T : ChartTemplate
     {
@@ -185,9 +184,9 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             };
         }
 
-        protected static FdsStatsState GetFdsStatsState(StatsDisplayType type, LabelPosition pos)
+        protected static AlvatecStatsState GetFdsStatsState(StatsDisplayType type, LabelPosition pos)
         {
-            return new FdsStatsState
+            return new AlvatecStatsState
             {
                 LabelPosition = pos,
                 StatsDisplayType = type
@@ -262,7 +261,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             // uses the series itself.
             var templateSeries = this.GetTemplateSeries(seriesObj);
             var objs = templateSeries.GetAllChildrenObjects();
-            foreach (var dataObj in objs)
+            foreach (ICS_Data dataObj in objs)
             {
                 datas.Add(this.CreateIcsData(dataObj));
             }
@@ -313,12 +312,12 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             // Tracks keys taken from user attributes so the build-attribute pass below can skip
             // them.
             var includedAttrKeyNames = new HashSet<string>();
-            var attributesList = new List<FdsChartAttributeXmlObj>();
+            var attributesList = new List<AlvatecChartAttributeXmlObj>();
             foreach (var attr in attributesStr)
             {
                 var pair = Attributes.GetAttrAsPair(attr);
                 includedAttrKeyNames.Add(pair.Key);
-                var attribute = new FdsChartAttributeXmlObj
+                var attribute = new AlvatecChartAttributeXmlObj
                 {
                     Key = pair.Key,
                     Value = pair.Value
@@ -331,7 +330,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             {
                 var pair = Attributes.GetAttrAsPair(attr);
                 if (includedAttrKeyNames.Contains(pair.Key)) continue;
-                var attribute = new FdsChartAttributeXmlObj
+                var attribute = new AlvatecChartAttributeXmlObj
                     {
                         Key = pair.Key,
                         Value = pair.Value
@@ -339,15 +338,15 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 attributesList.Add(attribute);
             }
            
-            var attributes = new FdsChartAttributesXmlObj
+            var attributes = new AlvatecChartAttributesXmlObj
                 {
                     AttributeKeyValuePairs = attributesList
                 };
 
             var dimension = new IcsDataDimensionXmlObj
                 {
-                    FdsChartObjectId = dataDimension.Name, 
-                    FdsChartAttributes = attributes
+                    AlvatecChartObjectId = dataDimension.Name, 
+                    AlvatecChartAttributes = attributes
                 };
 
             return dimension;
@@ -641,11 +640,11 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             }
 
             var spi = new SeriesPropertiesInfo();
-            spi.FdsStatsPropertyInfo.ShowCustomStats = fsspi.ShowCustomStats;
-            spi.FdsStatsPropertyInfo.StatsDecimalPlaces = fsspi.StatsDecimalPlaces;
-            spi.FdsStatsPropertyInfo.StatsDateFormat = fsspi.StatsDateFormat;
+            spi.AlvatecStatsPropertyInfo.ShowCustomStats = fsspi.ShowCustomStats;
+            spi.AlvatecStatsPropertyInfo.StatsDecimalPlaces = fsspi.StatsDecimalPlaces;
+            spi.AlvatecStatsPropertyInfo.StatsDateFormat = fsspi.StatsDateFormat;
             // Only enabled custom statistics are written, by name.
-            spi.FdsStatsPropertyInfo.FDSStats = fsspi.CustomStats.Where(cs => cs.IsStatEnabled).Select(cs => cs.Name).ToArray();
+            spi.AlvatecStatsPropertyInfo.ALVATECStats = fsspi.CustomStats.Where(cs => cs.IsStatEnabled).Select(cs => cs.Name).ToArray();
 
             foreach (var cpi in cpis)
             {
@@ -668,9 +667,9 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             return spi;
         }
 
-        protected IEnumerable<FdsVariable> GetFdsVariables(bool wantValidAG)
+        protected IEnumerable<AlvatecVariable> GetFdsVariables(bool wantValidAG)
         {
-            IList<FdsVariable> fdsVarList = new List<FdsVariable>();
+            IList<AlvatecVariable> fdsVarList = new List<AlvatecVariable>();
            
             IDictionary<string, string> activeVars = this._state.GetVarList();
 
@@ -695,7 +694,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 var varVal = varKeyPair.Value;
                 // Every state variable is serialised as a single-valued, writable string holding
                 // its current value.
-                var fdsVar = new FdsVariable
+                var fdsVar = new AlvatecVariable
                     {
                         Id = varKey,
                         MaxValues = "1",
@@ -730,7 +729,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             return fdsVarList;
         }
 
-        private void AddAnnotForAG(IList<FdsVariable> vars, string name)
+        private void AddAnnotForAG(IList<AlvatecVariable> vars, string name)
         {
             List<ICS_Annotation> annots;
 
@@ -743,7 +742,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 annotList.AddRange(annots.Select(e =>  e.AnnotName + ";___;" + e.selectedAnnot.Filter));
             }
 
-            var fdsVar = new FdsVariable
+            var fdsVar = new AlvatecVariable
             {
                 Id = name + "annots",
                 MinValues = "0",
@@ -899,7 +898,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             chartDoc.Data = cleanedData;
 
             var props = chartDoc.Properties;
-            var cleanedProps = new List<FdsProperty>();
+            var cleanedProps = new List<AlvatecProperty>();
             foreach (var prop in props)
             {
                 var name = prop.Name;
@@ -937,7 +936,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                             symbol = fcp.CustomId;
                         }
 
-                        var prp = new FdsProperty();
+                        var prp = new AlvatecProperty();
                         prp.Name = name;
                         prp.Symbol = symbol;
                         // The marked-variable variant keeps the whole escaped formula as XML with

@@ -12,7 +12,6 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
     using Core.LoggerExtensions;
     using BelreVo.Interop.MidaTia;
     using BelreVo.Platform.Application.ICS.General;
-    using BelreVo.Platform.Application.ICS.General.IDLists;
     using BelreVo.Platform.Application.ICS.Model.ChartTypes;
     using BelreVo.Platform.Application.ICS.Utilities;
     using BelreVo.Utilities.Atlas;
@@ -23,7 +22,6 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
     using General.ChartTypeBehavior;
     using General.FetcherCache.TickerMetadata;
     using IcsChartTemplateLib;
-    using ChartBasicObjects.Axis;
     using ChartBasicObjects.Series;
     using Model.Axis;
     using Model.ChartReport;
@@ -34,10 +32,12 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
     using Serialization.SeriesBehaviorSerialization;
     using SeriesDeserializer;
     using TechnicalParameters;
-    using BelreVo.Interop.ZendeNia;
+    using BelreVo.Interop.WelleDorUnicode;
     using Model.ChartTypes.YieldCurve.Serialization;
     using Model.Services;
     using Model.Perquency;
+    using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
+    using SeriesBehavior = BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series.SeriesBehavior;
 
     /// <summary>
     /// Turns a saved chart template into a live chart. Subclasses call the protected steps in order
@@ -157,7 +157,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
         protected readonly FdsChartToIcsSeriesDataMap FdsChartHierarchyAndSeriesToDataMap;
 
-        private readonly ISeriesDeserializer<FdsChartTemplateSeriesDeserializerInput> _seriesDeserializer;
+        private readonly ISeriesDeserializer<AlvatecChartTemplateSeriesDeserializerInput> _seriesDeserializer;
 
         private readonly ICustomAnnotationMetadataDeserializer<Series> _customAnnotationDeserializer;
 
@@ -185,7 +185,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
             var hierarchyMap = ChartDocumentHierarchyMap.GenerateMap(this._chartTemplate.Chart);
             this.FdsChartHierarchyAndSeriesToDataMap = new FdsChartToIcsSeriesDataMap(hierarchyMap);
-            this._seriesDeserializer = new FdsChartTemplateSeriesDeserializer(
+            this._seriesDeserializer = new AlvatecChartTemplateSeriesDeserializer(
                 this._chart,
                 chartTemplate,
                 this._state,
@@ -197,7 +197,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 this,
                 chartingFeatureCollection,
                 this._isPrototypeTemplate);
-            this._customAnnotationDeserializer = new FdsChartTemplateCustomAnnotationDeserializer(
+            this._customAnnotationDeserializer = new CustomAnnotationMetadataDeserializer.AlvatecChartTemplateCustomAnnotationDeserializer(
                 this._icsVariableMap,
                 this.FdsChartHierarchyAndSeriesToDataMap,
                 this._chart.IsNew,
@@ -443,7 +443,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
         protected void AddFdsProperties()
         {
-            foreach(FdsProperty prop in this._chartTemplate.Chart.Properties)
+            foreach(AlvatecProperty prop in this._chartTemplate.Chart.Properties)
             {
                 this.AddProperty(prop);
             }
@@ -556,14 +556,14 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
             // Make sure that variables related to the date/frequency range come after the market and cal variables, as they
             // depend on those variables to create the token value
-            FdsVariable frqVariable = fdsVariables.Find(var => this.NormalizeName(var.Id) == "varFRQ");
+            AlvatecVariable frqVariable = fdsVariables.Find(var => this.NormalizeName(var.Id) == "varFRQ");
             if(frqVariable != null)
             {
                 fdsVariables.Remove(frqVariable);
                 fdsVariables.Add(frqVariable);
             }
 
-            foreach(FdsVariable @var in fdsVariables)
+            foreach(AlvatecVariable @var in fdsVariables)
             {
                 this.SetVariable(@var);
             }
@@ -574,7 +574,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             this._chart.EndOfLineLabelsMode = this._chartTemplate.EndOfLineLabelMode;
         }
 
-        protected void SetFdsStatsState(FdsStatsState state)
+        protected void SetFdsStatsState(AlvatecStatsState state)
         {
             this._chart.StatsDisplayMode = state.StatsDisplayType;
             this._chart.LabelPos = state.LabelPosition;
@@ -637,20 +637,20 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 }
             }
 
-            fsspi.ShowCustomStats = spi.FdsStatsPropertyInfo.ShowCustomStats;
+            fsspi.ShowCustomStats = spi.AlvatecStatsPropertyInfo.ShowCustomStats;
 
             // An empty date format or missing decimal places keeps the current setting.
-            if(string.IsNullOrEmpty(spi.FdsStatsPropertyInfo.StatsDateFormat) == false)
+            if(string.IsNullOrEmpty(spi.AlvatecStatsPropertyInfo.StatsDateFormat) == false)
             {
-                fsspi.StatsDateFormat = spi.FdsStatsPropertyInfo.StatsDateFormat;
+                fsspi.StatsDateFormat = spi.AlvatecStatsPropertyInfo.StatsDateFormat;
             }
 
-            if(spi.FdsStatsPropertyInfo.StatsDecimalPlaces.HasValue)
+            if(spi.AlvatecStatsPropertyInfo.StatsDecimalPlaces.HasValue)
             {
-                fsspi.StatsDecimalPlaces = spi.FdsStatsPropertyInfo.StatsDecimalPlaces.Value;
+                fsspi.StatsDecimalPlaces = spi.AlvatecStatsPropertyInfo.StatsDecimalPlaces.Value;
             }
 
-            foreach(SeriesFdsChartPropertyInfo info in fsspi.CustomStats.Where(cs => spi.FdsStatsPropertyInfo.FDSStats.Contains(cs.Name)))
+            foreach(SeriesFdsChartPropertyInfo info in fsspi.CustomStats.Where(cs => spi.AlvatecStatsPropertyInfo.ALVATECStats.Contains(cs.Name)))
             {
                 info.IsStatEnabled = true;
             }
@@ -892,7 +892,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             }
         }
 
-        protected void AddProperty(FdsProperty prop)
+        protected void AddProperty(AlvatecProperty prop)
         {
             if(prop == null || prop.Name == null || prop.Formula == null)
             {
@@ -978,7 +978,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
             // Values that fail to parse are stored as 0. Flags other than the four handled here
             // add no object, but the name is still recorded and attributes are set.
-            if(addFlags == AddFlags.XFloatFlat)
+            if(addFlags == AddFlags.ADD_FLOAT_DATA)
             {
                 IList<float> floatData = new List<float>();
                 foreach(string curDataValue in data)
@@ -988,25 +988,13 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                     floatData.Add((float)x);
                 }
 
-                this._state.GetChart().AddObject(annotName, ObjectType.Series, AddFlags.XFloatFlat, dataId, floatData);
+                this._state.GetChart().AddObject(annotName, ObjectType.FC_SERIES, AddFlags.ADD_FLOAT_DATA, dataId, floatData);
             }
-            else if(addFlags == AddFlags.XStringFlat || addFlags == AddFlags.YStringFlat)
+            else if(addFlags == AddFlags.ADD_STRING_DATA || addFlags == AddFlags.ADD_STRING_DATA)
             {
-                this._state.GetChart().AddObject(annotName, ObjectType.Series, addFlags, dataId, data);
+                this._state.GetChart().AddObject(annotName, ObjectType.FC_SERIES, addFlags, dataId, data);
             }
-            else if(addFlags == AddFlags.YFloatFlat)
-            {
-                IList<float> floatData = new List<float>();
-                foreach(string curDataValue in data)
-                {
-                    double x;
-                    double.TryParse(curDataValue, out x);
-                    floatData.Add((float)x);
-                }
-
-                this._state.GetChart().AddObject(annotName, ObjectType.Series, addFlags, dataId, floatData);
-            }
-            else if(addFlags == AddFlags.Object3DFlat)
+            else if(addFlags == AddFlags.ADD_FLOAT_DATA)
             {
                 IList<float> floatData = new List<float>();
                 foreach(string curDataValue in data)
@@ -1016,14 +1004,26 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                     floatData.Add((float)x);
                 }
 
-                this._state.GetChart().AddObject(annotName, ObjectType.Series, addFlags, dataId, floatData);
+                this._state.GetChart().AddObject(annotName, ObjectType.FC_SERIES, addFlags, dataId, floatData);
+            }
+            else if(addFlags == AddFlags.ADD_NO_FLAGS)
+            {
+                IList<float> floatData = new List<float>();
+                foreach(string curDataValue in data)
+                {
+                    double x;
+                    double.TryParse(curDataValue, out x);
+                    floatData.Add((float)x);
+                }
+
+                this._state.GetChart().AddObject(annotName, ObjectType.FC_SERIES, addFlags, dataId, floatData);
             }
 
             // The name is recorded before attributes are set, so a repeat call returns at once.
             this._customAnnotationsAddedToChart.Add(annotName);
 
-            this._state.GetChart().SetAttributes(annotName, SetFlags.BuildAttr, attrs);
-            this._state.GetChart().SetAttributes(annotName, SetFlags.AppAttr, appAttrs);
+            this._state.GetChart().SetAttributes(annotName, SetFlags.SET_BATCH_FLAG, attrs);
+            this._state.GetChart().SetAttributes(annotName, SetFlags.SET_APP_FLAGS, appAttrs);
         }
 
         protected void AddPlot(Plot plot)
@@ -1068,7 +1068,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
             IXAxis plotXAxis = NoopAxis.Instance;
             IcsPlot icsPlotOld = null;
-            if(this._chartTemplate.ICSChartOptions.TryGetPlot(plot.Name, ref icsPlotOld))
+            if(this._chartTemplate.ICSChartOptions.TryGetPlot(plot.Name, out icsPlotOld))
             {
                 if(string.IsNullOrEmpty(icsPlotOld.XAxisInfo) == false)
                 {
@@ -1141,7 +1141,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             }
             else
             {
-                var deserializerInput = new FdsChartTemplateSeriesDeserializerInput
+                var deserializerInput = new AlvatecChartTemplateSeriesDeserializerInput
                                         {
                                             DrawingTools = tools,
                                             Series = series,
@@ -1283,8 +1283,8 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
         private static void GatherAttributesFromIcsDataTemplateElement(IcsData dataElement, out IList<string> xAttributes, out IList<string> yAttributes)
         {
-            var xAttrsXml = dataElement.DataDimensions.XDimension.FdsChartAttributes.AttributeKeyValuePairs;
-            var yAttrsXml = dataElement.DataDimensions.YDimension.FdsChartAttributes.AttributeKeyValuePairs;
+            var xAttrsXml = dataElement.DataDimensions.XDimension.AlvatecChartAttributes.AttributeKeyValuePairs;
+            var yAttrsXml = dataElement.DataDimensions.YDimension.AlvatecChartAttributes.AttributeKeyValuePairs;
 
             xAttributes = new List<string>();
             foreach(var attributeObj in xAttrsXml)
@@ -1337,8 +1337,8 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
             GatherAttributesFromIcsDataTemplateElement(dataElement, out xAttributes, out yAttributes);
 
-            var icsDataObjSeriesId = dataElement.DataDimensions.XDimension.FdsChartObjectId;
-            var icsDataObjDataId = dataElement.DataDimensions.YDimension.FdsChartObjectId;
+            var icsDataObjSeriesId = dataElement.DataDimensions.XDimension.AlvatecChartObjectId;
+            var icsDataObjDataId = dataElement.DataDimensions.YDimension.AlvatecChartObjectId;
 
             IXAxis dataXAxis = DeserializeXAxis(axisFactory, dataElement);
 
@@ -1603,7 +1603,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                     var curDefForDescriptor = textDescriptor.Definition;
                     if (curDefForDescriptor is DataItemDefinition)
                     {
-                        curDefForDescriptor = (curDefForDescriptor as DataItemDefinition).With(supportsTicker: needsTicker, supportsFiscalFrequencies: supportsFiscalFrequencies);
+                        curDefForDescriptor = (curDefForDescriptor as DataItemDefinition).With(needsTicker: needsTicker, supportsFiscalFrequencies: supportsFiscalFrequencies);
                     }
 
                     textDescriptor = textDescriptor.With(curDefForDescriptor);
@@ -1613,7 +1613,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 IXAxis dataXAxis = NoopAxis.Instance;
                 IcsData icsDataXml = null;
 
-                this._chartTemplate.ICSChartOptions.TryGetIcsData(IcsData.BuildName(xDimensionData.Id, yDimensionData.Id), ref icsDataXml);
+                this._chartTemplate.ICSChartOptions.TryGetIcsData(IcsData.BuildName(xDimensionData.Id, yDimensionData.Id), out icsDataXml);
                 if(icsDataXml != null && string.IsNullOrEmpty(icsDataXml.XAxisInfo) == false)
                 {
                     var axisJson = JsonConvert.DeserializeObject<XAxisInfo>(icsDataXml.XAxisInfo);
@@ -1627,7 +1627,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                                        (curSeriesParent.ChildIds.Count <= FdsChartConstants.IndexOfSeriesColorChild
                                         || curSeriesParent.ChildIds[FdsChartConstants.IndexOfSeriesColorChild] != yDimensionData.Id);
 
-                var icsDataCollectionNames = ICS_Data.GenerateFdsChartDataNames(curSeriesParent.Name, textDescriptor.Definition);
+                var icsDataCollectionNames = ICS_Data.GenerateAlvatecChartDataNames(curSeriesParent.Name, textDescriptor.Definition);
 
                 if(!thisDataIsShared)
                 {
@@ -1744,7 +1744,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
             itemMatch = itemMatch.With(dataSource: descriptor);
             dataSources.Add(itemMatch);
-            behavior = behavior.With(dataSourceReferences: dataSources);
+            behavior = behavior.With(dataSources: dataSources);
             this._icsSeriesInfoMap[seriesParentOfData.Name] = new SeriesInfo(behavior);
         }
 
@@ -1777,7 +1777,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 correctedDataSourceReferences.Add(dataSourceReference.With(null, null, !containsColor, false, null));
             }
 
-            curSeriesBehavior = curSeriesBehavior.With(dataSourceReferences: correctedDataSourceReferences);
+            curSeriesBehavior = curSeriesBehavior.With(dataSources: correctedDataSourceReferences);
 
             this._icsSeriesInfoMap[seriesParentOfData.Name] = new SeriesInfo(curSeriesBehavior);
         }
@@ -1838,7 +1838,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 StringComparison.OrdinalIgnoreCase);
         }
 
-        protected void SetVariable(FdsVariable @var)
+        protected void SetVariable(AlvatecVariable @var)
         {
             string varName = this.NormalizeName(@var.Id);
             string varVal;

@@ -45,8 +45,8 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             // Names derive from the series name, so a series "S1" yields "X:Color(S1)" and
             // "Y:Color(S1)".
             var colorDataNameInfo = new FdsChartDataNameInfo(
-                xDataName: $"X:Color({seriesName})",
-                yDataName: $"Y:Color({seriesName})");
+                x: $"X:Color({seriesName})",
+                y: $"Y:Color({seriesName})");
 
             ICS_Data colorData = ICS_Factories.CreateDataObject(state, colorDataSourceDescriptor, colorDataNameInfo, NoopAxis.Instance, false);
 
@@ -128,21 +128,21 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             var drawStyleCategory = UnknownDrawStyleCategory.Instance;
             var colorDataDataSourceReference = new DataSourceReference(
                 colorData.Descriptor,
-                isLocked: false,
-                hasEditHistory: false,
-                isRatioDefaultRequired: false,
-                namedTypesAndRoles: new Dictionary<string, string>
+                isPrimary: false,
+                isShownInReportView: false,
+                isReportViewOptional: false,
+                drawStyleRoles: new Dictionary<string, string>
                 {
                     { drawStyleCategory.Type, FdsChartConstants.IndexOfSeriesColorChild.ToString(CultureInfo.InvariantCulture) },
                     { LineDrawStyleCategory.Instance.Type, LineDrawStyleCategory.Instance.ColorRole }
                 },
-                isOptional: false);
+                isDynamicallyGenerated: false);
 
             seriesInfoDataSourceReferences.Add(colorDataDataSourceReference);
 
             // The new behaviour clears the context menu, draggers action and series param while
             // swapping in the extended reference list.
-            SeriesInfo result = new SeriesInfo(newSeriesBehavior.With(contextMenu: null, drawDraggersAction: null, dataSourceReferences: seriesInfoDataSourceReferences, seriesParam: null));
+            SeriesInfo result = new SeriesInfo(newSeriesBehavior.With(menuTitle: null, dataSources: seriesInfoDataSourceReferences));
             return result;
         }
     }

@@ -5,7 +5,6 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
     using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
     using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
-    using BelreVo.Platform.Application.ICS.Model.Templatizer;
 
     using Newtonsoft.Json;
 
@@ -40,7 +39,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             try
             {
                 DrawStyleManagerInfo drawStyleManagerInfo = JsonConvert.DeserializeObject<DrawStyleManagerInfo>(serializedDrawStyleManager.DrawStyleManagerJson);
-                drawStyleManager = DrawStyleManager.DeserializeDrawStyleManager(drawStyleManagerInfo);
+                drawStyleManager = Model.DrawStyleManager.DeserializeDrawStyleManager(drawStyleManagerInfo);
 
                 return true;
             }

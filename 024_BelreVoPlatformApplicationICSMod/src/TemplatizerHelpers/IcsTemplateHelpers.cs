@@ -26,6 +26,8 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             // implementations never return null.
             return null;
         }
+
+        public abstract bool TryDeserializeCustomAnnotations(T input, out CustomAnnotationMetadata customAnnotations);
     }
 
     /// <summary>
@@ -34,6 +36,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
     [ContractClassFor(typeof(ISeriesDeserializer<>))]
     internal abstract class ISeriesDeserializerContract<T> : ISeriesDeserializer<T>
     {
+        public abstract bool TryDeserializeSeries(T input, out ICS_Series icsSeries);
     }
 
     /// <summary>

@@ -8,6 +8,8 @@ using BelreVo.Platform.Application.ICS.Model.Benchmarks;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
 using System.Xml.XPath;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
+using ChartDocument = BelreVo.Platform.Application.ICS.IcsChartTemplateLib.ChartDocument;
+using PlotDataModeInfo = BelreVo.Platform.Application.ICS.Model.ChartTypes.PlotDataModeInfo;
 
 namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 {

@@ -9,6 +9,7 @@ using BelreVo.Platform.Application.ICS.General.Benchmarks;
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
 using BelreVo.Platform.Application.ICS.General;
+using PlotDataModeInfo = BelreVo.Platform.Application.ICS.Model.ChartTypes.PlotDataModeInfo;
 
 namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 {

@@ -4,6 +4,7 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Benchmarks;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
+using ChartDocument = BelreVo.Platform.Application.ICS.IcsChartTemplateLib.ChartDocument;
 
 namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 {

@@ -9,6 +9,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
+using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
 namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 {
@@ -43,7 +44,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             // The relative benchmark ticker is queued with the metadata tickers so its metadata
             // request goes out in the same batch; Distinct keeps a ticker that is both a grouped
             // ticker and the relative from being queued twice.
-            IEnumerable<string> tickersToQueue = tickersToGroupForMetadata.Append(_chartTemplate.Relative.CurrentValue).Distinct();
+            IEnumerable<string> tickersToQueue = System.Linq.Enumerable.Append(tickersToGroupForMetadata, _chartTemplate.Relative.CurrentValue).Distinct();
             QueueTickerMetadataRequest(tickersToQueue);
 
             customAnnotations = new List<CustomAnnotationMetadata>();
@@ -208,7 +209,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 {
                     // A series whose parent is the first plot is a spread; a series in any other
                     // plot is a yield. Only spread tickers become primary identifiers later.
-                    if (series.Parent.Name == _chart.Plots[0].Name)
+                    if ((series.Parent as ICS_Plot)?.Name == _chart.Plots[0].Name)
                     {
                         _chart.Plot1SpreadSeries.Add(series);
                         series.DescriptionFormatString = "Spread";
@@ -258,7 +259,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             // An empty or unknown SpreadOption description falls back to SpotSpd_TsySpd.
             if (!EnumExtensionMethods.TryGetEnumFromDescription(typeof(SpreadOption), spreadOption, out spdOption))
             {
-                spdOption = SpreadOption.SpotSpd_TsySpd;
+                spdOption = SpreadOption.YieldMaturity;
             }
 
             _chart.SetSpreadOption(spdOption);

@@ -1,4 +1,4 @@
-using BelreVo.Platform.Application.ICS.General.Globals;
+using static BelreVo.Platform.Application.ICS.General.Globals;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using System.Diagnostics.Contracts;
@@ -6,6 +6,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Xml;
+using ChartDocument = BelreVo.Platform.Application.ICS.Model.Documents.ChartDocument;
 
 namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 {

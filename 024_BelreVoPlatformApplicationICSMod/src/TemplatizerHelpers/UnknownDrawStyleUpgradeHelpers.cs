@@ -97,12 +97,12 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 			/// <param name="alvatecChartToIcsSeriesDataMap">The original AlvatecChartToIcsSeries data map</param>
 			/// <returns>A flattened and transformed version of alvatecChartToIcsSeriesDataMap</returns>
 			public static InternalAlvatecChartToIcsSeriesDataMap TranslateAlvatecChartToIcSeriesDataMap(string seriesName,
-				AlvatecChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap)
+				FdsChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap)
 			{
 				var alvatecChartDataToIcsDataMap = new Dictionary<string, ICS_Data>();
 				var alvatecChartDataToAlvatecChartDataDescendants = new Dictionary<string, IList<string>>();
 				BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Series series;
-				if (alvatecChartToIcsSeriesDataMap.TryGetAlvatecChartSeriesFromName(seriesName, out series))
+				if (alvatecChartToIcsSeriesDataMap.TryGetFdsChartSeriesFromName(seriesName, out series))
 				{
 					MapAlvatecChartDataToIcsData(alvatecChartToIcsSeriesDataMap, series, alvatecChartDataToIcsDataMap);
 					MapAllDataDescendants(alvatecChartToIcsSeriesDataMap, series, alvatecChartDataToAlvatecChartDataDescendants);
@@ -120,7 +120,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 			/// <param name="alvatecChartToIcsSeriesDataMap">The original mapping object</param>
 			/// <param name="seriesParent">The parent AlvatecChart Series</param>
 			/// <param name="alvatecChartDataToAlvatecChartDataDescendantsMap">The target mapping</param>
-			private static void MapAllDataDescendants(AlvatecChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap,
+			private static void MapAllDataDescendants(FdsChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap,
 				BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Series seriesParent,
 				IDictionary<string, IList<string>> alvatecChartDataToAlvatecChartDataDescendantsMap)
 			{
@@ -130,7 +130,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 				foreach (string childOrSubChildNames in seriesParent.ChildIds.WhereNotNull())
 				{
 					ChartData childOrSubChildData;
-					if (alvatecChartToIcsSeriesDataMap.TryGetAlvatecChartDataFromName(childOrSubChildNames, out childOrSubChildData))
+					if (alvatecChartToIcsSeriesDataMap.TryGetFdsChartDataFromName(childOrSubChildNames, out childOrSubChildData))
 					{
 						IList<string> allDescendants;
 						// Reuses an existing list for a name that appears twice among the child
@@ -160,17 +160,17 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 			/// <param name="alvatecChartToIcsSeriesDataMap">The original mapping object</param>
 			/// <param name="seriesParent">The parent Series</param>
 			/// <param name="alvatecChartDataToIcsDataMap">The target mapping</param>
-			private static void MapAlvatecChartDataToIcsData(AlvatecChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap,
+			private static void MapAlvatecChartDataToIcsData(FdsChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap,
 				BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Series seriesParent,
 				Dictionary<string, ICS_Data> alvatecChartDataToIcsDataMap)
 			{
 				foreach (string child in seriesParent.ChildIds.WhereNotNull())
 				{
 					ChartData childDataObj;
-					if (alvatecChartToIcsSeriesDataMap.TryGetAlvatecChartDataFromName(child, out childDataObj))
+					if (alvatecChartToIcsSeriesDataMap.TryGetFdsChartDataFromName(child, out childDataObj))
 					{
 						ICS_Data dataObject;
-						if (alvatecChartToIcsSeriesDataMap.TryGetIcsDataFromAlvatecChartSeriesAndAlvatecChartData(seriesParent, childDataObj,
+						if (alvatecChartToIcsSeriesDataMap.TryGetIcsDataFromFdsChartSeriesAndFdsChartData(seriesParent, childDataObj,
 							out dataObject))
 						{
 							// Dictionary.Add throws on a duplicate key, so a data name that
@@ -184,7 +184,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 							ICS_Data childDataGrandChildObject;
 							// Grandchildren are looked up by series name and data name rather than
 							// by object, because only their names are held by the child data.
-							if (alvatecChartToIcsSeriesDataMap.TryGetIcsDataFromAlvatecChartSeriesAndAlvatecChartData(seriesParent.Name,
+							if (alvatecChartToIcsSeriesDataMap.TryGetIcsDataFromFdsChartSeriesAndFdsChartData(seriesParent.Name,
 								childGrandChild, out childDataGrandChildObject))
 							{
 								alvatecChartDataToIcsDataMap.Add(childGrandChild, childDataGrandChildObject);
@@ -209,7 +209,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 		/// <returns>a populated Series Info.</returns>
 		internal static SeriesInfo InjectUnknownDrawStyleRoles(BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Series seriesItem,
 			SeriesInfo oldSeriesInfo, IEnumerable<ICS_Data> dataChildren,
-			AlvatecChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap)
+			FdsChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap)
 		{
 			InjectUnknownDrawStyleRolesHydrationMap hydratedMaps = HydrateMapsForUnknownDrawStyleHijacking(oldSeriesInfo,
 				dataChildren);
@@ -350,7 +350,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 				}
 
 				bool isLabelDrawStyleRole =
-					unknownDrawStyleRole.Equals(AlvatecChartConstants.IndexOfSeriesLabelChild.ToString(CultureInfo.InvariantCulture));
+					unknownDrawStyleRole.Equals(FdsChartConstants.IndexOfSeriesLabelChild.ToString(CultureInfo.InvariantCulture));
 
 				if (isLabelDrawStyleRole)
 				{
@@ -358,7 +358,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 				}
 
 				bool isDrawStyleRoleColorRole =
-					unknownDrawStyleRole.Equals(AlvatecChartConstants.IndexOfSeriesColorChild.ToString(CultureInfo.InvariantCulture));
+					unknownDrawStyleRole.Equals(FdsChartConstants.IndexOfSeriesColorChild.ToString(CultureInfo.InvariantCulture));
 
 				if (isDrawStyleRoleColorRole)
 				{

@@ -34,7 +34,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             base.PopulateChart(out customAnnotations, tickersToGroupForMetadata);
 
             //We need to convert the YC ENDDATE "Index of 1" to "latest" as the YC backend does not support going back a week
-            if (ContextRelativeDateEnum.TOD == _chart.EndDate.DateEnum)
+            if (ContextRelativeDateEnum.Today == _chart.EndDate.DateEnum)
             {
                 // A TOD end date is replaced with "0", because the yield curve backend only
                 // supports the latest value and cannot look back.
@@ -72,9 +72,9 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
         {
             // A label stored in the series attributes wins over the label passed in; without one
             // the passed label is used.
-            if (behavior.AlvatecChartAttributes.ContainsKey(AlvatecChartConstants.Label))
+            if (behavior.FdsChartAttributes.ContainsKey(FdsChartConstants.Label))
             {
-                return behavior.AlvatecChartAttributes[AlvatecChartConstants.Label];
+                return behavior.FdsChartAttributes[FdsChartConstants.Label];
             }
             return label;
         }

@@ -9,6 +9,7 @@ using BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve.Serialization
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using Newtonsoft.Json;
+using ChartDocument = BelreVo.Platform.Application.ICS.IcsChartTemplateLib.ChartDocument;
 
 namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 {

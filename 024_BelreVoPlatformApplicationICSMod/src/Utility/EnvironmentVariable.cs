@@ -1,5 +1,6 @@
 using BelreVo.Platform.Application.ICS.Batching;
 using System;
+using System.Diagnostics.Contracts;
 
 namespace BelreVo.Platform.Application.ICS.Model.Utility
 {
@@ -15,7 +16,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Utility
 
         public EnvironmentValue(string environmentVariableName, T defaultValue)
         {
-            Contracts.Requires(environmentVariableName != null, "null != environmentVariableName");
+            Contract.Requires(environmentVariableName != null, "null != environmentVariableName");
             _environmentVariableName = environmentVariableName;
 
             // Deferred through Lazy, so a change to the variable after the first read is not seen

@@ -344,7 +344,7 @@ namespace BelreVo.Platform.Application.ICS.General
             return menuArgs;
         }
 
-        public static T DeepClone<T>(T obj)
+        public static T DeepClone<T>(this T obj)
         {
             // The check uses the static type T, so it throws even when obj is null. Every object
             // reachable from obj must also be serializable, or BinaryFormatter throws during

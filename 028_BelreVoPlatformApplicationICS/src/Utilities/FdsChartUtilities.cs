@@ -135,11 +135,11 @@ namespace BelreVo.Platform.Application.ICS.Utilities
 			return new KeyValuePair<string, string>(key, val);
 		}
 
-		public static IEnumerable<string> GenerateAttributeList(IEnumerable<KeyValuePair<string, string>> attrs)
+		public static IEnumerable<string> GenerateAttributeList(this IEnumerable<KeyValuePair<string, string>> attrs)
 		{
 			return attrs.Select(kvp => GenerateAttributeString(kvp.Key, kvp.Value));
 		}
-		public static IEnumerable<string> GenerateAttributeList(IDictionary<string, string> attrs)
+		public static IEnumerable<string> GenerateAttributeList(this IDictionary<string, string> attrs)
 		{
 			return GenerateAttributeList(attrs.AsEnumerable());
 		}
@@ -165,7 +165,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
         /// For the given tree, the names of the data objects to keep along with their descendants.
         /// </param>
         public static void DeleteObjectWithChildExceptForSpecifiedFcData(
-            BelreVo.Platform.Application.ICS.General.IChartWrapper chart, string objectName, IEnumerable<string> excludedDataObjectNames)
+            this BelreVo.Platform.Application.ICS.General.IChartWrapper chart, string objectName, IEnumerable<string> excludedDataObjectNames)
         {
             Contract.Requires(chart != null, "chart != null");
             Contract.Requires(objectName != null, "objectName != null");

@@ -1,5 +1,4 @@
 using System;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Anchoring;
 
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Attribute
 {

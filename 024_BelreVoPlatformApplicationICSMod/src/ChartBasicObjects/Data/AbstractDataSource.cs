@@ -1,12 +1,10 @@
 using System.Collections.Generic;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Platform.Application.ICS.Model.AnnotationObjects;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
-using BelreVo.Platform.Application.ICS.Model.ICSCalendar;
 using BelreVo.Platform.Application.ICS.Model.SeriesMathandTransforms;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using System;

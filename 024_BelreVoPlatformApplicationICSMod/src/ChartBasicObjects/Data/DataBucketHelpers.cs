@@ -11,9 +11,9 @@ using BelreVo.Platform.Application.ICS.Extensions.FloatExtensions;
 
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 {
-	public class DataBucketHelpers
+	public static class DataBucketHelpers
 	{
-		public static Boolean IsNaList( IEnumerable<DataPoint> list )
+		public static Boolean IsNaList( this IEnumerable<DataPoint> list )
 		{
 			// An empty list is not treated as an NA list, so callers check for emptiness
 			// separately.
@@ -98,14 +98,14 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
 		public static Boolean IsDateTimeTypeXData( DataTypes types )
 		{
-			return types.X == DataType.DATETIME || types.X == DataType.DATE;
+			return types.X == DataType.DateTime || types.X == DataType.Date;
 		}
 
 		public static Boolean DataPointDimensionEquals( ResultData first, ResultData second, DataType type )
 		{
 			// Float values are compared with AlmostEqual so that rounding differences still match.
 			// Other types use Equals.
-			if( type == DataType.FLOAT )
+			if( type == DataType.Float )
 			{
 				Single value = second.ValueAs<Single>();
 				return first.ValueAs<Single>().AlmostEqual( value );

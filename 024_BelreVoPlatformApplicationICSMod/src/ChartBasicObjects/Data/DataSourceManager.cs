@@ -17,7 +17,6 @@ using BelreVo.Platform.Application.ICS.Model.FormulaMetadata;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.Model.SeriesMathandTransforms;
-using BelreVo.Platform.Application.ICS.Model.Services.Yellow_Key;
 using BelreVo.Platform.Application.ICS.Utilities;
 
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
@@ -478,7 +477,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
         {
             // A null parameter still allows an FQL source; only a non-daily frequency rules it
             // out.
-            if ((para != null) && (para.Frequency.Type != FrequencyType.DayFrequency))
+            if ((para != null) && (para.Frequency.Type != FrequencyType.Historical))
             {
                 return (null);
             }
@@ -496,7 +495,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
         {
             // Real-time data is only offered for daily frequency, and only once parameters are
             // known.
-            if ((para == null) || (para.Frequency.Type != FrequencyType.DayFrequency))
+            if ((para == null) || (para.Frequency.Type != FrequencyType.Historical))
             {
                 return (null);
             }
@@ -551,7 +550,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
             Contract.Requires(targetCurrency != null);
 
             // we only want to subscribe to realtime requests for when yield curve is set to today
-            if(para.StartDate.DateType == DateType.ContextRelativeDate &&
+            if(para.StartDate.DateType == DateType.Contextual &&
                para.StartDate.DateEnum == ContextRelativeDateEnum.Today)
             {
                 return new YieldCurveRealTimeDataSource(_services, _absoluteDataItemDefinition.RealTimeDataItem, AbsoluteDataItemDefinition.Types, Ticker, targetCurrency, OriginalFqlDefinitions);
@@ -562,7 +561,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         private IntradayDataSource CreateNewIntradayDataSource(DataSourceParameter para)
         {
-            if ((para == null) || (para.Frequency.Type != FrequencyType.IntradayFrequency))
+            if ((para == null) || (para.Frequency.Type != FrequencyType.Intraday))
             {
                 return (null);
             }
@@ -590,7 +589,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
         {
             // Date types are kept as declared, since the runtime object type would not tell daily
             // and intraday dates apart.
-            if ((defaultType == DataType.DateType) || (defaultType == DataType.IntradayDateType))
+            if ((defaultType == DataType.Date) || (defaultType == DataType.DateTime))
             {
                 return (defaultType);
             }

@@ -105,7 +105,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
             string startDateToUse;
 
             // Only an end date of RT_AsOf triggers rebasing of the start date.
-            var isNowAsEndDate = ed.DateEnum == ContextRelativeDateEnum.RT_AsOf;
+            var isNowAsEndDate = ed.DateEnum == ContextRelativeDateEnum.Latest;
 
             if (!isNowAsEndDate)
             {

@@ -312,8 +312,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series
             {"Value", new DefinitionInfo(sourceWithoutTransformation.DataSource.Definition)}
           });
       var historicalDefinition =
-        new CalculationHistoricalDefinition(DataItemDefinition.Default.With(requiredDataTypes:
-          new DataTypes(DataType.UserDefined, DataType.Period)),
+        new CalculationHistoricalDefinition(DataItemDefinition.Default.With(types:
+          new DataTypes(DataType.String, DataType.Date)),
           new Dictionary<string, DefinitionInfo>
           {
             {"Value", new DefinitionInfo(sourceWithoutTransformation.DataSource.Definition)}
@@ -330,7 +330,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series
       // constructor requires.
       return new DataSourceReference(
         new DataSourceDescriptor(newDefinition, sourceWithoutTransformation.DataSource.ChartInfo), false,
-        isInternal: false, isComparison: false, drawStyleRoles: newDrawStyleRoles, supportsCompositeWeightings: true);
+        isShownInReportView: false, isReportViewOptional: false, drawStyleRoles: newDrawStyleRoles, isDynamicallyGenerated: true);
     }
 
     /// <summary>

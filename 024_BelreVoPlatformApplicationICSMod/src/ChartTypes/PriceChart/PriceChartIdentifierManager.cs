@@ -71,7 +71,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.PriceChart
       var symSvc = serviceProvider.GetService<ISymbolService>();
       if (symSvc != null)
       {
-        var identifiersState = symSvc.GetImportIdentfiers(ChartType.PriceChart);
+        var identifiersState = symSvc.GetImportIdentfiers(ChartType.PRICE);
         SetPrimaryIdentifiersState(identifiersState, false);
       }
     }

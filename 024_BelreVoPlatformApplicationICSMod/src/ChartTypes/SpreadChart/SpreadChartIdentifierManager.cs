@@ -75,7 +75,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.SpreadChart
             var symbolService = services.GetService<ISymbolService>();
             if (symbolService != null)
             {
-                var identState = symbolService.GetImportIdentfiers(ChartType.Spread);
+                var identState = symbolService.GetImportIdentfiers(ChartType.SPREAD);
                 SetPrimaryIdentifiersState(new IdentifiersState(identState.Identifiers, identState.ActiveIdentifiers), false);
             }
 

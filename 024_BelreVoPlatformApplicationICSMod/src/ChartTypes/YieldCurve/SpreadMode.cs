@@ -27,10 +27,10 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
     {
       switch (spreadModeType)
       {
-        case YieldCurveSpreadMode.SpreadFromLatest: return new SpreadFromLatest();
-        case YieldCurveSpreadMode.SpreadFromEarliest: return new SpreadFromEarliest();
-        case YieldCurveSpreadMode.SequentialSpread: return new SequentialSpread();
-        case YieldCurveSpreadMode.AgainstSeries: return new AgainstSeries((int)(spreadModeParam ?? 1));
+        case YieldCurveSpreadMode.FromLatest: return new SpreadFromLatest();
+        case YieldCurveSpreadMode.FromEarliest: return new SpreadFromEarliest();
+        case YieldCurveSpreadMode.Sequential: return new SequentialSpread();
+        case YieldCurveSpreadMode.AgainstSpecificSeries: return new AgainstSeries((int)(spreadModeParam ?? 1));
         case YieldCurveSpreadMode.BaseCurve: return new BaseCurve();
         default: throw new ArgumentOutOfRangeException();
       }
@@ -66,21 +66,21 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
   [JsonObject(MemberSerialization.OptIn)]
   public class SequentialSpread : SpreadMode
   {
-    public SequentialSpread() : base(YieldCurveSpreadMode.SequentialSpread) { }
+    public SequentialSpread() : base(YieldCurveSpreadMode.Sequential) { }
   }
 
   [Serializable]
   [JsonObject(MemberSerialization.OptIn)]
   public class SpreadFromEarliest : SpreadMode
   {
-    public SpreadFromEarliest() : base(YieldCurveSpreadMode.SpreadFromEarliest) { }
+    public SpreadFromEarliest() : base(YieldCurveSpreadMode.FromEarliest) { }
   }
 
   [Serializable]
   [JsonObject(MemberSerialization.OptIn)]
   public class SpreadFromLatest : SpreadMode
   {
-    public SpreadFromLatest() : base(YieldCurveSpreadMode.SpreadFromLatest) { }
+    public SpreadFromLatest() : base(YieldCurveSpreadMode.FromLatest) { }
   }
 
   [Serializable]
@@ -100,7 +100,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
     [JsonProperty("SeriesNumber")]
     readonly int _seriesNumber;
     public int SeriesNumber { get { return _seriesNumber; } }
-    public AgainstSeries(int seriesNumber) : base(YieldCurveSpreadMode.AgainstSeries)
+    public AgainstSeries(int seriesNumber) : base(YieldCurveSpreadMode.AgainstSpecificSeries)
     {
       _seriesNumber = seriesNumber;
     }
@@ -118,12 +118,12 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
 
       switch (mode)
       {
-        case YieldCurveSpreadMode.AgainstSeries:
+        case YieldCurveSpreadMode.AgainstSpecificSeries:
           int seriesNum = (int)jObject["SeriesNumber"];
           return SpreadMode.Create(mode, seriesNum);
-        case YieldCurveSpreadMode.SpreadFromEarliest:
-        case YieldCurveSpreadMode.SpreadFromLatest:
-        case YieldCurveSpreadMode.SequentialSpread:
+        case YieldCurveSpreadMode.FromEarliest:
+        case YieldCurveSpreadMode.FromLatest:
+        case YieldCurveSpreadMode.Sequential:
         case YieldCurveSpreadMode.BaseCurve:
           return SpreadMode.Create(mode);
         default:

@@ -16,7 +16,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
       return tenors.Select(Friendlyize);
     }
 
-    public static string Friendlyize(double tenor)
+    public static string Friendlyize(this double tenor)
     {
       // The NA marker passes straight through as the label.
       if (tenor == NA.Val)

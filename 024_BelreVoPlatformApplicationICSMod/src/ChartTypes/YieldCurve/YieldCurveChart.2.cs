@@ -1,11 +1,7 @@
 using System.Collections.ObjectModel;
-using ICSData.Services;
 using BelreVo.Platform.Application.ICS.General;
-using Chart = BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Chart.Chart;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series.Renderer;
-using BelreVo.Platform.Application.ICS.Model.IcsDataRecord;
 using BelreVo.Platform.Application.ICS.Model.Property;
 using BelreVo.Platform.Application.ICS.Model.Property.DataSources;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;

@@ -4,14 +4,14 @@ using System.Collections.ObjectModel;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Text;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Extensions.DoubleExtensions;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Axis;
 using BelreVo.Platform.Application.ICS.General.Drawings;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
-using BelreVo.Platform.Application.ICS.General.Globals;
+using static BelreVo.Platform.Application.ICS.General.Globals;
 using BelreVo.Platform.Application.ICS.General.IcsPluginFramework;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.Axis;
@@ -409,7 +409,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
         private void OnComparisonIdentifiersChanged(object sender, TickersChangedEventArgs eventArgs)
         {
             // Removals are processed before additions.
-            RemoveComps(eventArgs.TickersRemoved, doRefreshUI: true, removalType: eventArgs.RemovalType);
+            RemoveComps(eventArgs.TickersRemoved, refresh: true, removalType: eventArgs.RemovalType);
             AddComps(eventArgs.TickersAdded);
 
             // Setting new comps will change the default data source on the underlying series \ plots and will also change how we should recalculate the spread
@@ -475,7 +475,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
 
         public override ChartType GetChartType()
         {
-            return ChartType.YieldCurve;
+            return ChartType.YIELD_CURVE;
         }
 
         internal override void DeletePlot(string plotName)
@@ -660,7 +660,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
 
             // This fires the gap logic to pick up any gaps from the saved template. Simulates an "Update" without the overhead
             // of an update or a resize.
-            _state.GetIcsChart().RaiseChartEvent(new RefreshFDSChart());
+            _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
 
             return true;
         }
@@ -766,7 +766,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
 
                 // Comps and the x axis labels are cleared so they are left out of the template
                 // xml. The axis state is kept to restore it when the original xml isn't reapplied.
-                RemoveCompsFromFdsChart();
+                RemoveCompsFromAlvatecChart();
 
                 existingXAxisState = XAxisState;
                 XAxisState = new YieldCurveXAxisState(string.Empty, Enumerable.Empty<KeyValuePair<string, int>>());
@@ -776,7 +776,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
                     return string.Empty;
                 }
 
-                templateXml = CorrectFdsChartXmlWithMissingFdsChartSeriesChildren(templateXml);
+                templateXml = CorrectAlvatecChartXmlWithMissingAlvatecChartSeriesChildren(templateXml);
 
                 RequestAnnotationUpdate(requests, false);
                 _state.DataFetcher.Execute(requests);
@@ -785,7 +785,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
             }
 
             // Since we modified the Chart's xml and annotations we need to restore our original xml and annotations.
-            if (!UpdateWhenFdsChartXmlRequiresCorrectionDueToMissingFdsChartSeriesChildren(existingXml))
+            if (!UpdateWhenAlvatecChartXmlRequiresCorrectionDueToMissingAlvatecChartSeriesChildren(existingXml))
             {
                 _state.GetChart().ObjectAction("", default(ActionFlags), "SetXMLString", existingXml);
                 // Refresh the chart and update our data tables after restoring the original fdsChart xml (BUG 561338 - 'Band Only' chart constituents are missing in the Available Data menu).

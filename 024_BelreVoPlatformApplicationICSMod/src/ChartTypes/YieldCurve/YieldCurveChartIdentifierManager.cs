@@ -6,7 +6,6 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve {
     using System.Linq;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.Model.Benchmarks;
-    using BelreVo.Platform.Application.ICS.Model.Controller;
     using BelreVo.Platform.Application.ICS.Model.Services;
 
     /// <summary>
@@ -46,8 +45,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve {
             // identifiers. Preview is not suppressed, so preview listeners see the import.
             var symbolService = serviceProvider.GetService<ISymbolService>();
             if (symbolService != null) {
-                var primaryIdsFromImportSettings = symbolService.GetImportIdentfiers(ChartType.YieldCurve);
-                SetPrimaryIdentifiersState(primaryIdsFromImportSettings, suppressPreview: false);
+                var primaryIdsFromImportSettings = symbolService.GetImportIdentfiers(ChartType.YIELD_CURVE);
+                SetPrimaryIdentifiersState(primaryIdsFromImportSettings, setTravellingIdentifiers: false);
             }
         }
 

@@ -1,5 +1,4 @@
 namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve {
-    using Data;
     using General;
     using System;
     using System.Collections.Generic;
@@ -9,7 +8,6 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve {
     using BelreVo.Platform.Application.ICS.Application.Services;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
-    using BelreVo.Platform.Application.ICS.Model.FqlVariables;
 
     /// <summary>
     /// Keeps one spread series on the spread plot for each curve and wires each spread to its base
@@ -160,16 +158,16 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve {
                 case YieldCurveSpreadMode.BaseCurve:
                     ApplyBaseCurveSpreadMode();
                     break;
-                case YieldCurveSpreadMode.ThisAgainst:
+                case YieldCurveSpreadMode.AgainstSpecificSeries:
                     ApplySpreadAgainst();
                     break;
-                case YieldCurveSpreadMode.SpreadFromEarliest:
+                case YieldCurveSpreadMode.FromEarliest:
                     ApplySpreadFromEarliest();
                     break;
-                case YieldCurveSpreadMode.SpreadFromLatest:
+                case YieldCurveSpreadMode.FromLatest:
                     ApplySpreadFromLatest();
                     break;
-                case YieldCurveSpreadMode.SpreadSequentially:
+                case YieldCurveSpreadMode.Sequential:
                     ApplySequentialSpread();
                     break;
                 default:

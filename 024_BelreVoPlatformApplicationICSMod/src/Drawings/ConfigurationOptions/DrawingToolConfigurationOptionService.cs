@@ -6,13 +6,12 @@ using System.ComponentModel.Composition;
 using System.Diagnostics.Contracts;
 using System.Linq;
 
-using BelreVo.Interop.ALVATECChartUnicode;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Collections;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.General.Drawings;
-using BelreVo.Platform.Application.ICS.General.Internationalization;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions.Serialization;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Utilities.Atlas;
@@ -69,8 +68,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new EnableDisableMasterSlaveAttributeNameValueCollection(
                                 new EnableDisableAttributeNameValue(
                                     "RegressionLabel0Level",
-                                    AlvatecChartConstants.True,
-                                    AlvatecChartConstants.False),
+                                    FdsChartConstants.True,
+                                    FdsChartConstants.False),
                                 new List<EnableDisableAttributeNameValue>
                                     {
                                         new EnableDisableAttributeNameValue(
@@ -83,8 +82,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                             string.Empty),
                                         new EnableDisableAttributeNameValue(
                                             "SeriesQuickLabel",
-                                            AlvatecChartConstants.False,
-                                            AlvatecChartConstants.False)
+                                            FdsChartConstants.False,
+                                            FdsChartConstants.False)
                                     })),
                         new ToggleOptionAttributeMap(
                             new ConfigurationOption<bool>(
@@ -101,8 +100,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new EnableDisableMasterSlaveAttributeNameValueCollection(
                                 new EnableDisableAttributeNameValue(
                                     "RegressionZeroOrderIsHarmonicMean",
-                                    AlvatecChartConstants.True,
-                                    AlvatecChartConstants.False),
+                                    FdsChartConstants.True,
+                                    FdsChartConstants.False),
                                 new List<EnableDisableAttributeNameValue>
                                     {
                                         new EnableDisableAttributeNameValue(
@@ -111,8 +110,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                             AverageSeries.StandardDeviationLabelsFormula),
                                         new EnableDisableAttributeNameValue(
                                             "RegressionStdDevFromTrend",
-                                            AlvatecChartConstants.True,
-                                            AlvatecChartConstants.True)
+                                            FdsChartConstants.True,
+                                            FdsChartConstants.True)
                                     })),
                         new OptionalSeriesLineOptionsInfoAttributeMap(
                             new ConfigurationOption<OptionalSeriesLineOptionsInfo>(
@@ -130,7 +129,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Formatting",
                                 "Average Line",
                                 0),
-                            new MasterSlaveAttributeNameCollection(AlvatecChartConstants.SeriesColor, Enumerable.Empty<string>()),
+                            new MasterSlaveAttributeNameCollection(FdsChartConstants.SeriesColor, Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
                                 Enumerable.Empty<string>()),
@@ -228,7 +227,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Formatting",
                                 "Regression Line",
                                 0),
-                            new MasterSlaveAttributeNameCollection(AlvatecChartConstants.SeriesColor, Enumerable.Empty<string>()),
+                            new MasterSlaveAttributeNameCollection(FdsChartConstants.SeriesColor, Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
                                 Enumerable.Empty<string>()),
@@ -322,8 +321,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new EnableDisableMasterSlaveAttributeNameValueCollection(
                                 new EnableDisableAttributeNameValue(
                                     "RegressionLabel0Level",
-                                    AlvatecChartConstants.True,
-                                    AlvatecChartConstants.False),
+                                    FdsChartConstants.True,
+                                    FdsChartConstants.False),
                                 new List<EnableDisableAttributeNameValue>
                                     {
                                         new EnableDisableAttributeNameValue(
@@ -339,8 +338,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                             string.Empty,
                                             string.Empty), new EnableDisableAttributeNameValue(
                                             "SeriesQuickLabel",
-                                            AlvatecChartConstants.False,
-                                            AlvatecChartConstants.False)
+                                            FdsChartConstants.False,
+                                            FdsChartConstants.False)
                                     })),
                         new OptionalSeriesLineOptionsInfoAttributeMap(
                             new ConfigurationOption<OptionalSeriesLineOptionsInfo>(
@@ -359,7 +358,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Median Line",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.SeriesColor,
+                                FdsChartConstants.SeriesColor,
                                 Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
@@ -439,8 +438,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new EnableDisableMasterSlaveAttributeNameValueCollection(
                                 new EnableDisableAttributeNameValue(
                                     "RegressionLabel0Level",
-                                    AlvatecChartConstants.True,
-                                    AlvatecChartConstants.False),
+                                    FdsChartConstants.True,
+                                    FdsChartConstants.False),
                                 new List<EnableDisableAttributeNameValue>
                                     {
                                         new EnableDisableAttributeNameValue(
@@ -463,8 +462,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new EnableDisableMasterSlaveAttributeNameValueCollection(
                                 new EnableDisableAttributeNameValue(
                                     "RegressionZeroOrderIsHarmonicMean",
-                                    AlvatecChartConstants.True,
-                                    AlvatecChartConstants.False),
+                                    FdsChartConstants.True,
+                                    FdsChartConstants.False),
                                 new List<EnableDisableAttributeNameValue>
                                     {
                                         new EnableDisableAttributeNameValue(
@@ -473,8 +472,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                             AverageSeries.StandardDeviationLabelsFormula),
                                         new EnableDisableAttributeNameValue(
                                             "RegressionStdDevFromTrend",
-                                            AlvatecChartConstants.True,
-                                            AlvatecChartConstants.False)
+                                            FdsChartConstants.True,
+                                            FdsChartConstants.False)
                                     })),
                         new OptionalSeriesLineOptionsInfoAttributeMap(
                             new ConfigurationOption<OptionalSeriesLineOptionsInfo>(
@@ -492,7 +491,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Formatting",
                                 "Average Line",
                                 0),
-                            new MasterSlaveAttributeNameCollection(AlvatecChartConstants.SeriesColor, Enumerable.Empty<string>()),
+                            new MasterSlaveAttributeNameCollection(FdsChartConstants.SeriesColor, Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
                                 Enumerable.Empty<string>()),
@@ -618,7 +617,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Baseline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.BaseLineFgColor,
+                                FdsChartConstants.BaseLineFgColor,
                                 SingletonEnumerable.Create("InteractionHandleFGColor")),
                             new MasterSlaveAttributeNameCollection(
                                 "BaseLineFGWidth",
@@ -639,13 +638,13 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Levels",
                                 0))
                     },
-                [DrawingTools.FibonacciTimeZone] = new List<ConfigurationOptionAttributeMap>
+                [DrawingTools.FibonacciTime] = new List<ConfigurationOptionAttributeMap>
                     {
                         new ToggleOptionAttributeMap(
                             new ConfigurationOption<bool>(
                                 new ConfigurationOptionDescriptor(
                                     "SupportsToggleFibonacciLabel",
-                                    DrawingTools.FibonacciTimeZone,
+                                    DrawingTools.FibonacciTime,
                                     ConfigurationOptionType.ToggleOption),
                                 true), 
                             new ConfigurationOptionClassificationDescriptor(
@@ -663,7 +662,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new ConfigurationOption<SeriesLineOptionsInfo>(
                                 new ConfigurationOptionDescriptor(
                                     SeriesDrawingSeries.PrimaryColorOptionId,
-                                    DrawingTools.FibonacciTimeZone,
+                                    DrawingTools.FibonacciTime,
                                     ConfigurationOptionType.RequiredSeriesLineOptions),
                                 new SeriesLineOptionsInfo(
                                     SeriesColorInfo.CreateSeriesNumber(0),
@@ -687,7 +686,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new ConfigurationOption<SeriesLineOptionsInfo>(
                                 new ConfigurationOptionDescriptor(
                                     SupportsSeriesLineBaselineOptionsId,
-                                    DrawingTools.FibonacciTimeZone,
+                                    DrawingTools.FibonacciTime,
                                     ConfigurationOptionType.RequiredSeriesLineOptions),
                                 new SeriesLineOptionsInfo(
                                     SeriesColorInfo.CreateSeriesNumber(0),
@@ -699,7 +698,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Baseline", 
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.BaseLineFgColor,
+                                FdsChartConstants.BaseLineFgColor,
                                 SingletonEnumerable.Create("InteractionHandleFGColor")),
                             new MasterSlaveAttributeNameCollection(
                                 "BaseLineFGWidth",
@@ -711,22 +710,22 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new ConfigurationOption<FibonacciLevels>(
                                 new ConfigurationOptionDescriptor(
                                     "SupportsFibonacciLevels",
-                                    DrawingTools.FibonacciTimeZone,
+                                    DrawingTools.FibonacciTime,
                                     ConfigurationOptionType.FibonacciLevels),
-                                    new FibonacciLevels(FibonacciLevels.DefaultFibonacciLevelsPerTool[DrawingTools.FibonacciTimeZone])),
+                                    new FibonacciLevels(FibonacciLevels.DefaultFibonacciLevelsPerTool[DrawingTools.FibonacciTime])),
                             new ConfigurationOptionClassificationDescriptor(
                                 ConfigurationOptionAffinities.ToolType | ConfigurationOptionAffinities.ToolInstance,
                                 "Formatting", 
                                 "Levels",
                                 0))
                     },
-                [DrawingTools.FibonacciRetracement] = new List<ConfigurationOptionAttributeMap>
+                [DrawingTools.FibonacciRetracements] = new List<ConfigurationOptionAttributeMap>
                     {
                         new ToggleOptionAttributeMap(
                             new ConfigurationOption<bool>(
                                 new ConfigurationOptionDescriptor(
                                     "SupportsToggleFibonacciLabel",
-                                    DrawingTools.FibonacciRetracement,
+                                    DrawingTools.FibonacciRetracements,
                                     ConfigurationOptionType.ToggleOption),
                                 true),
                             new ConfigurationOptionClassificationDescriptor(
@@ -743,7 +742,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                         new ExtendLineDirectionAttributeMap(
                             new ConfigurationOptionDescriptor(
                                 "ExtendLineDirection",
-                                DrawingTools.FibonacciRetracement,
+                                DrawingTools.FibonacciRetracements,
                                 ConfigurationOptionType.ExtendLineDirection),
                             new ConfigurationOptionClassificationDescriptor(
                                 ConfigurationOptionAffinities.ToolType | ConfigurationOptionAffinities.ToolInstance,
@@ -755,7 +754,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new ConfigurationOption<SeriesLineOptionsInfo>(
                                 new ConfigurationOptionDescriptor(
                                     SeriesDrawingSeries.PrimaryColorOptionId,
-                                    DrawingTools.FibonacciRetracement,
+                                    DrawingTools.FibonacciRetracements,
                                     ConfigurationOptionType.RequiredSeriesLineOptions),
                                 new SeriesLineOptionsInfo(
                                     SeriesColorInfo.CreateSeriesNumber(0),
@@ -779,7 +778,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                             new ConfigurationOption<SeriesLineOptionsInfo>(
                                 new ConfigurationOptionDescriptor(
                                     SupportsSeriesLineBaselineOptionsId,
-                                    DrawingTools.FibonacciRetracement,
+                                    DrawingTools.FibonacciRetracements,
                                     ConfigurationOptionType.RequiredSeriesLineOptions),
                                 new SeriesLineOptionsInfo(
                                     SeriesColorInfo.CreateSeriesNumber(0),
@@ -791,7 +790,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Baseline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.BaseLineFgColor,
+                                FdsChartConstants.BaseLineFgColor,
                                 SingletonEnumerable.Create("InteractionHandleFGColor")),
                             new MasterSlaveAttributeNameCollection(
                                 "BaseLineFGWidth",
@@ -869,7 +868,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Baseline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.BaseLineFgColor,
+                                FdsChartConstants.BaseLineFgColor,
                                 SingletonEnumerable.Create("InteractionHandleFGColor")),
                             new MasterSlaveAttributeNameCollection(
                                 "BaseLineFGWidth",
@@ -935,7 +934,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Attributes",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.SeriesColor,
+                                FdsChartConstants.SeriesColor,
                                 Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
@@ -991,7 +990,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Attributes",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.SeriesColor,
+                                FdsChartConstants.SeriesColor,
                                 Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
@@ -1057,7 +1056,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Baseline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.BaseLineFgColor,
+                                FdsChartConstants.BaseLineFgColor,
                                 SingletonEnumerable.Create("InteractionHandleFGColor")),
                             new MasterSlaveAttributeNameCollection(
                                 "BaseLineFGWidth",
@@ -1112,7 +1111,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Series",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.SeriesFgColor,
+                                FdsChartConstants.SeriesFgColor,
                                 new List<string> { "SeriesLabel1FontColor" }),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
@@ -1136,7 +1135,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Baseline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.BaseLineFgColor,
+                                FdsChartConstants.BaseLineFgColor,
                                 SingletonEnumerable.Create("InteractionHandleFGColor")),
                             new MasterSlaveAttributeNameCollection(
                                 "BaseLineFGWidth",
@@ -1173,13 +1172,13 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 NA.NAFromT<DateTime>(),
                                 DataType.DateTime))
                     },
-                [DrawingTools.Trendline] = new List<ConfigurationOptionAttributeMap>
+                [DrawingTools.Trendlines] = new List<ConfigurationOptionAttributeMap>
                     {
                         new RequiredSeriesLineOptionsInfoAttributeMap(
                             new ConfigurationOption<SeriesLineOptionsInfo>(
                                 new ConfigurationOptionDescriptor(
                                     "SeriesLineOptions",
-                                    DrawingTools.Trendline,
+                                    DrawingTools.Trendlines,
                                     ConfigurationOptionType.RequiredSeriesLineOptions),
                                 new SeriesLineOptionsInfo(
                                     SeriesColorInfo.CreateSeriesNumber(0),
@@ -1191,7 +1190,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Trendline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.SeriesColor,
+                                FdsChartConstants.SeriesColor,
                                 Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
@@ -1203,7 +1202,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                         new ExtendLineDirectionAttributeMap(
                             new ConfigurationOptionDescriptor(
                                 "ExtendLineDirection",
-                                DrawingTools.Trendline,
+                                DrawingTools.Trendlines,
                                 ConfigurationOptionType.ExtendLineDirection),
                             new ConfigurationOptionClassificationDescriptor(
                                 ConfigurationOptionAffinities.ToolType | ConfigurationOptionAffinities.ToolInstance,
@@ -1214,7 +1213,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                         new DataPointWithDataTypesAttributeMap(
                             new ConfigurationOptionDescriptor(
                                 "FirstPoint",
-                                DrawingTools.Trendline,
+                                DrawingTools.Trendlines,
                                 ConfigurationOptionType.DataPointComponentWithDataTypes),
                             new ConfigurationOptionClassificationDescriptor(
                                 ConfigurationOptionAffinities.ToolInstance,
@@ -1230,7 +1229,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                         new DataPointWithDataTypesAttributeMap(
                             new ConfigurationOptionDescriptor(
                                 "SecondPoint",
-                                DrawingTools.Trendline,
+                                DrawingTools.Trendlines,
                                 ConfigurationOptionType.DataPointComponentWithDataTypes),
                             new ConfigurationOptionClassificationDescriptor(
                                 ConfigurationOptionAffinities.ToolInstance,
@@ -1338,7 +1337,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Outline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.SeriesOutlineColor,
+                                FdsChartConstants.SeriesOutlineColor,
                                 Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
@@ -1390,7 +1389,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Outline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.SeriesOutlineColor,
+                                FdsChartConstants.SeriesOutlineColor,
                                 Enumerable.Empty<string>()),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
@@ -1442,8 +1441,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                 "Outline",
                                 0),
                             new MasterSlaveAttributeNameCollection(
-                                AlvatecChartConstants.SeriesOutlineColor,
-                                SingletonEnumerable.Create(AlvatecChartConstants.SeriesOutlineColor)),
+                                FdsChartConstants.SeriesOutlineColor,
+                                SingletonEnumerable.Create(FdsChartConstants.SeriesOutlineColor)),
                             new MasterSlaveAttributeNameCollection(
                                 "SeriesFGWidth",
                                 Enumerable.Empty<string>()),
@@ -1557,7 +1556,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                     new System.Windows.Media.FontFamily("Arial"),
                                     12d,
                                     FontColor.CreateAutomaticColor(),
-                                    FCPosition.Center)),
+                                    FCPosition.FC_POSITION_CENTER)),
                             new ConfigurationOptionClassificationDescriptor(
                                 ConfigurationOptionAffinities.ToolType | ConfigurationOptionAffinities.ToolInstance,
                                 "Formatting",
@@ -1645,7 +1644,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                                     new System.Windows.Media.FontFamily("Arial"),
                                     12d,
                                     FontColor.CreateAutomaticColor(),
-                                    FCPosition.Center)),
+                                    FCPosition.FC_POSITION_CENTER)),
                             new ConfigurationOptionClassificationDescriptor(
                                 ConfigurationOptionAffinities.ToolType | ConfigurationOptionAffinities.ToolInstance,
                                 "Formatting",
@@ -1829,7 +1828,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                 // value stored in the classification. For example, the third map registered for
                 // MovingAvg reports index 2 even though its table entry says 0.
                 var classification = currentOption.ClassificationDescriptor.With(
-                    subcategoryIndex: options.IndexOfKey(descriptor));
+                    ordinal: options.IndexOfKey(descriptor));
                 return classification;
             }
 
@@ -1879,7 +1878,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
                 // it sees the same attribute dictionary and can pick up whatever the managed maps
                 // do not claim. Moving it earlier would change which option captures shared
                 // attributes.
-                foreach (var optionMap in optionMaps.Values.Append(unmanagedMap))
+                foreach (var optionMap in System.Linq.Enumerable.Append(optionMaps.Values, unmanagedMap))
                 {
                     object opt;
                     // When no current value exists for a map, opt stays null and the map builds

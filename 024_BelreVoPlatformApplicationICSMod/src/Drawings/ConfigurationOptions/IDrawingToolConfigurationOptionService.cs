@@ -1,16 +1,12 @@
 #region
 
-using BelreVo.Platform.Contracts;
 using System.Collections.Generic;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Drawings;
-using BelreVo.Platform.Application.ICS.General.Drawings.Line;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
-using BelreVo.Platform.Application.ICS.Model.Drawings.DrawingsSerializationProxies;
 using BelreVo.Platform.Application.ICS.Model.Property;
 using BelreVo.Platform.Application.ICS.Model.Serialization;
-using BelreVo.Platform.IcsAppBase.Logging;
 using log4net;
 using Newtonsoft.Json;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;

@@ -64,14 +64,14 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.DataSources
 
             // In end-of-day mode, live ticks only matter when the chart reaches the latest date.
             // An older end date requests no intraday data at all.
-            if (dsp.Frequency.Type==FrequencyType.EndOfDay)
+            if (dsp.Frequency.Type==FrequencyType.Historical)
             {
                 if (_dateResolution.IsDateLaterThanOrEqualToLatest(dsp.EndDate))
                 {
                     var limitedDate = new ContextRelativeDate(ContextRelativeDateEnum.Latest);
                     // Both dates are pinned to Latest at tick frequency, so the request covers the
                     // current session only and not the chart's full range.
-                    _intradaySource.RequestUpdate(dsp.With(startDate: limitedDate, endDate:limitedDate, frequency:FrequencySetting.Ticks), group);
+                    _intradaySource.RequestUpdate(dsp.With(sd: limitedDate, ed:limitedDate, freq:FrequencySetting.Ticks), group);
                 }
             }
             else

@@ -6,9 +6,7 @@ using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
-using BelreVo.Platform.Application.ICS.Model.Property.Timing;
 using BelreVo.Platform.Application.ICS.Model.Services;
-using BelreVo.Platform.Application.ICS.Model.Types;
 using BelreVo.Platform.Application.ICS.Utilities;
 
 namespace BelreVo.Platform.Application.ICS.Model.Property.DataSources
@@ -94,7 +92,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.DataSources
             if (!supportedType)
                 RaiseValueUpdated(this, new ValueUpdatedEventArg(new[] { ResultData.NaData }));
 
-            if (dsp.Frequency.Type == General.FrequencyType.Interval)
+            if (dsp.Frequency.Type == General.FrequencyType.Intraday)
             {
                 // For interval frequencies, no intraday source is built without a usable ticker.
                 // That leaves _perModeDataSource null, so ProcessUpdate reports NA again.

@@ -8,6 +8,7 @@ using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
 using BelreVo.Platform.Application.ICS.Model.Services;
+using FetcherCache = BelreVo.Platform.Application.ICS.General.FetcherCache;
 
 namespace BelreVo.Platform.Application.ICS.Model.Property.DataSources
 {
@@ -93,10 +94,10 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.DataSources
         {
             // Exact bins over the requested period are only needed for interval frequencies that
             // have a time-and-sales field. In every other case the request is real-time only.
-            bool needExactFrequency = (dsp.Frequency.Type == General.FrequencyType.Interval)
+            bool needExactFrequency = (dsp.Frequency.Type == General.FrequencyType.Intraday)
                                           ? _intradayDefinition.TimeSalesDefinition != null
                                           : false;
-            bool tickerDoesSupportsFxConversions = (dsp.Frequency.Type == General.FrequencyType.Interval)
+            bool tickerDoesSupportsFxConversions = (dsp.Frequency.Type == General.FrequencyType.Intraday)
                                                        ? ChartBasicObjects.Data.DataSource.IntradayDataSource.SupportsRtFxConversion(_tickerCache, _ticker)
                                                        : RealTimeDataSource.SupportsRtFxConversion(_tickerCache, _ticker);
             var localCurrency = CurrencyResolver.ResolveLocalCurrency(_tickerCache, _ticker, dsp.Currency);

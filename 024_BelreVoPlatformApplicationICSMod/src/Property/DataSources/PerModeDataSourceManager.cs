@@ -86,11 +86,11 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.DataSources
 
             ContextRelativeDate newStartDate;
             if (ReplacementDate(StartDateKey, StartTimeKey, original.Variables, out newStartDate))
-                parameter = parameter.With(startDate: newStartDate);
+                parameter = parameter.With(sd: newStartDate);
 
             ContextRelativeDate newEndDate;
             if (ReplacementDate(EndDateKey, EndTimeKey, original.Variables, out newEndDate))
-                parameter = parameter.With(endDate: newEndDate);
+                parameter = parameter.With(ed: newEndDate);
 
             return parameter;
         }

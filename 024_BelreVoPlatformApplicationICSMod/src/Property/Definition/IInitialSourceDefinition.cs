@@ -1,13 +1,7 @@
 using System;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.IcsAppBase.Core;
-using BelreVo.Platform.IcsAppBase.Logging;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Chart;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
-using BelreVo.Platform.Application.ICS.Model.ChartTypes.Horizon;
-using BelreVo.Platform.Application.ICS.Model.Documents.Tabsets;
-using BelreVo.Platform.Application.ICS.Model.FdpProperties;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.Sliders;

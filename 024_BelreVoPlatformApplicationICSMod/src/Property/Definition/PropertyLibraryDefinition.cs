@@ -1,6 +1,5 @@
 using System.ComponentModel;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Categories;
 using BelreVo.Platform.Application.ICS.Model.Property.Definition;
 
 namespace BelreVo.Platform.Application.ICS.Model.Property.Definition
@@ -9,7 +8,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Definition
     /// The Description strings are display texts. Member order sets each underlying value, so
     /// insert new members only at the end.
     /// </summary>
-    public enum AlvatecChartPropertyIdType
+    public enum FdsChartPropertyIdType
     {
         [Description("Primary ID")]
         PrimaryId,
@@ -30,7 +29,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Definition
         CustomId
     }
 
-    public enum AlvatecChartPropertyResultType
+    public enum FdsChartPropertyResultType
     {
         [Description("String")]
         String,

@@ -13,6 +13,8 @@ using BelreVo.Platform.Application.ICS.Model.SYVAREL.SyvarelContent;
 using BelreVo.Platform.Application.ICS.Model.Logging;
 using BelreVo.Platform.ApplicationInterface;
 using log4net;
+using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
+using LoggingConstants = BelreVo.Platform.Application.ICS.Model.Logging.LoggingConstants;
 
 namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
 {
@@ -46,7 +48,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
         private static readonly BelreVo.Utilities.Atlas.Lazy<string> OutputLogFilePath = new BelreVo.Utilities.Atlas.Lazy<string>(() =>
         {
             string userLogDir;
-            if (!FdsFileLocationsWrapper.TryGetLogDirectory(out userLogDir))
+            if (!AlvatecFileLocationsWrapper.TryGetLogDirectory(out userLogDir))
             {
                 return string.Empty;
             }
@@ -159,7 +161,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
             bool loadInNewTab;
             if (TryExtractLoadInNewTab(state, out loadInNewTab))
             {
-                content.LoadTabOption = loadInNewTab ? NewTabOptions.New : NewTabOptions.Replaces;
+                content.LoadTabOption = loadInNewTab ? NewTabOptions.NewTab : NewTabOptions.CurrentTab;
             }
 
             FilePathInfo chartPath;
@@ -169,7 +171,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
             {
                 content.ChartPath = chartPath;
             }
-            else if (content.Action == SyvarelAction.Open)
+            else if (content.Action == SyvarelAction.OpenChart)
             {
                 throw new ArgumentException("Must provide a chart file path.");
             }
@@ -228,7 +230,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
             {
                 if (state.Read(ChartPathKey, out value))
                 {
-                    action = SyvarelAction.Open;
+                    action = SyvarelAction.OpenChart;
                 }
             }
 
@@ -385,7 +387,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
 
             // A value that cannot be parsed as a path returns false, the same as a missing key, so
             // callers cannot tell the two apart.
-            if (GuiPath.TryParseFilePathInfo(value, GuiPathStyle.WindowsNaive, ref path))
+            if (GuiPath.TryParseFilePathInfo(value, GuiPathStyle.NoSignature, out path))
             {
                 path.Signature = signature;
                 return true;

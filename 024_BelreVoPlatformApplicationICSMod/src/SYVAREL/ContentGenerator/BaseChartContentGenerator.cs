@@ -81,7 +81,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
         LabelPosition pos;
         // A stats position is read only for Individual stats. For any other display type STATS_POS
         // is ignored.
-        if (chartContent.StatsDisplayType == StatsDisplayType.Individual && TryExtractStatsDisplayPosition(out pos))
+        if (chartContent.StatsDisplayType == StatsDisplayType.AllSeries && TryExtractStatsDisplayPosition(out pos))
         {
           chartContent.LabelPosition = pos;
         }
@@ -120,7 +120,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
 
     private bool TryExtractStatsDisplayType(out StatsDisplayType type)
     {
-      type = StatsDisplayType.List;
+      type = StatsDisplayType.AllSeries;
 
       string stats;
       if (State.Read(StatsTypeKey, out stats))
@@ -142,7 +142,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
 
     private bool TryExtractStatsDisplayPosition(out LabelPosition pos)
     {
-      pos = LabelPosition.BottomLeft;
+      pos = LabelPosition.Left;
 
       string posString;
       if (State.Read(StatsPositionKey, out posString))

@@ -27,11 +27,11 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
     /// <param name="state">FDT application state that contains state information used to generate content</param>
     /// <param name="chartType">The chart type to create content for. If chart type is not specified then chart type will be extracted from the <see cref="IApplicationState"/></param>
     /// <returns><see cref="BaseChartContent"/> extracted from the state object.</returns>
-    public static BaseChartContent ExtractChartContent(IApplicationState state, ChartType chartType = ChartType.None)
+    public static BaseChartContent ExtractChartContent(IApplicationState state, ChartType chartType = ChartType.UNKNOWN)
     {
       Contract.Requires(state != null, "state != null");
 
-      if (chartType == ChartType.None)
+      if (chartType == ChartType.UNKNOWN)
       {
         chartType = ExtractChartType(state);
       }
@@ -41,16 +41,16 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
       {
         // Must stay in step with the switch in ApplicationContentPopulator, so that exported
         // content can be populated again.
-        case ChartType.Historical:
-        case ChartType.Price:
-        case ChartType.Valuation:
-        case ChartType.EconomicAnalysis:
+        case ChartType.HISTORICAL:
+        case ChartType.PRICE:
+        case ChartType.VALUATION:
+        case ChartType.ECONOMIC_ANALYSIS:
           chartContentGenerator = new HistoricalChartContentGenerator(state);
           break;
-        case ChartType.Spread:
+        case ChartType.SPREAD:
           chartContentGenerator = new SpreadChartContentGenerator(state);
           break;
-        case ChartType.YieldCurve:
+        case ChartType.YIELD_CURVE:
           chartContentGenerator = new YieldCurveChartContentGenerator(state);
           break;
         default:
@@ -70,7 +70,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
     {
       Contract.Requires(state != null, "state != null");
 
-      var chartType = ChartType.Historical;
+      var chartType = ChartType.HISTORICAL;
       string chartTypeString;
       if (!state.Read(ChartTypeKey, out chartTypeString))
       {
@@ -83,22 +83,22 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
       switch (chartTypeString)
       {
         case HistoricalType:
-          chartType = ChartType.Historical;
+          chartType = ChartType.HISTORICAL;
           break;
         case EconomicAnalysisType:
-          chartType = ChartType.EconomicAnalysis;
+          chartType = ChartType.ECONOMIC_ANALYSIS;
           break;
         case PriceType:
-          chartType = ChartType.Price;
+          chartType = ChartType.PRICE;
           break;
         case ValuationType:
-          chartType = ChartType.Valuation;
+          chartType = ChartType.VALUATION;
           break;
         case SpreadType:
-          chartType = ChartType.Spread;
+          chartType = ChartType.SPREAD;
           break;
         case YieldCurveType:
-          chartType = ChartType.YieldCurve;
+          chartType = ChartType.YIELD_CURVE;
           break;
         default:
           throw new ArgumentException($"Unknown chart type {chartTypeString}");

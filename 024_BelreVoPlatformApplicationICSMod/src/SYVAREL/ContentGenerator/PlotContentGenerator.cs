@@ -5,7 +5,6 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
     using BelreVo.Platform.Application.ICS.Model.ChartTypes;
     using BelreVo.Platform.Application.ICS.Model.SYVAREL.SyvarelContent;
     using BelreVo.Platform.ApplicationInterface;
-    using BelreVo.Platform.Utilities;
     using BelreVo.Utilities.Atlas;
     using System;
     using System.Collections.Generic;
@@ -273,14 +272,14 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
 
             // Default when no mode is given: Link with default index and an empty relative
             // identifier. Only P0 replaces this, in the else branch at the end.
-            var plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.Link, IndexInfo.CreateDefaultIndexInfo(), RelativeInfo.UseIndex(string.Empty));
+            var plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.ChartDefault, IndexInfo.CreateDefaultIndexInfo(), RelativeInfo.UseIndex(string.Empty));
 
             if (!string.IsNullOrWhiteSpace(pMode))
             {
                 var valId = string.Empty;
                 var valIndex = IndexInfo.DefaultIndexValue();
                 var indexValueType = IndexValueType.Value;
-                var indexDate = new ContextRelativeDate(ContextRelativeDateEnum.DateOfFirstPoint);
+                var indexDate = new ContextRelativeDate(ContextRelativeDateEnum.FirstTradingRecord);
                 string relativeIdentifier = string.Empty;
                 var indexParsed = false;
 
@@ -333,21 +332,21 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
                 switch (pMode)
                 {
                     case "IND":
-                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.IndividualSeries, indexInfo, relativeInfo);
+                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.ChartDefault, indexInfo, relativeInfo);
                         break;
                     case "IND_A":
-                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.AllIndividualSeries, indexInfo, relativeInfo);
+                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.ChartDefault, indexInfo, relativeInfo);
                         break;
                     case "REL":
-                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.RelativeToIndex, indexInfo, relativeInfo);
+                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.Relative, indexInfo, relativeInfo);
                         break;
                     case "REL_S":
                         // REL_S and REL_D share the RelativeToIndex mode and differ only in how
                         // the benchmark is applied: subtracted or divided.
-                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.RelativeToIndex, indexInfo, RelativeInfo.SubtractBenchmark(relativeIdentifier));
+                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.Relative, indexInfo, RelativeInfo.SubtractBenchmark(relativeIdentifier));
                         break;
                     case "REL_D":
-                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.RelativeToIndex, indexInfo, RelativeInfo.DivideByBenchmark(relativeIdentifier));
+                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.Relative, indexInfo, RelativeInfo.DivideByBenchmark(relativeIdentifier));
                         break;
                     case "LINK":
                         // P0 is the plot others link to, so linking it would refer to itself.
@@ -356,7 +355,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
                             throw new SyvarelException("P0 cannot link to itself.");
                         }
 
-                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.Link, indexInfo, relativeInfo);
+                        plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.ChartDefault, indexInfo, relativeInfo);
                         break;
                     case "ABS":
                         plotData = PlotDataModeInfo.CreatePlotDataInfo(PlotDataModeOptions.Absolute, indexInfo, relativeInfo);

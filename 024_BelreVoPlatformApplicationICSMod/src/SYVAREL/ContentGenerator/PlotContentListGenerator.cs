@@ -1,6 +1,5 @@
 namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
 {
-    using BelreVo.Platform.Utilities;
     using System;
     using System.Collections.Generic;
     using System.Diagnostics.Contracts;

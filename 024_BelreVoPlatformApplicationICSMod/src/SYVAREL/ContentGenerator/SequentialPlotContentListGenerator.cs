@@ -1,8 +1,6 @@
 using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.Model.Centerpane.HistoricalChart;
-using BelreVo.Platform.Application.ICS.Model.Centerpane.LinkedChart;
 using BelreVo.Platform.Application.ICS.Model.SYVAREL.SyvarelContent;
 using BelreVo.Platform.ApplicationInterface;
 

@@ -7,7 +7,6 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
     using BelreVo.Platform.Application.ICS.Model.SYVAREL.SyvarelContent;
     using BelreVo.Platform.Application.ICS.Utilities;
     using BelreVo.Platform.ApplicationInterface;
-    using BelreVo.Platform.Utilities;
     using System;
     using System.Collections.Generic;
     using System.Diagnostics.Contracts;

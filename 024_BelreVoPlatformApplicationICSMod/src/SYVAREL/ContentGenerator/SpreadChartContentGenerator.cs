@@ -80,7 +80,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
         {
             // The out value is only defined on success; Across is a placeholder that the caller
             // never reads when nothing is found.
-            option = SpreadOption.Across;
+            option = SpreadOption.YieldWorst;
 
             string spreadOption;
 

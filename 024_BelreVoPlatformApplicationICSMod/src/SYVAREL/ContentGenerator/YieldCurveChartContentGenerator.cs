@@ -121,7 +121,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
 
     private bool TryExtractSpreadMode(bool isSpreadEnabled, bool isGraphAll, out YieldCurveSpreadMode spreadMode)
     {
-      spreadMode = YieldCurveSpreadMode.None;
+      spreadMode = YieldCurveSpreadMode.FromEarliest;
 
       if (isSpreadEnabled)
       {
@@ -143,7 +143,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
         }
         else
         {
-          spreadMode = YieldCurveSpreadMode.GraphAll;
+          spreadMode = YieldCurveSpreadMode.FromEarliest;
           return true;
         }
       }
@@ -156,7 +156,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
       // The parameter is only meaningful for H3; every other mode leaves it at -1 and reports
       // failure.
       parameter = -1;
-      if (isSpreadEnabled && spreadMode == YieldCurveSpreadMode.H3 && ContentGeneratorHelpers.TryExtractIntegerProperty(this.State, SpreadModeParameterKey, out parameter))
+      if (isSpreadEnabled && spreadMode == YieldCurveSpreadMode.BaseCurve && ContentGeneratorHelpers.TryExtractIntegerProperty(this.State, SpreadModeParameterKey, out parameter))
       {
         return true;
       }

@@ -61,16 +61,16 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentPopulator
         {
           // These four types share one populator, and ChartContentGenerator groups them the same
           // way on export, so keep the two switches in step.
-          case ChartType.Historical:
-          case ChartType.EconomicAnalysis:
-          case ChartType.Price:
-          case ChartType.Valuation:
+          case ChartType.HISTORICAL:
+          case ChartType.ECONOMIC_ANALYSIS:
+          case ChartType.PRICE:
+          case ChartType.VALUATION:
             chartContentPopulator = new HistoricalChartContentPopulator(_currentChart, _services, chartContent);
             break;
-          case ChartType.Spread:
+          case ChartType.SPREAD:
             chartContentPopulator = new SpreadChartContentPopulator(_currentChart, _services, chartContent);
             break;
-          case ChartType.YieldCurve:
+          case ChartType.YIELD_CURVE:
             chartContentPopulator = new YieldCurveChartContentPopulator(_currentChart, _services, chartContent);
             break;
           default:

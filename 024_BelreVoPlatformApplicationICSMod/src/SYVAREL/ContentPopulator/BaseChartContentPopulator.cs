@@ -99,8 +99,8 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentPopulator
                 // Set attributes on the chart context
                 Services.GetServiceOrThrow<IChartWrapper>().SetAttributes(
                     string.Empty,
-                    Interop.FDSChartUnicode.SetFlags.Attr |
-                    Interop.FDSChartUnicode.SetFlags.Kv,
+                    BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS |
+                    BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS,
                     _chartContent.Attributes);
             }
         }

@@ -2,12 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Factories;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Benchmarks;
-using BelreVo.Platform.Application.ICS.General.Extensions;
 using BelreVo.Platform.Application.ICS.Model.Benchmarks;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
@@ -15,7 +13,6 @@ using BelreVo.Platform.Application.ICS.Model.ChartTypes;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 using BelreVo.Platform.Application.ICS.Model.SYVAREL.SyvarelContent;
 using BelreVo.Platform.Application.ICS.Model.Services;
-using Attributes = BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Attributes;
 
 namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentPopulator
 {
@@ -225,7 +222,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentPopulator
             if (_plotContent.Attributes.Any())
             {
                 _plot.ObjectAttributes.SetUserAttributes(_plotContent.Attributes);
-                _services.GetServiceOrThrow<IChartWrapper>().SetAttributes(_plot.Name, SetFlags.OnlySpecific,
+                _services.GetServiceOrThrow<IChartWrapper>().SetAttributes(_plot.Name, SetFlags.SET_NO_FLAGS,
                     _plotContent.Attributes);
             }
         }
@@ -405,7 +402,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentPopulator
             var dataSource = new DataSourceDescriptor( new DataItemDefinition( name, new FqlDataItemDefinitions( dateSource.Fql.FqlCode, fqlFormula, TimeSpan.MaxValue ), 
                                                                                      RealTimeDataItemDefinitions.Empty, 
                                                                                      IntradayDataItemDefinitions.Empty, 
-                                                                                     new DataTypes( DataType.Numeric, DataType.TimeSeries ), 
+                                                                                     new DataTypes( DataType.Float, DataType.Date ), 
                                                                                      needsTicker,
                                                                                      supportsFiscal ),
                                                        chartInfo );

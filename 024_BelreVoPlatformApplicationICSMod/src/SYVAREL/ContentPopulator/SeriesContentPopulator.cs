@@ -2,9 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Factories;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
@@ -68,7 +67,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentPopulator
 
             if (_seriesContent.AxisType != null)
             {
-                _chart.ChangeAxis(_series.Name, (ChartAxis)_seriesContent.AxisType);
+                _chart.ChangeAxis(_series.Name, (AxisType)_seriesContent.AxisType);
             }
 
             if (_seriesContent.DrawStyle != null)
@@ -82,7 +81,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentPopulator
             if (_seriesContent.Attributes.Any())
             {
                 _series.ObjectAttributes.SetUserAttributes(_seriesContent.Attributes);
-                _services.GetServiceOrThrow<IChartWrapper>().SetAttributes(_series.Name, SetFlags.OnlySpecific,
+                _services.GetServiceOrThrow<IChartWrapper>().SetAttributes(_series.Name, SetFlags.SET_NO_FLAGS,
                     _seriesContent.Attributes);
             }
         }
@@ -130,7 +129,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentPopulator
                 var plotName = _plot.Name;
                 foreach (var drawingTool in _seriesContent.DrawingTools)
                 {
-                    var seriesData = DrawingToolFactory.CreateSeriesDataFromToolAndChartData(drawingTool.ToolType, plotName, seriesName, DataType.Numeric);
+                    var seriesData = DrawingToolFactory.CreateSeriesDataFromToolAndChartData(drawingTool.ToolType, plotName, seriesName, DataType.Float);
                     seriesData.ExtraAttributes = Attributes.GetAttrsAsList( drawingTool.Attributes );
                     _chart.GetDrawingToolsManager().AddDrawingToolToChart(seriesData);
                 }

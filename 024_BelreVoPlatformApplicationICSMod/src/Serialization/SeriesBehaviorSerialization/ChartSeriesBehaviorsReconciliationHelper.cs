@@ -10,6 +10,7 @@ using BelreVo.Platform.Application.ICS.Model.SeriesMathandTransforms;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
+using TransformationDefinition = BelreVo.Platform.Application.ICS.Model.DataDefinition.TransformationDefinition;
 
 namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSerialization
 {
@@ -54,7 +55,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
                     behavior = ResolveSeriesBehaviorForBackwardsCompatablity(technicalParameters, behavior);
                     // A fresh parameter list is fetched here, so the variables added above do not
                     // take part in the label substitution.
-                    behavior.Label = Utilities.ResolveFqlFAndSubstituteVaribles(series.TechnicalParametersManager.GetParameterList(),
+                    behavior.Label = ChartBasicObjects.Data.Utilities.ResolveFqlFAndSubstituteVaribles(series.TechnicalParametersManager.GetParameterList(),
                         behavior.Label);
 
                     seriesNameToBehaviorDictionary.Add(seriesName, behavior);
@@ -121,7 +122,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
                     // Use the historical transformed definition, keeping the
                     // data item id of the calculation.
                     var definition = calcDefinition.Historical.TransformedDefinition.With(
-                        dataItemId: calcDefinition.DataItemId);
+                        id: calcDefinition.DataItemId);
 
 
                     // Update the data source to use the new data item definition.
@@ -138,7 +139,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
                 }
             }
 
-            var backwardsCompatableBehavior = behavior.With(dataSourceReferences: dataSourceReferences);
+            var backwardsCompatableBehavior = behavior.With(dataSources: dataSourceReferences);
 
             // This mutates the caller's dictionary, adding the special-handled series' variables
             // before resolving.
@@ -204,15 +205,15 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
 
                 switch (dataSourceReference.DataSource.Definition.DefinitionType)
                 {
-                    case DataItemDefinitionType.Calculation:
+                    case DataItemDefinitionType.CalculationDataItemDefinition:
                         definition = GetResolvedCalculationDataItemDefinition(dataSourceReference.DataSource.Definition,
                             ternarySearchTree);
                         break;
-                    case DataItemDefinitionType.YieldCurveSpread:
+                    case DataItemDefinitionType.CustomDataItemDefinition:
                         definition = GetResolvedYieldCurveSpreadDataItemDefinition(dataSourceReference.DataSource.Definition,
                             ternarySearchTree);
                         break;
-                    case DataItemDefinitionType.Data:
+                    case DataItemDefinitionType.DataItemDefinition:
                         definition = GetResolvedDataItemDefinition(dataSourceReference.DataSource.Definition,
                             ternarySearchTree);
                         break;
@@ -242,7 +243,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
                 var newDataSource = dataSourceReference.With(dataSource: dataSource);
                 dataSourceReferences.Add(newDataSource);
             }
-            var backwardsCompatableBehavior = seriesBehavior.With(dataSourceReferences: dataSourceReferences);
+            var backwardsCompatableBehavior = seriesBehavior.With(dataSources: dataSourceReferences);
             return backwardsCompatableBehavior;
         }
 
@@ -262,15 +263,15 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             // succeed; a mismatched type would make dataDefinition null and throw below.
             var dataDefinition = definition as DataItemDefinition;
 
-            var newXFqlDef = dataDefinition.FqlDataItem.X.With(fqlCode:
+            var newXFqlDef = dataDefinition.FqlDataItem.X.With(fqlcode:
                 FqlUtils.ReplaceValues(dataDefinition.FqlDataItem.X.FqlCode, ternarySearchTree));
-            var newYFqlDef = dataDefinition.FqlDataItem.Y.With(fqlCode:
+            var newYFqlDef = dataDefinition.FqlDataItem.Y.With(fqlcode:
                 FqlUtils.ReplaceValues(dataDefinition.FqlDataItem.Y.FqlCode, ternarySearchTree));
             var fqlDataItem = dataDefinition.FqlDataItem.With(x: newXFqlDef, y: newYFqlDef);
 
             // Parameters are cleared because, once variables are substituted into the FQL, the
             // definition no longer depends on them.
-            IDataItemDefinition retVal = dataDefinition.With(fqlDataItem: fqlDataItem, fdsParameters: new List<string>());
+            IDataItemDefinition retVal = dataDefinition.With(fqlDataItem: fqlDataItem, technicalParamters: new List<string>());
 
             return retVal;
         }
@@ -312,7 +313,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             var newHistoricalDefinition = GetResolvedHistoricalDefinition(calcDef.Historical, ternarySearchTree);
 
             IDataItemDefinition retVal = calcDef.With(
-                transformation: newTransformation,
+                tran: newTransformation,
                 intraday: newIntradayDefinition,
                 historical: newHistoricalDefinition);
 
@@ -342,7 +343,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             // literal values.
             var newTransformationDefinition = definition.With(
                 arguments: newArguments,
-                dependent: new List<string>());
+                techParams: new List<string>());
 
             return newTransformationDefinition;
         }
@@ -367,28 +368,28 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             {
                 switch (definitionInfo.Value.Definition.DefinitionType)
                 {
-                    case DataItemDefinitionType.Calculation:
+                    case DataItemDefinitionType.CalculationDataItemDefinition:
                         var calcDef = GetResolvedCalculationDataItemDefinition(definitionInfo.Value.Definition,
                             ternarySearchTree);
                         newNonTransformedDefinitions.Add(new KeyValuePair<string, DefinitionInfo>(
-                            definitionInfo.Key, definitionInfo.Value.With(definition: calcDef)));
+                            definitionInfo.Key, definitionInfo.Value.With(def: calcDef)));
                         break;
-                    case DataItemDefinitionType.YieldCurveSpread:
+                    case DataItemDefinitionType.CustomDataItemDefinition:
                         var yieldCurveSpreadDef = GetResolvedYieldCurveSpreadDataItemDefinition(definitionInfo.Value.Definition,
                             ternarySearchTree);
                         newNonTransformedDefinitions.Add(new KeyValuePair<string, DefinitionInfo>(
-                            definitionInfo.Key, definitionInfo.Value.With(definition: yieldCurveSpreadDef)));
+                            definitionInfo.Key, definitionInfo.Value.With(def: yieldCurveSpreadDef)));
                         break;
-                    case DataItemDefinitionType.Data:
+                    case DataItemDefinitionType.DataItemDefinition:
                         var definition = GetResolvedDataItemDefinition(definitionInfo.Value.Definition,
                             ternarySearchTree);
                         newNonTransformedDefinitions.Add(new KeyValuePair<string, DefinitionInfo>(
-                            definitionInfo.Key, definitionInfo.Value.With(definition: definition)));
+                            definitionInfo.Key, definitionInfo.Value.With(def: definition)));
                         break;
                 }
             }
 
-            var newIntradayDefinition = intraday.With(nonTransformedDefinitions: newNonTransformedDefinitions);
+            var newIntradayDefinition = intraday.With(nonTransDefs: newNonTransformedDefinitions);
 
             return newIntradayDefinition;
         }
@@ -417,30 +418,30 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             {
                 switch (definitionInfo.Value.Definition.DefinitionType)
                 {
-                    case DataItemDefinitionType.Calculation:
+                    case DataItemDefinitionType.CalculationDataItemDefinition:
                         var calcDef = GetResolvedCalculationDataItemDefinition(definitionInfo.Value.Definition,
                             ternarySearchTree);
                         newNonTransformedDefinitions.Add(new KeyValuePair<string, DefinitionInfo>(
-                            definitionInfo.Key, definitionInfo.Value.With(definition: calcDef)));
+                            definitionInfo.Key, definitionInfo.Value.With(def: calcDef)));
                         break;
-                    case DataItemDefinitionType.YieldCurveSpread:
+                    case DataItemDefinitionType.CustomDataItemDefinition:
                         var yieldCurveSpreadDef = GetResolvedYieldCurveSpreadDataItemDefinition(definitionInfo.Value.Definition,
                             ternarySearchTree);
                         newNonTransformedDefinitions.Add(new KeyValuePair<string, DefinitionInfo>(
-                            definitionInfo.Key, definitionInfo.Value.With(definition: yieldCurveSpreadDef)));
+                            definitionInfo.Key, definitionInfo.Value.With(def: yieldCurveSpreadDef)));
                         break;
-                    case DataItemDefinitionType.Data:
+                    case DataItemDefinitionType.DataItemDefinition:
                         var definition = GetResolvedDataItemDefinition(definitionInfo.Value.Definition,
                             ternarySearchTree);
                         newNonTransformedDefinitions.Add(new KeyValuePair<string, DefinitionInfo>(
-                            definitionInfo.Key, definitionInfo.Value.With(definition: definition)));
+                            definitionInfo.Key, definitionInfo.Value.With(def: definition)));
                         break;
                 }
             }
 
             var newHistoricalDefinition = historical.With(
-                transformedDefinition: newTransformedDefinition,
-                nonTransformedDefinitions: newNonTransformedDefinitions);
+                tranedDef: newTransformedDefinition,
+                nonTranedDefs: newNonTransformedDefinitions);
 
             return newHistoricalDefinition;
         }

@@ -14,12 +14,12 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.CustomAnnota
 	internal sealed class AlvatecChartTemplateCustomAnnotationDeserializer : ICustomAnnotationMetadataDeserializer<Series>
 	{
 		private readonly IDictionary<string, IcsVariable> _variableMap;
-		private readonly AlvatecChartToIcsSeriesDataMap _alvatecChartToIcsSeriesDataMap;
+		private readonly FdsChartToIcsSeriesDataMap _alvatecChartToIcsSeriesDataMap;
 		private readonly bool _chartIsNew;
 		private readonly bool _isPrototypeTemplate;
 
 		public AlvatecChartTemplateCustomAnnotationDeserializer(IDictionary<string, IcsVariable> variableMap,
-			AlvatecChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap, bool chartIsNew, bool isPrototypeTemplate)
+			FdsChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap, bool chartIsNew, bool isPrototypeTemplate)
 		{
 			_variableMap = variableMap;
 			_alvatecChartToIcsSeriesDataMap = alvatecChartToIcsSeriesDataMap;
@@ -88,9 +88,9 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.CustomAnnota
 		/// Returns null when the data map cannot supply children for this series. Only the child
 		/// ids are kept, in the order the map returns them.
 		/// </summary>
-		private static CustomAnnotationMetadata DeserializeAnnotation(AlvatecChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap, Series series, IEnumerable<string> attributes)
+		private static CustomAnnotationMetadata DeserializeAnnotation(FdsChartToIcsSeriesDataMap alvatecChartToIcsSeriesDataMap, Series series, IEnumerable<string> attributes)
 		{
-			if (alvatecChartToIcsSeriesDataMap.TryGetAllAlvatecChartDataChildrenFromAlvatecChartSeries(series, out var chartDatas))
+			if (alvatecChartToIcsSeriesDataMap.TryGetAllFdsChartDataChildrenFromFdsChartSeries(series, out var chartDatas))
 			{
 				IList<string> seriesChildrenIds = chartDatas.Select(seriesChild => seriesChild.Id).ToList();
 				return new CustomAnnotationMetadata{Name = series.Name, Children = seriesChildrenIds, Attrs = attributes.ToList()};

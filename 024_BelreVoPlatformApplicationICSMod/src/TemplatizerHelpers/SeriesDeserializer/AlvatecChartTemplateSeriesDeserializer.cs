@@ -23,7 +23,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeseri
 		private readonly IDictionary<string, SeriesInfo> _icsSeriesInfoMap;
 		private readonly IDictionary<string, IDictionary<string, ICS_Data>> _seriesAndChildIdToDataMap;
 		private readonly IDictionary<string, IDictionary<string, string>> _seriesValuesToBeUpgradedToTechnicalParams;
-		private readonly AlvatecChartToIcsSeriesDataMap _alvatecChartHierarchyAndSeriesToDataMap;
+		private readonly FdsChartToIcsSeriesDataMap _alvatecChartHierarchyAndSeriesToDataMap;
 		private readonly bool _isPrototypeTemplate;
 		private readonly ILabelProvider _labelProvider;
 		private readonly ChartingFeatureCollection _featureCollection;
@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeseri
 			IDictionary<string, SeriesInfo> icsSeriesInfoMap,
 			IDictionary<string, IDictionary<string, ICS_Data>> seriesAndChildIdToDataMap,
 			IDictionary<string, IDictionary<string, string>> seriesValuesToBeUpgradedToTechnicalParams,
-			AlvatecChartToIcsSeriesDataMap alvatecChartHierarchyAndSeriesToDataMap,
+			FdsChartToIcsSeriesDataMap alvatecChartHierarchyAndSeriesToDataMap,
 			ILabelProvider labelProvider,
 			ChartingFeatureCollection featureCollection,
 			bool isPrototypeTemplate)
@@ -180,7 +180,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeseri
 		{
 			Contract.Requires(variable != null);
 
-			return variable.EndOfLineLabels ?? EndOfLineLabelsType.Smart;
+			return variable.EndOfLineLabels ?? EndOfLineLabelsType.None;
 		}
 
 		private static IcsSeries GetIcsSeries(ChartTemplate chartTemplate, string seriesName)

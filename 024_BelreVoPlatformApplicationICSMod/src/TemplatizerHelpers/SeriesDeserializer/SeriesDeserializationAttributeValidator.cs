@@ -3,8 +3,6 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.ObjectId;
-using SeriesName = BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series.SpecialSeriesNames;
 using log4net;
 
 namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeserializer

@@ -5,11 +5,11 @@ using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
 using BelreVo.Platform.Application.ICS.Model.Serialization.TechnicalIndicatorsFeature;
-using BelreVo.Platform.Application.ICS.Offsets;
 using BelreVo.Platform.Application.ICS.Utilities;
 using BelreVo.Platform.Application.ICS.IcsChartTemplateLib;
 using Newtonsoft.Json;
 using JetBrains.Annotations;
+using BelreVo.Platform.Application.ICS.General;
 
 namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeserializer
 {

@@ -8,6 +8,7 @@ using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 using BelreVo.Platform.Application.ICS.Model.SeriesMathandTransforms;
+using TransformationDefinition = BelreVo.Platform.Application.ICS.Model.DataDefinition.TransformationDefinition;
 
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource
 {
@@ -95,7 +96,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                     {
                         // An index transformation is rebound to this child's own data type, so
                         // each input is indexed on itself.
-                        moddedTran = indexT.With(dataSymbol: child.DataChild.Type);
+                        moddedTran = indexT.With(parentObjectTyp: child.DataChild.Type);
                     }
                     var relT = tran as RelativeTransformation;
                     if (relT != null)
@@ -103,7 +104,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                         // A relative transformation is rebound to this child and its relative
                         // ticker is cleared, so the input is not made relative to another ticker.
                         moddedTran = relT.With(
-                            dataSymbol: child.DataChild.Type,
+                            parentObjType: child.DataChild.Type,
                             relativeTicker: string.Empty);
                     }
                     trs.Add(moddedTran);
@@ -215,7 +216,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                                         ? new DataSourceDescriptor(def as DataItemDefinition, FdsChartInfo.Empty)
                                         : new DataSourceDescriptor(def as CalculationDataItemDefinition, FdsChartInfo.Empty);
 
-            var dataNamesForFdsChartItem = ICS_Data.GenerateFdsChartDataNames("Non FdsChart Data", def);
+            var dataNamesForFdsChartItem = ICS_Data.GenerateAlvatecChartDataNames("Non FdsChart Data", def);
             var dataObj = ICS_Factories.CreateDataObject(state, dataSourceDescriptor, dataNamesForFdsChartItem, NoopAxis.Instance, isTransformable);
             return dataObj;
         }

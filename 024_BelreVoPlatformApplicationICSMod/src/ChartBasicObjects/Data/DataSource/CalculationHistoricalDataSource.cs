@@ -5,6 +5,8 @@ using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 using BelreVo.Platform.Application.ICS.Model.SeriesMathandTransforms;
+using TransformationDefinition = BelreVo.Platform.Application.ICS.Model.DataDefinition.TransformationDefinition;
+using BelreVo.Platform.Application.ICS.General;
 
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource
 {
@@ -88,7 +90,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
             //['u' calculation charts will be applied by the frequency override in the calculation]
             if (CalculationFrequency != FrequencySetting.Blank)
             {
-                p = p.With(frequency: CalculationFrequency);
+                p = p.With(freq: CalculationFrequency);
             }
 
             // A trailing "TD" is stripped, so "5DTD" becomes "5D" and the relative start date gets
@@ -105,7 +107,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
             {
                 //Calculate the start date for the non-transformed datachildren
                 var availableDate = string.Format(CalculationFrequency == FrequencySetting.Daily ? "-1AY" : "{0}-{1}{2}", para.StartDate.GetFqlCompliantString(), TransformationDef.Args.BackwardPeriod, freqWithoutTd);
-                p = p.With(startDate: new ContextRelativeDate(availableDate));
+                p = p.With(sd: new ContextRelativeDate(availableDate));
             }
 
             var dict = p.Variables;

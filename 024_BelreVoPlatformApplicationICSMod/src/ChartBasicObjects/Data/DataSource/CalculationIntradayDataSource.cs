@@ -22,11 +22,11 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 
             var changedDataTypes = types;
 
-            if (types.X == DataType.Bar)
+            if (types.X == DataType.Int)
             {
                 // Bar on the X type is turned into Line for the derived series, and the Y type is
                 // kept.
-                changedDataTypes = new DataTypes(DataType.Line, types.Y);
+                changedDataTypes = new DataTypes(DataType.Float, types.Y);
             }
             Types = changedDataTypes;
         }
@@ -53,7 +53,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 
             if (CalculationFrequency != FrequencySetting.Blank)
             {
-                updatedParams = para.With(frequency: CalculationFrequency);
+                updatedParams = para.With(freq: CalculationFrequency);
             }
 
             foreach (var nonTransformedChild in NonTransformedDataChildren.Values)

@@ -6,7 +6,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
     // Used to mark a DataItemDefinition to be a Custom Type and sets the name
     // ICS will refer when registering or resuming a custom type.
     [AttributeUsage(AttributeTargets.Class, AllowMultiple = false, Inherited = true)]
-    internal class CustomDataItemDefinitionAttribute : Attribute
+    internal class CustomDataItemDefinitionAttribute : System.Attribute
     {
         #region Constructors
 

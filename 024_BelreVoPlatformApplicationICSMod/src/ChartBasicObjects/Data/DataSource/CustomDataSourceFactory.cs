@@ -37,7 +37,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
         {
             // Only the executing assembly is scanned, so marked types elsewhere are never found.
             var types = Assembly.GetExecutingAssembly().GetTypes()
-                                .Where(x => Attribute.IsDefined(x, typeof(CustomDataItemDefinitionAttribute)));
+                                .Where(x => System.Attribute.IsDefined(x, typeof(CustomDataItemDefinitionAttribute)));
             // Two types with the same definition name make ToDictionary throw, which fails the
             // whole store.
             _dataItemDefinitions = types.ToDictionary(

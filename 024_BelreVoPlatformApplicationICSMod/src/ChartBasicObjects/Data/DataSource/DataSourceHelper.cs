@@ -21,7 +21,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
             TickerMetadata metadata = tickerCache.GetMetadata(ticker);
             // Any real-time FX support other than NotAvailable is enough, whatever the target
             // currency.
-            if (metadata.SupportsRtFxConversion != FxConversionType.NotAvailable)
+            if (metadata.SupportsRtFxConversion != FxConversionType.DoesNotSupportConversion)
             {
                 return true;
             }

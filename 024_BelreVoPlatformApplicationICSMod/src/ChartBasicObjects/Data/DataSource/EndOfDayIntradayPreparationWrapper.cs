@@ -246,7 +246,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
             {
                 // Asks for the value from the index start date forward; the first non-NA value is
                 // the base being indexed.
-                var indexedDSP = dsp.With(_indexTransformation.IndexStartDate, new ContextRelativeDate(ContextRelativeDateEnum.MinValue));
+                var indexedDSP = dsp.With(_indexTransformation.IndexStartDate, new ContextRelativeDate(ContextRelativeDateEnum.Latest));
                 _indexedDateValueRequest = Utilities.ParseFqlParameters(_fqlCode, indexedDSP);
                 fqlRequests.AddRequest(new FqlRequest(_ticker, _indexedDateValueRequest));
             }
@@ -308,10 +308,10 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                 var vars = new Dictionary<string, string>(dsp.Variables);
                 // The values are asked for in absolute mode so the factor comes from raw prices,
                 // not from values already made relative.
-                vars["varDATAMODE"] = DataMode.Absolute.GetNameForFqlVariable();
+                vars["varDATAMODE"] = DataMode.ABS_MODE.GetNameForFqlVariable();
 
                 var dspRelativeAndIndexed = dsp.With(_relativeTransformation.IndexedStartDate,
-                        new ContextRelativeDate(ContextRelativeDateEnum.MinValue), vars: vars);
+                        new ContextRelativeDate(ContextRelativeDateEnum.Latest), variables: vars);
                 var parsedPrimaryValueFqlFormula = Utilities.ParseFqlParameters(_fqlDataItemDefinition.Y.FqlCode, dspRelativeAndIndexed);
 
                 var parsedRelativeValueFqlFormula = parsedPrimaryValueFqlFormula;
@@ -355,9 +355,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                         var primaryDate = fqlRequests.GetResult(_primaryDateRequest);
                         // Date vectors are normalized before being paired with values, so primary
                         // and relative points line up by date.
-                        FqlDataSource.NormalizeDateResultVector(primaryDate);
+                        FqlDataSource.NormalizeDateResultVector(primaryDate, DataType.DateTime);
                         var relativeValueDate = fqlRequests.GetResult(_relativeDateRequest);
-                        FqlDataSource.NormalizeDateResultVector(relativeValueDate);
+                        FqlDataSource.NormalizeDateResultVector(relativeValueDate, DataType.DateTime);
                         var primaryDataPoints = DataVectorHelper.GetDataPointList(primaryDate, fqlRequests.GetResult(_primaryValueRequest), true);
                         var relativeDataPoints = DataVectorHelper.GetDataPointList(relativeValueDate, fqlRequests.GetResult(_relativeValueRequest), true);
 

@@ -1,7 +1,6 @@
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
-using BelreVo.Platform.Application.ICS.Model.ICSCalendar;
 using BelreVo.Platform.Application.ICS.Model.Services;
 
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource

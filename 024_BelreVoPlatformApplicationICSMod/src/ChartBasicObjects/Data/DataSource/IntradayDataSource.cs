@@ -8,6 +8,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
     using Extensions.DoubleExtensions;
     using ICS_Data_Fetcher;
     using Model.ChartTypes;
+    using NA = BelreVo.Platform.Application.ICS.Utilities.NA;
 
     /// <summary>
     /// The intraday data source.
@@ -110,9 +111,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
             var parsedDataType = types;
             // A RawPrimaryField type is stored as PrimaryField with the same Y type, so everything
             // after this point only ever sees PrimaryField.
-            if (types.X == General.DataType.RawPrimaryField)
+            if (types.X == General.DataType.String)
             {
-                parsedDataType = new DataDefinition.DataTypes(General.DataType.PrimaryField, types.Y);
+                parsedDataType = new DataDefinition.DataTypes(General.DataType.DateTime, types.Y);
             }
 
             _dataTypes = parsedDataType;
@@ -171,9 +172,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 
             // The update type is fixed for the whole request, because every live callback is tied
             // to the frequency chosen here.
-            var updateType = period.Frequency.Unit == IntradayFrequencyUnit.All
-                ? DataSourceUpdatedType.TransparentDynamicUpdate
-                : DataSourceUpdatedType.Normal;
+            var updateType = period.Frequency.Unit == IntradayFrequencyUnit.AllTicks
+                ? DataSourceUpdatedType.Append
+                : DataSourceUpdatedType.MergeInto;
 
             ISet<IntradayFieldInfo> fields = DataDefinition.IntradayDataItemDefinitions.GetIntradayFieldInfo(_itemDefs);
             // The comparison request has to exist before the primary request is added, because
@@ -283,9 +284,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                             result.GetResultsOf,
                             _relativeTransformation);
 
-                        var updateType = period.Frequency.Unit == IntradayFrequencyUnit.All
-                            ? DataSourceUpdatedType.TransparentDynamicUpdate
-                            : DataSourceUpdatedType.Normal;
+                        var updateType = period.Frequency.Unit == IntradayFrequencyUnit.AllTicks
+                            ? DataSourceUpdatedType.Append
+                            : DataSourceUpdatedType.MergeInto;
 
                         OnDataSourceUpdated(
                             this,
@@ -435,11 +436,11 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
             // An index value of (almost) zero is treated as unset and replaced by the default, so
             // every point would not scale to zero.
             indexValue = indexValue.AlmostEqual(0) ? IndexInfo.DefaultIndexValue() : indexValue;
-            double runningFactor = Utilities.NA.Val;
+            double runningFactor = NA.Val;
             // The factor is only computed when both operands are real numbers and the first price
             // is non-zero. Example: index value 100 and first price 25 give a factor of 4, so a
             // later price of 30 is shown as 120.
-            if (yVal != Utilities.NA.Val && indexValue != Utilities.NA.Val && !yVal.AlmostEqual(0))
+            if (yVal != NA.Val && indexValue != NA.Val && !yVal.AlmostEqual(0))
             {
                 runningFactor = indexValue / yVal;
             }
@@ -553,7 +554,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
             // Real-time FX conversion needs a known real-time exchange currency for the ticker as
             // well as support from the real-time data source.
             return
-                tickerMetadataCache.GetMetadata(ticker).RtExchangeCurrencyIsoCode != Utilities.NA.Val &&
+                tickerMetadataCache.GetMetadata(ticker).RtExchangeCurrencyIsoCode != NA.Val &&
                 RealTimeDataSource.SupportsRtFxConversion(tickerMetadataCache, ticker);
         }
 

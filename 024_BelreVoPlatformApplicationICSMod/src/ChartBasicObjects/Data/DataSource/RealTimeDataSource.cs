@@ -3,8 +3,6 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Data;
-using BelreVo.Platform.Application.ICS.Data.Intraday;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation;
@@ -148,7 +146,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                                        RealTimeDataItemDefinitions.GetIntradayFieldInfo(_itemDefs),
                                        IntradayDateTime.Now,
                                        IntradayDateTime.Now,
-                                       new IntradayFrequency(IntradayFrequencyUnit.Minutes, 1),
+                                       new IntradayFrequency(IntradayFrequencyUnit.Minute, 1),
                                        false,
                                        result =>
                                        {
@@ -246,7 +244,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 
             // OnlyLocalCode counts as supported, just like Yes; every other value means no RT FX
             // conversion.
-            return metadata == FxConversionType.Yes || metadata == FxConversionType.OnlyLocalCode;
+            return metadata == FxConversionType.SupportsConversion || metadata == FxConversionType.DoesNotSupportRtFxConversionForEndOfDayMode;
         }
 
         ///<summary>

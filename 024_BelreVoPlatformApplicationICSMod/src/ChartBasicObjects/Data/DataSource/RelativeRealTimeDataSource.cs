@@ -4,8 +4,6 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Data;
-using BelreVo.Platform.Application.ICS.Data.Intraday;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
@@ -171,7 +169,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                                         RealTimeDataItemDefinitions.GetIntradayFieldInfo(_itemDefs),
                                         IntradayDateTime.Now,
                                         IntradayDateTime.Now,
-                                        new IntradayFrequency(IntradayFrequencyUnit.Minutes,
+                                        new IntradayFrequency(IntradayFrequencyUnit.Minute,
                                                               1),
                                         false,
                                         result =>

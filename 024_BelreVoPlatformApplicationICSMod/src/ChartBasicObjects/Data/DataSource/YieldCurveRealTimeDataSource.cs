@@ -117,7 +117,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 					RealTimeDataItemDefinitions.GetIntradayFieldInfo (_itemDefs),
 					IntradayDateTime.Now,
 					IntradayDateTime.Now,
-					new IntradayFrequency (IntradayFrequencyUnit.Tick, 1),
+					new IntradayFrequency (IntradayFrequencyUnit.AllTicks, 1),
 					false,
 					HandleRealTimeTick);
 				_drg.AddRequest (areq);

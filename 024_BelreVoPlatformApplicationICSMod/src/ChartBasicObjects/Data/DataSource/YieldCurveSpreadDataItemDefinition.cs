@@ -33,7 +33,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 		{
 			get
 			{
-				return DataItemDefinitionType.Custom;
+				return DataItemDefinitionType.CustomDataItemDefinition;
 			}
 		}
 
@@ -45,7 +45,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 		}
 
 		private readonly DataTypes _dataTypes =
-			new DataTypes (DataType.Double, DataType.Double);
+			new DataTypes (DataType.Float, DataType.Float);
 
 		public DataTypes Types
 		{

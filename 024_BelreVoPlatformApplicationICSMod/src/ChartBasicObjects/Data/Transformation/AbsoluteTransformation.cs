@@ -2,7 +2,6 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
 {
     using System.Collections.Generic;
     using System.Diagnostics.Contracts;
-    using BelreVo.Platform.Application.ICS.Extensions.DictionaryExtension;
 
     /// <summary>
     /// Passes the Value ticks through unchanged into a new array; the point objects are shared with

@@ -2,9 +2,6 @@ using System.Collections.Generic;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Frequency;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
-using BelreVo.Platform.Application.ICS.Model.DataDefinition.Fqls;
-using BelreVo.Platform.Application.ICS.Model.ICSCalendar;
-using BelreVo.Platform.Application.ICS.Model.Util;
 using Newtonsoft.Json;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
 

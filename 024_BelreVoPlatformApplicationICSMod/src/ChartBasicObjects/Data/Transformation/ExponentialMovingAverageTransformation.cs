@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
+using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Utilities;
 using ResultData = BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.ResultData;
 

@@ -4,7 +4,6 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
     using System;
     using System.Collections.Generic;
     using System.Diagnostics.Contracts;
-    using BelreVo.Platform.Application.ICS.Extensions.DictionaryExtension;
     using BelreVo.Platform.Application.ICS.Extensions.DoubleExtensions;
 
 

@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Media;
+using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Utilities;
 using static System.Diagnostics.Contracts.Contract;
 

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.Extensions.DoubleExtensions;
+using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Utilities;
 
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation

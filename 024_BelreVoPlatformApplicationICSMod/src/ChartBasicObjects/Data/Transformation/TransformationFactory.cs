@@ -3,7 +3,6 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
     using System;
     using System.Diagnostics.Contracts;
     using log4net;
-    using BelreVo.Platform.Application.ICS.Extensions.StringExtension;
     using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
     using BelreVo.Platform.Application.ICS.Model.DataDefinition;
     using BelreVo.Platform.Application.ICS.General;

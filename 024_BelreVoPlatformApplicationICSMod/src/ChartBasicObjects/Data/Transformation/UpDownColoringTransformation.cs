@@ -1,7 +1,6 @@
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation
 {
     using System.Linq;
-    using BelreVo.Platform.Application.ICS.Extensions.DictionaryExtension;
     using BelreVo.Platform.Application.ICS.Utilities;
 
     using System;

@@ -1,9 +1,7 @@
 namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transformation
 {
     using System;
-    using BelreVo.Platform.Application.ICS.Extensions.DictionaryExtension;
     using BelreVo.Platform.Application.ICS.Extensions.DoubleExtensions;
-    using BelreVo.Platform.Application.ICS.Extensions.StringExtension;
     using BelreVo.Platform.Application.ICS.Utilities;
 
     using System.Collections.Generic;

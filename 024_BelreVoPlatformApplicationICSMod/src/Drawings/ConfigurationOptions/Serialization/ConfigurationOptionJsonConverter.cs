@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDor;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General.Serialization;
 using BelreVo.Platform.Application.ICS.Model.Serialization;

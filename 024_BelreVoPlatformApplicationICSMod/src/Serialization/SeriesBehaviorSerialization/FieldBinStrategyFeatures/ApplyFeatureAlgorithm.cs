@@ -4,7 +4,6 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
-using BelreVo.Platform.Application.ICS.Model.Expression.Calculation;
 
 namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSerialization.FieldBinStrategyFeatures
 {   /// <summary>
@@ -148,7 +147,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             // accumulate, for example a real-time Y and an intraday X both end up changed.
             foreach (var loc in locations.Locations)
             {
-                if (loc.Mode == Mode.RealTime)
+                if (loc.Mode == Mode.Intraday)
                 {
                     RealTimeDataItemDefinitions rtDef = newdid.RealTimeDataItem;
                     if (loc.Dimension == Dimensions.X)

@@ -103,7 +103,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
                 // Dictionary.Add throws on a repeated series id, so each series may be registered
                 // only once per instance.
                 _affectedSeries.Add(seriesId, newLocs);
-                return originalSb.With(newDataSourceReferences: alg.NewDataSources);
+                return originalSb.With(dataSources: alg.NewDataSources);
             }
             else
             {
@@ -138,7 +138,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
 
             // NewDataSources holds one entry per original reference in the same order, so
             // replacing the whole list keeps positions aligned.
-            return originalSb.With(newDataSourceReferences: alg.NewDataSources);
+            return originalSb.With(dataSources: alg.NewDataSources);
         }
     }
 }

@@ -1,6 +1,7 @@
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using Newtonsoft.Json;
+using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 
 namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSerialization.FieldBinStrategyFeatures
 {
@@ -29,7 +30,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             // only one of them still counts as having the feature.
             if (rtDef.BinStrategy == RepeatFirstValue)
             {
-                newRtDef = newRtDef.With(binStrategy: BinStrategy.SelectIfOne);
+                newRtDef = newRtDef.With(binStrategy: BinStrategy.RepeatFirstValue);
                 result = true;
             }
 

@@ -4,7 +4,6 @@ using System.Linq;
 
 using Diag = System.Diagnostics;
 
-using BelreVo.Platform.Application.ICS.Data.Utilities;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 
@@ -71,7 +70,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
                 bool modified = this.FromIDataItemDefinition(idid, out newIdid);
                 if (modified)
                 {
-                    DataSource newDs = dsr.DataSource.With(newIdid);
+                    DataSourceDescriptor newDs = dsr.DataSource.With(newIdid);
                     DataSourceReference newDsr = dsr.With(newDs);
                     this.NewDataSources.Add(newDsr);
                 }
@@ -170,7 +169,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             CalculationHistoricalDefinition newHid = newcdid.Historical;
             if (this.FromDataItemDefinition(cdid.Historical.TransformedDefinition, out DataItemDefinition newTh))
             {
-                newHid = newHid.With(transformedDefinition: newTh);
+                newHid = newHid.With(tranedDef: newTh);
                 newcdid = newcdid.With(historical: newHid);
                 hasTrimmed = true;
             }
@@ -178,7 +177,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             // calculations are trimmed at every depth.
             if (this.FromCollectionOfIDataItemDefinition(cdid.Historical.NonTransformedDefinitions, out Dictionary <string, DefinitionInfo> newNtHid))
             {
-                newHid = newHid.With(nonTransformedDefinitions: newNtHid);
+                newHid = newHid.With(nonTranedDefs: newNtHid);
                 newcdid = newcdid.With(historical: newHid);
                 hasTrimmed = true;
             }
@@ -275,13 +274,13 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             bool hasTrimmed = false;
             if (this._removeFromRealTime(inDef.RealTimeDataItem, out RealTimeDataItemDefinition newRt))
             {
-                newInDef = newInDef.With(realTimeDataItem: newRt);
+                newInDef = newInDef.With(rt: newRt);
                 pos.Locations.Add(new Location(Mode.Intraday, dim, Components.RealTime));
                 hasTrimmed = true;
             }
             if (this._removeFromTimeSales(inDef.TimeSalesDataItem, out TimeSalesDataItemDefinition newTs))
             {
-                newInDef = newInDef.With(timeSalesDataItem: newTs);
+                newInDef = newInDef.With(ts: newTs);
                 pos.Locations.Add(new Location(Mode.Intraday, dim, Components.TimeSales));
                 hasTrimmed = true;
             }

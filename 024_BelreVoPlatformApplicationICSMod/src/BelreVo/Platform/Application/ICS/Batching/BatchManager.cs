@@ -1,12 +1,7 @@
 using System.Collections.Concurrent;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.ColorTable;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
-using BelreVo.Platform.Application.ICS.Infrastructure.Services;
 using BelreVo.Platform.Application.ICS.Model;
-using BelreVo.Platform.Application.ICS.Model.Application;
-using BelreVo.Platform.Application.ICS.Model.Automatron.Commands;
-using BelreVo.Platform.Application.ICS.Model.Profiler;
 using BelreVo.Platform.Application.ICS.General;
 using System.ComponentModel;
 

@@ -4,7 +4,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Media;
 
-using BelreVo.Platform.Application.ICS.Batching.PDF.Font;
 
 namespace BelreVo.Platform.Application.ICS.Batching
 {
@@ -383,9 +382,9 @@ namespace BelreVo.Platform.Application.ICS.Batching
             /// These arrays are shared between table entries, so changing one changes every count
             /// that uses it.
             /// </summary>
-            static readonly PageLayoutInfo.LayoutType[] OneLayout = new PageLayoutInfo.LayoutType[] { PageLayoutInfo.LayoutType.ChartsEqual };
-            static readonly PageLayoutInfo.LayoutType[] TwoLayouts = new PageLayoutInfo.LayoutType[] { PageLayoutInfo.LayoutType.ChartsEqual, PageLayoutInfo.LayoutType.TopChartLarger };
-            static readonly PageLayoutInfo.LayoutType[] ThreeLayouts = new PageLayoutInfo.LayoutType[] { PageLayoutInfo.LayoutType.ChartsEqual, PageLayoutInfo.LayoutType.TopChartLarger, PageLayoutInfo.LayoutType.Charts1Top2 };
+            static readonly PageLayoutInfo.LayoutType[] OneLayout = new PageLayoutInfo.LayoutType[] { PageLayoutInfo.LayoutType.A };
+            static readonly PageLayoutInfo.LayoutType[] TwoLayouts = new PageLayoutInfo.LayoutType[] { PageLayoutInfo.LayoutType.A, PageLayoutInfo.LayoutType.B };
+            static readonly PageLayoutInfo.LayoutType[] ThreeLayouts = new PageLayoutInfo.LayoutType[] { PageLayoutInfo.LayoutType.A, PageLayoutInfo.LayoutType.B, PageLayoutInfo.LayoutType.C };
 
             /// <summary>
             /// An enum value is not tied to one arrangement. What each count and orientation does
@@ -663,7 +662,7 @@ namespace BelreVo.Platform.Application.ICS.Batching
         {
             get
             {
-                return BatchOptions.PageLayout.Layout == PageLayoutInfo.LayoutType.ChartsEqual;
+                return BatchOptions.PageLayout.Layout == PageLayoutInfo.LayoutType.A;
             }
         }
 
@@ -671,7 +670,7 @@ namespace BelreVo.Platform.Application.ICS.Batching
         {
             get
             {
-                return BatchOptions.PageLayout.Layout == PageLayoutInfo.LayoutType.TopChartLarger;
+                return BatchOptions.PageLayout.Layout == PageLayoutInfo.LayoutType.B;
             }
         }
 
@@ -679,7 +678,7 @@ namespace BelreVo.Platform.Application.ICS.Batching
         {
             get
             {
-                return BatchOptions.PageLayout.Layout == PageLayoutInfo.LayoutType.Charts1Top2;
+                return BatchOptions.PageLayout.Layout == PageLayoutInfo.LayoutType.C;
             }
         }
 

@@ -114,16 +114,16 @@ namespace BelreVo.Platform.Application.ICS.Exporting
             var outputFormat = CurrentJob.ExportOptions.OutputFormat;
             switch (outputFormat)
             {
-                case ExportFormatType.Bmp32:
-                case ExportFormatType.Jpeg:
-                case ExportFormatType.Png:
-                case ExportFormatType.Xps:
-                case ExportFormatType.Unicode:
+                case ExportFormatType.BMP:
+                case ExportFormatType.GIF:
+                case ExportFormatType.PNG:
+                case ExportFormatType.XML:
+                case ExportFormatType.HTML:
                     {
                         doc = new SingleChartPerPageExportDocument();
                         break;
                     }
-                case ExportFormatType.Pdf:
+                case ExportFormatType.PDF:
                     {
                         doc = new PdfExportDocument();
                         break;
@@ -571,18 +571,18 @@ namespace BelreVo.Platform.Application.ICS.Exporting
             var outputFormat = jobInfo.ExportOptions.OutputFormat;
             switch (outputFormat)
             {
-                case ExportFormatType.Bmp32:
-                case ExportFormatType.Jpeg:
-                case ExportFormatType.Png:
-                case ExportFormatType.Unicode:
-                case ExportFormatType.Xps:
+                case ExportFormatType.BMP:
+                case ExportFormatType.GIF:
+                case ExportFormatType.PNG:
+                case ExportFormatType.HTML:
+                case ExportFormatType.XML:
                     {
                         // (Support for export formats that export an individual item to a specific file.)
                         info.ChartsPerPage = 1;
-                        info.Layout = PageLayoutInfo.LayoutType.OneUp;
+                        info.Layout = PageLayoutInfo.LayoutType.A;
                         break;
                     }
-                case ExportFormatType.Pdf:
+                case ExportFormatType.PDF:
                 default:
                     {
                         break;
@@ -601,7 +601,7 @@ namespace BelreVo.Platform.Application.ICS.Exporting
             if (!doesLayoutExist)
             {
                 info.ChartsPerPage = 1;
-                info.Layout = PageLayoutInfo.LayoutType.OneUp;
+                info.Layout = PageLayoutInfo.LayoutType.A;
             }
         }
 

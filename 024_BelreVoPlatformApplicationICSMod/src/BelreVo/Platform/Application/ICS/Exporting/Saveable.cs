@@ -1,19 +1,12 @@
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.ColorTable;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
-using BelreVo.Platform.Application.ICS.Model.Application;
-using BelreVo.Platform.Application.ICS.Model.Automatron.Commands;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Anchoring;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Attribute;
-using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Attribute.StantardAttributes;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
-using BelreVo.Platform.Application.ICS.Model.ChartTypeStrategies;
 using BelreVo.Platform.Application.ICS.Model.DrawStyles;
-using BelreVo.Platform.Application.ICS.Model.Profiler;
 using Newtonsoft.Json;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 
 namespace BelreVo.Platform.Application.ICS.Exporting
 {

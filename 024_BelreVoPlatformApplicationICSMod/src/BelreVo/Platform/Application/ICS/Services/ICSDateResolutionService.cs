@@ -1,8 +1,5 @@
-using BelreVo.Platform.Services.ICSApi;
-using BelreVo.Platform.Application.ICS.General.Connections;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.General.Frequency;
-using BelreVo.Platform.Application.ICS.General.Calendars;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Application.Services;

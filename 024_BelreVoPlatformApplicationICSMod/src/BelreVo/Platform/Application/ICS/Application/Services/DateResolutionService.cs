@@ -1,5 +1,4 @@
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.General.Extensions;
 using BelreVo.Platform.Application.ICS.General.Frequency;
 using BelreVo.Platform.Application.ICS.General.TradingRecord;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
@@ -38,7 +37,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
                 if (_engine.CurrentChart != null)
                 {
-                    needToRebase = _engine.CurrentChart.EndDate.DateEnum == ContextRelativeDateEnum.Now;
+                    needToRebase = _engine.CurrentChart.EndDate.DateEnum == ContextRelativeDateEnum.Latest;
                 }
                 return needToRebase;
             }
@@ -71,7 +70,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // Unified dates are resolved to a concrete date before being put into the FETCH_DATE
             // expression. This resolution is done with the cache allowed.
             Func<ContextRelativeDate, ContextRelativeDate> resolveIfUnified = date =>
-                date.DateType == DateType.Unified 
+                date.DateType == DateType.Absolute 
                     ? ResolveDates(new[] { date }, false)[date]
                     : date;
 
@@ -123,8 +122,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
             if (string.IsNullOrEmpty(primary))
             {
-                var firstDateDatum = new ContextRelativeDate(ContextRelativeDateEnum.FirstDateInRange);
-                var lastDateDatum = new ContextRelativeDate(ContextRelativeDateEnum.Now);
+                var firstDateDatum = new ContextRelativeDate(ContextRelativeDateEnum.ChartStartDate);
+                var lastDateDatum = new ContextRelativeDate(ContextRelativeDateEnum.Latest);
 
                 // This fallback goes through the relative resolver with the cache allowed.
                 var resolutions = ResolveRelativeDates(new List<ContextRelativeDate>{firstDateDatum, lastDateDatum}, false);
@@ -143,10 +142,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             {
                 switch (dateDatum.DateEnum)
                 {
-                    case ContextRelativeDateEnum.SeriesFirst:
+                    case ContextRelativeDateEnum.FirstTradingRecord:
                         resultDictionary[dateDatum] = new ContextRelativeDate(dateOfFirstRecord, dateDatum.GetTimePortion());
                         break;
-                    case ContextRelativeDateEnum.SeriesLast:
+                    case ContextRelativeDateEnum.LastTradingRecord:
                         resultDictionary[dateDatum] = new ContextRelativeDate(dateOfLastRecord, dateDatum.GetTimePortion());
                         break;
                     default:
@@ -189,10 +188,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                     // The frequency id has every S, F and C removed before it is put into the econ
                     // FQL expression.
                     var firstEconDatum = new FqlRequest(null, 
-                        string.Format(ContextRelativeDateEnum.EconSeriesFirstAvailableDate.GetFQLExpression(), econMnemonic, frequency.Id.Replace("S", "").Replace("F", "").Replace("C", "")));
+                        string.Format(ContextRelativeDateEnum.EconFirstDate.GetFQLExpression(), econMnemonic, frequency.Id.Replace("S", "").Replace("F", "").Replace("C", "")));
 
                     var lastEconDatum = new FqlRequest(null,
-                        string.Format(ContextRelativeDateEnum.EconSeriesLastAvailableDate.GetFQLExpression(), econMnemonic, frequency.Id.Replace("S", "").Replace("F", "").Replace("C", "")));
+                        string.Format(ContextRelativeDateEnum.EconLastDate.GetFQLExpression(), econMnemonic, frequency.Id.Replace("S", "").Replace("F", "").Replace("C", "")));
                     
                     firstEconDateRequests.Add(firstEconDatum);
                     lastEconDateRequests.Add(lastEconDatum);
@@ -229,8 +228,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
             return new Dictionary<ContextRelativeDateEnum, string>
             {
-                { ContextRelativeDateEnum.EconSeriesFirstAvailableDate, firstDateStr }, 
-                { ContextRelativeDateEnum.EconSeriesLastAvailableDate, lastDateStr }
+                { ContextRelativeDateEnum.EconFirstDate, firstDateStr }, 
+                { ContextRelativeDateEnum.EconLastDate, lastDateStr }
             };
         }
 
@@ -338,11 +337,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             var chart = _engine.CurrentChart;
             if (date == ChartDate.End)
             {
-                chartDate = chart != null ? chart.EndDate : new ContextRelativeDate(ContextRelativeDateEnum.Now);
+                chartDate = chart != null ? chart.EndDate : new ContextRelativeDate(ContextRelativeDateEnum.Latest);
             }
             else if (date == ChartDate.Start)
             {
-                chartDate = chart != null ? chart.StartDate : new ContextRelativeDate(ContextRelativeDateEnum.FirstDateInRange);
+                chartDate = chart != null ? chart.StartDate : new ContextRelativeDate(ContextRelativeDateEnum.ChartStartDate);
             }
             else
             {
@@ -363,17 +362,17 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             {
                 return ResolutionPolicy.Absolute;
             }
-            if (date.DateType == DateType.Relative || date.DateType == DateType.Fiscal)
+            if (date.DateType == DateType.Relative || date.DateType == DateType.Relative)
             {
                 return ResolutionPolicy.Relative;
             }
-            if (date.DateEnum == ContextRelativeDateEnum.FirstDateInRange
-                || date.DateEnum == ContextRelativeDateEnum.LastDateInRange)
+            if (date.DateEnum == ContextRelativeDateEnum.ChartStartDate
+                || date.DateEnum == ContextRelativeDateEnum.ChartEndDate)
             {
                 return ResolutionPolicy.TradingRecord;
             }
-            if (date.DateEnum == ContextRelativeDateEnum.EconSeriesFirstAvailableDate
-                || date.DateEnum == ContextRelativeDateEnum.EconSeriesLastAvailableDate)
+            if (date.DateEnum == ContextRelativeDateEnum.EconFirstDate
+                || date.DateEnum == ContextRelativeDateEnum.EconLastDate)
             {
                 return ResolutionPolicy.EconFirstLastDate;
             }
@@ -493,7 +492,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         /// </summary>
         public bool IsDateLaterThanOrEqualToLatest(ContextRelativeDate date)
         {
-            var latestDate = new ContextRelativeDate(ContextRelativeDateEnum.Now);
+            var latestDate = new ContextRelativeDate(ContextRelativeDateEnum.Latest);
             var resolved = ResolveToAbsoluteDateTimes(new List<ContextRelativeDate>() { date, latestDate });
             var resolvedDate = resolved[date];
             var latestResolvedDate = resolved[latestDate];

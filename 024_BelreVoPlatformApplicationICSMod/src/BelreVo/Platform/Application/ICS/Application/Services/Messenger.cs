@@ -46,42 +46,42 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         /// <summary>
         /// Register a recipient for a type of message TMessage.
         /// </summary>
-        public void Register<TMessage>(object recipient, bool receiveDerivedMessagesToo, Action<TMessage> action)
+        public void Register<TMessage>(object recipient, bool receiveDerivedMessagesToo, Action<TMessage> action, bool keepTargetAlive = false)
         {
             // Registration must happen on the UI thread; the coordinator checks this before the
             // recipient is added.
             _coordinator.VerifyUIAccess();
-            _messenger.Register(recipient, receiveDerivedMessagesToo, action);
+            _messenger.Register(recipient, receiveDerivedMessagesToo, action, keepTargetAlive);
         }
 
         /// <summary>
         /// Register a recipient for a type of message TMessage.
         /// </summary>
-        public void Register<TMessage>(object recipient, object token, bool receiveDerivedMessagesToo, Action<TMessage> action)
+        public void Register<TMessage>(object recipient, object token, bool receiveDerivedMessagesToo, Action<TMessage> action, bool keepTargetAlive = false)
         {
             // Same UI-thread rule as the other Register overloads.
             _coordinator.VerifyUIAccess();
-            _messenger.Register(recipient, token, receiveDerivedMessagesToo, action);
+            _messenger.Register(recipient, token, receiveDerivedMessagesToo, action, keepTargetAlive);
         }
 
         /// <summary>
         /// Register a recipient for a type of message TMessage and a matching token.
         /// </summary>
-        public void Register<TMessage>(object recipient, object token, Action<TMessage> action)
+        public void Register<TMessage>(object recipient, object token, Action<TMessage> action, bool keepTargetAlive = false)
         {
             // Same UI-thread rule as the other Register overloads.
             _coordinator.VerifyUIAccess();
-            _messenger.Register(recipient, token, action);
+            _messenger.Register(recipient, token, action, keepTargetAlive);
         }
 
         /// <summary>
         /// Register a recipient for a type of message TMessage.
         /// </summary>
-        public void Register<TMessage>(object recipient, Action<TMessage> action)
+        public void Register<TMessage>(object recipient, Action<TMessage> action, bool keepTargetAlive = false)
         {
             // Same UI-thread rule as the other Register overloads.
             _coordinator.VerifyUIAccess();
-            _messenger.Register(recipient, action);
+            _messenger.Register(recipient, action, keepTargetAlive);
         }
 
         #endregion

@@ -201,7 +201,7 @@ namespace BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions
         /// </summary>
         /// <param name="dateTime">the date to be converted</param>
         /// <returns>a new date that is UTC</returns>
-        public static DateTime UtcFromAlvatecChartJulianDecimal(double dateTime)
+        public static DateTime UtcFromAlvatecChartJulianDecimal(this double dateTime)
         {
             // Only the Kind flag is set; the ticks are not shifted.
             return DateTime.SpecifyKind(FromAlvatecChartJulianDecimal(dateTime), DateTimeKind.Utc);

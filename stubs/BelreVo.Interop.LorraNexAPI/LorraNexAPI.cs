@@ -1,0 +1,142 @@
+// Stand-in for the maker's identifier-resolution widget (a COM server). Identifiers are resolved
+// against stubs/data/LorraNexAPI/entities.csv: one row per entity, its ticker, its name and other
+// identifiers (';'-separated) that name it. Matching ignores case; a bare identifier with no
+// exchange suffix also matches TICKER-<LOCAL_EXCHANGE> when SetArgs gave a local exchange.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Text;
+
+namespace BelreVo.Interop.LorraNexAPI
+{
+    public interface ILorraNexAPI
+    {
+        /// <summary>Arguments as KEY=VALUE strings (LOCAL_EXCHANGE, WIDGET_TEST_MODE).</summary>
+        void SetArgs(string[] args);
+
+        /// <summary>
+        /// One result per input, in order, as a string[] in <paramref name="output"/>: the entity's
+        /// ticker. An identifier that names no entity gives itself back when
+        /// <paramref name="returnAllIds"/> is true, and an empty string when false.
+        /// </summary>
+        void FullConversion(string[] identifiers, bool returnAllIds, ref object output);
+
+        /// <summary>
+        /// A JSON array with one object per input, in order: {"ticker": ..., "name": ...}; an
+        /// identifier that names no entity gives {"ticker": "", "name": ""}.
+        /// </summary>
+        void FullConversionJSON(string[] identifiers, ref string output, bool includeNames);
+    }
+
+    public class LorraNexAPIClass : ILorraNexAPI
+    {
+        private string _localExchange = string.Empty;
+
+        public void SetArgs(string[] args)
+        {
+            foreach (var arg in args ?? new string[0])
+            {
+                int eq = arg.IndexOf('=');
+                if (eq > 0 && arg.Substring(0, eq).Trim().Equals("LOCAL_EXCHANGE", StringComparison.OrdinalIgnoreCase))
+                    _localExchange = arg.Substring(eq + 1).Trim();
+            }
+        }
+
+        public void FullConversion(string[] identifiers, bool returnAllIds, ref object output)
+        {
+            var entities = Entity.Load();
+            output = (identifiers ?? new string[0])
+                .Select(id => Find(entities, id)?.Ticker ?? (returnAllIds ? id : string.Empty))
+                .ToArray();
+        }
+
+        public void FullConversionJSON(string[] identifiers, ref string output, bool includeNames)
+        {
+            var entities = Entity.Load();
+            var json = new StringBuilder("[");
+            foreach (var id in identifiers ?? new string[0])
+            {
+                var entity = Find(entities, id);
+                if (json.Length > 1) json.Append(',');
+                json.Append("{\"ticker\":").Append(Quote(entity?.Ticker ?? string.Empty))
+                    .Append(",\"name\":").Append(Quote(includeNames ? entity?.Name ?? string.Empty : string.Empty))
+                    .Append('}');
+            }
+            output = json.Append(']').ToString();
+        }
+
+        private Entity Find(IList<Entity> entities, string identifier)
+        {
+            if (string.IsNullOrWhiteSpace(identifier)) return null;
+            string id = identifier.Trim();
+            var entity = entities.FirstOrDefault(e => e.Names(id));
+            if (entity == null && id.IndexOf('-') < 0 && _localExchange.Length > 0)
+                entity = entities.FirstOrDefault(e => e.Names(id + "-" + _localExchange));
+            return entity;
+        }
+
+        private static string Quote(string text)
+        {
+            var sb = new StringBuilder("\"");
+            foreach (char c in text)
+            {
+                if (c == '"' || c == '\\') sb.Append('\\').Append(c);
+                else if (c < ' ') sb.AppendFormat("\\u{0:x4}", (int)c);
+                else sb.Append(c);
+            }
+            return sb.Append('"').ToString();
+        }
+
+        private sealed class Entity
+        {
+            public string Ticker;
+            public string Name;
+            public string[] Aliases;
+
+            public bool Names(string id) =>
+                string.Equals(Ticker, id, StringComparison.OrdinalIgnoreCase) ||
+                Aliases.Any(a => string.Equals(a, id, StringComparison.OrdinalIgnoreCase));
+
+            public static IList<Entity> Load()
+            {
+                var path = Path.Combine(DataDirectory, "entities.csv");
+                if (!File.Exists(path)) return new List<Entity>();
+                return File.ReadAllLines(path).Skip(1)
+                    .Where(line => line.Trim().Length > 0)
+                    .Select(line => line.Split(','))
+                    .Select(cells => new Entity
+                    {
+                        Ticker = cells[0].Trim(),
+                        Name = cells.Length > 1 ? cells[1].Trim() : string.Empty,
+                        Aliases = cells.Length > 2
+                            ? cells[2].Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Select(a => a.Trim()).ToArray()
+                            : new string[0],
+                    })
+                    .ToList();
+            }
+
+            /// <summary>BELREVO_STUB_DATA names the data folder, else the first stubs/data above the running program.</summary>
+            private static string DataDirectory
+            {
+                get
+                {
+                    var root = Environment.GetEnvironmentVariable("BELREVO_STUB_DATA");
+                    if (string.IsNullOrEmpty(root))
+                    {
+                        for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); dir != null; dir = dir.Parent)
+                        {
+                            var candidate = Path.Combine(dir.FullName, "stubs", "data");
+                            if (Directory.Exists(candidate))
+                            {
+                                root = candidate;
+                                break;
+                            }
+                        }
+                    }
+                    return Path.Combine(root ?? string.Empty, "LorraNexAPI");
+                }
+            }
+        }
+    }
+}
