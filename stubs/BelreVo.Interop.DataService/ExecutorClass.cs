@@ -5,7 +5,8 @@
 // signed-in user's entry of ALVATECAdmin/users.json, under the key USER-SERIAL. The market data
 // services (DFSnapshot, TickHistory, TS) compute their answers from trades (MarketDataServices), the
 // economic-analysis service converts formulas (EconomicAnalysisService), the sidebar's formula
-// service answers from its formula library (FuelService), the template library keeps
+// service answers from its formula library (FuelService), the logo service searches its companies
+// (LogoService), the template library keeps
 // each user's recently viewed templates (TemplateLibraryService), the Vault keeps each user's files,
 // urls and tags (VaultService), the user settings service its layers of settings
 // (UserSettingsService). A file's answer carries its bytes
@@ -71,6 +72,10 @@ namespace BelreVo.Interop.DataService
 
             if (request.ServiceName == UserSettingsService.ServiceName)
                 return UserSettingsService.Answer(DataDirectory, request.Path, request.HttpMethod, request.Parameters, request.Data);
+
+            Response logoAnswer;
+            if (LogoService.TryAnswer(DataDirectory, request.ServiceName, request.Path, request.Parameters, out logoAnswer))
+                return logoAnswer;
 
             Response templateLibraryAnswer;
             if (TemplateLibraryService.TryAnswer(request.ServiceName, request.Path, request.HttpMethod, request.Parameters, out templateLibraryAnswer))

@@ -5,7 +5,9 @@ using BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Services;
 using BelreVo.Office.Productivity.Core.Interfaces.SharePointOnline;
 using BelreVo.Office.Productivity.Core.Mvvm;
 using EvtaTra.Utilities;
+using Logger = EvtaTra.Utilities.Logger;
 using DMUtilities;
+using QuavoTec;
 using Microsoft.Identity.Client;
 
 namespace BelreVo.Office.Productivity.Core.ViewModels

@@ -38,7 +38,8 @@ namespace BelreVo.Office.Productivity.Core.Clients.PitchFlair
 
             // The prompt serializes with default Newtonsoft settings, so the JSON property names
             // keep their Pascal casing, for example Data, NewContent and ShouldRestrictSize.
-            string promptAsJson = await JsonConvert.SerializeObjectAsync(prompt);
+            // Json.NET 13 has no SerializeObjectAsync; it serialized on a task, as here.
+            string promptAsJson = await Task.Run(() => JsonConvert.SerializeObject(prompt));
 
             request.SetHeader("Content-Type", "application/json");
             request.SetHeader("fds-app-name", "reslide-ai");

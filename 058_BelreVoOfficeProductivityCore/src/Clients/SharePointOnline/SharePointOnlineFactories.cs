@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Threading.Tasks;
 using EvtaTra.Utilities;
+using Logger = EvtaTra.Utilities.Logger;
 using BelreVo.Interop.DataService;
 using BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Extensions;
 using BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Interceptors;
@@ -74,6 +75,9 @@ namespace BelreVo.Office.Productivity.Core.Clients.SharePointOnline
         {
             var storageProperties =
                 new StorageCreationPropertiesBuilder(SharePointOnlineMsalCacheFilename, SharePointOnlineMsalCacheBasePath)
+                // Windows keeps the cache encrypted for the user (DPAPI) and ignores this; on Linux, where
+                // there is no keyring, the cache is a file only the user can read.
+                .WithLinuxUnprotectedFile()
                 .Build();
 
             // The VSTHRD002 diagnostic is suppressed once, here, instead of everywhere, which makes the code below awaiting on a TPL Task synchronously.
