@@ -29,8 +29,6 @@ using ListViewItem = System.Windows.Controls.ListViewItem;
 
 namespace RMSContribution
 {
-  public delegate void RetrieveComplete();
-
   /// <summary>
   /// Interaction logic for Editor.xaml
   /// </summary>

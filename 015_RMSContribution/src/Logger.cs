@@ -68,6 +68,7 @@ namespace RMSContribution
 
         public static void Debug(String text)
         {
+            Log("DEBUG", text, null);
         }
 
         public static void Info(String text)

@@ -7,7 +7,6 @@ using System.Security.Cryptography.X509Certificates;
 using System.Threading;
 using BelreVo.Interop.BelreVo_API;
 
-using CEWins.Fds;
 using Newtonsoft.Json;
 
 /*
