@@ -1,0 +1,20 @@
+// Stand-in for the mshtml interop library (Internet Explorer's HTML document object model), which no
+// registry serves: only the interfaces that the parts name, with the members they call.
+namespace mshtml
+{
+    public interface IHTMLElement
+    {
+    }
+
+    public interface IHTMLElement2
+    {
+    }
+
+    public interface IHTMLTableCell
+    {
+    }
+
+    public interface IHTMLTxtRange
+    {
+    }
+}
