@@ -147,4 +147,16 @@ Partial Public Class iFileLocations
     Private Shared Function BuildPresLinkPath(vRoot As String, vFolderName As String) As String
         Return Path.Combine(vRoot, vFolderName)
     End Function
+
+    ''' <summary>
+    ''' PresLink's working folder for temporary files, in the local PresLink folder; created when
+    ''' missing.
+    ''' </summary>
+    Public ReadOnly Property PresLinkFolderCache As String
+        Get
+            Dim folder As String = Path.Combine(PresLinkLocalRootPath, dmCacheFolderName)
+            Directory.CreateDirectory(folder)
+            Return folder
+        End Get
+    End Property
 End Class

@@ -508,4 +508,14 @@ ProcError:
 
     Private Sub Class_Initialize_Renamed()
     End Sub
+
+    ''' <summary>
+    ''' Splits a full name into its folder and file name; with vGetBaseName, rBaseName gets the
+    ''' name that the versions of the file share (ExtractBasenameFromFilename).
+    ''' </summary>
+    Public Sub ParseFileFullName(vFullName As String, Optional ByRef rPath As String = "", Optional ByRef rFileName As String = "",
+                                 Optional vGetBaseName As Boolean = False, Optional ByRef rBaseName As String = "")
+        SplitFileFullName(vFullName, rPath, rFileName)
+        If vGetBaseName Then rBaseName = ExtractBasenameFromFilename(rFileName)
+    End Sub
 End Class

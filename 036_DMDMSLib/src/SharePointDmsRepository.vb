@@ -57,4 +57,15 @@ Friend Class SharePointDmsRepository
 
 #End Region
 
+
+    ''' <summary>
+    ''' The web address of an Office document opened from SharePoint Online (its FullName), in
+    ''' rURI; False for a document on a disk or a share.
+    ''' </summary>
+    Private Function OfficeDocURL(ByVal doc As Object, ByRef rURI As cURI) As Boolean
+        Dim fullName As String = CStr(doc.FullName)
+        If cURI.GetURIType(fullName) <> cURI.dmURIType.dmURITypeURL Then Return False
+        rURI = New cURI(fullName)
+        Return True
+    End Function
 End Class

@@ -28,4 +28,10 @@ Friend Partial Class cDMHTMLPage
     Private gOuterHTML As String
 
 #End Region
+
+    Private Sub Class_Initialize_Renamed()
+        DMFrames = New Collection
+        Bookmarks = New Collection
+        Authors = New Collection
+    End Sub
 End Class

@@ -38,4 +38,28 @@ Friend Partial Class cURI
 
 #End Region
 
+
+    Public Sub New(Optional ByVal vURI As String = "")
+        gURI = vURI
+    End Sub
+
+    ''' <summary>
+    ''' The address with its %-escapes turned back into characters.
+    ''' </summary>
+    Public ReadOnly Property URIUnencoded As String
+        Get
+            Return System.Uri.UnescapeDataString(If(gURI, ""))
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A web address, a UNC path (\\server\share...), a drive path (C:\...) or unknown.
+    ''' </summary>
+    Public Shared Function GetURIType(ByVal vURI As String) As dmURIType
+        If String.IsNullOrEmpty(vURI) Then Return dmURIType.dmURITypeUnknown
+        If DMUtilities.Win.PathIsURL(vURI) Then Return dmURIType.dmURITypeURL
+        If DMUtilities.Win.PathIsUNC(vURI) Then Return dmURIType.dmURITypeUNC
+        If vURI.Length >= 3 AndAlso Char.IsLetter(vURI(0)) AndAlso vURI.Substring(1, 2) = ":\" Then Return dmURIType.dmURITypeWinFS
+        Return dmURIType.dmURITypeUnknown
+    End Function
 End Class

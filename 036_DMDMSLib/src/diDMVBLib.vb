@@ -28,4 +28,9 @@ Friend Class diDMVBLib
 
     End Sub
 
+
+    Public Function iString(Optional vNew As Boolean = False) As DMVBLibB.iString
+        If vNew OrElse gString Is Nothing Then gString = New DMVBLibB.iString
+        Return gString
+    End Function
 End Class

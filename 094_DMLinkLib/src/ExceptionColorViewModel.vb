@@ -56,4 +56,28 @@ Partial Public Class ExceptionColorViewModel
         SetColorAndState(_colorInfo.Color, _colorInfo.ShouldUseColor)
     End Sub
 
+
+    Public Sub New(colorInfo As ExceptionColorModel)
+        _colorInfo = colorInfo
+        RefreshColorAndState()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the colour (an OLE colour, &amp;HBBGGRR) and whether it is used.
+    ''' </summary>
+    Public Sub SetColorAndState(vColor As Integer, vShouldUseColor As Boolean)
+        BackgroundColor = New SolidColorBrush(System.Windows.Media.Color.FromRgb(CByte(vColor And &HFF), CByte((vColor >> 8) And &HFF), CByte((vColor >> 16) And &HFF)))
+        ShouldUseColor = vShouldUseColor
+    End Sub
+
+    ''' <summary>
+    ''' A double click picks another colour and keeps it in the settings.
+    ''' </summary>
+    Private Sub ChangeColor(parameter As Object)
+        Using dialog As New System.Windows.Forms.ColorDialog With {.Color = System.Drawing.ColorTranslator.FromOle(_colorInfo.Color)}
+            If dialog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return
+            _colorInfo.Color = System.Drawing.ColorTranslator.ToOle(dialog.Color)
+        End Using
+        RefreshColorAndState()
+    End Sub
 End Class

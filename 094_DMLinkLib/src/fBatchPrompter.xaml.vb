@@ -24,4 +24,40 @@ Partial Public Class fBatchPrompter
         Me.Init(vDefaultApplyAllThisTime, vDefaultApplyAllFuture, vEnableCancel)
     End Sub
 
+
+    ''' <summary>
+    ''' Whether the answer applies to all this time and in future, and whether Cancel is offered.
+    ''' </summary>
+    Private Sub Init(ByVal vDefaultApplyAllThisTime As Boolean, ByVal vDefaultApplyAllFuture As Boolean, ByVal vEnableCancel As Boolean)
+        QAchkboxThisTime.IsChecked = vDefaultApplyAllThisTime
+        QAchkboxFuture.IsChecked = vDefaultApplyAllFuture
+        QAbtnCancel.IsEnabled = vEnableCancel
+    End Sub
+
+    Public ReadOnly Property ApplyAllThisTime As Boolean
+        Get
+            Return QAchkboxThisTime.IsChecked.GetValueOrDefault()
+        End Get
+    End Property
+
+    Public ReadOnly Property ApplyAllFuture As Boolean
+        Get
+            Return QAchkboxFuture.IsChecked.GetValueOrDefault()
+        End Get
+    End Property
+
+    Private Sub QAbtnYes_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        bYes = True
+        Close()
+    End Sub
+
+    Private Sub QAbtnNo_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        bNo = True
+        Close()
+    End Sub
+
+    Private Sub QAbtnCancel_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        Cancelled = True
+        Close()
+    End Sub
 End Class

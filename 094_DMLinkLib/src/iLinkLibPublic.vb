@@ -6,4 +6,14 @@ Public Class iLinkLibPublic
     Public Function CreateLocateSourceVersionResolver() As LinkHealing.ILocateSourceVersionResolver
         Return mDom.CreateLocateSourceVersionResolver()
     End Function
+
+    ''' <summary>
+    ''' Connects the library to the DMS library once, as the link healing needs it.
+    ''' </summary>
+    Public Sub New()
+        If mDom.oDMDMSLib Is Nothing Then
+            mDom.oDMDMSLib = New diDMDMSLib
+            mDom.IsDmsLibInitialized = mDom.oDMDMSLib.Create()
+        End If
+    End Sub
 End Class

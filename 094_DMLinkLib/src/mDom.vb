@@ -4,6 +4,7 @@ Imports BelreVo.Office.Productivity.Core.Services
 Imports DMLinkLib.LinkHealing
 Imports BelreVo.Interop
 Imports DMVBLibB
+Imports diDMVBLib = DMVBLibB.iVBLibPublic
 
 Module mDom
 

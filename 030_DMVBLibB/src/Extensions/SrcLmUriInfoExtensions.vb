@@ -5,6 +5,7 @@ Public Module SrcLmUriInfoExtensions
     ''' <summary>
     ''' Host is Nothing for invalid URIs, so that value can be Nothing.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function ToUsageProperties(uriInfo As SrcLmUriInfo) As Dictionary(Of String, String)
         Return New Dictionary(Of String, String) From {
             {"presLinkSourceUriType", uriInfo.UriType.ToString()},

@@ -163,5 +163,31 @@ Namespace LinkHealing
             Return props
         End Function
 
+
+        ''' <summary>
+        ''' DMLinkLibB's dmLocateResult.dmLocateDMSNA: the document management system did not answer.
+        ''' </summary>
+        Private Const dmLocateDMSNA As Integer = 46
+
+        ''' <summary>
+        ''' Asks the link healer for the source's latest version: Item1 the version (Nothing when
+        ''' none is known), Item2 the locate result when the DMS failed, Item3 the user's choice
+        ''' when SharePoint sign-in was needed and not given (no prompt when silent or while the
+        ''' prompt is turned off: healing goes on without SharePoint).
+        ''' </summary>
+        Private Function GetLatestVersionFile(ByVal srcLm As iSrcLM, ByVal silent As Boolean) As (BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Models.LatestVersionFile, Integer?, SharePointAuthenticationCancelledLinkHealingResultType?)
+            Try
+                Return (_linkHealer.GetLatestVersionFileAsync(srcLm, silent).GetAwaiter().GetResult(), Nothing, Nothing)
+            Catch ex As BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Exceptions.SharePointOnlineAuthenticationCanceledException
+                Logger.LogWarning("SharePoint Online sign-in was not given: " & ex.Message)
+                If silent OrElse Not _sharePointOnlineSettings.IsFailedSharePointAuthenticationLinkHealingPromptEnabled() Then
+                    Return (Nothing, Nothing, SharePointAuthenticationCancelledLinkHealingResultType.ContinueWithoutSharePointLinkHealing)
+                End If
+                Return (Nothing, Nothing, _cancelledAuthenticationHandler.HandleCancelledAuthentication())
+            Catch ex As Exception
+                Logger.LogError("Failed to find the latest version of " & srcLm.FileName, ex)
+                Return (Nothing, dmLocateDMSNA, Nothing)
+            End Try
+        End Function
     End Class
 End Namespace

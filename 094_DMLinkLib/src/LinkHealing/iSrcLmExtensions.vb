@@ -7,6 +7,7 @@ Namespace LinkHealing
 		''' Returns true when the link already names the latest version. It is a plain string
 		''' comparison with no path normalisation.
 		''' </summary>
+		<System.Runtime.CompilerServices.Extension>
 		Public Function IsLatestVersion(srcLm As iSrcLM, latestVersionFile As LatestVersionFile) As Boolean
 			Return srcLm.FileName = latestVersionFile.LatestVersionFilename
 		End Function

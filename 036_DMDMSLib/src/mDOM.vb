@@ -1,0 +1,6 @@
+''' <summary>
+''' The library's link to the VB library, made on first use.
+''' </summary>
+Friend Module mDOM
+    Friend oDMVBLib As New diDMVBLib
+End Module
