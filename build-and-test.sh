@@ -28,20 +28,23 @@ if [ -z "${DISPLAY:-}" ] && command -v Xvfb >/dev/null; then
 fi
 
 passed=0; failed=0
+results=$(mktemp -d)
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   [ -e "$dll" ] || continue
-  out=$(timeout 900 mono "$runner" "$dll" -nologo -noshadow -parallel none 2>&1)
+  xml="$results/$(basename "$dll").xml"
+  out=$(timeout 900 mono "$runner" "$dll" -nologo -noshadow -parallel none -xml "$xml" 2>&1)
   echo "$out" | grep -E '^\s*\[FAIL\]|^\s+(Assert|Expected|Actual|at )|Total:' | head -200
-  line=$(echo "$out" | grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' | tail -1)
-  if [ -z "$line" ]; then
+  # The result file is written when the assembly's run ends, so a crash of Mono at shut-down after
+  # that does not lose the results.
+  counts=$(python3 -c 'import sys, xml.etree.ElementTree as T
+a = T.parse(sys.argv[1]).getroot().find("assembly")
+print(int(a.get("passed")), int(a.get("failed")) + int(a.get("errors", "0")))' "$xml" 2>/dev/null)
+  if [ -z "$counts" ]; then
     echo "$dll: the runner gave no result"; echo "$out" | tail -20
     failed=$((failed + 1)); continue
   fi
-  t=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
-  e=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
-  f=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/')
-  s=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
-  passed=$((passed + t - f - s)); failed=$((failed + f + e))
+  passed=$((passed + ${counts% *})); failed=$((failed + ${counts#* }))
 done
+rm -rf "$results"
 echo "$passed passed, $failed failed"
 [ "$failed" -eq 0 ]
