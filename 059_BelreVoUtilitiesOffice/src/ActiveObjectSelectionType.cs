@@ -14,6 +14,11 @@ namespace BelreVo.Utilities.Office
         LinkedItem,
         LinkedSlide,
         WordActiveField,
-        WordActiveGraph
+        WordActiveGraph,
+        // The names the sidebar's PowerPoint pane reads them by.
+        Field = PptActiveField,
+        ActiveGraph = PptActiveGraph,
+        PowerPointLinkedItem = LinkedItem,
+        PowerPointLinkedSlide = LinkedSlide
     }
 }

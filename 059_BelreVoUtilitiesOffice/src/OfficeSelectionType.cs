@@ -28,6 +28,20 @@ namespace BelreVo.Utilities.Office
         LinkedItem,
         LinkedSlide,
         Appointment,
-        Other
+        Other,
+        // The names the sidebar reads them by.
+        None = NoSelection,
+        SlideRange = PowerPointSlideRange,
+        OtherView = PowerPointOther,
+        ActiveObject = ActiveField,
+        ActiveObjectSelection = ActiveField,
+        PowerPointActiveGraph = ActiveGraph,
+        PowerPointLinkedItem = LinkedItem,
+        PowerPointLinkedSlide = LinkedSlide,
+        // Where the focus is outside the document: no selection of the document is available.
+        NaSelection = Other + 1,
+        StatusBar,
+        Ribbon,
+        ContextMenu
     }
 }

@@ -16,6 +16,8 @@ namespace BelreVo.Utilities.Office.Excel
       {
       }
 
+      protected Application ExcelApp => XLApp;
+
       protected Application XLApp
       {
          get
@@ -338,6 +340,235 @@ namespace BelreVo.Utilities.Office.Excel
          catch (Exception)
          {
             return null;
+         }
+      }
+
+      /// <summary>
+      /// The dynamic array (spill) range the cell belongs to, otherwise null.
+      /// </summary>
+      public Range DynamicArray(Range cell)
+      {
+         try
+         {
+            dynamic dynamicCell = cell;
+            return (bool)dynamicCell.HasSpill ? GetSpillingToRange(dynamicCell.SpillParent) : null;
+         }
+         catch (Exception)
+         {
+            return null;
+         }
+      }
+
+      public bool IsArray(Range cell)
+      {
+         return Array(cell) != null || (IsDynamicArrayAware && DynamicArray(cell) != null);
+      }
+
+      /// <summary>
+      /// Rows and columns from the top-left of the cell's array (or, with includeDynamicArrays, its
+      /// spill range) to the cell; false, with -1 for both, when the cell belongs to none.
+      /// </summary>
+      public bool CellArrayOffsets(Range cell, out int rowOffset, out int columnOffset, bool includeDynamicArrays)
+      {
+         rowOffset = columnOffset = -1;
+         var array = Array(cell) ?? (includeDynamicArrays ? DynamicArray(cell) : null);
+         if (array == null)
+         {
+            return false;
+         }
+
+         rowOffset = cell.Row - array.Row;
+         columnOffset = cell.Column - array.Column;
+         return true;
+      }
+
+      public bool ActiveCellArrayOffsets(out int rowOffset, out int columnOffset, bool includeDynamicArrays)
+      {
+         return CellArrayOffsets(ActiveCell, out rowOffset, out columnOffset, includeDynamicArrays);
+      }
+
+      /// <summary>
+      /// The cell's formula as the user sees it: its dynamic-array form where Excel has them.
+      /// </summary>
+      public string DynamicArrayAwareFormula(Range cell)
+      {
+         if (IsDynamicArrayAware)
+         {
+            try
+            {
+               return Convert.ToString(((dynamic)cell).Formula2);
+            }
+            catch (Exception)
+            {
+               // Read the classic formula below.
+            }
+         }
+
+         return Convert.ToString(cell.Formula);
+      }
+
+      public string CellValue(Range cell)
+      {
+         return Convert.ToString(cell.Value2, System.Globalization.CultureInfo.CurrentCulture) ?? "";
+      }
+
+      /// <summary>
+      /// The input message of the cell's data validation, or an empty string.
+      /// </summary>
+      public string CellValidationInputMessage(Range cell)
+      {
+         try
+         {
+            return Convert.ToString(((dynamic)cell).Validation.InputMessage) ?? "";
+         }
+         catch (Exception)
+         {
+            return "";
+         }
+      }
+
+      /// <summary>
+      /// What Excel makes of the expression, as text; Excel's error values throw.
+      /// </summary>
+      public string Evaluate(string expression)
+      {
+         object result = ((dynamic)this.XLApp).Evaluate(expression);
+         if (result is int)
+         {
+            throw new System.Runtime.InteropServices.COMException("Excel cannot evaluate " + expression, (int)result);
+         }
+         if (result is Range)
+         {
+            result = ((Range)result).Value2;
+         }
+
+         return Convert.ToString(result, System.Globalization.CultureInfo.CurrentCulture);
+      }
+
+      public bool TryEvaluate(string expression, ref string result)
+      {
+         try
+         {
+            result = Evaluate(expression);
+            return true;
+         }
+         catch (Exception)
+         {
+            return false;
+         }
+      }
+
+      public object Run(string macro)
+      {
+         return ((dynamic)this.XLApp).Run(macro);
+      }
+
+      public bool IsInCutCopyMode()
+      {
+         try
+         {
+            return Convert.ToInt32(((dynamic)this.XLApp).CutCopyMode) != 0;
+         }
+         catch (Exception)
+         {
+            return false;
+         }
+      }
+
+      public bool IsValidRange(string address)
+      {
+         try
+         {
+            return !string.IsNullOrEmpty(address) && GetRange(address) != null;
+         }
+         catch (Exception)
+         {
+            return false;
+         }
+      }
+
+      /// <summary>
+      /// The range from the first cell to the second, on the first cell's sheet.
+      /// </summary>
+      public Range GetRange(Range topLeft, Range bottomRight)
+      {
+         return topLeft.Worksheet.Range[topLeft, bottomRight];
+      }
+
+      /// <summary>
+      /// Whether every cell of inner lies in outer.
+      /// </summary>
+      public bool IsRangeInside(Range outer, Range inner)
+      {
+         if (outer == null || inner == null || outer.Worksheet.Name != inner.Worksheet.Name)
+         {
+            return false;
+         }
+
+         foreach (Range innerArea in inner.Areas)
+         {
+            bool inside = false;
+            foreach (Range outerArea in outer.Areas)
+            {
+               inside |= innerArea.Row >= outerArea.Row && innerArea.Column >= outerArea.Column
+                         && innerArea.Row + innerArea.Rows.Count <= outerArea.Row + outerArea.Rows.Count
+                         && innerArea.Column + innerArea.Columns.Count <= outerArea.Column + outerArea.Columns.Count;
+            }
+            if (!inside)
+            {
+               return false;
+            }
+         }
+
+         return true;
+      }
+
+      /// <summary>
+      /// Clears the contents of the cell, or of its whole merged area, which Excel clears only as one.
+      /// </summary>
+      public void ClearRangeOrCellContents(Range range)
+      {
+         dynamic dynamicRange = range;
+         bool merged = false;
+         try
+         {
+            merged = Equals(dynamicRange.MergeCells, true);
+         }
+         catch (Exception)
+         {
+            // No merged cells.
+         }
+
+         if (merged)
+         {
+            dynamicRange.MergeArea.ClearContents();
+         }
+         else
+         {
+            dynamicRange.ClearContents();
+         }
+      }
+
+      /// <summary>
+      /// Cells take any fill colour from Excel 2007 (12) on; before, only the palette's.
+      /// </summary>
+      public bool SupportsFillColor => OfficeAppInfo.ExtractMajorVersion(this.XLApp.Version) >= 12;
+
+      /// <summary>
+      /// Whether the active workbook is embedded in another document (it then has a container).
+      /// </summary>
+      public bool IsActiveWorkbookEmbedded
+      {
+         get
+         {
+            try
+            {
+               return HasActiveWorkbook && ((dynamic)this.XLApp.ActiveWorkbook).Container != null;
+            }
+            catch (Exception)
+            {
+               return false;
+            }
          }
       }
 

@@ -34,7 +34,7 @@ namespace BelreVo.Utilities.Office.Excel
         /// <summary>
         /// Free for the caller, for example the evaluated value of the token.
         /// </summary>
-        public object Tag { get; set; }
+        public string Tag { get; set; }
 
         public override string ToString()
         {

@@ -40,14 +40,28 @@ namespace BelreVo.Utilities.Office.Excel
 
         private OfficeSelectionInfoBase _prevSelection;
 
+        private string _prevContents;
+
         #endregion "Members"
 
         public event EventHandler<SelectionChangedEventArgs> SelectionChanged;
+
+        /// <summary>The selection stayed, but what its active cell holds changed.</summary>
+        public event EventHandler<SelectionChangedEventArgs> SelectionContentsChanged;
+
+        /// <summary>As SelectionChanged, once the selection stayed for SelectionChangedBuffer polls.</summary>
+        public event EventHandler<SelectionChangedEventArgs> BufferedSelectionChanged;
+
+        /// <summary>As SelectionContentsChanged, once the contents stayed for SelectionContentsChangedBuffer polls.</summary>
+        public event EventHandler<SelectionChangedEventArgs> BufferedSelectionContentsChanged;
 
         protected override void OnDispose()
         {
             _excelApplication = null;
             SelectionChanged = null;
+            SelectionContentsChanged = null;
+            BufferedSelectionChanged = null;
+            BufferedSelectionContentsChanged = null;
         }
 
         public OfficeSelectionInfoBase CurrentSelection
@@ -62,7 +76,8 @@ namespace BelreVo.Utilities.Office.Excel
 
         protected override OfficeApplication OfficeApp => _excelApplication;
 
-        protected override bool HaveEventListeners => SelectionChanged != null;
+        protected override bool HaveEventListeners => SelectionChanged != null || SelectionContentsChanged != null
+            || BufferedSelectionChanged != null || BufferedSelectionContentsChanged != null;
 
         protected override void CheckForChangeInSelection()
         {
@@ -74,12 +89,41 @@ namespace BelreVo.Utilities.Office.Excel
 
             var latestSel = GetSelection();
 
+            var latestContents = Contents(latestSel);
+
             if (_prevSelection == null || !IsSameSelection(_prevSelection, latestSel))
             {
                 _selectionChangedDelay = 0;
+                _selectionContentsChangedDelay = _selectionContentsChangedBuffer;
                 _prevSelection = latestSel;
+                _prevContents = latestContents;
                 FireEvent(SelectionChanged, latestSel);
             }
+            else if (latestContents != _prevContents)
+            {
+                _selectionContentsChangedDelay = 0;
+                _prevSelection = latestSel;
+                _prevContents = latestContents;
+                FireEvent(SelectionContentsChanged, latestSel);
+            }
+            // A change fires its buffered event only after staying unchanged for the buffer's polls.
+            else if (_selectionChangedDelay < _selectionChangedBuffer && ++_selectionChangedDelay == _selectionChangedBuffer)
+            {
+                FireEvent(BufferedSelectionChanged, latestSel);
+            }
+            else if (_selectionContentsChangedDelay < _selectionContentsChangedBuffer && ++_selectionContentsChangedDelay == _selectionContentsChangedBuffer)
+            {
+                FireEvent(BufferedSelectionContentsChanged, latestSel);
+            }
+        }
+
+        /// <summary>
+        /// What the selection's active cell holds (its formula and contents); null without one.
+        /// </summary>
+        private static string Contents(OfficeSelectionInfoBase selection)
+        {
+            var cell = selection as IActiveCellInfo;
+            return cell == null ? null : cell.Formula + "\n" + cell.CellContents;
         }
 
         public void InvalidatePreviousSelection()

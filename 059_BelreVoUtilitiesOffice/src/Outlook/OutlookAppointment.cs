@@ -965,6 +965,7 @@ namespace BelreVo.Utilities.Office.Outlook {
         /// </summary>
         [Flags]
         public enum EventSinkSettings {
+            None = 0,
             CaptureUserDelete = 0x0040,
             CaptureUserWrite = 0x0080,
             CaptureUserSend = 0x0100,
@@ -974,6 +975,8 @@ namespace BelreVo.Utilities.Office.Outlook {
             HasNotifiedCapturedWrite = 0x1000,
             NotifyCloseIfCaptured = 0x2000,
             CaptureUncaughtClose = 0x00020000,
+            /// <summary>A meeting being cancelled sends its cancellation and closes: the sink takes both.</summary>
+            MeetingCanceled = CaptureUserSend | CaptureUserClose,
         }
         private enum OutlookAppointmentAction {
             Unknown,
