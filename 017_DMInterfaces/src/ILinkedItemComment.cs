@@ -17,5 +17,14 @@ namespace DMInterfaces
         /// Will contain a Timestamp of when the comment was last modified.
         /// </summary>
         DateTime DateModified { get; set; }
+
+        /// <summary>
+        /// When the comment was made; the ticks are the form the comment is stored in.
+        /// </summary>
+        DateTime DateCreated { get; set; }
+
+        long DateModifiedInTicks { get; set; }
+
+        long DateCreatedInTicks { get; set; }
     }
 }
