@@ -17,4 +17,11 @@ namespace mshtml
     public interface IHTMLTxtRange
     {
     }
+
+    /// <summary>
+    /// A page's document (036's HTML page holds one).
+    /// </summary>
+    public interface HTMLDocument
+    {
+    }
 }
