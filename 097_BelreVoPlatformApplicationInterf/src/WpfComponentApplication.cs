@@ -30,6 +30,11 @@ namespace BelreVo.Platform.ApplicationInterface
         public Visual RootVisual { get; private set; }
 
         /// <summary>
+        /// Keys of the window that run commands of the component.
+        /// </summary>
+        public List<HotkeyBinding> HotkeyBindings { get; } = new List<HotkeyBinding>();
+
+        /// <summary>
         /// The window that shows the root visual, once the host has asked for it.
         /// </summary>
         public IntPtr HostHwnd { get; private set; }
@@ -65,9 +70,11 @@ namespace BelreVo.Platform.ApplicationInterface
         private class HostedWindow : IHostedWindow
         {
             private readonly HwndSource _source;
+            private readonly WpfComponentApplication _application;
 
             public HostedWindow(WpfComponentApplication application, IntPtr parentHwnd)
             {
+                _application = application;
                 var root = application.RootVisual;
                 _source = new HwndSource(new HwndSourceParameters("BelreVoComponent")
                 {
@@ -103,6 +110,13 @@ namespace BelreVo.Platform.ApplicationInterface
 
             public bool TranslateAccelerator(MSG msg)
             {
+                const int WM_KEYDOWN = 0x0100;
+                if (msg.message == WM_KEYDOWN)
+                {
+                    var key = KeyInterop.KeyFromVirtualKey((int)msg.wParam);
+                    if (_application.HotkeyBindings.Exists(binding => binding.TryExecute(key, Keyboard.Modifiers)))
+                        return true;
+                }
                 return ((IKeyboardInputSink)_source).TranslateAccelerator(ref msg, Keyboard.Modifiers);
             }
 

@@ -51,10 +51,17 @@ namespace BelreVo.Interop.AtlasLogging
         void LogUsage(string eventName, ref Array usageParameters);
     }
 
+    /// <summary>
+    /// The logger as its callers hold it.
+    /// </summary>
+    public interface AtlasLogger : IAtlasLogger
+    {
+    }
+
     [Guid("8C2F4D7A-1E63-4B95-A0D8-6F3B9E1C7A24")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComVisible(true)]
-    public class AtlasLoggerClass : IAtlasLogger
+    public class AtlasLoggerClass : AtlasLogger
     {
         private const string LogFileName = "Atlas.log";
         private const string UsageLogFileName = "AtlasUsage.log";

@@ -56,6 +56,11 @@ namespace BelreVo.Interop.BelreVo_API
         object RunApplication(string application, ref object[] arguments);
 
         /// <summary>
+        /// Starts one of the workstation's applications with its arguments, without waiting.
+        /// </summary>
+        void StartApplication(string application, ref object[] arguments);
+
+        /// <summary>
         /// Evaluates a formula (FQL) for a ticker: one value, or an array when the formula gives
         /// several; null when it fails, with the reason in errors.
         /// </summary>
@@ -138,6 +143,14 @@ namespace BelreVo.Interop.BelreVo_API
             }
             var values = result.Cast<IRow>().Select(row => row[row.Count - 1]).ToArray();
             return values.Length == 1 ? values[0] : values;
+        }
+
+        /// <summary>
+        /// The workstation starts its application itself: the request is passed on when it runs.
+        /// </summary>
+        public void StartApplication(string application, ref object[] arguments)
+        {
+            GetOnline();
         }
 
         public void PokeFENDEMEX(string command)

@@ -1,7 +1,8 @@
 // Stand-in for the workstation program's internal API (BelreVoApp): the workstation, which hosts
 // the components and passes messages between them, is not rebuilt. The components the user may
 // open, and their fact search shortcuts, are read from stubs/data/BelreVoApp/components.json;
-// launched components and the messages sent are kept in the process (StandInWorkstation).
+// launched components, the messages sent and the scripts handed to its script engine (which runs
+// nothing here) are kept in the process (StandInWorkstation).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -42,6 +43,18 @@ namespace BelreVo.Interop.BelreVoApp
         /// Passes a message (JSON) to the workstation's browser components.
         /// </summary>
         void SendBrowserMessage(string message);
+    }
+
+    /// <summary>
+    /// What the workstation reports of a script it runs for its caller.
+    /// </summary>
+    public interface IBelreVoAppScriptingClient
+    {
+        void OnScriptCompleted(int scriptId);
+
+        void OnScriptError(int scriptId, string desc);
+
+        void OnScriptProgress(int scriptId, string msg);
     }
 
     public interface BelreVoAppInternal : IBelreVoAppInternal
@@ -89,6 +102,35 @@ namespace BelreVo.Interop.BelreVoApp
                 StandInWorkstation.BrowserMessages.Add(message);
         }
 
+        /// <summary>
+        /// Hands a script (Lua) to the workstation's script engine, which is not rebuilt: the
+        /// stand-in keeps the script and its client until it is stopped, and runs nothing.
+        /// </summary>
+        public uint RunScript(string script, IBelreVoAppScriptingClient client)
+        {
+            lock (StandInWorkstation.Scripts)
+            {
+                var id = (uint)StandInWorkstation.Scripts.Count + 1;
+                StandInWorkstation.Scripts[id] = new KeyValuePair<string, IBelreVoAppScriptingClient>(script, client);
+                return id;
+            }
+        }
+
+        /// <summary>
+        /// Stops a script; its client is told that it was terminated.
+        /// </summary>
+        public void StopScript(uint scriptId)
+        {
+            KeyValuePair<string, IBelreVoAppScriptingClient> script;
+            lock (StandInWorkstation.Scripts)
+            {
+                if (!StandInWorkstation.Scripts.TryGetValue(scriptId, out script) || script.Value == null)
+                    throw new COMException("No such script: " + scriptId, unchecked((int)0x80070057));
+                StandInWorkstation.Scripts[scriptId] = new KeyValuePair<string, IBelreVoAppScriptingClient>(script.Key, null);
+            }
+            script.Value.OnScriptError((int)scriptId, "Script Execution Terminated");
+        }
+
         private static IDictionary<string, JToken> Components()
         {
             var file = Path.Combine(StandInWorkstation.DataDirectory, "components.json");
@@ -104,6 +146,10 @@ namespace BelreVo.Interop.BelreVoApp
         public static readonly List<KeyValuePair<string, IDictionary<string, string>>> Launched = new List<KeyValuePair<string, IDictionary<string, string>>>();
         public static readonly List<string> LocalMessages = new List<string>();
         public static readonly List<string> BrowserMessages = new List<string>();
+        /// <summary>
+        /// The scripts handed to the workstation by id, with the client of each one still running.
+        /// </summary>
+        public static readonly Dictionary<uint, KeyValuePair<string, IBelreVoAppScriptingClient>> Scripts = new Dictionary<uint, KeyValuePair<string, IBelreVoAppScriptingClient>>();
 
         /// <summary>
         /// BELREVO_STUB_DATA names the data folder, else the first stubs/data above the running program.

@@ -29,7 +29,22 @@ namespace BelreVo.Interop.LorraNexAPI
         void FullConversionJSON(string[] identifiers, ref string output, bool includeNames);
     }
 
-    public class LorraNexAPIClass : ILorraNexAPI
+    /// <summary>
+    /// The widget as 041's identifier store holds it.
+    /// </summary>
+    public interface LorraNexAPI : ILorraNexAPI
+    {
+        void SetLocalExchange(string exchange);
+
+        /// <summary>
+        /// A JSON array with one object per identifier (a string[]), in order:
+        /// {"basicIdInfo": {"output": ticker, "name": name, "isValid": "true"|"false"},
+        /// "hasPortInfo": "false"}; an identifier that names no entity gives itself as output.
+        /// </summary>
+        void Resolve(object identifiers, out object result);
+    }
+
+    public class LorraNexAPIClass : LorraNexAPI
     {
         private string _localExchange = string.Empty;
 
@@ -41,6 +56,27 @@ namespace BelreVo.Interop.LorraNexAPI
                 if (eq > 0 && arg.Substring(0, eq).Trim().Equals("LOCAL_EXCHANGE", StringComparison.OrdinalIgnoreCase))
                     _localExchange = arg.Substring(eq + 1).Trim();
             }
+        }
+
+        public void SetLocalExchange(string exchange)
+        {
+            _localExchange = exchange ?? string.Empty;
+        }
+
+        public void Resolve(object identifiers, out object result)
+        {
+            var entities = Entity.Load();
+            var json = new StringBuilder("[");
+            foreach (var id in (string[])identifiers)
+            {
+                var entity = Find(entities, id);
+                if (json.Length > 1) json.Append(',');
+                json.Append("{\"basicIdInfo\":{\"output\":").Append(Quote(entity?.Ticker ?? id))
+                    .Append(",\"name\":").Append(Quote(entity?.Name ?? string.Empty))
+                    .Append(",\"isValid\":").Append(Quote(entity != null ? "true" : "false"))
+                    .Append("},\"hasPortInfo\":\"false\"}");
+            }
+            result = json.Append(']').ToString();
         }
 
         public void FullConversion(string[] identifiers, bool returnAllIds, ref object output)
