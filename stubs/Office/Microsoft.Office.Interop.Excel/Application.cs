@@ -49,6 +49,8 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>The active workbook's window; this stand-in opens none.</summary>
         Window ActiveWindow { get; }
+
+        WorksheetFunction WorksheetFunction { get; }
     }
 
     public delegate void AppEvents_SheetSelectionChangeEventHandler(object Sh, Range Target);
@@ -138,6 +140,8 @@ namespace Microsoft.Office.Interop.Excel
             return union;
         }
         public Window ActiveWindow => null;
+
+        public WorksheetFunction WorksheetFunction { get; } = new WorksheetFunctionClass();
 
         /// <summary>Closes every workbook without saving.</summary>
         public void Quit()

@@ -1,6 +1,12 @@
 // Stands in for Office (Excel): the enumerations that the model and the parts' copies name.
 namespace Microsoft.Office.Interop.Excel
 {
+    public enum XlColorIndex
+    {
+        xlColorIndexAutomatic = -4105,
+        xlColorIndexNone = -4142
+    }
+
     public enum XlLookAt
     {
         xlWhole = 1,

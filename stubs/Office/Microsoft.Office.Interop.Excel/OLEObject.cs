@@ -14,5 +14,8 @@ namespace Microsoft.Office.Interop.Excel
         dynamic Parent { get; }
         ShapeRange ShapeRange { get; }
         string progID { get; }
+
+        /// <summary>Opens the object for editing in place.</summary>
+        object Activate();
     }
 }

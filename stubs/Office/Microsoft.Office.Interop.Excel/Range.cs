@@ -92,6 +92,19 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>The cells of a type (constants, formulas, blanks, last cell), when they make one area; none found throws, as in Excel.</summary>
         Range SpecialCells(XlCellType Type, [Optional] object Value);
+
+        /// <summary>The width of the cells' columns, in characters; null when they differ.</summary>
+        dynamic ColumnWidth { get; set; }
+
+        /// <summary>The stand-in merges no cells: false, and a cell is its own merge area.</summary>
+        dynamic MergeCells { get; set; }
+        Range MergeArea { get; }
+
+        /// <summary>Empties the cells' values and formulas; their formats stay.</summary>
+        object ClearContents();
+
+        /// <summary>Marks the cells for recalculation; the stand-in calculates nothing.</summary>
+        void Dirty();
     }
 
     /// <summary>What a range counts and walks through: its cells, or its rows or columns (Range.Rows, Range.Columns).</summary>

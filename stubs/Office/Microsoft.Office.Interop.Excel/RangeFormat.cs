@@ -19,7 +19,7 @@ namespace Microsoft.Office.Interop.Excel
             ["Interior.Color"] = 16777215.0, ["Interior.ColorIndex"] = -4142,
             ["Border.Color"] = 0.0, ["Border.ColorIndex"] = -4105, ["Border.LineStyle"] = -4142, ["Border.Weight"] = 2,
             ["WrapText"] = false, ["ShrinkToFit"] = false, ["Orientation"] = -4128, ["IndentLevel"] = 0,
-            ["HorizontalAlignment"] = 1, ["VerticalAlignment"] = -4107,
+            ["HorizontalAlignment"] = 1, ["VerticalAlignment"] = -4107, ["ColumnWidth"] = 8.43,
         };
 
         internal object GetFormat(string key)
@@ -51,6 +51,32 @@ namespace Microsoft.Office.Interop.Excel
                     var cell = Sheet.WritableCell(row, column);
                     (cell.Formats ?? (cell.Formats = new Dictionary<string, object>()))[key] = A1.Given(value);
                 }
+        }
+
+        public dynamic ColumnWidth { get => GetFormat("ColumnWidth"); set => SetFormat("ColumnWidth", value); }
+
+        public dynamic MergeCells
+        {
+            get => false;
+            set
+            {
+                if (Equals(A1.Given(value), true) && (Row1 != Row2 || Column1 != Column2))
+                    throw A1.Error("The stand-in merges no cells.");
+            }
+        }
+
+        public Range MergeArea => this;
+
+        public object ClearContents()
+        {
+            for (int row = Row1; row <= Row2; row++)
+                for (int column = Column1; column <= Column2; column++)
+                    Sheet.WritableCell(row, column).Enter(null);
+            return true;
+        }
+
+        public void Dirty()
+        {
         }
 
         public Font Font => new FontClass(this);

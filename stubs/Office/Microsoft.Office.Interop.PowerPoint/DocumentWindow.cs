@@ -28,6 +28,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         float Width { get; set; }
         float Height { get; set; }
         PpWindowState WindowState { get; set; }
+
+        /// <summary>The window's handle; the stand-in's windows have none (0).</summary>
+        int HWND { get; }
     }
 
     public class DocumentWindowClass : DocumentWindow
@@ -56,6 +59,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public float Width { get; set; } = 960;
         public float Height { get; set; } = 600;
         public PpWindowState WindowState { get; set; } = PpWindowState.ppWindowNormal;
+        public int HWND => 0;
 
         private readonly PanesClass _panes = new PanesClass();
     }

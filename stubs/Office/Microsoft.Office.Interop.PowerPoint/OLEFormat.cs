@@ -10,5 +10,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         dynamic Object { get; }
 
         string ProgID { get; }
+
+        /// <summary>Opens the object for editing in place.</summary>
+        void Activate();
     }
 }

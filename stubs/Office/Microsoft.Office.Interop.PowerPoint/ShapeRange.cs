@@ -3,6 +3,7 @@
 using System.Collections;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
+using Microsoft.Office.Core;
 
 namespace Microsoft.Office.Interop.PowerPoint
 {
@@ -16,6 +17,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         FillFormat Fill { get; }
         CalloutFormat Callout { get; }
+
+        /// <summary>Selects the shapes, in place of the selection (msoTrue) or beside it.</summary>
+        void Select(MsoTriState Replace = MsoTriState.msoTrue);
     }
 
     public class ShapeRangeClass : ShapeRange
@@ -44,6 +48,12 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public FillFormat Fill => _background ?? (Count > 0 ? _shapes[0].Fill : throw new COMException("The range has no shapes."));
         public CalloutFormat Callout => Count > 0 ? _shapes[0].Callout : throw new COMException("The range has no shapes.");
+
+        public void Select(MsoTriState Replace = MsoTriState.msoTrue)
+        {
+            for (int i = 0; i < _shapes.Length; i++)
+                _shapes[i].Select(i == 0 ? Replace : MsoTriState.msoFalse);
+        }
 
         public IEnumerator GetEnumerator()
         {

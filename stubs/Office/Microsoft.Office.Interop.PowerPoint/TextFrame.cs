@@ -35,7 +35,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public TextStore Store { get; } = new TextStore();
 
         public MsoTriState HasText => Store.Length > 0 ? MsoTriState.msoTrue : MsoTriState.msoFalse;
-        public TextRange TextRange => new TextRangeClass(Store, 0, Store.Length);
+        public TextRange TextRange => new TextRangeClass(Store, 0, Store.Length) { Parent = this };
 
         /// <summary>PowerPoint's name of Office's MsoAutoSize (TextFrame2); one that fits text to the shape has none.</summary>
         public PpAutoSize AutoSize

@@ -34,6 +34,15 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Characters from Start (1-based) for Length; -1 means from the first, or to the end.</summary>
         TextRange Characters(int Start = -1, int Length = -1);
+
+        /// <summary>The text frame that holds the text.</summary>
+        dynamic Parent { get; }
+
+        /// <summary>The stand-in's windows select shapes and slides, not text: this refuses.</summary>
+        void Select();
+
+        /// <summary>Removes the text.</summary>
+        void Delete();
     }
 
     public class TextRangeClass : TextRange
@@ -66,11 +75,23 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Font Font => new FontClass((Font2Class)_range.Font);
         public ParagraphFormat ParagraphFormat => new ParagraphFormatClass((ParagraphFormat2Class)_range.ParagraphFormat);
 
-        public TextRange Runs(int Start = -1, int Length = -1) => new TextRangeClass((TextRange2Class)_range.get_Runs(Start, Length));
+        public TextRange Runs(int Start = -1, int Length = -1) => new TextRangeClass((TextRange2Class)_range.get_Runs(Start, Length)) { Parent = Parent };
 
-        public TextRange Paragraphs(int Start = -1, int Length = -1) => new TextRangeClass((TextRange2Class)_range[Start, Length]);
+        public TextRange Paragraphs(int Start = -1, int Length = -1) => new TextRangeClass((TextRange2Class)_range[Start, Length]) { Parent = Parent };
 
-        public TextRange Characters(int Start = -1, int Length = -1) => new TextRangeClass(_range.Characters(Start, Length));
+        public TextRange Characters(int Start = -1, int Length = -1) => new TextRangeClass(_range.Characters(Start, Length)) { Parent = Parent };
+
+        public dynamic Parent { get; internal set; }
+
+        public void Select()
+        {
+            throw new COMException("The stand-in's windows select no text.");
+        }
+
+        public void Delete()
+        {
+            _range.Text = "";
+        }
 
         public IEnumerator GetEnumerator()
         {

@@ -28,6 +28,11 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>True when the range spans the same characters of the same text.</summary>
         bool IsEqual(Range Range);
+
+        /// <summary>The paragraphs the range touches, each whole.</summary>
+        Paragraphs Paragraphs { get; }
+
+        Fields Fields { get; }
     }
 
     /// <summary>
@@ -53,6 +58,26 @@ namespace Microsoft.Office.Interop.Word
         }
 
         private string All => _content + _endMark;
+
+        public Paragraphs Paragraphs
+        {
+            get
+            {
+                var all = All;
+                var paragraphs = new System.Collections.Generic.List<Paragraph>();
+                int start = _start == 0 ? 0 : all.LastIndexOf('\r', _start - 1) + 1;
+                do
+                {
+                    int mark = all.IndexOf('\r', start);
+                    int end = mark < 0 ? all.Length : mark + 1;
+                    paragraphs.Add(new ParagraphClass(new RangeClass(_content, _endMark, start, end, _document)));
+                    start = end;
+                } while (start < _end && start < all.Length);
+                return new ParagraphsClass(paragraphs);
+            }
+        }
+
+        public Fields Fields => new FieldsClass();
 
         public string Text
         {

@@ -20,6 +20,13 @@ namespace Microsoft.Office.Interop.Word
         dynamic View { get; }
 
         Pane ActivePane { get; }
+
+        /// <summary>Where the range shows on the screen, in pixels; the stand-in shows no windows, so no range is
+        /// on the screen and this fails, as Word does for a range out of view.</summary>
+        void GetPoint(out int ScreenPixelsLeft, out int ScreenPixelsTop, out int ScreenPixelsWidth, out int ScreenPixelsHeight, object obj);
+
+        /// <summary>The range at a point of the screen; none (null) in the stand-in, whose windows are not shown.</summary>
+        dynamic RangeFromPoint(int x, int y);
     }
 
     [ComImport, Guid("06B48773-7E6A-436E-AC74-4198D51FF1BF")]
@@ -72,6 +79,13 @@ namespace Microsoft.Office.Interop.Word
         public Selection Selection => SelectionObject;
         public dynamic View { get; } = new FormatBag();
         public Pane ActivePane => this;
+
+        public void GetPoint(out int ScreenPixelsLeft, out int ScreenPixelsTop, out int ScreenPixelsWidth, out int ScreenPixelsHeight, object obj)
+        {
+            throw new COMException("The range is not on the screen.");
+        }
+
+        public dynamic RangeFromPoint(int x, int y) => null;
     }
 
     public class WindowsClass : Windows
