@@ -2,6 +2,7 @@
 // CreateObject("PowerPoint.Application") make. The interface's first part is the copy in
 // 033_BelreVoCOIWidgetsCoiHook (Name); this part adds what the callers use.
 using System;
+using System.Linq;
 using System.Runtime.InteropServices;
 using Microsoft.Office.Core;
 
@@ -20,6 +21,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         Microsoft.Office.Core.CommandBars CommandBars { get; }
         DefaultWebOptions DefaultWebOptions { get; }
         SlideShowWindows SlideShowWindows { get; }
+
+        /// <summary>The document windows of the open presentations.</summary>
+        DocumentWindows Windows { get; }
+
+        /// <summary>The folder the application is installed in.</summary>
+        string Path { get; }
 
         /// <summary>Runs a macro; the stand-in holds none, so every name is unknown.</summary>
         object Run(string MacroName, params object[] safeArrayOfParams);
@@ -48,6 +55,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Presentations Presentations => _presentations;
         public Presentation ActivePresentation => Active ?? throw new COMException("No presentation is open.");
         public DocumentWindow ActiveWindow => (Active ?? throw new COMException("No presentation is open.")).Window;
+
+        public DocumentWindows Windows => new DocumentWindowsClass(_presentations.List.Select(p => p.Window).ToArray());
+
+        /// <summary>The stand-in is installed where the program is.</summary>
+        public string Path => AppDomain.CurrentDomain.BaseDirectory.TrimEnd(System.IO.Path.DirectorySeparatorChar);
 
         /// <summary>Closes every presentation without saving.</summary>
         public int HWND => 0;

@@ -10,6 +10,9 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         string Name { get; set; }
         string NameFarEast { get; set; }
+
+        /// <summary>The font of the text's Latin characters.</summary>
+        string NameAscii { get; set; }
         string NameComplexScript { get; set; }
         float Size { get; set; }
         MsoTriState Bold { get; set; }
@@ -31,6 +34,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         }
 
         public string Name { get => _font.Name; set => _font.Name = value; }
+
+        /// <summary>The stand-in keeps one font for all scripts: the Latin font is the font.</summary>
+        public string NameAscii { get => Name; set => Name = value; }
         public string NameFarEast { get => _font.NameFarEast; set => _font.NameFarEast = value; }
         public string NameComplexScript { get => _font.NameComplexScript; set => _font.NameComplexScript = value; }
         public float Size { get => _font.Size; set => _font.Size = value; }

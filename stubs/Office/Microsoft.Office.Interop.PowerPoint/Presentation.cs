@@ -48,6 +48,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         dynamic CustomDocumentProperties { get; }
 
         MsoTriState ReadOnly { get; }
+
+        /// <summary>Whether the presentation can be checked in to the server it was checked out from.</summary>
+        bool CanCheckIn();
+
+        /// <summary>msoTrue when the presentation was marked final.</summary>
+        MsoTriState Final { get; set; }
         MsoTriState Saved { get; set; }
     }
 
@@ -105,6 +111,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         public SectionProperties SectionProperties { get; } = new SectionPropertiesClass();
         public dynamic CustomDocumentProperties { get; } = new DocumentPropertiesClass();
         public MsoTriState ReadOnly => MsoTriState.msoFalse;
+
+        /// <summary>The stand-in's presentations are files, never checked out from a server.</summary>
+        public bool CanCheckIn() => false;
+
+        public MsoTriState Final { get; set; } = MsoTriState.msoFalse;
 
         /// <summary>msoFalse until the presentation is saved, or set.</summary>
         public MsoTriState Saved { get; set; } = MsoTriState.msoFalse;

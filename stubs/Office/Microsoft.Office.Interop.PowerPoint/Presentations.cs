@@ -16,6 +16,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         [IndexerName("_Default")]
         Presentation this[object Index] { get; }
 
+        /// <summary>As the indexer, for callers that name the member.</summary>
+        Presentation Item(object Index);
+
         /// <summary>A new, empty presentation, made the active one.</summary>
         Presentation Add(MsoTriState WithWindow = MsoTriState.msoTrue);
 
@@ -47,6 +50,8 @@ namespace Microsoft.Office.Interop.PowerPoint
                 return found ?? throw new COMException("No presentation " + Index + ".");
             }
         }
+
+        public Presentation Item(object Index) => this[Index];
 
         public Presentation Open(string FileName, MsoTriState ReadOnly = MsoTriState.msoFalse, MsoTriState Untitled = MsoTriState.msoFalse, MsoTriState WithWindow = MsoTriState.msoTrue)
         {

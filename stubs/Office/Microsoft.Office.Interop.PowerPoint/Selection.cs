@@ -13,6 +13,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>The selected shapes; PowerPoint refuses it when no shape is selected.</summary>
         ShapeRange ShapeRange { get; }
 
+        /// <summary>msoTrue when shapes inside a group are selected.</summary>
+        Microsoft.Office.Core.MsoTriState HasChildShapeRange { get; }
+
+        /// <summary>The selected shapes inside a group.</summary>
+        ShapeRange ChildShapeRange { get; }
+
         /// <summary>The selected slides, or the slide of the selected shapes.</summary>
         SlideRange SlideRange { get; }
 
@@ -30,6 +36,11 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public PpSelectionType Type => _shapes.Count > 0 ? PpSelectionType.ppSelectionShapes
             : _slides.Count > 0 ? PpSelectionType.ppSelectionSlides : PpSelectionType.ppSelectionNone;
+
+        /// <summary>The stand-in's shapes are never grouped: no child is ever selected.</summary>
+        public Microsoft.Office.Core.MsoTriState HasChildShapeRange => Microsoft.Office.Core.MsoTriState.msoFalse;
+
+        public ShapeRange ChildShapeRange => throw new COMException("Nothing appropriate is currently selected.");
 
         public ShapeRange ShapeRange => _shapes.Count > 0 ? new ShapeRangeClass(_shapes.ToArray()) : throw new COMException("Nothing appropriate is currently selected.");
 

@@ -11,6 +11,15 @@ namespace Microsoft.Office.Interop.PowerPoint
     [ComImport, Guid("3B44D8C9-3C37-467C-A927-BE91667C4756")]
     public interface Shape
     {
+        /// <summary>msoTrue when the shape lies inside a group.</summary>
+        MsoTriState Child { get; }
+
+        /// <summary>The group the shape lies in (only for a child shape).</summary>
+        Shape ParentGroup { get; }
+
+        /// <summary>Copies the shape's formatting, to be applied to other shapes.</summary>
+        void PickUp();
+
         /// <summary>The shape's ID, unique on its slide.</summary>
         int Id { get; }
 
@@ -154,6 +163,16 @@ namespace Microsoft.Office.Interop.PowerPoint
         public CalloutFormat Callout => throw new COMException("This shape is not a callout.");
         public PictureFormat PictureFormat => throw new COMException("This shape is not a picture.");
         public PlaceholderFormat PlaceholderFormat => throw new COMException("This shape is not a placeholder.");
+
+        /// <summary>The stand-in's shapes are never grouped: none is a child.</summary>
+        public MsoTriState Child => MsoTriState.msoFalse;
+
+        public Shape ParentGroup => throw new COMException("This member can only be accessed for a child shape.");
+
+        /// <summary>The shape whose formatting was picked up last.</summary>
+        internal static ShapeClass PickedUp { get; private set; }
+
+        public void PickUp() => PickedUp = this;
         public TextEffectFormat TextEffect => throw new COMException("This shape is not WordArt.");
         public GroupShapes GroupItems => throw new COMException("This member can only be accessed for a group.");
         public dynamic Parent => _shapes?.Owner;

@@ -15,6 +15,18 @@ namespace Microsoft.Office.Interop.PowerPoint
         [IndexerName("_Default")]
         Shape this[object Index] { get; }
 
+        /// <summary>As the indexer, for callers that name the member.</summary>
+        Shape Item(object Index);
+
+        /// <summary>The type of the range's one shape; mixed for several.</summary>
+        MsoShapeType Type { get; }
+
+        /// <summary>msoTrue when the shapes lie inside a group.</summary>
+        MsoTriState Child { get; }
+
+        /// <summary>The group the shapes lie in (only for child shapes).</summary>
+        Shape ParentGroup { get; }
+
         FillFormat Fill { get; }
         CalloutFormat Callout { get; }
 
@@ -40,6 +52,15 @@ namespace Microsoft.Office.Interop.PowerPoint
         }
 
         public int Count => _shapes.Length;
+
+        public Shape Item(object Index) => this[Index];
+
+        public MsoShapeType Type => Count == 1 ? _shapes[0].Type : MsoShapeType.msoShapeTypeMixed;
+
+        /// <summary>The stand-in's shapes are never grouped: no range is a child.</summary>
+        public MsoTriState Child => MsoTriState.msoFalse;
+
+        public Shape ParentGroup => throw new COMException("This member can only be accessed for a child shape.");
 
         [IndexerName("_Default")]
         public Shape this[object Index] => Index is int position && position >= 1 && position <= Count

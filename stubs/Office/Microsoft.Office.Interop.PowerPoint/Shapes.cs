@@ -18,6 +18,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         [IndexerName("_Default")]
         Shape this[object Index] { get; }
 
+        /// <summary>As the indexer, for callers that name the member.</summary>
+        Shape Item(object Index);
+
+        /// <summary>The shapes that are placeholders of the slide's layout.</summary>
+        Shapes Placeholders { get; }
+
         Shape AddTextbox(MsoTextOrientation Orientation, float Left, float Top, float Width, float Height);
         Shape AddShape(MsoAutoShapeType Type, float Left, float Top, float Width, float Height);
         Shape AddTable(int NumRows, int NumColumns, float Left = -1, float Top = -1, float Width = -1, float Height = -1);
@@ -52,6 +58,19 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal object Owner { get; }
 
         public int Count => List.Count;
+
+        public Shape Item(object Index) => this[Index];
+
+        /// <summary>The stand-in's shapes are made by the code, never from a layout: none is a placeholder.</summary>
+        public Shapes Placeholders
+        {
+            get
+            {
+                var placeholders = new ShapesClass(Owner, _theme);
+                placeholders.List.AddRange(List.Where(s => s.Type == MsoShapeType.msoPlaceholder));
+                return placeholders;
+            }
+        }
 
         [IndexerName("_Default")]
         public Shape this[object Index]

@@ -13,6 +13,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         [IndexerName("_Default")]
         Slide this[object Index] { get; }
 
+        /// <summary>As the indexer, for callers that name the member.</summary>
+        Slide Item(object Index);
+
         /// <summary>Selects the slides; the stand-in selects the first of them.</summary>
         void Select();
 
@@ -35,6 +38,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Slide this[object Index] => Index is int position && position >= 1 && position <= Count
             ? _slides[position - 1]
             : System.Array.Find(_slides, s => s.Name == Index as string) ?? throw new COMException("No slide " + Index + ".");
+
+        public Slide Item(object Index) => this[Index];
 
         public void Select()
         {

@@ -35,6 +35,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Characters from Start (1-based) for Length; -1 means from the first, or to the end.</summary>
         TextRange Characters(int Start = -1, int Length = -1);
 
+        /// <summary>The range without the spaces and line breaks it starts or ends with.</summary>
+        TextRange TrimText();
+
         /// <summary>The text frame that holds the text.</summary>
         dynamic Parent { get; }
 
@@ -80,6 +83,14 @@ namespace Microsoft.Office.Interop.PowerPoint
         public TextRange Paragraphs(int Start = -1, int Length = -1) => new TextRangeClass((TextRange2Class)_range[Start, Length]) { Parent = Parent };
 
         public TextRange Characters(int Start = -1, int Length = -1) => new TextRangeClass(_range.Characters(Start, Length)) { Parent = Parent };
+
+        public TextRange TrimText()
+        {
+            var text = Text ?? "";
+            var start = text.Length - text.TrimStart().Length;
+            var length = text.Trim().Length;
+            return length == 0 ? Characters(1, 0) : Characters(start + 1, length);
+        }
 
         public dynamic Parent { get; internal set; }
 
