@@ -463,6 +463,21 @@ namespace BelreVo.Utilities.Office.Excel
          return ((dynamic)this.XLApp).Run(macro);
       }
 
+      /// <summary>
+      /// The handle of Excel's window with the caption; zero when there is none.
+      /// </summary>
+      public IntPtr GetWindow(string caption)
+      {
+         try
+         {
+            return new IntPtr(Convert.ToInt32(((dynamic)this.XLApp).Windows[caption].Hwnd));
+         }
+         catch (Exception)
+         {
+            return IntPtr.Zero;
+         }
+      }
+
       public bool IsInCutCopyMode()
       {
          try
