@@ -20,7 +20,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		{
 			// Code Contracts check; a null coordinator throws ArgumentNullException before any
 			// handler is wired.
-			System.Diagnostics.Contracts.Contract.Requires<ArgumentNullException>(coordinator != null);
+			if (coordinator == null) throw new ArgumentNullException();
 
 			Coordinator = coordinator;
 			// Handlers are wired only after Coordinator is set, since the view model handler

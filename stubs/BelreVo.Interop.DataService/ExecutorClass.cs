@@ -9,7 +9,8 @@
 // (LogoService), the template library keeps
 // each user's recently viewed templates (TemplateLibraryService), the Vault keeps each user's files,
 // urls and tags (VaultService), the user settings service its layers of settings
-// (UserSettingsService). A file's answer carries its bytes
+// (UserSettingsService), the benchmark resolution service resolves benchmarks per ticker
+// (BenchmarkService). A file's answer carries its bytes
 // and, as Etag, their MD5.
 using System;
 using System.Collections.Generic;
@@ -83,6 +84,9 @@ namespace BelreVo.Interop.DataService
 
             string answer;
             if (FuelService.TryAnswer(Path.Combine(DataDirectory, FuelService.ServiceName), request.ServiceName, request.Parameters, request.Data, out answer))
+                return new Response(200, "OK", answer);
+
+            if (BenchmarkService.TryAnswer(DataDirectory, request.ServiceName, request.Parameters, out answer))
                 return new Response(200, "OK", answer);
 
             if (MarketDataServices.TryAnswer(DataDirectory, request.ServiceName, request.Path, request.Parameters, out answer))

@@ -3,7 +3,9 @@
 // GET settings (section, path) answers the layer's settings as a JSON object; a compound path
 // ("a;b;c") answers the layers merged, a later layer winning, with the newest Metadata/LastUpdate.
 // PUT v2/sections/SECTION (path, removeMissingSettings) takes {"settings": {...}}: it replaces the
-// layer, or adds to it when removeMissingSettings is not "true".
+// layer, or adds to it when removeMissingSettings is not "true". Parameters may also come as the
+// path's query ("settings?section=SECTION"). A GET without a path answers the signed-in user's
+// layers: global, then client/SERIAL, then client/SERIAL/user/USER.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -11,6 +13,7 @@ using System.IO;
 using System.Linq;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
+using BelreVo.Interop.BelreVoUserInfo;
 
 namespace BelreVo.Interop.DataService
 {
@@ -25,7 +28,23 @@ namespace BelreVo.Interop.DataService
         public static ExecutorClass.Response Answer(string dataDirectory, string path, HttpMethod_t method, IDictionary<string, string> parameters, byte[] data)
         {
             string section, layerPath, remove;
+            int query = path.IndexOf('?');
+            if (query >= 0)
+            {
+                parameters = new Dictionary<string, string>(parameters);
+                foreach (var pair in path.Substring(query + 1).Split(new[] { '&' }, StringSplitOptions.RemoveEmptyEntries))
+                {
+                    int at = pair.IndexOf('=');
+                    parameters[at < 0 ? pair : pair.Substring(0, at)] = at < 0 ? string.Empty : Uri.UnescapeDataString(pair.Substring(at + 1));
+                }
+                path = path.Substring(0, query);
+            }
             parameters.TryGetValue("path", out layerPath);
+            if (string.IsNullOrEmpty(layerPath) && method == HttpMethod_t.HttpMethod_GET)
+            {
+                var client = "client/" + StandInSignIn.Serial;
+                layerPath = "global;" + client + ";" + client + "/user/" + StandInSignIn.UserName;
+            }
             lock (Layers)
             {
                 if (path == "settings" && method == HttpMethod_t.HttpMethod_GET && parameters.TryGetValue("section", out section))

@@ -109,11 +109,11 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
         {
             // These checks throw ArgumentException or ArgumentNullException only when the Code
             // Contracts rewriter is applied to the build.
-            Contract.Requires<ArgumentException>(!String.IsNullOrEmpty(dataItemId));
-            Contract.Requires<ArgumentNullException>(fqlDataItem != null);
-            Contract.Requires<ArgumentNullException>(realTimeDataItem != null);
-            Contract.Requires<ArgumentNullException>(intradayDataItem != null);
-            Contract.Requires<ArgumentNullException>(types != null);
+            if (String.IsNullOrEmpty(dataItemId)) throw new ArgumentException();
+            if (fqlDataItem == null) throw new ArgumentNullException();
+            if (realTimeDataItem == null) throw new ArgumentNullException();
+            if (intradayDataItem == null) throw new ArgumentNullException();
+            if (types == null) throw new ArgumentNullException();
             
             this._definitionType = DataItemDefinitionType.DataItemDefinition;
             this._dataItemId = dataItemId;

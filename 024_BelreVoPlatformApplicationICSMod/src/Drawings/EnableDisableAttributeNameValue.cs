@@ -42,9 +42,9 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             // All three strings are required non-null so callers can write either value to the
             // chart without a null check; empty strings are still accepted.
-            Contract.Requires<System.ArgumentNullException>(attributeName != null);
-            Contract.Requires<System.ArgumentNullException>(attributeEnableValue != null);
-            Contract.Requires<System.ArgumentNullException>(attributeDisableValue != null);
+            if (attributeName == null) throw new System.ArgumentNullException();
+            if (attributeEnableValue == null) throw new System.ArgumentNullException();
+            if (attributeDisableValue == null) throw new System.ArgumentNullException();
             // Fields are readonly and set only here, so an instance never changes after
             // construction.
             _attributeName = attributeName;

@@ -45,8 +45,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             string fibonacciLevelsCollectionAttributeName, string fibonacciLevelsSelectedAttributeName) : base(defaultOption, descriptor)
         {
             // Blank names would produce attribute keys that the chart could never read back.
-            Contract.Requires<System.ArgumentException>(!string.IsNullOrWhiteSpace(fibonacciLevelsCollectionAttributeName));
-            Contract.Requires<System.ArgumentException>(!string.IsNullOrWhiteSpace(fibonacciLevelsSelectedAttributeName));
+            if (string.IsNullOrWhiteSpace(fibonacciLevelsCollectionAttributeName)) throw new System.ArgumentException();
+            if (string.IsNullOrWhiteSpace(fibonacciLevelsSelectedAttributeName)) throw new System.ArgumentException();
 
             _fibonacciLevelsCollectionAttributeName = fibonacciLevelsCollectionAttributeName;
             _fibonacciLevelsSelectedAttributeName = fibonacciLevelsSelectedAttributeName;

@@ -39,8 +39,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             // Only null is rejected. An empty slave list is allowed and gives a collection holding
             // just the master name.
-            Contract.Requires<System.ArgumentNullException>(masterAttributeName != null);
-            Contract.Requires<System.ArgumentNullException>(slaveAttributeNames != null);
+            if (masterAttributeName == null) throw new System.ArgumentNullException();
+            if (slaveAttributeNames == null) throw new System.ArgumentNullException();
             _masterAttributeName = masterAttributeName;
             // The slave names are copied, so later changes to the caller's sequence are not seen
             // here.

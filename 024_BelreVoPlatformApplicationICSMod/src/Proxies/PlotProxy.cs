@@ -449,7 +449,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
 
         public Task<ModelProxy> AddSeriesAsync(string seriesId, ContextRelativeDate seriesStartDate, ContextRelativeDate seriesEndDate)
         {
-            Contract.Requires<ArgumentNullException>(null != seriesId, "seriesId");
+            if (null == seriesId) throw new ArgumentNullException("seriesId");
             Contract.Requires(null != seriesStartDate);
             Contract.Requires(null != seriesEndDate);
 

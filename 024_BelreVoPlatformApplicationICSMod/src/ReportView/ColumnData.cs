@@ -50,10 +50,10 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         {
             // Only these four arguments are checked; parentDataName may be null and is stored as
             // given.
-            Contract.Requires<ArgumentNullException>(null != displayName, "null != displayName");
-            Contract.Requires<ArgumentNullException>(null != cellData, "null != cellData");
-            Contract.Requires<ArgumentNullException>(null != sortVal, "null != sortVal");
-            Contract.Requires<ArgumentNullException>(null != optionalReportData, "null != optionalReportData");
+            if (null == displayName) throw new ArgumentNullException("displayName");
+            if (null == cellData) throw new ArgumentNullException("cellData");
+            if (null == sortVal) throw new ArgumentNullException("sortVal");
+            if (null == optionalReportData) throw new ArgumentNullException("optionalReportData");
 
             _displayName = displayName;
             // Stored by reference, not copied, so changes the caller makes to this list show up in

@@ -44,9 +44,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// <param name="fromIndex">the starting point we want for the new bucket</param>
         public DataBucketSnapshot(ICS_Data icsData, ICS_Data primaryData, IList<DataPoint> primaryDataPoints, int fromIndex)
         {
-            Contract.Requires<ArgumentNullException>(null != icsData, "null != icsData");
-            Contract.Requires<ArgumentNullException>(null != primaryData, "null != primaryData");
-            Contract.Requires<ArgumentNullException>(null != primaryDataPoints, "null != primaryDataPoints");
+            if (null == icsData) throw new ArgumentNullException("icsData");
+            if (null == primaryData) throw new ArgumentNullException("primaryData");
+            if (null == primaryDataPoints) throw new ArgumentNullException("primaryDataPoints");
 
             _icsDataName = icsData.Y.Name;
 

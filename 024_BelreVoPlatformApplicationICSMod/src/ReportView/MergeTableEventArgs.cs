@@ -25,7 +25,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         {
             // Only the event args are checked; chart is dereferenced by the helpers and must not
             // be null either.
-            Contract.Requires<System.ArgumentNullException>(null != dataPointsChangedArgs, "null != dataPointsChangedArgs");
+            if (null == dataPointsChangedArgs) throw new System.ArgumentNullException("dataPointsChangedArgs");
 
             _columns = new List<DataBucketSnapshot>();
             _hasIntradayData = TableHelpers.HasIntradayData(chart);

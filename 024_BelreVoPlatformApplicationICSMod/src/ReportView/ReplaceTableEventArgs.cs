@@ -40,7 +40,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// <param name="chart">The the current chart</param>
         public ReplaceTableEventArgs(ICS_Chart chart)
         {
-            Contract.Requires<ArgumentNullException>(null != chart, "null != chart");
+            if (null == chart) throw new ArgumentNullException("chart");
 
             _masterDates = new List<IComparable>();
             _columns = new List<ColumnData>();
@@ -221,8 +221,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// <returns></returns>
         private static ReportViewTitle CreateReportViewTitle(ICS_Data data, ICS_Chart chart)
         {
-            Contract.Requires<ArgumentNullException>(null != data, "null != data");
-            Contract.Requires<ArgumentNullException>(null != chart, "null != chart");
+            if (null == data) throw new ArgumentNullException("data");
+            if (null == chart) throw new ArgumentNullException("chart");
 
 
             var series = data.Parent as ICS_Series;
@@ -250,7 +250,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         
         static DataViewColumnSortValue CreateColumnSortValue(ICS_Data columnData)
         {
-            Contract.Requires<ArgumentNullException>(null != columnData, "null != columnData");
+            if (null == columnData) throw new ArgumentNullException("columnData");
 
             var parentSeries = columnData.GetSeriesParent();
 
@@ -302,8 +302,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// </summary>
         private static IEnumerable<OptionalReportDataInfo> GetOptionalReportViewData(ICS_Data associatedWith, ICS_Chart chart)
         {
-            Contract.Requires<ArgumentNullException>(null != associatedWith, "null != associatedWith");
-            Contract.Requires<ArgumentNullException>(null != chart, "null != chart");
+            if (null == associatedWith) throw new ArgumentNullException("associatedWith");
+            if (null == chart) throw new ArgumentNullException("chart");
 
             var parentSeries = associatedWith.GetSeriesParent();
             // Evaluated lazily; ColumnData copies it into a list, which runs the query and builds
@@ -323,7 +323,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// <returns></returns>
         static ICS_Data GetData(ICS_Chart chart, string dataName)
         {
-            Contract.Requires<ArgumentNullException>(null != chart, "null != chart");
+            if (null == chart) throw new ArgumentNullException("chart");
 
             // First throws if no data in any series of any plot has this name; a name shared by
             // several data objects takes the first found.
@@ -341,9 +341,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// <returns></returns>
         private static ColumnData CreateColumnData(ICS_Chart chart, string associatedIcsDataName, IList<CellData> cellData)
         {
-            Contract.Requires<ArgumentNullException>(null != chart, "null != chart");
-            Contract.Requires<ArgumentNullException>(null != associatedIcsDataName, "null != associatedIcsDataName");
-            Contract.Requires<ArgumentNullException>(null != cellData, "null != cellData");
+            if (null == chart) throw new ArgumentNullException("chart");
+            if (null == associatedIcsDataName) throw new ArgumentNullException("associatedIcsDataName");
+            if (null == cellData) throw new ArgumentNullException("cellData");
 
             var associatedData = GetData(chart, associatedIcsDataName);
             // The parent series is not null-checked here; CreateColumnSortValue throws if it is

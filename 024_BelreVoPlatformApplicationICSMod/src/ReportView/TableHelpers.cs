@@ -37,7 +37,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ReportView
         /// <returns></returns>
         public static bool HasIntradayData(ICS_Chart chart)
         {
-            Contract.Requires<ArgumentNullException>(null != chart, "null != chart");
+            if (null == chart) throw new ArgumentNullException("chart");
 
             // An intraday chart frequency is enough on its own; otherwise any single intraday
             // series makes the result true.

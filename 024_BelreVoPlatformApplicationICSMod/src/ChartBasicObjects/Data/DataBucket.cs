@@ -24,7 +24,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         public DataBucket( DataTypes types )
         {
-            Contract.Requires<ArgumentNullException>( types != null, "types != null" );
+            if (types == null) throw new ArgumentNullException("types");
 
             _data = new BulkObservableCollection<DataPoint>();
 			DataTypes = types;
@@ -51,7 +51,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         public int ReplaceAll( IEnumerable<DataPoint> data, DataTypes types )
         {
-            Contract.Requires<ArgumentNullException>( data != null, "data != null" );
+            if (data == null) throw new ArgumentNullException("data");
 
             Clear();
             if( types != null )
@@ -67,7 +67,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         public int ReplaceLast( IEnumerable<DataPoint> data )
         {
-            Contract.Requires<ArgumentNullException>( data != null, "data != null" );
+            if (data == null) throw new ArgumentNullException("data");
 
             // An empty input changes nothing and returns -1.
             if( !data.Any() ) return -1;
@@ -87,7 +87,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         public int AppendDateTimeData( IEnumerable<DataPoint> appendList )
         {
-            Contract.Requires<ArgumentNullException>( appendList != null, "appendList != null" );
+            if (appendList == null) throw new ArgumentNullException("appendList");
 
 			// Returns the first index touched while the append runs, as reported by the
 			// collection-changed wrapper.
@@ -96,7 +96,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         private void AppendDateTimeDataCore( IEnumerable<DataPoint> appendList )
         {
-            Contract.Requires<InvalidOperationException>( DataBucketHelpers.IsDateTimeTypeXData( DataTypes ) );
+            if (!(DataBucketHelpers.IsDateTimeTypeXData( DataTypes ))) throw new InvalidOperationException();
 
             // An empty batch, or one whose x or y values are all NA, changes nothing.
             if( !appendList.Any() || DataBucketHelpers.IsNaList( appendList ) ) return;
@@ -134,7 +134,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         public int UpdateExistingPoints( IEnumerable<DataPoint> dataToMergeIn )
         {
-            Contract.Requires<ArgumentNullException>( dataToMergeIn != null, "dataToMergeIn != null" );
+            if (dataToMergeIn == null) throw new ArgumentNullException("dataToMergeIn");
 
             return _data.GetFirstAffectedIndferOnCollectionChanged(
                 data => MergeCore( dataToMergeIn, ReplaceWithDataPoints )
@@ -143,7 +143,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         public int MergeInto( IEnumerable<DataPoint> dataToMergeIn )
         {
-            Contract.Requires<ArgumentNullException>( dataToMergeIn != null, "dataToMergeIn != null" );
+            if (dataToMergeIn == null) throw new ArgumentNullException("dataToMergeIn");
 
             return _data.GetFirstAffectedIndferOnCollectionChanged(
                 data => MergeCore( dataToMergeIn, TrueMerge )
@@ -152,7 +152,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         private void MergeCore( IEnumerable<DataPoint> data, Action<IEnumerable<DataPoint>> algorithm )
         {
-            Contract.Requires<ArgumentNullException>( algorithm != null, "algorithm != null" );
+            if (algorithm == null) throw new ArgumentNullException("algorithm");
 
             if ( !data.Any() ) return;
 
@@ -324,9 +324,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
         public void CopyTo( DataPoint[] array, Int32 arrayIndex )
         {
-            Contract.Requires<ArgumentNullException>( array != null, "array != null" );
-            Contract.Requires<ArgumentOutOfRangeException>( arrayIndex >= 0, "arrayIndex >= 0" );
-            Contract.Requires<ArgumentException>( arrayIndex <= array.Length - ( (ICollection<DataPoint>)this ).Count, "arrayIndex <= array.Length - this.Count" );
+            if (array == null) throw new ArgumentNullException("array");
+            if (arrayIndex < 0) throw new ArgumentOutOfRangeException("arrayIndex >= 0");
+            if (arrayIndex > array.Length - ( (ICollection<DataPoint>)this ).Count) throw new ArgumentException("arrayIndex <= array.Length - this.Count");
 
             _data.CopyTo( array, arrayIndex );
         }
