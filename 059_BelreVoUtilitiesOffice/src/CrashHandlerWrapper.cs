@@ -37,7 +37,7 @@ namespace BelreVo.Utilities.Office
                 return;
             }
 
-            if (_crashHandler != null)
+            if (_crashHandler != null && Marshal.IsComObject(_crashHandler))
             {
                 Marshal.ReleaseComObject(_crashHandler);
             }

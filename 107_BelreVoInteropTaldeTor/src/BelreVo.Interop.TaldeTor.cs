@@ -264,7 +264,9 @@ namespace BelreVo.Interop.TaldeTor
         RETIRED,
         RETIRED_ALLOW,
         NOT_RETIRED,
-        SOON_RETIRED
+        SOON_RETIRED,
+        // The name 023's OneNote add-in gives a version warned of its coming retirement.
+        WARNED = SOON_RETIRED
     }
 
     /// <summary>

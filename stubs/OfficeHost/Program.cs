@@ -2,7 +2,7 @@
 // stand-in Application named on its command line, registers the program's COI components from
 // HookKeys.reg as the installer would, connects the program's add-in, loads the ribbon the add-in
 // gives, lists its commands, then reads ribbon commands or ActionIDs typed on standard input, one a
-// line, and prints what each did.
+// line, and prints what each did. OneNote (onenote) loads the program's OneNote add-in instead.
 using System;
 using System.IO;
 using BelreVo.Interop.CoiAddin;
@@ -26,8 +26,12 @@ namespace OfficeHost
             var application = args.Length == 1 ? CreateApplication(args[0].ToLowerInvariant()) : null;
             if (application == null)
             {
-                output.WriteLine("usage: OfficeHost excel|powerpoint|word|outlook");
+                output.WriteLine("usage: OfficeHost excel|powerpoint|word|outlook|onenote");
                 return 2;
+            }
+            if (application is Microsoft.Office.Interop.OneNote.Application)
+            {
+                return RunOneNote(application, input, output);
             }
             Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"));
 
@@ -68,8 +72,40 @@ namespace OfficeHost
                 case "powerpoint": return new Microsoft.Office.Interop.PowerPoint.Application();
                 case "word": return new Microsoft.Office.Interop.Word.Application();
                 case "outlook": return new Microsoft.Office.Interop.Outlook.Application();
+                case "onenote": return new Microsoft.Office.Interop.OneNote.Application();
                 default: return null;
             }
+        }
+
+        /// <summary>
+        /// OneNote loads the program's OneNote add-in (023), which has no COI director: only its ribbon's
+        /// commands are taken.
+        /// </summary>
+        private static int RunOneNote(object application, TextReader input, TextWriter output)
+        {
+            var addin = new BelreVo.OneNote.OneNoteAddin();
+            Array custom = new object[0];
+            addin.OnConnection(application, ext_ConnectMode.ext_cm_Startup, addin, ref custom);
+            output.WriteLine("OfficeHost: Microsoft OneNote 16.0 connected the add-in");
+            var ribbon = new Ribbon(addin, addin.GetCustomUI("Microsoft.OneNote"), output);
+            addin.OnStartupComplete(ref custom);
+            ribbon.List();
+
+            output.WriteLine("Type a ribbon command, one a line:");
+            string line;
+            while ((line = input.ReadLine()) != null)
+            {
+                line = line.Trim();
+                if (line.Length != 0 && !ribbon.Click(line))
+                {
+                    output.WriteLine(line + ": refused, no ribbon command of the program handles it");
+                }
+            }
+
+            addin.OnBeginShutdown(ref custom);
+            addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, ref custom);
+            output.WriteLine("OfficeHost: add-in disconnected");
+            return 0;
         }
 
         private static string RibbonId(string name)

@@ -598,15 +598,16 @@ namespace BelreVo.Interop.BrowserMp {
 
     /// <summary>
     /// Creatable COM class exposing IBrowserInit; its CLSID must match the native registration.
+    /// Written in managed code: the browser engine behind it is not rebuilt, so there is nothing to
+    /// start and the browser counts as initialized once the class is made.
     /// </summary>
     [GuidAttribute("6889CE2B-FAF5-4DC6-888A-64762854081C")]
     [TypeLibTypeAttribute(TypeLibTypeFlags.FCanCreate)]
     [ClassInterfaceAttribute(ClassInterfaceType.None)]
-    [ComImportAttribute()]
     public class BrowserMpInitClass : IBrowserInit, BrowserMpInit {
         
-        [MethodImplAttribute(MethodImplOptions.InternalCall)]
-        public virtual extern void IsInitialized();
+        public virtual void IsInitialized() {
+        }
     }
 
     /// <summary>

@@ -61,7 +61,7 @@ namespace BelreVo.OneNote
             }
             finally
             {
-                if (irn != null)
+                if (irn != null && System.Runtime.InteropServices.Marshal.IsComObject(irn))
                 {
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(irn);
                 }
@@ -82,7 +82,7 @@ namespace BelreVo.OneNote
             }
             finally
             {
-                if (irn != null)
+                if (irn != null && System.Runtime.InteropServices.Marshal.IsComObject(irn))
                 {
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(irn);
                 }
@@ -170,7 +170,7 @@ namespace BelreVo.OneNote
             }
             finally
             {
-                if (irn != null)
+                if (irn != null && System.Runtime.InteropServices.Marshal.IsComObject(irn))
                 {
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(irn);
                 }
@@ -244,7 +244,7 @@ namespace BelreVo.OneNote
             }
             finally
             {
-                if (irn != null)
+                if (irn != null && System.Runtime.InteropServices.Marshal.IsComObject(irn))
                 {
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(irn);
                 }
@@ -409,7 +409,7 @@ namespace BelreVo.OneNote
             }
             finally
             {
-                if (irn != null)
+                if (irn != null && System.Runtime.InteropServices.Marshal.IsComObject(irn))
                 {
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(irn);
                 }

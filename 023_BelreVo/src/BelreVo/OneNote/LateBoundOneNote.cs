@@ -22,7 +22,7 @@ namespace BelreVo.OneNote
             // Look at this link for details about registering the OneNotePIA dll in the GAC to avoid major versioning issues as we move forwards
             // http://msdn.microsoft.com/en-us/library/0405t9c5.aspx
 
-            Type t = Type.GetTypeFromProgID("OneNote.Application");
+            Type t = Microsoft.VisualBasic.Interaction.CreateObject("OneNote.Application").GetType();
             // The assembly must be captured before any call, because every interop enum and
             // interface type used in the argument lists is looked up from it.
             this._oneNoteAssembly = Assembly.GetAssembly(t);
@@ -38,7 +38,7 @@ namespace BelreVo.OneNote
            return this._oneNoteAssembly.GetName().Version.Major;
         }
 
-        public void GetHierarchy(string startNodeId, Constants.HierarchyScope hScope, out string outputXml, Constants.XMLSchema xmlSchema)
+        public void GetHierarchy(string startNodeId, Constants.HierarchyScope hScope, out string outputXml, Constants.XMLSchema xmlSchema = Constants.XMLSchema.xs2010)
         {
             // The argument types must match the interop signature exactly, including the by-ref
             // string, or GetMethod finds no overload and the call fails.
@@ -68,7 +68,7 @@ namespace BelreVo.OneNote
             outputXml = (string)args[1];
         }
 
-        public void UpdatePageContent(string bstrPageChangesXmlIn, DateTime dateExpectedLastModified, Constants.XMLSchema xmlSchema)
+        public void UpdatePageContent(string bstrPageChangesXmlIn, DateTime dateExpectedLastModified = default, Constants.XMLSchema xmlSchema = Constants.XMLSchema.xs2010)
         {
             // The expected last-modified time is passed through as given; OneNote compares it
             // against the page when applying the change.
@@ -159,6 +159,14 @@ namespace BelreVo.OneNote
             {
                 // If no method matches the name and argument types, GetMethod returns null and the
                 // Invoke call throws, which is logged here and rethrown.
+                // The add-in's own enums become OneNote's, which the interop method takes.
+                for (int i = 0; i < args.Length; i++)
+                {
+                    if (args[i] is Enum && argTypes[i].IsEnum)
+                    {
+                        args[i] = Enum.ToObject(argTypes[i], args[i]);
+                    }
+                }
                 result = oneNoteObj.GetType()
                     .GetMethod(methodName, argTypes)
                     .Invoke(oneNoteObj, args);
