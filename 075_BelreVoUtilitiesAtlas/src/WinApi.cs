@@ -9,6 +9,17 @@ using System.Windows.Interop;
 namespace BelreVo.Utilities.Atlas
 {
 	/// <summary>
+	/// SetWindowPos's flags, as the docking container passes them.
+	/// </summary>
+	public static class SWP
+	{
+		public const uint NOSIZE = 0x0001;
+		public const uint NOMOVE = 0x0002;
+		public const uint NOZORDER = 0x0004;
+		public const uint NOACTIVATE = 0x0010;
+	}
+
+	/// <summary>
 	/// The Windows functions the utilities call, and the process checks built on them.
 	/// </summary>
 	public static class WinApi
@@ -75,13 +86,13 @@ namespace BelreVo.Utilities.Atlas
 		public static extern IntPtr FindWindowEx(IntPtr hwndParent, IntPtr hwndChildAfter, string lpszClass, string lpszWindow);
 
 		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
-		public static extern IntPtr FindWindowEx(IntPtr hwndParent, IntPtr hwndChildAfter, string lpszClass, IntPtr lpszWindow);
+		public static extern IntPtr FindWindowEx(this IntPtr hwndParent, IntPtr hwndChildAfter, string lpszClass, IntPtr lpszWindow);
 
 		[DllImport("user32.dll")]
 		public static extern bool IsWindow(IntPtr hWnd);
 
 		[DllImport("user32.dll")]
-		public static extern bool IsWindowVisible(IntPtr hWnd);
+		public static extern bool IsWindowVisible(this IntPtr hWnd);
 
 		[DllImport("user32.dll")]
 		public static extern bool BringWindowToTop(IntPtr hWnd);
@@ -96,7 +107,7 @@ namespace BelreVo.Utilities.Atlas
 		public static extern IntPtr GetDlgItem(IntPtr hDlg, int nIDDlgItem);
 
 		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
-		public static extern int GetClassName(IntPtr hWnd, System.Text.StringBuilder lpClassName, int nMaxCount);
+		public static extern int GetClassName(this IntPtr hWnd, System.Text.StringBuilder lpClassName, int nMaxCount);
 
 		[DllImport("user32.dll", EntryPoint = "GetWindowLongPtrW")]
 		public static extern IntPtr GetWindowLongPtr(IntPtr hWnd, int nIndex);
@@ -212,6 +223,17 @@ namespace BelreVo.Utilities.Atlas
 
 			public int Width => Right - Left;
 			public int Height => Bottom - Top;
+
+			/// <summary>Whether the point lies inside: the left and top edges are in, the right and bottom out.</summary>
+			public bool ContainsPoint(System.Drawing.Point point)
+			{
+				return point.X >= Left && point.X < Right && point.Y >= Top && point.Y < Bottom;
+			}
+
+			public static implicit operator System.Drawing.Rectangle(RECT rect)
+			{
+				return System.Drawing.Rectangle.FromLTRB(rect.Left, rect.Top, rect.Right, rect.Bottom);
+			}
 		}
 
 		[StructLayout(LayoutKind.Sequential)]
@@ -246,7 +268,7 @@ namespace BelreVo.Utilities.Atlas
 		/// <summary>
 		/// The window's bounds on the screen.
 		/// </summary>
-		public static RECT GetWindowRect(IntPtr hWnd)
+		public static RECT GetWindowRect(this IntPtr hWnd)
 		{
 			var rect = new RECT();
 			GetWindowRect(hWnd, ref rect);
@@ -285,7 +307,7 @@ namespace BelreVo.Utilities.Atlas
 		public static extern bool ShowWindow(IntPtr hWnd, ShowWindowCmd nCmdShow);
 
 		[DllImport("user32.dll", SetLastError = true)]
-		public static extern bool SetWindowPos(IntPtr hWnd, IntPtr hWndInsertAfter, int X, int Y, int cx, int cy, uint uFlags);
+		public static extern bool SetWindowPos(this IntPtr hWnd, IntPtr hWndInsertAfter, int X, int Y, int cx, int cy, uint uFlags);
 
 		[DllImport("user32.dll", EntryPoint = "SetWindowLongPtrW")]
 		public static extern IntPtr SetWindowLongPtr(HandleRef hWnd, int nIndex, IntPtr dwNewLong);
@@ -294,7 +316,7 @@ namespace BelreVo.Utilities.Atlas
 		public static extern bool RedrawWindow(IntPtr hWnd, IntPtr lprcUpdate, IntPtr hrgnUpdate, RedrawWindowFlags flags);
 
 		[DllImport("user32.dll", SetLastError = true)]
-		public static extern bool MoveWindow(IntPtr hWnd, int X, int Y, int nWidth, int nHeight, bool bRepaint);
+		public static extern bool MoveWindow(this IntPtr hWnd, int X, int Y, int nWidth, int nHeight, bool bRepaint);
 
 		[DllImport("user32.dll")]
 		public static extern bool SetLayeredWindowAttributes(IntPtr hwnd, uint crKey, byte bAlpha, uint dwFlags);
