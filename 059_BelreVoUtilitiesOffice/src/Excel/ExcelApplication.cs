@@ -464,6 +464,11 @@ namespace BelreVo.Utilities.Office.Excel
       }
 
       /// <summary>
+      /// The caption of Excel's active window; null when there is none.
+      /// </summary>
+      public string ActiveWindowCaption => this.XLApp.ActiveWindow?.Caption?.ToString();
+
+      /// <summary>
       /// The handle of Excel's window with the caption; zero when there is none.
       /// </summary>
       public IntPtr GetWindow(string caption)
