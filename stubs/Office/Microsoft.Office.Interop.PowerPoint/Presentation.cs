@@ -128,7 +128,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public string FullName
         {
             get => _fullName ?? Name;
-            private set => _fullName = value;
+            internal set => _fullName = value;
         }
 
         public Application Application => App;

@@ -31,7 +31,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public static PresentationClass Load(ApplicationClass app, string path)
         {
             var root = XElement.Load(path);
-            var presentation = new PresentationClass(app, System.IO.Path.GetFileName(path));
+            var presentation = new PresentationClass(app, System.IO.Path.GetFileName(path)) { FullName = System.IO.Path.GetFullPath(path) };
             foreach (var slideXml in root.Elements("Slide"))
             {
                 var slide = (SlideClass)presentation.Slides.Add(presentation.Slides.Count + 1, (PpSlideLayout)(int)slideXml.Attribute("Layout"));
