@@ -18,4 +18,20 @@ Partial Public Class iCollection
     Private Sub Class_Initialize_Renamed()
         gCollection = New Collection
     End Sub
+
+
+    Public Function Count() As Integer
+        Return gCollection.Count
+    End Function
+
+    ''' <summary>
+    ''' An item by its 1-based position or its key.
+    ''' </summary>
+    Public Function Item(ByVal vIndex As Object) As Object
+        Return gCollection(vIndex)
+    End Function
+
+    Public Sub Add(ByVal vItem As Object, Optional ByVal vKey As String = Nothing)
+        gCollection.Add(vItem, vKey)
+    End Sub
 End Class

@@ -623,4 +623,19 @@ failed:
     Shared Function DMInStrRev(vString As String, vFind As String) As Integer
         Return InStrRev(vString, vFind)
     End Function
+
+    ''' <summary>
+    ''' The path with its mapped drive letter replaced by the network path the drive stands for
+    ''' ("Z:\Decks" may give "\\server\share\Decks"); other paths come back as given.
+    ''' </summary>
+    Public Shared Function UseUNCs(ByVal vPath As String) As String
+        If String.IsNullOrEmpty(vPath) OrElse vPath.Length < 2 OrElse vPath(1) <> ":"c Then Return vPath
+        Dim unc As String = ""
+        Try
+            unc = GetUncName(vPath)
+        Catch ex As Exception
+            Logger.LogWarning("No network path for " & vPath & ": " & ex.Message)
+        End Try
+        Return If(String.IsNullOrEmpty(unc), vPath, unc.TrimEnd("\"c) & vPath.Substring(2))
+    End Function
 End Class

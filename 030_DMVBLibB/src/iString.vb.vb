@@ -518,4 +518,13 @@ ProcError:
         SplitFileFullName(vFullName, rPath, rFileName)
         If vGetBaseName Then rBaseName = ExtractBasenameFromFilename(rFileName)
     End Sub
+
+    ''' <summary>
+    ''' The folder one level up: "C:\Program Files\Office\root" gives "C:\Program Files\Office".
+    ''' </summary>
+    Public Shared Function RaisePathLevel(ByVal vPath As String) As String
+        Dim folder As String = Nothing, name As String = Nothing
+        SplitFileFullName(If(vPath, "").TrimEnd("\"c, "/"c), folder, name)
+        Return folder
+    End Function
 End Class

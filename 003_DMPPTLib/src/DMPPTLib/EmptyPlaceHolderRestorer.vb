@@ -33,5 +33,34 @@ Partial Public Class EmptyPlaceholderRestorer
             Call Logger.LogError(ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The slide's placeholders whose text is blank.
+    ''' </summary>
+    Private Shared Function GetEmptyPlaceholder(ByVal vSlide As PowerPoint.Slide) As IList(Of PowerPoint.Shape)
+        Dim result As New List(Of PowerPoint.Shape)
+        For Each shape As PowerPoint.Shape In vSlide.Shapes.Placeholders
+            If shape.HasTextFrame = Microsoft.Office.Core.MsoTriState.msoTrue AndAlso String.IsNullOrWhiteSpace(shape.TextFrame.TextRange.Text) Then result.Add(shape)
+        Next
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' While the deck is published, each empty placeholder holds a space, so it keeps no "click
+    ''' here to add text" prompt; afterwards it is emptied again.
+    ''' </summary>
+    Private Sub AdjustForEmptyPlaceholdersIfNeeded(ByVal vHoldSpace As Boolean)
+        For Each shape In _emptyPlaceholders
+            shape.TextFrame.TextRange.Text = If(vHoldSpace, " ", "")
+        Next
+    End Sub
+
+    Protected Overrides Sub OnDispose()
+        Try
+            AdjustForEmptyPlaceholdersIfNeeded(False)
+        Catch ex As Exception
+            Call Logger.LogError(ex)
+        End Try
+    End Sub
 End Class
 End Namespace

@@ -29,5 +29,10 @@ Class diDMVBLib
     Private gWinAPI                         As DMVBLibB.iWinAPI
     Private gFilelocations                  As DMVBLibB.iFileLocations
 
+
+    Public Function iFilelocations(Optional vNew As Boolean = False) As DMVBLibB.iFileLocations
+        If vNew OrElse gFilelocations Is Nothing Then gFilelocations = New DMVBLibB.iFileLocations
+        Return gFilelocations
+    End Function
 End Class
 End Namespace

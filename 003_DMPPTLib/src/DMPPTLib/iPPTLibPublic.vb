@@ -6,5 +6,19 @@ Public Class iPPTLibPublic
 
 
 
+
+    ''' <summary>
+    ''' Connects the library to the PowerPoint it works in (as iDMSLibPublic.Init connects the DMS
+    ''' library); True once it is ready.
+    ''' </summary>
+    Public Function Init(ByVal vHostApp As Microsoft.Office.Interop.PowerPoint.Application) As Boolean
+        If vHostApp Is Nothing Then Return False
+        mDom.HostApp = vHostApp
+        mDom.oPres = New RalroRex.iPres
+        mDom.oSlide = New RalroRex.iSlide
+        mDom.oPPTShape = New RalroRex.iPPTShape
+        mDom.PPTLibLoaded = True
+        Return True
+    End Function
 End Class
 End Namespace

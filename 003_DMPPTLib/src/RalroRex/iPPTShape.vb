@@ -1,3 +1,4 @@
+Imports DMPPTLib
 Imports System.Runtime.InteropServices
 Imports DMDMSLib
 Imports EvtaTra
@@ -7,6 +8,7 @@ Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.PowerPoint
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
+Imports ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange
 
 Namespace RalroRex
 Partial Public Class iPPTShape
@@ -40,7 +42,7 @@ Partial Public Class iPPTShape
         On Error GoTo trap
         Dim lCollection As New Microsoft.VisualBasic.Collection
         Dim lShape As Microsoft.Office.Interop.PowerPoint.Shape
-        Dim lSlides As iCollection = mDom.oPres.ActiveSlides(vPres)
+        Dim lSlides As iCollection = DMPPTLib.mDom.oPres.ActiveSlides(vPres)
         If lSlides.Count = 0 Then
             Return lCollection
         End If
@@ -169,7 +171,7 @@ trap:
 
             If rFirstSelectedShape Is Nothing Then Return Nothing
 
-            Dim lSelection As Selection = mDom.HostApp.ActiveWindow.Selection
+            Dim lSelection As Selection = DMPPTLib.mDom.HostApp.ActiveWindow.Selection
             ' For a table, text selected in a cell is accepted by selection type alone, because
             ' IsTextRangeInShapeObject refuses tables.
             If (CBool(rFirstSelectedShape.HasTable) AndAlso lSelection.Type = PpSelectionType.ppSelectionText) OrElse (CBool(rFirstSelectedShape.HasTextFrame) AndAlso IsTextRangeInShapeObject(lSelection.TextRange, rFirstSelectedShape)) Then
@@ -273,6 +275,29 @@ trap:
             Logger.LogError(ex)
         End Try
         Return Nothing
+    End Function
+
+    Private Sub Class_Initialize_Renamed()
+        Cousins = New DMVBLibB.iCollection
+    End Sub
+
+    ''' <summary>
+    ''' PowerPoint's bullet for a library bullet code (mConst: none, bullet, A., 1., I.).
+    ''' </summary>
+    Private Shared Function PPTBulletType(ByVal vDMBulletIdx As Integer) As Microsoft.Office.Interop.PowerPoint.PpBulletType
+        Select Case vDMBulletIdx
+            Case DMPPTLib.mConst.dmBulletNone : Return Microsoft.Office.Interop.PowerPoint.PpBulletType.ppBulletNone
+            Case DMPPTLib.mConst.dmBulletBullet : Return Microsoft.Office.Interop.PowerPoint.PpBulletType.ppBulletUnnumbered
+            Case Else : Return Microsoft.Office.Interop.PowerPoint.PpBulletType.ppBulletNumbered
+        End Select
+    End Function
+
+    Private Shared Function PPTBulletStyle(ByVal vDMBulletIdx As Integer) As Microsoft.Office.Interop.PowerPoint.PpNumberedBulletStyle
+        Select Case vDMBulletIdx
+            Case DMPPTLib.mConst.dmBulletAlphaUCDot : Return Microsoft.Office.Interop.PowerPoint.PpNumberedBulletStyle.ppBulletAlphaUCPeriod
+            Case DMPPTLib.mConst.dmBulletRomanUCDot : Return Microsoft.Office.Interop.PowerPoint.PpNumberedBulletStyle.ppBulletRomanUCPeriod
+            Case Else : Return Microsoft.Office.Interop.PowerPoint.PpNumberedBulletStyle.ppBulletArabicPeriod
+        End Select
     End Function
 End Class
 End Namespace

@@ -1,3 +1,4 @@
+Imports DMPPTLib
 Imports System.IO
 Imports DMDMSLib
 Imports EvtaTra
@@ -205,5 +206,81 @@ trap:
         Return allOpenHandles
     End Function
 
+
+    ''' <summary>
+    ''' The folder of the user's own Office templates (Office's Common\General UserTemplates
+    ''' setting), "" when none is set.
+    ''' </summary>
+    Public Function UserTemplatesPath() As String
+        Dim version As String = CStr(mDom.HostApp.Version)
+        Return CStr(If(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\" & version & "\Common\General", "UserTemplates", ""), ""))
+    End Function
+
+    ''' <summary>
+    ''' The presentation of that name: the one already open (rHasConflict when it was opened from
+    ''' another file than vFullName), or the file opened as the options ask (rWasOpened); Nothing
+    ''' when it can't be opened. The DMS arguments after these name no file for a path.
+    ''' </summary>
+    Public Function GetPresB(ByVal vName As String, ByVal vPath As String, ByVal vFullName As String, ByVal openDocumentOptions As DMDMSLib.OpenDocumentOptions,
+                             ByRef rWasOpened As Boolean, ByRef rHasConflict As Boolean,
+                             ByVal vFileID As Integer, ByVal vAltPath As String, ByVal vAltName As String, ByVal vLocateResult As Integer, ByVal vMRUNames As String) As Microsoft.Office.Interop.PowerPoint.Presentation
+        rWasOpened = False
+        rHasConflict = False
+        If String.IsNullOrEmpty(vFullName) Then vFullName = DMVBLibB.iString.MakeFullName(vName, vPath)
+        For Each lPres As Microsoft.Office.Interop.PowerPoint.Presentation In mDom.HostApp.Presentations
+            If String.Equals(lPres.Name, vName, StringComparison.OrdinalIgnoreCase) Then
+                rHasConflict = Not String.Equals(lPres.FullName, vFullName, StringComparison.OrdinalIgnoreCase)
+                Return lPres
+            End If
+        Next
+        Try
+            Dim options = If(openDocumentOptions, New DMDMSLib.OpenDocumentOptions())
+            Dim lOpened = mDom.HostApp.Presentations.Open(vFullName,
+                ReadOnly:=If(options.IsReadOnly, Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoTriState.msoFalse),
+                WithWindow:=If(options.IsVisible.GetValueOrDefault(True), Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoTriState.msoFalse))
+            rWasOpened = True
+            Return lOpened
+        Catch ex As Exception
+            Logger.LogError("Failed to open " & vFullName, ex)
+            Return Nothing
+        End Try
+    End Function
+
+    Public Shared Function FindShapeInSlide(ByVal vName As String, ByVal vSlide As Microsoft.Office.Interop.PowerPoint.Slide) As Microsoft.Office.Interop.PowerPoint.Shape
+        For Each lShape As Microsoft.Office.Interop.PowerPoint.Shape In vSlide.Shapes
+            If lShape.Name = vName Then Return lShape
+        Next
+        Return Nothing
+    End Function
+
+    Public Shared Function FileIsReadOnly(ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation) As Boolean
+        Return vPres.ReadOnly = Microsoft.Office.Core.MsoTriState.msoTrue
+    End Function
+
+    ''' <summary>
+    ''' Closes the open presentation of that name when it has no window (the library opened it).
+    ''' </summary>
+    Public Shared Sub ClosePresentationIfHidden(ByVal vPresentationName As String)
+        For Each lPres As Microsoft.Office.Interop.PowerPoint.Presentation In mDom.HostApp.Presentations
+            If lPres.Name = vPresentationName Then
+                If IsHidden(lPres) Then lPres.Close()
+                Return
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The slides selected in the presentation's window (its current slide when none is).
+    ''' </summary>
+    Public Function ActiveSlides(ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation) As DMVBLibB.iCollection
+        Dim result As New DMVBLibB.iCollection
+        For Each window As Microsoft.Office.Interop.PowerPoint.DocumentWindow In vPres.Windows
+            For Each slide As Microsoft.Office.Interop.PowerPoint.Slide In window.Selection.SlideRange
+                result.Add(slide)
+            Next
+            Exit For
+        Next
+        Return result
+    End Function
 End Class
 End Namespace
