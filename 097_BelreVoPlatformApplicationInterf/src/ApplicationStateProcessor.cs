@@ -1,13 +1,16 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 
 namespace BelreVo.Platform.ApplicationInterface
 {
     /// <summary>
     /// Keeps the properties that the base ComponentApplication owns (its title and active symbols)
     /// in the host's state: read on load and on host updates, written on save and on export to a
-    /// script. Subclasses keep their own keys in the same state.
+    /// script. Subclasses keep their own keys in the same state, and the properties they mark
+    /// [ApplicationState] are kept by name.
     /// </summary>
     internal class ApplicationStateProcessor
     {
@@ -24,6 +27,7 @@ namespace BelreVo.Platform.ApplicationInterface
         internal void Load()
         {
             Read(_app.InternalState);
+            ReadMarked(_app.InternalState, a => a.IsPersistent);
         }
 
         /// <summary>
@@ -32,11 +36,16 @@ namespace BelreVo.Platform.ApplicationInterface
         internal void Merge(ApplicationState state)
         {
             Read(state);
+            ReadMarked(state, a => a.IsMutable);
         }
 
         internal void Save()
         {
             Write(_app.InternalState);
+            foreach (var property in Marked(a => a.IsPersistent))
+            {
+                _app.InternalState.Write(property.Name, property.GetValue(_app));
+            }
         }
 
         internal void ExportScript(ApplicationState state)
@@ -69,6 +78,26 @@ namespace BelreVo.Platform.ApplicationInterface
             }
 
             state.Write(ActiveSymbolsKey, (_app.ActiveSymbols ?? Enumerable.Empty<string>()).ToArray());
+        }
+
+        /// <summary>
+        /// The component's properties marked [ApplicationState] that the condition selects.
+        /// </summary>
+        private IEnumerable<PropertyInfo> Marked(Func<ApplicationStateAttribute, bool> condition)
+        {
+            return _app.GetType().GetProperties()
+                .Where(p => p.GetCustomAttribute<ApplicationStateAttribute>() is ApplicationStateAttribute a && condition(a) && p.CanRead && p.CanWrite);
+        }
+
+        private void ReadMarked(ApplicationState state, Func<ApplicationStateAttribute, bool> condition)
+        {
+            foreach (var property in Marked(condition))
+            {
+                if (state.Read(property.Name, out object value))
+                {
+                    property.SetValue(_app, value);
+                }
+            }
         }
     }
 }

@@ -23,11 +23,18 @@ namespace BelreVo.Platform.ApplicationInterface
         private static readonly Dictionary<Visual, WpfComponentApplication> Applications = new Dictionary<Visual, WpfComponentApplication>();
 
         /// <summary>
-        /// Creates the component's content; called once, when the host asks for the window.
+        /// Creates the component's content; called once, when the host asks for the window. By
+        /// default the content is the root visual that the component's markup sets, bound to the
+        /// component.
         /// </summary>
-        protected abstract Visual CreateRootVisual();
+        protected virtual Visual CreateRootVisual()
+        {
+            if (RootVisual is FrameworkElement element && element.DataContext == null)
+                element.DataContext = this;
+            return RootVisual;
+        }
 
-        public Visual RootVisual { get; private set; }
+        public Visual RootVisual { get; set; }
 
         /// <summary>
         /// Keys of the window that run commands of the component.
