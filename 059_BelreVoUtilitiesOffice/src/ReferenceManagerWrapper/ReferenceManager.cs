@@ -20,8 +20,8 @@ namespace BelreVo.Utilities.Office.ReferenceManagerWrapper
     {
         /// <summary>
         /// The instance is created during type initialization. If the ProgID is not registered,
-        /// Type.GetTypeFromProgID returns null and CreateInstance throws, which surfaces as a
-        /// TypeInitializationException on first use of the class.
+        /// CreateObject throws, which surfaces as a TypeInitializationException on first use of the
+        /// class.
         /// </summary>
         private static readonly ReferenceManager Instance = new ReferenceManager();
 
@@ -57,8 +57,7 @@ namespace BelreVo.Utilities.Office.ReferenceManagerWrapper
             {
                 // The as-cast leaves CoiDirector null if the created COM object does not implement
                 // ICoiDirectorInternal, and GetOfficeApplication then throws.
-                CoiDirector = Activator.CreateInstance(
-                    Type.GetTypeFromProgID("BelreVo.CoiDirector")) as Interop.CoiDirector.ICoiDirectorInternal;
+                CoiDirector = Microsoft.VisualBasic.Interaction.CreateObject("BelreVo.CoiDirector") as Interop.CoiDirector.ICoiDirectorInternal;
             }
 
             if(_officeApplication == null)
