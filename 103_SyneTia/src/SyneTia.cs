@@ -1,7 +1,6 @@
 using BelreVo.Utilities.Atlas;
 using SyneTia.ApiStructs;
 using Newtonsoft.Json;
-using static BelreVo.Utilities.Atlas.Hresults;
 using static SyneTia.ApiStructs.StructMethods;
 
 namespace SyneTia

@@ -1,4 +1,3 @@
-using BelreVoWindows.Common;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -67,7 +67,7 @@ namespace SyneTia
             return m_caccess.Contains(sCode);
         }
 
-        public MenuItem CreateMenuItem(string header, RoutedEventHandler handler, string tag = "")
+        public MenuItem CreateMenuItem(string header, RoutedEventHandler handler = null, string tag = "")
         {
             MenuItem menuItem = new MenuItem();
             menuItem.Header = header;

@@ -2,6 +2,8 @@
 // against stubs/data/LorraNexAPI/entities.csv: one row per entity, its ticker, its name and other
 // identifiers (';'-separated) that name it. Matching ignores case; a bare identifier with no
 // exchange suffix also matches TICKER-<LOCAL_EXCHANGE> when SetArgs gave a local exchange.
+// Formulas go to the FQL stand-in, and the user's access codes to the DataService stand-in's user
+// administration (none while signed out).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -27,13 +29,7 @@ namespace BelreVo.Interop.LorraNexAPI
         /// identifier that names no entity gives {"ticker": "", "name": ""}.
         /// </summary>
         void FullConversionJSON(string[] identifiers, ref string output, bool includeNames);
-    }
 
-    /// <summary>
-    /// The widget as 041's identifier store holds it.
-    /// </summary>
-    public interface LorraNexAPI : ILorraNexAPI
-    {
         void SetLocalExchange(string exchange);
 
         /// <summary>
@@ -42,6 +38,42 @@ namespace BelreVo.Interop.LorraNexAPI
         /// "hasPortInfo": "false"}; an identifier that names no entity gives itself as output.
         /// </summary>
         void Resolve(object identifiers, out object result);
+
+        /// <summary>The identifier widget's limits, as JSON: maxIds, numScrollbarIds, taDatasets.</summary>
+        void GetClientParams(out object clientParams);
+
+        void IsValid(string identifier, out bool isValid);
+
+        /// <summary>
+        /// The ticker of each identifier (a sequence of strings), the identifier itself when it
+        /// names no entity; with stripIso, the country code after the ticker (-US) is left off.
+        /// </summary>
+        void SymbologyOnlyConversion(object identifiers, bool stripIso, out object converted);
+
+        /// <summary>The identifiers of a portfolio file, one a line.</summary>
+        void GetPortfolioIdents(string filename, bool fromLatestDate, out object identifiers);
+
+        /// <summary>
+        /// A command is an identifier or an array of them: the tickers of those that name an
+        /// entity, or null when none does.
+        /// </summary>
+        void RunCommand(object input, out object result);
+
+        /// <summary>
+        /// The signed-in user's content access codes, separated by spaces, from the user
+        /// administration of the DataService stand-in; fails while nobody is signed in.
+        /// </summary>
+        void GetCACCESS(out object caccess);
+
+        /// <summary>The formula's values for the ticker, as strings, from the FQL stand-in.</summary>
+        void EvaluateFqlFormula(string formula, string ticker, out object result);
+    }
+
+    /// <summary>
+    /// The widget as 041's identifier store holds it.
+    /// </summary>
+    public interface LorraNexAPI : ILorraNexAPI
+    {
     }
 
     public class LorraNexAPIClass : LorraNexAPI
@@ -77,6 +109,60 @@ namespace BelreVo.Interop.LorraNexAPI
                     .Append("},\"hasPortInfo\":\"false\"}");
             }
             result = json.Append(']').ToString();
+        }
+
+        public void GetClientParams(out object clientParams)
+        {
+            clientParams = "{\"maxIds\":100,\"numScrollbarIds\":10,\"taDatasets\":[\"equity\"]}";
+        }
+
+        public void IsValid(string identifier, out bool isValid)
+        {
+            isValid = Find(Entity.Load(), identifier) != null;
+        }
+
+        public void SymbologyOnlyConversion(object identifiers, bool stripIso, out object converted)
+        {
+            var entities = Entity.Load();
+            converted = ((System.Collections.IEnumerable)identifiers).Cast<string>().Select(id =>
+            {
+                var ticker = Find(entities, id)?.Ticker ?? id;
+                var dash = ticker.LastIndexOf('-');
+                return stripIso && dash > 0 && ticker.Length - dash == 3 ? ticker.Substring(0, dash) : ticker;
+            }).ToArray();
+        }
+
+        public void GetPortfolioIdents(string filename, bool fromLatestDate, out object identifiers)
+        {
+            identifiers = File.ReadAllLines(filename).Select(line => line.Trim()).Where(line => line.Length > 0).ToArray();
+        }
+
+        public void RunCommand(object input, out object result)
+        {
+            var entities = Entity.Load();
+            var ids = input is string single ? new[] { single } : ((System.Collections.IEnumerable)input).OfType<string>().ToArray();
+            var tickers = ids.Select(id => Find(entities, id)?.Ticker).Where(t => t != null).ToArray();
+            result = tickers.Length == 0 ? null : tickers;
+        }
+
+        public void GetCACCESS(out object caccess)
+        {
+            var executor = new BelreVo.Interop.DataService.ExecutorClass();
+            var response = executor.Execute(executor.CreateRequest("ALVATECAdmin", string.Empty));
+            if (!response.RequestSucceeded())
+                throw new System.Runtime.InteropServices.COMException("No user information: " + response.StatusText, unchecked((int)0x80004005));
+            var user = Newtonsoft.Json.Linq.JObject.Parse(response.DataAsString).Properties().First().Value;
+            caccess = string.Join(" ", (user["CACCESS"] ?? new Newtonsoft.Json.Linq.JArray()).Select(code => (string)code));
+        }
+
+        public void EvaluateFqlFormula(string formula, string ticker, out object result)
+        {
+            var request = new BelreVo.Interop.FQLDLL.RequestListClass();
+            request.Add(ticker, formula);
+            var answer = new BelreVo.Interop.FQLDLL.Client().Fetch(request).get_Item(0);
+            if (answer.Status == BelreVo.Interop.FQLDLL.ResultStatus.resultStatusFailed)
+                throw new System.Runtime.InteropServices.COMException(answer.Message, unchecked((int)0x80004005));
+            result = answer.Cast<BelreVo.Interop.FQLDLL.IRow>().SelectMany(row => Enumerable.Range(0, row.Count).Select(i => Convert.ToString(row[i]))).ToArray();
         }
 
         public void FullConversion(string[] identifiers, bool returnAllIds, ref object output)

@@ -9,44 +9,11 @@ using SyneTia.BenchmarkMenu;
 using log4net;
 using Newtonsoft.Json;
 
-using SyneTia.Controls;
 
 namespace SyneTia.BenchmarkMenu
 {
     partial class BenchmarkLookupMenu
     {
-        #region Variables
-        /// <summary>
-        /// All access flags start false, so each Build method adds nothing until its flag is set.
-        /// The Russell extended, Barclays muni and corp/sov provider and rating flags only matter
-        /// when their parent flag is also true.
-        /// </summary>
-        bool m_bAggAccess = false;          //* HAS ACCESS TO BELREVO AGGREGATES
-        bool m_bRUSSAccess = false;         //* HAS ACCESS TO RUSSELL
-        bool m_bRUSSMicroAccess = false;    //* HAS ACCESS TO RUSSELL EXTENDED
-        bool m_bSTOXXAccess = false;        //* HAS ACCESS TO STOXX
-        bool m_bAccMuni = false;            //* HAS ACCESS TO MUNI BENCHMARKS
-        bool m_bAccMuniBarclays = false;    //* HAS ACCESS TO BARCLAYS MUNI BENCHMARKS
-        bool m_bAccCpSv = false;            //* HAS ACCESS TO CORP/SOV BENCHMARKS
-        bool m_bAccCpSvRatings = false;     //* HAS ACCESS TO CORP/SOV RATING BENCHMARKS
-        bool m_bAccCpSvBarclays = false;    //* HAS ACCESS TO BARCLAYS CORP/SOV BENCHMARKS
-        bool m_bAccCpSvBofA = false;        //* HAS ACCESS TO BofA CORP/SOV BENCHMARKS
-        bool m_bAccCpSvCiti = false;        //* HAS ACCESS TO CITIGROUP CORP/SOV BENCHMARKS
-        bool m_bAccCpSvJPM = false;         //* HAS ACCESS TO JP MORGAN CORP/SOV BENCHMARKS
-        bool m_bAccCpSvIBOXX = false;       //* HAS ACCESS TO iBOXX CORP/SOV BENCHMARKS
-
-
-        /// <summary>
-        /// This and m_menu are dereferenced only inside the access branches. Both must be assigned
-        /// before any access flag is true and a Build method runs.
-        /// </summary>
-        Utils m_utils = null;
-        /// <summary>
-        /// Top-level collection that every family header is appended to. Entries keep the order in
-        /// which the Build methods are called.
-        /// </summary>
-        ObservableCollection<System.Windows.Controls.MenuItem> m_menu = null;
-        #endregion
         
         #region Menu Build
         #region Russell Menu

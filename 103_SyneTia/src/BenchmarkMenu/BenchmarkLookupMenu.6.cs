@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using System.Windows.Controls;
 using SyneTia.ApiStructs;
-using SyneTia.BenchmarkMenu.Menus;
 using static SyneTia.ApiStructs.StructMethods;
 
 namespace SyneTia.BenchmarkMenu

@@ -6,7 +6,6 @@ using System.Windows;
 using System.Windows.Controls;
 
 using BelreVo.Interop.LorraNexAPI;
-using BelreVo.Platform.Presentation.Controls;
 
 namespace SyneTia.BenchmarkMenu
 {
