@@ -19,6 +19,10 @@ namespace BelreVo.Interop.OfficeProgressMeter
         /// </summary>
         PROGRESSMETER_RESULT_CANCEL = 2,
         PROGRESSMETER_RESULT_BADRESULT = 3,
+
+        // The names Chronos (063) gives a meter that ended well and one the user cancelled.
+        PROGRESSMETER_SUCCESSFUL = PROGRESSMETER_RESULT_SUCCESS,
+        PROGRESSMETER_USERCANCELLED = PROGRESSMETER_RESULT_CANCEL,
     }
 
     /// <summary>

@@ -31,6 +31,9 @@ namespace Microsoft.Office.Interop.Outlook
 
         Accounts Accounts { get; }
 
+        /// <summary>The send/receive groups of the session.</summary>
+        SyncObjects SyncObjects { get; }
+
         /// <summary>Logs on to the profile; the stand-in's one local profile is always logged on.</summary>
         void Logon([Optional] object Profile, [Optional] object Password, [Optional] object ShowDialog, [Optional] object NewSession);
     }
@@ -100,6 +103,8 @@ namespace Microsoft.Office.Interop.Outlook
         private StoreClass _store;
 
         public Accounts Accounts { get; } = new AccountsClass();
+
+        public SyncObjects SyncObjects { get; } = new SyncObjectsClass();
 
         public void Logon([Optional] object Profile, [Optional] object Password, [Optional] object ShowDialog, [Optional] object NewSession)
         {
