@@ -39,6 +39,20 @@ namespace BelreVo.Interop.AtlasLogging
         ATLOG_ERROR = AtlasLogLevelError,
     }
 
+    /// <summary>
+    /// The library's constants, as 010's browser names them (AtlasLogging.AtlasLoggingConstants).
+    /// </summary>
+    public static class AtlasLogging
+    {
+        public enum AtlasLoggingConstants
+        {
+            ATLAS_LOGGING_LEVEL_DEBUG = AtlasLoggingLevel.AtlasLogLevelDebug,
+            ATLAS_LOGGING_LEVEL_INFO = AtlasLoggingLevel.AtlasLogLevelInfo,
+            ATLAS_LOGGING_LEVEL_WARN = AtlasLoggingLevel.AtlasLogLevelWarning,
+            ATLAS_LOGGING_LEVEL_ERROR = AtlasLoggingLevel.AtlasLogLevelError,
+        }
+    }
+
     [Guid("3E9A6C15-2B7D-4F80-8E41-D5C09B7A2F63")]
     [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IAtlasLogger
