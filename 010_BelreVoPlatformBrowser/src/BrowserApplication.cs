@@ -1,8 +1,5 @@
 using BelreVo.Interop.BelreVoApp;
-using BelreVo.Platform.Application.AppLauncher;
 using BelreVo.Platform.ApplicationInterface;
-using BelreVo.Platform.Browser.Commands;
-using BelreVo.Platform.Browser.Client;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -10,7 +7,6 @@ using System.Windows;
 using System.Windows.Media;
 using Visual = System.Windows.Media.Visual;
 using BelreVo.Platform.ApplicationInterface.Scripting;
-using BelreVo.Platform.Application.Util;
 using System.ComponentModel;
 using System.Windows.Threading;
 

@@ -1,4 +1,3 @@
-using BelreVo.Platform.Browser.Interfaces;
 using BelreVo.Platform.Browser.JavascriptRegistration;
 using BelreVo.Utilities.Atlas;
 using System;

@@ -122,7 +122,7 @@ namespace BelreVo.Platform.Browser.Toolbar
 			// Only public instance properties declared on the argument's own type are read, so
 			// inherited properties are ignored. Each value is cast to string, so a property of any
 			// other non-null type throws InvalidCastException; a null args throws on GetType.
-			IDictionary<string, string> idwidgetArgs = args.GetType()
+			Dictionary<string, string> idwidgetArgs = args.GetType()
 				.GetProperties(System.Reflection.BindingFlags.DeclaredOnly
 				| System.Reflection.BindingFlags.Public
 				| System.Reflection.BindingFlags.Instance).

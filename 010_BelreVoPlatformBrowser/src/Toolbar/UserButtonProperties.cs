@@ -1,5 +1,6 @@
 using System;
 using System.Windows.Media.Imaging;
+using BelreVo.Utilities.Atlas;
 
 namespace BelreVo.Platform.Browser.Toolbar
 {

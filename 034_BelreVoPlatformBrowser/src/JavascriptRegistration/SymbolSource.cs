@@ -23,6 +23,11 @@ namespace BelreVo.Platform.Browser.JavascriptRegistration
         /// <summary>
         /// Indicates a <see cref="SymbolSource"/> that is from the widget e.g. via <see cref="ActiveSymbols.Set(SymbolSource, string, int)"/>.
         /// </summary>
-        WIDGET
+        WIDGET,
+
+        /// <summary>
+        /// The name 010's toolbar gives the identifier widget's changes.
+        /// </summary>
+        IdWidget = WIDGET
     }
 }
