@@ -74,7 +74,7 @@ namespace ScriptBuilder
                 newItem.Id = id != null ? Regex.Replace(id.Value, "&&", "&") : "";
                 newItem.Children = null;
 
-                if (!_fai.get_HasComponentAccess(newItem.Id) || !CanScriptComponentAtAll(newItem.Id))
+                if (!_fai.HasComponentAccess(newItem.Id) || !CanScriptComponentAtAll(newItem.Id))
                     return;
             }
             else

@@ -1,5 +1,3 @@
-using BelreVo.Atlas.SBLua;
-using BelreVo.Enterprise.Runtime;
 using BelreVo.Platform.ApplicationInterface;
 using BelreVo.Utilities.Atlas;
 using GalaSoft.MvvmLight;

@@ -1,5 +1,6 @@
 // Stand-in for the maker's data services (DataService), which this program cannot reach. A request
-// for service S and path P is answered from the file stubs/data/DataService/S/P (P empty: "index");
+// for service S and path P is answered from the file stubs/data/DataService/S/P (P empty: the
+// parameter RESOURCE, else "index");
 // the serial parameters name the file more closely: P with "section=X" reads P/X. Every answer needs
 // a signed-in user (401 otherwise); the user administration service (ALVATECAdmin) answers the
 // signed-in user's entry of ALVATECAdmin/users.json, under the key USER-SERIAL. The market data
@@ -92,7 +93,9 @@ namespace BelreVo.Interop.DataService
             if (MarketDataServices.TryAnswer(DataDirectory, request.ServiceName, request.Path, request.Parameters, out answer))
                 return new Response(200, "OK", answer);
 
-            var file = Path.Combine(DataDirectory, request.ServiceName, string.IsNullOrEmpty(request.Path) ? "index" : Uri.UnescapeDataString(request.Path));
+            string resource;
+            var file = Path.Combine(DataDirectory, request.ServiceName, string.IsNullOrEmpty(request.Path)
+                ? (request.Parameters.TryGetValue("RESOURCE", out resource) ? resource : "index") : Uri.UnescapeDataString(request.Path));
             string section;
             if (request.Parameters.TryGetValue("section", out section))
                 file = Path.Combine(file, section);

@@ -5,7 +5,8 @@
 // quarters and years CQ, FQ, CY, FY are the calendar ones); NAME() returns the latest
 // value. Items of a ticker that have no history (its name, its exchange's offset from GMT in
 // milliseconds) are the columns of stubs/data/fql/identifiers.csv, one row per ticker, and NAME()
-// returns them. DATE_YYYYMMDD(start, end, frequency) returns the dates of those rows. Dates are yyyyMMdd,
+// returns them. DATE_YYYYMMDD(start, end, frequency) returns the dates of those rows;
+// GET_FQL_ARRAY(TICKER_LIST("A B"), "FORMULA") returns the formula's value for each ticker of the list. Dates are yyyyMMdd,
 // 0 (the latest date), NOW, or an offset from the latest date such as -1Y, -6M, -2W or -10D.
 // Session commands (PSETCAL, SFL2_RELOAD, SET_DATE_POLICY) are accepted. Statements are separated
 // by ';' and the last one gives the result. Anything else is a failed result.
@@ -58,6 +59,10 @@ namespace BelreVo.Interop.FQLDLL
 
             var name = statement.Substring(0, open).Trim().ToUpperInvariant();
             var args = statement.Substring(open + 1, statement.Length - open - 2).Split(',').Select(a => a.Trim().Trim('\'')).ToList();
+            if (name == "GET_FQL_ARRAY" && args.Count == 2 && args[0].StartsWith("TICKER_LIST(", StringComparison.OrdinalIgnoreCase))
+            {
+                return TickerListArray(args[0].Substring("TICKER_LIST(".Length).TrimEnd(')').Trim('"'), args[1].Trim('"'));
+            }
             if (SessionCommands.Contains(name))
             {
                 return new Result(ResultStatus.resultStatusGood, string.Empty, new[] { new Row(0) });
@@ -96,6 +101,21 @@ namespace BelreVo.Interop.FQLDLL
 
             return new Result(ResultStatus.resultStatusGood, string.Empty,
                 rows.Select(r => new Row(isDate ? (object)int.Parse(r.Date.ToString("yyyyMMdd", CultureInfo.InvariantCulture)) : r.Values[name])));
+        }
+
+        /// <summary>
+        /// GET_FQL_ARRAY(TICKER_LIST("A B ..."), "FORMULA"): the formula's last value for each ticker
+        /// of the list, a row each, in order; a ticker whose formula fails gives an empty value.
+        /// </summary>
+        private IResult TickerListArray(string tickers, string formula)
+        {
+            var rows = tickers.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Select(t =>
+            {
+                var result = EvaluateStatement(t, formula);
+                var last = result.Status == ResultStatus.resultStatusGood ? result.Cast<IRow>().LastOrDefault() : null;
+                return (IRow)new Row(last == null ? string.Empty : last[last.Count - 1]);
+            }).ToList();
+            return new Result(ResultStatus.resultStatusGood, string.Empty, rows);
         }
 
         private bool TryGetIdentifierItem(string ticker, string name, out object item)
