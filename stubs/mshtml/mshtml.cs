@@ -23,5 +23,15 @@ namespace mshtml
     /// </summary>
     public interface HTMLDocument
     {
+        /// <summary>The window (or frame) that shows the document.</summary>
+        IHTMLWindow2 parentWindow { get; }
+    }
+
+    /// <summary>
+    /// A browser window or frame.
+    /// </summary>
+    public interface IHTMLWindow2
+    {
+        string name { get; set; }
     }
 }
