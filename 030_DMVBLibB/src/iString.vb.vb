@@ -527,4 +527,27 @@ ProcError:
         SplitFileFullName(If(vPath, "").TrimEnd("\"c, "/"c), folder, name)
         Return folder
     End Function
+
+    ''' <summary>
+    ''' Whether two texts are the same once their spaces are evened out and case is ignored
+    ''' ("Net  income" and "net income").
+    ''' </summary>
+    Public Function StringsAreMappable(ByVal vText1 As String, ByVal vText2 As String) As Boolean
+        Dim even = Function(vText As String) System.Text.RegularExpressions.Regex.Replace(If(vText, "").Trim(), "\s+", " ")
+        Return String.Equals(even(vText1), even(vText2), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    ''' <summary>
+    ''' The number of digits after the decimal point of a number written out ("12.340" gives 3).
+    ''' </summary>
+    Public Function NumDecimals(ByVal vValue As Object) As Integer
+        Dim text As String = Convert.ToString(vValue, Globalization.CultureInfo.InvariantCulture)
+        Dim point As Integer = text.IndexOf("."c)
+        If point < 0 Then Return 0
+        Dim digits As Integer = 0
+        Do While point + 1 + digits < text.Length AndAlso Char.IsDigit(text(point + 1 + digits))
+            digits += 1
+        Loop
+        Return digits
+    End Function
 End Class

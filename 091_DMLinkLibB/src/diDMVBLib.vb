@@ -26,4 +26,14 @@ Friend Class diDMVBLib
     Private gWinEnum As iWinEnum
     Private gXML As iXML
     Private gFileLocations As iFileLocations
+
+    Public Function iXML(Optional vNew As Boolean = False) As iXML
+        If vNew OrElse gXML Is Nothing Then gXML = New iXML
+        Return gXML
+    End Function
+
+    Public Function iString(Optional vNew As Boolean = False) As iString
+        If vNew OrElse gString Is Nothing Then gString = New iString
+        Return gString
+    End Function
 End Class

@@ -140,4 +140,66 @@ Partial Public Class iDMStyle
         End Get
     End Property
 
+
+    Private Sub Class_Initialize_Renamed()
+        ' One row per component: whether the style sets it, and the value it sets.
+        Dim styleVar(dmStyleComponentType.dmStyleComponentMax - 1, dmVarIndexType.dmVarIndexComponentValue) As Object
+        For component As Integer = 0 To dmStyleComponentType.dmStyleComponentMax - 1
+            styleVar(component, dmVarIndexType.dmVarIndexHasComponent) = False
+            styleVar(component, dmVarIndexType.dmVarIndexComponentValue) = gcStyleUndefined
+        Next
+        gStyleVar = styleVar
+    End Sub
+
+    Private Function HasStyleComponent(ByVal vComponent As dmStyleComponentType) As Boolean
+        Return CBool(gStyleVar(vComponent, dmVarIndexType.dmVarIndexHasComponent))
+    End Function
+
+    Private Function GetStyleComponent(ByVal vComponent As dmStyleComponentType) As Object
+        Return gStyleVar(vComponent, dmVarIndexType.dmVarIndexComponentValue)
+    End Function
+
+    Private Sub SetStyleComponent(ByVal vComponent As dmStyleComponentType, ByVal vValue As Object)
+        gStyleVar(vComponent, dmVarIndexType.dmVarIndexHasComponent) = True
+        gStyleVar(vComponent, dmVarIndexType.dmVarIndexComponentValue) = vValue
+    End Sub
+
+    Public Property NumberType As dmStyleNumberType
+        Get
+            Return CType(GetStyleComponent(dmStyleComponentType.dmStyleComponentNumberType), dmStyleNumberType)
+        End Get
+        Set(value As dmStyleNumberType)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentNumberType, value)
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The character that marks the number type in the text ("$", "%", "x" ...).
+    ''' </summary>
+    Public Property NumberTypeChar As String
+        Get
+            Return CStr(GetStyleComponent(dmStyleComponentType.dmStyleComponentNumberTypeChar))
+        End Get
+        Set(value As String)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentNumberTypeChar, value)
+        End Set
+    End Property
+
+    Public Property IsNegative As Boolean
+        Get
+            Return HasIsNegative AndAlso CBool(GetStyleComponent(dmStyleComponentType.dmStyleComponentIsNegative))
+        End Get
+        Set(value As Boolean)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentIsNegative, value)
+        End Set
+    End Property
+
+    Public Property DecimalPlaces As Integer
+        Get
+            Return CInt(GetStyleComponent(dmStyleComponentType.dmStyleComponentDecimalPlaces))
+        End Get
+        Set(value As Integer)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentDecimalPlaces, value)
+        End Set
+    End Property
 End Class

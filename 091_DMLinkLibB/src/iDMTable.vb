@@ -125,4 +125,25 @@ ErrHandler:
     End Function
 #End Region
 
+
+    Public ReadOnly Property RowCount As Integer
+        Get
+            Return gRowCount
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The table's cells, row by row.
+    ''' </summary>
+    Public Function Cells() As IEnumerable(Of iDMTableCell)
+        Dim result As New List(Of iDMTableCell)
+        If gTableCellMatrix Is Nothing Then Return result
+        For row As Integer = 0 To UBound(gTableCellMatrix, 1)
+            For col As Integer = 0 To UBound(gTableCellMatrix, 2)
+                Dim cell = TryCast(gTableCellMatrix(row, col), iDMTableCell)
+                If cell IsNot Nothing Then result.Add(cell)
+            Next
+        Next
+        Return result
+    End Function
 End Class

@@ -148,4 +148,33 @@ Partial Public Class iDMTableCell
     End Sub
 #End Region
 
+
+    ''' <summary>
+    ''' The cell's 1-based row in its table.
+    ''' </summary>
+    Public ReadOnly Property RowIndex As Integer
+        Get
+            Return gRowIndex
+        End Get
+    End Property
+
+    Public ReadOnly Property ColIndex As Integer
+        Get
+            Return gColIndex
+        End Get
+    End Property
+
+    Public ReadOnly Property HasTextRange As Boolean
+        Get
+            Return gTextRange IsNot Nothing
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' What the cell's value means: the headers of its row and its column.
+    ''' </summary>
+    Public Sub SetCellContext(ByVal vRowHeader As String, ByVal vColumnHeader As String)
+        gContext = Trim(vRowHeader & " " & vColumnHeader)
+        gContextSet = True
+    End Sub
 End Class

@@ -10,7 +10,6 @@ Partial Public Class iDocDefn
     Public FullItemText As String
     Public DocSizeVar As String
     Public DocSizeLTGT As String
-    Public DocBodyStart As String
     Public DocBodyStartVar As String
     Public DocBodyStartLTGT As String
     Public LastVerifiedInfo As InfoCheckLocate

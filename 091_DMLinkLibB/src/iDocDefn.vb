@@ -125,4 +125,50 @@ ErrHandler:
         Resume lExit
     End Function
 
+
+    Private Sub Class_Initialize_Renamed()
+        DocLocations = New Collection
+        gOrigLocations = New Collection
+        Version = gcVersionCurrent
+    End Sub
+
+    ''' <summary>
+    ''' Reads the definition (the DocDefn element): what identifies the document (its size, body
+    ''' start, company, class, period, names, who changed it last and when, its application, its
+    ''' ids and order) and its locations under DocLocations.
+    ''' </summary>
+    Public Function LoadFromXMLNode(ByVal vNode As System.Xml.Linq.XElement) As Boolean
+        If vNode Is Nothing Then Return False
+        Dim xml = oDMVBLib.iXML
+        LocationMarkup = xml.GAttr(gcLocationMarkup, vNode)
+        DocSize = CInt(Val(xml.GAttr(gcDocSize, vNode)))
+        gFileSize = CInt(Val(xml.GAttr(gcFileSize, vNode)))
+        gDocBodyStart = xml.GAttr(gcDocBodyStart, vNode)
+        CompanyName = xml.GAttr(gcCompanyName, vNode)
+        DocClass = xml.GAttr(gcDocClass, vNode)
+        PeriodEnd = xml.GAttr(gcPeriodEnd, vNode)
+        MosInPeriod = CInt(Val(xml.GAttr(gcMosInPeriod, vNode)))
+        FriendlyName = xml.GAttr(gcFriendlyName, vNode)
+        Description = xml.GAttr(gcDescription, vNode)
+        LastModifiedBy = xml.GAttr(gcLastModifiedBy, vNode)
+        LastModifiedWhen = xml.GAttr(gcLastModifiedWhen, vNode)
+        AltPath = xml.GAttr(gcLastAltPath, vNode)
+        gSourceApp = CType(CInt(Val(xml.GAttr(gcSourceApp, vNode))), iLinkLibConst.dmSourceApp)
+        gUsername = xml.GAttr(gcFdsUsername, vNode)
+        gSerial = xml.GAttr(gcFdsSerial, vNode)
+        gFdsDocName = xml.GAttr(gcFdsDocName, vNode)
+        FdsDocUrl = xml.GAttr(gcFdsDocUrl, vNode)
+        gID = xml.GAttr(gcID, vNode)
+        COrder = CInt(Val(xml.GAttr(gcCOrder, vNode)))
+        Version = CInt(Val(xml.GAttr(gcVersion, vNode)))
+        gIsPointer = oDMVBLib.iString.ConvertToBool(xml.GAttr(gcIsPointer, vNode))
+        DocLocations = New Collection
+        Dim locations = vNode.Element(gcDocLocations)
+        If locations IsNot Nothing Then
+            For Each location In locations.Elements()
+                DocLocations.Add(location.Value)
+            Next
+        End If
+        Return True
+    End Function
 End Class

@@ -11,4 +11,8 @@ Partial Public Class iDocDefns
         Class_Initialize_Renamed()
     End Sub
 
+
+    Private Sub Class_Initialize_Renamed()
+        gCol = New Microsoft.VisualBasic.Collection
+    End Sub
 End Class

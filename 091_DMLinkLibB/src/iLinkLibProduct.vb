@@ -10,4 +10,10 @@ Public Class iLinkLibProduct
 	''' <summary>Friendly name of the product</summary>
     Private gName As String
 
+
+    ''' <summary>
+    ''' A product holds only its names: nothing to release.
+    ''' </summary>
+    Protected Overrides Sub OnDispose()
+    End Sub
 End Class

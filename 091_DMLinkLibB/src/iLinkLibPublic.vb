@@ -23,4 +23,16 @@ Public Class iLinkLibPublic
     Private gParseLib As iParseLib
     Private gTools As iTools
 
+
+    ''' <summary>
+    ''' The library's user settings (RalroMex/SourceDocumentManager/UserSettings), as the source
+    ''' document manager keeps its own in them.
+    ''' </summary>
+    Public Function GetSetting(key As String, Optional defaultValue As String = "") As String Implements IStringSettingsStorage.GetSetting
+        Return mDom.GetBasicSetting(key, defaultValue)
+    End Function
+
+    Public Sub SetSetting(key As String, value As String) Implements IStringSettingsStorage.SetSetting
+        mDom.SetBasicSetting(key, value)
+    End Sub
 End Class

@@ -194,4 +194,62 @@ LoadFromXMLStrExit:
 
 #End Region
 
+
+    Private Sub Class_Initialize_Renamed()
+        LinkedParts = New CompatibleCollection
+    End Sub
+
+    ''' <summary>
+    ''' The item's whole text, as it was when the link info was stored (vRefresh asks the host's
+    ''' item for it anew).
+    ''' </summary>
+    Default Public ReadOnly Property FullItemText(ByVal vRefresh As Boolean) As String
+        Get
+            If vRefresh AndAlso AppLinkedItem IsNot Nothing Then
+                Try
+                    gFullItemText = CStr(AppLinkedItem.Text)
+                Catch ex As Exception
+                    Logger.LogWarning("The linked item gives no text: " & ex.Message)
+                End Try
+            End If
+            Return gFullItemText
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Reads the item (the Itm element: its full text and its parts under Prts, its comments).
+    ''' </summary>
+    Private Function LoadFromXMLNode(ByVal vNode As System.Xml.Linq.XElement) As Boolean
+        If vNode Is Nothing Then Return False
+        gFullItemText = oDMVBLib.iXML.GAttr(gcFullItemText, vNode)
+        LinkedParts = New CompatibleCollection
+        Dim parts = vNode.Element(gcLinkedParts)
+        If parts IsNot Nothing Then
+            For Each partNode In parts.Elements()
+                Dim part As New iLinkedPart
+                If part.LoadFromXMLNode(partNode) Then LinkedParts.Add(part)
+            Next
+        End If
+        LoadCommentsFromXmlNode(vNode)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Writes the item's link info back to the host's item it belongs to (its LinkInfo), where
+    ''' LoadFromXMLStr reads it.
+    ''' </summary>
+    Private Sub StoreLinkInfo()
+        If AppLinkedItem Is Nothing Then Return
+        Dim xml As New DMVBLibB.iXML
+        xml.DMHeader("LinkLib", "", dmXMLVersionLinkLib)
+        xml.OElem(gcLinkedItem)
+        xml.Attr(gcFullItemText, gFullItemText)
+        WriteCommentsToXmlNode(xml)
+        xml.CElem(gcLinkedItem)
+        Try
+            AppLinkedItem.LinkInfo = xml.XML
+        Catch ex As Exception
+            Logger.LogError("Failed to store the link info of the linked item", ex)
+        End Try
+    End Sub
 End Class

@@ -68,4 +68,21 @@ Partial Public Class iLinkedPart
 LoadFromXMLStrErr:
 	End Function
 
+
+	''' <summary>
+	''' Reads the part (the Prt element: its value V, instance I, type T and its source Src).
+	''' </summary>
+	Public Function LoadFromXMLNode(ByVal vNode As System.Xml.Linq.XElement) As Boolean
+		If vNode Is Nothing Then Return False
+		Dim xml = oDMVBLib.iXML
+		CurrentValue = xml.GAttr(gcPartValue, vNode)
+		_instance = CInt(Val(xml.GAttr(gcPartInstance, vNode)))
+		_partType = CType(CInt(Val(xml.GAttr(gcPartType, vNode))), LinkedPartType)
+		Dim sourceNode = vNode.Element(gcSource)
+		If sourceNode IsNot Nothing Then
+			Source = New iSource
+			If Not Source.LoadFromXMLNode(sourceNode) Then Return False
+		End If
+		Return True
+	End Function
 End Class

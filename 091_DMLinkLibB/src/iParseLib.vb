@@ -1,5 +1,5 @@
 Imports System.Xml.Linq
-Imports DMXLLibB.iFormula
+Imports GaldaTro.iFormula
 Imports SDMUtilities
 
 Partial Public Class iParseLib
@@ -208,4 +208,27 @@ Partial Public Class iParseLib
 
 #End Region
 
+
+    ''' <summary>
+    ''' The number type that a designator marks: a currency sign, "%", "x" (a multiple) or "bp".
+    ''' </summary>
+    Private Shared Function GetNumberFormatType(ByVal vDesignator As String) As iDMStyle.dmStyleNumberType
+        If String.IsNullOrEmpty(vDesignator) Then Return iDMStyle.dmStyleNumberType.dmNumberTypeGeneral
+        If DefaultCurrencySymbols.Contains(vDesignator) Then Return iDMStyle.dmStyleNumberType.dmNumberTypeCurrency
+        If PercentSymbols = vDesignator Then Return iDMStyle.dmStyleNumberType.dmNumberTypePercent
+        If MultipleSymbols.Equals(vDesignator, StringComparison.OrdinalIgnoreCase) Then Return iDMStyle.dmStyleNumberType.dmNumberTypeMultiple
+        If BPPostfixSymbols.Equals(vDesignator, StringComparison.OrdinalIgnoreCase) Then Return iDMStyle.dmStyleNumberType.dmNumberTypebp
+        Return iDMStyle.dmStyleNumberType.dmNumberTypeGeneral
+    End Function
+
+    ''' <summary>
+    ''' A hyphen, an en or em dash, or the minus sign.
+    ''' </summary>
+    Private Shared Function IsMinusSign(ByVal vChar As String) As Boolean
+        Return vChar = "-" OrElse vChar = ChrW(&H2013) OrElse vChar = ChrW(&H2014) OrElse vChar = ChrW(&H2212)
+    End Function
+
+    Private Shared Function IsFootnoteChar(ByVal vChar As String) As Boolean
+        Return Not String.IsNullOrEmpty(vChar) AndAlso DefaultFootnoteSymbols.Contains(vChar)
+    End Function
 End Class

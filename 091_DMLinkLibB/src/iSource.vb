@@ -163,4 +163,32 @@ LoadFromXMLStrErr:
 LoadFromXMLStrExit:
 	End Function
 
+
+    ''' <summary>
+    ''' Reads the source (the Src element: its application, Syvarel address and context, the
+    ''' value it gave last and before, its document definition and its steps under Stps).
+    ''' </summary>
+    Public Function LoadFromXMLNode(ByVal vNode As System.Xml.Linq.XElement) As Boolean
+        If vNode Is Nothing Then Return False
+        Dim xml = oDMVBLib.iXML
+        SourceApp = CType(CInt(Val(xml.GAttr(gcSourceApp, vNode))), iLinkLibConst.dmSourceApp)
+        SyvarelUrl = xml.GAttr(gcSourceSyvarel, vNode)
+        _context = xml.GAttr(gcContext, vNode)
+        gUpdateValue = xml.GAttr(gcUpdateValue, vNode)
+        gLastValue = xml.GAttr(gcLastValue, vNode)
+        Dim docDefnNode = vNode.Element(iDocDefn.gcDocDefn)
+        If docDefnNode IsNot Nothing Then
+            DocDefn = New iDocDefn
+            If Not DocDefn.LoadFromXMLNode(docDefnNode) Then Return False
+        End If
+        LMSteps = New Microsoft.VisualBasic.Collection
+        Dim steps = vNode.Element(gcLMSteps)
+        If steps IsNot Nothing Then
+            For Each stepNode In steps.Elements()
+                Dim lStep As New iStep
+                If lStep.LoadFromXMLNode(stepNode) Then LMSteps.Add(lStep)
+            Next
+        End If
+        Return True
+    End Function
 End Class

@@ -34,4 +34,26 @@ LoadFromXMLStrErr:
 LoadFromXMLStrExit:
     End Function
 
+
+    Private Sub Class_Initialize_Renamed()
+        Dimensions = New Microsoft.VisualBasic.Collection
+    End Sub
+
+    ''' <summary>
+    ''' Reads the step (the Stp element: its method M, its dimensions under Dims) from the node,
+    ''' or from the reader's current node.
+    ''' </summary>
+    Public Function LoadFromXMLNode(ByVal vNode As System.Xml.Linq.XElement) As Boolean
+        If vNode Is Nothing Then vNode = oDMVBLib.iXML.oNode
+        If vNode Is Nothing Then Return False
+        StepMethod = CInt(Val(oDMVBLib.iXML.GAttr(gcMethod, vNode)))
+        Dimensions = New Microsoft.VisualBasic.Collection
+        Dim dims = vNode.Element(gcDims)
+        If dims IsNot Nothing Then
+            For Each dimNode In dims.Elements()
+                Dimensions.Add(dimNode.Value)
+            Next
+        End If
+        Return True
+    End Function
 End Class

@@ -14,4 +14,8 @@ Partial Public Class iTree
         Class_Initialize_Renamed()
     End Sub
 
+
+    Private Sub Class_Initialize_Renamed()
+        AllNodes = New Microsoft.VisualBasic.Collection
+    End Sub
 End Class

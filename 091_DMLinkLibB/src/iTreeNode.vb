@@ -14,4 +14,9 @@ Partial Public Class iTreeNode
         Class_Initialize_Renamed()
     End Sub
 
+
+    Private Sub Class_Initialize_Renamed()
+        ChildNodes = New Microsoft.VisualBasic.Collection
+        Attributes = New Microsoft.VisualBasic.Collection
+    End Sub
 End Class

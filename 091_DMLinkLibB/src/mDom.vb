@@ -13,7 +13,7 @@ Friend Module mDom
     Public HostApp As Object
     Public LinkLibProducts As Microsoft.VisualBasic.Collection
     Public LinkLibLoaded As Boolean
-    Public oDMVBLib as diDMVBLib
+    Public oDMVBLib As New diDMVBLib
     Public oDMDMSLib As DMLinkLib.diDMDMSLib
     Public oAppConn As iAppConn
     Public oLocation As iLocation
