@@ -13,6 +13,7 @@ namespace BelreVo.Interop.DataService
         Template = 6,
         ParameterType_EXPLICIT_OVERRIDE = 7,
         URL = 8,
+        Request = 9,
         ParameterType_PATH_PARAM = PARAMETER_TYPE_PATH,
         paramURI = URL,
     }
