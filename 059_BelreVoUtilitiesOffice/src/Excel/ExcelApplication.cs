@@ -2,6 +2,7 @@ namespace BelreVo.Utilities.Office.Excel
 {
    using System;
    using System.Collections.Generic;
+   using System.Linq;
    using System.Diagnostics;
    using System.Runtime.InteropServices;
    using Microsoft.Office.Interop.Excel;
@@ -123,6 +124,8 @@ namespace BelreVo.Utilities.Office.Excel
       public Workbook ActiveWorkbook => this.XLApp.ActiveWorkbook;
 
       public bool HasActiveWorkbook => this.XLApp.ActiveWorkbook != null;
+
+      public string ActiveWorkbookName => this.XLApp.ActiveWorkbook?.Name;
 
       public dynamic ActiveSheet => this.XLApp.ActiveSheet;
 
@@ -336,6 +339,22 @@ namespace BelreVo.Utilities.Office.Excel
          {
             dynamic dynamicCell = cell;
             return dynamicCell.SpillingToRange as Range;
+         }
+         catch (Exception)
+         {
+            return null;
+         }
+      }
+
+      /// <summary>
+      /// The cell whose formula spills into this cell, otherwise null.
+      /// </summary>
+      public Range GetSpillParent(Range cell)
+      {
+         try
+         {
+            dynamic dynamicCell = cell;
+            return (bool)dynamicCell.HasSpill ? dynamicCell.SpillParent as Range : null;
          }
          catch (Exception)
          {
@@ -627,6 +646,32 @@ namespace BelreVo.Utilities.Office.Excel
       }
 
       /// <summary>
+      /// Adds a workbook (from the template file when one is given) and activates it, so that it
+      /// saves properly; when the activation fails, the added workbook is returned all the same.
+      /// </summary>
+      public Workbook SafelyAddWorkbook(Workbook activeWorkbook, string sourceFileName = null)
+      {
+         var added = string.IsNullOrEmpty(sourceFileName) ? this.XLApp.Workbooks.Add() : this.XLApp.Workbooks.Add(sourceFileName);
+         try
+         {
+            added.Activate();
+         }
+         catch (Exception e)
+         {
+            OfficeLogger.Error("Failed to activate the added workbook.", e);
+         }
+         return added;
+      }
+
+      /// <summary>
+      /// Opens the workbook file; updateLinks as Excel's Workbooks.Open takes it (0: no update).
+      /// </summary>
+      public Workbook OpenWorkbook(string filePath, int updateLinks)
+      {
+         return this.XLApp.Workbooks.Open(filePath, updateLinks);
+      }
+
+      /// <summary>
       /// Closes the open workbook of that name or full name; false when none is open.
       /// </summary>
       public bool CloseWorkbook(string name, bool saveChanges)
@@ -732,6 +777,16 @@ namespace BelreVo.Utilities.Office.Excel
                yield return worksheet;
             }
          }
+      }
+
+      /// <summary>
+      /// Selects (groups) the named sheets of the active workbook; all of its sheets when no name is given.
+      /// </summary>
+      public void SelectSheetsByName(IEnumerable<string> names)
+      {
+         var sheets = this.XLApp.ActiveWorkbook.Sheets;
+         var list = names?.ToArray() ?? new string[0];
+         SelectSheets(list.Length == 0 ? sheets : (Sheets)sheets[list]);
       }
 
       public static void SelectSheets(Sheets sheets)

@@ -8,7 +8,7 @@ using System.Linq;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {
-    using Excel = Microsoft.Office.Interop.Excel;
+    using XL = Microsoft.Office.Interop.Excel;
     /// <summary>
     /// Inherits from <see cref="IExcelApplicationWrapper"/> to wrap a <see cref="ExcelApplication"/> object.
     /// </summary>
@@ -72,13 +72,13 @@ namespace BelreVo.Utilities.Office.OiRemote
 
             // A selection that is not a range, such as a chart or shape, yields null rather than
             // an error, the same result as no selection.
-            var selectedRange = selection as Excel.Range;
+            var selectedRange = selection as XL.Range;
             if (selectedRange == null) 
             {
                 return null;
             }
 
-            Excel.Worksheet sheet = selectedRange.Worksheet;
+            XL.Worksheet sheet = selectedRange.Worksheet;
                 
             return new RangeReferenceAddress 
             {
@@ -110,7 +110,7 @@ namespace BelreVo.Utilities.Office.OiRemote
                 throw new ExcelNoActiveWorkbookException("No active workbook available.");
             }
 
-            var activeSheet = _excelApp.ActiveSheet as Excel.Worksheet;
+            var activeSheet = _excelApp.ActiveSheet as XL.Worksheet;
             if (activeSheet == null)
             {
                 throw new ExcelSheetInvalidException("Active sheet is not a worksheet.");
@@ -119,7 +119,7 @@ namespace BelreVo.Utilities.Office.OiRemote
             // Joining with commas turns several areas into one multi-area range, e.g. A1, B2 and
             // C3:D4 become "A1,B2,C3:D4", so they are selected in one call.
             var combinedAddress = string.Join(",", addressList);
-            Excel.Range rangeToSelect;
+            XL.Range rangeToSelect;
 
             try
             {

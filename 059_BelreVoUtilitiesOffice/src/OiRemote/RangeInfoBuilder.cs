@@ -138,7 +138,7 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // Constants.xlNone instead of as a bare number.
                 if (resultInt == -4142) // -4142 == XlLineStyle.xlLineStyleNone
                 {
-                    return Constants.xlNone.ToString();
+                    return Microsoft.Office.Interop.Excel.Constants.xlNone.ToString();
                 }
 
                 // Numbers the enum does not define and that are not -4142 come back as decimal

@@ -340,7 +340,7 @@ namespace BelreVo.Utilities.Office.OiRemote
                 var info = new ChartInfo
                 {
                     Name = chart.Name,
-                    ChartType = chart.ChartType.FromPia(),
+                    ChartType = ExtendedXlChartTypeExtensions.FromPia(chart.ChartType),
                     Title = new ChartTitleInfo
                     {
                         HasTitle = chart.HasTitle,

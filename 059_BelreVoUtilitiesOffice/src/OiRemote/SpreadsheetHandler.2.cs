@@ -47,7 +47,7 @@ namespace BelreVo.Utilities.Office.OiRemote
             // The Areas collection is 1-based, so the loop runs from 1 up to Count inclusive.
             for (int i = 1; i <= areaCount; i++)
             {
-                XL.Range area = areas[i];
+                XL.Range area = areas.Item(i);
                 int rowCount = area.Rows.Count;
                 int colCount = area.Columns.Count;
                 int firstRow = area.Row;

@@ -38,7 +38,7 @@ namespace BelreVo.Utilities.Office.OiRemote
 					GetTargetWorkbook(modification.Shape.WorkbookName),
 					modification.Shape.SheetName
 				);
-				var shape = ExcelShapeFinder.FindShape(targetSheet.Shapes, modification.Shape.Id);
+				var shape = ExcelShapeFinder.FindShape(modification.Shape.Id, targetSheet.Shapes);
 				if (shape == null)
 				{
 					throw new ExcelShapeNotFoundException(modification.Shape.Id);
@@ -184,7 +184,7 @@ namespace BelreVo.Utilities.Office.OiRemote
 					GetTargetWorkbook(shapeRef.WorkbookName),
 					shapeRef.SheetName
 				);
-				var shape = ExcelShapeFinder.FindShape(targetSheet.Shapes, shapeRef.Id);
+				var shape = ExcelShapeFinder.FindShape(shapeRef.Id, targetSheet.Shapes);
 				if (shape == null)
 				{
 					throw new ExcelShapeNotFoundException(shapeRef.Id);

@@ -36,7 +36,7 @@ namespace BelreVo.Utilities.Office.OiRemote
 
             // Value2 gives a bare object for a single cell and an array for a block, so it is
             // brought to one two-dimensional form before indexing.
-            var normalizedChunk = this.NormalizeChunkValues(chunkValues);
+            var normalizedChunk = NormalizeChunkValues(chunkValues);
 
             var lowerRow = normalizedChunk.GetLowerBound(0);
             var upperRow = normalizedChunk.GetUpperBound(0);

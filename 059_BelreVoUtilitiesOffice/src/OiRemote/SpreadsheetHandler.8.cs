@@ -10,6 +10,7 @@ using BelreVo.Utilities.Office.OiRemote.Excel.Models.WorkbookObjects;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using Microsoft.Office.Interop.Excel;
 using Application = Microsoft.Office.Interop.Excel.Application;
+using Comment = BelreVo.Utilities.Office.OiRemote.Excel.Models.WorkbookObjects.Comment;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {

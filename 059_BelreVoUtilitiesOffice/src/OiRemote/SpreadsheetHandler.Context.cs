@@ -7,6 +7,7 @@ using BelreVo.Utilities.Office.OiRemote.Charting;
 using BelreVo.Utilities.Office.OiRemote.Excel.Models;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using Microsoft.Office.Interop.Excel;
+using ChartDetailLevel = BelreVo.Utilities.Office.OiRemote.Excel.Models.ChartDetailLevel;
 
 namespace BelreVo.Utilities.Office.OiRemote
 {

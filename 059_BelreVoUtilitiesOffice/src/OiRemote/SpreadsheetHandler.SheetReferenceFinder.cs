@@ -167,6 +167,19 @@ namespace BelreVo.Utilities.Office.OiRemote
 		}
 
 		/// <summary>
+		/// The first row and column of the used range and its size, which the formulas are read by;
+		/// false when it holds no cells.
+		/// </summary>
+		private static bool TryGetUsedRangeFormulaMatchingCellRange( Range usedRange, out int firstRow, out int firstColumn, out int rowCount, out int columnCount )
+		{
+			firstRow = usedRange.Row;
+			firstColumn = usedRange.Column;
+			rowCount = usedRange.Rows.Count;
+			columnCount = usedRange.Columns.Count;
+			return rowCount > 0 && columnCount > 0;
+		}
+
+		/// <summary>
 		/// Scans the series formulas of a chart for sheet references.
 		/// </summary>
 		private void ScanChartSeriesForReferences( Chart chart, string currentSheetName,

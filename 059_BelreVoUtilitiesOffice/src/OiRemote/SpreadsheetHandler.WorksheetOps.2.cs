@@ -103,12 +103,12 @@ namespace BelreVo.Utilities.Office.OiRemote
                     GetTargetWorkbook(options?.WorkbookName), worksheetName);
 
                 sheet.Activate();
-                return new ActivateWorksheetResult(success: true);
+                return new ActivateWorksheetResult(true);
             }
             catch (Exception ex)
             {
                 OfficeLogger.Error("Error activating worksheet", ex);
-                return new ActivateWorksheetResult(success: false, errorMessage: ex.Message);
+                return new ActivateWorksheetResult(false, ex.Message);
             }
         }
 
@@ -131,12 +131,12 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // Excel rejects names that are invalid or already used in the workbook; that error
                 // reaches the caller as the result message.
                 sheet.Name = newWorksheetName;
-                return new RenameWorksheetResult(success: true);
+                return new RenameWorksheetResult(true);
             }
             catch (Exception ex)
             {
                 OfficeLogger.Error("Error renaming worksheet", ex);
-                return new RenameWorksheetResult(success: false, errorMessage: ex.Message);
+                return new RenameWorksheetResult(false, ex.Message);
             }
         }
 
@@ -167,12 +167,12 @@ namespace BelreVo.Utilities.Office.OiRemote
                     GetTargetWorkbook(options?.WorkbookName), worksheetName);
 
                 sheet.Delete();
-                return new DeleteWorksheetResult(success: true);
+                return new DeleteWorksheetResult(true);
             }
             catch (Exception ex)
             {
                 OfficeLogger.Error("Error deleting worksheet", ex);
-                return new DeleteWorksheetResult(success: false, errorMessage: ex.Message);
+                return new DeleteWorksheetResult(false, ex.Message);
             }
             finally
             {
@@ -224,12 +224,12 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // VeryHidden sheets cannot be shown again from Excel's Unhide dialog, only through
                 // code such as this method with Visible.
                 sheet.Visible = xlVisibility;
-                return new SetWorksheetVisibilityResult(success: true);
+                return new SetWorksheetVisibilityResult(true);
             }
             catch (Exception ex)
             {
                 OfficeLogger.Error("Error setting worksheet visibility", ex);
-                return new SetWorksheetVisibilityResult(success: false, errorMessage: ex.Message);
+                return new SetWorksheetVisibilityResult(false, ex.Message);
             }
         }
 
@@ -251,12 +251,12 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // a supplied password is passed as is.
                 object password = options?.Password ?? Type.Missing;
                 sheet.Protect(password);
-                return new ProtectSheetResult(success: true);
+                return new ProtectSheetResult(true);
             }
             catch (Exception ex)
             {
                 OfficeLogger.Error("Error protecting sheet", ex);
-                return new ProtectSheetResult(success: false, errorMessage: ex.Message);
+                return new ProtectSheetResult(false, ex.Message);
             }
         }
 
@@ -278,12 +278,12 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // without one.
                 object password = options?.Password ?? Type.Missing;
                 sheet.Unprotect(password);
-                return new UnprotectSheetResult(success: true);
+                return new UnprotectSheetResult(true);
             }
             catch (Exception ex)
             {
                 OfficeLogger.Error("Error unprotecting sheet", ex);
-                return new UnprotectSheetResult(success: false, errorMessage: ex.Message);
+                return new UnprotectSheetResult(false, ex.Message);
             }
         }
     }

@@ -51,6 +51,23 @@ namespace Microsoft.Office.Interop.Excel
         Window ActiveWindow { get; }
 
         WorksheetFunction WorksheetFunction { get; }
+
+        /// <summary>The active sheet's rows and columns.</summary>
+        Range Rows { get; }
+        Range Columns { get; }
+
+        /// <summary>The cells both ranges hold; null when they don't overlap.</summary>
+        Range Intersect(Range Arg1, Range Arg2);
+
+        /// <summary>Recalculation; the stand-in calculates no formulas, so these change nothing.</summary>
+        void Calculate();
+        void CalculateFull();
+        void CalculateFullRebuild();
+
+        /// <summary>Iterative calculation settings, kept as set.</summary>
+        bool Iteration { get; set; }
+        int MaxIterations { get; set; }
+        double MaxChange { get; set; }
     }
 
     public delegate void AppEvents_SheetSelectionChangeEventHandler(object Sh, Range Target);
@@ -140,6 +157,34 @@ namespace Microsoft.Office.Interop.Excel
             return union;
         }
         public Window ActiveWindow => null;
+        public Range Rows => ActiveWorksheetOrFail.Rows;
+        public Range Columns => ActiveWorksheetOrFail.Columns;
+        public bool Iteration { get; set; }
+        public int MaxIterations { get; set; } = 100;
+        public double MaxChange { get; set; } = 0.001;
+
+        public Range Intersect(Range Arg1, Range Arg2)
+        {
+            var first = (RangeClass)Arg1;
+            var second = (RangeClass)Arg2;
+            if (first.Sheet != second.Sheet)
+                throw A1.Error("Intersect method of Application class failed: the ranges are on different sheets.");
+            int r1 = Math.Max(first.Row1, second.Row1), c1 = Math.Max(first.Column1, second.Column1);
+            int r2 = Math.Min(first.Row2, second.Row2), c2 = Math.Min(first.Column2, second.Column2);
+            return r1 > r2 || c1 > c2 ? null : new RangeClass(first.Sheet, r1, c1, r2, c2);
+        }
+
+        public void Calculate()
+        {
+        }
+
+        public void CalculateFull()
+        {
+        }
+
+        public void CalculateFullRebuild()
+        {
+        }
 
         public WorksheetFunction WorksheetFunction { get; } = new WorksheetFunctionClass();
 

@@ -21,6 +21,13 @@ namespace Microsoft.Office.Interop.Excel
         public string Formula;
         public string NumberFormat = General;
 
+        /// <summary>A cell holding the same value, formula and formats.</summary>
+        public Cell Copy()
+        {
+            return new Cell { Constant = Constant, Formula = Formula, NumberFormat = NumberFormat,
+                              Formats = Formats == null ? null : new System.Collections.Generic.Dictionary<string, object>(Formats) };
+        }
+
         public object GetValue(bool dates)
         {
             return dates && Constant is double serial && IsDateFormat(NumberFormat) ? DateTime.FromOADate(serial) : Constant;

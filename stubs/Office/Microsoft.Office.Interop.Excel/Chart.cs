@@ -10,5 +10,23 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>Writes a picture of the chart to a file.</summary>
         bool Export(string Filename, [Optional] object FilterName, [Optional] object Interactive);
+
+        int Index { get; }
+        XlChartType ChartType { get; set; }
+        bool HasTitle { get; set; }
+        dynamic ChartTitle { get; }
+        bool HasLegend { get; set; }
+        dynamic Legend { get; }
+        bool PlotVisibleOnly { get; set; }
+        bool ProtectContents { get; }
+        dynamic Visible { get; set; }
+        bool ShowAllFieldButtons { get; set; }
+        bool ShowAxisFieldButtons { get; set; }
+        bool ShowLegendFieldButtons { get; set; }
+        bool ShowReportFilterFieldButtons { get; set; }
+        bool ShowValueFieldButtons { get; set; }
+
+        /// <summary>The chart's series (a SeriesCollection), or one by its 1-based index.</summary>
+        dynamic SeriesCollection([Optional] object Index);
     }
 }

@@ -16,6 +16,11 @@ namespace Microsoft.Office.Interop.Excel
         Range RefersToRange { get; }
         string Value { get; }
         void Delete();
+
+        /// <summary>The sheet the name is defined on, or the workbook for its own names.</summary>
+        dynamic Parent { get; }
+
+        bool Visible { get; set; }
     }
 
     public class NameClass : Name
@@ -37,6 +42,8 @@ namespace Microsoft.Office.Interop.Excel
         internal bool Matches(string name) => string.Equals(_name, name, StringComparison.OrdinalIgnoreCase);
 
         public string Name => Scope == null ? _name : A1.QuoteSheet(Scope.Name) + "!" + _name;
+        public dynamic Parent => (object)Scope ?? _book;
+        public bool Visible { get; set; } = true;
 
         public dynamic RefersTo
         {

@@ -17,5 +17,16 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>Opens the object for editing in place.</summary>
         object Activate();
+
+        /// <summary>The object's 1-based position among the sheet's objects.</summary>
+        int Index { get; }
+
+        /// <summary>Linked or embedded (an XlOLEType).</summary>
+        dynamic OLEType { get; }
+
+        double Top { get; set; }
+        double Left { get; set; }
+        double Width { get; set; }
+        double Height { get; set; }
     }
 }

@@ -94,7 +94,7 @@ namespace Microsoft.Office.Interop.Excel
         public dynamic VerticalAlignment { get => GetFormat("VerticalAlignment"); set => SetFormat("VerticalAlignment", value); }
     }
 
-    public class FontClass : Font
+    public partial class FontClass : Font
     {
         private readonly RangeClass _range;
 
@@ -114,7 +114,7 @@ namespace Microsoft.Office.Interop.Excel
         public object Underline { get => _range.GetFormat("Font.Underline"); set => _range.SetFormat("Font.Underline", value); }
     }
 
-    public class InteriorClass : Interior
+    public partial class InteriorClass : Interior
     {
         private readonly RangeClass _range;
 
@@ -127,7 +127,7 @@ namespace Microsoft.Office.Interop.Excel
         public object ColorIndex { get => _range.GetFormat("Interior.ColorIndex"); set => _range.SetFormat("Interior.ColorIndex", value); }
     }
 
-    public class BorderClass : Border
+    public partial class BorderClass : Border
     {
         private readonly RangeClass _range;
         private readonly string _prefix;

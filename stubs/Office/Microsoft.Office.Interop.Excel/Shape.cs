@@ -20,6 +20,18 @@ namespace Microsoft.Office.Interop.Excel
 
         float Width { get; set; }
         float Height { get; set; }
+        float Top { get; set; }
+        float Left { get; set; }
+
+        /// <summary>The stand-in's shapes are pictures: no autoshape, no chart, no OLE object, no text.</summary>
+        Microsoft.Office.Core.MsoAutoShapeType AutoShapeType { get; }
+        Microsoft.Office.Core.MsoTriState HasChart { get; }
+        Chart Chart { get; }
+        dynamic OLEFormat { get; }
+        dynamic TextFrame2 { get; }
+
+        /// <summary>Selects the shape, adding it to the selected shapes when Replace is false.</summary>
+        void Select([Optional] object Replace);
     }
 
     public class ShapeClass : Shape
@@ -32,6 +44,8 @@ namespace Microsoft.Office.Interop.Excel
             _at = at;
             Width = width;
             Height = height;
+            Top = (float)(double)at.Top;
+            Left = (float)(double)at.Left;
         }
 
         private readonly RangeClass _at;
@@ -44,5 +58,18 @@ namespace Microsoft.Office.Interop.Excel
         public Range TopLeftCell => new RangeClass(_at.Sheet, _at.Row1, _at.Column1, _at.Row1, _at.Column1);
         public float Width { get; set; }
         public float Height { get; set; }
+        public float Top { get; set; }
+        public float Left { get; set; }
+        public Microsoft.Office.Core.MsoAutoShapeType AutoShapeType => Microsoft.Office.Core.MsoAutoShapeType.msoShapeNotPrimitive;
+        public Microsoft.Office.Core.MsoTriState HasChart => Microsoft.Office.Core.MsoTriState.msoFalse;
+        public Chart Chart => throw A1.Error("This member can only be accessed for a chart object.");
+        public dynamic OLEFormat => throw A1.Error("This member can only be accessed for an OLE object.");
+        public dynamic TextFrame2 => throw A1.Error("This shape has no text frame.");
+
+        public void Select([Optional] object Replace)
+        {
+            if (_at.Sheet.Book.App.ActiveBook != _at.Sheet.Book || _at.Sheet.Book.ActiveSheetObject != _at.Sheet)
+                throw A1.Error("Select method of Shape class failed: the sheet isn't active.");
+        }
     }
 }

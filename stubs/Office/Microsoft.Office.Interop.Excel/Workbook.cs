@@ -45,6 +45,23 @@ namespace Microsoft.Office.Interop.Excel
 
         void Activate();
         void Close([Optional] object SaveChanges, [Optional] object Filename, [Optional] object RouteWorkbook);
+
+        bool ReadOnly { get; }
+
+        /// <summary>The workbook's data connections; the stand-in connects to no data.</summary>
+        Connections Connections { get; }
+
+        /// <summary>The properties of the workbook's content type (a MetaProperties); a workbook that is in no
+        /// document library has none, and reading them fails, as in Excel.</summary>
+        dynamic ContentTypeProperties { get; }
+
+        /// <summary>Removes personal information: notes (xlRDIComments), document properties (xlRDIDocumentProperties), or all.</summary>
+        void RemoveDocumentInformation(XlRemoveDocInfoType RemoveDocInfoType);
+
+        /// <summary>The files the workbook links to; the stand-in's workbooks link to none, so null.</summary>
+        dynamic LinkSources([Optional] object Type);
+        dynamic LinkInfo(string Name, XlLinkInfo LinkInfo, [Optional] object Type, [Optional] object EditionRef);
+        void BreakLink(string Name, XlLinkType Type);
     }
 
     [ComImport, Guid("C41B45BD-6C99-4C1B-BDEB-148DB090FA4E")]
@@ -80,12 +97,40 @@ namespace Microsoft.Office.Interop.Excel
         public Sheets Sheets => new SheetsClass(this);
         public dynamic ActiveSheet => ActiveSheetObject;
         public Names Names => new NamesClass(this, null);
-        public dynamic CustomDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
-        public dynamic BuiltinDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
+        public dynamic CustomDocumentProperties { get; private set; } = new Microsoft.Office.Core.DocumentPropertiesClass();
+        public dynamic BuiltinDocumentProperties { get; private set; } = new Microsoft.Office.Core.DocumentPropertiesClass();
         public bool Saved { get; set; }
         public string Path => _path;
         public Windows Windows { get; } = new WindowsClass();
         public Styles Styles { get; } = new StylesClass();
+        public bool ReadOnly => false;
+        public Connections Connections => new ConnectionsClass();
+        public dynamic ContentTypeProperties => throw A1.Error("The workbook is in no document library: it has no content type properties.");
+
+        public void RemoveDocumentInformation(XlRemoveDocInfoType RemoveDocInfoType)
+        {
+            bool all = RemoveDocInfoType == XlRemoveDocInfoType.xlRDIAll;
+            if (all || RemoveDocInfoType == XlRemoveDocInfoType.xlRDIComments)
+                SheetList.ForEach(sheet => sheet.NoteList.Clear());
+            if (all || RemoveDocInfoType == XlRemoveDocInfoType.xlRDIDocumentProperties)
+            {
+                CustomDocumentProperties = new Microsoft.Office.Core.DocumentPropertiesClass();
+                BuiltinDocumentProperties = new Microsoft.Office.Core.DocumentPropertiesClass();
+            }
+            Saved = false;
+        }
+
+        public dynamic LinkSources([Optional] object Type) => null;
+
+        public dynamic LinkInfo(string Name, XlLinkInfo LinkInfo, [Optional] object Type, [Optional] object EditionRef)
+        {
+            throw A1.Error("The workbook has no link to " + Name + ".");
+        }
+
+        public void BreakLink(string Name, XlLinkType Type)
+        {
+            throw A1.Error("The workbook has no link to " + Name + ".");
+        }
 
         public void Save()
         {
@@ -115,6 +160,32 @@ namespace Microsoft.Office.Interop.Excel
         public void Activate()
         {
             App.ActivateBook(this);
+        }
+
+        /// <summary>Reads a file that SaveAs wrote: a line per cell ("Sheet1!A1", a tab, what it holds); lines of
+        /// pictures ("Sheet1!Picture 1") are passed over, as the stand-in keeps no picture's content.</summary>
+        internal static WorkbookClass Load(ApplicationClass app, string file)
+        {
+            var book = new WorkbookClass(app, System.IO.Path.GetFileName(file));
+            book.SheetList.Clear();
+            foreach (string line in System.IO.File.ReadAllLines(file))
+            {
+                int tab = line.IndexOf('\t');
+                string reference = A1.SplitSheet(tab < 0 ? line : line.Substring(0, tab), out string sheetName);
+                if (sheetName == null || line.IndexOf('\0') >= 0)
+                    throw A1.Error("The file format or file extension of " + System.IO.Path.GetFileName(file) + " is not valid.");
+                var sheet = book.FindSheet(sheetName);
+                if (sheet == null)
+                    book.SheetList.Add(sheet = new WorksheetClass(book, sheetName));
+                if (tab >= 0 && A1.TryParseArea(reference, out int row, out int column, out _, out _))
+                    sheet.WritableCell(row, column).Enter(line.Substring(tab + 1));
+            }
+            if (book.SheetList.Count == 0)
+                book.SheetList.Add(new WorksheetClass(book, "Sheet1"));
+            book.ActiveSheetObject = book.SheetList[0];
+            book._path = System.IO.Path.GetDirectoryName(file);
+            book.Saved = true;
+            return book;
         }
 
         /// <summary>Closes the workbook unless a WorkbookBeforeClose handler cancels; nothing is saved.</summary>

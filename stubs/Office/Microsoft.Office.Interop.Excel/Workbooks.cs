@@ -19,6 +19,14 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>A new workbook with one sheet, made the active one; from a template file, it is named
         /// after the template ("Report1" of Report.xlsx), as Excel names it.</summary>
         Workbook Add([Optional] object Template);
+
+        /// <summary>Opens a workbook file that the stand-in saved (SaveAs: a line per cell, "Sheet1!A1", a tab,
+        /// its value or formula), made the active one; the file's name is the workbook's. A workbook already open
+        /// under that name is activated. Other files are refused.</summary>
+        Workbook Open(string Filename, [Optional] object UpdateLinks, [Optional] object ReadOnly, [Optional] object Format,
+            [Optional] object Password, [Optional] object WriteResPassword, [Optional] object IgnoreReadOnlyRecommended,
+            [Optional] object Origin, [Optional] object Delimiter, [Optional] object Editable, [Optional] object Notify,
+            [Optional] object Converter, [Optional] object AddToMru, [Optional] object Local, [Optional] object CorruptLoad);
     }
 
     public class WorkbooksClass : Workbooks
@@ -61,6 +69,27 @@ namespace Microsoft.Office.Interop.Excel
                 _made--;
             }
             var book = new WorkbookClass(_app, name);
+            Books.Add(book);
+            book.Activate();
+            return book;
+        }
+
+        public Workbook Open(string Filename, [Optional] object UpdateLinks, [Optional] object ReadOnly, [Optional] object Format,
+            [Optional] object Password, [Optional] object WriteResPassword, [Optional] object IgnoreReadOnlyRecommended,
+            [Optional] object Origin, [Optional] object Delimiter, [Optional] object Editable, [Optional] object Notify,
+            [Optional] object Converter, [Optional] object AddToMru, [Optional] object Local, [Optional] object CorruptLoad)
+        {
+            string file = System.IO.Path.GetFullPath(Filename ?? "");
+            if (!System.IO.File.Exists(file))
+                throw A1.Error("Sorry, we couldn't find " + Filename + ".");
+            string name = System.IO.Path.GetFileName(file);
+            var open = Books.Find(b => string.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase));
+            if (open != null)
+            {
+                open.Activate();
+                return open;
+            }
+            var book = WorkbookClass.Load(_app, file);
             Books.Add(book);
             book.Activate();
             return book;

@@ -1,6 +1,7 @@
 // Stands in for Office (Excel): a worksheet, its cells and selection, and the class behind it.
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Excel
@@ -31,6 +32,45 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Pastes the clipboard's picture at the destination (the selection when left out) as a
         /// picture shape; with nothing to paste, it fails as Excel does.</summary>
         void Paste([Optional] object Destination, [Optional] object Link);
+
+        /// <summary>The sheet's name in code ("Sheet1" as it was made).</summary>
+        string CodeName { get; }
+
+        XlSheetVisibility Visible { get; set; }
+
+        /// <summary>From the first to the last cell that holds a value or formula; A1 on an empty sheet.</summary>
+        Range UsedRange { get; }
+
+        /// <summary>The notes on the sheet's cells.</summary>
+        Comments Comments { get; }
+
+        bool ProtectContents { get; }
+
+        /// <summary>Protects the cells; Unprotect takes the same password back.</summary>
+        void Protect([Optional] object Password, [Optional] object DrawingObjects, [Optional] object Contents, [Optional] object Scenarios,
+            [Optional] object UserInterfaceOnly);
+        void Unprotect([Optional] object Password);
+
+        /// <summary>Copies the sheet, its cells, notes and names' scope, before or after a sheet of its workbook.</summary>
+        void Copy([Optional] object Before, [Optional] object After);
+
+        /// <summary>The sheet's filter; null when it has none.</summary>
+        AutoFilter AutoFilter { get; }
+
+        /// <summary>True while the sheet has a filter; false removes it and shows its rows.</summary>
+        bool AutoFilterMode { get; set; }
+
+        /// <summary>A cell whose formula refers to itself; the stand-in calculates nothing, so none.</summary>
+        Range CircularReference { get; }
+
+        /// <summary>The embedded charts (a ChartObjects), or one by its 1-based index; the stand-in makes none.</summary>
+        object ChartObjects([Optional] object Index);
+
+        /// <summary>The sheet's tables; the stand-in makes none.</summary>
+        ListObjects ListObjects { get; }
+
+        /// <summary>The sheet's pivot tables, or one by index; the stand-in makes none.</summary>
+        object PivotTables([Optional] object Index);
     }
 
     [ComImport, Guid("7DC4450D-997F-4515-9E5B-6DDB40CDBE49")]
@@ -47,11 +87,98 @@ namespace Microsoft.Office.Interop.Excel
         private int _shapesMade;
         private string _name;
 
+        internal readonly List<CommentClass> NoteList = new List<CommentClass>();
+        internal readonly HashSet<int> HiddenRows = new HashSet<int>(), HiddenColumns = new HashSet<int>();
+        internal readonly Dictionary<int, double> RowHeights = new Dictionary<int, double>();
+        internal readonly Dictionary<int, int> RowLevels = new Dictionary<int, int>(), ColumnLevels = new Dictionary<int, int>();
+        internal AutoFilterClass Filter;
+        private string _password;
+
         internal WorksheetClass(WorkbookClass book, string name)
         {
             Book = book;
             _name = name;
+            CodeName = name;
             SelectedRange = ActiveCellRange = new RangeClass(this, 1, 1, 1, 1);
+        }
+
+        public string CodeName { get; }
+        public XlSheetVisibility Visible { get; set; } = XlSheetVisibility.xlSheetVisible;
+        public Comments Comments => new CommentsClass(this);
+        public bool ProtectContents => _password != null;
+        public Range CircularReference => null;
+        public ListObjects ListObjects => new ListObjectsClass();
+
+        public Range UsedRange
+        {
+            get
+            {
+                var cells = UsedCells().ToList();
+                return cells.Count == 0 ? new RangeClass(this, 1, 1, 1, 1)
+                    : new RangeClass(this, cells.Min(c => c.Row), cells.Min(c => c.Column), cells.Max(c => c.Row), cells.Max(c => c.Column));
+            }
+        }
+
+        public void Protect([Optional] object Password, [Optional] object DrawingObjects, [Optional] object Contents, [Optional] object Scenarios,
+            [Optional] object UserInterfaceOnly)
+        {
+            _password = Convert.ToString(A1.Given(Password)) ?? "";
+        }
+
+        public void Unprotect([Optional] object Password)
+        {
+            if (_password != null && _password != (Convert.ToString(A1.Given(Password)) ?? ""))
+                throw A1.Error("The password you supplied is not correct.");
+            _password = null;
+        }
+
+        /// <summary>Refuses to change a protected sheet's cells, as Excel does.</summary>
+        internal void ThrowIfProtected()
+        {
+            if (_password != null)
+                throw A1.Error("The cell or chart you're trying to change is on a protected sheet.");
+        }
+
+        public void Copy([Optional] object Before, [Optional] object After)
+        {
+            int number = 2;
+            while (Book.FindSheet(Name + " (" + number + ")") != null)
+                number++;
+            var copy = new WorksheetClass(Book, Name + " (" + number + ")");
+            foreach (var pair in _cells)
+                copy._cells[pair.Key] = pair.Value.Copy();
+            foreach (var note in NoteList)
+                copy.NoteList.Add(new CommentClass(copy, note.Row, note.Column, note.Text()));
+            int position = A1.Given(Before) is WorksheetClass before ? before.Index - 1 : A1.Given(After) is WorksheetClass after ? after.Index : Book.SheetList.Count;
+            Book.SheetList.Insert(position, copy);
+            copy.Activate();
+        }
+
+        public AutoFilter AutoFilter => Filter;
+
+        public bool AutoFilterMode
+        {
+            get => Filter != null;
+            set
+            {
+                if (value)
+                    throw A1.Error("AutoFilterMode can only be turned off; Range.AutoFilter turns a filter on.");
+                Filter?.Remove();
+            }
+        }
+
+        public object ChartObjects([Optional] object Index)
+        {
+            if (A1.Given(Index) != null)
+                throw A1.Error("The sheet has no chart " + Index + ": the stand-in makes no charts.");
+            return new ChartObjectsClass();
+        }
+
+        public object PivotTables([Optional] object Index)
+        {
+            if (A1.Given(Index) != null)
+                throw A1.Error("The sheet has no pivot table " + Index + ".");
+            return new object[0];
         }
 
         internal RangeClass SelectedRange { get; private set; }
@@ -112,6 +239,56 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         private static long Key(int row, int column) => (long)row * (A1.MaxColumns + 1) + column;
+
+        /// <summary>Puts a cell in place; null empties it.</summary>
+        internal void Put(int row, int column, Cell cell)
+        {
+            if (cell == null)
+                _cells.Remove(Key(row, column));
+            else
+                _cells[Key(row, column)] = cell;
+        }
+
+        /// <summary>
+        /// Moves the cells and notes of the columns from the row on by count rows: down when count is positive,
+        /// up when negative, where the rows moved over are lost.
+        /// </summary>
+        internal void ShiftRows(int fromRow, int column1, int column2, int count)
+        {
+            Shift((row, column) => column >= column1 && column <= column2 && row >= Math.Min(fromRow, fromRow + count),
+                  (row, column) => row >= fromRow ? (row + count, column) : ((int, int)?)null);
+        }
+
+        /// <summary>As ShiftRows, across: the cells of the rows from the column on move by count columns.</summary>
+        internal void ShiftColumns(int fromColumn, int row1, int row2, int count)
+        {
+            Shift((row, column) => row >= row1 && row <= row2 && column >= Math.Min(fromColumn, fromColumn + count),
+                  (row, column) => column >= fromColumn ? (row, column + count) : ((int, int)?)null);
+        }
+
+        private void Shift(Func<int, int, bool> affected, Func<int, int, (int Row, int Column)?> target)
+        {
+            var moved = new List<(int, int, Cell)>();
+            foreach (var pair in _cells.ToList())
+            {
+                int row = (int)(pair.Key / (A1.MaxColumns + 1)), column = (int)(pair.Key % (A1.MaxColumns + 1));
+                if (!affected(row, column))
+                    continue;
+                _cells.Remove(pair.Key);
+                if (target(row, column) is (int Row, int Column) to && to.Row >= 1 && to.Row <= A1.MaxRows && to.Column >= 1 && to.Column <= A1.MaxColumns)
+                    moved.Add((to.Row, to.Column, pair.Value));
+            }
+            foreach (var (row, column, cell) in moved)
+                _cells[Key(row, column)] = cell;
+            foreach (var note in NoteList.ToList())
+            {
+                if (!affected(note.Row, note.Column))
+                    continue;
+                NoteList.Remove(note);
+                if (target(note.Row, note.Column) is (int Row, int Column) to && to.Row >= 1 && to.Column >= 1)
+                    NoteList.Add(new CommentClass(this, to.Row, to.Column, note.Text()));
+            }
+        }
 
         /// <summary>The cells that hold something.</summary>
         internal IEnumerable<(int Row, int Column)> UsedCells()

@@ -14,12 +14,23 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Whether the cell is selected; the stand-in selects no cells.</summary>
         bool Selected { get; }
+
+        /// <summary>Merges the cells from this one to MergeTo into one: the first cell keeps the text of all of them,
+        /// a paragraph each.</summary>
+        void Merge(Cell MergeTo);
+
+        /// <summary>Splits the merged area this cell begins into NumRows by NumColumns cells again; the stand-in
+        /// splits merged cells only, and 1 by 1 leaves a cell as it is.</summary>
+        void Split(int NumRows, int NumColumns);
     }
 
     public class CellClass : Cell
     {
-        internal CellClass(Func<MsoThemeColorIndex, int?> theme)
+        private readonly TableClass _table;
+
+        internal CellClass(TableClass table, Func<MsoThemeColorIndex, int?> theme)
         {
+            _table = table;
             Shape = ShapeClass.ForCell(theme);
             Borders = new BordersClass(theme);
         }
@@ -27,5 +38,36 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Shape Shape { get; }
         public Borders Borders { get; }
         public bool Selected => false;
+
+        public void Merge(Cell MergeTo)
+        {
+            var (row1, column1) = _table.Find(this);
+            var (row2, column2) = _table.Find((CellClass)MergeTo);
+            int top = Math.Min(row1, row2), left = Math.Min(column1, column2), bottom = Math.Max(row1, row2), right = Math.Max(column1, column2);
+            if (_table.Merged.Exists(m => m.Row1 <= bottom && m.Row2 >= top && m.Column1 <= right && m.Column2 >= left))
+                throw new COMException("The cells are merged already.");
+            var texts = new System.Collections.Generic.List<string>();
+            for (int row = top; row <= bottom; row++)
+                for (int column = left; column <= right; column++)
+                {
+                    var range = _table.Cell(row, column).Shape.TextFrame.TextRange;
+                    if (range.Text.Length > 0)
+                        texts.Add(range.Text);
+                    if (row != top || column != left)
+                        range.Text = "";
+                }
+            _table.Cell(top, left).Shape.TextFrame.TextRange.Text = string.Join("\r", texts);
+            _table.Merged.Add((top, left, bottom, right));
+        }
+
+        public void Split(int NumRows, int NumColumns)
+        {
+            var (row, column) = _table.Find(this);
+            int area = _table.Merged.FindIndex(m => m.Row1 == row && m.Column1 == column);
+            if (area >= 0 && _table.Merged[area].Row2 - row + 1 == NumRows && _table.Merged[area].Column2 - column + 1 == NumColumns)
+                _table.Merged.RemoveAt(area);
+            else if (NumRows != 1 || NumColumns != 1)
+                throw new COMException("The stand-in splits merged cells only, into the cells they were.");
+        }
     }
 }

@@ -9,6 +9,9 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         float Width { get; set; }
         CellRange Cells { get; }
+
+        /// <summary>Removes the column; the columns to its right move left.</summary>
+        void Delete();
     }
 
     public class ColumnClass : Column
@@ -27,6 +30,8 @@ namespace Microsoft.Office.Interop.PowerPoint
             get => _table.ColumnWidths[_index - 1];
             set => _table.ColumnWidths[_index - 1] = value;
         }
+
+        public void Delete() => _table.Resize(false, _index, -1);
 
         public CellRange Cells => new CellRangeClass(Enumerable.Range(1, _table.RowCount).Select(r => (Cell)_table.Cell(r, _index)).ToArray());
     }

@@ -12,6 +12,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>A column by its 1-based position.</summary>
         [IndexerName("_Default")]
         Column this[int Index] { get; }
+
+        /// <summary>A new column before BeforeColumn (1-based), or at the end (-1).</summary>
+        Column Add(int BeforeColumn = -1);
     }
 
     public class ColumnsClass : Columns
@@ -27,5 +30,14 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         [IndexerName("_Default")]
         public Column this[int Index] => Index >= 1 && Index <= Count ? new ColumnClass(_table, Index) : throw new COMException("The table has no column " + Index + ".");
+
+        public Column Add(int BeforeColumn = -1)
+        {
+            int at = BeforeColumn < 0 ? Count + 1 : BeforeColumn;
+            if (at < 1 || at > Count + 1)
+                throw new COMException("The table has no column " + BeforeColumn + ".");
+            _table.Resize(false, at, 1);
+            return new ColumnClass(_table, at);
+        }
     }
 }

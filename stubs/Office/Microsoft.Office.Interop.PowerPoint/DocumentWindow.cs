@@ -70,6 +70,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         dynamic Slide { get; }
         PpViewType Type { get; }
         int Zoom { get; set; }
+
+        /// <summary>Shows the slide at the 1-based index: it becomes the selected slide.</summary>
+        void GotoSlide(int Index);
     }
 
     public class ViewClass : View
@@ -99,5 +102,10 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public PpViewType Type => _window.ViewType;
         public int Zoom { get; set; } = 100;
+
+        public void GotoSlide(int Index)
+        {
+            _window.Presentation.Slides[Index].Select();
+        }
     }
 }

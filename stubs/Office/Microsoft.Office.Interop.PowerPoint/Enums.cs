@@ -353,4 +353,16 @@ namespace Microsoft.Office.Interop.PowerPoint
         ppBodyStyle,
         ppDefaultStyle
     }
+
+    // Charts: the stand-in's shapes hold none, but the parts' chart formatting names these.
+    public enum XlMarkerStyle { xlMarkerStyleNone }
+    public enum XlDataLabelPosition { xlLabelPositionBestFit }
+    public enum XlChartElementPosition { xlChartElementPositionAutomatic }
+    public enum XlDisplayUnit { xlHundreds }
+    public enum XlTickLabelPosition { xlTickLabelPositionNextToAxis }
+    public enum XlTickMark { xlTickMarkNone, xlTickMarkOutside }
+    public enum XlAxisCrosses { xlAxisCrossesAutomatic }
+    public enum XlTimeUnit { xlDays }
+    public enum XlChartSplitType { xlSplitByPosition }
+    public enum XlSizeRepresents { xlSizeIsArea }
 }

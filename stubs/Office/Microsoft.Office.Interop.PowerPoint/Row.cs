@@ -9,6 +9,9 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         float Height { get; set; }
         CellRange Cells { get; }
+
+        /// <summary>Removes the row; the rows below move up.</summary>
+        void Delete();
     }
 
     public class RowClass : Row
@@ -27,6 +30,8 @@ namespace Microsoft.Office.Interop.PowerPoint
             get => _table.RowHeights[_index - 1];
             set => _table.RowHeights[_index - 1] = value;
         }
+
+        public void Delete() => _table.Resize(true, _index, -1);
 
         public CellRange Cells => new CellRangeClass(Enumerable.Range(1, _table.ColumnCount).Select(c => (Cell)_table.Cell(_index, c)).ToArray());
     }

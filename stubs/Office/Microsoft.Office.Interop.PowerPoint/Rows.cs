@@ -12,6 +12,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>A row by its 1-based position.</summary>
         [IndexerName("_Default")]
         Row this[int Index] { get; }
+
+        /// <summary>A new row before BeforeRow (1-based), or at the end (-1).</summary>
+        Row Add(int BeforeRow = -1);
     }
 
     public class RowsClass : Rows
@@ -27,5 +30,14 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         [IndexerName("_Default")]
         public Row this[int Index] => Index >= 1 && Index <= Count ? new RowClass(_table, Index) : throw new COMException("The table has no row " + Index + ".");
+
+        public Row Add(int BeforeRow = -1)
+        {
+            int at = BeforeRow < 0 ? Count + 1 : BeforeRow;
+            if (at < 1 || at > Count + 1)
+                throw new COMException("The table has no row " + BeforeRow + ".");
+            _table.Resize(true, at, 1);
+            return new RowClass(_table, at);
+        }
     }
 }

@@ -158,7 +158,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public SoftEdgeFormat SoftEdge { get; } = new SoftEdgeFormatClass();
         public ReflectionFormat Reflection { get; } = new ReflectionFormatClass();
         public Tags Tags { get; } = new TagsClass();
-        public MsoTriState Connector => MsoTriState.msoFalse;
+        public MsoTriState Connector { get; internal set; } = MsoTriState.msoFalse;
         public ConnectorFormat ConnectorFormat => throw new COMException("This shape is not a connector.");
         public CalloutFormat Callout => throw new COMException("This shape is not a callout.");
         public PictureFormat PictureFormat => throw new COMException("This shape is not a picture.");

@@ -33,6 +33,13 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Adds copies of the shapes on the application's clipboard.</summary>
         ShapeRange Paste();
+
+        /// <summary>A line, or a connector, from the begin point to the end point; its box spans both.</summary>
+        Shape AddLine(float BeginX, float BeginY, float EndX, float EndY);
+        Shape AddConnector(MsoConnectorType Type, float BeginX, float BeginY, float EndX, float EndY);
+
+        /// <summary>A picture of the image file; the stand-in keeps its size (the image's, where -1), not its pixels.</summary>
+        Shape AddPicture(string FileName, MsoTriState LinkToFile, MsoTriState SaveWithDocument, float Left, float Top, float Width = -1, float Height = -1);
     }
 
     public class ShapesClass : Shapes
@@ -120,6 +127,35 @@ namespace Microsoft.Office.Interop.PowerPoint
             if (clipboard == null || clipboard.Length == 0)
                 throw new COMException("The clipboard is empty.");
             return new ShapeRangeClass(clipboard.Select(AddCopy).ToArray());
+        }
+
+        public Shape AddLine(float BeginX, float BeginY, float EndX, float EndY)
+        {
+            return Add(MsoShapeType.msoLine, MsoAutoShapeType.msoShapeNotPrimitive, "Straight Connector", Math.Min(BeginX, EndX), Math.Min(BeginY, EndY),
+                       Math.Abs(EndX - BeginX), Math.Abs(EndY - BeginY), null);
+        }
+
+        public Shape AddConnector(MsoConnectorType Type, float BeginX, float BeginY, float EndX, float EndY)
+        {
+            var shape = (ShapeClass)AddLine(BeginX, BeginY, EndX, EndY);
+            shape.Connector = MsoTriState.msoTrue;
+            return shape;
+        }
+
+        public Shape AddPicture(string FileName, MsoTriState LinkToFile, MsoTriState SaveWithDocument, float Left, float Top, float Width = -1, float Height = -1)
+        {
+            if (!System.IO.File.Exists(FileName))
+                throw new COMException("The picture file " + FileName + " can't be found.");
+            float width = Width, height = Height;
+            if (width < 0 || height < 0)
+            {
+                using (var image = System.Drawing.Image.FromFile(FileName))
+                {
+                    width = width < 0 ? image.Width * 72f / 96 : width;
+                    height = height < 0 ? image.Height * 72f / 96 : height;
+                }
+            }
+            return Add(MsoShapeType.msoPicture, MsoAutoShapeType.msoShapeNotPrimitive, "Picture", Left, Top, width, height, null);
         }
 
         /// <summary>A copy of a shape: its box, text, table text and tags.</summary>

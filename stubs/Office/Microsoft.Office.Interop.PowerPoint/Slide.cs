@@ -42,6 +42,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         dynamic Parent { get; }
         void Select();
         void Delete();
+
+        /// <summary>Copies the slide right after it; the copy, as a range of one slide.</summary>
+        SlideRange Duplicate();
     }
 
     [ComImport, Guid("B2063E8F-1514-45DE-9B10-4260FAC5038F")]
@@ -111,6 +114,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         public void Select()
         {
             Slides.Presentation.Window.SelectionObject.SelectSlide(this);
+        }
+
+        public SlideRange Duplicate()
+        {
+            return new SlideRangeClass(new[] { Slides.Duplicate(this) });
         }
 
         public void Delete()

@@ -20,6 +20,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         Slide FindBySlideID(int SlideID);
 
+        /// <summary>A new slide at Index with the custom layout; the slides after it move down.</summary>
+        Slide AddSlide(int Index, CustomLayout pCustomLayout);
+
         /// <summary>The slides named or numbered by Index (one or an array), or all of them.</summary>
         SlideRange Range([Optional] object Index);
     }
@@ -56,6 +59,26 @@ namespace Microsoft.Office.Interop.PowerPoint
             var slide = new SlideClass(this, ++_lastSlideId, Layout);
             List.Insert(Index - 1, slide);
             return slide;
+        }
+
+        public Slide AddSlide(int Index, CustomLayout pCustomLayout)
+        {
+            var layout = pCustomLayout as CustomLayoutClass ?? throw new COMException("Slides.AddSlide needs a layout of the presentation.");
+            var slide = Add(Index, layout.Kind);
+            slide.CustomLayout = layout;
+            return slide;
+        }
+
+        /// <summary>A copy of the slide (its layout, name, shapes and tags) right after it.</summary>
+        internal SlideClass Duplicate(SlideClass source)
+        {
+            var copy = (SlideClass)Add(source.SlideIndex + 1, source.Layout);
+            copy.CustomLayout = source.CustomLayout;
+            foreach (ShapeClass shape in ((ShapesClass)source.Shapes).List)
+                ((ShapesClass)copy.Shapes).AddCopy(shape);
+            for (int i = 1; i <= source.Tags.Count; i++)
+                copy.Tags.Add(source.Tags.Name(i), source.Tags.Value(i));
+            return copy;
         }
 
         public SlideRange Range([Optional] object Index)

@@ -46,6 +46,20 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Removes the text.</summary>
         void Delete();
+
+        /// <summary>The indent level (1 to 9) of the range's first paragraph; set on all of its paragraphs.</summary>
+        int IndentLevel { get; set; }
+
+        /// <summary>Changes the letters' case, each character keeping its font.</summary>
+        void ChangeCase(PpChangeCase Type);
+
+        /// <summary>Adds the text after the range; the added text, as a range.</summary>
+        TextRange InsertAfter(string NewText = "");
+
+        /// <summary>Replaces the first FindWhat after the 0-based After with ReplaceWhat; the replaced text as a
+        /// range, or null when FindWhat is not there.</summary>
+        TextRange Replace(string FindWhat, string ReplaceWhat, int After = 0, MsoTriState MatchCase = MsoTriState.msoFalse,
+            MsoTriState WholeWords = MsoTriState.msoFalse);
     }
 
     public class TextRangeClass : TextRange
@@ -102,6 +116,60 @@ namespace Microsoft.Office.Interop.PowerPoint
         public void Delete()
         {
             _range.Text = "";
+        }
+
+        public int IndentLevel
+        {
+            get => _range.ParagraphFormat.IndentLevel;
+            set => _range.ParagraphFormat.IndentLevel = value;
+        }
+
+        public void ChangeCase(PpChangeCase Type)
+        {
+            string text = Text;
+            var culture = System.Globalization.CultureInfo.CurrentCulture;
+            for (int i = 0; i < text.Length; i++)
+            {
+                bool first = i == 0 || char.IsWhiteSpace(text[i - 1]);
+                bool sentence = i == 0 || text.Substring(0, i).TrimEnd().EndsWith(".") || text[i - 1] == '\r';
+                char changed;
+                switch (Type)
+                {
+                    case PpChangeCase.ppCaseUpper: changed = char.ToUpper(text[i], culture); break;
+                    case PpChangeCase.ppCaseLower: changed = char.ToLower(text[i], culture); break;
+                    case PpChangeCase.ppCaseTitle: changed = first ? char.ToUpper(text[i], culture) : char.ToLower(text[i], culture); break;
+                    case PpChangeCase.ppCaseSentence: changed = sentence ? char.ToUpper(text[i], culture) : char.ToLower(text[i], culture); break;
+                    default: changed = char.IsUpper(text[i]) ? char.ToLower(text[i], culture) : char.ToUpper(text[i], culture); break;
+                }
+                if (changed != text[i])
+                    _range.Characters(i + 1, 1).Text = changed.ToString();
+            }
+        }
+
+        public TextRange InsertAfter(string NewText = "")
+        {
+            var added = _range.Characters(_range.Length + 1, 0);
+            added.Text = NewText ?? "";
+            return new TextRangeClass(added) { Parent = Parent };
+        }
+
+        public TextRange Replace(string FindWhat, string ReplaceWhat, int After = 0, MsoTriState MatchCase = MsoTriState.msoFalse,
+            MsoTriState WholeWords = MsoTriState.msoFalse)
+        {
+            if (string.IsNullOrEmpty(FindWhat))
+                return null;
+            string text = Text;
+            var comparison = MatchCase == MsoTriState.msoTrue ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase;
+            for (int at = text.IndexOf(FindWhat, Math.Max(0, Math.Min(After, text.Length)), comparison); at >= 0; at = text.IndexOf(FindWhat, at + 1, comparison))
+            {
+                bool whole = (at == 0 || !char.IsLetterOrDigit(text[at - 1])) && (at + FindWhat.Length == text.Length || !char.IsLetterOrDigit(text[at + FindWhat.Length]));
+                if (WholeWords == MsoTriState.msoTrue && !whole)
+                    continue;
+                var found = _range.Characters(at + 1, FindWhat.Length);
+                found.Text = ReplaceWhat ?? "";
+                return new TextRangeClass(found) { Parent = Parent };
+            }
+            return null;
         }
 
         public IEnumerator GetEnumerator()

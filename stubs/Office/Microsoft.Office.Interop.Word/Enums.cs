@@ -38,4 +38,12 @@ namespace Microsoft.Office.Interop.Word
         wdFormatText = 2,
         wdFormatHTML = 8
     }
+
+    /// <summary>Reading order; callers read an Excel cell's by this name.</summary>
+    public enum XlReadingOrder
+    {
+        xlContext = -5002,
+        xlLTR = -5003,
+        xlRTL = -5004
+    }
 }

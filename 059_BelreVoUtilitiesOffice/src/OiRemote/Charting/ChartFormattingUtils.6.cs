@@ -142,7 +142,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Charting
 
             if (info.AxisLine != null)
             {
-                TrySilent(() => ApplyLineFormat(axis.Border, info.AxisLine),
+                TrySilent(() => ApplyLine(axis.Border, info.AxisLine),
                     $"Axis line not applicable to axis (type={info.AxisType}, group={info.AxisGroup}).");
             }
 
@@ -152,7 +152,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Charting
             if (info.MajorGridLine != null)
             {
                 TrySet<bool>(v => axis.HasMajorGridlines = v, true);
-                TrySilent(() => ApplyLineFormat(axis.MajorGridlines.Border, info.MajorGridLine),
+                TrySilent(() => ApplyLine(axis.MajorGridlines.Border, info.MajorGridLine),
                     $"MajorGridlines not applicable to axis (type={info.AxisType}, group={info.AxisGroup}).");
             }
 
@@ -161,7 +161,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Charting
             if (info.MinorGridLine != null)
             {
                 TrySet<bool>(v => axis.HasMinorGridlines = v, true);
-                TrySilent(() => ApplyLineFormat(axis.MinorGridlines.Border, info.MinorGridLine),
+                TrySilent(() => ApplyLine(axis.MinorGridlines.Border, info.MinorGridLine),
                     $"MinorGridlines not applicable to axis (type={info.AxisType}, group={info.AxisGroup}).");
             }
 

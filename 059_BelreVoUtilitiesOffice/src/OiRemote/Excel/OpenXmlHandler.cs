@@ -61,7 +61,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                     return;
 
                 // Get worksheets
-                var sheets = workbookPart.Workbook?.Sheets?.Elements<Sheet>();
+                var sheets = workbookPart.Workbook?.Sheets?.Elements<DocumentFormat.OpenXml.Spreadsheet.Sheet>();
                 if (sheets == null) return;
 
                 // Materialised once so sheet positions stay stable for the index map and the
@@ -97,7 +97,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
         // Method to find referred named ranges
         private static void FindReferredNamedRanges(
             WorkbookPart workbookPart,
-            List<Sheet> sheets,
+            List<DocumentFormat.OpenXml.Spreadsheet.Sheet> sheets,
             Dictionary<string, List<ExcelNamedObject>> namedRangeLookup,
             Dictionary<string, int> sheetIndexMap
         )
@@ -196,10 +196,11 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                     var seriesList = chart.PlotArea.ChildElements.OfType<Charts.LineChartSeries>();
                     foreach (var series in seriesList)
                     {
-                        if (series.Values?.NumberReference?.Formula?.Text != null)
+                        var values = series.GetFirstChild<Charts.Values>();
+                        if (values?.NumberReference?.Formula?.Text != null)
                         {
                             CheckFormulaForNames(
-                                series.Values.NumberReference.Formula.Text,
+                                values.NumberReference.Formula.Text,
                                 namedRangeLookup,
                                 sheetIndexMap,
                                 currentSheetIndex
@@ -207,10 +208,11 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                         }
                         // Category data is read only when it is numeric; text category references
                         // are not checked.
-                        if (series.CategoryAxisData?.NumberReference?.Formula?.Text != null)
+                        var categories = series.GetFirstChild<Charts.CategoryAxisData>();
+                        if (categories?.NumberReference?.Formula?.Text != null)
                         {
                             CheckFormulaForNames(
-                                series.CategoryAxisData.NumberReference.Formula.Text,
+                                categories.NumberReference.Formula.Text,
                                 namedRangeLookup,
                                 sheetIndexMap,
                                 currentSheetIndex
@@ -228,7 +230,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                     {
                         // Look up the pivot cache
                         var pivotCache = workbookPart.PivotTableCacheDefinitionParts
-                            .FirstOrDefault(p => pivotTablePart.TryGetIdOfPart(p, out var id) && id == pivotTablePart.GetIdOfPart(p));
+                            .FirstOrDefault(p => pivotTablePart.Parts.Any(r => r.OpenXmlPart == p));
                         // The cache part is only used as a presence check; the names are read from
                         // pivotDefinition itself.
                         if (pivotCache != null)

@@ -7,6 +7,7 @@ using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using BelreVo.Utilities.Office.OiRemote.PowerPoint.Models;
 using BelreVo.Utilities.Office.PowerPoint;
 using BelreVo.Utilities.Office.PowerPoint.Exceptions;
+using PowerPointNoActivePresentationException = BelreVo.Utilities.Office.PowerPoint.Exceptions.PowerPointNoActivePresentationException;
 using BelreVo.Utilities.Office.PowerPoint.Interfaces;
 using Microsoft.Office.Interop.PowerPoint;
 
@@ -85,14 +86,14 @@ namespace BelreVo.Utilities.Office.OiRemote.PowerPoint {
 
         public SlideSetup GetSlideSetup() {
             Presentation pres = GetActivePresentation();
-            // Page sizes are in points, as the DocHeightPTs and DocWidthPTs names state.
+            // Page sizes are in points, as SlideSetup's height and width are.
             PageSetup? ps = pres.PageSetup;
             if (ps is null)
                 throw new InvalidOperationException("Active presentation has no PageSetup.");
             return new SlideSetup(
-                   FirstSlideNumber: ps.FirstSlideNumber,
-                   DocHeightPTs: ps.SlideHeight,
-                   DocWidthPTs: ps.SlideWidth);
+                   firstSlideNumber: ps.FirstSlideNumber,
+                   height: ps.SlideHeight,
+                   width: ps.SlideWidth);
         }
 
         public PerformBatchPPTOperationsResult PerformBatchOperations(string json, Presentation? presentation = null, ChartCreateMethod? chartCreateMethod = default) {

@@ -9,6 +9,7 @@ using DMInterfaces.Pitchbook.Models.PrimitivesApi;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using BelreVo.Utilities.Office.PowerPoint;
 using BelreVo.Utilities.Office.PowerPoint.Exceptions;
+using PowerPointNoActivePresentationException = BelreVo.Utilities.Office.PowerPoint.Exceptions.PowerPointNoActivePresentationException;
 using BelreVo.Utilities.Office.PowerPoint.Interfaces;
 
 using Microsoft.Office.Interop.PowerPoint;

@@ -113,5 +113,34 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
         [JsonProperty("axisGroup")]
         [JsonConverter(typeof(StringEnumConverter))]
         public XlAxisGroup? AxisGroup { get; set; }
+
+        public ChartGroupInfo()
+        {
+        }
+
+        /// <summary>
+        /// Reads a chart group of Excel (ChartInfo's full detail); Index is 0-based, as the
+        /// groups' collection is 1-based. A setting the chart type lacks stays unset.
+        /// </summary>
+        public ChartGroupInfo(dynamic group)
+        {
+            ChartStyleReader.TryRead(() => (int)group.Index - 1, v => Index = v);
+            ChartStyleReader.TryRead(() => (int)group.GapWidth, v => GapWidth = v);
+            ChartStyleReader.TryRead(() => (int)group.Overlap, v => Overlap = v);
+            ChartStyleReader.TryRead(() => (bool)group.VaryByCategories, v => VaryByCategories = v);
+            ChartStyleReader.TryRead(() => (int)group.FirstSliceAngle, v => FirstSliceAngle = v);
+            ChartStyleReader.TryRead(() => (int)group.DoughnutHoleSize, v => DoughnutHoleSize = v);
+            ChartStyleReader.TryRead(() => (XlChartSplitType)group.SplitType, v => SplitType = v);
+            ChartStyleReader.TryRead(() => (double)group.SplitValue, v => SplitValue = v);
+            ChartStyleReader.TryRead(() => (int)group.SecondPlotSize, v => SecondPlotSize = v);
+            ChartStyleReader.TryRead(() => (int)group.BubbleScale, v => BubbleScale = v);
+            ChartStyleReader.TryRead(() => (bool)group.ShowNegativeBubbles, v => ShowNegativeBubbles = v);
+            ChartStyleReader.TryRead(() => (XlSizeRepresents)group.SizeRepresents, v => SizeRepresents = v);
+            ChartStyleReader.TryRead(() => (bool)group.HasSeriesLines, v => HasSeriesLines = v);
+            ChartStyleReader.TryRead(() => (bool)group.HasDropLines, v => HasDropLines = v);
+            ChartStyleReader.TryRead(() => (bool)group.HasHiLoLines, v => HasHiLoLines = v);
+            ChartStyleReader.TryRead(() => (bool)group.HasUpDownBars, v => HasUpDownBars = v);
+            ChartStyleReader.TryRead(() => (XlAxisGroup)group.AxisGroup, v => AxisGroup = v);
+        }
     }
 }

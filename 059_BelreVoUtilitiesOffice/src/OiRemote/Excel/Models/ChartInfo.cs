@@ -257,10 +257,10 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
 						{
 							// Each nested object is built inside TryRead, so a missing gridline or
 							// font leaves only that field null.
-							ChartStyleReader.TryRead(() => new ChartFontInfo((object)axis.TickLabels.Font), v =>  axisInfo.TickLabelFont = v);
-							ChartStyleReader.TryRead(() => new ChartLineInfo(axis.Border), v =>  axisInfo.Border = v);
-							ChartStyleReader.TryRead(() => new ChartLineInfo(axis.MajorGridlines.Border), v =>  axisInfo.MajorGridlinesBorder = v);
-							ChartStyleReader.TryRead(() => new ChartLineInfo(axis.MinorGridlines.Border), v =>  axisInfo.MinorGridlinesBorder = v);
+							ChartStyleReader.TryRead(() => ChartStyleReader.ReadFont((object)axis.TickLabels.Font), v =>  axisInfo.TickLabelFont = v);
+							ChartStyleReader.TryRead(() => ChartStyleReader.ReadLine((object)axis.Border), v =>  axisInfo.AxisLine = v);
+							ChartStyleReader.TryRead(() => ChartStyleReader.ReadLine((object)axis.MajorGridlines.Border), v =>  axisInfo.MajorGridLine = v);
+							ChartStyleReader.TryRead(() => ChartStyleReader.ReadLine((object)axis.MinorGridlines.Border), v =>  axisInfo.MinorGridLine = v);
 						}
 
 						axes.Add(axisInfo);

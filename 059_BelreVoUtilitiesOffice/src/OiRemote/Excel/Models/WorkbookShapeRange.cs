@@ -33,7 +33,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
         /// Initializes a new instance of the WorkbookShapeRange class from an Excel ShapeRange object
         /// </summary>
         /// <param name="shapeRange">The Excel ShapeRange object to convert</param>
-        public WorkbookShapeRange(ShapeRange shapeRange)
+        public WorkbookShapeRange(Microsoft.Office.Interop.Excel.ShapeRange shapeRange)
         {
             // Shapes is always non-null after this constructor, and it is empty for an empty shape
             // range.

@@ -2,6 +2,7 @@ using Microsoft.Office.Interop.Excel;
 using Newtonsoft.Json;
 using System;
 using System.Linq;
+using ExcelComment = Microsoft.Office.Interop.Excel.Comment;
 
 namespace BelreVo.Utilities.Office.OiRemote.Excel.Models.WorkbookObjects
 {
@@ -32,7 +33,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models.WorkbookObjects
         [JsonProperty("index")]
         public int Index { get; set; }
 
-        public Note(Comment comment, int? index = null)
+        public Note(ExcelComment comment, int? index = null)
         {
             if (comment != null)
             {
@@ -54,7 +55,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models.WorkbookObjects
         /// Matches by parent cell address, not reference; FindIndex gives -1 when absent, so the
         /// result is 0.
         /// </summary>
-        private static int ExtractIndex(Comment comment, Worksheet ws = null) => ((Worksheet)(ws ?? comment?.Parent?.Worksheet)).Comments.Cast<Comment>().ToList().FindIndex(c => c.Parent.Address == comment.Parent.Address) + 1;
+        private static int ExtractIndex(ExcelComment comment, Worksheet ws = null) => ((Worksheet)(ws ?? comment?.Parent?.Worksheet)).Comments.Cast<ExcelComment>().ToList().FindIndex(c => c.Parent.Address == comment.Parent.Address) + 1;
 
 
     }

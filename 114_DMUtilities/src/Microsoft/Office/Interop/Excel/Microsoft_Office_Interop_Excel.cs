@@ -16,7 +16,7 @@ namespace Microsoft.Office.Interop.Excel
   /// match Excel's type library even though member order does not matter.
   /// </summary>
   [ComImport, Guid("00020854-0000-0000-C000-000000000046"), InterfaceType((short) 2), TypeIdentifier]
-  public interface Border
+  public partial interface Border
   {
     /// <summary>
     /// PreserveSig and the VARIANT marshalling mean a mixed or missing value comes back as whatever
@@ -173,7 +173,7 @@ namespace Microsoft.Office.Interop.Excel
   /// rather than a typed value.
   /// </summary>
   [ComImport, InterfaceType((short) 2), Guid("0002084D-0000-0000-C000-000000000046"), TypeIdentifier]
-  public interface Font
+  public partial interface Font
   {
     [DispId(99)]
     object Color
@@ -279,7 +279,7 @@ namespace Microsoft.Office.Interop.Excel
   /// other.
   /// </summary>
   [ComImport, Guid("00020870-0000-0000-C000-000000000046"), InterfaceType((short) 2), TypeIdentifier]
-  public interface Interior
+  public partial interface Interior
   {
     [DispId(99)]
     object Color
