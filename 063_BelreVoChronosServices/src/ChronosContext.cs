@@ -15,6 +15,11 @@ namespace BelreVo.Chronos.Services
         /// The back pointer that is used to relaunch CioDirector
         /// </summary>
         public ICoiDirectorInternal CoiDirectorInternal { get; private set; }
+
+        /// <summary>
+        /// The Outlook application the context was created in
+        /// </summary>
+        public ChronosOutlookApplication Application { get; private set; }
         
         /// <summary>
         /// Information about the current office application

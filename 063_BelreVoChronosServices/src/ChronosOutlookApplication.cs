@@ -19,6 +19,18 @@ namespace BelreVo.Chronos.Services
 
     public class ChronosOutlookApplication : OutlookApplication
     {
+        /// <summary>
+        /// The user property that holds a synced appointment's uid in its feed, as the base class
+        /// names its own properties; NumberedUidPropName numbers it per subscription.
+        /// </summary>
+        public const string UidPropName = @"x-belrevo-chronos-uid";
+
+        /// <summary>
+        /// Outlook's send/receive group of the application folders, while folder sync completion is
+        /// notified.
+        /// </summary>
+        private Outlook.SyncObject _appFoldersSyncObject;
+
         #region Public Static Methods
 
         /// <summary>
@@ -68,6 +80,36 @@ namespace BelreVo.Chronos.Services
                     break;
             }
             return success;
+        }
+
+        /// <summary>
+        /// Turns the notification of an application event on or off: explorer and inspector events
+        /// as the base class does, folder sync completion by the end of the application folders'
+        /// send/receive.
+        /// </summary>
+        public void SetNotify(ChronosOutlookApplicationEvent applicationEvents, bool enable)
+        {
+            switch (applicationEvents)
+            {
+                case ChronosOutlookApplicationEvent.ExplorerEvents:
+                    base.SetNotify(OutlookApplication.OutlookApplicationEvent.ExplorerEvents, enable);
+                    break;
+                case ChronosOutlookApplicationEvent.InspectorEvents:
+                    base.SetNotify(OutlookApplication.OutlookApplicationEvent.InspectorEvents, enable);
+                    break;
+                case ChronosOutlookApplicationEvent.FolderSyncCompletion:
+                    if (enable && _appFoldersSyncObject == null)
+                    {
+                        _appFoldersSyncObject = OutlookApp.Session.SyncObjects.AppFolders;
+                        _appFoldersSyncObject.SyncEnd += AppFoldersSyncObject_SyncEnd;
+                    }
+                    else if (!enable && _appFoldersSyncObject != null)
+                    {
+                        _appFoldersSyncObject.SyncEnd -= AppFoldersSyncObject_SyncEnd;
+                        _appFoldersSyncObject = null;
+                    }
+                    break;
+            }
         }
 
         #region Event Firing

@@ -94,6 +94,12 @@ namespace BelreVo.Utilities.Atlas
 		[DllImport("user32.dll")]
 		public static extern bool IsWindowVisible(this IntPtr hWnd);
 
+		/// <summary>
+		/// Frees an icon made from a bitmap's handle (Bitmap.GetHicon), once the Icon copied from it is made.
+		/// </summary>
+		[DllImport("user32.dll")]
+		public static extern bool DestroyIcon(IntPtr hIcon);
+
 		[DllImport("user32.dll")]
 		public static extern bool BringWindowToTop(IntPtr hWnd);
 

@@ -19,5 +19,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
         OutOfOffice = 4,
         //     The busy status is Out of Office.
+
+        olOutOfOffice = OutOfOffice,
     }
 }

@@ -20,6 +20,11 @@ namespace BelreVo.Utilities.Office.Outlook
         //An item is sent as a meeting update. When an item is sent, the following 2 events occur: Send and Close.
         Send = 256,
         //The item is closed. The Send event always accompanies the Close event when an item is sent.
-        Close = 512
+        Close = 512,
+        // The names Chronos (063) gives these events; a cancellation sent to the invitees is its own.
+        OutlookNoEvent = Unknown,
+        OutlookAppointmentEventBeforeDelete = Delete,
+        NewAppointment = Delete,
+        OutlookAppointmentEventCancelerInvitation = 1024
     }
 }

@@ -10,5 +10,8 @@ namespace BelreVo.Utilities.Office.Outlook
         Instance = 1,
         Exception = 2,
         Series = 3,
+        // The names Chronos (063) gives a single appointment.
+        OutlookAppointmentNotARecurringEvent = NonRecurring,
+        NotRecurring = NonRecurring,
     }
 }

@@ -25,5 +25,9 @@ namespace BelreVo.Utilities.Office.Outlook
 
         AttachmentPreview,
         FloatingMsoCommandBar,
+
+        // The names Chronos (063) gives the main windows.
+        OutlookHandleTypeExplorer = ExplorerWindow,
+        OutlookHandleTypeInspector = InspectorWindow,
     }
 }

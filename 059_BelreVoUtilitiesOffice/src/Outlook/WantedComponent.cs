@@ -9,5 +9,9 @@ namespace BelreVo.Utilities.Office.Outlook
         Inspector = 1,
         Any = 2,
         NumOfTypes = 3,
+
+        // The names Chronos (063) gives: any window, and the explorer showing a calendar.
+        None = Any,
+        Calendar = Explorer,
     }
 }

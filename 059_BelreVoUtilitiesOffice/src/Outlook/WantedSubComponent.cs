@@ -9,5 +9,8 @@ namespace BelreVo.Utilities.Office.Outlook
         Editor = 1,
         Any = 2,
         NumOfTypes = 3,
+
+        // The name Chronos (063) gives the window that lists the items.
+        List = Window,
     }
 }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
 using BelreVo.Chronos.Services.Component;
-using BelreVo.Chronos.Services.Monitoring.OutlookMeetingEmailAdoption;
 using BelreVo.Chronos.Services.Research;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;

@@ -475,7 +475,7 @@ namespace BelreVo.Chronos.Services.Sync
                                     // The item is saved only when PopulateFields returns true. It
                                     // counts as a successful update either way, and 'updated' only
                                     // feeds the usage report.
-                                    if (subjectAppointment.PopulateFields(updateAction.AppointmentData, ref updated))
+                                    if (subjectAppointment.PopulateFields(updateAction.AppointmentData, out updated))
                                         subjectAppointment.Save();
                                     _updateCount.SuccessNb++;
                                     if (updated)
@@ -550,7 +550,7 @@ namespace BelreVo.Chronos.Services.Sync
                     {"EventCount", "@JSON:"+_expectedDataCount.SuccessNb}
                 };
                 OfficeLogger.LogTiming("ChronosServices::Synchronization", updateTime, _contextProvider.AppInfo.Name,
-                    _contextProvider.AppInfo.Version, usageProps: usageProps);
+                    _contextProvider.AppInfo.Version, props: usageProps);
 
                 subjectFolder?.Dispose();
 

@@ -10,6 +10,7 @@ namespace BelreVo.Chronos.Services.Sync
     /// </summary>
     public interface IProcessContextProvider
     {
+        ChronosOutlookApplication Application { get; }
         OfficeAppInfo AppInfo { get; }
         TaskScheduler NonUiTaskScheduler { get; }
         TaskScheduler UiTaskScheduler { get; }

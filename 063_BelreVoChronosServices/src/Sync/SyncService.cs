@@ -399,6 +399,40 @@ namespace BelreVo.Chronos.Services.Sync
         }
 
         /// <summary>
+        /// As ClearSubscriptionEntries, with one Sync process per id: replaces the whole batch and
+        /// starts the first one. A null or empty list (no subscription, or no calendar window) does
+        /// nothing.
+        /// </summary>
+        private void SyncSubscriptions(IList<int> subscriptionIds, SyncServiceDisplayMode displayMode)
+        {
+            if (subscriptionIds == null || subscriptionIds.Count < 1) return;
+
+            lock (_subscriptionManager)
+            {
+                _updateProcesses.Clear();
+                foreach (int id in subscriptionIds)
+                {
+                    Subscription subscription = _subscriptionManager.Subscriptions[id];
+                    var process = new CalendarUpdateProcess(this, subscription, CalendarUpdateProcessOperation.Sync, displayMode);
+                    _updateProcesses.Add(id, process);
+                }
+            }
+
+            _displayMode = displayMode;
+            LaunchPendingProcesses();
+        }
+
+        /// <summary>
+        /// Once the progress bar of a failed batch has closed, the failure is shown in a balloon of
+        /// the notification icon, which shuts down on its own.
+        /// </summary>
+        private void DelayedHideOutlookProgressBarInitialization()
+        {
+            LaunchNotificationIcon();
+            LaunchNotificationIconError(Resources.SyncFailedErrorMessage);
+        }
+
+        /// <summary>
         /// Launch a calendar update process if a calendar has not been updated yet.
         /// </summary>
         /// <returns></returns>
@@ -757,7 +791,7 @@ namespace BelreVo.Chronos.Services.Sync
                 switch (displayMode)
                 {
                     default:
-                        statusMessage = Resources.ChronosProgressBarBusyMessage;
+                        statusMessage = Resources.SyncAlreadyRunning;
                         break;
                 }
                 MessageBox.Show(statusMessage, String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information);

@@ -8,6 +8,8 @@ namespace BelreVo.Chronos.Services.Sync
         Stealth,
         NotificationIcon,
         NotificationIconWithBalloon,
-        ProgressBar
+        ProgressBar,
+        // The name the COI handler (001) gives the progress bar, a meter that blocks nothing.
+        Modeless = ProgressBar
     }
 }

@@ -3,7 +3,7 @@ using System.IO;
 using System.Security.Cryptography;
 using System.Text;
 using System.Threading;
-using BelreVo.Interop.ALVATECSettingsDLL;
+using BelreVo.Interop.FDSSettingsDLL;
 using BelreVo.Utilities.Office;
 
 namespace BelreVo.Chronos.Services.Utility
@@ -22,7 +22,7 @@ namespace BelreVo.Chronos.Services.Utility
         /// The BelreVo directory in which all App data is stored
         /// </summary>
         private static readonly string BelreVoDirLocation =
-            new ALVATECFileLocationsClass().getFileLocationsDirectory("BelreVoDir");
+            new FDSFileLocationsClass().getFileLocationsDirectory("BelreVoDir");
 
         /// <summary>
         /// The name of the Main App storage directory within the BelreVo directory 'BelreVoDir'
