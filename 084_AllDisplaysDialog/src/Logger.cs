@@ -113,7 +113,7 @@ namespace AllDisplaysDialog
 
 			try
 			{
-				logger.LogInfo(level, file, line, message);
+				logger.LogInfo(level switch { Level.Error => AtlasLoggingLevel.Error, Level.Warning => AtlasLoggingLevel.Warn, Level.Info => AtlasLoggingLevel.Info, _ => AtlasLoggingLevel.Debug }, file, line, message);
 			}
 			catch (System.Runtime.InteropServices.COMException e)
 			{
