@@ -460,7 +460,7 @@ static public class UIExtensions
         }
     }
 
-    public static string SafeToString(object o)
+    public static string SafeToString(this object o)
     {
         return o == null ? "" : o.ToString();
     }

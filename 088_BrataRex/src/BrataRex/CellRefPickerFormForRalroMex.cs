@@ -4,6 +4,7 @@ using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.CellRefPicker;
 using BelreVo.Utilities.Office.Excel;
 using EvtaTra.Utilities;
+using Logger = EvtaTra.Utilities.Logger;
 
 namespace BrataRex
 {

@@ -3,6 +3,7 @@ using System.IO;
 using System.Windows.Controls;
 using BelreVo.Utilities.Atlas;
 using EvtaTra.Utilities;
+using Logger = EvtaTra.Utilities.Logger;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 

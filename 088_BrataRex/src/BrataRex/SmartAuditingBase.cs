@@ -16,7 +16,7 @@ using Logger = EvtaTra.Utilities.Logger;
 using DataGridCell = System.Windows.Controls.DataGridCell;
 using DataGridRow = System.Windows.Controls.DataGridRow;
 using TextBlock = System.Windows.Controls.TextBlock;
-using UIExtensions = EvtaTra.Utilities.ExtensionMethods.UIExtensions;
+using UIExtensions = global::UIExtensions;
 
 namespace BrataRex
 {

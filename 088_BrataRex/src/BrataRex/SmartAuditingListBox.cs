@@ -1,4 +1,5 @@
 using EvtaTra.Utilities;
+using EvtaTra.UIControls.VBCompatibleControls;
 using System;
 using System.Windows;
 using System.Windows.Controls;

@@ -7,6 +7,7 @@ using System.Windows.Input;
 using EvtaTra.Utilities;
 using BelreVo.Office.Productivity.Core.DataService.Exceptions;
 using DMUtilities;
+using QuavoTec;
 
 namespace BrataRex.TypeaheadSearch
 {

@@ -64,9 +64,9 @@ namespace EvtaTra.UIControls.VBCompatibleControls
         {
             try
             {
-                if (showMode == FormShowConstants.Modeless || showMode == FormShowConstants.modal || showMode == FormShowConstants.NonBlockingModal)
+                if (showMode == FormShowConstants.Modeless || showMode == FormShowConstants.Modal || showMode == FormShowConstants.NonBlockingModal)
                 {
-                    ShowModalDialogWithSdiMonitor(showMode);
+                    ShowModalDialogWithSdiMonitor((SupportedModal)showMode);
                     return;
                 }
 

@@ -61,7 +61,7 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 
             try
             {
-                var val = (double)_product.DMProductGetRegKeyValueDbl(BuildRegKeyName(regKey), false, dmRegFolderName, QuavoTec.Win.HKEY_CURRENT_USER.ToInt32());
+                var val = (double)_product.DMProductGetRegKeyValueDbl(BuildRegKeyName(regKey), false, dmRegFolderName, DMUtilities.Win.HKEY_CURRENT_USER.ToInt32());
                 // Negative stored values are clamped to 0, while -1 is returned only when the read
                 // fails or there is no product. This lets a failed Top or Left read fail the ">=
                 // 0" check in IsSavedStateValid.
@@ -84,7 +84,7 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 
             try
             {
-                _product.DMProductSetRegKeyValue(BuildRegKeyName(regKey), value, false, dmRegFolderName, QuavoTec.Win.HKEY_CURRENT_USER.ToInt32());
+                _product.DMProductSetRegKeyValue(BuildRegKeyName(regKey), value, false, dmRegFolderName, DMUtilities.Win.HKEY_CURRENT_USER.ToInt32());
             }
             catch (Exception e)
             {

@@ -1,6 +1,5 @@
 using BrataRex;
 using EvtaTra.Utilities;
-using EvtaTra.Utilities.Interfaces;
 using System;
 using System.Windows;
 using System.Windows.Forms;
