@@ -37,6 +37,7 @@ namespace BelreVo.Interop.AtlasLogging
         ATLOG_INFO = AtlasLogLevelInfo,
         ATLOG_WARNING = AtlasLogLevelWarning,
         ATLOG_ERROR = AtlasLogLevelError,
+        ERROR = AtlasLogLevelError,
     }
 
     /// <summary>
