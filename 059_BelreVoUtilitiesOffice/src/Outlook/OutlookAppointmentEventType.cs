@@ -25,6 +25,9 @@ namespace BelreVo.Utilities.Office.Outlook
         OutlookNoEvent = Unknown,
         OutlookAppointmentEventBeforeDelete = Delete,
         NewAppointment = Delete,
-        OutlookAppointmentEventCancelerInvitation = 1024
+        OutlookAppointmentEventCancelerInvitation = 1024,
+        // The names the sidebar gives a meeting's cancellation and its forwarding.
+        MeetingCancelled = OutlookAppointmentEventCancelerInvitation,
+        MeetingForwarded = 2048
     }
 }

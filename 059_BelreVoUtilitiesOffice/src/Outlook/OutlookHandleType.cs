@@ -29,5 +29,8 @@ namespace BelreVo.Utilities.Office.Outlook
         // The names Chronos (063) gives the main windows.
         OutlookHandleTypeExplorer = ExplorerWindow,
         OutlookHandleTypeInspector = InspectorWindow,
+        // The names the sidebar (002, 019) gives them.
+        Explorer = ExplorerWindow,
+        Inspector = InspectorWindow,
     }
 }

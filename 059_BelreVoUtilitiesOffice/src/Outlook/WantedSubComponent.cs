@@ -12,5 +12,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
         // The name Chronos (063) gives the window that lists the items.
         List = Window,
+        // The sidebar's name for it.
+        ExplorerContentPanel = Window,
     }
 }
