@@ -6,6 +6,8 @@ namespace BelreVo.Chronos.Services.Monitoring
     public enum AppointmentSnapshotAction
     {
         Taken = 0,
-        Invalidate = 1
+        Invalidate = 1,
+        // The sidebar's name for it.
+        Take = Taken
     }
 }
