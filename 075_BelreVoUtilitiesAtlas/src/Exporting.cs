@@ -35,7 +35,10 @@ namespace BelreVo.Utilities.Atlas
             // The names the exporters (037) and their callers give the same modes.
             Embed = ActiveInstance,
             Link = NewInstance,
-            SaveAs = NewFile
+            SaveAs = NewFile,
+            // The sidebar's names in Outlook: into the mail being written, or into a new mail.
+            MailInline = ActiveInstance,
+            MailPopup = NewInstance
         }
 
         /// <summary>
