@@ -22,11 +22,11 @@ namespace ScriptBuilder.Views
     /// in UpdateActions throw.
     /// </summary>
     private static readonly Dictionary<SyneTia.SortType, SortType> SortEnumMap = new Dictionary<SyneTia.SortType, SortType>() {
-          { SyneTia.SortType.NAME_ASC, SortType.NAME_ASC },
-          { SyneTia.SortType.NAME_DESC, SortType.NAME_DESC },
-          { SyneTia.SortType.ID_ASC, SortType.ID_ASC },
-          { SyneTia.SortType.ID_DESC, SortType.ID_DESC },
-          { SyneTia.SortType.NONE, SortType.NONE },
+          { SyneTia.SortType.eSORT_ASCENDING_BY_NAME, SortType.NAME_ASC },
+          { SyneTia.SortType.eSORT_DESCENDING_BY_NAME, SortType.NAME_DESC },
+          { SyneTia.SortType.eSORT_ASCENDING_BY_ID, SortType.ID_ASC },
+          { SyneTia.SortType.eSORT_DESCENDING_BY_ID, SortType.ID_DESC },
+          { SyneTia.SortType.eSORT_NO_SORTING, SortType.NONE },
         };
     private ApplicationViewModel _appVM;
     private _DLorraNexEvents_IdentifierChangedEventHandler _widgetChangedHandler;
