@@ -32,6 +32,9 @@ namespace Microsoft.Office.Interop.Outlook
         /// <summary>When the mail was sent; for one not sent, the far date Outlook uses (4501-01-01).</summary>
         DateTime SentOn { get; }
 
+        /// <summary>True once the mail was sent.</summary>
+        bool Sent { get; }
+
         PropertyAccessor PropertyAccessor { get; }
         UserProperties UserProperties { get; }
     }
@@ -53,6 +56,7 @@ namespace Microsoft.Office.Interop.Outlook
         public Attachments Attachments => State.Attachments;
         public DateTime ReceivedTime { get; }
         public DateTime SentOn { get; private set; } = new DateTime(4501, 1, 1);
+        public bool Sent => SentOn.Year < 4501;
         public PropertyAccessor PropertyAccessor => State.PropertyAccessor;
         public UserProperties UserProperties => State.UserProperties;
 

@@ -26,6 +26,9 @@ namespace Microsoft.Office.Interop.Outlook
 
         Recipient CreateRecipient(string RecipientName);
 
+        /// <summary>The profile's user: the account of this machine's user.</summary>
+        Recipient CurrentUser { get; }
+
         /// <summary>The store of the stand-in's one local mailbox.</summary>
         Store DefaultStore { get; }
 
@@ -98,6 +101,8 @@ namespace Microsoft.Office.Interop.Outlook
         {
             return new RecipientClass(this, RecipientName);
         }
+
+        public Recipient CurrentUser => CreateRecipient(Environment.UserName);
 
         public Store DefaultStore => _store ?? (_store = new StoreClass());
         private StoreClass _store;

@@ -9,5 +9,8 @@ namespace Microsoft.Office.Interop.Outlook
     public interface NavigationPane
     {
         NavigationModules Modules { get; }
+
+        /// <summary>The module the pane shows.</summary>
+        NavigationModule CurrentModule { get; set; }
     }
 }
