@@ -1,8 +1,8 @@
 // Stand-in for the workstation program's internal API (BelreVoApp): the workstation, which hosts
 // the components and passes messages between them, is not rebuilt. The components the user may
 // open, and their fact search shortcuts, are read from stubs/data/BelreVoApp/components.json;
-// launched components, the messages sent and the scripts handed to its script engine (which runs
-// nothing here) are kept in the process (StandInWorkstation).
+// launched components, the messages sent, the identifiers broadcast and the scripts handed to its
+// script engine (which runs nothing here) are kept in the process (StandInWorkstation).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -23,6 +23,11 @@ namespace BelreVo.Interop.BelreVoApp
         bool HasComponentAccess(string componentId);
 
         string GetFactSearchShortcut(string componentId);
+
+        /// <summary>
+        /// Makes the identifier the current one of the workstation's components.
+        /// </summary>
+        void BroadcastIdentifier(string identifier);
     }
 
     [Guid("9A6E3C17-5B84-4D2F-8E09-F1B7C4A2D653")]
@@ -89,6 +94,12 @@ namespace BelreVo.Interop.BelreVoApp
             return (string)component["shortcut"] ?? string.Empty;
         }
 
+        public void BroadcastIdentifier(string identifier)
+        {
+            lock (StandInWorkstation.BroadcastIdentifiers)
+                StandInWorkstation.BroadcastIdentifiers.Add(identifier);
+        }
+
         public void EnqueueLocalMessage(string message)
         {
             JToken.Parse(message);
@@ -146,6 +157,7 @@ namespace BelreVo.Interop.BelreVoApp
         public static readonly List<KeyValuePair<string, IDictionary<string, string>>> Launched = new List<KeyValuePair<string, IDictionary<string, string>>>();
         public static readonly List<string> LocalMessages = new List<string>();
         public static readonly List<string> BrowserMessages = new List<string>();
+        public static readonly List<string> BroadcastIdentifiers = new List<string>();
         /// <summary>
         /// The scripts handed to the workstation by id, with the client of each one still running.
         /// </summary>
