@@ -18,10 +18,17 @@ namespace BelreVo.Interop.DataService
         string Url(string serviceName);
     }
 
+    [ComImport]
+    [Guid("D3A621F7-6B77-4D33-B2AA-C490692A9B63")]
+    [CoClass(typeof(ServiceBrokerClass))]
+    public interface ServiceBroker : IServiceBroker
+    {
+    }
+
     [Guid("F29B4C61-7A35-4E8D-B0C6-5D1E8A3F2B94")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComVisible(true)]
-    public class ServiceBrokerClass : IServiceBroker
+    public class ServiceBrokerClass : ServiceBroker
     {
         public string Url(string serviceName)
         {

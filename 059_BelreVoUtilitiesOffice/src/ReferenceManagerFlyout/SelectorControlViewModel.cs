@@ -4,6 +4,7 @@ using System.Windows.Input;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.ReferenceManagerWrapper;
 using BelreVo.Utilities.Office.ReferenceManagerWrapper.ViewModels;
+using Models = BelreVo.Utilities.Office.ReferenceManagerWrapper.Models;
 
 namespace BelreVo.Utilities.Office.ReferenceManagerFlyout
 {

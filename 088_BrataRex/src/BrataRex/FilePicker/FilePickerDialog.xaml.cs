@@ -7,6 +7,7 @@ using BrataRex.FilePicker.Models;
 using EvtaTra.UIControls.VBCompatibleControls;
 using EvtaTra.Utilities;
 using DMUtilities;
+using QuavoTec;
 using BelreVo.Office.Productivity.Core.Clients.SharePointOnline;
 using BelreVo.Platform.Browser;
 using BelreVo.Utilities.Office.OfficeBrowserControlWrapper;

@@ -1,5 +1,6 @@
 using BrataRex.FilePicker.Models;
 using DMUtilities;
+using QuavoTec;
 using BelreVo.Utilities.Office.OfficeBrowserControlWrapper;
 using System;
 

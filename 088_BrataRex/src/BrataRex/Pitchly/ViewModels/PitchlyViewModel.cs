@@ -1,4 +1,3 @@
-using BrataRex.Pitchly.Constants;
 using BrataRex.Pitchly.Interfaces;
 using BrataRex.Pitchly.Models;
 using BrataRex.Pitchly.Services;
