@@ -23,6 +23,11 @@ namespace BelreVo.Interop.OfficeProgressMeter
         // The names Chronos (063) gives a meter that ended well and one the user cancelled.
         PROGRESSMETER_SUCCESSFUL = PROGRESSMETER_RESULT_SUCCESS,
         PROGRESSMETER_USERCANCELLED = PROGRESSMETER_RESULT_CANCEL,
+
+        // The names LEO's meter (043) gives them.
+        OK = PROGRESSMETER_RESULT_SUCCESS,
+        USER_CANCEL = PROGRESSMETER_RESULT_CANCEL,
+        ERROR = PROGRESSMETER_RESULT_BADRESULT,
     }
 
     /// <summary>
