@@ -14,6 +14,9 @@ namespace BelreVo.Interop.DataService
         ParameterType_EXPLICIT_OVERRIDE = 7,
         URL = 8,
         Request = 9,
+        PARAMTYPE_HEADER = 10,
+        QUERY = 11,
+        e_POST_BODY = 12,
         ParameterType_PATH_PARAM = PARAMETER_TYPE_PATH,
         paramURI = URL,
     }
@@ -41,6 +44,8 @@ namespace BelreVo.Interop.DataService
         PUT = kHttpMethodPut,
         HttpMethod_GET = kHttpMethodGet,
         HttpMethod_PUT = kHttpMethodPut,
+        HttpMethod_POST = kHttpMethodPost,
+        Post = kHttpMethodPost,
     }
 
     [Guid("F3B81E6C-2D49-4A7F-9C05-8E1A6D4B3F72")]
@@ -109,6 +114,29 @@ namespace BelreVo.Interop.DataService
         bool IsResponseReady();
     }
 
+    /// <summary>The state of a streamed answer: pending while chunks may still come.</summary>
+    public enum StreamStatus_t
+    {
+        STREAM_STATUS_PENDING = 0,
+        STREAM_STATUS_SUCCESS = 1,
+        STREAM_STATUS_FAILURE = 2,
+    }
+
+    [Guid("4C7E2A19-6B3D-4F85-A0E2-9D1B7C5F3A68")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IStreamReceiverCallback
+    {
+        /// <summary>A chunk of the answer (a byte[]) and the stream's state after it.</summary>
+        void OnDataReceived(System.Array data, StreamStatus_t status, IResponse response);
+    }
+
+    [Guid("B2F5D8E3-1A4C-4B97-8E6F-3C0A9D2B7E15")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    public interface IStreamReceiver
+    {
+        void CancelRequest();
+    }
+
     [Guid("8E1F6B34-C5A7-4290-9D3E-4B0A7C1F5D86")]
     [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IExecutor
@@ -116,6 +144,8 @@ namespace BelreVo.Interop.DataService
         IRequest CreateRequest(string serviceName, string path);
         IResponse Execute(IRequest request);
         IReceiver AsyncExecute(IRequest request, IReceiverCallback callback);
+        /// <summary>Sends the request; its answer comes to the callback in chunks.</summary>
+        IStreamReceiver StreamAsyncExecute(IRequest request, IStreamReceiverCallback callback);
     }
 
     [ComImport]

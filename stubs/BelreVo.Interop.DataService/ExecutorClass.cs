@@ -51,6 +51,23 @@ namespace BelreVo.Interop.DataService
             return receiver;
         }
 
+        /// <summary>
+        /// The stand-in answers the whole request at once: one chunk, then the stream's end
+        /// (success when the answer is).
+        /// </summary>
+        public IStreamReceiver StreamAsyncExecute(IRequest request, IStreamReceiverCallback callback)
+        {
+            var receiver = new Receiver();
+            ThreadPool.QueueUserWorkItem(_ =>
+            {
+                var response = Answer((Request)request);
+                if (!receiver.Cancelled)
+                    callback.OnDataReceived(response.DataAsBinary, response.RequestSucceeded() ? StreamStatus_t.STREAM_STATUS_SUCCESS : StreamStatus_t.STREAM_STATUS_FAILURE, response);
+                receiver.Ready = true;
+            });
+            return receiver;
+        }
+
         private static Response Answer(Request request)
         {
             if (!StandInSignIn.IsSignedIn)
@@ -247,7 +264,7 @@ namespace BelreVo.Interop.DataService
             }
         }
 
-        private class Receiver : IReceiver
+        private class Receiver : IReceiver, IStreamReceiver
         {
             public volatile bool Cancelled;
             public volatile bool Ready;
