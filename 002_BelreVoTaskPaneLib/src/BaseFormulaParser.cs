@@ -47,6 +47,7 @@ namespace BelreVo.TaskPane.Lib
             ScreeningData,
             DeactivatedEqualsFds,
             ActiveField,
+            None = Uninitialized,
         }
 
         #region Public Properties

@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using System.Xml;
 using BelreVo.Interop.WelleDor;
+using FDSChart = BelreVo.Interop.FDSChart.FDSChart;
 using System.IO;
 using System;
 using System.Linq;

@@ -6,6 +6,7 @@ namespace BelreVo.TaskPane.Lib
         /// Uninitialized is 0, the default value, distinct from None.
         /// </summary>
         Uninitialized,
+        NotInitialized = Uninitialized,
         None,
         ActiveGraph,
         AuditFormula,

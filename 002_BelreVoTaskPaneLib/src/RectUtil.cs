@@ -1,4 +1,4 @@
-using BelreVo.Utilities.Atlas.WinApi;
+using static BelreVo.Utilities.Atlas.WinApi;
 
 namespace BelreVo.TaskPane.Lib
 {

@@ -2,7 +2,6 @@ using System;
 using System.Globalization;
 using System.Text.RegularExpressions;
 using System.Threading;
-using TelriVik.Util;
 
 namespace BelreVo.TaskPane.Lib
 {

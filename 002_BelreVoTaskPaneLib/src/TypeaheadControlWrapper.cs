@@ -2,7 +2,6 @@ using System;
 using System.Windows;
 using System.Windows.Controls;
 using BelreVo.Platform.Presentation;
-using BelreVo.Platform.Presentation.Controls;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.Utilities.Atlas;
 using SyneTia;
@@ -43,7 +42,7 @@ namespace BelreVo.TaskPane.Lib
 					return;
 
 				// Offline leaves TypeaheadControl null, which callers receive from the factory.
-				if (!AlvatecApi.IsOnline())
+				if (!FdsApi.IsOnline())
 				{
 					return;
 				}
@@ -131,7 +130,7 @@ namespace BelreVo.TaskPane.Lib
 				if (TypeaheadControl != null && TypeaheadControl.IsInitialized)
 					return;
 
-				if (!AlvatecApi.IsOnline())
+				if (!FdsApi.IsOnline())
 				{
 					return;
 				}

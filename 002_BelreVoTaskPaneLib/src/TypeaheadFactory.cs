@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Controls;
-using BelreVo.Platform.Presentation.Controls;
 using BelreVo.Platform.Presentation.Typeahead;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.Utilities.Atlas;

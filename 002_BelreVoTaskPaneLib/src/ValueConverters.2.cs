@@ -38,7 +38,7 @@ namespace BelreVo.TaskPane.Lib
         public override object ConvertImplementation(object value, Type targetType, object parameter,
                                                      System.Globalization.CultureInfo culture)
         {
-            double result = (double)value - Convert.ToDouble(parameter);
+            double result = (double)value - System.Convert.ToDouble(parameter);
             // Clamped at zero because a negative result is not a valid width. A 5-pixel parent
             // with a 12-pixel margin yields 0, not -7.
             return result < 0 ? 0 : result;
@@ -48,7 +48,7 @@ namespace BelreVo.TaskPane.Lib
         {
             // Adds the margin back for two-way bindings; the clamp here only matters if the bound
             // value is already negative.
-            double result = (double)value + Convert.ToDouble(parameter);
+            double result = (double)value + System.Convert.ToDouble(parameter);
             return result < 0 ? 0 : result;
         }
     }

@@ -1,5 +1,6 @@
 using System;
 using System.Windows.Forms;
+using Constants = BelreVo.Utilities.Atlas.WinApi;
 
 namespace BelreVo.TaskPane.Lib
 {

@@ -6,27 +6,12 @@ using System.Windows.Forms;
 
 using BelreVo.TaskPane.Lib;
 using BelreVo.Utilities.Atlas;
-using OfficeAppInfo = BelreVo.TaskPane.Lib.OfficeAppInfo;
+using OfficeAppInfo = BelreVo.Utilities.Office.OfficeAppInfo;
 
 #endregion Imports
 
 namespace BelreVo.TaskPane.Popout
 {
-    /// <summary>
-    /// Hold on to the boundaries of the document area so that a float container will not go over it
-    /// </summary>
-    public interface IDocumentArea
-    {
-    	/// <summary>
-    	/// Screen rectangle of the document area.
-    	/// </summary>
-    	WinApi.RECT Rect { get; }
-
-		IntPtr OwnerHandle { get; }
-
-		bool ShouldBeVisible { get; }
-    }
-
     /// <summary>
     /// Base manager for a popped-out container form: it shows, hides and positions the form over
     /// the Office window and keeps the settings for its location and size.

@@ -81,7 +81,7 @@ namespace BelreVo.TaskPane.Popout
                 if (hwnd != IntPtr.Zero)
                 {
                     uint processId = 0;
-                    WinApi.GetWindowThreadProcessId(hwnd, ref processId);
+                    WinApi.GetWindowThreadProcessId(hwnd, out processId);
 
                     // A match owned by another process is rejected, so only this process's window
                     // is returned.

@@ -81,7 +81,7 @@ namespace BelreVo.TaskPane.DockingContainer
 
             if (!FormulaBarHandle.Equals(IntPtr.Zero))
             {
-                Container.Handle.SetWindowPos(FormulaBarHandle, 0, 0, 0, 0, 0, SWP.NOACTIVATE |
+                Container.Handle.SetWindowPos(FormulaBarHandle, 0, 0, 0, 0, SWP.NOACTIVATE |
                                                                             SWP.NOSIZE |
                                                                             SWP.NOMOVE);
             }
@@ -100,7 +100,7 @@ namespace BelreVo.TaskPane.DockingContainer
             // formula bar.
             if (!FormulaBarHandle.Equals(IntPtr.Zero) && DockPos != DockPosition.Floating)
             {
-                Container.Handle.SetWindowPos(FormulaBarHandle, 0, 0, 0, 0, 0, SWP.NOACTIVATE |
+                Container.Handle.SetWindowPos(FormulaBarHandle, 0, 0, 0, 0, SWP.NOACTIVATE |
                                                                             SWP.NOSIZE |
                                                                             SWP.NOMOVE);
             }

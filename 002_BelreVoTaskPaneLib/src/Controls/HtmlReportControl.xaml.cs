@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using BelreVo.Platform.Browser;
 using System.Windows;
 using BelreVo.Utilities.Atlas;
-using BelreVo.Disconnected.Lib.Settings;
 using System.Windows.Forms.Integration;
 using System.Timers;
 using BelreVo.Interop.BrowserMp.Ax;
@@ -12,6 +11,8 @@ using BelreVo.Platform.ApplicationInterface;
 
 namespace BelreVo.TaskPane.Lib.Controls
 {
+	using BrowserWindow = BelreVo.Platform.Browser.BrowserWindow;
+
 	public partial class HtmlReportControl : IDisposable
 	{
 		private string _stateKey;
@@ -19,7 +20,7 @@ namespace BelreVo.TaskPane.Lib.Controls
 		public const string ReportIdKey = "SIDEBAR_HTML_REPORT_ID";
 		private const string ReportJavaScript = "SIDEBAR_HTML_REPORT_JS";
 		private const string ReportEndOfLoadJavaString = "SIDEBAR_HTML_REPORT_EOL_JS";
-		private Lazy<Timer> _browserFocusTimerLazy = new Lazy<Timer>(InitBrowserFocusTimer);
+		private System.Lazy<Timer> _browserFocusTimerLazy = new System.Lazy<Timer>(InitBrowserFocusTimer);
 		
 		public HtmlReportControl()
 		{

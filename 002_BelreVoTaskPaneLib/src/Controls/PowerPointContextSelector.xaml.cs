@@ -153,6 +153,19 @@ namespace BelreVo.TaskPane.Lib.Controls
             }
         }
 
+        /// <summary>
+        /// Fills the list from the manager's latest active objects; whether the list can show.
+        /// </summary>
+        private bool RefreshOnNewContext(PowerPoint.PowerPointContextManager contextManager)
+        {
+            if (!IsRefreshingEnabled)
+                return IsDisplayed;
+            if (contextManager?.PreviousSelectionChangedArgs == null)
+                return false;
+            _contextSelectorViewModel.SetActiveObjectsAndCurrentSelection(contextManager.PreviousSelectionChangedArgs, null);
+            return _contextSelectorViewModel.CanDisplayContextCollection;
+        }
+
         #endregion
 
         #region Public Methods

@@ -11,6 +11,11 @@ namespace BelreVo.TaskPane.Lib.Controls
     /// </summary>
     public class SidebarCellRefPicker : CellRefPickerForm
     {
+        public SidebarCellRefPicker(bool useRangeSelection)
+            : base(useRangeSelection, Globals.ExcelApplication)
+        {
+        }
+
         public bool IsInExcel
         {
             get

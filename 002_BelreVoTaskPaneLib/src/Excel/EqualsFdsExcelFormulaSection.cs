@@ -118,7 +118,7 @@ namespace BelreVo.TaskPane.Lib.Excel
                 // Evaluating the whole FQL through Excel is tried first. If that fails, references
                 // and concatenations are resolved piece by piece, and those references are
                 // recorded in CellReferences.
-                if (Globals.ExcelApplication.TryEvaluate(FqlFormula, out retValue))
+                if (Globals.ExcelApplication.TryEvaluate(FqlFormula, ref retValue))
                 {
                     FqlFormula = retValue;
                 }

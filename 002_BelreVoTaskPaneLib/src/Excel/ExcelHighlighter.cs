@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using BelreVo.Utilities.Office.Excel;
 using Microsoft.Office.Interop.Excel;
-using BelreVo.TaskPane.Controls;
 
 namespace BelreVo.TaskPane.Lib.Excel
 {

@@ -18,6 +18,7 @@ namespace BelreVo.TaskPane.Lib.Excel
         /// Test code can set TestApp to stand in for the host application; when it is null, the
         /// add-in's global Excel application is used.
         /// </summary>
+        internal SidebarExcelApplication TestApp { get; set; }
         private SidebarExcelApplication App => TestApp ?? Globals.ExcelApplication;
 
         #endregion Properties

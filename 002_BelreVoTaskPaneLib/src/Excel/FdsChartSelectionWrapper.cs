@@ -1,6 +1,7 @@
 using Microsoft.Office.Interop.Excel;
 
 using BelreVo.Interop.WelleDor;
+using FDSChart = BelreVo.Interop.FDSChart.FDSChart;
 
 using ActionFlags = BelreVo.Interop.WelleDor.ActionFlags;
 

@@ -82,10 +82,25 @@ namespace BelreVo.TaskPane.Lib.Excel
 			}
 		}
 
+		/// <summary>
+		/// The cell as the formula names it: its name, else its address with the anchors, qualified
+		/// by workbook and sheet only where they are not the active ones.
+		/// </summary>
 		public string ReferencePart
 		{
-            // The setter has no getter, so ReferencePart is write-only here; every path resets the
-            // anchors and Name before deriving them again.
+            get
+            {
+                if (_range == null)
+                    return "";
+                if (!string.IsNullOrEmpty(Name))
+                    return Name;
+                var worksheet = (Microsoft.Office.Interop.Excel.Worksheet)_range.Worksheet;
+                var application = _range.Application;
+                bool sameWorkbook = application.ActiveWorkbook != null && application.ActiveWorkbook.Name == ((Microsoft.Office.Interop.Excel.Workbook)worksheet.Parent).Name;
+                bool sameSheet = sameWorkbook && ((Microsoft.Office.Interop.Excel.Worksheet)application.ActiveSheet)?.Name == worksheet.Name;
+                return TrimAddress(_range.get_Address(RowAnchor, ColumnAnchor, Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, true), sameWorkbook, sameSheet);
+            }
+            // Every path resets the anchors and Name before deriving them again.
             private set
             {
                 if (string.IsNullOrEmpty(value))
@@ -158,6 +173,17 @@ namespace BelreVo.TaskPane.Lib.Excel
                 }
             }	    
         }
+
+		/// <summary>
+		/// The cell's full address (workbook and sheet) and the text after it.
+		/// </summary>
+		public string Key
+		{
+			get
+			{
+				return (_range == null ? "" : _range.get_Address(true, true, Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, true)) + Suffix;
+			}
+		}
 
 		public string ReferenceOutput
 		{

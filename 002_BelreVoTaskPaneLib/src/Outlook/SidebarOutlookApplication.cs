@@ -22,6 +22,13 @@ namespace BelreVo.TaskPane.Lib.Outlook
 {
 	public partial class SidebarOutlookApplication : OutlookApplication
 	{
+		private int _contextSnapshotSeqNo;
+		private Dictionary<int, SidebarOutlookContextSnapshot> _contextSnapshots;
+		private Dictionary<OutlookObjKey, SidebarOutlookContextSnapshot> _contextSnapshotsShowAndAction;
+		private Dictionary<IntPtr, SidebarInspector> _inspectors;
+		private Dictionary<IntPtr, OutlookAppointmentSnapshot> _appointmentSnapshots;
+		private int _versionNumber;
+
 		#region Ctor
 		public SidebarOutlookApplication(Microsoft.Office.Interop.Outlook.Application app) : base(app)
 		{

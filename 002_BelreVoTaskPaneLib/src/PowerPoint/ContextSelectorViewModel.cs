@@ -42,6 +42,8 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
         /// </summary>
         public SelectorHighlighterViewModel SelectorHighlighter { get; set; }
 
+        private PowerPointSelectionInfoBase _pptSelectionInfo;
+
         /// <summary>
         /// Constructor, should be fixed for the lifespan of the ContextCollectionManager
         /// </summary>

@@ -39,7 +39,7 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
                         textRange.Characters(0, 0);
                         //if the shape is currently empty this preview can interfere with the dynamic sizing so keep a
                         //placeholder to maintain sizing and remove it in the ClearPreview
-                        if (Globals.PowerPointApplication.SelectedTextFrame.AutoSize != MsoAutoSize.msoAutoSizeNone &&
+                        if (Globals.PowerPointApplication.SelectedTextFrame.AutoSize != PpAutoSize.ppAutoSizeNone &&
                             Globals.PowerPointApplication.SelectedTextFrameTextRange.Text == "")
                         {
                             _requiresPlaceholderSpaceToMaintainFontSize = true;
@@ -59,7 +59,7 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
                     // throws if it is empty.
                     _previousState.Guid = guid;
                     // Changing a lot of text and then changing its color will crash Powerpoint
-                    if ((Globals.PowerPointApplication.SelectedTextFrame.AutoSize == MsoAutoSize.msoAutoSizeNone) || 
+                    if ((Globals.PowerPointApplication.SelectedTextFrame.AutoSize == PpAutoSize.ppAutoSizeNone) || 
                         Globals.PowerPointApplication.SelectedTextFrameTextRange.Text.Length < 2500)
                     {
                         // Colors are read before ColorText overwrites them. Index i in FontColors

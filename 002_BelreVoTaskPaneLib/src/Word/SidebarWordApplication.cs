@@ -1,6 +1,5 @@
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Word;
-using BelreVo.Utilities.Office.Word.Objects;
 using BelreVo.Utilities.Office.Word;
 using System;
 using Microsoft.Office.Interop.Word;

@@ -12,6 +12,7 @@ namespace BelreVo.TaskPane.Lib.Word
     {
         private string _checkSum;
         private WordDocumentMapping _mapping;
+        private readonly WordWindowRef _wordWindowRef;
 
         /// <summary>
         /// The checksum of the Word document.

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
+using Constants = BelreVo.Utilities.Atlas.WinApi;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.Word;
 

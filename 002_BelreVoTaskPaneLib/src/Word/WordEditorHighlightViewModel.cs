@@ -6,6 +6,8 @@ using BelreVo.Utilities.Atlas;
 
 namespace BelreVo.TaskPane.Lib.Word
 {
+    using ContextMenu = System.Windows.Controls.ContextMenu;
+
     /// <summary>
     /// Turns highlighted character ranges into screen rectangles for the overlay and delays
     /// redrawing until the editor view has stopped moving.

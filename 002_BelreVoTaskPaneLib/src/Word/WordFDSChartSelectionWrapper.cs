@@ -9,6 +9,7 @@ namespace BelreVo.TaskPane.Lib.Word
     public class WordFDSChartSelectionWrapper : Excel.FdsChartSelectionWrapper
     {
         private readonly OLEFormat _format;
+        private readonly Utilities.Office.Word.ActiveGraphSelection _activeGraphSelection;
 
         public WordFDSChartSelectionWrapper(Utilities.Office.Word.ActiveGraphSelection activeGraphSelection)
         {

@@ -7,6 +7,11 @@ namespace BelreVo.TaskPane.Popout.Model
     {
         DockLeft,
         DockRight,
-        Float
+        Float,
+        // The names the docking container and the pane manager use.
+        Left = DockLeft,
+        Right = DockRight,
+        Floating = Float,
+        Undocked = Float
     }
 }
