@@ -1,5 +1,6 @@
 using System;
 using System.Diagnostics.Contracts;
+using BelreVo.Platform.Application.ICS.Application.Controls;
 
 namespace BelreVo.Platform.Application.ICS.Application
 {

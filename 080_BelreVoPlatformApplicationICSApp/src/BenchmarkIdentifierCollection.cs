@@ -6,6 +6,7 @@ using System.Collections.ObjectModel;
 using System.Diagnostics;
 using System.Diagnostics.Contracts;
 using System.Linq;
+using BelreVo.Platform.Application.ICS.Application.Controls;
 
 namespace BelreVo.Platform.Application.ICS.Application
 {   

@@ -1,4 +1,5 @@
 using BelreVo.Platform.Application.ICS.Core;
+using BelreVo.Platform.Application.ICS.Application.Controls;
 
 namespace BelreVo.Platform.Application.ICS.Application
 {

@@ -157,7 +157,7 @@ namespace BelreVo.Platform.Application.ICS.Application
 		/// singletons are taken from the UI or model providers or their static instances.
 		/// </summary>
 		private Core.ServiceProvider CreateBatchingServices(IServiceProvider uiServiceProvider, IServiceProvider modelServiceProvider, 
-			IChartingApplication application, Threading.FdsChartDispatcherThread batchThread)
+			IChartingApplication application, Threading.AlvatecChartDispatcherThread batchThread)
 		{
 			#region Contract
 
@@ -180,8 +180,8 @@ namespace BelreVo.Platform.Application.ICS.Application
 				// UI state, chart level first and then user level, so batch work never mutates the
 				// live UI state. If either level fails to copy, creating the batching services
 				// fails as a whole.
-				if (!batchingAppState.SetState(uiState.GetSerialzedState(Globals.SettingsLevel_t.SESS_CHART), Globals.SettingsLevel_t.SESS_CHART) ||
-					!batchingAppState.SetState(uiState.GetSerialzedState(Globals.SettingsLevel_t.SESS_USER), Globals.SettingsLevel_t.SESS_USER))
+				if (!batchingAppState.SetState(uiState.GetSerialzedState(Globals.SettingsLevel_t.WS_LEVEL), Globals.SettingsLevel_t.WS_LEVEL) ||
+					!batchingAppState.SetState(uiState.GetSerialzedState(Globals.SettingsLevel_t.WS_LEVEL), Globals.SettingsLevel_t.WS_LEVEL))
 				{
 					throw new InvalidOperationException("Failed copying application state.");
 				}

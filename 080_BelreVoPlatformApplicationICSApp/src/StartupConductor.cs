@@ -27,6 +27,7 @@ using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.ApplicationInterface;
 using BelreVo.Utilities.Atlas;
+using LoggingConstants = BelreVo.Platform.Application.ICS.Application.Logging.LoggingConstants;
 
 namespace BelreVo.Platform.Application.ICS.Application
 {
@@ -467,8 +468,8 @@ namespace BelreVo.Platform.Application.ICS.Application
         {
             // These tagging tasks are not chained or awaited. They only label the two threads for
             // the startup timer and are queued ahead of group zero.
-            _coordinator.ScheduleOnUI(() => { _timer.TagThread(ThreadTag.UI); }, TaskCreationOptions.None);
-            _coordinator.ScheduleOnModel(() => { _timer.TagThread(ThreadTag.Model); }, TaskCreationOptions.None);
+            _coordinator.ScheduleOnUI(() => { _timer.TagThread(ThreadTag.UIThread); }, TaskCreationOptions.None);
+            _coordinator.ScheduleOnModel(() => { _timer.TagThread(ThreadTag.ModelThread); }, TaskCreationOptions.None);
         }
 
         /// <summary>
@@ -716,7 +717,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                 IChartWrapper chartWrapper = _uiServiceProvider.GetServiceOrThrow<IChartWrapper>();
                 // Empty object name and default flags address the chart as a whole. The call turns
                 // on state logging on the chart control.
-                chartWrapper.ObjectAction(string.Empty, default(BelreVo.Interop.ZendeNia.ActionFlags), "EnableStateLogging", "true");
+                chartWrapper.ObjectAction(string.Empty, default(BelreVo.Interop.WelleDorUnicode.ActionFlags), "EnableStateLogging", "true");
             }
         }
 
@@ -740,7 +741,7 @@ namespace BelreVo.Platform.Application.ICS.Application
             // For a non-SYVAREL start the directive is built from the application's launch state
             // with a pass-through logger and an unknown chart type. IsLoadedFromSyvarel is expected
             // to be false in this case.
-            _syvarelDirective = new SyvarelDirectives(_application.State, new PassthroughLogManager(string.Empty), ChartType.Unknown);
+            _syvarelDirective = new SyvarelDirectives(_application.State, new PassthroughLogManager(string.Empty), ChartType.UNKNOWN);
         }
 
         /// <summary>
@@ -756,11 +757,11 @@ namespace BelreVo.Platform.Application.ICS.Application
             // A request without an action is treated as Create.
             if (!newState.TryExtractAction(out syvarelAction))
             {
-                syvarelAction = SyvarelAction.Create;
+                syvarelAction = SyvarelAction.NewChart;
             }
 
             ILogInfoManager logInfoManager = _uiServiceProvider.GetServiceOrThrow<ILoggingService>().CreateLogger(LoggingConstants.SyvarelStartupLoggingKey);
-            if (syvarelAction == SyvarelAction.Load || syvarelAction == SyvarelAction.Edit)
+            if (syvarelAction == SyvarelAction.OpenChart || syvarelAction == SyvarelAction.SetIdentifiers)
             {
                 FilePathInfo chartPath;
                 // For Load or Edit with a chart path, the document is fetched first. The directive
@@ -808,7 +809,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                     return
                         _coordinator.ScheduleOnUI(() =>
                         {
-                            _syvarelDirective = new SyvarelDirectives(newState, logInfoManager, ChartType.Unknown);
+                            _syvarelDirective = new SyvarelDirectives(newState, logInfoManager, ChartType.UNKNOWN);
                         }, TaskCreationOptions.None)
                         .Then(HydrateModelFromSyvarel);
                 }
@@ -1339,9 +1340,9 @@ namespace BelreVo.Platform.Application.ICS.Application
                         var chartType = syvarelDirectives.Content.ChartContent.ChartType;
                         // A monthly option chart also sets the stock chart's travel identifiers,
                         // so both chart types receive the tickers.
-                        if (chartType.Equals(ChartType.OMonthly))
+                        if (chartType.Equals(ChartType.HISTORICAL))
                         {
-                            this.SetTravellingIdentifiers(syvarelDirectives, ChartType.Stock);
+                            this.SetTravellingIdentifiers(syvarelDirectives, ChartType.PRICE);
                         }
 
                         this.SetTravellingIdentifiers(syvarelDirectives, chartType);
@@ -1355,7 +1356,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                 SyvarelAction syvarelAction = syvarelDirectives.Content.Action;
                 switch (syvarelAction)
                 {
-                    case SyvarelAction.Create:
+                    case SyvarelAction.NewChart:
                         // SYVAREL INJECTION
                         actionTask = _uiServiceProvider.GetService<IChartsServices>().
                             NewDocumentAsync(
@@ -1365,7 +1366,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                                 tab: syvarelDirectives.Content.LoadTabOption);
 
                         break;
-                    case SyvarelAction.Edit:
+                    case SyvarelAction.SetIdentifiers:
                         // SYVAREL INJECTION
                         FilePathInfo filePath = GetFilePath(syvarelDirectives);
                         if (FilePathInfo.IsPathEmpty(filePath))
@@ -1391,7 +1392,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                                 tab: syvarelDirectives.Content.LoadTabOption);
                         }
                         break;
-                    case SyvarelAction.Load:
+                    case SyvarelAction.OpenChart:
                         // SYVAREL INJECTION
                         FilePathInfo loadFilePath = GetFilePath(syvarelDirectives);
                         if (FilePathInfo.IsPathEmpty(loadFilePath))
@@ -1419,7 +1420,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                         }
                         
                         break;
-                    case SyvarelAction.NewTab:
+                    case SyvarelAction.NewChart:
                         // SYVAREL INJECTION
                         var option = OpenDocumentOptions.None;
                         if (syvarelDirectives.Content.LoadTabOption == NewTabOptions.NewTab)

@@ -1,3 +1,4 @@
+using System;
 using System.Windows.Input;
 
 namespace BelreVo.Platform.ApplicationInterface
@@ -8,6 +9,13 @@ namespace BelreVo.Platform.ApplicationInterface
     /// </summary>
     public class HotkeyBinding
     {
+        /// <summary>
+        /// A binding made in markup: it raises Fired instead of running a command.
+        /// </summary>
+        public HotkeyBinding()
+        {
+        }
+
         public HotkeyBinding(ICommand command, KeyGesture gesture)
         {
             Command = command;
@@ -16,16 +24,22 @@ namespace BelreVo.Platform.ApplicationInterface
 
         public ICommand Command { get; private set; }
 
-        public KeyGesture Gesture { get; private set; }
+        public KeyGesture Gesture { get; set; }
+
+        /// <summary>
+        /// Raised when the binding's key runs it.
+        /// </summary>
+        public event EventHandler Fired;
 
         /// <summary>
         /// Runs the command when the key and modifiers are the binding's and the command can run.
         /// </summary>
         public bool TryExecute(Key key, ModifierKeys modifiers)
         {
-            if (key != Gesture.Key || modifiers != Gesture.Modifiers || !Command.CanExecute(null))
+            if (Gesture == null || key != Gesture.Key || modifiers != Gesture.Modifiers || (Command != null && !Command.CanExecute(null)))
                 return false;
-            Command.Execute(null);
+            Command?.Execute(null);
+            Fired?.Invoke(this, EventArgs.Empty);
             return true;
         }
     }

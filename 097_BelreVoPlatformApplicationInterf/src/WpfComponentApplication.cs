@@ -11,7 +11,8 @@ namespace BelreVo.Platform.ApplicationInterface
     /// A component whose window is WPF: the root visual that the component creates is shown in a
     /// child window of the host's window.
     /// </summary>
-    public abstract class WpfComponentApplication : ComponentApplication
+    // Not abstract: a component's markup may name its root (x:Name), which needs a type it can create.
+    public class WpfComponentApplication : ComponentApplication
     {
         private const int WS_CHILD = 0x40000000;
         private const int WS_VISIBLE = 0x10000000;
@@ -40,6 +41,11 @@ namespace BelreVo.Platform.ApplicationInterface
         /// Keys of the window that run commands of the component.
         /// </summary>
         public List<HotkeyBinding> HotkeyBindings { get; } = new List<HotkeyBinding>();
+
+        /// <summary>
+        /// The same bindings under the name the components' markup gives them.
+        /// </summary>
+        public List<HotkeyBinding> Hotkeys => HotkeyBindings;
 
         /// <summary>
         /// The window that shows the root visual, once the host has asked for it.

@@ -17,6 +17,10 @@ namespace BelreVo.Interop.WelleDorUnicode
         FC_SERIES = 2,
         FC_PLOT = 4,
         FC_ANNOTATION = 9,
+        // The kinds 080's chart view models name.
+        FC_PAGE = 17,
+        FC_LEGEND = 8,
+        FC_ARRAY = 18,
     }
 
     public enum AddFlags
@@ -28,6 +32,10 @@ namespace BelreVo.Interop.WelleDorUnicode
         ADD_STRING_DATA = 4,
         ADD_TIME_DATA = 7,
         ADD_DATETIME_DATA = 8,
+        // The data kinds 080's data presenters pass beside the engine's own.
+        ADD_DIRECTIVE_DATA = 0x100,
+        ADD_UTC_DATA = 0x200,
+        ADD_BOOL_DATA = 0x400,
     }
 
     public enum ClearFlags
@@ -39,17 +47,31 @@ namespace BelreVo.Interop.WelleDorUnicode
     {
         DELETE_NO_FLAGS = 0,
         DELETE_WITH_CHILD_FLAG = 1,
+        DELETE_POINT_ONLY_FLAG = 2,
     }
 
     public enum GetFlags
     {
         GET_NO_FLAGS = 0,
+        // The lookups 080 asks for, as bits.
+        GET_ALL_ATTRS = 0x100,
+        GET_USER_ATTRS = 0x200,
+        GET_APP_ATTRS = 0x400,
+        GET_TYPE_PAGE = 0x800,
+        GET_TYPE_PLOT = 0x1000,
+        GET_TYPE_LEGEND = 0x2000,
+        GET_NO_VECTORS = 0x4000,
+        GET_CHECK_CHART_AVAILABILITY = 0x8000,
     }
 
     public enum ActionFlags
     {
         ACTION_NO_FLAGS = 0,
         None = 0,
+        // The object actions 080 runs.
+        ACTION_OBJECT_VALUES = 0x100,
+        ACTION_OBJECT_APPEND = 0x200,
+        ACTION_KEEP_SERIES = 0x400,
     }
 
     public enum SetFlags
@@ -68,12 +90,26 @@ namespace BelreVo.Interop.WelleDorUnicode
         RemoveValues = 0x200,
         AddOrAppend = 0x400,
         FullyQualified = 0x800,
+        // The names 080's view models set attributes with, as bits.
+        ArrayItem = 0x1000,
+        UserAttribute = 0x2000,
+        Silent = 0x4000,
+        DestroyedOnClear = 0x8000,
+        Recurse = 0x10000,
+        Directive = 0x20000,
+        NoChanges = 0x40000,
+        Static = 0x80000,
+        NoRedraw = 0x100000,
     }
 
     public enum ChildFlags
     {
         CHILD_NO_FLAGS = 0,
         None = 0,
+        // The links 080's presenters make and break.
+        CHILD_USER = 0x100,
+        CHILD_DIRECTIVE = 0x200,
+        CHILD_DISCONNECT_ONLY = 0x400,
     }
 
     /// <summary>

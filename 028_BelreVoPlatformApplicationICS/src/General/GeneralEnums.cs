@@ -961,6 +961,19 @@ namespace BelreVo.Platform.Application.ICS.General {
 		[FqlExpression("T(1Y)-0D")]
 		[DateType(BelreVo.Platform.Application.ICS.General.DateType.Contextual)]
 		StartOfCurrentYear,
+
+		/// <summary>
+		///   Dates of other versions that the application's date lists leave out (080's start and
+		///   end date and period toolbars remove them); no list here holds them.
+		/// </summary>
+		SpecificDate,
+		SpecificDateFromYearEnd,
+		TwoMonthsAgo,
+		TwentyFourWeeksAgo,
+		FortyTwoWeekHigh,
+		FortyTwoWeekLow,
+		FiftyTwoDayHigh,
+		FiftyTwoDayLow,
 	}
 
 	/// <summary>

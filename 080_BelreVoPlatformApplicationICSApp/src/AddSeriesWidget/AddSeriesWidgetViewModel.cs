@@ -138,15 +138,15 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
         LogUsageUtilities.TryLogAsJsonValue(LogUsageUtilities.LogConstants.SeriesOps, () => new { msg = seriesLookupMethod });
 
         var seriesLookupRes = Services.GetService<IDialogServices>().LaunchSeriesLookUpDialog(adapter);
-        if (seriesLookupRes.Status == IcsServiceStatus.Succeeded)
+        if (seriesLookupRes.Status == IcsServiceStatus.Success)
         {
           adapter = ICS_Adapter.FromJson(seriesLookupRes.Value);
           // Items marked Add become Added so the chart treats them as already requested.
           foreach (ICS_Adapter.Data dataItem in adapter.DataItems)
           {
-            if (dataItem.State == ICS_Adapter.Data.SeriesState.Add)
+            if (dataItem.State == ICS_Adapter.Data.SeriesState.SS_NEW)
             {
-              dataItem.State = ICS_Adapter.Data.SeriesState.Added;
+              dataItem.State = ICS_Adapter.Data.SeriesState.SS_NEW;
             }
           }
 

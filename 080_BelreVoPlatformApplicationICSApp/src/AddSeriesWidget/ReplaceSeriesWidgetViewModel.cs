@@ -163,7 +163,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
                 var launchSuccess = this.Services.GetService<IDialogServices>().LaunchSeriesLookUpDialog(adapter);
                 // Any status other than OK leaves the series as it is. If a plot was created just
                 // for this lookup, it is removed, on the assumption that it is the last plot.
-                if (launchSuccess.Status == IcsServiceStatus.OK)
+                if (launchSuccess.Status == IcsServiceStatus.Success)
                 {
                     adapter = ICS_Adapter.FromJson(launchSuccess.Value);
 
@@ -171,9 +171,9 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
                     // take the direct replace path below.
                     foreach (var item in adapter.DataItems)
                     {
-                        if (item.State == ICS_Adapter.Data.SeriesState.Resolving)
+                        if (item.State == ICS_Adapter.Data.SeriesState.SS_UPDATED)
                         {
-                            item.State = ICS_Adapter.Data.SeriesState.Resolved;
+                            item.State = ICS_Adapter.Data.SeriesState.SS_UPDATED;
                         }
                     }
 
@@ -199,14 +199,14 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
 
             switch (item.State)
             {
-                case ICS_Adapter.Data.SeriesState.Resolving:
-                case ICS_Adapter.Data.SeriesState.Resolved:
+                case ICS_Adapter.Data.SeriesState.SS_UPDATED:
+                case ICS_Adapter.Data.SeriesState.SS_UPDATED:
                     {
                         // Builds a numeric series over dates from the item's description, formula,
                         // ticker and fiscal flags, then carries over its frequency.
                         var series = this.Services.GetServiceOrThrow<ISeriesLibrary>()
                             .CreateDateValueSeries("ICS Series", item.Description, item.Formula, string.Empty, item.NeedsTicker, item.SupportsFiscal,
-                                DataType.Numeric, DataType.Date);
+                                DataType.Float, DataType.Date);
 
                         series.DefaultFrequency = item.Frequency;
 
@@ -217,11 +217,11 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
 
                         break;
                     }
-                case ICS_Adapter.Data.SeriesState.Replacing:
+                case ICS_Adapter.Data.SeriesState.SS_UPDATED:
                     {
                         // In the Replacing state the replacement is a different item in
                         // SeriesSelection state, and the first one found wins.
-                        var item2 = SLresult.DataItems.FirstOrDefault(data => data.Name != _Series.Name && data.State == ICS_Adapter.Data.SeriesState.SeriesSelection);
+                        var item2 = SLresult.DataItems.FirstOrDefault(data => data.Name != _Series.Name && data.State == ICS_Adapter.Data.SeriesState.SS_UPDATED_SL);
 
                         if (item2 == null)
                         {
@@ -240,7 +240,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
 
                         var series = this.Services.GetServiceOrThrow<ISeriesLibrary>()
                             .CreateDateValueSeries("ICS Series", item2.Description, item2.Formula, string.Empty, item2.NeedsTicker, item2.SupportsFiscal,
-                                DataType.Numeric, DataType.Date);
+                                DataType.Float, DataType.Date);
 
                         series.DefaultFrequency = item2.Frequency;
 
@@ -268,15 +268,15 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
         {
             Action<ICS_Adapter> response = (adapter) => {
                 var launchSuccess = this.Services.GetService<IDialogServices>().LaunchSeriesLookUpDialog(adapter);
-                if (launchSuccess.Status == IcsServiceStatus.OK)
+                if (launchSuccess.Status == IcsServiceStatus.Success)
                 {
                     adapter = ICS_Adapter.FromJson(launchSuccess.Value);
 
                     foreach (var item in adapter.DataItems)
                     {
-                        if (item.State == ICS_Adapter.Data.SeriesState.Resolving)
+                        if (item.State == ICS_Adapter.Data.SeriesState.SS_UPDATED)
                         {
-                            item.State = ICS_Adapter.Data.SeriesState.Resolved;
+                            item.State = ICS_Adapter.Data.SeriesState.SS_UPDATED;
                         }
                     }
 

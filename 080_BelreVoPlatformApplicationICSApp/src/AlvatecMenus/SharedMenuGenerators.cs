@@ -2,25 +2,20 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
 using BelreVo.Platform.Application.ICS.Model;
-using BelreVo.Platform.Application.ICS.Model.ChartObjects;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Model.Perquency;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Service;
-using WPFinance.Charting.ALVATECChart.Util;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using BelreVo.Platform.Application.ICS.Application.AlvatecChart;
+using BelreVo.Platform.Application.ICS.Application.FdsChart;
 using BelreVo.Platform.Application.ICS.Application.SeriesBrowser;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.General.Perspective;
 using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.IO;
-using BelreVo.Platform.Application.ICS.IO.FileLocations;
 using BelreVo.Platform.Application.ICS.Linq;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
-using BelreVo.Platform.Application.ICS.Model.Proxies.Widget;
 using BelreVo.Platform.Application.ICS.Model.Services;
 // Ignore Spelling: plotName
 
@@ -44,8 +39,8 @@ namespace BelreVo.Platform.Application.ICS.Application.AlvatecMenus
                 {
                     OnSelect(period);
                 },
-                ToggleType.RADIO,
-                currPeriod == period ? IsToggled.YES : IsToggled.NO);
+                ToggleType.CanToggle,
+                currPeriod == period ? IsToggled.On : IsToggled.Off);
         }
 
         /// <summary>
@@ -129,9 +124,9 @@ namespace BelreVo.Platform.Application.ICS.Application.AlvatecMenus
                 {
                     // OFDB requires a file path
                     var openFilePath = "";
-                    var openFileDialog = servProv.GetService<IDialogServices>().LaunchOpenDialog(FileType.Announcement);
+                    var openFileDialog = servProv.GetService<IDialogServices>().LaunchOpenDialog(FileType.OFDB);
 
-                    if (openFileDialog.Status != IcsServiceStatus.CANCELLED)
+                    if (openFileDialog.Status != IcsServiceStatus.Cancel)
                     {
                         openFilePath = openFileDialog.FilePath.ToString();
                         if (!string.IsNullOrEmpty(openFilePath))
@@ -253,7 +248,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AlvatecMenus
                 }
 
                 chartProxy.RequestAdapterAsync(plotName, primaryActiveIdentifier, handler);
-            }, ToggleType.NONE, IsToggled.NO));
+            }, ToggleType.CannotToggle, IsToggled.Off));
         }
     }
 }

@@ -10,13 +10,11 @@ using BelreVo.Platform.Application.ICS.Core.Collections;
 using BelreVo.Platform.Application.ICS.Core.IEnumerableExtensions;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.Interop;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.DocumentsManager;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Rendering;
 using BelreVo.Platform.Application.ICS.Utilities;
 
 
@@ -77,7 +75,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchJobApplication {
 				var waterfallTextModeValue = embedFontForPdfExportingChecked
 					? 2
 					: 0;
-				this.Services.GetServiceOrThrow<IChartWrapper>().SetAttribute("", default(BelreVo.Interop.ZendeNia.SetFlags), "PDFFontRenderMode", waterfallTextModeValue);
+				this.Services.GetServiceOrThrow<IChartWrapper>().SetAttribute("", default(BelreVo.Interop.WelleDorUnicode.SetFlags), "PDFFontRenderMode", waterfallTextModeValue);
 
 				// Assign series to the instance
 				ICS_Chart chart = ChartEngine.CurrentChart;

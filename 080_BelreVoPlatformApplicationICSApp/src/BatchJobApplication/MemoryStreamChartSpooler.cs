@@ -102,11 +102,11 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchJobApplication {
 			case ExportFormatType.WMF:
 				outputStream = chart.CreateMetafileStream(outputSize, outputResolution);
 				break;
-			case ExportFormatType.PowerPoint:
+			case ExportFormatType.WMF:
 				// PowerPoint export is rendered as a PNG stream.
 				outputStream = chart.CreatePngStream(outputSize, outputResolution);
 				break;
-			case ExportFormatType.Excel:
+			case ExportFormatType.XLS:
 				// Excel output ignores both size and resolution.
 				outputStream = chart.CreateXmlStream();
 				break;

@@ -949,7 +949,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchingDialog
                 throw new InvalidOperationException(IcsApplicationStrings.CoordinatorServiceRequiredError);
             }
 
-            var fileDialogResponse = Services.GetService<IDialogServices>().LaunchOpenDialog(FileType.Chartlist);
+            var fileDialogResponse = Services.GetService<IDialogServices>().LaunchOpenDialog(FileType.CHARTLIST);
             if (fileDialogResponse.Status != IcsServiceStatus.Success)
             {
                 return;

@@ -130,8 +130,8 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchingStyleWidget
         {
             // GroupBy has no storage of its own. Any value other than Symbol maps to LayoutType,
             // so a round trip keeps only Symbol or LayoutType.
-            get { return OrderBySymbol ? PageLayoutInfo.GroupByType.Symbol : PageLayoutInfo.GroupByType.LayoutType; }
-            set { OrderBySymbol = value == PageLayoutInfo.GroupByType.Symbol; }
+            get { return OrderBySymbol ? PageLayoutInfo.GroupByType.Ticker : PageLayoutInfo.GroupByType.Chart; }
+            set { OrderBySymbol = value == PageLayoutInfo.GroupByType.Ticker; }
         }
 
         /// <summary>
@@ -200,7 +200,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchingStyleWidget
                 // Undefined, so GetCurrentLayout can report a layout that the engine never
                 // offered.
                 var selectedOption = LayoutOptions.FirstOrDefault(opt => opt.IsSelected);
-                return selectedOption == null ? PageLayoutInfo.LayoutType.Undefined : selectedOption.Layout;
+                return selectedOption == null ? PageLayoutInfo.LayoutType.A : selectedOption.Layout;
             }
         }
         
@@ -227,7 +227,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchingStyleWidget
         if (!validLayouts.Any())
         {
             numChartsPerPage = 1;
-            currentLayout = PageLayoutInfo.LayoutType.Undefined;
+            currentLayout = PageLayoutInfo.LayoutType.A;
         }
 
         // Orientation is written before ChartsPerPage, because changing it can reset ChartsPerPage
@@ -302,7 +302,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchingStyleWidget
         // Every observable property must be created before SetCurrentLayout runs below, because
         // that call writes Orientation, ChartsPerPage, GroupBy and LayoutOptions through these
         // fields.
-        _orderBySymbol = CreateProperty(OrderBySymbolPropertyName, batchOptions.PageLayout.GroupBy == PageLayoutInfo.GroupByType.Symbol);
+        _orderBySymbol = CreateProperty(OrderBySymbolPropertyName, batchOptions.PageLayout.GroupBy == PageLayoutInfo.GroupByType.Ticker);
         _isLandscape = CreateProperty(IsLandscapePropertyName, batchOptions.PageLayout.PageOrientation == PageLayoutInfo.PageOrientationType.Landscape);
         _spacing = CreateProperty(SpacingPropertyName, batchOptions.PageMargin.ChartSpacing);
         _chartsPerPage = CreateProperty("ChartsPerPage", batchOptions.PageLayout.ChartsPerPage);

@@ -24,6 +24,7 @@ using BelreVo.Platform.Application.ICS.Model.TechnicalParameters;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Messaging;
+using ViewModelBase = BelreVo.Platform.Application.ICS.Application.Infrastructure.ViewModelBase;
 
 namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
 {
@@ -294,7 +295,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
             if (!Services.GetServiceOrThrow<BindableInstancePropertiesService>().UIEnabled) return;
             // The returned task is not awaited, so any failure is handled inside the charts
             // services.
-            Services.GetService<IChartsServices>().NewDocumentAsync(String.Empty, BelreVo.Platform.Application.ICS.General.ChartType.PriceChart, false);
+            Services.GetService<IChartsServices>().NewDocumentAsync(String.Empty, BelreVo.Platform.Application.ICS.General.ChartType.PRICE, false);
         }
 
         private void OnLongRunningBegin()
@@ -421,7 +422,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
             // finishes. Loading clears only when the flag is true.
             this.ChartType.Canvas.WeakBindOnce(this, vm => vm.IsFdsChartInitialized, (isInit) => 
             {
-                if (this.Chart.ChartType == BelreVo.Platform.Application.ICS.General.ChartType.EcsChart)
+                if (this.Chart.ChartType == BelreVo.Platform.Application.ICS.General.ChartType.ECONOMIC_ANALYSIS)
                 {
                     this.Chart.UpdateAsync();
                 }

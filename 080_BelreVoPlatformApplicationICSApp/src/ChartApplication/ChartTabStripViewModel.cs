@@ -13,6 +13,7 @@ using BelreVo.Platform.Application.ICS.Core.Services;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.DocumentsManager;
 using BelreVo.Platform.Presentation;
+using LoggingConstants = BelreVo.Platform.Application.ICS.Application.Logging.LoggingConstants;
 
 namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
 {

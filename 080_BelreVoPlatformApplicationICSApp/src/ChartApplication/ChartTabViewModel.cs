@@ -225,7 +225,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
                                                       {
                                                           // A chart whose file was never saved or no longer
                                                           // exists cannot be reloaded.
-                                                          CanReload = info.DocumentState != DocumentSaveState.NotFound;
+                                                          CanReload = info.DocumentState != DocumentSaveState.New;
                                                       }, TaskContinuationOptions.OnlyOnRanToCompletion);
         }
 
@@ -248,7 +248,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
                                                                            if (doc == null)
                                                                                return false;
 
-                                                                           if (doc.DocumentInfo.DocumentState == DocumentSaveState.NotFound)
+                                                                           if (doc.DocumentInfo.DocumentState == DocumentSaveState.New)
                                                                            {
                                                                                string message = ChartApplicationResources.MustSaveToLockMessage;
                                                                                string dialogId = MustSaveToLockDialogId;
@@ -304,7 +304,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
         private Task ReloadChartInTab()
         {
             // The reload prompt is disabled because the user explicitly asked to reload.
-            return _chartService.OpenDocumentAsync(ChartDocumentFilePath.SinglePath(_tab.Chart), OpenDocumentOptions.DisableReloadPrompt, false);
+            return _chartService.OpenDocumentAsync(ChartDocumentFilePath.SinglePath(_tab.Chart), OpenDocumentOptions.None, false);
         }
 
         private bool CanUnlock()

@@ -1,6 +1,6 @@
 namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
 {
-    using BelreVo.Platform.Application.ICS.Application.AlvatecChart;
+    using BelreVo.Platform.Application.ICS.Application.FdsChart;
     using BelreVo.Platform.Application.ICS.Application.IcsChart;
     using BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars.YieldCurveChartTopToolbar;
     using BelreVo.Platform.Application.ICS.Model.Proxies;
@@ -20,7 +20,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
             EngineProxy engine,
             ChartlistEngineProxy clEngine,
             YieldCurveChartProxy chart,
-            AlvatecChartViewModel alvatecChartVm)
+            FdsChartViewModel alvatecChartVm)
             : base(services)
         {
             // clEngine and alvatecChartVm are not checked and are passed on as given, so null

@@ -102,11 +102,11 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartCreation
             // appended last.
             _items = new ObservableCollection<ChartCreatorItemViewModel>
             {
-               new ChartCreatorItemViewModel(chartService, General.ChartType.HistoricalPlot),
-               new ChartCreatorItemViewModel(chartService, General.ChartType.Spread),
-               new ChartCreatorItemViewModel(chartService, General.ChartType.YieldCurve),
-               new ChartCreatorItemViewModel(chartService, General.ChartType.Valuation),
-               new ChartCreatorItemViewModel(chartService, General.ChartType.Intraday)
+               new ChartCreatorItemViewModel(chartService, General.ChartType.HISTORICAL),
+               new ChartCreatorItemViewModel(chartService, General.ChartType.SPREAD),
+               new ChartCreatorItemViewModel(chartService, General.ChartType.YIELD_CURVE),
+               new ChartCreatorItemViewModel(chartService, General.ChartType.VALUATION),
+               new ChartCreatorItemViewModel(chartService, General.ChartType.LEGACY_INTRADAY)
             };
             // to check if user has access to 01ICC code
             _hasEconConversionCaccess = CaccessUtilities.HasCode("01ICC");
@@ -116,17 +116,17 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartCreation
             // OpenChart; any non-economic type would behave the same.
             _openChartItems = new ObservableCollection<OpenChartViewModelItem>
             {
-                new OpenChartViewModelItem(chartService, General.ChartType.Spread, "OpenInteractiveChartLabel")
+                new OpenChartViewModelItem(chartService, General.ChartType.SPREAD, "OpenInteractiveChartLabel")
             };
             //  Econ Chart creation will be applicable for Chart bar when EconVisible is enabled
             if (IsEconVisible)
             {
-                _items.Add(new ChartCreatorItemViewModel(chartService, ChartType.EconomicChart));
+                _items.Add(new ChartCreatorItemViewModel(chartService, ChartType.ECONOMIC_ANALYSIS));
             }
             // show Open econ chart when econ visible is enabled and user has the above caccess
             if (CanConvertEcon)
             {
-                _openChartItems.Add(new OpenChartViewModelItem(chartService, General.ChartType.EconomicChart, "OpenEconChartLabel"));
+                _openChartItems.Add(new OpenChartViewModelItem(chartService, General.ChartType.ECONOMIC_ANALYSIS, "OpenEconChartLabel"));
             }
             // These commands ignore the two visibility checks; the view must hide the econ command
             // when CanConvertEcon is false.

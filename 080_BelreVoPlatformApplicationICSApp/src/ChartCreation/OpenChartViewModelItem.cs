@@ -63,7 +63,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartCreation
         {
             // Only EconomicChart goes to the econ open path; every other chart type, including the
             // Spread item the start screen builds, opens through the standard document dialog.
-            if (_type.Equals(ChartType.EconomicChart))
+            if (_type.Equals(ChartType.ECONOMIC_ANALYSIS))
             {
 
                 // The returned task is not awaited, so the command returns at once and any failure

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Text;
-using BelreVo.Platform.Data.Fetcher;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Application;
 using BelreVo.Platform.Application.ICS.Core;

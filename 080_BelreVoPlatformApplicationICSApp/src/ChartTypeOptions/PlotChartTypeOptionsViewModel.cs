@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using BelreVo.Platform.Application.ICS.Application.Controls.MultiSelect;
 using BelreVo.Platform.Application.ICS.Application.Dialogs;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Core;

@@ -6,7 +6,6 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Application.Dialogs;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Application.SeriesBrowser;
-using BelreVo.Platform.Application.ICS.Chart.DefinitionModel;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using GalaSoft.MvvmLight.Command;
 using Math = System.Math;

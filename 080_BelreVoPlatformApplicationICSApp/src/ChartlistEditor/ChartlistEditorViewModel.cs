@@ -7,19 +7,17 @@ using System.Windows.Input;
 using BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Patterns;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Model.RenderEngine;
 using BelreVo.Platform.Dialogs;
 using GalaSoft.MvvmLight.Command;
 using Microsoft.Win32;
 using Path = System.IO.Path;
 using System.Threading.Tasks;
-using BelreVo.Platform.Application.ICS.Model.FileSystem;
 using BelreVo.Platform.Application.ICS.Model.OnlineFileSystem;
+using BelreVo.Platform.Application.ICS.Application.Panes;
 
 namespace BelreVo.Platform.Application.ICS.Application.ChartlistEditor
 {

@@ -6,7 +6,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Input;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.ChartAccess;
 using BelreVo.Platform.Application.ICS.Application.Services;
 
 using BelreVo.Platform.Application.ICS.Model.Documents;

@@ -1,7 +1,6 @@
 using System;
 using System.Windows;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.ChartAccess;
 
 using BelreVo.Platform.Application.ICS.Model.Documents;
 

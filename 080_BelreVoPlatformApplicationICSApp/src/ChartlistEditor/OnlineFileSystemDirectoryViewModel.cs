@@ -3,7 +3,6 @@ using System.Threading.Tasks;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.ChartAccess;
 
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.OnlineFileSystem;

@@ -1,6 +1,5 @@
 using System;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.ChartAccess;
 
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.OnlineFileSystem;

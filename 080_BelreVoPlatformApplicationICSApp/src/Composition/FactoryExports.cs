@@ -51,14 +51,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Composition
 		}
 
 		[Export]
-		public AlvatecChartDebuggerService ChartDebuggerService
+		public FdsChartDebuggerService ChartDebuggerService
 		{
 			get
 			{
 				// Only a LazyChartWrapper carries its own debugger service; any other wrapper gets
 				// a new standalone one.
 				var chartWrapper = _chartWrapper as LazyChartWrapper;
-				return chartWrapper == null ? new AlvatecChartDebuggerService() : chartWrapper.DebuggerService;
+				return chartWrapper == null ? new FdsChartDebuggerService() : chartWrapper.DebuggerService;
 			}
 		}
 

@@ -1,5 +1,6 @@
 using System.ComponentModel.Composition;
 using BelreVo.Platform.ALVATECChart;
+using BelreVo.Platform.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Application.Composition
 {
@@ -10,10 +11,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Composition
 	[PartCreationPolicy(CreationPolicy.Shared)]
 	class ThirdPartyExports
 	{
-		[Export(typeof(ALVATECChartUnicode))]
-		public ALVATECChartUnicode ALVATECChart
+		[Export(typeof(WelleDorUnicode))]
+		public WelleDorUnicode ALVATECChart
 		{
-			get { return new ALVATECChartUnicode(); }
+			get { return new WelleDorUnicode(); }
 		}
 	}
 }

@@ -7,7 +7,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
-using BelreVo.Platform.Application.ICS.FdsChart.CommandLine;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Benchmarks;
 using BelreVo.Platform.Application.ICS.Model;
@@ -159,19 +158,19 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
 					item.Command = IdWidgetCommands.LaunchIdentifierLookup;
 					break;
 
-				case IDWidgetDialogType.EquityUniverseBuilder:
+				case IDWidgetDialogType.UniverseBuilderEquity:
 					item.Command = IdWidgetCommands.LaunchEquityUniverseBuilder;
 					break;
 
-				case IDWidgetDialogType.DebtUniverseBuilder:
+				case IDWidgetDialogType.UniverseBuilderDebt:
 					item.Command = IdWidgetCommands.LaunchDebtUniverseBuilder;
 					break;
 
-				case IDWidgetDialogType.EquityCompositeBuilder:
+				case IDWidgetDialogType.COMPOSEquity:
 					item.Command = IdWidgetCommands.LaunchEquityCompositeBuilder;
 					break;
 
-				case IDWidgetDialogType.DebtCompositeBuilder:
+				case IDWidgetDialogType.COMPOSDebt:
 					item.Command = IdWidgetCommands.LaunchDebtCompositeBuilder;
 					break;
 			}

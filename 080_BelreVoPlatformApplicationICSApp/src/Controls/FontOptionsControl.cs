@@ -13,7 +13,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
     using BelreVo.Platform.Application.ICS.Application.InputMasks;
     using BelreVo.Platform.WelleDor.Formatter.Controls;
     using BelreVo.Platform.WelleDor.Formatter.Converters;
-    using BelreVo.Interop.ZendeNia;
+    using BelreVo.Interop.WelleDor;
 
     /// <summary>Interaction logic for FontOptionsControl.xaml</summary>
     public partial class FontOptionsControl
@@ -160,7 +160,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
         /// <param name="chart">The chart.</param>
         /// <param name="objectName">Name of the chart object.</param>
         /// <returns>The font color of the chart object as an automatic chart color.</returns>
-        public static ChartColorData GetFontColorFromFdsChart(FDSChart chart, string objectName = "")
+        public static ChartColorData GetFontColorFromFdsChart(BelreVo.Interop.ZendeNia.ALVATECChart chart, string objectName = "")
         {
             // Code Contracts precondition: the chart must not be null. The object name defaults to
             // empty, and the attribute is read with that name as given.

@@ -24,7 +24,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Converters
                 var date = DateTime.MinValue;
                 // Only exact dates are reformatted; other date kinds, or text that does not parse
                 // as yyyyMMdd, fall back to the value's own ToString.
-                if (crdate.DateType == DateType.Exact &&
+                if (crdate.DateType == DateType.Absolute &&
                     DateTime.TryParseExact(crdate.GetFqlCompliantString(), "yyyyMMdd", null, DateTimeStyles.None, out date))
                 {
                     return date.ToString(DateFormat);

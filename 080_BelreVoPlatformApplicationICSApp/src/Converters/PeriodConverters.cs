@@ -29,7 +29,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Converters
         {
             // The Unknown entry is read first so the out value is set even on failure; this throws
             // if the dictionary has no Unknown key.
-            period = Globals.PeriodDataDictionary[Period.Unknown];
+            period = Globals.PeriodDataDictionary[Period.Start];
             if (!(value is Period))
             {
                 return false;

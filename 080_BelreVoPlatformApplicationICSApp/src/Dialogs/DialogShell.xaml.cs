@@ -1,4 +1,3 @@
-using BelreVo.Platform.Application.ICS.Application.Window;
 using System;
 using System.ComponentModel;
 using System.Windows;

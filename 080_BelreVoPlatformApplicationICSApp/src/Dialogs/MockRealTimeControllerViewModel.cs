@@ -2,7 +2,7 @@ using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.IEnumerableExtensions;
-using BelreVo.Platform.Application.ICS.General.FileChooser;
+using static BelreVo.Platform.Application.ICS.General.FileChooser;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.RealTime;
 using BelreVo.Platform.Application.ICS.Model;
 using GalaSoft.MvvmLight.Command;
@@ -115,7 +115,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs
         private void LoadTickFileCommandHandler()
         {
             IDialogServices dialogService = Services.GetServiceOrThrow<IDialogServices>();
-            string path = dialogService.LaunchFileChooser(new FileType[] { FileType.TickDataJson }, DialogType.Open);
+            string path = dialogService.LaunchFileChooser(new FileType[] { FileType.TICK }, DialogType.Open);
 
             // A null or empty path means the chooser was dismissed, so nothing changes.
             if (String.IsNullOrEmpty(path))

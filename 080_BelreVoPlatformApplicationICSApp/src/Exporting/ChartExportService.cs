@@ -142,7 +142,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
             PhysicalSize size = null;
             // Only the prompt mode asks the user; the chosen size is kept as the next prompt
             // default while the mode and explicit size are left unchanged.
-            if(storedSize.Mode == ActiveChartSizeMode.PromptForSize)
+            if(storedSize.Mode == ActiveChartSizeMode.PromptOnExportForSize)
             {
                 size = storedSize.PromptSize;
                 var wasOk = this._dialogService.LaunchSizeSelectorDialog(ExportingResources.PromptForSizeDialogTitle, ExportingResources.PromptForSizeDialogMessage, ref size);
@@ -388,11 +388,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
             {
                 mList = ExcelConnectMode.RawDataSingle;
             }
-            else if(mode == ExcelDownloadMode.FdsCodes && target == ExcelDownloadTarget.SeparateWorksheets)
+            else if(mode == ExcelDownloadMode.FetchCodes && target == ExcelDownloadTarget.SeparateWorksheets)
             {
                 mList = ExcelConnectMode.FdsCodesSeparate;
             }
-            else if(mode == ExcelDownloadMode.FdsCodes && target == ExcelDownloadTarget.SingleWorksheet)
+            else if(mode == ExcelDownloadMode.FetchCodes && target == ExcelDownloadTarget.SingleWorksheet)
             {
                 mList = ExcelConnectMode.FdsCodesSingle;
             }

@@ -3,7 +3,6 @@ using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.Core.Logging;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Service.Logging;
 
 namespace BelreVo.Platform.Application.ICS.Application.Exporting
 {

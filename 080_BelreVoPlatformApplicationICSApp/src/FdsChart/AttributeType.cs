@@ -1,4 +1,3 @@
-using BelreVo.Platform.Application.ICS.Interop.BelreVoGraphInfo;
 using MSG = global::BelreVo.Platform.Application.ICS.Application.Services.Messaging;
 using SER = global::BelreVo.Platform.Application.ICS.Service.Serialization;
 

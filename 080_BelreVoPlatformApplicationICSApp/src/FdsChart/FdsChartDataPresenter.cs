@@ -2,14 +2,13 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.FdsChart;
 using BelreVo.Platform.Application.ICS.Model.Services;
-using BelreVo.Platform.Application.ICS.Presentation;
 using BelreVo.Platform.Application.ICS.Utilities;
 using log4net;
 
@@ -197,7 +196,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             var normalizedData = NormalizeInputData(data);
             FdsChartWrapper.ObjectAction(
                 Name,
-                ActionFlags.ObjVal,
+                ActionFlags.ACTION_OBJECT_VALUES,
                 FdsChartConstants.ReplaceObjectAction,
                 normalizedData);
 
@@ -255,7 +254,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             var normalizedData = NormalizeInputData(data);
             FdsChartWrapper.ObjectAction(
                 Name,
-                ActionFlags.ObjVal,
+                ActionFlags.ACTION_OBJECT_VALUES,
                 FdsChartConstants.ReplaceLastObjectAction,
                 normalizedData);
         }
@@ -273,7 +272,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             var normalizedData = NormalizeInputData(data);
             FdsChartWrapper.ObjectAction(
                 Name,
-                ActionFlags.ObjVal,
+                ActionFlags.ACTION_OBJECT_VALUES,
                 FdsChartConstants.AppendObjectAction,
                 normalizedData);
         }
@@ -291,7 +290,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             var normalizedData = NormalizeInputData(data);
             FdsChartWrapper.ObjectAction(
                 Name,
-                ActionFlags.ObjVal,
+                ActionFlags.ACTION_OBJECT_VALUES,
                 FdsChartConstants.AppendLastObjectAction,
                 normalizedData);
         }
@@ -313,17 +312,17 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         {
             // The object is unset from every parent array before it is deleted, so no array keeps
             // a link to the deleted object.
-            foreach (var parentName in GetParentNamesOfType(ObjectType.OBJ_ARRAY))
+            foreach (var parentName in GetParentNamesOfType(ObjectType.FC_ARRAY))
             {
-                FdsChartWrapper.UnsetChild(parentName, Name, ChildFlags.DisconnectOnly);
+                FdsChartWrapper.UnsetChild(parentName, Name, ChildFlags.CHILD_DISCONNECT_ONLY);
             }
 
-            FdsChartWrapper.DeleteObject(Name, DeleteFlags.PointOnly);
+            FdsChartWrapper.DeleteObject(Name, DeleteFlags.DELETE_POINT_ONLY_FLAG);
         }
 
         protected override ObjectType ViewObjectType
         {
-            get { return ObjectType.OBJ_DATA; }
+            get { return ObjectType.FC_DATA; }
         }
 
         /// <summary>
@@ -381,10 +380,10 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             switch (addFlag)
             {
                 // UTC values are stored as longs, so they share the long NA.
-                case AddFlags.Long:
-                case AddFlags.UTC:
+                case AddFlags.ADD_INT_DATA:
+                case AddFlags.ADD_UTC_DATA:
                     return NA.NAFromT<long>();
-                case AddFlags.String:
+                case AddFlags.ADD_STRING_DATA:
                     return NA.NAFromT<string>();
                 // Double and any other flag fall back to the double NA.
                 default:
@@ -403,7 +402,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
                 // Only Long data is converted; all other flags pass through unchanged. The
                 // conversion is lazy and runs when the result is enumerated.
-                return addFlag != AddFlags.Long
+                return addFlag != AddFlags.ADD_INT_DATA
                     ? data
                     : NormalizeDataCore(data);
             }
@@ -420,9 +419,9 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             {
                 // This must match NormalizeData: a Long series is created as Double, so the values
                 // written to it must be doubles as well.
-                return addFlag != AddFlags.Long
+                return addFlag != AddFlags.ADD_INT_DATA
                     ? addFlag
-                    : AddFlags.Double;
+                    : AddFlags.ADD_FLOAT_DATA;
             }
         }
 

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
@@ -36,7 +36,13 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             ConnectToViewCore(label);
         }
 
-        protected abstract void ConnectToViewCore(string label);
+        /// <remarks>
+        /// Presenters of objects that the model creates (series, plots) don't connect them.
+        /// </remarks>
+        protected virtual void ConnectToViewCore(string label)
+        {
+            throw new NotSupportedException("Connecting this object to the view is not supported.");
+        }
 
         /// <summary>
         /// This may be called repeatedly, and calling it when nothing is connected returns without
@@ -59,7 +65,10 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         /// Runs only while connected. On return the engine must no longer report the object, or the
         /// postcondition of DisconnectFromView fails.
         /// </summary>
-        protected abstract void DisconnectFromViewCore();
+        protected virtual void DisconnectFromViewCore()
+        {
+            throw new NotSupportedException("Disconnecting this object from the view is not supported.");
+        }
 
         /// <summary>
         /// Initializes a new instance of the <see cref="FdsChartObjectViewModel" /> class.
@@ -109,7 +118,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
             string attributeValue = FdsChartWrapper.GetAttribute<string>(
                 this.Name,
-                GetFlags.ALL_ATTRS | GetFlags.NO_VECTORS,
+                GetFlags.GET_ALL_ATTRS | GetFlags.GET_NO_VECTORS,
                 attributeName: propertyName);
 
             return attributeValue;
@@ -152,7 +161,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
             var attribute = fdsChartWrapper.GetAttribute<T>(
                 objectName,
-                GetFlags.ALL_ATTRS,
+                GetFlags.GET_ALL_ATTRS,
                 attributeName);
 
             return attribute;
@@ -170,11 +179,11 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             switch (attribute.Type)
             {
                 case AttributeType.User:
-                    this.FdsChartWrapper.SetAttribute(this.Name, SetFlags.USER_ATTR, attribute.Name, attribute.Value);
+                    this.FdsChartWrapper.SetAttribute(this.Name, SetFlags.UserAttribute, attribute.Name, attribute.Value);
                     break;
 
                 case AttributeType.Application:
-                    this.FdsChartWrapper.SetAttribute(this.Name, SetFlags.APP_ATTR, attribute.Name, attribute.Value);
+                    this.FdsChartWrapper.SetAttribute(this.Name, SetFlags.SET_APP_FLAGS, attribute.Name, attribute.Value);
                     break;
 
                 default:
@@ -222,8 +231,8 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
             // Application attributes are written before user attributes. Both writes pass SILENT.
             // An empty group is still passed through as an empty list.
-            this.FdsChartWrapper.SetAttributes(this.Name, SetFlags.APP_ATTR | SetFlags.SILENT, appAttributes);
-            this.FdsChartWrapper.SetAttributes(this.Name, SetFlags.USER_ATTR | SetFlags.SILENT, userAttributes);
+            this.FdsChartWrapper.SetAttributes(this.Name, SetFlags.SET_APP_FLAGS | SetFlags.Silent, appAttributes);
+            this.FdsChartWrapper.SetAttributes(this.Name, SetFlags.UserAttribute | SetFlags.Silent, userAttributes);
         }
 
         /// <summary>
@@ -332,16 +341,16 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
             switch (objectType)
             {
-                case ObjectType.FCO_PAGE:
-                    objectTypeAsGetFlag = GetFlags.TYPE_PAGE;
+                case ObjectType.FC_PAGE:
+                    objectTypeAsGetFlag = GetFlags.GET_TYPE_PAGE;
                     break;
 
-                case ObjectType.FCO_PLOT:
-                    objectTypeAsGetFlag = GetFlags.TYPE_PLOT;
+                case ObjectType.FC_PLOT:
+                    objectTypeAsGetFlag = GetFlags.GET_TYPE_PLOT;
                     break;
 
-                case ObjectType.FCO_LEGEND:
-                    objectTypeAsGetFlag = GetFlags.TYPE_LEGEND;
+                case ObjectType.FC_LEGEND:
+                    objectTypeAsGetFlag = GetFlags.GET_TYPE_LEGEND;
                     break;
 
                 default:
@@ -372,16 +381,16 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
             switch (objectType)
             {
-                case ObjectType.FCO_PAGE:
-                    objectTypeAsGetFlag = GetFlags.TYPE_PAGE;
+                case ObjectType.FC_PAGE:
+                    objectTypeAsGetFlag = GetFlags.GET_TYPE_PAGE;
                     break;
 
-                case ObjectType.FCO_PLOT:
-                    objectTypeAsGetFlag = GetFlags.TYPE_PLOT;
+                case ObjectType.FC_PLOT:
+                    objectTypeAsGetFlag = GetFlags.GET_TYPE_PLOT;
                     break;
 
-                case ObjectType.FCO_LEGEND:
-                    objectTypeAsGetFlag = GetFlags.TYPE_LEGEND;
+                case ObjectType.FC_LEGEND:
+                    objectTypeAsGetFlag = GetFlags.GET_TYPE_LEGEND;
                     break;
 
                 default:
@@ -415,7 +424,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                     return new Dictionary<string, string>();
                 }
 
-                return this.GetAttributes(GetFlags.USER_ATTRS);
+                return this.GetAttributes(GetFlags.GET_USER_ATTRS);
             }
         }
 
@@ -435,7 +444,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                     return new Dictionary<string, string>();
                 }
 
-                return this.GetAttributes(GetFlags.APP_ATTRS);
+                return this.GetAttributes(GetFlags.GET_APP_ATTRS);
             }
         }
 

@@ -1,6 +1,6 @@
 using System;
 using System.Diagnostics.Contracts;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
@@ -52,7 +52,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         {
             get
             {
-                return ObjectType.FCO_PLOT;
+                return ObjectType.FC_PLOT;
             }
         }
 

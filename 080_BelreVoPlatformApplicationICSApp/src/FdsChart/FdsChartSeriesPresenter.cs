@@ -3,12 +3,14 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Windows.Media;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Utilities;
+using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
+using FCPlacement = BelreVo.Interop.WelleDor.FCPlacement;
 
 
 namespace BelreVo.Platform.Application.ICS.Application.FdsChart
@@ -21,7 +23,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
     {
         protected override ObjectType ViewObjectType
         {
-            get { return ObjectType.Data; }
+            get { return ObjectType.FC_DATA; }
         }
 
         public static FdsChartSeriesPresenter CreateConnectedPresenter([UIServices] IServiceProvider services, string objectName)
@@ -43,7 +45,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                 DrawStyle drawStyle;
                 // The attribute is stored as text; an empty or unrecognised name (parsed
                 // case-sensitively) yields DrawStyle.Invalid instead of throwing.
-                return Enum.TryParse(GetObjectAttribute<string>(FdsChartConstants.DrawStyle), false, out drawStyle) ? drawStyle : DrawStyle.Invalid;
+                return Enum.TryParse(GetObjectAttribute<string>(FdsChartConstants.DrawStyle), false, out drawStyle) ? drawStyle : DrawStyle.FC_DRAW_NONE;
             }
             
             set
@@ -62,7 +64,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             get
             {
                 return this.Services.GetServiceOrThrow<IChartWrapper>().
-                    GetAttribute<bool>(Name, GetFlags.GetUser, OutlineColorForcedPropertyName);
+                    GetAttribute<bool>(Name, GetFlags.GET_USER_ATTRS, OutlineColorForcedPropertyName);
             }
 
             set
@@ -71,7 +73,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                 // Written with DoNotUpdateOrRedraw, so changing this flag alone never triggers a
                 // chart refresh; it only records state for later reads.
                 this.Services.GetServiceOrThrow<IChartWrapper>().
-                    SetAttribute(Name, SetFlags.DoNotUpdateOrRedraw, OutlineColorForcedPropertyName, strValue);
+                    SetAttribute(Name, SetFlags.NoRedraw, OutlineColorForcedPropertyName, strValue);
             }
         }
 
@@ -105,7 +107,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                 FCPlacement fCPlacement;
                 // Falls back to FcPlacementLeft when the stored text is empty or not a valid
                 // FCPlacement name.
-                return Enum.TryParse(GetObjectAttribute<string>(FdsChartConstants.SeriesValuePlacement), false, out fCPlacement) ? fCPlacement : FCPlacement.FcPlacementLeft;
+                return Enum.TryParse(GetObjectAttribute<string>(FdsChartConstants.SeriesValuePlacement), false, out fCPlacement) ? fCPlacement : FCPlacement.FC_PLACEMENT_POINT;
             }
             set { SetObjectAttribute(new Model.Attribute<FCPlacement>(AttributeType.User, FdsChartConstants.SeriesValuePlacement, value)); }
         }
@@ -122,7 +124,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
         public IEnumerable<string> DataChildrenNames
         {
-            get { return GetChildrenNamesOfType(ObjectType.Array); }
+            get { return GetChildrenNamesOfType(ObjectType.FC_ARRAY); }
         }
 
         public string ColorDataChildName

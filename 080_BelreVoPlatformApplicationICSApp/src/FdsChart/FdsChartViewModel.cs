@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.FdsMenus;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
@@ -84,14 +84,14 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
         protected override ObjectType ViewObjectType
         {
-            get { return ObjectType.CHART; }
+            get { return ObjectType.FC_PAGE; }
         }
 
         void AddOperationCallbacks()
         {
             IOperationManager opMgr = Services.GetServiceOrThrow<IOperationManager>();
 
-            opMgr.AddBehaviorDoneCallback(OperationBehavior.RequiresRefresh, OnRequiresRefreshEnd);
+            opMgr.AddBehaviorDoneCallback(OperationBehavior.RequiresRedraw, OnRequiresRefreshEnd);
             opMgr.AddBehaviorCallbacks(OperationBehavior.StateVolatile, OnStateVolatileBegin, OnStateVolatileEnd);
         }
 
@@ -199,7 +199,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
         public void QuickPrint()
         {
-            FdsChartWrapper.ObjectAction(String.Empty, ActionFlags.CALLBACK_NONE, "Print", ((Int32)PrintType.NONINTERACTIVE).ToString());
+            FdsChartWrapper.ObjectAction(String.Empty, ActionFlags.ACTION_NO_FLAGS, "Print", ((Int32)PrintType.NONINTERACTIVE).ToString());
         }
 
         #region Private Members
@@ -353,7 +353,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         public String GetSelectedObject()
         {
             // Get array of Objects below cursor
-            String[] cursorObjects = FdsChartWrapper.ObjectAction<String[]>("", ActionFlags.CALLBACK_NONE, "GetSelectedObjectList", "");
+            String[] cursorObjects = FdsChartWrapper.ObjectAction<String[]>("", ActionFlags.ACTION_NO_FLAGS, "GetSelectedObjectList", "");
 
             // Uses the FirstOrDefault overload that takes a default value, so an empty list gives
             // an empty string. Text after the last colon is the object name. "a:b:c" gives "c",
@@ -451,16 +451,16 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         {
             switch (args.FormatAction)
             {
-                case FormatterEventArgs.FormatterAction.CLOSED:
+                case FormatterEventArgs.FormatterAction.Closed:
                     FormatterClosed();
                     _formatterStatus = FormatterStatus.CLOSED;
                     break;
-                case FormatterEventArgs.FormatterAction.OPENED:
+                case FormatterEventArgs.FormatterAction.Opened:
                     LogUsageUtilities.TryLogAsJsonValue(LoggingConstants.UsageLogging, "Formatter", () => new { OpenFormatter = true });
                     FormatterOpened();
                     _formatterStatus = FormatterStatus.OPENED;
                     break;
-                case FormatterEventArgs.FormatterAction.APPLIED:
+                case FormatterEventArgs.FormatterAction.Applied:
                     FormatterApplied();
                     break;
                 default:
@@ -498,7 +498,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                     .GetOnAxisCrosshairLabelAttributes(seriesNameForLabelText, labelsOn, yAxesWithLabelOn, xAxesWithLabelOn);
 
                 //apply the attrs
-                FdsChartWrapper.SetAttributes(plotName, SetFlags.NO_REDRAW, attrs);
+                FdsChartWrapper.SetAttributes(plotName, SetFlags.NoRedraw, attrs);
             }
         }
 
@@ -506,7 +506,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         {
             // A plot with no children yields empty sets. Empty axis names are skipped, and the
             // sets remove duplicates.
-            List<String> childSeriesList = FdsChartWrapper.GetAttribute<List<String>>(plotName, GetFlags.CALLBACK_NONE, "Children");
+            List<String> childSeriesList = FdsChartWrapper.GetAttribute<List<String>>(plotName, GetFlags.GET_NO_FLAGS, "Children");
             yAxesInUse = new HashSet<String>();
             xAxesInUse = new HashSet<String>();
 
@@ -515,14 +515,14 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                 foreach (String seriesName in childSeriesList)
                 {
                     //YAxis
-                    String yAxis = FdsChartWrapper.GetAttribute<String>(seriesName, GetFlags.CALLBACK_NONE, "OnYAxis");
+                    String yAxis = FdsChartWrapper.GetAttribute<String>(seriesName, GetFlags.GET_NO_FLAGS, "OnYAxis");
                     if (!String.IsNullOrEmpty(yAxis))
                     {
                         yAxesInUse.Add(yAxis);
                     }
 
                     //XAxis
-                    String xAxis = FdsChartWrapper.GetAttribute<String>(seriesName, GetFlags.CALLBACK_NONE, "OnXAxis");
+                    String xAxis = FdsChartWrapper.GetAttribute<String>(seriesName, GetFlags.GET_NO_FLAGS, "OnXAxis");
                     if (!String.IsNullOrEmpty(xAxis))
                     {
                         xAxesInUse.Add(xAxis);
@@ -538,7 +538,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             foreach (String yAxis in axesToCheck)
             {
                 // is the yLabel attribute set to true?
-                if (FdsChartWrapper.GetAttribute<Boolean>(plotName, GetFlags.CALLBACK_NONE, (yAxis + "Label")))
+                if (FdsChartWrapper.GetAttribute<Boolean>(plotName, GetFlags.GET_NO_FLAGS, (yAxis + "Label")))
                 {
                     axesWithLabelOn.Add(yAxis);
                 }
@@ -549,7 +549,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         public void ApplyPrimaryYAxisPosition(YAxisPosition axisPosition)
         {
             var fdsAxisPosition = (int)axisPosition.ToFdsChartPosition();
-            FdsChartWrapper.SetAttribute(String.Empty, SetFlags.CALLBACK_NONE, FdsChartConstants.YAxisPosition, fdsAxisPosition);
+            FdsChartWrapper.SetAttribute(String.Empty, SetFlags.SET_NO_FLAGS, FdsChartConstants.YAxisPosition, fdsAxisPosition);
         }
 
         #endregion
@@ -574,7 +574,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 
                 IOperationManager opMgr = Services.GetService<IOperationManager>();
 
-                opMgr.RemoveBehaviorDoneCallback(OperationBehavior.RequiresRefresh, OnRequiresRefreshEnd);
+                opMgr.RemoveBehaviorDoneCallback(OperationBehavior.RequiresRedraw, OnRequiresRefreshEnd);
                 opMgr.RemoveBehaviorCallbacks(OperationBehavior.StateVolatile, OnStateVolatileBegin, OnStateVolatileEnd);
             }
 

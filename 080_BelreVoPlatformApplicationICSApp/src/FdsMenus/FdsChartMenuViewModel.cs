@@ -229,10 +229,10 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus
 			generator.OpenSubmenu("Toolbars", FdsChartResources.Toolbars);
 
 			generator.AddEntry(new MenuEntry("Show Top Toolbar", FdsChartResources.ShowTopToolbar, info => this.IsTopToolbarVisible = !this.IsTopToolbarVisible,
-				ToggleType.Check, this.IsTopToolbarVisible ? IsToggled.Toggled : IsToggled.NotToggled));
+				ToggleType.CanToggle, this.IsTopToolbarVisible ? IsToggled.On : IsToggled.Off));
 
 			generator.AddEntry(new MenuEntry("Show Tabs", FdsChartResources.ShowTabs, info => this.IsTabStripVisible = !this.IsTabStripVisible,
-				ToggleType.Check, this.IsTabStripVisible ? IsToggled.Toggled : IsToggled.NotToggled));
+				ToggleType.CanToggle, this.IsTabStripVisible ? IsToggled.On : IsToggled.Off));
 
 			generator.CloseSubmenu();
 

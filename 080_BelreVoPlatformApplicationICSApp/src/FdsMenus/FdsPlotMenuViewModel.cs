@@ -85,11 +85,11 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus
             {
                 AppendPriceChartPlotMenu(generator);
             }
-            else if (_chartProx.ChartType == ChartType.Spread)
+            else if (_chartProx.ChartType == ChartType.SPREAD)
             {
                 AppendSpreadChartPlotMenu(generator);
             }
-            else if (_chartProx.ChartType == ChartType.Yield)
+            else if (_chartProx.ChartType == ChartType.YIELD_CURVE)
             {
                 AppendYieldChartPlotMenu(generator);
             }
@@ -309,8 +309,8 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus
                                           event_value = !selectedAnnotations.Contains(annotId)
                                       });
                     },
-                ToggleType.Checkbox,
-                selectedAnnotations.Contains(annotId) ? IsToggled.No : IsToggled.Yes));
+                ToggleType.CanToggle,
+                selectedAnnotations.Contains(annotId) ? IsToggled.Off : IsToggled.On));
         }
 
         private FdsSeriesMenuViewModel SeriesMenuFromProxy(SeriesProxy serProx)

@@ -15,9 +15,7 @@ using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Application.Messages;
 using BelreVo.Platform.Application.ICS.Application.Parameters;
 using BelreVo.Platform.Application.ICS.Application.Services;
-using BelreVo.Platform.Application.ICS.Application.SystemWidePreferences;
 using BelreVo.Platform.Application.ICS.Application.TDI;
-using BelreVo.Platform.Application.ICS.Application.ViewModels.ChartFormAnalytics;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.EaTorvozoService;
@@ -217,11 +215,11 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 				Services.GetServiceOrThrow<BindableInstancePropertiesService>().DisableUI();
 				// The travelling identifiers must be set before the new document is created so the
 				// new time-series chart picks up the clicked ticker.
-				symbolService.SetTravellingIdentifiers(ChartType.TimeSeries, new IdentifiersState(new[] { ticker }, new[] { ticker }));
+				symbolService.SetTravellingIdentifiers(ChartType.PRICE, new IdentifiersState(new[] { ticker }, new[] { ticker }));
 				IChartTabService tabService = Services.GetServiceOrThrow<IChartTabService>();
 				IChartTab tab = tabService.CreateTab();
 				tabService.Activate(tab);
-				Task<bool> documentTask = Services.GetServiceOrThrow<IChartsServices>().NewDocumentAsync(String.Empty, ChartType.Price, false, NewTabOptions.None);
+				Task<bool> documentTask = Services.GetServiceOrThrow<IChartsServices>().NewDocumentAsync(String.Empty, ChartType.PRICE, false, NewTabOptions.CurrentTab);
 				coordinator.ContinueOnUI(documentTask, () => {
 					// CurrentChartProxy is read after activation and document creation, so it
 					// refers to the newly created chart, not to _chartProx.
@@ -356,10 +354,10 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 			}
 
 			if ( SupportsPeriod ) {
-				var period = Period.CustomDateRange;
+				var period = Period.Custom;
 				// A matching named period exists only for relative ranges ending at the last date;
 				// otherwise the radio selection stays on Custom Date Range.
-				if ( _chartProx.EndDate.DateEnum == ContextRelativeDateEnum.XAgoToLast ) {
+				if ( _chartProx.EndDate.DateEnum == ContextRelativeDateEnum.LastTradingRecord ) {
 					// The chart start date is compared ordinally against each period's FQL start
 					// string; when several entries match, the first one wins.
 					List<KeyValuePair<Period, PeriodData>> queryPriodDataEntry = Globals.PeriodDataDictionary
@@ -373,7 +371,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 				generator.OpenSubmenu("Dates", FdsChartResources.Date);
 				// Custom Date Range is excluded here and appended last with its own click action,
 				// which opens the date tab of the options dialog instead of setting a period.
-				foreach ( Period each in PeriodMenuOptions.Where(t => t != Period.CustomDateRange) ) {
+				foreach ( Period each in PeriodMenuOptions.Where(t => t != Period.Custom) ) {
 					generator.AddEntry(SharedMenuGenerators.GeneratePeriodMenuEntry(period, each, per => {
 						LogUsageUtilities.TryLogAsJsonValue(LogUsageUtilities.LogConstants.ChartOps, () => new {
 							rightClick = "rightClick",
@@ -387,7 +385,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 					var message = new ChartOptionsDialogMessage(_chartProx, typeof(DateTabViewModel));
 					periodMessenger.Send(message);
 				};
-				generator.AddEntry(SharedMenuGenerators.GeneratePeriodMenuEntry(period, Period.CustomDateRange, periodClick));
+				generator.AddEntry(SharedMenuGenerators.GeneratePeriodMenuEntry(period, Period.Custom, periodClick));
 				generator.CloseSubmenu();
 			}
 
@@ -432,15 +430,15 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 		// Y-Axis
 		private void AppendInYAxisMenu(MenuGenerator generator) {
 			generator.OpenSubmenu("Y Axis", FdsChartResources.YAxis, true);
-			generator.AddEntry(GenerateYAxisMenuEntry(AxisType.Left));
-			generator.AddEntry(GenerateYAxisMenuEntry(AxisType.Right));
-			generator.AddEntry(GenerateYAxisMenuEntry(AxisType.Hidden));
-			generator.AddEntry(GenerateYAxisMenuEntry(AxisType.HiddenRight));
+			generator.AddEntry(GenerateYAxisMenuEntry(AxisType.AXIS_LEFT));
+			generator.AddEntry(GenerateYAxisMenuEntry(AxisType.AXIS_RIGHT));
+			generator.AddEntry(GenerateYAxisMenuEntry(AxisType.AXIS_HIDDEN));
+			generator.AddEntry(GenerateYAxisMenuEntry(AxisType.AXIS_HIDDEN));
 
 			// Auto is offered only when the series behaviour allows automatic axis placement; the
 			// other four axis choices are always listed.
 			if ( _seriesProx.ChartTypeBehavior.CanUseAutoAxis ) {
-				generator.AddEntry(GenerateYAxisMenuEntry(AxisType.Auto));
+				generator.AddEntry(GenerateYAxisMenuEntry(AxisType.AXIS_AUTO));
 			}
 			generator.CloseSubmenu();
 		}
@@ -451,7 +449,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 					rightClick = "rightClick"
 				});
 				_seriesProx.SetAxisAsync(axis);
-			}), toggleType: ToggleType.Radio, isToggled: YAxis == axis ? IsToggled.On : IsToggled.Off);
+			}), toggleType: ToggleType.CanToggle, isToggled: YAxis == axis ? IsToggled.On : IsToggled.Off);
 		}
 
 		private MenuEntry GenerateYAxisMenuEntry(AxisType axis) {
@@ -479,7 +477,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 					freq = frequency.LogDescription
 				});
 				_seriesProx.SetFrequencyAsync(frequency);
-			}), toggleType: ToggleType.Radio, isToggled: Frequency == frequency ? IsToggled.On : IsToggled.Off);
+			}), toggleType: ToggleType.CanToggle, isToggled: Frequency == frequency ? IsToggled.On : IsToggled.Off);
 		}
 
 		// Draw Styles
@@ -490,7 +488,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 			}
 			// The current draw style is read from the native chart by series name; if its name
 			// cannot be resolved, the More entry is shown as selected instead.
-			long drawStyle = _chartWrapper.GetAttribute<long>(_seriesProx.Name, default(BelreVo.Interop.ZendeNia.GetFlags), "DrawStyle");
+			long drawStyle = _chartWrapper.GetAttribute<long>(_seriesProx.Name, default(BelreVo.Interop.WelleDorUnicode.GetFlags), "DrawStyle");
 			string drawStyleName = String.Empty;
 			bool drawStyleNameResolved = _chartWrapper.ResolveDrawStyleName(drawStyle, ref drawStyleName);
 			generator.OpenSubmenu("Draw Style", FdsChartResources.DrawStyle, hasCheckMenu: true);
@@ -508,12 +506,12 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 							// clicked, addressed by series id, not the captured _chartProx.
 							var action = new Action<FDSChartMenuInfo>(_ => ServiceProviderExtensions.GetServiceOrThrow<IChartingApplication>(Services).ShellViewModel.ChartApplication.Engine.CurrentChartProxy.SetDrawStyleAsync(SeriesId, key));
 							generator.AddEntry(new MenuEntry(
-								title, title, action, toggleType: ToggleType.Radio,
+								title, title, action, toggleType: ToggleType.CanToggle,
 								isToggled: drawStyleNameResolved && drawStyleName == title ? IsToggled.On : IsToggled.Off
 							));
 						}
 					}
-					generator.AddEntry(new FDSChartSystemMenuEntry("More...", FdsChartResources.More, "SYS_SERIES_DRAWSTYLE", ToggleType.Radio, isToggled: drawStyleNameResolved ? IsToggled.Off : IsToggled.On));
+					generator.AddEntry(new FDSChartSystemMenuEntry("More...", FdsChartResources.More, "SYS_SERIES_DRAWSTYLE", ToggleType.CanToggle, isToggled: drawStyleNameResolved ? IsToggled.Off : IsToggled.On));
 				}
 			}
 			generator.CloseSubmenu();
@@ -528,14 +526,14 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 			foreach ( string currencyMenuOption in CurrencyMenuOptions ) {
 				generator.AddEntry(GenerateCurrencyEntry(currencyMenuOption));
 			}
-			generator.AddEntry(new MenuEntry("Other...", FdsChartResources.Other, (_ => Services.GetService<IMessenger>().Send(new ChartOptionsDialogMessage(_chartProx, typeof(CurrencyTabViewModel)))), toggleType: ToggleType.Radio,
+			generator.AddEntry(new MenuEntry("Other...", FdsChartResources.Other, (_ => Services.GetService<IMessenger>().Send(new ChartOptionsDialogMessage(_chartProx, typeof(CurrencyTabViewModel)))), toggleType: ToggleType.CanToggle,
 				isToggled: CurrencyMenuOptions.All(cur => CurrencyTools.GetCodeFromName(cur) != SeriesCurrency) ? IsToggled.On : IsToggled.Off));
 			generator.CloseSubmenu();
 		}
 
 		private MenuEntry GenerateCurrencyEntry(string currencyName) {
 			string currencyCode = CurrencyTools.GetCodeFromName(currencyName);
-			return new MenuEntry(currencyName, currencyName, ((_) => _seriesProx.SetCurrencyAsync(new CurrencyInfo(currencyCode))), toggleType: ToggleType.Radio, isToggled: SeriesCurrency == currencyCode ? IsToggled.On : IsToggled.Off);
+			return new MenuEntry(currencyName, currencyName, ((_) => _seriesProx.SetCurrencyAsync(new CurrencyInfo(currencyCode))), toggleType: ToggleType.CanToggle, isToggled: SeriesCurrency == currencyCode ? IsToggled.On : IsToggled.Off);
 		}
 
 		// Annotations
@@ -618,7 +616,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 			// All is used only for its side effect: every item is first marked Removed, because
 			// the predicate always returns true and visits all items.
 			adapter.DataItems.All(item => {
-				item.State = ICS_Adapter.Data.SeriesState.Removed;
+				item.State = ICS_Adapter.Data.SeriesState.SS_DELETED;
 				return true;
 			});
 
@@ -632,7 +630,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 				}
 				data.Description = series.Label;
 				data.Formula = series.Fql;
-				data.State = ICS_Adapter.Data.SeriesState.Modified;
+				data.State = ICS_Adapter.Data.SeriesState.SS_UPDATED;
 			});
 
 			// The adapter is sent back keyed by the series name captured at construction.
@@ -726,7 +724,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 				var thisId = annotId;
 				var newArgs = SharedMenuGenerators.GetAnnotationArgs(thisId, selectedAnnotations, Services);
 				_chartProx.HandleAnnotationAsync(new SelectedAnnotation(thisId, newArgs, Services.GetServiceOrThrow<IStaticResourceManager>()), _seriesProx.Name);
-			}), toggleType: ToggleType.Radio, isToggled: selectedAnnotations.Contains(annotId) ? IsToggled.On : IsToggled.Off));
+			}), toggleType: ToggleType.CanToggle, isToggled: selectedAnnotations.Contains(annotId) ? IsToggled.On : IsToggled.Off));
 		}
 
 		// Comps Menu
@@ -763,7 +761,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 				// IsExtended on any other proxy throws here.
 				var _drawingSeriesProx = _seriesProx as TwoPointDrawingSeriesProxy;
 				generator.AddEntry(new MenuEntry("Stretch Across Chart", FdsChartResources.StretchAcrossChart, (_ => _chartProx.DrawingToolManager.ToggleStretchDrawingToolAsync(_drawingSeriesProx)),
-					toggleType: ToggleType.Radio, isToggled: _drawingSeriesProx.IsExtended ? IsToggled.On : IsToggled.Off));
+					toggleType: ToggleType.CanToggle, isToggled: _drawingSeriesProx.IsExtended ? IsToggled.On : IsToggled.Off));
 			}
 
 			if ( SupportsRemovalTool ) {

@@ -4,7 +4,6 @@ using System.Linq;
 using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
-using BelreVo.Platform.Application.ICS.General.DateRange;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using GalaSoft.MvvmLight.Command;
 

@@ -7,23 +7,23 @@ namespace BelreVo.Platform.Application.ICS.Application.Frequency
     using System.Diagnostics.Contracts;
     using System.Linq;
     using System.Linq.Expressions;
-
     using Core;
-
     using General;
     using General.ChartTypeBehavior;
+
+
     using General.Frequency;
     using General.Utilities;
 
     using Model;
     using Model.Proxies;
     using Model.Services;
-
     using Parameters;
 
-    using Parameters.UI;
 
+    using Parameters.UI;
     using Utilities;
+
     using BelreVo.Platform.Application.ICS.Model.Perquency;
     using BelreVo.Platform.Application.ICS.Application.Services;
 
@@ -175,7 +175,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Frequency
             foreach (FrequencyItemViewModel frequencyVM in frequencyVMs)
             {
                 //every frequency other than the chart frequency is re-evaluated against our date span
-                if(frequencyVM.Value.Type != FrequencyType.ChartFrequency)
+                if(frequencyVM.Value.Type != FrequencyType.Historical)
                 {
                     var frequencyService = this._services.GetServiceOrThrow<IFrequencyService>();
                     // Reading ResolvedPeriodInfo here may trigger the lazy resolution on the first

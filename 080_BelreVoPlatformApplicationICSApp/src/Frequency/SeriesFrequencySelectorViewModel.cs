@@ -47,7 +47,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Frequency
         {
             // Chart frequency, or no unit chosen, has no span constraint, so any interval from 1
             // is allowed.
-            if (this.SelectedFrequencyUnit == null || this.SelectedFrequencyUnit.Type == FrequencyType.ChartFrequency)
+            if (this.SelectedFrequencyUnit == null || this.SelectedFrequencyUnit.Type == FrequencyType.Historical)
             {
                 this.MinInterval = 1;
                 return;

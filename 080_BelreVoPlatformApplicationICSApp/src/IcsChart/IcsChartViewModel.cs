@@ -22,7 +22,6 @@ using BelreVo.Platform.Application.ICS.General.Drawings;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Axis;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSource;
-using BelreVo.Platform.Application.ICS.Model.DrawingToolInstanceProperties;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.Model.Sliders;
@@ -265,7 +264,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         /// The chart control
         /// </summary>
         /// <invariant>result != null</invariant>
-        internal FDSChartUnicode ChartControl { get; private set; }
+        internal WelleDorUnicode ChartControl { get; private set; }
 
         public IChartWrapper FdsChartWrapper { get; private set; }
 
@@ -553,7 +552,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // SingleOrDefault throws if two remaining drawing series share the picked name.
             DrawingSeriesProxy pickedDrawingSeries = _chartProxy.PlotProxies.SelectMany(plot => plot.Series)
                 .OfType<DrawingSeriesProxy>()
-                .Where(drawingSeries => drawingSeries.ToolType != DrawingTools.AnnotatedRectangle
+                .Where(drawingSeries => drawingSeries.ToolType != DrawingTools.RectangleText
                                         && drawingSeries.ToolType != DrawingTools.YieldCurveAnnotation)
                 .SingleOrDefault(series => series.Name == drawingSeriesName);
             // A pick on a non-drawing series, or on one of the excluded tools, is ignored.
@@ -814,7 +813,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
 
             //GENT-131849 - pull the neutral color form T0 so secondary yaxis visibility calculation could apply the correct rules to it.
             Color fds_NeutralColor =
-                FdsChartUtilities.FdsChartAttributeValueToColor(FdsChartWrapper.GetAttribute<int>(string.Empty, BelreVo.Interop.ZendeNia.GetFlags.GET_NONE, $"SeriesColor{0}"));
+                FdsChartUtilities.FdsChartAttributeValueToColor(FdsChartWrapper.GetAttribute<int>(string.Empty, BelreVo.Interop.WelleDorUnicode.GetFlags.GET_NO_FLAGS, $"SeriesColor{0}"));
 
             Services.GetServiceOrThrow<IHostSettingsService>().NeutralColor = fds_NeutralColor;
         }

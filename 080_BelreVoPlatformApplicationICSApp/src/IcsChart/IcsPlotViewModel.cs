@@ -4,7 +4,7 @@ using System.Collections.Specialized;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Threading.Tasks;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.FdsChart;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
@@ -291,7 +291,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // Every attribute that the chosen set does not supply is reset, so switching between
             // tick mode and a span-based set leaves nothing behind from the previous set.
             var attrsToReset = DateRangeXAxisAttributes.Default.AllAttributes.Except(attrSetValues.Keys);
-            FdsChartWrapper.SetAttributes(XAxisName, SetFlags.ArrayItem | SetFlags.User, attrSetValues);
+            FdsChartWrapper.SetAttributes(XAxisName, SetFlags.ArrayItem | SetFlags.UserAttribute, attrSetValues);
             FdsChartWrapper.ResetAttributes(XAxisName, attrsToReset);
         }
 
@@ -299,13 +299,13 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         {
             switch (effectiveMode)
             {
-                case AlternatingBackgroundMode.DaysSinceEpoch:
+                case AlternatingBackgroundMode.Auto:
                 {
                     // DaysSinceEpoch turns alternating shading off on this axis.
                     FdsChartWrapper.SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.AlternatingBackground, false);
                     break;
                 }
-                case AlternatingBackgroundMode.DefaultColors:
+                case AlternatingBackgroundMode.Auto:
                 {
                     FdsChartWrapper.SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.AlternatingBackground, true);
                     FdsChartWrapper.SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.IntradayScaleMajorUnitBGStyle, 0);
@@ -315,7 +315,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
                     FdsChartWrapper.ResetAttribute(XAxisName, FdsChartConstants.IntradayScaleMajorUnitBGColor);
                     break;
                 }
-                case AlternatingBackgroundMode.CustomColors:
+                case AlternatingBackgroundMode.Custom:
                 {
                     FdsChartWrapper.SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.AlternatingBackground, true);
                     FdsChartWrapper.SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.IntradayScaleMajorUnitBGStyle, 0);
@@ -357,7 +357,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // range crosses a day boundary.
             if (!IsIntraday || !info.DateRange.CrossesDayBoundary)
             {
-                effectiveMode = AlternatingBackgroundMode.DaysSinceEpoch;
+                effectiveMode = AlternatingBackgroundMode.Auto;
             }
 
             ApplyAlternatingDaysSetting(effectiveMode);
@@ -509,7 +509,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
 
                 switch (option.OptionType)
                 {
-                    case TitleColorOptions.StyleSheet:
+                    case TitleColorOptions.Styleset:
                     {
                         // Stylesheet colours arrive asynchronously, so this attribute may be
                         // written after the Refresh call below.
@@ -531,13 +531,13 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
                         });
                         break;
                     }
-                    case TitleColorOptions.FollowSeriesColor:
+                    case TitleColorOptions.Series:
                     {
                         var followSeriesColor = (FollowSeriesColor)option;
                         // The colour is copied from the chart's current SeriesColor entry at this
                         // moment, so a later change to that series colour is not followed until
                         // title colours are applied again.
-                        string seriesColor = fdsChart.GetAttribute<string>("", GetFlags.NothingSpecial, $"SeriesColor{followSeriesColor.SeriesNumberToFollow}");
+                        string seriesColor = fdsChart.GetAttribute<string>("", GetFlags.GET_NO_FLAGS, $"SeriesColor{followSeriesColor.SeriesNumberToFollow}");
                         fdsChart.SetAttribute(Name, SetFlags.ArrayItem, titleColorAttributeName, seriesColor);
                         break;
                     }
@@ -556,7 +556,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
 
         #endregion
 
-        protected override ObjectType ViewObjectType => ObjectType.Plot;
+        protected override ObjectType ViewObjectType => ObjectType.FC_PLOT;
 
         protected override void Dispose(bool isDisposing)
         {

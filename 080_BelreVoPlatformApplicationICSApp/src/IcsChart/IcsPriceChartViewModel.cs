@@ -7,7 +7,6 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.Serialization;
-using BelreVo.Platform.Application.ICS.Properties;
 using BelreVo.Platform.Dialogs;
 
 

@@ -5,7 +5,7 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Linq.Expressions;
 using System.Threading.Tasks;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.FdsChart;
 using BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
@@ -460,8 +460,8 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         {
             // Empty object name queries a chart-level attribute; "1" means the Y axis sits on the
             // right.
-            bool axisIsOnRight = Services.GetService<IChartWrapper>().GetAttribute<string>("", GetFlags.kFlag_None, "YAxisPosition") == "1";
-            string axisIsOnString = Services.GetService<IChartWrapper>().GetAttribute<string>(Name, GetFlags.kFlag_None, "OnYAxis");
+            bool axisIsOnRight = Services.GetService<IChartWrapper>().GetAttribute<string>("", GetFlags.GET_NO_FLAGS, "YAxisPosition") == "1";
+            string axisIsOnString = Services.GetService<IChartWrapper>().GetAttribute<string>(Name, GetFlags.GET_NO_FLAGS, "OnYAxis");
             if (string.IsNullOrEmpty(axisIsOnString))
             {
                 // No label axis info is set in this case, so the previous placement stays.
@@ -556,7 +556,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // The chart availability flag is passed so the chart id can be compared with this
             // proxy's channel; a mismatch means the chart now belongs to a different channel and
             // the queued operation is skipped.
-            var chartId = Services.GetServiceOrThrow<IChartWrapper>().GetAttribute<int>("", GetFlags.kFlag_ShouldCheckChartAvailability, "ICS_CHART_ID");
+            var chartId = Services.GetServiceOrThrow<IChartWrapper>().GetAttribute<int>("", GetFlags.GET_CHECK_CHART_AVAILABILITY, "ICS_CHART_ID");
 
             if (chartId != _chartProx.ChartChannelId)
             {

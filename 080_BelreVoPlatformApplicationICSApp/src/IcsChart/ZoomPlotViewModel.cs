@@ -12,7 +12,7 @@ using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Utilities;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using ZoomExtents = BelreVo.Platform.Application.ICS.Model.HorizontalZoom.ZoomExtents;
 
 namespace BelreVo.Platform.Application.ICS.Application.IcsChart
@@ -52,22 +52,22 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         {
             var wrapper = Services.GetServiceOrThrow<IChartWrapper>();
             var xAxisName = string.Format("FC_{0}_Y_AXIS", Name);
-            wrapper.SetAttribute(XAxisName, SetFlags.NONE, "ZoomSliderRegion", "True");
-            wrapper.SetAttribute(XAxisName, SetFlags.NONE, "ZoomEnabled", "True");
-            wrapper.SetAttribute(XAxisName, SetFlags.NONE, "MajorGrid", Boolean.FalseString);
-            wrapper.SetAttribute(XAxisName, SetFlags.NONE, "MinorGrid", Boolean.FalseString);
-            wrapper.SetAttribute(XAxisName, SetFlags.NONE, "Grid", Boolean.FalseString);
-            wrapper.SetAttribute(XAxisName, SetFlags.NONE, "Ticks", Boolean.FalseString);
-            wrapper.SetAttribute(xAxisName, SetFlags.NONE, "MajorGrid", Boolean.FalseString);
-            wrapper.SetAttribute(xAxisName, SetFlags.NONE, "MinorGrid", Boolean.FalseString);
-            wrapper.SetAttribute(xAxisName, SetFlags.NONE, "Grid", Boolean.FalseString);
-            wrapper.SetAttribute(xAxisName, SetFlags.NONE, "Label", Boolean.FalseString);
-            wrapper.SetAttribute(xAxisName, SetFlags.NONE, "Ticks", Boolean.FalseString);
-            wrapper.SetAttribute(this.Name, SetFlags.NONE, "RightMargin", 15);
-            wrapper.SetAttribute(this.Name, SetFlags.NONE, "Legend", Boolean.FalseString);
+            wrapper.SetAttribute(XAxisName, SetFlags.SET_NO_FLAGS, "ZoomSliderRegion", "True");
+            wrapper.SetAttribute(XAxisName, SetFlags.SET_NO_FLAGS, "ZoomEnabled", "True");
+            wrapper.SetAttribute(XAxisName, SetFlags.SET_NO_FLAGS, "MajorGrid", Boolean.FalseString);
+            wrapper.SetAttribute(XAxisName, SetFlags.SET_NO_FLAGS, "MinorGrid", Boolean.FalseString);
+            wrapper.SetAttribute(XAxisName, SetFlags.SET_NO_FLAGS, "Grid", Boolean.FalseString);
+            wrapper.SetAttribute(XAxisName, SetFlags.SET_NO_FLAGS, "Ticks", Boolean.FalseString);
+            wrapper.SetAttribute(xAxisName, SetFlags.SET_NO_FLAGS, "MajorGrid", Boolean.FalseString);
+            wrapper.SetAttribute(xAxisName, SetFlags.SET_NO_FLAGS, "MinorGrid", Boolean.FalseString);
+            wrapper.SetAttribute(xAxisName, SetFlags.SET_NO_FLAGS, "Grid", Boolean.FalseString);
+            wrapper.SetAttribute(xAxisName, SetFlags.SET_NO_FLAGS, "Label", Boolean.FalseString);
+            wrapper.SetAttribute(xAxisName, SetFlags.SET_NO_FLAGS, "Ticks", Boolean.FalseString);
+            wrapper.SetAttribute(this.Name, SetFlags.SET_NO_FLAGS, "RightMargin", 15);
+            wrapper.SetAttribute(this.Name, SetFlags.SET_NO_FLAGS, "Legend", Boolean.FalseString);
             // This attribute is destroyed when the chart state is cleared; Dispose still sets it
             // back to False.
-            wrapper.SetAttribute(string.Empty, SetFlags.DESTROYED_ON_CLEAR, "HorizontalZoom", "True");
+            wrapper.SetAttribute(string.Empty, SetFlags.DestroyedOnClear, "HorizontalZoom", "True");
             // The stored extents are taken from the plot before the refresh, which checks them
             // against the data.
             _zoomExtents = _zoomPlot.ZoomExtents;
@@ -151,7 +151,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         {
             // With no series or no data presenter, NONE is returned so the type checks that use it
             // fall through to the plain conversion.
-            return !Series.Any() || !Series.First().DataPresenters.Any() ? AddFlags.NONE : Series.First().DataPresenters.First().DataType;
+            return !Series.Any() || !Series.First().DataPresenters.Any() ? AddFlags.ADD_NO_FLAGS : Series.First().DataPresenters.First().DataType;
         }
 
         /// <summary>
@@ -171,7 +171,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // Begin and end are each converted to the chart's string form; SetZoomExtents takes
             // them as one two-element array.
             var normalizedExtents = new[] { this.NormalizeZoomExtents(this.ZoomExtents.ZoomExtentBegin).ToString(), this.NormalizeZoomExtents(this.ZoomExtents.ZoomExtentEnd).ToString() };
-            this.FdsChartWrapper.ObjectAction(this.XAxisName, ActionFlags.OA, "SetZoomExtents", (object) normalizedExtents);
+            this.FdsChartWrapper.ObjectAction(this.XAxisName, ActionFlags.ACTION_OBJECT_APPEND, "SetZoomExtents", (object) normalizedExtents);
         }
 
         /// <summary>
@@ -186,7 +186,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             if(ShouldResetZoomExtent(extents[0]))
             {
                 var intialVale =  xDataPresenter.Data.First().ToString();
-                var normedValue = DataPointComponentFactory.CreateDataPointComponent(value: (double) 0,type:DataType.DOUBLE);
+                var normedValue = DataPointComponentFactory.CreateDataPointComponent(value: (double) 0,type:DataType.Float);
                 // Index data resets the begin to index 0; value data takes the first raw value and
                 // converts it back to a date or value of the series type.
                 extents[0] = xDataPresenter.TreatDataAsIndexValues ? (DataPointComponent) normedValue :  DenormalizeZoomExtents(new[] { intialVale }).First();
@@ -198,7 +198,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
                 string lastValue = xDataPresenter.Data.Last().ToString();
                 // The end resets to the last index, DataCount - 1, so with 10 points the extent
                 // becomes 9.
-                var normedValue = DataPointComponentFactory.CreateDataPointComponent(value: (double)xDataPresenter.DataCount-1,type:DataType.DOUBLE);
+                var normedValue = DataPointComponentFactory.CreateDataPointComponent(value: (double)xDataPresenter.DataCount-1,type:DataType.Float);
                 extents[1] = xDataPresenter.TreatDataAsIndexValues ? (DataPointComponent) normedValue : DenormalizeZoomExtents(new[] { lastValue }).First();
                 rTooperated = true;
             }
@@ -238,7 +238,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             {
                 // A date or time extent cannot be compared with index data, so a change of data
                 // kind always forces a reset.
-                if (extent.Type == DataType.DATE || extent.Type == DataType.TIME)
+                if (extent.Type == DataType.Date || extent.Type == DataType.DateTime)
                     return true;
             }
 
@@ -247,7 +247,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             {
                 // Likewise, an extent that is not a date or time cannot sit on value-based date
                 // data and is reset.
-                if (extent.Type != DataType.DATE && extent.Type != DataType.TIME)
+                if (extent.Type != DataType.Date && extent.Type != DataType.DateTime)
                     return true;
             }
 
@@ -308,7 +308,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         {
             // The chart returns the extents as strings in its own normalized form; they are
             // converted back below.
-            string[] extents = FdsChartWrapper.ObjectAction<string[]>(XAxisName, ActionFlags.OA, "QueryZoomExtents", "");
+            string[] extents = FdsChartWrapper.ObjectAction<string[]>(XAxisName, ActionFlags.ACTION_OBJECT_APPEND, "QueryZoomExtents", "");
             FdsChartDataPresenter xChild = GetXChildOfMirrorSeries();
 
             // Without a mirrored X presenter or a chart answer there is nothing to convert, so the
@@ -322,7 +322,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             {
                 // In index mode the chart strings are parsed as doubles, which keeps fractional
                 // positions from a drag.
-                zoomExtentsValues = new DataPointComponent[] { DataPointComponentFactory.CreateDataPointComponent(NaConvert.Convert<double>(extents[0]), DataType.DOUBLE), DataPointComponentFactory.CreateDataPointComponent(NaConvert.Convert<double>(extents[1]), DataType.DOUBLE) };
+                zoomExtentsValues = new DataPointComponent[] { DataPointComponentFactory.CreateDataPointComponent(NaConvert.Convert<double>(extents[0]), DataType.Float), DataPointComponentFactory.CreateDataPointComponent(NaConvert.Convert<double>(extents[1]), DataType.Float) };
             }
             else
             {
@@ -349,8 +349,8 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
                 // In index mode the inner bounds are fixed at index 1 and count - 2, so with 10
                 // points the range passed on is 1 to 8, one point in from each end.
                 double pointsRemaining = data.Count() - 2.0;
-                fromPoint = DataPointComponentFactory.CreateDataPointComponent(1.0,type:DataType.DOUBLE);
-                toPoint = DataPointComponentFactory.CreateDataPointComponent(pointsRemaining,type:DataType.DOUBLE);
+                fromPoint = DataPointComponentFactory.CreateDataPointComponent(1.0,type:DataType.Float);
+                toPoint = DataPointComponentFactory.CreateDataPointComponent(pointsRemaining,type:DataType.Float);
             }
             else
             {
@@ -390,17 +390,17 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             {
                 switch (denormalizedExtents.Position.Type)
                 {
-                    case DataType.DATE:
-                    case DataType.TIME:
+                    case DataType.Date:
+                    case DataType.DateTime:
                     {
                         TimeZoneInfo hostTimeZone = Services.GetServiceOrThrow<IHostSettingsService>().TimeZone;
                         resultValue = FdsChartUtilities.NormalizeDateTimeValues(new[] {denormalizedExtents.Position.Value}, GetDataType(), hostTimeZone).First();
                         break;
                     }
-                    case DataType.BOOL:
-                    case DataType.DOUBLE:
-                    case DataType.INT:
-                    case DataType.STRING:
+                    case DataType.Enum:
+                    case DataType.Float:
+                    case DataType.Int:
+                    case DataType.String:
                         resultValue = denormalizedExtents.Position.Value.ToString();
                         break;
                     default:
@@ -419,7 +419,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             AddFlags type = GetDataType();
             // Date, time and bool values need the host time zone conversion; other types are
             // wrapped as they are.
-            if (type == AddFlags.DATE || type == AddFlags.TIME || type == AddFlags.DATETIME || type == AddFlags.BOOL)
+            if (type == AddFlags.ADD_DATE_DATA || type == AddFlags.ADD_TIME_DATA || type == AddFlags.ADD_DATETIME_DATA || type == AddFlags.ADD_BOOL_DATA)
             {
                 return from unresolvedExtent in unresolvedExtents select DataPointComponentFactory.CreateDataPointComponent(DenormalizeDate(unresolvedExtent), type);
             }
@@ -436,7 +436,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         protected override void Dispose(bool isDisposing)
         {
             //The horizontal zoom gets cleared by the chart's state clear but we still need to clear the chart attribute.
-            FdsChartWrapper.SetAttribute(string.Empty, SetFlags.DESTROYED_ON_CLEAR, "HorizontalZoom", "False");
+            FdsChartWrapper.SetAttribute(string.Empty, SetFlags.DestroyedOnClear, "HorizontalZoom", "False");
             // The attribute change is sent before the listeners are removed.
             _chartProx.UpdateAsync();
             HookOrUnhookChartListeners(isHooking:false);

@@ -23,15 +23,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Infrastructure
         /// Called with the dedicated batching thread so services built by the factory are tied to
         /// that thread.
         /// </summary>
-        private readonly Func<FdsChartDispatcherThread, ServiceProvider> _batchingServicesFactory;
+        private readonly Func<AlvatecChartDispatcherThread, ServiceProvider> _batchingServicesFactory;
         private readonly IServiceProvider _uiServices;
         private readonly CancellationToken _cancellationToken;
 
         private BatchingServices _instance;
-        private FdsChartDispatcherThread _batchThread;
+        private AlvatecChartDispatcherThread _batchThread;
         internal BatchingServicesReferenceManager(
             [UIServices] IServiceProvider uiServices,
-            Func<FdsChartDispatcherThread, ServiceProvider> batchingServicesFactory,
+            Func<AlvatecChartDispatcherThread, ServiceProvider> batchingServicesFactory,
             CancellationToken token)
         {
             Contract.Requires(uiServices != null, "null != uiServices");
@@ -56,7 +56,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Infrastructure
 
             // Each instance gets its own new dispatcher thread, which DisposeBatchingServices
             // tears down.
-            _batchThread = new FdsChartDispatcherThread("Batching Service");
+            _batchThread = new AlvatecChartDispatcherThread("Batching Service");
             var batchingProvider = _batchingServicesFactory(_batchThread);
 
             _instance = new BatchingServices(

@@ -12,6 +12,8 @@ using BelreVo.Platform.Application.ICS.Model.TechnicalParameters;
 
 namespace BelreVo.Platform.Application.ICS.Application.Infrastructure
 {
+    using PropertyLibrary = BelreVo.Platform.Application.ICS.Model.Property.PropertyLibrary;
+
     /// <summary>
     /// Factory class that creates proxy objects wrapping their respective model objects.
     /// </summary>

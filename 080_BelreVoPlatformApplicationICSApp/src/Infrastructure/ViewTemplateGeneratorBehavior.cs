@@ -5,6 +5,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
 using System.Windows.Interactivity;
+using System.Windows.Media;
 using BelreVo.Platform.Application.ICS.Application.Converters;
 
 namespace BelreVo.Platform.Application.ICS.Application.Infrastructure

@@ -51,7 +51,7 @@ namespace BelreVo.Platform.Application.ICS.Application.MessageManagers
         {
             switch (proxy.ChartType)
             {
-                case ChartType.Line:
+                case ChartType.PRICE:
                     var newTabs = new List<ITabViewModel>();
                     newTabs.Add(new DateTabViewModel(proxy, _provider));
                     newTabs.Add(new YAxisTabViewModel(proxy, _provider));
@@ -79,7 +79,7 @@ namespace BelreVo.Platform.Application.ICS.Application.MessageManagers
                     }
 
                     return newTabs;
-                case ChartType.Area:
+                case ChartType.SPREAD:
                     var newAreaTabs = new List<ITabViewModel>();
                     newAreaTabs.Add(new DateTabViewModel(proxy, _provider));
                     newAreaTabs.Add(new YAxisTabViewModel(proxy, _provider));
@@ -95,7 +95,7 @@ namespace BelreVo.Platform.Application.ICS.Application.MessageManagers
                     }
 
                     return newAreaTabs;
-                case ChartType.Data:
+                case ChartType.YIELD_CURVE:
                     var newDataTabs = new List<ITabViewModel>();
                     // A Data chart can end up with no tabs, and LaunchChartOptionsDialog then
                     // throws from First().

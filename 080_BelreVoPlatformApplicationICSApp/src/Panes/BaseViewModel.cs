@@ -5,7 +5,6 @@ using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
-using BelreVo.ALVATEC.Platform.Diagnostics;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes
 {

@@ -1,7 +1,6 @@
 using System.Diagnostics.Contracts;
 using System.Threading.Tasks;
 using log4net;
-using BelreVo.Platform.Application.ICS.Application.ErrorService;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 

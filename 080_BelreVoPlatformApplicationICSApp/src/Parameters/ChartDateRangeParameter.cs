@@ -7,8 +7,6 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Presentation;
-using BelreVo.Platform.Application.ICS.Presentation.Converters;
 
 namespace BelreVo.Platform.Application.ICS.Application.Parameters
 {

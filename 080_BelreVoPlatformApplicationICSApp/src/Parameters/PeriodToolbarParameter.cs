@@ -2,12 +2,10 @@ using System;
 using System.Diagnostics.Contracts;
 using System.Threading.Tasks;
 using log4net;
-using BelreVo.Platform.Application.ICS.Application.ChartProperties.PeriodSettings;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Presentation;
 
 namespace BelreVo.Platform.Application.ICS.Application.Parameters
 {

@@ -1,6 +1,5 @@
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Presentation;
 
 namespace BelreVo.Platform.Application.ICS.Application.Parameters
 {

@@ -6,7 +6,6 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Presentation;
 using log4net;
 
 namespace BelreVo.Platform.Application.ICS.Application.Parameters

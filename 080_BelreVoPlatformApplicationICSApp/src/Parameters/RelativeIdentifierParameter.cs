@@ -7,7 +7,6 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.Model.Benchmarks;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
-using BelreVo.Platform.Application.ICS.Presentation;
 using log4net;
 using System.Threading.Tasks;
 

@@ -15,15 +15,15 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
     /// </summary>
     public abstract class AlvatecChartPropertyCategoryVM : ObservableObject, IDisposable
     {
-        protected readonly ObservableCollectionProperty<AlvatecChartPropertyVM> _propertiesInCategory;
-        protected readonly AlvatecChartPropertyCategoryProxy _category;
-        private readonly BoundProperty<AlvatecChartPropertyCategoryType> _catType;
+        protected readonly ObservableCollectionProperty<FdsChartPropertyVM> _propertiesInCategory;
+        protected readonly FdsChartPropertyCategoryProxy _category;
+        private readonly BoundProperty<FdsChartPropertyCategoryType> _catType;
 
         /// <summary>
         /// Setting replaces the contents of the existing collection instead of swapping the
         /// instance, so subscriptions on the collection stay in place.
         /// </summary>
-        public IList<AlvatecChartPropertyVM> PropertiesInCategory
+        public IList<FdsChartPropertyVM> PropertiesInCategory
         {
             get
             {
@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
             }
         }
 
-        public AlvatecChartPropertyCategoryType CategoryType
+        public FdsChartPropertyCategoryType CategoryType
         {
             get { return _catType.Value; }
         }
@@ -44,7 +44,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
 
         protected bool disposed;
 
-        protected AlvatecChartPropertyCategoryVM(AlvatecChartPropertyCategoryProxy propCategory)
+        protected AlvatecChartPropertyCategoryVM(FdsChartPropertyCategoryProxy propCategory)
         {
             if (propCategory == null)
             {
@@ -54,7 +54,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
             _category = propCategory;
 
             // Reads CategoryType from the proxy through a binding rather than storing a copy.
-            _catType = BindProperty<AlvatecChartPropertyCategoryType>("CategoryType", propCategory);
+            _catType = BindProperty<FdsChartPropertyCategoryType>("CategoryType", propCategory);
             
             // The handler is weakly wrapped so that the proxy does not keep this view model alive.
             // Dispose removes it again with a fresh wrap of the same target and method.
@@ -63,7 +63,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
                     .Wrap<EventHandler<NotifyCollectionChangedEventArgs>>( this
                                                                          , OnPropCollectionChanged));
 
-            _propertiesInCategory = CreateCollection<AlvatecChartPropertyVM>("PropertiesInCategory");
+            _propertiesInCategory = CreateCollection<FdsChartPropertyVM>("PropertiesInCategory");
             // Subscribed before the initial fill, so every property added below also gets its
             // PropertyChanged hooked.
             _propertiesInCategory.Value.CollectionChanged += OnVMPropCollectionChanged;
@@ -74,7 +74,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
                 // the proxy add every property, hidden ones included.
                 if (!prop.HideFromPropertyLibrary)
                 {
-                    PropertiesInCategory.Add(new AlvatecChartPropertyVM(prop));
+                    PropertiesInCategory.Add(new FdsChartPropertyVM(prop));
                 }
             }
         }
@@ -88,13 +88,13 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
             switch (args.Action)
             {
                 case NotifyCollectionChangedAction.Add:
-                    foreach (AlvatecChartPropertyVM vm in args.NewItems.Cast<AlvatecChartPropertyVM>())
+                    foreach (FdsChartPropertyVM vm in args.NewItems.Cast<FdsChartPropertyVM>())
                     {
                         vm.PropertyChanged += OnPropertyVMPropChange;
                     }
                     break;
                 case NotifyCollectionChangedAction.Remove:
-                    foreach (AlvatecChartPropertyVM vm in args.OldItems.Cast<AlvatecChartPropertyVM>())
+                    foreach (FdsChartPropertyVM vm in args.OldItems.Cast<FdsChartPropertyVM>())
                     {
                         vm.PropertyChanged -= OnPropertyVMPropChange;
                     }
@@ -134,7 +134,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
                     // their own structures in step.
                     foreach (AlvatecChartPropertyProxy prop in args.NewItems)
                     {
-                        DoAdd(new AlvatecChartPropertyVM(prop));
+                        DoAdd(new FdsChartPropertyVM(prop));
                     }
                     break;
                 case NotifyCollectionChangedAction.Remove:
@@ -188,22 +188,22 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
 
             foreach ( AlvatecChartPropertyProxy prop in _category.Properties ) 
             {
-                var toAdd = new AlvatecChartPropertyVM(prop);
+                var toAdd = new FdsChartPropertyVM(prop);
                 DoAdd(toAdd);
             }
         }
 
-        protected virtual void DoAdd(AlvatecChartPropertyVM propAdded)
+        protected virtual void DoAdd(FdsChartPropertyVM propAdded)
         {
             PropertiesInCategory.Add(propAdded);
         }
 
-        protected virtual void DoRemove(AlvatecChartPropertyVM propRemoved)
+        protected virtual void DoRemove(FdsChartPropertyVM propRemoved)
         {
             PropertiesInCategory.Remove(propRemoved);
         }
 
-        public Task AddProperty(AlvatecChartPropertyDefinition lb)
+        public Task AddProperty(FdsChartPropertyDefinition lb)
         {
             return _category.AddPropertyAsync(lb);
         }

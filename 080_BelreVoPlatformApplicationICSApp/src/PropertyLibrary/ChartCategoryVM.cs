@@ -6,7 +6,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
 {
     public class ChartCategoryVM : AlvatecChartPropertyCategoryVM
     {                
-        public ChartCategoryVM(ChartAlvatecChartPropertyCategoryProxy chartCategory)
+        public ChartCategoryVM(ChartFdsChartPropertyCategoryProxy chartCategory)
             : base(chartCategory)
         {           
         }
@@ -18,7 +18,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
         /// Structured view of the same property view models, kept in step through DoAdd and
         /// DoRemove.
         /// </summary>
-        public SelfOrganizingContainer<string, AlvatecChartPropertyVM> StructuredSeriesProperties
+        public SelfOrganizingContainer<string, FdsChartPropertyVM> StructuredSeriesProperties
         {
             get; 
             private set;
@@ -29,13 +29,13 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
         /// PropertiesInCategory.Add directly rather than DoAdd, so this container is still null at
         /// that point.
         /// </summary>
-        protected override void DoAdd(AlvatecChartPropertyVM propAdded)
+        protected override void DoAdd(FdsChartPropertyVM propAdded)
         {
             PropertiesInCategory.Add(propAdded);
             StructuredSeriesProperties.Add(propAdded);
         }
 
-        protected override void DoRemove(AlvatecChartPropertyVM propRemoved)
+        protected override void DoRemove(FdsChartPropertyVM propRemoved)
         {
             base.DoRemove(propRemoved);
             if (propRemoved != null)
@@ -48,10 +48,10 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
         /// The base constructor has already filled PropertiesInCategory, so after the container is
         /// created those items are copied in here. The refresh task is started but not awaited.
         /// </summary>
-        public SeriesCategoryVM(SeriesAlvatecChartPropertyCategoryProxy seriesCategory) : base(seriesCategory)
+        public SeriesCategoryVM(SeriesFdsChartPropertyCategoryProxy seriesCategory) : base(seriesCategory)
         {
             seriesCategory.RefreshUndecoratedNamesAsync();
-            this.StructuredSeriesProperties = new SelfOrganizingContainer<string, AlvatecChartPropertyVM>();
+            this.StructuredSeriesProperties = new SelfOrganizingContainer<string, FdsChartPropertyVM>();
             foreach (var structuredProp in PropertiesInCategory)
             {       
                 StructuredSeriesProperties.Add(structuredProp);

@@ -12,7 +12,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
 {
     public class FdsChartPropertyLibraryVM : ObservableObject, IDisposable
     {
-        private readonly TransformedCollectionProperty<FdsChartPropertyCategoryProxy, FdsChartPropertyCategoryVM>
+        private readonly TransformedCollectionProperty<FdsChartPropertyCategoryProxy, AlvatecChartPropertyCategoryVM>
             _propertyCategories;
 
         private readonly FdsChartPropertyLibraryProxy _propLibrary;
@@ -22,14 +22,14 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
         /// private TemplateCategory. Each read re-resolves TemplateCategory, so it throws if no
         /// template category exists.
         /// </summary>
-        public IEnumerable<FdsChartPropertyCategoryVM> PropertyCategories
+        public IEnumerable<AlvatecChartPropertyCategoryVM> PropertyCategories
             =>
                 _propertyCategories.Value.Except(new ChartCategoryVM[]
                     {
                         TemplateCategory
                     });
 
-        private IEnumerable<FdsChartPropertyCategoryVM> AllCategories => _propertyCategories.Value;
+        private IEnumerable<AlvatecChartPropertyCategoryVM> AllCategories => _propertyCategories.Value;
 
         public FdsChartPropertyLibraryVM(FdsChartPropertyLibraryProxy PropLibrary)
         {
@@ -38,16 +38,16 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
                 throw new ArgumentNullException(nameof(PropLibrary));
             }
             _propLibrary = PropLibrary;
-            _propertyCategories = TransformCollection<FdsChartPropertyCategoryProxy, FdsChartPropertyCategoryVM>("Categories", _propLibrary, CatVmFromProxy);
+            _propertyCategories = TransformCollection<FdsChartPropertyCategoryProxy, AlvatecChartPropertyCategoryVM>("Categories", _propLibrary, CatVmFromProxy);
         }
 
         /// <summary>
         /// Any proxy that is not a series category proxy is cast to the chart category proxy type,
         /// so any other proxy type throws InvalidCastException here.
         /// </summary>
-        private FdsChartPropertyCategoryVM CatVmFromProxy(FdsChartPropertyCategoryProxy prox)
+        private AlvatecChartPropertyCategoryVM CatVmFromProxy(FdsChartPropertyCategoryProxy prox)
         {
-            FdsChartPropertyCategoryVM VM;
+            AlvatecChartPropertyCategoryVM VM;
             if (prox is SeriesFdsChartPropertyCategoryProxy)
             {
                 VM = new SeriesCategoryVM((SeriesFdsChartPropertyCategoryProxy)prox);
@@ -63,7 +63,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
             return VM;
         }
 
-        FdsChartPropertyCategoryVM GetCategory(FdsChartPropertyCategoryType type)
+        AlvatecChartPropertyCategoryVM GetCategory(FdsChartPropertyCategoryType type)
         {
             // Throws InvalidOperationException when no category has this type. UserCategory and
             // TemplateCategory both rely on exactly one match existing.

@@ -12,7 +12,7 @@ using BelreVo.Platform.Application.ICS.Batching;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Collections;
 using BelreVo.Platform.Application.ICS.Exporting;
-using BelreVo.Platform.Application.ICS.General.Globals;
+using static BelreVo.Platform.Application.ICS.General.Globals;
 using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model;
@@ -123,7 +123,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ScriptBuilderApplication
                         ExportOptions = new ExportOptions
                         {
                             OutputFilePath = outputfile,
-                            OutputFormat = ExportFormatType.Pdf
+                            OutputFormat = ExportFormatType.PDF
                         }
                     };
 
@@ -178,7 +178,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ScriptBuilderApplication
                 FilePathInfo documentPath;
                 // If only EditingInScript is present, scriptDocumentPath is whatever Read put in
                 // its out parameter, and a failed parse keeps the unsupported target.
-                if (GuiPath.TryParseFilePathInfo(scriptDocumentPath, GuiPathStyle.Absolute, out documentPath))
+                if (GuiPath.TryParseFilePathInfo(scriptDocumentPath, GuiPathStyle.WithSignature, out documentPath))
                 {
                     ScriptDocumentFilePath = documentPath;
                     if (ScriptDocumentFilePath.Signature == ".ICS_CHART")
@@ -200,9 +200,9 @@ namespace BelreVo.Platform.Application.ICS.Application.ScriptBuilderApplication
             State state = Services.GetServiceOrThrow<State>();
             if (new ControllerStateWrapper(state, Services.GetServiceOrThrow<IStaticResourceManager>()).InitialChartDocument.DocumentInfo.GuiFilePathInfo != info)
             {
-                state.SetString("ICS$INITIAL_CHART_DOCUMENT", "", SettingsLevel_t.Application);
+                state.SetString("ICS$INITIAL_CHART_DOCUMENT", "", SettingsLevel_t.APP_LEVEL);
             }
-            state.SetString("ICS_WS_CURRENT_TEMPLATE", info.ToString(), SettingsLevel_t.Application);
+            state.SetString("ICS_WS_CURRENT_TEMPLATE", info.ToString(), SettingsLevel_t.APP_LEVEL);
             var service = Services.GetServiceOrThrow<IChartTabService>();
             service.SetChart(service.Tabs.Active, info);
         }
@@ -242,7 +242,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ScriptBuilderApplication
                     //Treat documents with a state of new as having never been saved.
                     //(This should never actually happen because of the auto-save behavior,
                     //but better safe.)
-                    if (info.DocumentState == DocumentSaveState.NewDocument)
+                    if (info.DocumentState == DocumentSaveState.New)
                     {
                         // A new document is written as an empty path, so a script never gets a
                         // path to a file that was never written.

@@ -151,7 +151,7 @@ namespace BelreVo.Platform.Application.ICS.Application.SeriesBrowser
                                               FrequencySetting frequency)
         {
             // At millisecond frequency, only items that support intraday are allowed.
-            if (frequency != null && frequency.Type == FrequencyType.Milliseconds && !item.SupportsIntraday)
+            if (frequency != null && frequency.Type == FrequencyType.Intraday && !item.SupportsIntraday)
                 return false;
             // An empty whitelist allows every item.
             return !whitelist.Any() || whitelist.Contains(item.SeriesId);
@@ -168,7 +168,7 @@ namespace BelreVo.Platform.Application.ICS.Application.SeriesBrowser
 
             // Fast path: with automatic frequency and no whitelist every node is shown, so the
             // subtree walk is skipped.
-            if (frequency.Type == FrequencyType.Automatic && !whiteList.Any())
+            if (frequency.Type == FrequencyType.Historical && !whiteList.Any())
                 return true;
             
             if (item != null)

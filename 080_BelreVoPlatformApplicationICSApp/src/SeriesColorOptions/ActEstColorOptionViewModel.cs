@@ -59,7 +59,7 @@ namespace BelreVo.Platform.Application.ICS.Application.SeriesColorOptions
             _estColor = CreateProperty<Color>(nameof(EstColor), modelSetting.EstimatesColor);
         }
 
-        public override ColorSettingType ColorSettingType => ColorSettingType.ActEst;
+        public override ColorSettingType ColorSettingType => ColorSettingType.ActualEstimates;
 
         public override Task Apply()
         {

@@ -65,7 +65,7 @@ namespace BelreVo.Platform.Application.ICS.Application.SeriesColorOptions
             _solidColor = CreateProperty(nameof(SolidColor), modelSetting.IsAutomatic ? AutoColor : modelSetting.Color);
         }
 
-        public override ColorSettingType ColorSettingType => ColorSettingType.Automatic;
+        public override ColorSettingType ColorSettingType => ColorSettingType.Solid;
 
         public override Task Apply()
         {

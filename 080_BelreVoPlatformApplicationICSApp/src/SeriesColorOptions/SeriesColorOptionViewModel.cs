@@ -28,7 +28,7 @@ namespace BelreVo.Platform.Application.ICS.Application.SeriesColorOptions
 
 			switch ( setting )
 			{
-				case ColorSettingType.Auto:
+				case ColorSettingType.Solid:
 					// Auto is modelled as an automatic SolidColorSetting, so its colour argument
 					// is a placeholder and the Auto view model handles it.
 					return Create( new SolidColorSetting( true , default( Color ) ) , series , services );
@@ -85,7 +85,7 @@ namespace BelreVo.Platform.Application.ICS.Application.SeriesColorOptions
 		{
 			switch ( setting.ColorSettingType )
 			{
-				case ColorSettingType.Auto:
+				case ColorSettingType.Solid:
 					return new AutoOrSolidColorOptionsViewModel( (SolidColorSetting)setting , series , services );
 
 				case ColorSettingType.AlternatingDays:

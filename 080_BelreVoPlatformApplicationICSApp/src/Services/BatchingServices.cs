@@ -98,7 +98,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             Services = services;
             _sendMessageAction = sendMsgAction;
             _timer = new TokenTimer(new TokenTimerDatabase("IC - " + AssemblyInfo.Version + " - Batching"), StartupTimingManager.Instance.GetNewInstanceId(), StartupTimingManager.Instance.GetCurrentSessionGuid());
-            _timer.TagThread(ThreadTag.Batching);
+            _timer.TagThread(ThreadTag.AgnosticThread);
             _token = token;
         }
 
@@ -107,7 +107,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // We have to do this manually, as the using statement is hidden away in a worker thread.
             timerSnapshot.Dispose();
 
-            StartupTimingManager.Instance.PrintToStartupLog(_timer, TimingMode.NetPerformanceMonitor, string.Format("{0}.{1}", _timer.Name, _timer.InstanceId), PrintFlags.OnlyPrintTotal);
+            StartupTimingManager.Instance.PrintToStartupLog(_timer, TimingMode.ServiceCalls, string.Format("{0}.{1}", _timer.Name, _timer.InstanceId), PrintFlags.None);
         }
 
         /// <summary>

@@ -10,7 +10,6 @@ using BelreVo.Platform.Application.ICS.Model.DocumentsManager;
 using BelreVo.Platform.Application.ICS.Model.Logging;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Service;
-using BelreVo.Platform.Application.ICS.Service.Requests.All;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 
@@ -130,7 +129,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
             var taskUI = _coordinator.ScheduleOnUI(() =>
             {
-                response = _dialogServices.LaunchOpenDialog(FileType.Chartlist);
+                response = _dialogServices.LaunchOpenDialog(FileType.CHARTLIST);
             });
 
             // Reads response, which is assigned only by the UI step; OnlyOnRanToCompletion keeps
@@ -207,7 +206,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
             var taskUI = _coordinator.ScheduleOnUI(() =>
             {
-                response = _dialogServices.LaunchSaveAsDialog(FileType.Chartlist, DocumentInfo.Empty);
+                response = _dialogServices.LaunchSaveAsDialog(FileType.CHARTLIST, DocumentInfo.Empty);
             });
 
             var taskModel = _coordinator.ContinueOnModel(taskUI, () =>
@@ -239,7 +238,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
             var taskUI = _coordinator.ScheduleOnUI(() =>
             {
-                response = _dialogServices.LaunchRenameDialog(FileType.Chartlist, new DocumentInfo(path));
+                response = _dialogServices.LaunchRenameDialog(FileType.CHARTLIST, new DocumentInfo(path));
             });
 
             var taskModel = _coordinator.ContinueOnModel(taskUI, () =>
@@ -338,7 +337,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         {
             var activeChartlistDocument = _chartlistsMgr.ActiveDocument;
             var path = FilePathInfo.IsPathEmpty(activeChartlistDocument.DocumentInfo.GuiFilePathInfo) ? "VIEWALL_CHARTLIST" : activeChartlistDocument.DocumentInfo.GuiFilePathInfo.ToString();
-            _state.State.SetString("ICS_WS_CURRENT_CHARTLIST", path, Globals.SettingsLevel_t.SLVL_CACHE_ONLY);
+            _state.State.SetString("ICS_WS_CURRENT_CHARTLIST", path, Globals.SettingsLevel_t.WS_LEVEL);
         }
 
         #endregion

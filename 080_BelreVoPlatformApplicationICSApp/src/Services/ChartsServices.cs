@@ -12,7 +12,6 @@ using System.Windows;
 using BelreVo.Platform.Application.ICS.Application.Logging;
 using BelreVo.Platform.Application.ICS.Application.Messages;
 using BelreVo.Platform.Application.ICS.Application.TDI;
-using BelreVo.Platform.Application.ICS.Application.TemplateServices;
 
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
@@ -23,7 +22,7 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.General.EaTorvozoService;
-using BelreVo.Platform.Application.ICS.General.FileChooser;
+using static BelreVo.Platform.Application.ICS.General.FileChooser;
 
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.EconAnalysis;
 
@@ -49,6 +48,7 @@ using BelreVo.Utilities.Atlas;
 
 using FileType = BelreVo.Platform.Application.ICS.General.FileType;
 using ChooserFileType = BelreVo.Platform.Application.ICS.General.FileChooser.FileType;
+using LoggingConstants = BelreVo.Platform.Application.ICS.Application.Logging.LoggingConstants;
 
 
 namespace BelreVo.Platform.Application.ICS.Application.Services {
@@ -115,7 +115,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
             // receiving SuppressProcessing start notifications until it is disposed.
             _disposables = new CompositeDisposable(_UIServices
                                                           .GetServiceOrThrow<IOperationManager>()
-                                                          .RegisterBehaviorCallback(OperationBehavior.SuppressProcessing,
+                                                          .RegisterBehaviorCallback(OperationBehavior.None,
                                                                                     OnResetsChartOperationStart));
         }
         #endregion
@@ -176,7 +176,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                           // continuation.
                                                           return _chartsMgr.ActiveDocument.DocumentInfo.GuiFilePathInfo;
                                                       },
-                                                      OperationBehavior.SuppressProcessing, "New Chart");
+                                                      OperationBehavior.None, "New Chart");
             var nextTask = _coordinator.ContinueOnUI(task, (path) => {
                                                                // The tab is pointed at the path the manager
                                                                // actually ended up with, which can differ from the
@@ -201,7 +201,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
         /// Its completion signal only indicates the new chart document was received by the ChartDocumentManager
         /// completing before the UI chart is actually updated.
         /// </remarks>
-        public Task<bool> NewDocumentAsync(string chartName, ChartType chartType, bool fromSyvarel = false, NewTabOptions tabLocation = NewTabOptions.Current) {
+        public Task<bool> NewDocumentAsync(string chartName, ChartType chartType, bool fromSyvarel = false, NewTabOptions tabLocation = NewTabOptions.CurrentTab) {
             return NewDocumentAsyncImpl(() => {
                                             _chartsMgr.NewDocument(chartName, chartType);
                                         }, fromSyvarel, tabLocation);
@@ -224,7 +224,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
         public Task<bool> NewDocumentFromExistingAsync(string chartName,
                                                        ChartDocumentFilePath chartDocumentFilePath,
                                                        bool fromSyvarel = false,
-                                                       NewTabOptions tabLocation = NewTabOptions.Current) {
+                                                       NewTabOptions tabLocation = NewTabOptions.CurrentTab) {
             return NewDocumentAsyncImpl(() => {
                                             _chartsMgr.NewDocumentFromExistingChart(chartName, chartDocumentFilePath);
                                         }, fromSyvarel, tabLocation);
@@ -243,7 +243,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
         /// completing before the UI chart is actually updated.
         /// </remarks>
         /// <exception cref="ArgumentNullException">If <paramref name="chartDoc"/> is null</exception>
-        public Task<bool> NewDocumentFromExistingAsync(string chartName, ChartDocument chartDoc, bool fromSyvarel = false, NewTabOptions tabLocation = NewTabOptions.Current) {
+        public Task<bool> NewDocumentFromExistingAsync(string chartName, ChartDocument chartDoc, bool fromSyvarel = false, NewTabOptions tabLocation = NewTabOptions.CurrentTab) {
             return NewDocumentAsyncImpl(() => {
                                             _chartsMgr.NewDocumentFromExistingChart(chartName, chartDoc);
                                         }, fromSyvarel, tabLocation);
@@ -277,7 +277,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
             // the dialog task having completed first.
             IFileDialogResponse response = null;
             var task = _coordinator.ScheduleOnUI(() => {
-                                                     response = _dialogServices.LaunchOpenDialog(FileType.Econ);
+                                                     response = _dialogServices.LaunchOpenDialog(FileType.ECON);
                                                  });
 
             // The whole request is skipped if the dialog step faults, because of
@@ -299,7 +299,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                             // On OK the returned link is passed as the command
                                                             // line argument to the helper program located in the
                                                             // program directory.
-                                                            if (r.Status == EaServiceStatus.OK) {
+                                                            if (r.Status == EaServiceStatus.Success) {
                                                                 string fileUpPath = FileLocations.ProgramDir;
                                                                 // The helper's executable name depends on the
                                                                 // bitness of the current process, so a 64-bit
@@ -311,7 +311,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                     fileUpPath = System.IO.Path.Combine(fileUpPath, "SYVAREL.EXE");
                                                                 }
                                                                 System.Diagnostics.Process.Start(fileUpPath, r.ResponseData.Link);
-                                                            } else if (r.Visibility == MessageVisibility.UserWarning) {
+                                                            } else if (r.Visibility == MessageVisibility.LogAndError) {
                                                                 var err = new Exception(r.Message);
                                                                 _dialogServices.LaunchDocumentErrorHandlingDialog(response.FilePath, err);
                                                             }
@@ -332,12 +332,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
 
             IFileDialogResponse response = null;
             var task = _coordinator.ScheduleOnUI(() => {
-                                                     response = _dialogServices.LaunchOpenDialog(FileType.Chart);
+                                                     response = _dialogServices.LaunchOpenDialog(FileType.CHART);
                                                      // Marking the chosen file as the default only
                                                      // records a new ChartDocument for it as the initial
                                                      // document; that assignment is queued on the model
                                                      // side and is not awaited by the rest of this flow.
-                                                     if (response.Status == IcsServiceStatus.OK && response.UseDocumentAsDefault) {
+                                                     if (response.Status == IcsServiceStatus.Success && response.UseDocumentAsDefault) {
                                                          _coordinator.ScheduleOnModel(() => {
                                                                                           var doc = new ChartDocument(new Model.Documents.DocumentInfo(response.FilePath));
                                                                                           _state.InitialChartDocument = doc;
@@ -350,7 +350,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
             bool needToPrompt = false;
 
             var modelTask1 = _coordinator.ContinueOnModel(task, () => {
-                                                              if (response.Status == IcsServiceStatus.OK) {
+                                                              if (response.Status == IcsServiceStatus.Success) {
                                                                   // A prompt is needed only when the manager already
                                                                   // holds a cached copy of the chosen file, so the
                                                                   // user can decide whether to reload it.
@@ -370,10 +370,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
             // Then chains the returned task, so the caller's task completes when the open itself
             // completes, not when the dialog closes.
             var uiTask2 = uiTask1.Then(() => {
-                                           if (response.Status == IcsServiceStatus.OK) {
+                                           if (response.Status == IcsServiceStatus.Success) {
                                                return OpenDocumentAsync(ChartDocumentFilePath.SinglePath(response.FilePath),reload);
                                            }
-                                           if (response.Status == IcsServiceStatus.Canceled) {
+                                           if (response.Status == IcsServiceStatus.Cancel) {
                                                // A task created with an already-cancelled token is
                                                // in the Canceled state, letting callers tell a user
                                                // cancel apart from a plain no-op.
@@ -440,7 +440,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                  // written, so the saved file is formatted, not the
                                                  // raw template text.
                                                  chartXML = TemplatizerUtils.PrettyPrintXml(chartXML);
-                                                 WriteFileToLocalDisk(chartXML, new[] { ChooserFileType.Xml });
+                                                 WriteFileToLocalDisk(chartXML, new[] { ChooserFileType.XML });
                                              }, TaskContinuationOptions.OnlyOnRanToCompletion);
         }
 
@@ -456,7 +456,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                               // Behaviors are written as indented JSON, the same
                                                               // format LoadChartTypeBehavior reads back.
                                                               WriteFileToLocalDisk(JsonConvert.SerializeObject(behavior, Formatting.Indented),
-                                                                                   new[] { ChooserFileType.Json });
+                                                                                   new[] { ChooserFileType.JSON });
                                                           }, TaskContinuationOptions.OnlyOnRanToCompletion);
         }
 
@@ -464,7 +464,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
         /// Reads a chart type behavior from a local file chosen by the user and registers it under the file's name.
         /// </summary>
         public void LoadChartTypeBehavior() {
-            string path = _dialogServices.LaunchFileChooser(new[] { ChooserFileType.Json }, DialogType.Open);
+            string path = _dialogServices.LaunchFileChooser(new[] { ChooserFileType.JSON }, DialogType.Open);
             // A null or empty path means the user cancelled the chooser.
             if (string.IsNullOrEmpty(path)) {
                 return;
@@ -551,13 +551,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
 
             return loggers.TimeTask(LoggingConstants.OpenDocumentAsyncImpl,
                                     () => {
-                                        NewTabOptions newTabOption = NewTabOptions.Current;
+                                        NewTabOptions newTabOption = NewTabOptions.CurrentTab;
 
                                         // Any options value that includes OpenInNewTab routes the
                                         // chart to a new tab; other flags are passed through to
                                         // the manager unchanged.
-                                        if (options.HasFlag(OpenDocumentOptions.OpenInNewTab)) {
-                                            newTabOption = NewTabOptions.New;
+                                        if (options.HasFlag(OpenDocumentOptions.NewTab)) {
+                                            newTabOption = NewTabOptions.NewTab;
                                         }
                                         // Cache state is sampled before the tab is chosen or the
                                         // load starts, so it reflects the manager's state before
@@ -625,7 +625,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                                   // Returns the path actually active after the
                                                                                   // fallbacks, which may be the default chart's.
                                                                                   return _chartsMgr.ActiveDocument.DocumentInfo.GuiFilePathInfo;
-                                                                              }, OperationBehavior.SuppressProcessing, "Open Chart");
+                                                                              }, OperationBehavior.None, "Open Chart");
                                         return _coordinator.ContinueOnUI(task, path => {
                                                                             OnLoadDocumentCompleted(new LoadDocumentCompletedArgs(activeTab,
                                                                                                                                   activeDocumentFilePathInfo,
@@ -683,7 +683,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
 
                                                           return _chartsMgr.ActiveDocument.DocumentInfo.GuiFilePathInfo;
                                                       },
-                                                      OperationBehavior.SuppressProcessing, "Open Chart");
+                                                      OperationBehavior.None, "Open Chart");
             var nextTask = _coordinator.ContinueOnUI(task, (path) => {
                                                                OnLoadDocumentCompleted(new LoadDocumentCompletedArgs(activeTab,
                                                                                                                      activeDocumentFilePathInfo,
@@ -709,7 +709,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
         /// <param name="chart">The path of the desired chart document.</param>
         /// <param name="tabLocation">If the new chart should be in the active tab or a new tab</param>
         /// <returns>The tab to display the specified chart definition</returns>
-        private IChartTab GetTargetTab(FilePathInfo chart, NewTabOptions tabLocation = NewTabOptions.Current) {
+        private IChartTab GetTargetTab(FilePathInfo chart, NewTabOptions tabLocation = NewTabOptions.CurrentTab) {
             IChartTab targetTab = null;
 
             // An empty path skips the search for a tab already showing that chart.
@@ -726,7 +726,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
 
             // A new tab is created only when no tab already shows the chart; an existing matching
             // tab is reused even when a new tab was asked for.
-            if (targetTab == null && tabLocation == NewTabOptions.New) {
+            if (targetTab == null && tabLocation == NewTabOptions.NewTab) {
                 targetTab = _tabService.CreateTab();
             }
 
@@ -819,7 +819,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                   if (!defaultDocResult.Succeeded) {
                                                                       // If the Default chart can't be loaded, something is very wrong with ICS
                                                                       // Just create a new chart as the last possible resort
-                                                                      _chartsMgr.NewDocument(String.Empty,ChartType.Line);
+                                                                      _chartsMgr.NewDocument(String.Empty,ChartType.PRICE);
                                                                   }
                                                                  
                                                               }
@@ -848,7 +848,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                               startupTimer.ChartPath = finalFilePath.ToStringWithSignature();
                                                               return finalFilePath;
                                                           }
-                                                      }, OperationBehavior.SuppressProcessing, "Open Chart");
+                                                      }, OperationBehavior.None, "Open Chart");
 
             var uiTask = _coordinator.ContinueOnUI(task, (finalFilePath) => {
                                                              OnLoadDocumentCompleted(new LoadDocumentCompletedArgs(activeTab,
@@ -880,7 +880,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
             bool needToSaveAs = false;
             // SaveDocument returning false with no error means the document has no target yet and
             // must go through Save As.
-            var modelSaveTask = _coordinator.ScheduleOperation(() => needToSaveAs = !_chartsMgr.SaveDocument(doc, out error), OperationBehavior.Synchronous, "Save Chart");
+            var modelSaveTask = _coordinator.ScheduleOperation(() => needToSaveAs = !_chartsMgr.SaveDocument(doc, out error), OperationBehavior.None, "Save Chart");
 
             IFileDialogResponse response = null;
             var uiSaveTask = _coordinator.ContinueOnUI(modelSaveTask, () => {
@@ -890,7 +890,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                               _dialogServices.LaunchDocumentErrorHandlingDialog(doc.DocumentInfo.GuiFilePathInfo, error);
                                                                           }
                                                                           else if (needToSaveAs) {
-                                                                              response = _dialogServices.LaunchSaveAsDialog(FileType.Chart, doc.DocumentInfo);
+                                                                              response = _dialogServices.LaunchSaveAsDialog(FileType.CHART, doc.DocumentInfo);
                                                                           }
                                                                       }, TaskContinuationOptions.OnlyOnRanToCompletion);
 
@@ -906,7 +906,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                                             newDoc = HandleSaveAsResponse(doc, response, out error);
                                                                                         }
                                                                                         return newDoc;
-                                                                                    }, OperationBehavior.Synchronous, "Save Chart As"));
+                                                                                    }, OperationBehavior.None, "Save Chart As"));
 
             return _coordinator.ContinueOnUI(finalDocTask, newDoc => {
                                                                if (error != null) {
@@ -979,7 +979,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                 var tempState = info.DocumentState;
                 // The document is marked saved and pointed at the tab's working path only
                 // temporarily, so the manager writes it to the working copy without a prompt.
-                info.DocumentState = DocumentSaveState.CurrentlySaved;
+                info.DocumentState = DocumentSaveState.Saved;
 
                 var tempPath = chart.DocumentInfo.GuiFilePathInfo;
                 info.GuiFilePathInfo = tab.WorkingChart;
@@ -1093,15 +1093,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
 
         private static SaveOperationResult GetSaveResult(IFileDialogResponse response, Exception saveError) {
             // A missing dialog response, a save error or an error status all count as not saved.
-            if (saveError != null || response == null || response.Status == IcsServiceStatus.Error) {
+            if (saveError != null || response == null || response.Status == IcsServiceStatus.Failure) {
                 return SaveOperationResult.NotSaved;
             }
 
-            if (response.Status == IcsServiceStatus.Canceled) {
+            if (response.Status == IcsServiceStatus.Cancel) {
                 return SaveOperationResult.Canceled;
             }
 
-            if (response.Status == IcsServiceStatus.OK) {
+            if (response.Status == IcsServiceStatus.Success) {
                 return SaveOperationResult.Saved;
             }
 
@@ -1129,7 +1129,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
 
             ChartDocument result = null;
             switch (response.Status) {
-                case IcsServiceStatus.OK:
+                case IcsServiceStatus.Success:
                     // The new document takes the dialog's chosen path and description.
                     var info = new Model.Documents.DocumentInfo(response.FilePath) {
                                                                                        Description = response.FileDescription,
@@ -1141,12 +1141,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                         _state.InitialChartDocument = result;
                     }
                     break;
-                case IcsServiceStatus.Error:
+                case IcsServiceStatus.Failure:
                     // A dialog error becomes the out error, so callers show it like a save
                     // failure.
                     error = new InvalidOperationException(response.Message, response.Exception);
                     break;
-                case IcsServiceStatus.Canceled:
+                case IcsServiceStatus.Cancel:
                     // ignoring this, not an error
                     break;
                 // Any other status throws instead of returning null.
@@ -1165,7 +1165,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
         public Task<SaveOperationResult> SaveAsDocumentAsync(ChartDocument srcDoc) {
             IFileDialogResponse response = null;
             var uiSaveAsTask = _coordinator.ScheduleOnUI(() => {
-                                                             response = _dialogServices.LaunchSaveAsDialog(FileType.Chart, srcDoc.DocumentInfo);
+                                                             response = _dialogServices.LaunchSaveAsDialog(FileType.CHART, srcDoc.DocumentInfo);
                                                          });
 
             Exception error = null;
@@ -1173,7 +1173,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
             var modelSaveTask = uiSaveAsTask.Then(() => _coordinator.ScheduleOperation(() => {
                                                            // The model needs to be responsible for making sure another document isn't open with the target name of the document being saved.  
                                                            return HandleSaveAsResponse(srcDoc, response, out error);
-                                                       }, OperationBehavior.Synchronous, "Save Chart As"));
+                                                       }, OperationBehavior.None, "Save Chart As"));
 
             // The UI step runs only if the model step completed; on a Canceled status no tab is
             // changed.
@@ -1181,7 +1181,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                 if (error != null) {
                                                                     _dialogServices.LaunchDocumentErrorHandlingDialog(response.FilePath, error);
                                                                 }
-                                                                else if (response != null && response.Status == IcsServiceStatus.OK) {
+                                                                else if (response != null && response.Status == IcsServiceStatus.Success) {
                                                                     // Update tabs with new reference to document
                                                                     UpdateTabReferences(srcDoc.DocumentInfo.GuiFilePathInfo, newDoc.DocumentInfo.GuiFilePathInfo);
                                                                 }
@@ -1227,7 +1227,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                     foreach (var doc in docs) {
                                                         var request = new DeleteDocumentRequest { GuiPathInfo = doc.DocumentInfo.GuiFilePathInfo };
                                                         var response = _ModelServices.GetServiceOrThrow<IServiceProtocolFactory>().CreateProtocol<DeleteDocumentResponse>().Execute(request);
-                                                        if (response.Status != IcsServiceStatus.OK) {
+                                                        if (response.Status != IcsServiceStatus.Success) {
                                                             Log.Error(String.Format("Failed to delete file: {0}", request.GuiPathInfo.Name));
                                                         }
                                                     }

@@ -14,17 +14,14 @@ using BelreVo.Platform.Application.ICS.Application.DebugViews.Automation;
 using BelreVo.Platform.Application.ICS.Application.DebugViews.Parameters;
 using BelreVo.Platform.Application.ICS.Application.Parameters;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.BelreVoIdServiceInterop;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Benchmarks;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.General.FetcherCache;
-using BelreVo.Platform.Application.ICS.General.FileChooser;
-using BelreVo.Platform.Application.ICS.General.Globals;
-using BelreVo.Platform.Application.ICS.General.Guarded;
-using BelreVo.Platform.Application.ICS.General.Helpers;
-using BelreVo.Platform.Application.ICS.General.SavingSystem;
+using static BelreVo.Platform.Application.ICS.General.FileChooser;
+using FileType = BelreVo.Platform.Application.ICS.General.FileChooser.FileType;
+using static BelreVo.Platform.Application.ICS.General.Globals;
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model;
@@ -37,7 +34,6 @@ using BelreVo.Platform.Application.ICS.Model.OnlineFileSystem;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers;
 using BelreVo.Platform.Application.ICS.Model.Utility;
-using BelreVo.Platform.Application.ICS.ServiceLayer;
 using BelreVo.Platform.Application.ICS.Model.FormulaMetadata;
 using BelreVo.Platform.Application.ICS.Model.FormulaMetadata.Serialization;
 
@@ -106,7 +102,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
             // When the data cache is disabled by environment the mode starts as Off, otherwise as
             // Normal. It is stored as an int so it can be swapped with Interlocked.Exchange.
-            _dataCacheModeInt = EnvironmentVariable.DisableDataCache ? (int) CacheMode.Off : (int) CacheMode.Normal;
+            _dataCacheModeInt = EnvironmentVariable.DisableDataCache ? (int) CacheMode.DISABLED : (int) CacheMode.ENABLED;
 
             UiServices = uiServices;
         }
@@ -120,7 +116,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // The active chartlist's XML is written as is; the save dialog offers only the XML
             // file type.
             return UiServices.GetServiceOrThrow<IChartlistsServices>().GetActiveDocumentAsync()
-                             .Then( doc => WriteFileContentToLocalDiskAsync( new[] { FileType.Xml }, doc.Xml ) );
+                             .Then( doc => WriteFileContentToLocalDiskAsync( new[] { FileType.XML }, doc.Xml ) );
         }
 
 
@@ -172,7 +168,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
                                                                 return
                                                                     WriteFileContentToLocalDiskAsync(
-                                                                        new[] { FileType.Json }, serializedData );
+                                                                        new[] { FileType.JSON }, serializedData );
                                                             }, TaskContinuationOptions.OnlyOnRanToCompletion );
                                                     }, TaskContinuationOptions.OnlyOnRanToCompletion );
         }
@@ -230,7 +226,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
                                              return
                                                  WriteFileContentToLocalDiskAsync(
-                                                     new[] { FileType.Json }, serializedData );
+                                                     new[] { FileType.JSON }, serializedData );
                                          } );
         }
 
@@ -278,7 +274,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
                                                                 return
                                                                     WriteFileContentToLocalDiskAsync(
-                                                                        new[] { FileType.Json }, serializedData );
+                                                                        new[] { FileType.JSON }, serializedData );
                                                             }, TaskContinuationOptions.OnlyOnRanToCompletion );
                                                     }, TaskContinuationOptions.OnlyOnRanToCompletion );
         }
@@ -300,7 +296,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
                                              return
                                                  WriteFileContentToLocalDiskAsync(
-                                                     new[] { FileType.Json }, jsonRepresentation );
+                                                     new[] { FileType.JSON }, jsonRepresentation );
                                          } );
         }
 
@@ -312,7 +308,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         {
             // if there is no path then the dialog was canceled.
             Task<string> loadContentFromDiskTask =
-                ReadFileContentFromLocalDiskAsync( new[] { FileType.Xml } );
+                ReadFileContentFromLocalDiskAsync( new[] { FileType.XML } );
 
             // The content is turned into a document on the model thread. A null content means the
             // chooser was cancelled or the read failed, and the failure was already reported.
@@ -367,7 +363,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // Both JSON and chart files are offered, since either holds the JSON form that
             // FromJson parses.
             Task<string> loadContentFromDiskTask =
-                ReadFileContentFromLocalDiskAsync( new[] { FileType.Json, FileType.IcsChart } );
+                ReadFileContentFromLocalDiskAsync( new[] { FileType.JSON, FileType.ICS_CHART } );
 
             return
                 Coordinator.ContinueOnModel( loadContentFromDiskTask, fileContent =>
@@ -406,7 +402,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
                                                                            return
                                                                                WriteFileContentToLocalDiskAsync(
-                                                                                   new[] { FileType.Xml },
+                                                                                   new[] { FileType.XML },
                                                                                    prettyPrintXml );
                                                                        } );
 
@@ -438,7 +434,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                                                                        {
                                                                            return
                                                                                WriteFileContentToLocalDiskAsync(
-                                                                                   new[] { FileType.IcsChart, FileType.Json },
+                                                                                   new[] { FileType.ICS_CHART, FileType.JSON },
                                                                                    chartDocument.ToPrettyPrintedJson() );
                                                                        } );
 
@@ -472,7 +468,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                 string ctSerialized = JsonConvert.SerializeObject( new SortedDictionary<string, ChartTypeDefinition>( UiServices.GetServiceOrThrow<IStaticResourceManager>()
                                                                                    .ChartTypeBehaviors.Definitions ), Formatting.Indented );
 
-                return WriteFileContentToLocalDiskAsync( new[] { FileType.Json }, ctSerialized );
+                return WriteFileContentToLocalDiskAsync( new[] { FileType.JSON }, ctSerialized );
             }
             catch ( Exception e )
             {
@@ -495,9 +491,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // level; only the save dialog and write are deferred.
             string state =
                 UiServices.GetServiceOrThrow<State>()
-                          .GetPrettySerialzedState( SettingsLevel_t.Global );
+                          .GetPrettySerialzedState( SettingsLevel_t.APP_LEVEL );
 
-            return WriteFileContentToLocalDiskAsync( new[] { FileType.Json }, state );
+            return WriteFileContentToLocalDiskAsync( new[] { FileType.JSON }, state );
         }
 
 
@@ -534,7 +530,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             string defaultConfigurationOptionJson =
                 ConfigurationOptionSerializationHelper.SerializeDefaultConfigurationOptions( UiServices.GetServiceOrThrow<IDrawingToolConfigurationOptionService>(), true );
 
-            return WriteFileContentToLocalDiskAsync( new[] { FileType.Json }, defaultConfigurationOptionJson );
+            return WriteFileContentToLocalDiskAsync( new[] { FileType.JSON }, defaultConfigurationOptionJson );
         }
 
 
@@ -544,7 +540,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         public Task LoadDrawingToolConfigurationOptionsFromLocalDiscAsync()
         {
             // get the string, deserialize on the service and return void.
-            return ReadFileContentFromLocalDiskAsync( new[] { FileType.Json, FileType.AllFiles } ).Then(
+            return ReadFileContentFromLocalDiskAsync( new[] { FileType.JSON, FileType.All } ).Then(
                 jsonString =>
                 {
                     // The text read from disk is handed to the helper, which deserialises it and
@@ -797,7 +793,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                                                                                                                                 // been added.
                                                                                                                                 chartlistServices.SaveDocumentAsync(
                                                                                                                                                                     newChartlistDocument );
-                                                                                                                        }, OperationBehavior.ReadOnly, "CreateFlattenedChartList");
+                                                                                                                        }, OperationBehavior.None, "CreateFlattenedChartList");
 
                                                                                                             return Tasks.NoOp;
                                                                                                         } );

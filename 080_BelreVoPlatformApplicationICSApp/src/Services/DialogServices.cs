@@ -41,6 +41,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
     using Logging;
     using log4net;
     using Newtonsoft.Json;
+    using LoggingConstants = BelreVo.Platform.Application.ICS.Application.Logging.LoggingConstants;
 
     /// <summary>
     /// Implementation of IDialogService
@@ -420,7 +421,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
                     case ReloadTemplateMessageBox.PromptReloadState.RELOAD:
                         {
-                            options = OpenDocumentOptions.Reload;
+                            options = OpenDocumentOptions.ReloadDirtyDocument;
                             return true;
                         }
 

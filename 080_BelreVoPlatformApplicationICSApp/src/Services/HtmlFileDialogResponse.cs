@@ -66,14 +66,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         {
             // Unparseable input produces an error response rather than an exception.
             FilePathInfo filePathInfo;
-            var parsedSuccess = GuiPath.TryParseFilePathInfo(filePath, GuiPathStyle.Local, out filePathInfo);
+            var parsedSuccess = GuiPath.TryParseFilePathInfo(filePath, GuiPathStyle.NoSignature, out filePathInfo);
 
             // On parse failure the path is FilePathInfo.Empty, so consumers should check Status
             // before using FilePath.
             this.FilePath = parsedSuccess ? filePathInfo : FilePathInfo.Empty;
             // The default-document flag is forced false when the path could not be parsed.
             this.UseDocumentAsDefault = parsedSuccess && useDocumentAsDefault;
-            this.Status = parsedSuccess ? IcsServiceStatus.Success : IcsServiceStatus.OperationError;
+            this.Status = parsedSuccess ? IcsServiceStatus.Success : IcsServiceStatus.Failure;
             // The exception is created but not thrown; it only carries the localized parse error
             // so Message and Exception agree.
             this.Exception = parsedSuccess ? null : new HtmlFileDialogResponseParseException(IcsApplicationStrings.LoadDocumentFromHTMLDialogParseError);
@@ -90,7 +90,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         {
             this.FilePath = FilePathInfo.Empty;
             this.UseDocumentAsDefault = false;
-            this.Status = IcsServiceStatus.OperationError;
+            this.Status = IcsServiceStatus.Failure;
             this.Exception = ex;
             this.Message = message;
             this.FileDescription = string.Empty;
@@ -113,7 +113,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         {
             this.FilePath = FilePathInfo.Empty;
             this.UseDocumentAsDefault = false;
-            this.Status = IcsServiceStatus.UserCanceled;
+            this.Status = IcsServiceStatus.Cancel;
             this.Exception = null;
             this.Message = string.Empty;
             this.FileDescription = string.Empty;

@@ -167,7 +167,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // This throws when called off the UI thread, because it shows a modal dialog.
             _coordinator.VerifyUIAccess();
 
-            var resp = _dialogServices.LaunchOpenDialog(General.FileType.Styleset);
+            var resp = _dialogServices.LaunchOpenDialog(General.FileType.STYLESET);
             switch (resp.Status)
             {
                 case Service.IcsServiceStatus.Success:
@@ -183,7 +183,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
                         return resp.FilePath;
                     }
-                case Service.IcsServiceStatus.Fault:
+                case Service.IcsServiceStatus.Failure:
                     {
                         // When the response has no exception, its message is wrapped so the error
                         // dialog always has one to show.

@@ -12,12 +12,5 @@ namespace BelreVo.Platform.Application.ICS.Application.Shell
         {
             InitializeComponent();
         }
-
-        /// <summary>
-        /// Field named to match x:Name in the XAML; the attribute stops the analyzer from flagging
-        /// it as unused.
-        /// </summary>
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal ShellView _Shell;
     }
 }

@@ -1,7 +1,6 @@
 using System;
 using System.Windows.Markup;
 using BelreVo.Platform.Application.ICS.Core;
-using SharpVectors.Converters;
 using log4net;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 

@@ -4,6 +4,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
     using ICS.Core;
     using IO;
     using Model.DocumentsManager;
+    using Model.Documents;
     using Newtonsoft.Json;
 
     /// <summary>

@@ -7,6 +7,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Threading
     using System.Windows.Threading;
     using BelreVo.Platform.Application.ICS.General;
     using BelreVo.Platform.ALVATECChart;
+    using BelreVo.Platform.WelleDor;
 #endregion
 
     /// <summary>
@@ -72,7 +73,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Threading
                         // The chart, its wrapper and the dispatcher are created on the new thread,
                         // so they belong to it. They are created under the lock, so the
                         // constructor can only read them after the Pulse below.
-                        var chartInstance = new ALVATECChartUnicode();
+                        var chartInstance = new WelleDorUnicode();
                         this.ChartWrapper = new ChartWrapper(chartInstance);
                         this.Dispatcher = Dispatcher.CurrentDispatcher;
                         // On shutdown the wrapper is disposed on this thread, before

@@ -147,7 +147,14 @@ namespace BelreVo.Platform.Application.ICS.General.Drawings
         [Description("CUMULATIVERETURNANCHOR"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
         CumulativeReturnAnchor = 36,
         [Description("ANNOTATIONSELECTOR"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
-        AnnotationSelector = 37
+        AnnotationSelector = 37,
+        // Tools that 080's drawing toolbox lists and that this engine has no drawing data for.
+        [Description("MAXLINE"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        MaxLine = 38,
+        [Description("MINLINE"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        MinLine = 39,
+        [Description("YIELDCURVEANNOTATION"), FeatureUnavailable, SupportsNonUniqueXValues(false)]
+        YieldCurveAnnotation = 40
     }
 
     /// <summary>

@@ -7,9 +7,9 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
     using System.Linq;
     using System.Threading.Tasks;
     using System.Windows.Input;
-
     using Core;
     using General;
+
     using General.Utilities;
     using LabelEditor;
     using Model;
@@ -278,14 +278,14 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
             LabelsStructures.Insert(currentPlot, headerFooter);
 
             // Get current active state of header settings
-            headerFooter.Header.IsActive = _fdsChartWrapper.GetLabelLocationVisible(string.Empty, LabelLocation.LocationHeader);
-            headerFooter.Footer.IsActive = _fdsChartWrapper.GetLabelLocationVisible(string.Empty, LabelLocation.LocationFooter);
+            headerFooter.Header.IsActive = _fdsChartWrapper.GetLabelLocationVisible(string.Empty, LabelLocation.Header);
+            headerFooter.Footer.IsActive = _fdsChartWrapper.GetLabelLocationVisible(string.Empty, LabelLocation.Footer);
 
             // Get current header and footer states
             foreach (LabelPosition pos in labelPositions)
             {
-                headerFooter.Header[pos] = _fdsChartWrapper.GetLabelAt(string.Empty, LabelLocation.LocationHeader, pos);
-                headerFooter.Footer[pos] = _fdsChartWrapper.GetLabelAt(string.Empty, LabelLocation.LocationFooter, pos);
+                headerFooter.Header[pos] = _fdsChartWrapper.GetLabelAt(string.Empty, LabelLocation.Header, pos);
+                headerFooter.Footer[pos] = _fdsChartWrapper.GetLabelAt(string.Empty, LabelLocation.Footer, pos);
             }
         }
 
@@ -361,13 +361,13 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
                 FdsChartPropertyDefinition theProp;
                 // Only the custom-ID type carries the editor's current custom ID; all other types
                 // get an empty one.
-                if (labelEditorVM.IdType != FdsChartPropertyIdType.RATN_TYPE_UDIDS)
+                if (labelEditorVM.IdType != FdsChartPropertyIdType.CustomId)
                 {
                     theProp = FdsChartPropertyDefinition.CreateVersion1FdsChartPropertyDefinition(
                         labelEditorVM.Name,
                         labelEditorVM.Formula,
                         labelEditorVM.IdType,
-                        FdsChartPropertyResultType.RATN_NUMBER,
+                        FdsChartPropertyResultType.Decimal,
                         string.Empty);
                 }
                 else
@@ -376,7 +376,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
                         labelEditorVM.Name,
                         labelEditorVM.Formula,
                         labelEditorVM.IdType,
-                        FdsChartPropertyResultType.RATN_NUMBER,
+                        FdsChartPropertyResultType.Decimal,
                         labelEditorVM.CustomIds.Current);
                 }
 

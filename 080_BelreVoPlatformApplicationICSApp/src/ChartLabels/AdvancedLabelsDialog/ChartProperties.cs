@@ -61,7 +61,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
 			foreach ( string propertyName in CurrentSparePropertyNames ) {
 				// The series category is tried first, so a name that exists both as a series
 				// property and elsewhere resolves to the series one.
-				FdsChartPropertyVM tempProp = _propLibrary.GetProperty(propertyName, FdsChartPropertyCategoryType.SeriesProperty);
+				FdsChartPropertyVM tempProp = _propLibrary.GetProperty(propertyName, FdsChartPropertyCategoryType.Series);
 
 				// Looked up twice, as ids are not unique for series.
 				if(tempProp == null) 
@@ -159,13 +159,13 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
 		public PlotChartLabel this [LabelLocation labelLocation] {
 			get {
 				switch (labelLocation) {
-				case LabelLocation.Main:
+				case LabelLocation.MainTitle:
 					return MainLabel;
-				case LabelLocation.SubLeft:
+				case LabelLocation.Subtitle1:
 					return SubLabel1;
-				case LabelLocation.SubCenter:
+				case LabelLocation.Subtitle2:
 					return SubLabel2;
-				case LabelLocation.SubRight:
+				case LabelLocation.Subtitle3:
 					return SubLabel3;
 				case LabelLocation.Header:
 				case LabelLocation.Footer
@@ -177,16 +177,16 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
 			}
 			set {
 				switch (labelLocation) {
-				case LabelLocation.Main:
+				case LabelLocation.MainTitle:
 					MainLabel = value;
 					break;
-				case LabelLocation.SubLeft:
+				case LabelLocation.Subtitle1:
 					SubLabel1 = value;
 					break;
-				case LabelLocation.SubCenter:
+				case LabelLocation.Subtitle2:
 					SubLabel2 = value;
 					break;
-				case LabelLocation.SubRight:
+				case LabelLocation.Subtitle3:
 					SubLabel3 = value;
 					break;
 				case LabelLocation.Header:
@@ -210,10 +210,10 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
 			_plot = plot;
 			_plotNum = plotNum;
 			PlotName = _plot.PlotName;
-			_mainLabel = CreateProperty( "MainLabel", new PlotChartLabel( LabelLocation.Main, _plot, services ) );
-			_subLabel1 = CreateProperty( "SubLabel1", new PlotChartLabel( LabelLocation.SubLeft, _plot, services ) );
-			_subLabel2 = CreateProperty( "SubLabel2", new PlotChartLabel( LabelLocation.SubCenter, _plot, services ) );
-			_subLabel3 = CreateProperty( "SubLabel3", new PlotChartLabel( LabelLocation.SubRight, _plot, services ) );
+			_mainLabel = CreateProperty( "MainLabel", new PlotChartLabel( LabelLocation.MainTitle, _plot, services ) );
+			_subLabel1 = CreateProperty( "SubLabel1", new PlotChartLabel( LabelLocation.Subtitle1, _plot, services ) );
+			_subLabel2 = CreateProperty( "SubLabel2", new PlotChartLabel( LabelLocation.Subtitle2, _plot, services ) );
+			_subLabel3 = CreateProperty( "SubLabel3", new PlotChartLabel( LabelLocation.Subtitle3, _plot, services ) );
 		}
 	}
 
@@ -281,10 +281,10 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
 		private static readonly Dictionary<LabelLocation, String> PositionDisplayNames = new Dictionary<LabelLocation, String>() {
 			{ LabelLocation.Header, "Header" },
 			{ LabelLocation.Footer, "Footer" },
-			{ LabelLocation.Main, "Main Title" },
-			{ LabelLocation.SubLeft, "Subtitle 1" },
-			{ LabelLocation.SubCenter, "Subtitle 2" },
-			{ LabelLocation.SubRight, "Subtitle 3" }
+			{ LabelLocation.MainTitle, "Main Title" },
+			{ LabelLocation.Subtitle1, "Subtitle 1" },
+			{ LabelLocation.Subtitle2, "Subtitle 2" },
+			{ LabelLocation.Subtitle3, "Subtitle 3" }
 		};
 
 		/// <summary>

@@ -66,10 +66,10 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
         {
             switch (valueChangedEventArgs.NewValue)
             {
-                case ICS.Model.TitleColorOptions.FollowStyleSet:
+                case ICS.Model.TitleColorOptions.Styleset:
                     CurrentOption = TitleColorOptionViewModel.Create(new FollowStyleset(), _services);
                     break;
-                case ICS.Model.TitleColorOptions.FollowSeriesColor:
+                case ICS.Model.TitleColorOptions.Series:
                     CurrentOption = TitleColorOptionViewModel.Create(new FollowSeriesColor(0), _services);
                     break;
                 case ICS.Model.TitleColorOptions.SpecificColor:
@@ -102,10 +102,10 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
             var type = currentOption.OptionType;
             switch (type)
             {
-                case ICS.Model.TitleColorOptions.FollowStyleSet:
+                case ICS.Model.TitleColorOptions.Styleset:
                     return new FollowStylsetOptionViewModel((FollowStyleset)currentOption);
 
-                case ICS.Model.TitleColorOptions.FollowSeriesColor:
+                case ICS.Model.TitleColorOptions.Series:
                     return new FollowSeriesColorOptionViewModel((FollowSeriesColor)currentOption);
 
                 case ICS.Model.TitleColorOptions.SpecificColor:

@@ -42,7 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.LabelEditor
                 // Package is left out, so the dialog never offers it as an identifier type.
                 return from FdsChartPropertyIdType labEnum in 
                        typeof(FdsChartPropertyIdType).EnumAsEnumerable<FdsChartPropertyIdType>()
-                       where labEnum != FdsChartPropertyIdType.Package
+                       where labEnum != FdsChartPropertyIdType.NotAFormula
                        select labEnum;
             }
         }
@@ -296,7 +296,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.LabelEditor
             _formula = CreateProperty<string>("Formula", string.Empty);
             _previewText = CreateProperty<string>("PreviewText", String.Empty);
             _name = CreateProperty<string>("Name", String.Empty);
-            _idType = CreateProperty<FdsChartPropertyIdType>("IdType", FdsChartPropertyIdType.Company);
+            _idType = CreateProperty<FdsChartPropertyIdType>("IdType", FdsChartPropertyIdType.PrimaryId);
             _matchingProperties = CreateProperty<ObservableCollection<FdsChartPropertyVM>>("MatchingProperties", new ObservableCollection<FdsChartPropertyVM>());
             _custId = CreateProperty<IdentifierCollection>("CustomId",IdentifierCollection.Empty);
             _resolvingPreview = CreateProperty<bool>("ResolvingPreview");

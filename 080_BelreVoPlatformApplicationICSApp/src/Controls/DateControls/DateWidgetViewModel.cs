@@ -13,7 +13,6 @@ using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core.Services;
-using BelreVo.Platform.Application.ICS.Model.Converters.Json;
 using BelreVo.Platform.Application.ICS.Model.Serialization;
 
 namespace BelreVo.Platform.Application.ICS.Application.Controls.DateControls
@@ -136,7 +135,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls.DateControls
 
 			// Slot 0 always exists after this branch; SelectedDatePickerDate overwrites _dates[0]
 			// and relies on it.
-			if (dateType == DateType.RelativeDate || (dateType == DateType.ContextRelativeDate && selectedDate.DateEnum != ContextRelativeDateEnum.NA))
+			if (dateType == DateType.Relative || (dateType == DateType.Contextual && selectedDate.DateEnum != ContextRelativeDateEnum.None))
 			{
 				//edge case for Relative Dates and input dates (CRD other than NA) should always show Today's date since it will be resolved client side
 				_dates.Insert(0, new ContextRelativeDate(DateTime.Now));
@@ -312,7 +311,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls.DateControls
 				var resultDateParsed = DateTime.MinValue;
 				// Only absolute dates whose text parses as yyyyMMdd update the picker; any other
 				// result is dropped.
-				if (dates.DateType == DateType.AbsoluteDate && DateTime.TryParseExact(dates.GetFqlCompliantString(), "yyyyMMdd", null, DateTimeStyles.None, out resultDateParsed))
+				if (dates.DateType == DateType.Absolute && DateTime.TryParseExact(dates.GetFqlCompliantString(), "yyyyMMdd", null, DateTimeStyles.None, out resultDateParsed))
 				{
 					// Writes the backing field instead of the property, so the picker shows the
 					// resolved day while _dates[0] and SelectedDate stay unchanged.

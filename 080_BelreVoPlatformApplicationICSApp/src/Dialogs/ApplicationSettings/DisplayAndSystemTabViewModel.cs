@@ -84,7 +84,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ApplicationSettin
             _booleanSettingsMap[ShowGraphsInTabName] = stateWrapper.ShowGraphsInTab;
             _booleanSettingsMap[PromptToSaveName] = stateWrapper.PromptToSave;
             // The cache checkbox is true only for Normal mode; any other mode shows as unchecked.
-            _booleanSettingsMap[EnableCacheName] = _developerToolsService.DataCacheMode == ICS_Data_Fetcher.CacheMode.Normal;
+            _booleanSettingsMap[EnableCacheName] = _developerToolsService.DataCacheMode == ICS_Data_Fetcher.CacheMode.ENABLED;
             _booleanSettingsMap[SnapDrawingToolsToSeries] = stateWrapper.SnapDrawingToolsToSeries;
             _booleanSettingsMap[CreateNewTabWhenActiveIsLocked] = stateWrapper.CreateNewTabWhenActiveIsLocked;
             _booleanSettingsMap[OpenUserDefaultChart] = stateWrapper.OpenUserDefaultChartOnStartup;
@@ -249,7 +249,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ApplicationSettin
             if (DeveloperToolsEnabled)
             {
                 // Unchecked maps to ByPass; no other mode is written from here.
-                _developerToolsService.DataCacheMode = _booleanSettingsMap[EnableCacheName] ? ICS_Data_Fetcher.CacheMode.Normal : ICS_Data_Fetcher.CacheMode.ByPass;
+                _developerToolsService.DataCacheMode = _booleanSettingsMap[EnableCacheName] ? ICS_Data_Fetcher.CacheMode.ENABLED : ICS_Data_Fetcher.CacheMode.DISABLED;
                 _developerToolsService.DataCacheTime = CacheDuration;
             }
         }

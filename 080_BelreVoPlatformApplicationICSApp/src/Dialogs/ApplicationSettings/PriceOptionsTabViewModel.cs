@@ -8,7 +8,8 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Logging;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
+using DrawStyle = BelreVo.Interop.WelleDor.DrawStyle;
 
 namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ApplicationSettings
 {
@@ -27,15 +28,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ApplicationSettin
         /// </summary>
         private static readonly IEnumerable<DrawStyle> DefaultDrawStyles = new List<DrawStyle>
                                                                             {
-                                                                                DrawStyle.OHLC_T,
-                                                                                DrawStyle.LINE,
-                                                                                DrawStyle.CANDLE,
+                                                                                DrawStyle.FC_DRAW_OHLC,
+                                                                                DrawStyle.FC_DRAW_LINE,
+                                                                                DrawStyle.FC_DRAW_CANDLE,
                                                                             };
         private static readonly IDictionary<DrawStyle, string> DrawStyleToStringMapping = new Dictionary<DrawStyle, string>
                                                                                               {
-                                                                                                  { DrawStyle.OHLC_T, ApplicationSettingsDialogStrings.OHLC },
-                                                                                                  { DrawStyle.LINE, ApplicationSettingsDialogStrings.Line },
-                                                                                                  { DrawStyle.CANDLE, ApplicationSettingsDialogStrings.Candlestick }
+                                                                                                  { DrawStyle.FC_DRAW_OHLC, ApplicationSettingsDialogStrings.OHLC },
+                                                                                                  { DrawStyle.FC_DRAW_LINE, ApplicationSettingsDialogStrings.Line },
+                                                                                                  { DrawStyle.FC_DRAW_CANDLE, ApplicationSettingsDialogStrings.Candlestick }
                                                                                               };
 
         /// <summary>

@@ -106,16 +106,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ApplicationSettin
             this.ShouldEmbedFontsInPdf = this._state.EmbedFontForPdfExporting;
 
             // The three size flags are set from one mode, so exactly one is true after loading.
-            this.ShouldOleExportWithCurrentChartSize = this._state.ActiveChartSize.Mode == ActiveChartSizeMode.MatchActiveChart;
-            this.ShouldPromptForOleExportSize = this._state.ActiveChartSize.Mode == ActiveChartSizeMode.AlwaysPrompt;
+            this.ShouldOleExportWithCurrentChartSize = this._state.ActiveChartSize.Mode == ActiveChartSizeMode.CurrentChartSize;
+            this.ShouldPromptForOleExportSize = this._state.ActiveChartSize.Mode == ActiveChartSizeMode.PromptOnExportForSize;
             this.ShouldOleExportWithExplicitSize = this._state.ActiveChartSize.Mode == ActiveChartSizeMode.ExplicitSize;
             
             // The explicit size is kept even when another mode is chosen, so it survives switching
             // modes.
             this.ExplicitOleExportSize = this._state.ActiveChartSize.ExplicitSize;
 
-            this.ShouldUpdateActiveChartWithCurrentStyleset = this._state.ActiveChartStyleset.Mode == ActiveChartStylesetMode.MatchActiveChart;
-            this.ShouldUpdateActiveChartWithExplicitStyleset = this._state.ActiveChartStyleset.Mode == ActiveChartStylesetMode.ExplicitStyleset;
+            this.ShouldUpdateActiveChartWithCurrentStyleset = this._state.ActiveChartStyleset.Mode == ActiveChartStylesetMode.Current;
+            this.ShouldUpdateActiveChartWithExplicitStyleset = this._state.ActiveChartStyleset.Mode == ActiveChartStylesetMode.Explicit;
             this.ExplicitActiveChartStyleset = this._state.ActiveChartStyleset.ExplicitStylesetPath;
         }
 
@@ -131,13 +131,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ApplicationSettin
         {
             // Match-current wins over explicit; if neither flag is set, the mode falls back to
             // always prompting.
-            var newChartSizeSetting = this.ShouldOleExportWithCurrentChartSize ? ActiveChartSizeMode.MatchActiveChart :
+            var newChartSizeSetting = this.ShouldOleExportWithCurrentChartSize ? ActiveChartSizeMode.CurrentChartSize :
                 this.ShouldOleExportWithExplicitSize ? ActiveChartSizeMode.ExplicitSize :
-                                              ActiveChartSizeMode.AlwaysPrompt;
+                                              ActiveChartSizeMode.PromptOnExportForSize;
 
             // Any state other than explicit maps to matching the active chart.
-            var newStylesetSetting = this.ShouldUpdateActiveChartWithExplicitStyleset ? ActiveChartStylesetMode.ExplicitStyleset :
-                                              ActiveChartStylesetMode.MatchActiveChart;
+            var newStylesetSetting = this.ShouldUpdateActiveChartWithExplicitStyleset ? ActiveChartStylesetMode.Explicit :
+                                              ActiveChartStylesetMode.Current;
 
             // Logs only when a mode actually changes; the null result suppresses the entry. The
             // comparison runs before the state is overwritten below, so it sees the old modes.

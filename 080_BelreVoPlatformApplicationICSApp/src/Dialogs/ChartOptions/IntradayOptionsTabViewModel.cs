@@ -4,7 +4,7 @@ using System.Collections.ObjectModel;
 using System.Diagnostics.Contracts;
 using System.Threading.Tasks;
 using System.Windows.Media;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
@@ -61,7 +61,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
                 IList<string> colors = new List<string>();
                 for (int index = 0; index < 16; ++index)
                 {
-                    string colorAttr = chart.GetAttribute<string>("", GetFlags.None, $"SeriesColor{index}");
+                    string colorAttr = chart.GetAttribute<string>("", GetFlags.GET_NO_FLAGS, $"SeriesColor{index}");
                     colors.Add(colorAttr);
                 }
 

@@ -7,7 +7,6 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using ValueChangedEventArgs = BelreVo.Platform.Application.ICS.Core.ValueChangedEventArgs;
 
 namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
 {
@@ -28,7 +27,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
         /// gets DoNotShow added back.
         /// </summary>
         public IEnumerable<string> EndOfLineLabelOptions => _chartProxy.ChartTypeBehavior.SupportedEndOfLineLabelsTypes
-                .Where(type => type != EndOfLineLabelsType.CumulativeValue && type != EndOfLineLabelsType.DoNotShow)
+                .Where(type => type != EndOfLineLabelsType.LatestValue && type != EndOfLineLabelsType.None)
                 .Select(type => type.GetDescription());
 
         public string EndOfLineLabelsMode
@@ -72,7 +71,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
 
             var allEndOfLineLabels = EndOfLineLabelOptions.ToList();
             // DoNotShow is put first so it is the top choice for each series.
-            allEndOfLineLabels.Insert(0, EndOfLineLabelsType.DoNotShow.GetDescription());
+            allEndOfLineLabels.Insert(0, EndOfLineLabelsType.None.GetDescription());
 
             _seriesListViewModel = new SeriesListViewModel<SeriesEndOfLineLabelsMode>(
                 chartProxy,

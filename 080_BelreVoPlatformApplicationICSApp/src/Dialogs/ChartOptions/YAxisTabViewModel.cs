@@ -4,7 +4,6 @@ using System.Linq;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
-using BelreVo.Platform.Application.ICS.Core.Charting;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.SystemWidePreferences;
 using BelreVo.Platform.Application.ICS.General.Utilities;
@@ -48,7 +47,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
             // dictionary round-trip returns just the keys.
             Func<SeriesProxy, IEnumerable<string>> seriesSelectionOptions = series =>
                 (from keyValPair in StringToAxisType
-                    where keyValPair.Value != AxisType.Auto || (keyValPair.Value == AxisType.Auto && series.ChartTypeBehavior.CanUseAutoAxis)
+                    where keyValPair.Value != AxisType.AXIS_AUTO || (keyValPair.Value == AxisType.AXIS_AUTO && series.ChartTypeBehavior.CanUseAutoAxis)
                     select keyValPair).ToDictionary(pair => pair.Key, pair => pair.Value).Keys;
 
             _seriesListViewModel = new SeriesListViewModel<AxisType>(

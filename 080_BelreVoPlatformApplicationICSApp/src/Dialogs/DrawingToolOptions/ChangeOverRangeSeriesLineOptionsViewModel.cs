@@ -9,6 +9,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
     using BelreVo.Platform.Application.ICS.Model.Drawings;
     using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
     using BelreVo.Platform.ALVATECChart.Formatter.Controls;
+    using BelreVo.Platform.WelleDor.Formatter.Controls;
 
     /// <summary>
     /// Encapsulates the capability to edit <see cref="ChangeOverRangeSeriesLineOptionsInfo"/> instances within the user interface.

@@ -139,7 +139,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
 
 			// TrendLine is the initial tool, so the first options panel shows its defaults and the
 			// framework invariant of a non-None active tool holds from construction.
-			_lastSetActiveTool = DrawingTools.TrendLine;
+			_lastSetActiveTool = DrawingTools.Trendlines;
 			_currentlyDirtyConfigurationOptionsViewModels = new Dictionary<DrawingTools, DrawingToolOptionCollectionViewModel>();
 
 			// The option collection must exist before the toolbox binding is set up, because
@@ -216,7 +216,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
 				// DrawingToolOptionCollectionViewModel.CreateToolTypeViewModel
 				switch (activeDrawingTool)
 				{
-					case DrawingTools.Crosshair:
+					case DrawingTools.Crosshairs:
 						var crosshairOptionsVm = new CrosshairsOptionsViewModel(Services);
 						return DrawingToolOptionCollectionViewModel.CreateStandaloneCompositeOptionForDetailsDrawingToolTypeViewModel(Services, crosshairOptionsVm);
 					case DrawingTools.Zoom:
@@ -377,7 +377,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
 				{
 					var configOptionService = Services.GetServiceOrThrow<IDrawingToolConfigurationOptionService>();
 					var userSetSeriesColorOptions = options
-						.Where(o => configOptionService.FilterOptionByAffinities(o, ConfigurationOptionAffinities.CustomSeriesOptions))
+						.Where(o => configOptionService.FilterOptionByAffinities(o, ConfigurationOptionAffinities.ToolInstance))
 						.ToArray();
 
 					// With no options matching the CustomSeriesOptions affinity, the existing

@@ -99,7 +99,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
             // afterwards and read back when the option is generated.
             this._fibonacciLevelsCollection = this.CreateCollection<double>("FibonacciLevelsCollection", option.Value.Levels);
             this._value = this.CreateProperty<string>("NewFibonacciLevelValue", string.Empty);
-            this._type = this.CreateProperty<DataType>("FibonacciLevelDataType", DataType.Double);
+            this._type = this.CreateProperty<DataType>("FibonacciLevelDataType", DataType.Float);
             // Starts at -1 so no default level is shown as picked; the setter never stores a
             // value, so the index stays -1.
             this._selectedFibonacciLevelIndex = this.CreateProperty<int>("SelectedFibonacciLevelIndex", -1);
@@ -236,7 +236,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
                 // The defaults shown are always those of the retracement tool, whatever the tool
                 // type is. Each is formatted with "P2", so 0.618 shows as the text for 61.80
                 // followed by a percent sign in the current culture.
-                return FibonacciLevels.DefaultFibonacciLevelsPerTool[DrawingTools.FibonacciRetracement].Select(fib => fib.ToString("P2")).ToList();
+                return FibonacciLevels.DefaultFibonacciLevelsPerTool[DrawingTools.FibonacciRetracements].Select(fib => fib.ToString("P2")).ToList();
             }
         }
 

@@ -7,13 +7,14 @@ using System.Windows.Media;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.WelleDor.Formatter.Controls;
 using BelreVo.Platform.WelleDor.Formatter.Controls.Extensions;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.Controls;
 using BelreVo.Platform.Application.ICS.Application.Panes.Drawing;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
+using FCPosition = BelreVo.Interop.WelleDor.FCPosition;
 
 namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOptions
 {
@@ -228,9 +229,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
             // again.
             switch (textAlignment)
             {
-                case FCPosition.epLeft:
+                case FCPosition.FC_POSITION_LEFT:
                     return TextAlignment.Left;
-                case FCPosition.epRight:
+                case FCPosition.FC_POSITION_RIGHT:
                     return TextAlignment.Right;
                 default:
                     return TextAlignment.Center;
@@ -245,11 +246,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
             switch (textAlignment)
             {
                 case TextAlignment.Left:
-                    return FCPosition.epLeft;
+                    return FCPosition.FC_POSITION_LEFT;
                 case TextAlignment.Right:
-                    return FCPosition.epRight;
+                    return FCPosition.FC_POSITION_RIGHT;
                 default:
-                    return FCPosition.epMiddle;
+                    return FCPosition.FC_POSITION_CENTER;
             }
         }
         #endregion

@@ -240,7 +240,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle
                     case DataOperationType.Append:
                         dataPresenter.AppendData(dataValues);
                         break;
-                    case DataOperationType.ReplaceSubPart:
+                    case DataOperationType.Replace:
                         // Keeps values before FirstAffectedIndex and replaces from that index
                         // onwards.
                         dataPresenter.ReplaceDataStartingAt(dataValues, parameters.FirstAffectedIndex);

@@ -1,6 +1,6 @@
 using System;
 
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
@@ -48,8 +48,8 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
     #region Private Fields
 
     private const string PrimaryCurveLabelPropertyName = "YIELD_CURVE_PRIMARY_IDENTIFIER";
-    private const LabelPosition PrimaryCurveLabelPosition = LabelPosition.First;
-    private const LabelLocation PrimaryCurveLabelLocation = LabelLocation.Top;
+    private const LabelPosition PrimaryCurveLabelPosition = LabelPosition.Left;
+    private const LabelLocation PrimaryCurveLabelLocation = LabelLocation.Header;
 
     private readonly BoundProperty<string> _yieldCurveLabel;
 

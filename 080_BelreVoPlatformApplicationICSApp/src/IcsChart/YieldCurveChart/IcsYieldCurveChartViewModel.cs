@@ -2,17 +2,17 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.FdsChart;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 
-using AddFlags = BelreVo.Interop.ZendeNia.AddFlags;
-using ChildFlags = BelreVo.Interop.ZendeNia.ChildFlags;
-using DeleteFlags = BelreVo.Interop.ZendeNia.DeleteFlags;
-using ObjectType = BelreVo.Interop.ZendeNia.ObjectType;
+using AddFlags = BelreVo.Interop.WelleDorUnicode.AddFlags;
+using ChildFlags = BelreVo.Interop.WelleDorUnicode.ChildFlags;
+using DeleteFlags = BelreVo.Interop.WelleDorUnicode.DeleteFlags;
+using ObjectType = BelreVo.Interop.WelleDorUnicode.ObjectType;
 
 
 namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
@@ -95,10 +95,10 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
       }
 
       // Delete existing series, ignore failure
-      FdsChartWrapper.DeleteObject("LabelSeries", DeleteFlags.Recurse);
+      FdsChartWrapper.DeleteObject("LabelSeries", DeleteFlags.DELETE_WITH_CHILD_FLAG);
       // Both series are deleted first so a rebuild never adds duplicate objects; when the state is
       // empty, the old labels are removed and nothing replaces them.
-      FdsChartWrapper.DeleteObject("XFriendlyNamesSeries", DeleteFlags.Recurse);
+      FdsChartWrapper.DeleteObject("XFriendlyNamesSeries", DeleteFlags.DELETE_WITH_CHILD_FLAG);
 
       if (string.IsNullOrEmpty(xAxisState.LabeledPlot) || !xAxisState.Points.Any())
       {
@@ -115,11 +115,11 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
       IList<string> labels = orderedPoints.Select(x => x.Key).ToList();
       IList<int> ticks = orderedPoints.Select(x => x.Value).ToList();
 
-      FdsChartWrapper.AddObject("XFriendlyNamesSeries", ObjectType.Series, AddFlags.Directive, "XFriendlyNamesSeries");
-      FdsChartWrapper.AddObject("Labels(XFriendlyNamesSeries)", ObjectType.Data, AddFlags.Text, string.Empty, labels);
-      FdsChartWrapper.AddObject("Values(XFriendlyNamesSeries)", ObjectType.Data, AddFlags.Integer, string.Empty, ticks);
+      FdsChartWrapper.AddObject("XFriendlyNamesSeries", ObjectType.FC_SERIES, AddFlags.ADD_DIRECTIVE_DATA, "XFriendlyNamesSeries");
+      FdsChartWrapper.AddObject("Labels(XFriendlyNamesSeries)", ObjectType.FC_DATA, AddFlags.ADD_STRING_DATA, string.Empty, labels);
+      FdsChartWrapper.AddObject("Values(XFriendlyNamesSeries)", ObjectType.FC_DATA, AddFlags.ADD_INT_DATA, string.Empty, ticks);
       FdsChartWrapper.SetChildren("XFriendlyNamesSeries", new List<string> { "Labels(XFriendlyNamesSeries)", "Values(XFriendlyNamesSeries)" },
-        ChildFlags.Directive);
+        ChildFlags.CHILD_DIRECTIVE);
 
       // Create a label series; which contains major ticks.
       // A label series is the series of labels that are shown on the x axis of the chart
@@ -171,10 +171,10 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
         }
       }
 
-      FdsChartWrapper.AddObject("LabelSeries", ObjectType.Series, AddFlags.Directive, "LabelSeries");
-      FdsChartWrapper.AddObject("Labels(LabelSeries)", ObjectType.Data, AddFlags.Text, string.Empty, displayLabels);
-      FdsChartWrapper.AddObject("Values(LabelSeries)", ObjectType.Data, AddFlags.Integer, string.Empty, displayTicks);
-      FdsChartWrapper.SetChildren("LabelSeries", new List<string> { "Labels(LabelSeries)", "Values(LabelSeries)" }, ChildFlags.Directive);
+      FdsChartWrapper.AddObject("LabelSeries", ObjectType.FC_SERIES, AddFlags.ADD_DIRECTIVE_DATA, "LabelSeries");
+      FdsChartWrapper.AddObject("Labels(LabelSeries)", ObjectType.FC_DATA, AddFlags.ADD_STRING_DATA, string.Empty, displayLabels);
+      FdsChartWrapper.AddObject("Values(LabelSeries)", ObjectType.FC_DATA, AddFlags.ADD_INT_DATA, string.Empty, displayTicks);
+      FdsChartWrapper.SetChildren("LabelSeries", new List<string> { "Labels(LabelSeries)", "Values(LabelSeries)" }, ChildFlags.CHILD_DIRECTIVE);
 
       // Pass the series to the x axis.
       FdsChartWrapper.SetAttribute($"FC_{xAxisState.LabeledPlot}_X_AXIS", SetFlags.Directive,

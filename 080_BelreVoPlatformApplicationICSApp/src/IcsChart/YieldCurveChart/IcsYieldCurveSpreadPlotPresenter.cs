@@ -1,6 +1,6 @@
 using System;
 using System.Linq;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
@@ -47,23 +47,23 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
       var chart = Services.GetServiceOrThrow<IChartWrapper>();
 
       // The title reuses the axis font colour so it matches the tick labels.
-      var fontColor = chart.GetAttribute<string>(plotYaxisName, GetFlags.None, "FontColor");
+      var fontColor = chart.GetAttribute<string>(plotYaxisName, GetFlags.GET_NO_FLAGS, "FontColor");
       chart.SetAttribute(plotYaxisName, SetFlags.None, "TitleText", "Yield Change (bps)");
       chart.SetAttribute(plotYaxisName, SetFlags.None, "Title", "True");
       chart.SetAttribute(plotYaxisName, SetFlags.None, "TitleFontColor", fontColor);
 
       //Show the bottom Label
-      chart.SetLabelLocationVisible(_plotProx.PlotName, LabelLocation.Bottom, true);
+      chart.SetLabelLocationVisible(_plotProx.PlotName, LabelLocation.Footer, true);
 
 
       //Get current bottom label. Insert property(spreadModePropertyName) setting at start of bottom label
-      string currentLabel = chart.GetLabelAt(_plotProx.PlotName, LabelLocation.Bottom, LabelPosition.First);
+      string currentLabel = chart.GetLabelAt(_plotProx.PlotName, LabelLocation.Footer, LabelPosition.Left);
       // The tag is inserted only when absent, so the label is not given duplicate tags when
       // initialization runs again.
       if (!currentLabel.Contains(spreadModePropertyName.MakeTag()))
       {
         currentLabel = currentLabel.Insert(0, spreadModePropertyName.MakeTag());
-        chart.SetLabelAt(_plotProx.PlotName, LabelLocation.Bottom, LabelPosition.First, currentLabel);
+        chart.SetLabelAt(_plotProx.PlotName, LabelLocation.Footer, LabelPosition.Left, currentLabel);
       }
 
       // Pushes current values immediately, since no change events fired before initialization.
@@ -79,30 +79,30 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
       var chart = Services.GetServiceOrThrow<IChartWrapper>();
 
       //if the property isn't set in the label, set it in there
-      string currentLabel = chart.GetLabelAt(_plotProx.PlotName, LabelLocation.Bottom, LabelPosition.First);
+      string currentLabel = chart.GetLabelAt(_plotProx.PlotName, LabelLocation.Footer, LabelPosition.Left);
 
       if (!currentLabel.Contains(spreadModePropertyName.MakeTag()))
       {
         // The check is repeated here because the label may have been edited after initialization.
         currentLabel = currentLabel.Insert(0, spreadModePropertyName.MakeTag() + " ");
-        chart.SetLabelAt(_plotProx.PlotName, LabelLocation.Bottom, LabelPosition.First, currentLabel);
+        chart.SetLabelAt(_plotProx.PlotName, LabelLocation.Footer, LabelPosition.Left, currentLabel);
       }
 
       string spreadLabel;
       switch (SpreadMode.SpreadModeType)
       {
-        case YieldCurveSpreadMode.AgainstAnother:
+        case YieldCurveSpreadMode.AgainstSpecificSeries:
           // If there are no active identifiers, the metadata lookup receives an empty ticker name.
           string tickerName = PrimaryIdentifierState.ActiveIdentifiers.FirstOrDefault(string.Empty);
           spreadLabel = $"Spread Against: {Services.GetService<TickerMetadataCache>().GetMetadata(tickerName).CompanyName} ({tickerName})"; //spread against idx 0
           break;
-        case YieldCurveSpreadMode.Normal:
-        case YieldCurveSpreadMode.Percentage:
-        case YieldCurveSpreadMode.AdditiveNormal:
+        case YieldCurveSpreadMode.Sequential:
+        case YieldCurveSpreadMode.Sequential:
+        case YieldCurveSpreadMode.BaseCurve:
           // The nested FDSLabel tag shows the label of the series being spread against.
           spreadLabel = $"Spread: {SpreadMode.SpreadModeType.GetDisplayDescription()} (<FDSProperty name=\"FDSLabel\" object=\"{_spreadAgainstSeriesName.Value}\">)";
           break;
-        case YieldCurveSpreadMode.AdditiveSpotFwd:
+        case YieldCurveSpreadMode.BaseCurve:
           spreadLabel = $"Spread: {SpreadMode.SpreadModeType.GetDisplayDescription()}";
           break;
         default:
@@ -146,8 +146,8 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
     #region Private Fields
 
     private const string spreadModePropertyName = "YIELD_CURVE_SPREAD_MODE";
-    private const LabelPosition spreadModePosition = LabelPosition.First;
-    private const LabelLocation spreadModeLocation = LabelLocation.Bottom;
+    private const LabelPosition spreadModePosition = LabelPosition.Left;
+    private const LabelLocation spreadModeLocation = LabelLocation.Footer;
 
     private readonly BoundProperty<SpreadMode> _spreadMode;
     private readonly BoundProperty<IdentifiersState> _primaryIdentifierState;

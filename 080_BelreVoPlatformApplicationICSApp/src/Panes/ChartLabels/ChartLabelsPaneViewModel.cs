@@ -93,7 +93,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartLabels
             {
                 // Position changes are logged and pushed only while stats appear as line labels;
                 // in other modes the position is kept but nothing is updated.
-                if (StatsDisplayMode == StatsDisplayType.StatsLineLabelsOnly)
+                if (StatsDisplayMode == StatsDisplayType.FirstSeries)
                 {
                     LogUsageUtilities.TryLogAsJsonValue(
                        LoggingConstants.UsageLogging,
@@ -224,8 +224,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartLabels
             // These two last-point modes are never offered here, even when the chart type supports
             // them.
             EndOfLineLabelsType[] excludeFromList = {
-                EndOfLineLabelsType.LastPointHorizontal,
-                EndOfLineLabelsType.LastPointVertical
+                EndOfLineLabelsType.LatestValue,
+                EndOfLineLabelsType.LatestValueOnAxis
             };
 
             return behavior.SupportedEndOfLineLabelsTypes.Except(excludeFromList);

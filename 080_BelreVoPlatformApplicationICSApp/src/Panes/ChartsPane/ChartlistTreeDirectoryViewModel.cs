@@ -7,6 +7,7 @@ using System.Linq;
 using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.OnlineFileSystem;
+using BelreVo.Platform.Application.ICS.Application.Panes.Projects;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
 {

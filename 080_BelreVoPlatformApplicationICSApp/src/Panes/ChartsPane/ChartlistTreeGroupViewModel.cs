@@ -6,6 +6,7 @@ using System.IO;
 using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.Documents;
+using BelreVo.Platform.Application.ICS.Application.Panes.Projects;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
 {

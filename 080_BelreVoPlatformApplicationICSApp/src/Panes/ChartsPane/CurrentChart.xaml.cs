@@ -2,7 +2,6 @@ using System.Windows;
 using System.Windows.Controls;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Dialogs;
-using Xceed.Wpf.Toolkit;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
 {

@@ -4,7 +4,6 @@ using BelreVo.Platform.Application.ICS.Application.TDI;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.Documents;
-using BelreVo.ALVATEC.Platform.Diagnostics;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.Diagnostics.CodeAnalysis;

@@ -5,7 +5,6 @@ using System.Linq;
 using System.Threading.Tasks;
 
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Controls;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.Model;
@@ -13,6 +12,8 @@ using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
 using BelreVo.Platform.ALVATECChart.Formatter.Controls;
 using BelreVo.Platform.ALVATECChart.Formatter.Controls.Extensions;
+using BelreVo.Platform.WelleDor.Formatter.Controls;
+using BelreVo.Platform.WelleDor.Formatter.Controls.Extensions;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
 {
@@ -164,7 +165,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
             // Only the in-series and explicit modes are handled; any other mode throws.
             switch (colorInfo.Mode)
             {
-                case SeriesColorMode.InSeries:
+                case SeriesColorMode.StylesetSeriesNumber:
                     var stylesetNumber = colorInfo.StylesetSeriesNumber;
                     // An out-of-range styleset number yields null from ElementAtOrDefault, so the
                     // cached automatic color is used instead; either way the result is marked
@@ -172,7 +173,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
                     return (_colorPalette.ElementAtOrDefault(stylesetNumber) ??
                                        AutomaticColor.AsAutomaticChartColor()).Color.AsAutomaticChartColor();
 
-                case SeriesColorMode.ExplicitColor:
+                case SeriesColorMode.Explicit:
                     return colorInfo.ExplicitColor.AsDefinedChartColor();
 
                 default:

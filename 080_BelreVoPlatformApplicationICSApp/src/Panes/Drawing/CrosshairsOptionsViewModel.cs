@@ -178,24 +178,24 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
 
             // Only Ball and Arrow can be shown. Any other stored value is replaced by the default,
             // and the replacement is written back to state.
-            if (crosshairMarkerStyle != CrosshairsMarkerStyle.Ball && 
-                crosshairMarkerStyle != CrosshairsMarkerStyle.Arrow) {
+            if (crosshairMarkerStyle != CrosshairsMarkerStyle.TRACKBALL && 
+                crosshairMarkerStyle != CrosshairsMarkerStyle.MOUSE_POINTER) {
                 Log.ErrorFormat("State contains invalid crosshairs indicator type: {0}; falling back to default",
                     crosshairMarkerStyle);
                 crosshairMarkerStyle = _State.CrosshairMarkerStyle = _State.DefaultCrosshairsMarkerStyle;
             }
             // The default is checked too, since it may also be neither style; Ball is the last
             // fallback, so one of the two outputs is always true.
-            if (crosshairMarkerStyle != CrosshairsMarkerStyle.Ball &&
-                crosshairMarkerStyle != CrosshairsMarkerStyle.Arrow)
+            if (crosshairMarkerStyle != CrosshairsMarkerStyle.TRACKBALL &&
+                crosshairMarkerStyle != CrosshairsMarkerStyle.MOUSE_POINTER)
             {
                 Log.ErrorFormat("State contains invalid default crosshairs indicator type: {0}; falling back to ball",
                     crosshairMarkerStyle);
-                crosshairMarkerStyle = _State.CrosshairMarkerStyle = CrosshairsMarkerStyle.Ball;
+                crosshairMarkerStyle = _State.CrosshairMarkerStyle = CrosshairsMarkerStyle.TRACKBALL;
             }
 
-            isBall = crosshairMarkerStyle == CrosshairsMarkerStyle.Ball;
-            isArrow = crosshairMarkerStyle == CrosshairsMarkerStyle.Arrow;
+            isBall = crosshairMarkerStyle == CrosshairsMarkerStyle.TRACKBALL;
+            isArrow = crosshairMarkerStyle == CrosshairsMarkerStyle.MOUSE_POINTER;
         }
 
         /// <summary>
@@ -211,9 +211,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
             // Only ShowTrackBall is checked, because the setters keep it as the inverse of
             // ShowArrow.
             if (ShowTrackBall) {
-                _State.CrosshairMarkerStyle = CrosshairsMarkerStyle.Ball;
+                _State.CrosshairMarkerStyle = CrosshairsMarkerStyle.TRACKBALL;
             } else {
-                _State.CrosshairMarkerStyle = CrosshairsMarkerStyle.Arrow;
+                _State.CrosshairMarkerStyle = CrosshairsMarkerStyle.MOUSE_POINTER;
             }
 
             ((IStateManager)new StateManager()).SaveApplicationState(_State.State);

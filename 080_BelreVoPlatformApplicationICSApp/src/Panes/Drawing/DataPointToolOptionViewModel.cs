@@ -2,7 +2,6 @@ using System;
 using System.Linq.Expressions;
 using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Composition;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.Model;

@@ -32,7 +32,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
                 "Type",
                 typeof(DataType),
                 typeof(DataValueToolOptionView),
-                new FrameworkPropertyMetadata() { DefaultValue = DataType.Invalid });
+                new FrameworkPropertyMetadata() { DefaultValue = DataType.None });
 
         /// <summary>
         /// Initializes a new instance of the DataValueToolOptionView class.

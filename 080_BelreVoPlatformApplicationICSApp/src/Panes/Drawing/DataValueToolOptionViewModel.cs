@@ -6,7 +6,6 @@ using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.Application.Controls.DateControls;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Controls;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.Model;

@@ -26,28 +26,28 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
             // used by HorzLine.
             switch (tool)
             {
-                case DrawingTools.CrossHairs: return "SvgDrawingTools/crossHairs.svg";
+                case DrawingTools.Crosshairs: return "SvgDrawingTools/crossHairs.svg";
                 case DrawingTools.Zoom: return "SvgDrawingTools/zoom.svg";
-                case DrawingTools.TrendLine: return "SvgDrawingTools/trendline.svg";
-                case DrawingTools.FibRetracement: return "SvgDrawingTools/fRetrace.svg";
-                case DrawingTools.FibArc: return "SvgDrawingTools/fArc.svg";
-                case DrawingTools.FibTimeZone: return "SvgDrawingTools/fTimeZone.svg";
-                case DrawingTools.FibFan: return "SvgDrawingTools/fFan.svg";
-                case DrawingTools.Fan: return "SvgDrawingTools/gannFan.svg";
-                case DrawingTools.Change: return "SvgDrawingTools/change.svg";
-                case DrawingTools.HorzLine: return "SvgDrawingTools/horizLine.svg";
-                case DrawingTools.VertLine: return "SvgDrawingTools/vertLine.svg";
-                case DrawingTools.Regression: return "SvgDrawingTools/regression.svg";
+                case DrawingTools.Trendlines: return "SvgDrawingTools/trendline.svg";
+                case DrawingTools.FibonacciRetracements: return "SvgDrawingTools/fRetrace.svg";
+                case DrawingTools.FibonacciArc: return "SvgDrawingTools/fArc.svg";
+                case DrawingTools.FibonacciTime: return "SvgDrawingTools/fTimeZone.svg";
+                case DrawingTools.FibonacciFan: return "SvgDrawingTools/fFan.svg";
+                case DrawingTools.GannFan: return "SvgDrawingTools/gannFan.svg";
+                case DrawingTools.PriceChangeTool: return "SvgDrawingTools/change.svg";
+                case DrawingTools.HorizontalReferenceLine: return "SvgDrawingTools/horizLine.svg";
+                case DrawingTools.VerticalReferenceLine: return "SvgDrawingTools/vertLine.svg";
+                case DrawingTools.RegressionLine: return "SvgDrawingTools/regression.svg";
                 case DrawingTools.MaxLine: return "SvgDrawingTools/horizLine.svg";
                 case DrawingTools.MinLine: return "SvgDrawingTools/horizLine.svg";
-                case DrawingTools.AverageLine: return "SvgDrawingTools/avdSD.svg";
-                case DrawingTools.QuadLines: return "SvgDrawingTools/quadrantLines.svg";
-                case DrawingTools.TironeLines: return "SvgDrawingTools/tironeLines.svg";
+                case DrawingTools.Average: return "SvgDrawingTools/avdSD.svg";
+                case DrawingTools.QuadrantLines: return "SvgDrawingTools/quadrantLines.svg";
+                case DrawingTools.TironeLevels: return "SvgDrawingTools/tironeLines.svg";
                 case DrawingTools.Rectangle: return "SvgDrawingTools/rectangle.svg";
                 case DrawingTools.Circle: return "SvgDrawingTools/circle.svg";
                 case DrawingTools.Arrow: return "SvgDrawingTools/arrow.svg";
-                case DrawingTools.Textbox: return "SvgDrawingTools/textbox.svg";
-                case DrawingTools.AverageSeriesTextbox: return "SvgDrawingTools/seriestextbox.svg";
+                case DrawingTools.TextBox: return "SvgDrawingTools/textbox.svg";
+                case DrawingTools.SeriesTextBox: return "SvgDrawingTools/seriestextbox.svg";
             }
 
             // Any tool without a case, including values added to the enum later, falls back to a

@@ -59,7 +59,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
         /// Only tools listed here get a name in the options tooltip; any other tool formats the
         /// tooltip with an empty string.
         /// </summary>
-        private static readonly IDictionary<DrawingTools, string> _tooltipNames = new Dictionary<DrawingTools, string> { { DrawingTools.Crosshair, "Crosshair" } };
+        private static readonly IDictionary<DrawingTools, string> _tooltipNames = new Dictionary<DrawingTools, string> { { DrawingTools.Crosshairs, "Crosshair" } };
         public string OptionsTooltip
         {
             get { return string.Format(DrawingResources.DrawingToolOptionsFormat, _tooltipNames.ContainsKey(_Tool) ? _tooltipNames[_Tool] : string.Empty); }

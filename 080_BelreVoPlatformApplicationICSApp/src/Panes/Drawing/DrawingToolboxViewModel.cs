@@ -222,7 +222,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
             }
             else
             {
-                DrawingToolCategoryView.Add(new BasicNonInteractiveDrawingToolViewModel(Services, this._ToolManager, DrawingTools.CrossHairs, _chart));
+                DrawingToolCategoryView.Add(new BasicNonInteractiveDrawingToolViewModel(Services, this._ToolManager, DrawingTools.Crosshairs, _chart));
                 DrawingToolCategoryView.Add(new BasicNonInteractiveDrawingToolViewModel(Services, this._ToolManager, DrawingTools.Zoom, _chart));
             }
             return DrawingToolCategoryView;
@@ -239,19 +239,19 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
             // The array order is the order tools appear in the category, so reordering it reorders
             // the toolbox.
             foreach (var drawingToolViewModel in new[] {
-                                                DrawingTools.TrendLine,
-                                                DrawingTools.FibRetracement,
-                                                DrawingTools.FibArc,
-                                                DrawingTools.FibTimeZone,
-                                                DrawingTools.FibFan,
-                                                DrawingTools.Fan,
-                                                DrawingTools.Change,
-                                                DrawingTools.HorzLine,
-                                                DrawingTools.VertLine,
+                                                DrawingTools.Trendlines,
+                                                DrawingTools.FibonacciRetracements,
+                                                DrawingTools.FibonacciArc,
+                                                DrawingTools.FibonacciTime,
+                                                DrawingTools.FibonacciFan,
+                                                DrawingTools.GannFan,
+                                                DrawingTools.PriceChangeTool,
+                                                DrawingTools.HorizontalReferenceLine,
+                                                DrawingTools.VerticalReferenceLine,
                                                 DrawingTools.Rectangle,
                                                 DrawingTools.Circle,
                                                 DrawingTools.Arrow,
-                                                DrawingTools.Textbox })
+                                                DrawingTools.TextBox })
             {
                 // Every general tool takes the same mode as the toolbox at build time; a later
                 // change to IsChartInteractiveMode does not alter tools already added, so the
@@ -270,13 +270,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
             var DrawingToolCategoryView = new DrawingToolCategoryViewModel(Services, DrawingResources.PerSeriesCatLabel);
             // Same pattern as the general category, for tools that draw against a single series;
             // order here is display order.
-            foreach (var drawingToolViewModel in new[] { DrawingTools.Regression,
+            foreach (var drawingToolViewModel in new[] { DrawingTools.RegressionLine,
                                                          DrawingTools.MaxLine,
                                                          DrawingTools.MinLine,
-                                                         DrawingTools.AverageLine,
-                                                         DrawingTools.QuadLines,
-                                                         DrawingTools.TironeLines,
-                                                         DrawingTools.AverageSeriesTextbox})
+                                                         DrawingTools.Average,
+                                                         DrawingTools.QuadrantLines,
+                                                         DrawingTools.TironeLevels,
+                                                         DrawingTools.SeriesTextBox})
             {
                 DrawingToolCategoryView.Add(BasicDrawingToolViewModelFactory(drawingToolViewModel, IsChartInteractiveMode));
             }

@@ -5,13 +5,13 @@ using System.Media;
 using System.Threading.Tasks;
 using System.Windows.Media;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Composition;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
 using BelreVo.Platform.ALVATECChart.Formatter.Controls;
+using BelreVo.Platform.WelleDor.Formatter.Controls;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing {
     /// <summary>

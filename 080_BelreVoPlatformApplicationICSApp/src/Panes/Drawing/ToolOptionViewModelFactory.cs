@@ -30,15 +30,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing {
             // together.
             switch(optionType) {
 
-            case ConfigurationOptionType.Color:
+            case ConfigurationOptionType.SeriesLineColor:
                 return new ColorToolOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<SeriesColorInfo>(option), label);
 
-            case ConfigurationOptionType.FillColor:
+            case ConfigurationOptionType.SeriesFillColor:
                 return new Dialogs.DrawingToolOptions.FillColorToolOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<SeriesFillColorInfo>(option), label);
 
-            case ConfigurationOptionType.FillColorTransparency:
+            case ConfigurationOptionType.SeriesFillColorTransparencyOptions:
                 return new Dialogs.DrawingToolOptions.FillColorTransparencyToolOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<SeriesFillColorTransparencyOptionsInfo>(option), label);
 
@@ -60,7 +60,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing {
                 return new Dialogs.DrawingToolOptions.ChangeOverRangeSeriesLineOptionsViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<ChangeOverRangeSeriesLineOptionsInfo>(option), label);
 
-            case ConfigurationOptionType.SeriesFonts:
+            case ConfigurationOptionType.SeriesFontOptions:
                 return new Dialogs.DrawingToolOptions.SeriesFontOptionsViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<SeriesFontOptionsInfo>(option), label);
 
@@ -69,16 +69,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing {
                 return new ExtendBaselineToolOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<ExtendLineDirection>(option));
 
-            case ConfigurationOptionType.DataPoint:
+            case ConfigurationOptionType.DataPointComponent:
                 return new DataValueToolOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<DataPointComponent>(option), label);
 
             // Data points that carry types get the composite X/Y editor, while plain components
             // get a single value editor above.
-            case ConfigurationOptionType.DataPointWithDataType:
+            case ConfigurationOptionType.DataPointComponentWithDataTypes:
                 return new DataPointToolOptionViewModel(services, ConfigurationOption.TranslateOptionOrThrow<DataPointWithDataTypes>(option), label);
 
-            case ConfigurationOptionType.Toggle:
+            case ConfigurationOptionType.ToggleOption:
                 return new Dialogs.DrawingToolOptions.ToggleOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<bool>(option), label);
 
@@ -94,11 +94,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing {
                 return new Dialogs.DrawingToolOptions.ToggleDecimalPrecisionOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<ToggleDecimalPrecision>(option), label);
 
-            case ConfigurationOptionType.FibonacciLevelsOption:
+            case ConfigurationOptionType.FibonacciLevels:
                 return new Dialogs.DrawingToolOptions.FibonacciLevelsOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<FibonacciLevels>(option), label);
 
-            case ConfigurationOptionType.FibonacciLabelOption:
+            case ConfigurationOptionType.FibonacciLabels:
                 return new Dialogs.DrawingToolOptions.FibonacciLabelOptionViewModel(services,
                     ConfigurationOption.TranslateOptionOrThrow<FibonacciLabels>(option), label);
 

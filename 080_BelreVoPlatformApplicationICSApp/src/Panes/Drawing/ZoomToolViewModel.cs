@@ -73,7 +73,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
         {
             // Plot zoom is active only when the source supports it and the controller is in plot
             // mode; in every other case the base rule decides.
-            if (SupportsZoomMode && _state.ZoomType == ZoomType.Plot)
+            if (SupportsZoomMode && _state.ZoomType == ZoomType.ZoomPlot)
             {
                 return _chart.ZoomPlotEnabled;
             }
@@ -89,7 +89,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
         {
             // Same test as ComputeIsActive, so toggling and the active state always agree on which
             // path applies.
-            if (SupportsZoomMode && _state.ZoomType == ZoomType.Plot)
+            if (SupportsZoomMode && _state.ZoomType == ZoomType.ZoomPlot)
             {
                 // Flips the chart's plot zoom to the opposite of its current state; the bound
                 // property change then refreshes IsActive.

@@ -455,10 +455,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             this._IsSynchronizing = true;
             switch (this.ModeType)
             {
-                case PlotDataModeOptions.DefaultMode:
+                case PlotDataModeOptions.ChartDefault:
                     this.Description = PlotOptionsResources.ChartDefaultDataModeLabel;
                     break;
-                case PlotDataModeOptions.AbsoluteValues:
+                case PlotDataModeOptions.Absolute:
                     this.Description = PlotOptionsResources.AbsoluteDataModeLabel;
                     break;
                 case PlotDataModeOptions.Index:
@@ -467,7 +467,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
                 case PlotDataModeOptions.Relative:
                     this.Description = PlotOptionsResources.RelativeDataModeLabel;
                     break;
-                case PlotDataModeOptions.IndexComp:
+                case PlotDataModeOptions.IndexComps:
                     this.Description = PlotOptionsResources.IndexCompDataModeLabel;
                     break;
                 default:
@@ -503,10 +503,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
                 case IndexValueType.Value:
                     this.SelectedIndexValueSource = this.AbsoluteIndexValueSource;
                     break;
-                case IndexValueType.CustomTicker:
+                case IndexValueType.CustomIdentifier:
                     this.SelectedIndexValueSource = this.IdentifierIndexValueSource;
                     break;
-                case IndexValueType.Ticker:
+                case IndexValueType.PrimaryIdentifier:
                     this.SelectedIndexValueSource = this.PrimaryIdentifierIndexValueSource;
                     break;
                 default:
@@ -516,8 +516,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             // from the index's stored context start date.
             this.IndexDate = new DateWidgetViewModel( new ContextRelativeDate[2]
             {
-        new ContextRelativeDate( ContextRelativeDateEnum.Historical, null),
-        new ContextRelativeDate( ContextRelativeDateEnum.Unadjusted, null)
+        new ContextRelativeDate( ContextRelativeDateEnum.FirstTradingRecord, null),
+        new ContextRelativeDate( ContextRelativeDateEnum.None, null)
             }, index.GetContextStartDate(), this.Services);
         }
 
@@ -539,13 +539,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             };
             switch (relative.ValueType)
             {
-                case RelativeValueType.IndexValue:
+                case RelativeValueType.UseIndexValueAndDate:
                     this.SelectedRelativeCalculation = this.IndexBasedRelativeCalculation;
                     break;
-                case RelativeValueType.Divide:
+                case RelativeValueType.DivideByBenchmark:
                     this.SelectedRelativeCalculation = this.DivideByBenchmarkRelativeCalculation;
                     break;
-                case RelativeValueType.Substract:
+                case RelativeValueType.SubtractbyBenchmark:
                     this.SelectedRelativeCalculation = this.SubtractByBenchmarkRelativeCalculation;
                     break;
                 default:
@@ -563,13 +563,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
         /// </summary>
         private void UpdateUsingFlags()
         {
-            if (this.ModeType == PlotDataModeOptions.AbsoluteValues || this.ModeType == PlotDataModeOptions.DefaultMode)
+            if (this.ModeType == PlotDataModeOptions.Absolute || this.ModeType == PlotDataModeOptions.ChartDefault)
             {
                 this.UsesParameters = false;
                 this.UsesIndexParameters = false;
                 this.UsesRelativeParameters = false;
             }
-            else if (this.ModeType == PlotDataModeOptions.Index || this.ModeType == PlotDataModeOptions.IndexComp)
+            else if (this.ModeType == PlotDataModeOptions.Index || this.ModeType == PlotDataModeOptions.IndexComps)
             {
                 this.UsesParameters = true;
                 this.UsesIndexParameters = true;
@@ -626,9 +626,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             if (this.SelectedIndexValueSource == this.AbsoluteIndexValueSource)
                 return IndexInfo.CreateIndexInfo(IndexValueType.Value, num, userSelectedDateTime, current);
             if (this.SelectedIndexValueSource == this.IdentifierIndexValueSource)
-                return IndexInfo.CreateIndexInfo(IndexValueType.CustomTicker, num, userSelectedDateTime, current);
+                return IndexInfo.CreateIndexInfo(IndexValueType.CustomIdentifier, num, userSelectedDateTime, current);
             if (this.SelectedIndexValueSource == this.PrimaryIdentifierIndexValueSource)
-                return IndexInfo.CreateIndexInfo(IndexValueType.Ticker, num, userSelectedDateTime, current);
+                return IndexInfo.CreateIndexInfo(IndexValueType.PrimaryIdentifier, num, userSelectedDateTime, current);
             throw new InvalidOperationException("Invalid index value source selection: " + this.SelectedIndexValueSource?.ToString());
         }
 

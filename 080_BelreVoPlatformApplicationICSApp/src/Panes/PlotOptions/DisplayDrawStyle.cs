@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
@@ -41,7 +41,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             // The chart wrapper must be registered; GetServiceOrThrow fails rather than returning
             // null, so a missing service surfaces here.
             var chart = services.GetServiceOrThrow<IChartWrapper>();
-            var id = chart.GetAttribute<long>(series.Name, GetFlags.None, DrawStyleAttributeName);
+            var id = chart.GetAttribute<long>(series.Name, GetFlags.GET_NO_FLAGS, DrawStyleAttributeName);
             var description = string.Empty;
             // When the chart cannot resolve the id, the entry keeps its id but shows a placeholder
             // name, so the current style is still listed.

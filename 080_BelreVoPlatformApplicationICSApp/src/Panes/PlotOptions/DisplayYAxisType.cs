@@ -46,20 +46,20 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
         public static IEnumerable<DisplayYAxisType> SupportedBy(SeriesProxy series)
         {
             // Add Left axis
-            yield return new DisplayYAxisType(AxisType.AlwaysLeft,
-                AxisType.AlwaysLeft.GetDisplayDescription());
-            yield return new DisplayYAxisType(AxisType.LeftIfFirst,
-                AxisType.LeftIfFirst.GetDisplayDescription());
-            yield return new DisplayYAxisType(AxisType.LeftIfLast,
-                AxisType.LeftIfLast.GetDisplayDescription());
+            yield return new DisplayYAxisType(AxisType.AXIS_LEFT,
+                AxisType.AXIS_LEFT.GetDisplayDescription());
+            yield return new DisplayYAxisType(AxisType.AXIS_BOTH,
+                AxisType.AXIS_BOTH.GetDisplayDescription());
+            yield return new DisplayYAxisType(AxisType.AXIS_AUTO,
+                AxisType.AXIS_AUTO.GetDisplayDescription());
             // Add Right axis
-            yield return new DisplayYAxisType(AxisType.AlwaysRight,
-                AxisType.AlwaysRight.GetDisplayDescription());
+            yield return new DisplayYAxisType(AxisType.AXIS_RIGHT,
+                AxisType.AXIS_RIGHT.GetDisplayDescription());
            // Add CanUseAutoAxis instances
            if (series.ChartTypeBehavior.CanUseAutoAxis)
             {
-            yield return new DisplayYAxisType(AxisType.Auto,
-                AxisType.Auto.GetDisplayDescription());
+            yield return new DisplayYAxisType(AxisType.AXIS_AUTO,
+                AxisType.AXIS_AUTO.GetDisplayDescription());
         }
         }
         #endregion Methods

@@ -3,8 +3,9 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using System.Windows.Input;
-
 using BelreVo.Interop.ALVATECChartUnicode;
+
+using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.Dialogs;
 using BelreVo.Platform.Application.ICS.Application.Frequency;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
@@ -384,7 +385,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             LaunchDrawStyleFormatterCommand = new StrongRelayCommand(
                 () => Services.GetServiceOrThrow<IChartWrapper>()
                               .ObjectAction(series.Name, 
-                                  ActionFlags.ACTN_NONE, "MENU", "SYS_SERIES_DRAWSTYLE"));
+                                  ActionFlags.ACTION_NO_FLAGS, "MENU", "SYS_SERIES_DRAWSTYLE"));
 
             // YAxisType
             _SupportedYAxisTypes.Reset(DisplayYAxisType.SupportedBy(series));

@@ -49,12 +49,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
                 // All attribute writes happen between BeginGetCheckpoint and EndGetCheckpoint so
                 // the primary and comparison series changes are captured as one checkpoint.
                 var checkpoint = chart.BeginGetCheckpoint();
-                chart.SetAttribute(_Series.Name, BelreVo.Interop.ZendeNia.SetFlags.SET_FLAGS_NONE, "SeriesValue", value);
+                chart.SetAttribute(_Series.Name, BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS, "SeriesValue", value);
                 // Comparison series follow the primary series, so the same flag is written to each
                 // of them; with no comparison series only the primary changes.
                 foreach (var series in GetComparisonSeries())
                 {
-                    chart.SetAttribute(series.Name, BelreVo.Interop.ZendeNia.SetFlags.SET_FLAGS_NONE, "SeriesValue", value);
+                    chart.SetAttribute(series.Name, BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS, "SeriesValue", value);
                 }
                 chart.EndGetCheckpoint(checkpoint);
                 var stateParser = new ChartStateCheckpointParser(checkpoint.CheckpointXML);
@@ -82,7 +82,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
 
             // Initial value read synchronously from the chart so the property has a value before
             // the async initialization completes.
-            var showSeriesValues = Services.GetServiceOrThrow<IChartWrapper>().GetAttribute<bool>(_Series.Name, BelreVo.Interop.ZendeNia.GetFlags.GET_FLAGS_NONE, "SeriesValue");
+            var showSeriesValues = Services.GetServiceOrThrow<IChartWrapper>().GetAttribute<bool>(_Series.Name, BelreVo.Interop.WelleDorUnicode.GetFlags.GET_NO_FLAGS, "SeriesValue");
             _showSeriesValues = CreateProperty("ShowSeriesValues", showSeriesValues);
 
             _supportsShowSeriesValues = TransformProperty("SupportsShowSeriesValues", chart,
@@ -112,7 +112,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
         private void OnInitialized()
         {
             var chartWrapper = Services.GetServiceOrThrow<IChartWrapper>();
-            var showSeriesValues = chartWrapper.GetAttribute<bool>(_Series.Name, BelreVo.Interop.ZendeNia.GetFlags.GET_FLAGS_NONE, "SeriesValue");
+            var showSeriesValues = chartWrapper.GetAttribute<bool>(_Series.Name, BelreVo.Interop.WelleDorUnicode.GetFlags.GET_NO_FLAGS, "SeriesValue");
             _showSeriesValues.Value = showSeriesValues;
             OnChartTypeOptionsChange();
             chartWrapper.Refresh();

@@ -167,7 +167,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
                 return desc;
             }
             
-            return chart.ObjectAction<string>(_Series.Name, BelreVo.Interop.ZendeNia.ActionFlags.ACTION_FLAGS_NONE, "ResolveString", desc);
+            return chart.ObjectAction<string>(_Series.Name, BelreVo.Interop.WelleDorUnicode.ActionFlags.ACTION_NO_FLAGS, "ResolveString", desc);
         }
 
         protected virtual string SeriesNumberToLabel(int seriesNumber)

@@ -147,7 +147,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
 
             // Only Ratio and Vsp are offered; the list is fixed at construction and never changes
             // afterwards.
-            _SpreadOptions.Reset(new SpreadOption[] { SpreadOption.Ratio, SpreadOption.Vsp });
+            _SpreadOptions.Reset(new SpreadOption[] { SpreadOption.YieldMaturity, SpreadOption.YieldWorst });
             // The handler is attached after the collection is filled but before Initialize copies
             // the chart's option, so that first copy is also sent back to the chart.
             _SelectedSpreadOption.ValueChanged += OnSelectedSpreadOptionChanged;

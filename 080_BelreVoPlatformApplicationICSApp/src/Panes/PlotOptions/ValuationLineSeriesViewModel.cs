@@ -3,7 +3,7 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Model.ValuationLineSeries;
+using static BelreVo.Platform.Application.ICS.Model.ValuationLineSeries;
 using BelreVo.Platform.Application.ICS.Utilities;
 using GalaSoft.MvvmLight.Command;
 using System;
@@ -100,10 +100,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             {
                 switch (value)
                 {
-                    case PerShareValuationDenominatorType.PARENT_BASED:
+                    case PerShareValuationDenominatorType.ParentSeries:
                         Series.SetPerShareDenominatorAsync(PerShareDenominatorInfo.CreateParentBasedDenominator());
                         break;
-                    case PerShareValuationDenominatorType.SPECIFIC_VALUE:
+                    case PerShareValuationDenominatorType.Value:
                         // Switching to a specific value starts from the current line position.
                         Series.SetPerShareDenominatorAsync(PerShareDenominatorInfo.CreateSpecificValueDenominator(LinePosition));
                         break;

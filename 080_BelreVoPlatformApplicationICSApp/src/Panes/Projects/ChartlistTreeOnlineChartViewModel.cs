@@ -4,9 +4,9 @@ using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.OnlineFileSystem;
-using BelreVo.ALVATEC.Platform.Diagnostics;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using System.Diagnostics.Contracts;
+using BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.Projects
 {

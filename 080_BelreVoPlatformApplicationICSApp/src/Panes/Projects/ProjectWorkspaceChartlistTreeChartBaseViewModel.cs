@@ -5,8 +5,8 @@ using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.DocumentsManager;
-using BelreVo.ALVATEC.Platform.Diagnostics;
 using System.Threading.Tasks;
+using BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane;
 
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.Projects

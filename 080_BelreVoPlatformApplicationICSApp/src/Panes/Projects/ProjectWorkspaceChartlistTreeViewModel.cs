@@ -4,10 +4,9 @@ using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using System.Diagnostics.Contracts;
-using BelreVo.ALVATEC.Platform.Diagnostics;
 using BelreVo.Platform.Application.ICS.Model.OnlineFileSystem;
 using BelreVo.Platform.Application.ICS.Application.Services;
-using BelreVo.Platform.Application.ICS.FileSystem;
+using BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.Projects
 {

@@ -9,7 +9,6 @@ using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Application.Messages;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
-using BelreVo.Platform.Application.ICS.Core.Spreadsheet;
 using BelreVo.Platform.Application.ICS.General;
 using GalaSoft.MvvmLight.Messaging;
 

@@ -100,7 +100,7 @@ public class ComparisonIdentifierParameterViewModel : ParameterViewModel<Compari
 			IStaticResourceManager serviceOrThrow = _services.GetServiceOrThrow<IStaticResourceManager>();
 			// Each read looks up the general menu again from the resource manager; the result is
 			// not cached.
-			string key = BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.General];
+			string key = BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.Comparison];
 			return serviceOrThrow.BenchmarkMenus.Menus[key];
 		}
 	}
@@ -131,7 +131,7 @@ public class ComparisonIdentifierParameterViewModel : ParameterViewModel<Compari
 		Contract.Requires(e != null);
 		Task result;
 		// Silent changes leave the parameter untouched and return a completed task.
-		if (e.Source == BenchmarkIdentifiersChangedSource.Silent)
+		if (e.Source == BenchmarkIdentifiersChangedSource.Other)
 		{
 			result = Tasks.NoOp;
 		}
@@ -140,13 +140,13 @@ public class ComparisonIdentifierParameterViewModel : ParameterViewModel<Compari
 			Parameter.Identifiers = e.NewValue;
 			// Clearing by the user and a change of local exchange count as user removals; every
 			// other source counts as a data removal.
-			Parameter.RemovalMode = ((e.Source == BenchmarkIdentifiersChangedSource.UserCleared || e.Source == BenchmarkIdentifiersChangedSource.LocalExchangeChanged) ? TickersChangedRemovalType.User : TickersChangedRemovalType.Data);
+			Parameter.RemovalMode = ((e.Source == BenchmarkIdentifiersChangedSource.UserCleared || e.Source == BenchmarkIdentifiersChangedSource.LocalExchangeChanged) ? TickersChangedRemovalType.TickerDeletion : TickersChangedRemovalType.None);
 			result = ApplyUnlessBatchingAsync();
 		}
 		return result;
 	}
 
-	private void UpdateChartBehavior(ChartTypeBehavior.ChartBehavior behavior)
+	private void UpdateChartBehavior(General.ChartTypeBehavior.ChartBehavior behavior)
 	{
 		// A null behavior keeps the previous identifier types.
 		if (behavior != null)
@@ -159,7 +159,7 @@ public class ComparisonIdentifierParameterViewModel : ParameterViewModel<Compari
 	{
 		// Only datastream operations switch the progress flag, so other operations never show as
 		// in progress here.
-		if (e.Behavior == OperationBehavior.Datastream)
+		if (e.Behavior == OperationBehavior.LongRunning)
 		{
 			IsOperationInProgress = true;
 		}
@@ -167,7 +167,7 @@ public class ComparisonIdentifierParameterViewModel : ParameterViewModel<Compari
 
 	private void OnOperationBehaviorCompleted(object sender, OperationBehaviorEventArgs e)
 	{
-		if (e.Behavior == OperationBehavior.Datastream)
+		if (e.Behavior == OperationBehavior.LongRunning)
 		{
 			IsOperationInProgress = false;
 		}
@@ -211,7 +211,7 @@ public class ComparisonIdentifierParameterViewModel : ParameterViewModel<Compari
 		LocalExchange = e;
 	}
 
-	private void OnChartBehaviorChanged(ChartTypeBehavior.ChartBehavior b)
+	private void OnChartBehaviorChanged(General.ChartTypeBehavior.ChartBehavior b)
 	{
 		UpdateChartBehavior(b);
 	}

@@ -69,7 +69,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
         {
             // Throws if no static resource manager is registered, and the indexer fails if the
             // single menu name has no entry in the menus.
-            get { return this._services.GetServiceOrThrow<IStaticResourceManager>().BenchmarkMenus.Menus[BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.Single]]; }
+            get { return this._services.GetServiceOrThrow<IStaticResourceManager>().BenchmarkMenus.Menus[BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.Comparison]]; }
         }
 
         #endregion public UI Properties
@@ -85,7 +85,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
             Contract.Requires(e != null);
             // Batch changes are ignored here and return a completed task, so the parameter is
             // neither updated nor applied for them.
-            if (e.Source == BenchmarkIdentifiersChangedSource.Batch)
+            if (e.Source == BenchmarkIdentifiersChangedSource.Other)
             {
                 return Tasks.NoOp;
             }

@@ -66,7 +66,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
         {
             // Throws if no static resource manager is registered, and the indexer fails if the
             // spread menu name has no entry in the menus.
-            get { return this._services.GetServiceOrThrow<IStaticResourceManager>().BenchmarkMenus.Menus[BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.Spread]]; }
+            get { return this._services.GetServiceOrThrow<IStaticResourceManager>().BenchmarkMenus.Menus[BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.Relative]]; }
         }
 
         #endregion public UI Properties
@@ -82,7 +82,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
             Contract.Requires(e != null);
             // Batch changes are ignored here and return a completed task, so the parameter is
             // neither updated nor applied for them.
-            if (e.Source == BenchmarkIdentifiersChangedSource.Batch)
+            if (e.Source == BenchmarkIdentifiersChangedSource.Other)
             {
                 return Tasks.NoOp;
             }
@@ -91,8 +91,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
             // Clearing by the user or a change of local exchange replaces the whole set, so every
             // ticker is removed; any other source removes only the dropped identifiers.
             this.Parameter.RemovalMode = (e.Source == BenchmarkIdentifiersChangedSource.UserCleared || e.Source == BenchmarkIdentifiersChangedSource.LocalExchangeChanged)
-                            ? TickersChangedRemovalType.All
-                            : TickersChangedRemovalType.Removed;
+                            ? TickersChangedRemovalType.TickerRemoval
+                            : TickersChangedRemovalType.TickerRemoval;
 
             // The removal mode must be set before applying, since the apply step reads it together
             // with the new identifiers.

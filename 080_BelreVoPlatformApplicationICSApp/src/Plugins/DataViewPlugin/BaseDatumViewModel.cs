@@ -65,7 +65,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
         {
             switch (xAxisType)
             {
-                case XAxisType.Date:
+                case XAxisType.NoOp:
                     if (datum is DateTime)
                     {
                         return new DateTimeDatumViewModel(NaConvert.Convert<DateTime>(datum), timezone, isIntraday, dateFormat, specifyDate);

@@ -100,7 +100,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
                 var path =
                     FileChooser.GetFileName(
                         "Data View Export", 
-                        new List<FileChooser.FileType> { FileChooser.FileType.CSV, FileChooser.FileType.Excel },
+                        new List<FileChooser.FileType> { FileChooser.FileType.CSV, FileChooser.FileType.CSV },
                         FileChooser.DialogType.Save);
 
                 if (string.IsNullOrEmpty(path)) {

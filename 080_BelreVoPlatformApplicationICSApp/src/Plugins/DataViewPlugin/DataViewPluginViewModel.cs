@@ -220,25 +220,25 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
                 AxisType axisType;
                 if (param == "Left")
                 {
-                    axisType = AxisType.Left;
+                    axisType = AxisType.AXIS_LEFT;
                 }
                 else if (param == "Right")
                 {
-                    axisType = AxisType.Right;
+                    axisType = AxisType.AXIS_RIGHT;
                 }
                 else if (param == "Both")
                 {
-                    axisType = AxisType.Both;
+                    axisType = AxisType.AXIS_BOTH;
                 }
                 else if (param == "Hidden")
                 {
-                    axisType = AxisType.Hidden;
+                    axisType = AxisType.AXIS_HIDDEN;
                 }
                 else
                 {
                     // Unrecognised parameters fall through to Unkown rather than throwing, so a
                     // bad command parameter still raises an event.
-                    axisType = AxisType.Unkown;
+                    axisType = AxisType.AXIS_AUTO;
                 }
                 this.RaiseViewModelEvent(this, new ModifyAxisEventArgs((IEnumerable<string>)additionalParameters, axisType));
             }

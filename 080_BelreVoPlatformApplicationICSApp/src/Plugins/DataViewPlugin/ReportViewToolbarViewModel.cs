@@ -7,7 +7,6 @@ using System.Linq;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Extensions;
-using BelreVo.Platform.Application.ICS.Extensions.StringExtension;
 using BelreVo.Platform.Application.ICS.General.DataViewPlugin;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 

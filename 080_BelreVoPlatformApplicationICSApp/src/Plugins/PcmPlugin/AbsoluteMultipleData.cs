@@ -80,7 +80,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
 
                     EndDate = dateRangePoint.EndPoint.ValueDate;
 
-                    if (point.DataType == SeriesDataType.Price)
+                    if (point.DataType == SeriesDataType.CLOSE_PRICE)
                     {
                         e.BeginDateClosePrice = dateRangePoint.BeginPoint.Value;
 
@@ -92,12 +92,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                 // PercentReturn; other data types are ignored.
                 if (point is ChangeValue changePoint)
                 {
-                    if (changePoint.DataType == SeriesDataType.Price)
+                    if (changePoint.DataType == SeriesDataType.CLOSE_PRICE)
                     {
                         e.PercentChange = changePoint.Value;
                     }
 
-                    else if (changePoint.DataType == SeriesDataType.PercentageChange)
+                    else if (changePoint.DataType == SeriesDataType.TOTAL_RETURN)
                     {
                         e.PercentReturn = changePoint.Value;
                     }

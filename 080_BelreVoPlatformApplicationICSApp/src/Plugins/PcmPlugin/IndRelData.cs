@@ -91,7 +91,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
 
                     EndDate = dateRangePoint.EndPoint.ValueDate;
 
-                    if (point.DataType == SeriesDataType.Price)
+                    if (point.DataType == SeriesDataType.CLOSE_PRICE)
                     {
                         e.BeginDateClosePrice = dateRangePoint.BeginPoint.Value;
 
@@ -100,7 +100,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                 }
 
                 // Only price change points are used here; this data keeps no percent return.
-                if (point is ChangeValue changePoint && changePoint.DataType == SeriesDataType.Price)
+                if (point is ChangeValue changePoint && changePoint.DataType == SeriesDataType.CLOSE_PRICE)
                 {
                     e.PercentChange = changePoint.Value;
                 }

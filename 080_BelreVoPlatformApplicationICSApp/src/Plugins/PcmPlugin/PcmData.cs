@@ -2,7 +2,6 @@ using System;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General.PcmPlugin;
-using BelreVo.Platform.Application.ICS.Model.Chart;
 using BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.Utilities;
@@ -133,11 +132,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             ChangeValue cp = point as ChangeValue;
             if (cp == null) return;
 
-            if (cp.DataType == SeriesDataType.Close)
+            if (cp.DataType == SeriesDataType.CLOSE_PRICE)
             {
                 BenchmarkPercentChange = cp.Value;
             }
-            else if (cp.DataType == SeriesDataType.Return)
+            else if (cp.DataType == SeriesDataType.TOTAL_RETURN)
             {
                 BenchmarkPercentReturn = cp.Value;
             }
@@ -246,22 +245,22 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                 IdName = pp.IdName;
                 BeginDate = pp.BeginPoint.ValueDate;
                 EndDate = pp.EndPoint.ValueDate;
-                if (pp.DataType == SeriesDataType.Close)
+                if (pp.DataType == SeriesDataType.CLOSE_PRICE)
                 {
                     BeginDateClosePrice = pp.BeginPoint.Value;
                     EndDateClosePrice = pp.EndPoint.Value;
                 }
-                else if (pp.DataType == SeriesDataType.High)
+                else if (pp.DataType == SeriesDataType.HIGH_PRICE)
                 {
                     BeginDateHighPrice = pp.BeginPoint.Value;
                     EndDateHighPrice = pp.EndPoint.Value;
                 }
-                else if (pp.DataType == SeriesDataType.Low)
+                else if (pp.DataType == SeriesDataType.LOW_PRICE)
                 {
                     BeginDateLowPrice = pp.BeginPoint.Value;
                     EndDateLowPrice = pp.EndPoint.Value;
                 }
-                else if (pp.DataType == SeriesDataType.Volume)
+                else if (pp.DataType == SeriesDataType.VOLUME)
                 {
                     BeginDateVolume = pp.BeginPoint.Value;
                     EndDateVolume = pp.EndPoint.Value;
@@ -271,11 +270,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             ChangeValue cp = point as ChangeValue;
             if (cp != null)
             {
-                if (cp.DataType == SeriesDataType.Close)
+                if (cp.DataType == SeriesDataType.CLOSE_PRICE)
                 {
                     PercentChange = cp.Value;
                 }
-                else if (cp.DataType == SeriesDataType.Return)
+                else if (cp.DataType == SeriesDataType.TOTAL_RETURN)
                 {
                     PercentReturn = cp.Value;
                 }
@@ -325,23 +324,23 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                 IdName = rp.IdName;
                 BeginDate = rp.StartDate;
                 EndDate = rp.EndDate;
-                if (rp.DataType == SeriesDataType.High)
+                if (rp.DataType == SeriesDataType.HIGH_PRICE)
                 {
-                    if (rp.ValueType == ValueType.High)
+                    if (rp.ValueType == ValueType.HIGH)
                     {
                         HighPrice = rp.Point.Value;
                     }
                 }
-                else if (rp.DataType == SeriesDataType.Low)
+                else if (rp.DataType == SeriesDataType.LOW_PRICE)
                 {
-                    if (rp.ValueType == ValueType.Low)
+                    if (rp.ValueType == ValueType.LOW)
                     {
                         LowPrice = rp.Point.Value;
                     }
                 }
-                else if (rp.DataType == SeriesDataType.Close)
+                else if (rp.DataType == SeriesDataType.CLOSE_PRICE)
                 {
-                    if (rp.ValueType == ValueType.Avg)
+                    if (rp.ValueType == ValueType.AVERAGE)
                     {
                         AvgPrice = rp.Point.Value;
                     }
@@ -352,17 +351,17 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             PointInRange<float> volp = point as PointInRange<float>;
             if (volp != null)
             {
-                if (volp.DataType == SeriesDataType.Volume)
+                if (volp.DataType == SeriesDataType.VOLUME)
                 {
-                    if (volp.ValueType == ValueType.High)
+                    if (volp.ValueType == ValueType.HIGH)
                     {
                         HighVol = volp.Point.Value;
                     }
-                    else if (volp.ValueType == ValueType.Low)
+                    else if (volp.ValueType == ValueType.LOW)
                     {
                         LowVol = volp.Point.Value;
                     }
-                    else if (volp.ValueType == ValueType.Avg)
+                    else if (volp.ValueType == ValueType.AVERAGE)
                     {
                         AvgVol = volp.Point.Value;
                     }
@@ -372,11 +371,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             ChangeValue cp = point as ChangeValue;
             if (cp != null)
             {
-                if (cp.DataType == SeriesDataType.Close)
+                if (cp.DataType == SeriesDataType.CLOSE_PRICE)
                 {
                     PercentChange = cp.Value;
                 }
-                else if (cp.DataType == SeriesDataType.Return)
+                else if (cp.DataType == SeriesDataType.TOTAL_RETURN)
                 {
                     PercentReturn = cp.Value;
                 }

@@ -4,7 +4,6 @@ using System.Globalization;
 using System.Windows;
 using System.Windows.Data;
 using BelreVo.Platform.Application.ICS.Application.Converters;
-using BelreVo.Platform.Application.ICS.Resources.Localization.Texts;
 using BelreVo.Platform.Application.ICS.General.PcmPlugin;
 
 namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
@@ -26,10 +25,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
         private static readonly Dictionary<PcmMode, String> ModeToTextMapping =
             new Dictionary<PcmMode, String>
                 {
-                    { PcmMode.Range, PointInfo },
-                    { PcmMode.Point, RangeInfo },
-                    { PcmMode.DateRange, RangeInfo },
-                    { PcmMode.DetailedDateRange, RangeInfo }
+                    { PcmMode.ABS_SINGLE_RANGE, PointInfo },
+                    { PcmMode.ABS_SINGLE_POINT, RangeInfo },
+                    { PcmMode.ABS_SINGLE_RANGE, RangeInfo },
+                    { PcmMode.ABS_SINGLE_RANGE, RangeInfo }
                 };
 
         public override Object Convert(Object value, Type targetType, Object parameter, CultureInfo culture)

@@ -3,7 +3,6 @@ using System.Globalization;
 using System.Windows;
 using System.Windows.Data;
 using BelreVo.Platform.Application.ICS.Application.Converters;
-using BelreVo.Platform.Application.ICS.Resources.Localization.Texts;
 using BelreVo.Platform.Application.ICS.General.PcmPlugin;
 
 namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
@@ -22,8 +21,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
 
             var pcmMode = (PcmMode)value;
 
-            return pcmMode == PcmMode.Point ||
-                   pcmMode == PcmMode.Range;
+            return pcmMode == PcmMode.ABS_SINGLE_POINT ||
+                   pcmMode == PcmMode.ABS_SINGLE_RANGE;
         }
     }
 }

@@ -49,9 +49,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
         {
             // Toggles between Point and Range; any other mode switches to Point.
             _viewModel.PcmMode =
-                _viewModel.PcmMode == General.PcmPlugin.PcmMode.Point
-                ? General.PcmPlugin.PcmMode.Range
-                : General.PcmPlugin.PcmMode.Point;
+                _viewModel.PcmMode == General.PcmPlugin.PcmMode.ABS_SINGLE_POINT
+                ? General.PcmPlugin.PcmMode.ABS_SINGLE_RANGE
+                : General.PcmPlugin.PcmMode.ABS_SINGLE_POINT;
         }
 
         private void DatesButton_Click(object sender, RoutedEventArgs e)

@@ -21,7 +21,7 @@ using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.Services;
 using BelreVo.Platform.Application.ICS.Model.Sliders;
 using BelreVo.Platform.Application.ICS.Utilities;
-using BelreVo.Interop.ZendeNia;
+using BelreVo.Interop.WelleDorUnicode;
 using log4net;
 
 using GalaSoft.MvvmLight.Command;
@@ -52,7 +52,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
         public string LocalExchangePropertyName = nameof(LocalExchange);
         private ISliderStable _sliderStable => Services.GetServiceOrThrow<ISliderStable>();
         public IntPtr ParentHwnd => Services.GetServiceOrThrow<Services.IApplicationWindow>().Handle;
-        public BenchmarkMenu SourceBenchmarkMenu => Services.GetService<IStaticResourceManager>().BenchmarkMenus.Menus[BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.TopMenu]];
+        public BenchmarkMenu SourceBenchmarkMenu => Services.GetService<IStaticResourceManager>().BenchmarkMenus.Menus[BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.Comparison]];
         private readonly ComputedProperty<bool> _iDWidgetVisible;
         public bool IDWidgetVisible => _iDWidgetVisible.Value;
 
@@ -164,7 +164,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             _endDate = CreateProperty<DateTime?>("EndDate");
 
             _useHiLowDates = CreateProperty<bool>("UseHiLowDates");
-            _pcmMode = CreateProperty("PcmMode", PcmMode.AbsSingleMode);
+            _pcmMode = CreateProperty("PcmMode", PcmMode.ABS_SINGLE_POINT);
 
             _pcmData = CreateProperty<List<PcmData>>("PcmData");
             _dataMode = BindProperty<DataMode>(ICS_PriceChart.DataModePropertyName, _priceChartProxy);
@@ -175,7 +175,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             _localExchange = BindProperty<string>(LocalExchangePropertyName, _priceChartProxy, ICS_Chart.HomeExchangePropertyName);
             _pcmActivated = BindProperty<bool>(nameof(PcmActivated), _priceChartProxy, nameof(ICS_PriceChart.TopPanelEnabled));
 
-            _iDWidgetVisible = ComputeProperty(nameof(IDWidgetVisible), () => PcmActivated && DataMode != DataMode.Standard);
+            _iDWidgetVisible = ComputeProperty(nameof(IDWidgetVisible), () => PcmActivated && DataMode != DataMode.ABS_MODE);
             _iDWidgetVisible.AddDependency(this, ICS_PriceChart.DataModePropertyName);
             _iDWidgetVisible.AddDependency(this, nameof(PcmActivated));
 
@@ -383,7 +383,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             // bindings.
             switch (PcmMode)
             {
-                case PcmMode.AbsSingleMode:
+                case PcmMode.ABS_SINGLE_POINT:
                     var absSinglePointData = new AbsoluteSinglePointData(Services)
                                              {
                                                  //Data fields are generally tickers and benchmark names, but realtively always the respective identifierar values in fid representation
@@ -399,7 +399,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                         PcmData = t;
                     }
                     break;
-                case PcmMode.AbsRangeMode:
+                case PcmMode.ABS_SINGLE_RANGE:
                     var absSingleRangeData = new AbsoluteSingleRangeData(Services)
                                              {
                                                  //Data fields are generally tickers and benchmark names, but realtively always the respective identifier ar values in fid representation
@@ -417,7 +417,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                     break;
                 // Comparisons are added first and the primary is inserted at index 0. The primary
                 // is therefore always the first entry, whatever the comparisons contain.
-                case PcmMode.AbsMultipleMode:
+                case PcmMode.ABS_MUTLI:
                     var absMultipleData = new AbsoluteMultipleData(Services);
                     foreach (var tick in comps)
                     {
@@ -450,7 +450,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                         PcmData = t;
                     }
                     break;
-                case PcmMode.IndRelMode:
+                case PcmMode.IND_REL:
                     var indRelData = new IndRelData(e.IsBenchmarkSeriesVisible, Services);
                     foreach (var tick in comps)
                     {
@@ -516,19 +516,19 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             }
 
             // ReSharper disable once ConvertIfStatementToReturnStatement
-            if (PcmMode == PcmMode.AbsSingleMode)
+            if (PcmMode == PcmMode.ABS_SINGLE_POINT)
             {
                 UpdateAbsoluteSingle(e);
             }
-            else if (PcmMode == PcmMode.AbsRangeMode)
+            else if (PcmMode == PcmMode.ABS_SINGLE_RANGE)
             {
                 UpdateAbsoluteSingle(e);
             }
-            else if (PcmMode == PcmMode.AbsMultipleMode)
+            else if (PcmMode == PcmMode.ABS_MUTLI)
             {
                 UpdateAbsoluteMultiple(e);
             }
-            else if (PcmMode == PcmMode.IndRelMode)
+            else if (PcmMode == PcmMode.IND_REL)
             {
                 UpdateIndRel(e);
             }
@@ -600,7 +600,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
         internal DateTimeWidgetViewModel BuildDateTimeDialogContext()
         {
             var contextRelativeDates =
-                ContextRelativeDate.DefaultFQLCompatibleDates.Where(n => n.DateType != DateType.DayRange)
+                ContextRelativeDate.DefaultFQLCompatibleDates.Where(n => n.DateType != DateType.Relative)
                 .ToList();
             var startDate = UtcStartDate ?? NA.NAFromT<DateTime>();
 
@@ -662,7 +662,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                 return string.Empty;
             
             object sliderArgs = new[] { slider, PrimarySeriesProx.Name };
-            var result = _chart.ObjectAction<string>("", ActionFlags.DoNotClearSeries, "GetSliderSeriesPosition", sliderArgs);
+            var result = _chart.ObjectAction<string>("", ActionFlags.ACTION_KEEP_SERIES, "GetSliderSeriesPosition", sliderArgs);
 
             double dbl;
             var xDP = GetPrimarySeriesXDataPresenter();
@@ -985,7 +985,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
         private void OnBenchmarkUpdatedCommandHandler(BenchmarkIdentifiersChangedEventArgs args)
         {
             // Updates with no source menu are ignored.
-            if (args.Source == BenchmarkMenus.BenchmarkMenuType.None)
+            if (args.Source == BenchmarkMenus.BenchmarkMenuType.Comparison)
                 return;
 
             var mappedNewValue = args.NewValue.ToInfos().ToList();
@@ -1109,16 +1109,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
         /// </summary>
         private void SetPcmMode()
         {
-            if (DataMode == DataMode.FQL)
+            if (DataMode == DataMode.Edit)
             {
                 if (_priceChartProxy.ComparisonIdentifiersState == null)
-                    PcmMode = PcmMode.AbsSingleMode;
+                    PcmMode = PcmMode.ABS_SINGLE_POINT;
                 else
-                    PcmMode = _priceChartProxy.ComparisonIdentifiersState.Identifiers.Any() ? PcmMode.AbsMultipleMode : PcmMode.AbsSingleMode;
+                    PcmMode = _priceChartProxy.ComparisonIdentifiersState.Identifiers.Any() ? PcmMode.ABS_MUTLI : PcmMode.ABS_SINGLE_POINT;
             }
             else
             {
-                PcmMode = PcmMode.IndRelMode;
+                PcmMode = PcmMode.IND_REL;
             }
 
             FetchPcmData();

@@ -2,7 +2,6 @@ using System;
 using System.Globalization;
 using System.Windows.Data;
 using BelreVo.Platform.Application.ICS.Application.Converters;
-using BelreVo.Platform.Application.ICS.Resources.Localization.Texts;
 
 namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
 {

@@ -14,7 +14,6 @@ using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Batching;
-using BelreVo.Platform.Application.ICS.Model.Core;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Dialogs;
@@ -22,7 +21,6 @@ using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Messaging;
 using System.Windows.Threading;
 using System.Linq.Expressions;
-using BelreVo.Platform.Application.ICS.Application.Properties;
 using BelreVo.Platform.Application.ICS.Application.ChartCreation;
 using BelreVo.Platform.Application.ICS.Application.BatchingDialog;
 using BelreVo.Platform.Application.ICS.Application.Dialogs;
@@ -305,7 +303,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars
             // delayed timer. Both kinds share OnLongRunningEnd, so finishing any operation hides
             // the spinner and cancels a pending tick.
             Services.GetServiceOrThrow<IOperationManager>().AddBehaviorCallbacks(OperationBehavior.LongRunning, OnLongRunningBegin, OnLongRunningEnd);
-            Services.GetServiceOrThrow<IOperationManager>().AddBehaviorCallbacks(OperationBehavior.AnyOperation, OnAnyOperationBegin, OnLongRunningEnd);
+            Services.GetServiceOrThrow<IOperationManager>().AddBehaviorCallbacks(OperationBehavior.None, OnAnyOperationBegin, OnLongRunningEnd);
 
             // With a 200 ms interval, an operation that ends at 150 ms stops the timer before it
             // ticks, and no spinner is shown.
@@ -449,14 +447,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars
             var chartExportService = Services.GetServiceOrThrow<IChartExportService>();
             // Any CopyAs value other than Metafile or ActiveChart copies the chart window handle
             // format.
-            ChartClipboardFormat copyFormat = ChartClipboardFormat.FdsChartWindowHandle;
+            ChartClipboardFormat copyFormat = ChartClipboardFormat.Bitmap;
             switch (arg)
             {
                 case CopyAs.Metafile:
-                    copyFormat = ChartClipboardFormat.FdsChartMetafile;
+                    copyFormat = ChartClipboardFormat.Metafile;
                     break;
                 case CopyAs.ActiveChart:
-                    copyFormat = ChartClipboardFormat.XmlEntityPathKey;
+                    copyFormat = ChartClipboardFormat.ActiveChart;
                     break;
             }
 
@@ -955,7 +953,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars
         public void Dispose()
         {
             Services.GetService<IOperationManager>().RemoveBehaviorCallbacks(OperationBehavior.LongRunning, OnLongRunningBegin, OnLongRunningEnd);
-            Services.GetService<IOperationManager>().RemoveBehaviorCallbacks(OperationBehavior.AnyOperation, OnAnyOperationBegin, OnLongRunningEnd);
+            Services.GetService<IOperationManager>().RemoveBehaviorCallbacks(OperationBehavior.None, OnAnyOperationBegin, OnLongRunningEnd);
             Services.GetServiceOrThrow<IChartActivatedService>().RemoveTopToolbar(this);
         }
     }

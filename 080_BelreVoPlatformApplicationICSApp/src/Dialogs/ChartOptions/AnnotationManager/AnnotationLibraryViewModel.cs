@@ -303,10 +303,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
 
                 if (Services.GetService<IStaticResourceManager>().AnnotationList.IsAnnotationOFDB(type))
                 {
-                    var response = Services.GetService<IDialogServices>().LaunchOpenDialog(FileType.CSV);
+                    var response = Services.GetService<IDialogServices>().LaunchOpenDialog(FileType.OFDB);
                     // An aborted dialog leaves file empty, and then nothing below runs, so the
                     // annotation keeps its defaults.
-                    if (response.Status != IcsServiceStatus.Aborted)
+                    if (response.Status != IcsServiceStatus.Cancel)
                     {
                         file = response.FilePath.ToStringWithSignature();
                     }

@@ -6,7 +6,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
     using System.IO;
     using System.Windows.Media;
     using System.Windows.Media.Imaging;
-    using BelreVo.Interop.ZendeNia;
+    using BelreVo.Interop.WelleDor;
     using BelreVo.Platform.Application.ICS.Application.Services;
     using BelreVo.Platform.Application.ICS.Application.Threading;
     using BelreVo.Platform.Application.ICS.Core;
@@ -120,7 +120,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
         {
             // Rendering runs on a dedicated chart dispatcher thread that is disposed after use.
             // The images are frozen so they can be used from the UI thread.
-            using (var thread = new FdsChartDispatcherThread("Annotation Marker Image Service"))
+            using (var thread = new AlvatecChartDispatcherThread("Annotation Marker Image Service"))
                 return thread.Invoke(chart => GenerateImagesImpl(chart, clientMachineSettings));
         }
 
@@ -136,14 +136,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
             var images = new Dictionary<int, ImageSource>();
             // The whole chart is loaded once. Only the marker style attribute changes per
             // iteration.
-            chartWrapper.ObjectAction("", ActionFlags.ACTION_NONE, "SetXMLString", Chart);
+            chartWrapper.ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "SetXMLString", Chart);
 
             // 25 is the number of marker styles rendered. The keys are the style indices 0 to 24.
             for (var i = 0; i < 25; ++i)
             {
-                chartWrapper.SetAttribute("Series", SetFlags.SET_NONE, "SeriesMarkerStyle", i);
+                chartWrapper.SetAttribute("Series", SetFlags.SET_NO_FLAGS, "SeriesMarkerStyle", i);
                 // InlineDIB returns the bitmap bytes at the requested size in pixels.
-                using (var ms = new MemoryStream(chartWrapper.ObjectAction<byte[]>("", ActionFlags.ACTION_NONE, "InlineDIB", new[] { size, size })))
+                using (var ms = new MemoryStream(chartWrapper.ObjectAction<byte[]>("", ActionFlags.ACTION_NO_FLAGS, "InlineDIB", new[] { size, size })))
                 {
                     try
                     {

@@ -6,7 +6,6 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle.Algori
     using System.Linq;
 
     using BelreVo.Platform.Application.ICS.Application.FdsChart;
-    using BelreVo.Platform.Application.ICS.Application.Relationships;
     using BelreVo.Platform.Application.ICS.Application.SeriesColorOptions;
     using BelreVo.Platform.Application.ICS.Application.Services;
     using BelreVo.Platform.Application.ICS.Core;
@@ -14,7 +13,6 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle.Algori
     using BelreVo.Platform.Application.ICS.Model;
     using BelreVo.Platform.Application.ICS.Model.Documents;
     using BelreVo.Platform.Application.ICS.Model.Proxies;
-    using BelreVo.Platform.Application.ICS.Model.Proxies.Helper;
     using BelreVo.Platform.Application.ICS.Utilities;
 
     using log4net;

@@ -3,7 +3,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle.Algori
     using System;
     using System.Collections.Generic;
 
-    using BelreVo.Interop.ZendeNia;
+    using BelreVo.Interop.WelleDor;
     using BelreVo.Platform.Application.ICS.Application.FdsChart;
     using BelreVo.Platform.Application.ICS.Model;
     using BelreVo.Platform.Application.ICS.Model.Proxies;
@@ -55,17 +55,17 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle.Algori
             base.SetChartAttributes(seriesPresenter, drawStyle);
 
             // Only the variant with closes shows high-low labels placed at the far side.
-            if (drawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAWSTYLE_HILOCLOSES)
+            if (drawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAW_HLC)
             {
                 seriesPresenter.IsHighLowLabelVisible = true;
-                seriesPresenter.SeriesValuePlacement = FCPlacement.FC_FAR;
+                seriesPresenter.SeriesValuePlacement = FCPlacement.FC_PLACEMENT_OUTSIDE;
             }
         }
 
         protected override void UnsetChartAttributes(FdsChartSeriesPresenter seriesPresenter, IcsDrawStyle previousDrawStyle)
         {
             // Resets only what SetChartAttributes set for the same variant.
-            if (previousDrawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAWSTYLE_HILOCLOSES)
+            if (previousDrawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAW_HLC)
             {
                 seriesPresenter.ResetIsHighLowLabelVisible();
                 seriesPresenter.ResetSeriesValuePlacement();

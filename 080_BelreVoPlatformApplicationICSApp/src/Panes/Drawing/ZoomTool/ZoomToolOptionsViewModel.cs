@@ -43,7 +43,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing.ZoomTool
             // already ZoomOnPlot.
             _isZoomPlotMode = CreateProperty(
                 "IsZoomPlotMode",
-                SupportsZoomPlotMode && _state.ZoomType == ZoomType.ZoomOnPlot);
+                SupportsZoomPlotMode && _state.ZoomType == ZoomType.ZoomPlot);
         }
 
         /// <summary>
@@ -53,7 +53,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing.ZoomTool
         public override Task ApplyAsync()
         {
             _state.ZoomType = SupportsZoomPlotMode && IsZoomPlotMode 
-                ? ZoomType.ZoomOnPlot : ZoomType.ZoomOnAxes;
+                ? ZoomType.ZoomPlot : ZoomType.ZoomTool;
 
             // The save task is not awaited; only the re-apply of the zoom type is returned to the
             // caller.

@@ -9,7 +9,6 @@ using BelreVo.Platform.Application.ICS.General.Utilities;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
-using BelreVo.Platform.Application.ICS.Model.Utilities;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -98,7 +97,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.PriceCh
                     if (dvm.ModeType == _Plot.DataMode.DataModeSelection) return true;
 
                     //never show the overlay option for the first plot
-                    if (dvm.ModeType == PlotDataModeOptions.Overlay) return _Plot.PlotNumber != 1;
+                    if (dvm.ModeType == PlotDataModeOptions.ChartDefault) return _Plot.PlotNumber != 1;
 
                     //only show options if they are supported
                     return ChartTypeBehavior == null || ChartTypeBehavior.SupportedDataModes.Contains(dvm.ModeType);
@@ -145,16 +144,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.PriceCh
         /// </summary>
         private IEnumerable<DataModeViewModel> CreateDataModes()
         {
-            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.Overlay);
-            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.Regular);
-            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.AbsoluteSpread);
-            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.RelativeSpread);
-            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.RelativeLiteral);
+            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.ChartDefault);
+            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.ChartDefault);
+            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.Absolute);
+            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.Relative);
+            yield return new DataModeViewModel(Services, _Plot, PlotDataModeOptions.Relative);
         }
 
         public BenchmarkMenu RelativeBenchmarkMenu
             => Services.GetService<IStaticResourceManager>()
-                        .BenchmarkMenus.Menus[BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.Securities]];
+                        .BenchmarkMenus.Menus[BenchmarkMenus.BenchmarkMenuNames[BenchmarkMenus.BenchmarkMenuType.Comparison]];
 
         #endregion Constructors
 

@@ -12,6 +12,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.SeriesO
     using Core;
     using General;
     using Utilities;
+    using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
     /// <summary>
     /// This class is used to convert the technical parameter mnemonic map
@@ -109,10 +110,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.SeriesO
             TechnicalParameters enumTPs;
             if (!EnumExtensionMethods.TryGetEnumFromDescription(typeof(TechnicalParameters), key, out enumTPs))
             {
-                enumTPs = TechnicalParameters.OBVSignalPeriod;
+                enumTPs = TechnicalParameters.VolumeMovingAverage;
             }
 
-            if (enumTPs.Equals(TechnicalParameters.OBVSignalPeriod))
+            if (enumTPs.Equals(TechnicalParameters.VolumeMovingAverage))
             {
                 DisplayString = string.Empty;
             }
@@ -123,7 +124,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.SeriesO
 
             // Only the Bollinger standard deviation is a double; every other parameter is
             // validated as an integer.
-            if (enumTPs.GetDescription().Equals(TechnicalParameters.BollingerStd.GetDescription()))
+            if (enumTPs.GetDescription().Equals(TechnicalParameters.BollingerStandardDeviation.GetDescription()))
             {
                 _isBollingerStd = true;
             }

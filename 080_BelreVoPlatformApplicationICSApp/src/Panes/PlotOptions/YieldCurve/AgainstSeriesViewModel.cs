@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.Application.Controls;
-using BelreVo.Platform.Application.ICS.Application.Controls.IdentifierWidgets;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.General;
@@ -48,7 +47,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
         #region Constructors
 
         public AgainstSeriesViewModel(IServiceProvider services, int seriesNumber,
-            YieldCurveChartProxy ycChartProxy, SpreadPlotProxy plot) : base(services, YieldCurveSpreadMode.AgainstSeries)
+            YieldCurveChartProxy ycChartProxy, SpreadPlotProxy plot) : base(services, YieldCurveSpreadMode.AgainstSpecificSeries)
         {
             _spreadPlot = plot;
 

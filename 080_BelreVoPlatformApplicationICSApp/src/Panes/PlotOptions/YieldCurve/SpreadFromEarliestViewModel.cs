@@ -25,7 +25,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
         #region Constructors
 
         public SpreadFromEarliestViewModel(IServiceProvider services) :
-            base(services, YieldCurveSpreadMode.SpreadFromEarliest)
+            base(services, YieldCurveSpreadMode.FromEarliest)
         {
         }
 

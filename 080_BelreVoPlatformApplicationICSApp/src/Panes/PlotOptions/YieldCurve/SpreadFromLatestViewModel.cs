@@ -21,7 +21,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
 
         #region Constructors
 
-        public SpreadFromLatestViewModel(IServiceProvider services) : base(services, YieldCurveSpreadMode.SpreadFromLatest)
+        public SpreadFromLatestViewModel(IServiceProvider services) : base(services, YieldCurveSpreadMode.FromLatest)
         {
         }
         public override SpreadMode CreateSpreadMode()

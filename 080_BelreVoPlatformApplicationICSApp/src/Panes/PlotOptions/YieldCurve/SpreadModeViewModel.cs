@@ -46,15 +46,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
 
             switch (modelSetting.SpreadModeType)
             {
-                case YieldCurveSpreadMode.SpreadFromLatest:
+                case YieldCurveSpreadMode.FromLatest:
                     return new SpreadFromLatestViewModel(services);
-                case YieldCurveSpreadMode.SpreadFromEarliest:
+                case YieldCurveSpreadMode.FromEarliest:
                     return new SpreadFromEarliestViewModel(services);
                 case YieldCurveSpreadMode.Sequential:
                     return new SequentialSpreadViewModel(services);
                 case YieldCurveSpreadMode.BaseCurve:
                     return new BaseCurveViewModel(services, chart);
-                case YieldCurveSpreadMode.AgainstSeries:
+                case YieldCurveSpreadMode.AgainstSpecificSeries:
                     // Only AgainstSeries carries extra data, so only this case casts the setting
                     // to read its series number.
                     return new AgainstSeriesViewModel(services,

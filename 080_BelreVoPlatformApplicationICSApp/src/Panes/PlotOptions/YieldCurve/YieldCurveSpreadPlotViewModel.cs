@@ -9,6 +9,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
     using System.Linq;
     using System;
     using Model.Proxies;
+    using EnumExtensionMethods = BelreVo.Platform.Application.ICS.Core.EnumExtensionMethods;
 
     /// <summary>
     /// Presents a Yield Curve spread plot for the plot options view

@@ -8,22 +8,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars.Pric
     using BelreVo.Platform.Application.ICS.Application.AddSeriesWidget;
     using BelreVo.Platform.Application.ICS.Application.Frequency;
     using BelreVo.Platform.Application.ICS.Application.Parameters;
-    using BelreVo.Platform.Application.ICS.Application.Models;
-    using BelreVo.Platform.Application.ICS.Application.Parameters.Enums;
     using BelreVo.Platform.Application.ICS.Application.Parameters.UI;
     using BelreVo.Platform.Application.ICS.General;
     using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
     using BelreVo.Platform.Application.ICS.General.Utilities;
     using BelreVo.Platform.Application.ICS.Model;
-    using BelreVo.Platform.Application.ICS.Model.Parameters;
     using BelreVo.Platform.Application.ICS.Model.Proxies;
-    using BelreVo.Platform.Application.ICS.Model.ValueConverters;
     using BelreVo.Platform.Application.ICS.Service;
     using GalaSoft.MvvmLight.Command;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.Application.Services;
-    using BelreVo.Platform.Application.ICS.General.Utilities.LogHolders;
-    using BelreVo.Platform.Application.ICS.Application.Gauges.Utility;
 
     /// <summary>
     /// Price chart toolbar: add-series widget, quick frequency, price change monitor and series
@@ -92,7 +86,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars.Pric
 
                 var response = this.Services.GetService<IDialogServices>().LaunchSeriesLookUpDialog(adapter);
 
-                if (response.Status == IcsServiceStatus.Ok)
+                if (response.Status == IcsServiceStatus.Success)
                 {
                     // The dialog answers in JSON; the adapter passed in is replaced by the parsed
                     // one.
@@ -101,9 +95,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars.Pric
                     {
                         // Series still missing a formula come back from the dialog as NIM before
                         // being handed to the chart.
-                        if (item.State == ICS_Adapter.Data.SeriesState.MissingFormula)
+                        if (item.State == ICS_Adapter.Data.SeriesState.SS_NOOP)
                         {
-                            item.State = ICS_Adapter.Data.SeriesState.NIM;
+                            item.State = ICS_Adapter.Data.SeriesState.SS_NOOP;
                         }
                     }
 

@@ -9,9 +9,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars.Yiel
     using BelreVo.Platform.Application.ICS.Application.Parameters.UI;
     using BelreVo.Platform.Application.ICS.General;
     using BelreVo.Platform.Application.ICS.Model;
-    using BelreVo.Platform.Application.ICS.Model.Parameters;
     using BelreVo.Platform.Application.ICS.Model.Proxies;
-    using BelreVo.Platform.Application.ICS.Model.ValueConverters;
     using GalaSoft.MvvmLight.Command;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.Application.Infrastructure;
