@@ -46,6 +46,14 @@ namespace BelreVo.Utilities.Atlas
 		public static extern bool SetForegroundWindow(IntPtr hWnd);
 
 		/// <summary>
+		/// Makes the native window (an Office window) the owner of the WPF window; zero clears it.
+		/// </summary>
+		public static void SetWindowOwner(Window window, IntPtr owner)
+		{
+			new WindowInteropHelper(window).Owner = owner;
+		}
+
+		/// <summary>
 		/// Closing handler of a WPF window that has a Win32 owner: brings the owner to the front, so
 		/// the caller's window gets the focus back when the window goes.
 		/// </summary>

@@ -18,6 +18,7 @@ namespace BelreVo.Interop.Environment
     {
         e_production = 0,
         e_staging = 1,
+        EnvironmentType_Staging = e_staging,
     }
 
     [Guid("5E0C7A92-D4B1-4E36-8F27-A93B6C15D8E4")]

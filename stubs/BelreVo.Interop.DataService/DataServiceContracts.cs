@@ -19,6 +19,7 @@ namespace BelreVo.Interop.DataService
         e_POST_BODY = 12,
         ParameterType_PATH_PARAM = PARAMETER_TYPE_PATH,
         paramURI = URL,
+        PT_QUERYSTRING = QUERY,
     }
 
     public enum HttpMethod_t
@@ -45,6 +46,8 @@ namespace BelreVo.Interop.DataService
         HttpMethod_GET = kHttpMethodGet,
         HttpMethod_PUT = kHttpMethodPut,
         HttpMethod_POST = kHttpMethodPost,
+        HM_GET = kHttpMethodGet,
+        HM_PUT = kHttpMethodPut,
         Post = kHttpMethodPost,
     }
 
