@@ -199,6 +199,49 @@ namespace BelreVo.Utilities.Office.OiRemote
             return sheets;
         }
 
+        /// <inheritdoc cref="ISpreadsheetHandler.GetActiveWorkbookSheetsInfo"/>
+        public List<SheetInfo> GetActiveWorkbookSheetsInfo(SheetInfoOptions options = null)
+        {
+            var workbook = _excelInteropApp.ActiveWorkbook ?? throw new ExcelNoActiveWorkbookException("No active workbook found.");
+            var properties = new HashSet<SheetInfoProperties>();
+            foreach (var name in options?.Properties ?? new string[0])
+            {
+                // Names that match no property are passed over, as SheetOptions does.
+                if (Enum.TryParse<SheetInfoProperties>(name, true, out var property))
+                {
+                    properties.Add(property);
+                }
+            }
+
+            var infos = new List<SheetInfo>();
+            foreach (dynamic sheet in workbook.Sheets)
+            {
+                bool isWorksheet = sheet is Microsoft.Office.Interop.Excel.Worksheet;
+                var info = new SheetInfo
+                {
+                    Index = (int)sheet.Index - 1,
+                    Name = (string)sheet.Name,
+                    SheetType = isWorksheet ? XlSheetType.xlWorksheet : XlSheetType.xlChart,
+                };
+                if (isWorksheet && properties.Contains(SheetInfoProperties.UsedRange))
+                {
+                    info.UsedRange = ((Microsoft.Office.Interop.Excel.Worksheet)sheet).UsedRange.Address[
+                        Type.Missing, Type.Missing, Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing];
+                }
+                if (properties.Contains(SheetInfoProperties.IsVisible))
+                {
+                    info.IsVisible = (int)sheet.Visible == (int)XlSheetVisibility.xlSheetVisible;
+                }
+                if (properties.Contains(SheetInfoProperties.IsProtected))
+                {
+                    info.IsProtected = (bool)sheet.ProtectContents;
+                }
+                infos.Add(info);
+            }
+
+            return infos;
+        }
+
         /// <summary>
         /// Gathers worksheet metadata
         /// </summary>

@@ -54,6 +54,11 @@ namespace BelreVo.Utilities.Atlas.Settings.CompletionLogging
         }
 
         /// <summary>
+        /// Starts an operation that takes no parameters, as Start(operationName, null) does.
+        /// </summary>
+        public string Start(string operationName) => this.Start(operationName, null);
+
+        /// <summary>
         /// Starts an operation
         /// </summary>
         /// <param name="operationName">The name of the operation</param>

@@ -2,6 +2,7 @@
 // CreateObject("Excel.Application") make. The interface's first part is the copy in
 // 033_BelreVoCOIWidgetsCoiHook (ActiveWorkbook, _Default); this part adds what the callers use.
 using System;
+using System.Linq;
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Excel
@@ -68,6 +69,25 @@ namespace Microsoft.Office.Interop.Excel
         bool Iteration { get; set; }
         int MaxIterations { get; set; }
         double MaxChange { get; set; }
+
+        /// <summary>FileDialog[Type]: the application's file or folder dialog (office's FileDialog).</summary>
+        Microsoft.Office.Core.FileDialogIndexer FileDialog { get; }
+
+        /// <summary>The application's build; the stand-in's is 0.</summary>
+        int Build { get; }
+
+        /// <summary>The printer the application prints on; the stand-in prints nothing and keeps the name set.</summary>
+        string ActivePrinter { get; set; }
+
+        /// <summary>The spelling options (IgnoreCaps, IgnoreMixedDigits, IgnoreFileNames, SuggestMainOnly, DictLang), kept as set.</summary>
+        dynamic SpellingOptions { get; }
+
+        /// <summary>AutoCorrect's replacements: ReplacementList() as a two-column array, AddReplacement(What, Replacement).</summary>
+        dynamic AutoCorrect { get; }
+
+        /// <summary>The stand-in has no spelling dictionary: a word is misspelled only when a custom dictionary
+        /// file is given and the word, neither in it nor a number, is not.</summary>
+        bool CheckSpelling(string Word, [Optional] object CustomDictionary, [Optional] object IgnoreUppercase);
     }
 
     public delegate void AppEvents_SheetSelectionChangeEventHandler(object Sh, Range Target);
@@ -187,6 +207,20 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public WorksheetFunction WorksheetFunction { get; } = new WorksheetFunctionClass();
+        public Microsoft.Office.Core.FileDialogIndexer FileDialog { get; } = new Microsoft.Office.Core.FileDialogIndexer();
+        public int Build => 0;
+        public string ActivePrinter { get; set; } = "";
+        public dynamic SpellingOptions { get; } = new SpellingOptionsClass();
+        public dynamic AutoCorrect { get; } = new AutoCorrectClass();
+
+        public bool CheckSpelling(string Word, [Optional] object CustomDictionary, [Optional] object IgnoreUppercase)
+        {
+            if (string.IsNullOrEmpty(Word) || !Word.Any(char.IsLetter))
+                return true;
+            if (!(A1.Given(CustomDictionary) is string dictionary) || !System.IO.File.Exists(dictionary))
+                return true;
+            return System.IO.File.ReadAllLines(dictionary).Any(line => string.Equals(line.Trim(), Word, StringComparison.OrdinalIgnoreCase));
+        }
 
         /// <summary>Closes every workbook without saving.</summary>
         public void Quit()
@@ -246,6 +280,40 @@ namespace Microsoft.Office.Interop.Excel
         {
             if (EnableEvents)
                 WorkbookNewSheet?.Invoke(book, sheet);
+        }
+    }
+
+    /// <summary>Application.SpellingOptions, kept as set.</summary>
+    public class SpellingOptionsClass
+    {
+        public bool IgnoreCaps { get; set; }
+        public bool IgnoreMixedDigits { get; set; }
+        public bool IgnoreFileNames { get; set; }
+        public bool SuggestMainOnly { get; set; }
+        public int DictLang { get; set; } = 1033;
+    }
+
+    /// <summary>Application.AutoCorrect: its replacement table, empty until AddReplacement fills it.</summary>
+    public class AutoCorrectClass
+    {
+        private readonly System.Collections.Generic.List<(string What, string Replacement)> _list = new System.Collections.Generic.List<(string, string)>();
+
+        public object ReplacementList([Optional] object Index)
+        {
+            var based = Array.CreateInstance(typeof(object), new[] { _list.Count, 2 }, new[] { 1, 1 });
+            for (int i = 0; i < _list.Count; i++)
+            {
+                based.SetValue(_list[i].What, i + 1, 1);
+                based.SetValue(_list[i].Replacement, i + 1, 2);
+            }
+            return based;
+        }
+
+        public object AddReplacement(string What, string Replacement)
+        {
+            _list.RemoveAll(r => string.Equals(r.What, What, StringComparison.OrdinalIgnoreCase));
+            _list.Add((What, Replacement));
+            return true;
         }
     }
 }

@@ -28,5 +28,13 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>The chart's series (a SeriesCollection), or one by its 1-based index.</summary>
         dynamic SeriesCollection([Optional] object Index);
+
+        PageSetup PageSetup { get; }
+
+        /// <summary>The drawing objects on the chart.</summary>
+        Shapes Shapes { get; }
+
+        /// <summary>An axis (an Axis) by its type and group, or the axes.</summary>
+        dynamic Axes([Optional] object Type, XlAxisGroup AxisGroup = XlAxisGroup.xlPrimary);
     }
 }

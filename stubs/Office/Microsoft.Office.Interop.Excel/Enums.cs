@@ -75,6 +75,8 @@ namespace Microsoft.Office.Interop.Excel
     {
         xlOpenXMLWorkbook = 51,
         xlOpenXMLWorkbookMacroEnabled = 52,
+        xlExcel8 = 56,
+        xlCSV = 6,
         xlWorkbookNormal = -4143
     }
 

@@ -29,6 +29,7 @@ namespace Microsoft.Office.Interop.Excel
         Chart Chart { get; }
         dynamic OLEFormat { get; }
         dynamic TextFrame2 { get; }
+        dynamic TextFrame { get; }
 
         /// <summary>Selects the shape, adding it to the selected shapes when Replace is false.</summary>
         void Select([Optional] object Replace);
@@ -65,6 +66,7 @@ namespace Microsoft.Office.Interop.Excel
         public Chart Chart => throw A1.Error("This member can only be accessed for a chart object.");
         public dynamic OLEFormat => throw A1.Error("This member can only be accessed for an OLE object.");
         public dynamic TextFrame2 => throw A1.Error("This shape has no text frame.");
+        public dynamic TextFrame => throw A1.Error("This shape has no text frame.");
 
         public void Select([Optional] object Replace)
         {

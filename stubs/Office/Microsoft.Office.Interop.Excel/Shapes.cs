@@ -11,15 +11,46 @@ namespace Microsoft.Office.Interop.Excel
 
         [System.Runtime.CompilerServices.IndexerName("_Default")]
         Shape this[object Index] { get; }
+
+        /// <summary>A picture of the image file at Left and Top (points), on the cell there; -1 for Width or Height
+        /// takes the image's. The stand-in keeps the picture's size, not its pixels.</summary>
+        Shape AddPicture(string Filename, Microsoft.Office.Core.MsoTriState LinkToFile, Microsoft.Office.Core.MsoTriState SaveWithDocument,
+            float Left, float Top, float Width = -1, float Height = -1);
     }
 
     public class ShapesClass : Shapes
     {
-        private readonly List<ShapeClass> _shapes;
+        private readonly WorksheetClass _sheet;
+        private List<ShapeClass> _shapes => _sheet.ShapeList;
 
-        internal ShapesClass(List<ShapeClass> shapes)
+        internal ShapesClass(WorksheetClass sheet)
         {
-            _shapes = shapes;
+            _sheet = sheet;
+        }
+
+        public Shape AddPicture(string Filename, Microsoft.Office.Core.MsoTriState LinkToFile, Microsoft.Office.Core.MsoTriState SaveWithDocument,
+            float Left, float Top, float Width = -1, float Height = -1)
+        {
+            if (!System.IO.File.Exists(Filename))
+                throw A1.Error("Unable to get the Insert property: the picture file " + Filename + " can't be found.");
+            float width = Width, height = Height;
+            if (width < 0 || height < 0)
+            {
+                using (var image = System.Drawing.Image.FromFile(Filename))
+                {
+                    width = width < 0 ? image.Width * 72f / 96 : width;
+                    height = height < 0 ? image.Height * 72f / 96 : height;
+                }
+            }
+            int row = 1, column = 1;
+            while (row < A1.MaxRows && (double)new RangeClass(_sheet, row + 1, 1, row + 1, 1).Top <= Top)
+                row++;
+            while (column < A1.MaxColumns && (double)new RangeClass(_sheet, 1, column + 1, 1, column + 1).Left <= Left)
+                column++;
+            var picture = new ShapeClass(++_sheet.ShapesMade, "Picture " + _sheet.ShapesMade, Microsoft.Office.Core.MsoShapeType.msoPicture,
+                                         new RangeClass(_sheet, row, column, row, column), width, height) { Top = Top, Left = Left };
+            _shapes.Add(picture);
+            return picture;
         }
 
         public int Count => _shapes.Count;

@@ -48,6 +48,12 @@ namespace Microsoft.Office.Interop.Excel
 
         bool ReadOnly { get; }
 
+        /// <summary>The stand-in's workbooks are saved in Open XML format (xlOpenXMLWorkbook), in its own lines of text.</summary>
+        XlFileFormat FileFormat { get; }
+
+        /// <summary>Writes the workbook to the file as SaveAs does, keeping its own name, path and saved state.</summary>
+        void SaveCopyAs([Optional] object Filename);
+
         /// <summary>The workbook's data connections; the stand-in connects to no data.</summary>
         Connections Connections { get; }
 
@@ -104,6 +110,13 @@ namespace Microsoft.Office.Interop.Excel
         public Windows Windows { get; } = new WindowsClass();
         public Styles Styles { get; } = new StylesClass();
         public bool ReadOnly => false;
+        public XlFileFormat FileFormat => XlFileFormat.xlOpenXMLWorkbook;
+
+        public void SaveCopyAs([Optional] object Filename)
+        {
+            string file = System.IO.Path.GetFullPath(Convert.ToString(A1.Given(Filename)) ?? throw A1.Error("SaveCopyAs method of Workbook class failed: no file name."));
+            System.IO.File.WriteAllLines(file, Lines());
+        }
         public Connections Connections => new ConnectionsClass();
         public dynamic ContentTypeProperties => throw A1.Error("The workbook is in no document library: it has no content type properties.");
 
@@ -143,15 +156,7 @@ namespace Microsoft.Office.Interop.Excel
             [Optional] object Local)
         {
             string file = System.IO.Path.GetFullPath(Convert.ToString(A1.Given(Filename)) ?? throw A1.Error("SaveAs method of Workbook class failed: no file name."));
-            var lines = new List<string>();
-            foreach (var sheet in SheetList)
-            {
-                foreach (var (row, column) in sheet.UsedCells())
-                    lines.Add(sheet.Name + "!" + A1.ColumnName(column) + row + "\t" + sheet.Peek(row, column).FormulaText);
-                foreach (ShapeClass shape in sheet.ShapeList)
-                    lines.Add(sheet.Name + "!" + shape.Name);
-            }
-            System.IO.File.WriteAllLines(file, lines);
+            System.IO.File.WriteAllLines(file, Lines());
             _path = System.IO.Path.GetDirectoryName(file);
             _name = System.IO.Path.GetFileName(file);
             Saved = true;
@@ -162,9 +167,24 @@ namespace Microsoft.Office.Interop.Excel
             App.ActivateBook(this);
         }
 
+        /// <summary>The workbook as the stand-in saves it: a line per cell ("Sheet1!A1", a tab, its formula or value), a line per picture.</summary>
+        private List<string> Lines()
+        {
+            var lines = new List<string>();
+            foreach (var sheet in SheetList)
+            {
+                foreach (var (row, column) in sheet.UsedCells())
+                    lines.Add(sheet.Name + "!" + A1.ColumnName(column) + row + "\t" + sheet.Peek(row, column).FormulaText);
+                foreach (ShapeClass shape in sheet.ShapeList)
+                    lines.Add(sheet.Name + "!" + shape.Name);
+            }
+            return lines;
+        }
+
         /// <summary>Reads a file that SaveAs wrote: a line per cell ("Sheet1!A1", a tab, what it holds); lines of
-        /// pictures ("Sheet1!Picture 1") are passed over, as the stand-in keeps no picture's content.</summary>
-        internal static WorkbookClass Load(ApplicationClass app, string file)
+        /// pictures ("Sheet1!Picture 1") are passed over, as the stand-in keeps no picture's content. Null for
+        /// another kind of file.</summary>
+        internal static WorkbookClass TryLoad(ApplicationClass app, string file)
         {
             var book = new WorkbookClass(app, System.IO.Path.GetFileName(file));
             book.SheetList.Clear();
@@ -173,7 +193,7 @@ namespace Microsoft.Office.Interop.Excel
                 int tab = line.IndexOf('\t');
                 string reference = A1.SplitSheet(tab < 0 ? line : line.Substring(0, tab), out string sheetName);
                 if (sheetName == null || line.IndexOf('\0') >= 0)
-                    throw A1.Error("The file format or file extension of " + System.IO.Path.GetFileName(file) + " is not valid.");
+                    return null;
                 var sheet = book.FindSheet(sheetName);
                 if (sheet == null)
                     book.SheetList.Add(sheet = new WorksheetClass(book, sheetName));
@@ -186,6 +206,15 @@ namespace Microsoft.Office.Interop.Excel
             book._path = System.IO.Path.GetDirectoryName(file);
             book.Saved = true;
             return book;
+        }
+
+        /// <summary>The workbook under a new name, as one never saved.</summary>
+        internal WorkbookClass Renamed(string name)
+        {
+            _name = name;
+            _path = "";
+            Saved = false;
+            return this;
         }
 
         /// <summary>Closes the workbook unless a WorkbookBeforeClose handler cancels; nothing is saved.</summary>

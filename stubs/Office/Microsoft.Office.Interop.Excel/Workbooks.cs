@@ -17,7 +17,8 @@ namespace Microsoft.Office.Interop.Excel
         Workbook this[object Index] { get; }
 
         /// <summary>A new workbook with one sheet, made the active one; from a template file, it is named
-        /// after the template ("Report1" of Report.xlsx), as Excel names it.</summary>
+        /// after the template ("Report1" of Report.xlsx), as Excel names it, and holds the template's sheets
+        /// when the stand-in saved it (see Open).</summary>
         Workbook Add([Optional] object Template);
 
         /// <summary>Opens a workbook file that the stand-in saved (SaveAs: a line per cell, "Sheet1!A1", a tab,
@@ -68,7 +69,9 @@ namespace Microsoft.Office.Interop.Excel
                 name = stem + (_madeFromTemplate[stem] = made + 1);
                 _made--;
             }
-            var book = new WorkbookClass(_app, name);
+            var book = A1.Given(Template) is string file && WorkbookClass.TryLoad(_app, file) is WorkbookClass loaded
+                ? loaded.Renamed(name)
+                : new WorkbookClass(_app, name);
             Books.Add(book);
             book.Activate();
             return book;
@@ -89,7 +92,7 @@ namespace Microsoft.Office.Interop.Excel
                 open.Activate();
                 return open;
             }
-            var book = WorkbookClass.Load(_app, file);
+            var book = WorkbookClass.TryLoad(_app, file) ?? throw A1.Error("The file format or file extension of " + name + " is not valid.");
             Books.Add(book);
             book.Activate();
             return book;

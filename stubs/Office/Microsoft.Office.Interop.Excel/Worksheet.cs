@@ -51,7 +51,7 @@ namespace Microsoft.Office.Interop.Excel
             [Optional] object UserInterfaceOnly);
         void Unprotect([Optional] object Password);
 
-        /// <summary>Copies the sheet, its cells, notes and names' scope, before or after a sheet of its workbook.</summary>
+        /// <summary>Copies the sheet, its cells and notes, before or after a sheet of its workbook or of another.</summary>
         void Copy([Optional] object Before, [Optional] object After);
 
         /// <summary>The sheet's filter; null when it has none.</summary>
@@ -71,6 +71,13 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>The sheet's pivot tables, or one by index; the stand-in makes none.</summary>
         object PivotTables([Optional] object Index);
+
+        PageSetup PageSetup { get; }
+
+        bool DisplayPageBreaks { get; set; }
+
+        /// <summary>Removes the sheet from its workbook; a workbook keeps at least one sheet.</summary>
+        void Delete();
     }
 
     [ComImport, Guid("7DC4450D-997F-4515-9E5B-6DDB40CDBE49")]
@@ -84,7 +91,7 @@ namespace Microsoft.Office.Interop.Excel
         private readonly Dictionary<long, Cell> _cells = new Dictionary<long, Cell>();
         internal readonly List<HyperlinkClass> HyperlinkList = new List<HyperlinkClass>();
         internal readonly List<ShapeClass> ShapeList = new List<ShapeClass>();
-        private int _shapesMade;
+        internal int ShapesMade;
         private string _name;
 
         internal readonly List<CommentClass> NoteList = new List<CommentClass>();
@@ -108,6 +115,18 @@ namespace Microsoft.Office.Interop.Excel
         public bool ProtectContents => _password != null;
         public Range CircularReference => null;
         public ListObjects ListObjects => new ListObjectsClass();
+        public PageSetup PageSetup { get; } = new PageSetupClass();
+        public bool DisplayPageBreaks { get; set; }
+
+        public void Delete()
+        {
+            if (Book.SheetList.Count == 1)
+                throw A1.Error("A workbook must contain at least one visible worksheet.");
+            int index = Index;
+            Book.SheetList.Remove(this);
+            if (Book.ActiveSheetObject == this)
+                Book.ActivateSheet(Book.SheetList[Math.Min(index, Book.SheetList.Count) - 1]);
+        }
 
         public Range UsedRange
         {
@@ -141,16 +160,17 @@ namespace Microsoft.Office.Interop.Excel
 
         public void Copy([Optional] object Before, [Optional] object After)
         {
-            int number = 2;
-            while (Book.FindSheet(Name + " (" + number + ")") != null)
-                number++;
-            var copy = new WorksheetClass(Book, Name + " (" + number + ")");
+            var book = (A1.Given(Before) as WorksheetClass ?? A1.Given(After) as WorksheetClass)?.Book ?? Book;
+            string name = Name;
+            for (int number = 2; book.FindSheet(name) != null; number++)
+                name = Name + " (" + number + ")";
+            var copy = new WorksheetClass(book, name);
             foreach (var pair in _cells)
                 copy._cells[pair.Key] = pair.Value.Copy();
             foreach (var note in NoteList)
                 copy.NoteList.Add(new CommentClass(copy, note.Row, note.Column, note.Text()));
-            int position = A1.Given(Before) is WorksheetClass before ? before.Index - 1 : A1.Given(After) is WorksheetClass after ? after.Index : Book.SheetList.Count;
-            Book.SheetList.Insert(position, copy);
+            int position = A1.Given(Before) is WorksheetClass before ? before.Index - 1 : A1.Given(After) is WorksheetClass after ? after.Index : book.SheetList.Count;
+            book.SheetList.Insert(position, copy);
             copy.Activate();
         }
 
@@ -206,7 +226,7 @@ namespace Microsoft.Office.Interop.Excel
         public Range Rows => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns, RangeUnit.Rows);
         public Range Columns => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns, RangeUnit.Columns);
         public Names Names => new NamesClass(Book, this);
-        public Shapes Shapes => new ShapesClass(ShapeList);
+        public Shapes Shapes => new ShapesClass(this);
 
         public void Paste([Optional] object Destination, [Optional] object Link)
         {
@@ -214,7 +234,7 @@ namespace Microsoft.Office.Interop.Excel
             if (image == null)
                 throw A1.Error("Paste method of Worksheet class failed: the clipboard holds no picture.");
             var at = A1.Given(Destination) as RangeClass ?? SelectedRange;
-            ShapeList.Add(new ShapeClass(++_shapesMade, "Picture " + _shapesMade, Microsoft.Office.Core.MsoShapeType.msoPicture, at, image.Width, image.Height));
+            ShapeList.Add(new ShapeClass(++ShapesMade, "Picture " + ShapesMade, Microsoft.Office.Core.MsoShapeType.msoPicture, at, image.Width, image.Height));
         }
 
         public void Activate()

@@ -30,6 +30,12 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Runs a macro; the stand-in holds none, so every name is unknown.</summary>
         object Run(string MacroName, params object[] safeArrayOfParams);
+
+        /// <summary>FileDialog[Type]: the application's file or folder dialog (office's FileDialog).</summary>
+        Microsoft.Office.Core.FileDialogIndexer FileDialog { get; }
+
+        /// <summary>The application's build; the stand-in's is 0.</summary>
+        string Build { get; }
     }
 
     [ComImport, Guid("2EF52CBC-C16A-4C44-BED3-8843404B6C70"), CoClass(typeof(ApplicationClass))]
@@ -53,6 +59,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public string Version => "16.0";
         public MsoTriState Visible { get; set; } = MsoTriState.msoFalse;
         public Presentations Presentations => _presentations;
+        public Microsoft.Office.Core.FileDialogIndexer FileDialog { get; } = new Microsoft.Office.Core.FileDialogIndexer();
+        public string Build => "0";
         public Presentation ActivePresentation => Active ?? throw new COMException("No presentation is open.");
         public DocumentWindow ActiveWindow => (Active ?? throw new COMException("No presentation is open.")).Window;
 

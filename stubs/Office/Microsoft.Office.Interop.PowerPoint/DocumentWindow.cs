@@ -31,6 +31,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>The window's handle; the stand-in's windows have none (0).</summary>
         int HWND { get; }
+
+        /// <summary>Makes the window's presentation the application's active one.</summary>
+        void Activate();
     }
 
     public class DocumentWindowClass : DocumentWindow
@@ -53,6 +56,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         public dynamic Parent => _presentation.App;
         public View View => new ViewClass(this);
         public MsoTriState Active => _presentation.App.Active == _presentation ? MsoTriState.msoTrue : MsoTriState.msoFalse;
+
+        public void Activate()
+        {
+            _presentation.App.Active = _presentation;
+        }
         public string Caption => _presentation.Name;
         public float Left { get; set; }
         public float Top { get; set; }

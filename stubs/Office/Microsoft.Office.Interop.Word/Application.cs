@@ -31,6 +31,12 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The web options (UpdateLinksOnSave, ...), as a property bag.</summary>
         dynamic DefaultWebOptions();
+
+        /// <summary>FileDialog[Type]: the application's file or folder dialog (office's FileDialog).</summary>
+        Microsoft.Office.Core.FileDialogIndexer FileDialog { get; }
+
+        /// <summary>The application's build; the stand-in's is 0.</summary>
+        string Build { get; }
     }
 
     [ComImport, Guid("085C7E77-015C-4278-8E63-1B7B3B06AA98"), CoClass(typeof(ApplicationClass))]
@@ -54,6 +60,8 @@ namespace Microsoft.Office.Interop.Word
         public string Version => "16.0";
         public bool Visible { get; set; }
         public Documents Documents => _documents;
+        public Microsoft.Office.Core.FileDialogIndexer FileDialog { get; } = new Microsoft.Office.Core.FileDialogIndexer();
+        public string Build => "0";
         public Document ActiveDocument => Active ?? throw new COMException("No document is open.");
 
         /// <summary>Closes every document without saving.</summary>

@@ -810,4 +810,12 @@ namespace Microsoft.Office.Core
         msoThemeHyperlink,
         msoThemeFollowedHyperlink
     }
+
+    public enum MsoFileDialogType
+    {
+        msoFileDialogOpen = 1,
+        msoFileDialogSaveAs = 2,
+        msoFileDialogFilePicker = 3,
+        msoFileDialogFolderPicker = 4
+    }
 }

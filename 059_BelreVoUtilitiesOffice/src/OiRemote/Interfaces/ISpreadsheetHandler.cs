@@ -29,6 +29,12 @@ namespace BelreVo.Utilities.Office.OiRemote.Interfaces
 
         List<Sheet> GetWorkbookSheets(string workbookName, SheetOptions options = null);
 
+        /// <summary>
+        /// Returns the index, name and type of each sheet of the active workbook, with the properties the options name
+        /// (<see cref="SheetInfoProperties"/>).
+        /// </summary>
+        List<SheetInfo> GetActiveWorkbookSheetsInfo(SheetInfoOptions options = null);
+
         RangeReferenceAddress GetSelectedAddressRange();
 
         void SelectRange(RangeReferenceAddress address);

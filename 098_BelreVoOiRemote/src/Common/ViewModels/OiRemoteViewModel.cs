@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Windows.Input;
 using BelreVo.OiRemote.Features.Models;
 using BelreVo.OiRemote.Features.Services;
-using BelreVo.OiRemote.PrimitiveHandlers.Base;
 using BelreVo.OiRemote.PrimitiveHandlers.Interfaces;
 using BelreVo.OiRemote.Windows.Extensions;
 using BelreVo.OiRemote.Windows.Interfaces;

@@ -4,8 +4,6 @@ using BelreVo.OiRemote.Common.Constants;
 using BelreVo.OiRemote.HostContext.Enums;
 using BelreVo.OiRemote.HostContext.Interfaces;
 using BelreVo.OiRemote.HostContext.Models;
-using BelreVo.OiRemote.Message.Interfaces;
-using BelreVo.OiRemote.Message.Models;
 using BelreVo.OiRemote.PrimitiveHandlers.Models;
 using BelreVo.Utilities.Atlas;
 using System;

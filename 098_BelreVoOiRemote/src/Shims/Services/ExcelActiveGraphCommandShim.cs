@@ -1,7 +1,8 @@
+using BelreVo.OiRemote.Shims.Interfaces;
 using BelreVo.OiRemote.Shims.Models;
 using BelreVo.Utilities.Office.Excel.Exceptions;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
-using BelreVo.Utilities.Office.OiRemote.Spreadsheet.Models;
+using SpreadsheetSheetRef = BelreVo.Utilities.Office.OiRemote.Excel.Models.SheetRef;
 using Microsoft.Office.Interop.Excel;
 using BelreVo.OiRemote.PrimitiveHandlers.Exceptions;
 using BelreVo.OiRemote.PrimitiveHandlers.Helpers;
@@ -11,6 +12,8 @@ namespace BelreVo.OiRemote.Shims.Services
 {
     public partial class ExcelActiveGraphCommandShim : IActiveGraphCommandShim
     {
+        private readonly IExcelApplicationWrapper _excelApp;
+
         private readonly Application _excelInteropApp;
         private readonly ISpreadsheetChartHandler _spreadsheetChartHandler;
 

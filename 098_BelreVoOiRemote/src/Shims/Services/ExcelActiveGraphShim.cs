@@ -9,6 +9,8 @@ namespace BelreVo.OiRemote.Shims.Services
 {
     public partial class ExcelActiveGraphShim : IExcelActiveGraphShim
     {
+        private readonly IExcelApplicationWrapper _excelApp;
+
         private readonly ICoiDirectorInternal _coiDirector;
         private readonly ICoiEventFactory _coiEventFactory;
 

@@ -21,6 +21,8 @@ namespace BelreVo.OiRemote.Shims.Services;
 /// </summary>
 public partial class ExcelAddPictureFromBase64 : IExcelAddPictureFromBase64
 {
+    private readonly IExcelApplicationWrapper _excelAppWrapper;
+
     private readonly IFileSystem _fileSystem;
 
     public ExcelAddPictureFromBase64(

@@ -8,6 +8,8 @@ namespace BelreVo.OiRemote.Shims.Services
 {
     public partial class HarmonizedRefreshShim : IHarmonizedRefreshShim
     {
+        private readonly IExcelApplicationWrapper _excelApp;
+
         /// <summary>
         /// The same three events cover workbook, worksheet and selection scope; only the action ID
         /// differs.

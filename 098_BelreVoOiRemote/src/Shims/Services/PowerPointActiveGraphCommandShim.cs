@@ -1,3 +1,4 @@
+using BelreVo.OiRemote.Shims.Interfaces;
 using BelreVo.OiRemote.Shims.Models;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using BelreVo.Utilities.Office.PowerPoint.Exceptions;
@@ -11,6 +12,8 @@ namespace BelreVo.OiRemote.Shims.Services
 {
     public partial class PowerPointActiveGraphCommandShim : IActiveGraphCommandShim
     {
+        private readonly IPowerPointApplicationWrapper _pptWrapper;
+
         private readonly Application _powerPointApp;
 
         public PowerPointActiveGraphCommandShim(IPowerPointApplicationWrapper pptWrapper, Application powerPointApp)
@@ -41,7 +44,7 @@ namespace BelreVo.OiRemote.Shims.Services
 
         private object GetSelectedFdsChart()
         {
-            ShapeRange selection;
+            Microsoft.Office.Interop.PowerPoint.ShapeRange selection;
             try
             {
                 // Reading the selection throws through COM when nothing or no shape is selected,

@@ -9,6 +9,8 @@ namespace BelreVo.OiRemote.Shims.Services
 {
     public partial class PowerPointActiveGraphShim : IPowerPointActiveGraphShim
     {
+        private readonly IPowerPointApplicationWrapper _pptWrapper;
+
         private readonly ICoiDirectorInternal _coiDirector;
         private readonly ICoiEventFactory _coiEventFactory;
 

@@ -64,6 +64,9 @@ public class PresentationAddPictureOptions
 /// </summary>
 public partial class PresentationAddPictureFromBase64 : IPresentationAddPictureFromBase64
 {
+    private readonly IPowerPointApplicationWrapper _powerPointAppWrapper;
+    private readonly IPowerPointSlideSelector _slideSelector;
+
     private readonly IFileSystem _fileSystem;
 
     public PresentationAddPictureFromBase64(

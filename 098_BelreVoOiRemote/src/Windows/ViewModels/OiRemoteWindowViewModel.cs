@@ -63,7 +63,7 @@ namespace BelreVo.OiRemote.Windows.ViewModels
                             break;
                         // Pixel sizes must be in (0, screen size]; otherwise 1100 by 600 is used,
                         // even when that is larger than the screen.
-                        case FeaturePreferredSizeUnit.Pixel:
+                        case FeaturePreferredSizeUnit.Pixels:
                         default:
                             _window.Width = IsSizeValid(options.WidthPx, _getScreenWidth())
                                 ? options.WidthPx.Value

@@ -31,6 +31,13 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Factories.Presentation
 {
     internal partial class PowerPointPrimitiveHandlersFactory : IOfficePrimitivesHandlersFactory
     {
+        private readonly ISlideTagger _addSlideTags;
+        private readonly IPowerPointApplicationWrapper _applicationWrapper;
+        private readonly IPresentationExtractor2 _presentationExtractor2;
+        private readonly IPowerPointPresentationOperations _presentationOperations;
+        private readonly IPowerPointShapeOperations _shapeOperations;
+        private readonly IUndo _undo;
+
         readonly IDMPowerPointShim _dmPowerPointShim;
         readonly IPowerPointActiveGraphShim _powerPointActiveGraphShim;
         readonly IActiveGraphCommandShim _activeGraphCommandShim;

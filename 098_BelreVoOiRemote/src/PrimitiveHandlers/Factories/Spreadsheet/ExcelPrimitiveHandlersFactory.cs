@@ -9,6 +9,15 @@ using BelreVo.OiRemote.Shims.Interfaces;
 using BelreVo.OiRemote.PrimitiveHandlers.Interfaces.Spreadsheet;
 using BelreVo.Utilities.Office;
 using BelreVo.Utilities.Office.OiRemote.Interfaces;
+using BelreVo.Interop.CoiDirector;
+using BelreVo.OiRemote.Coi.Services;
+using BelreVo.OiRemote.PrimitiveHandlers.Services.Spreadsheet;
+using BelreVo.OiRemote.Shims.Services;
+using BelreVo.Utilities.Office.Excel;
+using BelreVo.Utilities.Office.OiRemote;
+using Microsoft.Office.Interop.Excel;
+using IFileSystem = System.IO.Abstractions.IFileSystem;
+using FileSystem = System.IO.Abstractions.FileSystem;
 
 namespace BelreVo.OiRemote.PrimitiveHandlers.Factories.Spreadsheet
 {
@@ -66,6 +75,39 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Factories.Spreadsheet
             _getWorksheetsAsBase64Service = base64Services.GetWorksheetsAsBase64Service;
             _getChartImageAsBase64Service = base64Services.GetChartImageAsBase64Service;
             _spellCheckService = spellCheckService ?? throw new ArgumentNullException(nameof(spellCheckService));
+        }
+
+        /// <summary>
+        /// Builds the factory on the director's Excel. Every service acts on that one Application,
+        /// through one wrapper, as PowerPointPrimitiveHandlersFactory.Create does for PowerPoint.
+        /// </summary>
+        public static IOfficePrimitivesHandlersFactory Create(ICoiDirectorInternal coiDirector)
+        {
+            if (coiDirector == null)
+                throw new ArgumentNullException(nameof(coiDirector));
+
+            if (!(coiDirector.Context.Application is Application excel))
+                throw new InvalidOperationException($"Failed to create {nameof(ExcelPrimitiveHandlersFactory)}: not in an Excel context.");
+
+            var wrapper = new ExcelApplicationWrapper(new ExcelApplication(excel));
+            var coiEventFactory = new CoiEventFactory();
+            IFileSystem fileSystem = new FileSystem();
+            var chartHandler = new SpreadsheetChartHandler(excel);
+            var harmonizedRefreshShim = new HarmonizedRefreshShim(coiDirector, coiEventFactory, wrapper);
+            var sheetsSelector = new TemporarySheetsSelector(wrapper);
+            Func<IDisposable> disabledProgressMeterScope = () => new DisabledProgressMeterScope();
+
+            return new ExcelPrimitiveHandlersFactory(
+                new ExcelActiveGraphDependencies(new ExcelActiveGraphShim(coiDirector, coiEventFactory, wrapper),
+                                                 new ExcelActiveGraphCommandShim(wrapper, excel, chartHandler)),
+                new WorksheetsFromBase64Inserter(fileSystem, new WorksheetsFromFileInserter(excel, wrapper)),
+                new SpreadsheetHandler(excel, coiDirector),
+                chartHandler,
+                new HarmonizedRefreshWorksheetsService(harmonizedRefreshShim, sheetsSelector, disabledProgressMeterScope),
+                new HarmonizedRefreshService(harmonizedRefreshShim, new TemporaryRangesSelector(wrapper), sheetsSelector, disabledProgressMeterScope),
+                new ExcelAddPictureFromBase64(wrapper, fileSystem),
+                new ExcelBase64Dependencies(new GetWorksheetsAsBase64Service(excel, fileSystem), new GetChartImageAsBase64Service(excel, fileSystem)),
+                new SpellCheckService(excel));
         }
 
         /// <summary>

@@ -6,6 +6,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 {
     public partial class BeginUndoPrimitiveHandler : IPrimitiveHandler
     {
+        private readonly IUndo _undo;
+
         public string Name => "presentation.experimental.beginUndo";
 
         public BeginUndoPrimitiveHandler(IUndo undo)

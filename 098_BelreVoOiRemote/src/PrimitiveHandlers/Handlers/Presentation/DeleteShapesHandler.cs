@@ -14,6 +14,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
     /// </summary>
     public partial class DeleteShapesHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointShapeOperations _shapeOperations;
+
         /// <summary>
         /// Gets the name of the primitive.
         /// </summary>

@@ -13,6 +13,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 {
     public partial class DeleteSlidesHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointPresentationOperations _presentationOperations;
+
         /// <summary>
         /// Resolves which presentation the slides are deleted from.
         /// </summary>

@@ -9,6 +9,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 {
     public partial class EndUndoPrimitiveHandler : IPrimitiveHandler
     {
+        private readonly IUndo _undo;
+
         private readonly IPresentationByRefLocator _locator;
 
         public string Name => "presentation.experimental.endUndo";

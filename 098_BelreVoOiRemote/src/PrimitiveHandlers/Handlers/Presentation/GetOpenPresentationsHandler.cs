@@ -8,6 +8,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 {
     public partial class GetOpenPresentationsHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointPresentationOperations _presentationOperations;
+
         public string Name => "presentation.getOpenPresentations";
 
         public GetOpenPresentationsHandler(IPowerPointPresentationOperations presentationOperations)

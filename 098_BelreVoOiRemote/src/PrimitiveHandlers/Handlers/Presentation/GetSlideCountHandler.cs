@@ -6,6 +6,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 {
     public partial class GetSlideCountHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointPresentationOperations _presentationOperations;
+
         public string Name => "presentation.getSlideCount";
 
         public GetSlideCountHandler(IPowerPointPresentationOperations presentationOperations)

@@ -13,6 +13,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
     /// </summary>
     public partial class GetSlideListHandler : IPrimitiveHandler
     {
+        private readonly ISlideTagger _slideTagger;
+
         /// <summary>
         /// Chooses the presentation whose slides are listed.
         /// </summary>

@@ -7,6 +7,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 {
     public partial class GetSlideSetupHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointPresentationOperations _presentationOperations;
+
         public string Name => "presentation.getSlideSetup";
 
         public GetSlideSetupHandler(IPowerPointPresentationOperations presentationOperations)

@@ -12,6 +12,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 {
     public partial class ModifyShapesHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointShapeOperations _shapeOperations;
+
         private readonly IShapeModifier _shapeModifier;
 
         /// <inheritdoc />
@@ -76,11 +78,11 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
             catch (PowerPointNoActivePresentationException e)
             {
                 // This error carries no shape context because it applies to the whole batch.
-                errors.Add(PrimitivesResultHelper.ToPrimitivesResultError(e, null));
+                errors.Add(PrimitivesResultHelper.ToPrimitivesResultError<ModifyShape>(e, null));
             }
             catch (Exception e)
             {
-                errors.Add(PrimitivesResultHelper.ToPrimitivesResultError(e, null));
+                errors.Add(PrimitivesResultHelper.ToPrimitivesResultError<ModifyShape>(e, null));
             }
 
             // Success is returned only when no entry produced an error; otherwise the caller

@@ -7,6 +7,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 {
     public partial class SetSelectedShapesHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointShapeOperations _shapeOperations;
+
         public string Name => "presentation.setSelectedShapes";
 
         public SetSelectedShapesHandler(IPowerPointShapeOperations shapeOperations)

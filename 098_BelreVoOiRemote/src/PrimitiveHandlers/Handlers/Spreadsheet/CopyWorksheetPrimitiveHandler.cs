@@ -29,8 +29,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Spreadsheet
 
         public CopyWorksheetResult Invoke(string sheetName = null, string location = null)
         {
-            // A null or empty location copies the sheet after all the others.
-            var loc = WorksheetLocation.AfterAll;
+            // A null or empty location copies the sheet right after the original, as CopyWorksheet does.
+            var loc = WorksheetLocation.After;
             if (!string.IsNullOrEmpty(location))
             {
                 // Parsing ignores case, so "afterall" and "AfterAll" give the same location. An

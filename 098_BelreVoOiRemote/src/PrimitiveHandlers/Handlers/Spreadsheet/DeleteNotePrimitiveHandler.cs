@@ -51,7 +51,7 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Spreadsheet
             if(addresses.Count == 0)
             {
                 // Empty activeCell result if no address provided
-                deleteResults.Add(new DeleteNoteResult(success: true, error: null));
+                deleteResults.Add(new DeleteNoteResult(true, null));
                 return deleteResults;
             }
 

@@ -45,7 +45,7 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Converters
 				return true;
 			}
 
-			return ExceptionMessageSanitizer.IsSafeToExpose(exception);
+			return exception.SafeMessage(null) != null;
 		}
 
 		/// <summary>

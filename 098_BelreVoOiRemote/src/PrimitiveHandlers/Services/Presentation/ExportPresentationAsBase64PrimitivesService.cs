@@ -14,6 +14,10 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
     /// </summary>
     public partial class ExportPresentationAsBase64PrimitivesService : IExportPresentationAsBase64PrimitivesService
     {
+        private readonly IPowerPointApplicationWrapper _applicationWrapper;
+        private readonly IPowerPointExporter _slideExporter;
+        private readonly IPowerPointSlideSelector _slideSelector;
+
         private readonly IPresentationByRefLocator _presentationByRefLocator;
 
         public ExportPresentationAsBase64PrimitivesService(

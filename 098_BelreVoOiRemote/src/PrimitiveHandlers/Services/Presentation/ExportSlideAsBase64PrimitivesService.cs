@@ -13,6 +13,10 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
     /// </summary>
     public partial class ExportSlideAsBase64PrimitivesService : IExportSlideAsBase64PrimitivesService
     {
+        private readonly IPowerPointApplicationWrapper _applicationWrapper;
+        private readonly IPowerPointExporter _powerPointExporter;
+        private readonly IPowerPointSlideSelector _slideSelector;
+
         private readonly IPresentationByRefLocator _presentationByRefLocator;
 
         public ExportSlideAsBase64PrimitivesService(

@@ -46,6 +46,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
     /// </summary>
     internal partial class FetchPreslinkFilesService : IFetchPreslinkFilesService
     {
+        private readonly IPowerPointExporter _powerPointExporter;
+
         // ---------------------------------------------------------------------
         // Injected dependencies
         // ---------------------------------------------------------------------

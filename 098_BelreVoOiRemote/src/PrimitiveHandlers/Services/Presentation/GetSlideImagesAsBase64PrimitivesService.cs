@@ -15,6 +15,10 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
 	/// </summary>
 	public partial class GetSlideImagesAsBase64PrimitivesService : IGetSlideImagesAsBase64PrimitivesService
 	{
+		private readonly IPowerPointApplicationWrapper _applicationWrapper;
+		private readonly IPowerPointExporter _slideExporter;
+		private readonly IPowerPointSlideSelector _slideSelector;
+
 		private readonly IPresentationByRefLocator _presentationByRefLocator;
 
 		public GetSlideImagesAsBase64PrimitivesService(

@@ -14,6 +14,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
 {
 	public partial class OpenPresentationFromBase64Service : IOpenPresentationFromBase64Service
 	{
+		private readonly IPowerPointApplicationWrapper _applicationWrapper;
+
 		/// <summary>
 		/// Delay before deleting the temp file to allow PowerPoint to release its file handle.
 		/// </summary>

@@ -5,18 +5,21 @@ using BelreVo.Utilities.Office.OiRemote.Interfaces;
 using BelreVo.Utilities.Office.OiRemote.PowerPoint.Helpers;
 using BelreVo.Utilities.Office.PowerPoint.Exceptions;
 using Microsoft.Office.Interop.PowerPoint;
+using PowerPointPresentation = Microsoft.Office.Interop.PowerPoint.Presentation;
 
 namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
 {
 	public partial class PresentationByRefLocator : IPresentationByRefLocator
 	{
+		private readonly IPowerPointApplicationWrapper _application;
+
 		public PresentationByRefLocator(IPowerPointApplicationWrapper applicationWrapper)
 		{
 			_application = applicationWrapper ?? throw new ArgumentNullException(nameof(applicationWrapper));
 		}
 
 		/// <inheritdoc />
-		public Presentation FindByRefOrActive(PresentationRef presentationRef)
+		public PowerPointPresentation FindByRefOrActive(PresentationRef presentationRef)
 		{
 			// A supplied ref must match an open presentation; the active one is never used as a
 			// fallback in that case.
@@ -34,7 +37,7 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
 		}
 
 		/// <inheritdoc />
-		public Presentation FindByRefOrNull(PresentationRef presentationRef)
+		public PowerPointPresentation FindByRefOrNull(PresentationRef presentationRef)
 		{
 			foreach (var openPresentation in _application.GetOpenPresentations)
 			{
@@ -69,7 +72,7 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
 		/// <summary>
 		/// Finds the open presentation that matches a ref (throws if none).
 		/// </summary>
-		private Presentation FindByRef(PresentationRef presentationRef)
+		private PowerPointPresentation FindByRef(PresentationRef presentationRef)
 		{
 			var presentation = FindByRefOrNull(presentationRef);
 

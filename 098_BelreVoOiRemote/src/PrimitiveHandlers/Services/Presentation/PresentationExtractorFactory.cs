@@ -2,6 +2,7 @@ using BelreVo.OfficeExtractor.PowerPoint.Core;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop;
 using BelreVo.OiRemote.PrimitiveHandlers.Interfaces.Presentation;
 using Microsoft.Office.Interop.PowerPoint;
+using PowerPointPresentation = Microsoft.Office.Interop.PowerPoint.Presentation;
 
 namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
 {
@@ -11,7 +12,7 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
 	internal class PresentationExtractorFactory : IPresentationExtractorFactory
 	{
 		/// <inheritdoc />
-		public IPresentationExtractor CreateExtractor(Presentation presentation)
+		public IPresentationExtractor CreateExtractor(PowerPointPresentation presentation)
 		{
 			// Each call creates a new extractor bound to the given presentation; nothing is cached
 			// or shared.

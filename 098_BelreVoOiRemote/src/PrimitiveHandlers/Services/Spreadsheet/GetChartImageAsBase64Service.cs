@@ -17,6 +17,9 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Spreadsheet
     [ExcludeFromCodeCoverage]
     public partial class GetChartImageAsBase64Service : IGetChartImageAsBase64Service
     {
+        private readonly SpreadsheetChartHandler _chartHandler;
+        private readonly ExcelChartExporter _exporter;
+
         public GetChartImageAsBase64Service(
             Application excelInteropApp,
             IFileSystem fileSystem)

@@ -1,5 +1,4 @@
 using BelreVo.OiRemote.Common.Interfaces;
-using BelreVo.OiRemote.Common.Office;
 using BelreVo.OiRemote.PrimitiveHandlers.Handlers.UserFileSystem;
 using BelreVo.OiRemote.PrimitiveHandlers.Interfaces.UserFileSystem;
 using Microsoft.Office.Core;

@@ -11,6 +11,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Finster.Experimental
 {
     public partial class PerformBatchPptOperationsHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointPresentationOperations _powerPointPresentationOperations;
+
         private readonly IPresentationByRefLocator _locator;
         
         public string Name

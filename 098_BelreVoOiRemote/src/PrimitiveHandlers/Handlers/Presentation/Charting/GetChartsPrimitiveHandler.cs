@@ -5,6 +5,7 @@ using BelreVo.Utilities.Office.OiRemote.Excel.Models;
 using BelreVo.Utilities.Office.OiRemote.PowerPoint;
 using System;
 using System.Collections.Generic;
+using GetChartsOptions = BelreVo.OiRemote.PrimitiveHandlers.Models.Presentation.GetChartsOptions;
 
 namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Charting
 {
@@ -31,12 +32,12 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Charting
             var presentation = _locator.FindByRefOrActive(options?.PresentationRef);
 
             // Null slide ids or shape refs pass through unchanged, and the detail level defaults
-            // to Simple when the caller omits it.
+            // to Summary when the caller omits it.
             var o = new GetPresentationChartsOptions()
             {
                 SlideIds = options?.SlideIds,
                 ShapeRefs = options?.ShapeRefs,
-                Detail = options?.Detail ?? Utilities.Office.OiRemote.Charting.ChartDetailLevel.Simple
+                Detail = options?.Detail ?? Utilities.Office.OiRemote.Charting.ChartDetailLevel.Summary
             };
 
             return PresentationChartHandler.GetCharts(presentation, o);

@@ -12,6 +12,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
     /// </summary>
     public partial class AddPresentationHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointApplicationWrapper _applicationWrapper;
+
         /// <summary>
         /// Constructor
         /// </summary>

@@ -10,6 +10,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
 {
     public partial class AddPresentationTagsHandler : IPrimitiveHandler
     {
+        private readonly IPresentationTagger _presentationTagger;
+
         private readonly IPresentationByRefLocator _locator;
 
         /// <inheritdoc />

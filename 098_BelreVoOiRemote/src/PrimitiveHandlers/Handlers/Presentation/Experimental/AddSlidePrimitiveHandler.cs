@@ -8,6 +8,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
 {
     public partial class AddSlidePrimitiveHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointPresentationOperations _presentationOperations;
+
         private readonly IPresentationByRefLocator _presentationByRefLocator;
 
         /// <inheritdoc />

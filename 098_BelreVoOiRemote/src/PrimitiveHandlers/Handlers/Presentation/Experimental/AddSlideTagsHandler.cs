@@ -10,6 +10,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
 {
     public partial class AddSlideTagsHandler : IPrimitiveHandler
     {
+        private readonly ISlideTagger _addSlideTags;
+
         private readonly IPresentationByRefLocator _locator;
 
         /// <inheritdoc />

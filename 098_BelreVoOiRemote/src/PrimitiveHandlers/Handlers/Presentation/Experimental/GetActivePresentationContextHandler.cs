@@ -9,6 +9,9 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
 {
     public partial class GetActivePresentationContextHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointApplicationWrapper _applicationWrapper;
+        private readonly IPresentationTagger _presentationTagger;
+
         /// <summary>
         /// Both dependencies are required; a null for either fails here at construction instead of
         /// later inside Invoke.

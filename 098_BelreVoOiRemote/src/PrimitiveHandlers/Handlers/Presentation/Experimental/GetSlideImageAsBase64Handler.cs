@@ -13,6 +13,10 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
     /// </summary>
     public partial class GetSlideImageAsBase64Handler : IPrimitiveHandler
     {
+        private readonly IPowerPointApplicationWrapper _applicationWrapper;
+        private readonly IPowerPointExporter _exporter;
+        private readonly IPowerPointSlideSelector _slideSelector;
+
         /// <summary>
         /// Initializes a new instance of the GetSlideImageAsBase64Handler class.
         /// </summary>

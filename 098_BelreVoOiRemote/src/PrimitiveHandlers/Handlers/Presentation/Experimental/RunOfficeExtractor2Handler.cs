@@ -16,6 +16,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
     /// </summary>
     public partial class RunOfficeExtractor2Handler : IPrimitiveHandler
     {
+        private readonly IPresentationExtractor2 _extractor;
+
         private readonly IPresentationByRefLocator _locator;
 
         /// <summary>

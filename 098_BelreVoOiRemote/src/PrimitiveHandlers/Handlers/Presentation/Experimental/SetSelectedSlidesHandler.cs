@@ -11,6 +11,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
 {
     public partial class SetSelectedSlidesHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointPresentationOperations _presentationOperations;
+
         public string Name => "presentation.experimental.setSelectedSlides";
 
         public SetSelectedSlidesHandler(IPowerPointPresentationOperations presentationOperations)

@@ -9,6 +9,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
 {
     public partial class SetSlideLayoutPrimitiveHandler : IPrimitiveHandler
     {
+        private readonly IPowerPointPresentationOperations _presentationOperations;
+
         private readonly IPresentationByRefLocator _presentationByRefLocator;
 
         /// <inheritdoc />
