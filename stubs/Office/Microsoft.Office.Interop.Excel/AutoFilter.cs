@@ -17,6 +17,9 @@ namespace Microsoft.Office.Interop.Excel
     {
         Range Range { get; }
         Filters Filters { get; }
+
+        /// <summary>Clears every column's criteria and shows all rows; the filter stays on.</summary>
+        void ShowAllData();
     }
 
     [ComImport, Guid("2A04CF43-6D79-4FAE-A013-5FE23173CE31")]
@@ -104,6 +107,17 @@ namespace Microsoft.Office.Interop.Excel
         public Filter this[int Index] => Index >= 1 && Index <= _filters.Count ? _filters[Index - 1] : throw A1.Error("No filter " + Index + ".");
 
         public IEnumerator GetEnumerator() => _filters.ToArray().GetEnumerator();
+
+        public void ShowAllData()
+        {
+            foreach (var filter in _filters)
+            {
+                filter.On = false;
+                filter.Criteria1 = null;
+                filter.Criteria2 = null;
+            }
+            Apply();
+        }
 
         /// <summary>Sets a column's criteria (none: the column's filter is cleared) and filters the rows again.</summary>
         internal void Set(int field, object criteria1, XlAutoFilterOperator op, object criteria2)

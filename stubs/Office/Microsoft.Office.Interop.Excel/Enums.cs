@@ -1,6 +1,14 @@
 // Stands in for Office (Excel): the enumerations that the model and the parts' copies name.
 namespace Microsoft.Office.Interop.Excel
 {
+    public enum XlRunAutoMacro
+    {
+        xlAutoOpen = 1,
+        xlAutoClose = 2,
+        xlAutoActivate = 3,
+        xlAutoDeactivate = 4
+    }
+
     public enum XlColorIndex
     {
         xlColorIndexAutomatic = -4105,

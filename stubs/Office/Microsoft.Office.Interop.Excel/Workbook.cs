@@ -68,6 +68,11 @@ namespace Microsoft.Office.Interop.Excel
         dynamic LinkSources([Optional] object Type);
         dynamic LinkInfo(string Name, XlLinkInfo LinkInfo, [Optional] object Type, [Optional] object EditionRef);
         void BreakLink(string Name, XlLinkType Type);
+
+        /// <summary>Runs the workbook's Auto_Open (Auto_Close ...) macros; the stand-in's workbooks hold no macros.</summary>
+        void RunAutoMacros(XlRunAutoMacro Which);
+
+        CustomViews CustomViews { get; }
     }
 
     [ComImport, Guid("C41B45BD-6C99-4C1B-BDEB-148DB090FA4E")]
@@ -134,6 +139,13 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public dynamic LinkSources([Optional] object Type) => null;
+
+        public void RunAutoMacros(XlRunAutoMacro Which)
+        {
+        }
+
+        private CustomViewsClass _customViews;
+        public CustomViews CustomViews => _customViews ?? (_customViews = new CustomViewsClass(this));
 
         public dynamic LinkInfo(string Name, XlLinkInfo LinkInfo, [Optional] object Type, [Optional] object EditionRef)
         {
