@@ -2,11 +2,13 @@
 // calls, written from those calls. Finished spans go to the span recorder; Flush (and a full
 // buffer, and the report period) reports them to the collector client. The default client sends
 // nothing over the network: the stand-in collector (LightStep.Collector.LocalCollector) records
-// the reports in this process.
+// the reports in this process. The report sent is the collector's ReportRequest (Collector.cs,
+// generated from the stand-in's collector.proto).
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading;
+using System.Threading.Tasks;
 using LightStep.Collector;
 using LightStep.Propagation;
 using OpenTracing;
@@ -18,6 +20,7 @@ namespace LightStep
     public static class LightStepConstants
     {
         public const string ComponentNameKey = "lightstep.component_name";
+        public const string SatelliteReportPath = "api/v2/reports";
     }
 
     public sealed class SatelliteOptions
@@ -32,6 +35,15 @@ namespace LightStep
         public string SatelliteHost { get; }
         public int SatellitePort { get; }
         public bool UsePlainText { get; }
+        public bool UsePlaintext => UsePlainText;
+    }
+
+    /// <summary>How a report is encoded: protobuf's binary form or its JSON.</summary>
+    [Flags]
+    public enum TransportOptions
+    {
+        BinaryProto = 1,
+        JsonProto = 2,
     }
 
     public sealed class Options
@@ -46,6 +58,8 @@ namespace LightStep
         public IDictionary<string, object> Tags { get; private set; } = new Dictionary<string, object>();
         public int MaxBufferedSpans { get; private set; } = 1000;
         public TimeSpan ReportPeriod { get; private set; } = TimeSpan.FromSeconds(5);
+        public TimeSpan ReportTimeout { get; private set; } = TimeSpan.FromSeconds(30);
+        public TransportOptions Transport { get; private set; } = TransportOptions.BinaryProto;
 
         public Options WithToken(string token) { AccessToken = token; return this; }
         public Options WithSatellite(SatelliteOptions satellite) { Satellite = satellite; return this; }
@@ -137,7 +151,7 @@ namespace LightStep
             _options = options;
             _recorder = recorder ?? new LightStepSpanRecorder();
             _propagator = propagator ?? Propagators.HttpHeadersPropagator;
-            _client = client ?? new LocalCollectorClient(options);
+            _client = client ?? new LightStepHttpClient(options);
             _scopeManager = scopeManager ?? this;
             _reportTimer = new Timer(_ => Flush(), null, options.ReportPeriod, options.ReportPeriod);
         }
@@ -163,9 +177,17 @@ namespace LightStep
         /// </summary>
         public void Flush()
         {
-            var spans = _recorder.TakeSpans();
-            if (spans.Count > 0)
-                _client.Report(spans);
+            var report = _client.Translate(_recorder);
+            if (report.Spans.Count == 0)
+                return;
+            try
+            {
+                _client.SendReport(report).Wait();
+            }
+            catch (Exception)
+            {
+                // A report the collector did not take is dropped, as the tracer drops it.
+            }
         }
 
         IScope IScopeManager.Active => _active.Value;
@@ -360,7 +382,10 @@ namespace LightStep.Collector
 {
     public interface ILightStepHttpClient
     {
-        void Report(IList<SpanData> spans);
+        Task<ReportResponse> SendReport(ReportRequest report);
+
+        /// <summary>Takes the recorded spans into a report.</summary>
+        ReportRequest Translate(ISpanRecorder spanBuffer);
     }
 
     /// <summary>
@@ -386,19 +411,64 @@ namespace LightStep.Collector
         }
     }
 
-    internal sealed class LocalCollectorClient : ILightStepHttpClient
+    /// <summary>
+    /// The collector client: a report carries the spans taken from the recorder; the stand-in
+    /// collector (LocalCollector) records them under the satellite they were meant for.
+    /// </summary>
+    public class LightStepHttpClient : ILightStepHttpClient
     {
         private readonly Options _options;
+        private readonly string _satellite;
 
-        public LocalCollectorClient(Options options)
+        public LightStepHttpClient(string url, Options options)
         {
             _options = options;
+            var uri = new Uri(url);
+            _satellite = uri.Host + ":" + uri.Port;
         }
 
-        public void Report(IList<SpanData> spans)
+        internal LightStepHttpClient(Options options)
         {
-            var satellite = _options.Satellite;
-            LocalCollector.Record(satellite == null ? "" : satellite.SatelliteHost + ":" + satellite.SatellitePort, spans);
+            _options = options;
+            var satellite = options.Satellite;
+            _satellite = satellite == null ? "" : satellite.SatelliteHost + ":" + satellite.SatellitePort;
         }
+
+        public ReportRequest Translate(ISpanRecorder spanBuffer)
+        {
+            var spans = spanBuffer.TakeSpans();
+            var report = new ReportRequest { Auth = new Auth { AccessToken = _options.AccessToken ?? "" }, SpanData = spans };
+            report.Spans.AddRange(spans.Select(span =>
+            {
+                var translated = new Collector.Span
+                {
+                    OperationName = span.OperationName ?? "",
+                    TraceId = span.TraceId ?? "",
+                    SpanId = span.SpanId ?? "",
+                    ParentSpanId = span.ParentSpanId ?? "",
+                    StartTimestamp = Google.Protobuf.WellKnownTypes.Timestamp.FromDateTimeOffset(span.StartTimestamp),
+                    DurationMicros = (ulong)(span.Duration.Ticks / 10),
+                };
+                translated.Tags.AddRange(span.Tags.Select(tag => new KeyValue { Key = tag.Key, Value = Convert.ToString(tag.Value) ?? "" }));
+                translated.Logs.AddRange(span.Logs.Select(log => new KeyValue { Key = log.Key, Value = Convert.ToString(log.Value) ?? "" }));
+                return translated;
+            }));
+            return report;
+        }
+
+        public virtual Task<ReportResponse> SendReport(ReportRequest report)
+        {
+            LocalCollector.Record(_satellite, report.SpanData ?? new List<SpanData>());
+            return Task.FromResult(new ReportResponse());
+        }
+    }
+}
+
+namespace LightStep.Collector
+{
+    public sealed partial class ReportRequest
+    {
+        /// <summary>The spans the report was made of, as the tracer recorded them.</summary>
+        internal IList<SpanData> SpanData { get; set; }
     }
 }
