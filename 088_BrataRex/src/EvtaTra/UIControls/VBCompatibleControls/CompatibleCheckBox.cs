@@ -34,6 +34,15 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 		}
 
 		/// <summary>
+		/// The type that <see cref="Value"/> is read as by the converted forms (Boolean).
+		/// </summary>
+		public System.Type ValueType
+		{
+			get;
+			set;
+		}
+
+		/// <summary>
 		/// Enabled property emulation
 		/// </summary>
 		public new bool Enabled

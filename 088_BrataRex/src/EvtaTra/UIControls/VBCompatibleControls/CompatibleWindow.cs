@@ -54,6 +54,24 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 
         public bool Cancelled { get; set; }
 
+        /// <summary>
+        /// MaximizeBox property emulation: without it the window can be minimized but not maximized or resized.
+        /// </summary>
+        public bool HasMaximizeBox
+        {
+            get { return ResizeMode == ResizeMode.CanResize || ResizeMode == ResizeMode.CanResizeWithGrip; }
+            set { ResizeMode = value ? ResizeMode.CanResize : ResizeMode.CanMinimize; }
+        }
+
+        /// <summary>
+        /// Whether the window opens maximized (VB form's WindowState).
+        /// </summary>
+        public bool ShowMaximized
+        {
+            get { return WindowState == WindowState.Maximized; }
+            set { WindowState = value ? WindowState.Maximized : WindowState.Normal; }
+        }
+
         public IntPtr HWnd => new WindowInteropHelper(this).Handle;
 
         /// <summary>
