@@ -10,7 +10,6 @@ using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.DataService;
 using BelreVo.Interop.DMNative;
 using BelreVo.Interop.BelreVo_API;
-using BelreVo.Interop.SSLib;
 using BelreVo.LEO.CoiHook.CydaDex;
 using BelreVo.LEO.CoiHook.CydaDex.Audit;
 using BelreVo.LEO.CoiHook.Fql;
@@ -25,6 +24,7 @@ using BelreVo.Utilities.Office.CellRefPicker;
 using SyneTia;
 using Microsoft.Office.Interop.Excel;
 using Newtonsoft.Json;
+using CompletionLogging = BelreVo.Utilities.Atlas.Settings.CompletionLogging;
 using OpenTracing;
 
 namespace BelreVo.LEO.CoiHook

@@ -2,11 +2,12 @@ using BelreVo.LEO.CoiHook.Fql;
 using BelreVo.Utilities.Atlas;
 using System;
 using System.Runtime.CompilerServices;
-using Interop = BelreVo.Interop.OfficeProgressMeter;
 using ProgMeter = BelreVo.Utilities.OfficeProgressMeter.ProgressMeter;
 
 namespace BelreVo.LEO.CoiHook
 {
+    using Interop = BelreVo.Interop.OfficeProgressMeter;
+
     /// <summary>
     /// Convenience class that wraps the common setup and teardown of the BelreVo.Utilities.OfficeProgressMeter.ProgressMeter class for LEO.
     /// Also provides methods for updating the progress meter.

@@ -11,7 +11,6 @@ using Cydadex.Proto.General;
 using OpenTracing;
 using static BelreVo.OpenTracing.OtExceptionExtensions;
 using static BelreVo.OpenTracing.OtExtensions;
-using static BelreVo.OpenTracing.OtGenericExtensions;
 
 namespace BelreVo.LEO.CoiHook.CydaDex
 {
@@ -438,7 +437,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                 // Formulas of any other type count toward neither total. If all queued formulas
                 // are of other types, the message is an empty string.
                 var tables = _queuedTables.Where((formula) => formula.Type == TableFormulaType.CydaDex).Count();
-                var reports = _queuedTables.Where((formula) => formula.Type == TableFormulaType.FdsReport).Count();
+                var reports = _queuedTables.Where((formula) => formula.Type == TableFormulaType.AlvatecReport).Count();
                 var message = "";
                 if (tables > 0)
                 {

@@ -95,9 +95,9 @@ public class CydaDexFormula
     public virtual TableFormulaType Type => TableFormulaType.CydaDex;
 
     /// <summary>
-    /// Unknown is counted as a table formula alongside CydaDex.
+    /// An auditable CYDADEX is counted as a table formula alongside CydaDex.
     /// </summary>
-    public bool IsACydaDex => this.Type == TableFormulaType.CydaDex || this.Type == TableFormulaType.Unknown;
+    public bool IsACydaDex => this.Type == TableFormulaType.CydaDex || this.Type == TableFormulaType.AuditableCydaDex;
 
     /// <summary>
     /// Gets the formula name string based on the derived type - these were most easy for now to represent with an enum "Type"

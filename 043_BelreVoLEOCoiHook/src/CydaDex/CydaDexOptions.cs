@@ -1,4 +1,5 @@
 using BelreVo.Utilities.Office;
+using OfficePreferences = BelreVo.Utilities.Office.OfficePreferences;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -1,5 +1,4 @@
 using BelreVo.Interop.CoiDirector;
-using BelreVo.LEO.CoiHook.AWP;
 using BelreVo.LEO.CoiHook.CydaDex;
 using BelreVo.LEO.CoiHook.RefreshUtilities;
 using BelreVo.OpenTracing;

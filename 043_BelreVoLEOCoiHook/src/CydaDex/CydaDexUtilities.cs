@@ -3,7 +3,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using CoiHook;
+using OfficePreferences = BelreVo.Utilities.Office.OfficePreferences;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office;
 using Newtonsoft.Json.Linq;
@@ -114,7 +114,7 @@ public static class CydaDexUtilities
     /// </summary>
     public static string GetCydaDexNaForExcel()
     {
-        switch (OfficePreferences.AlvatecFormulaSettings.NaTypeText)
+        switch (OfficePreferences.FdsFormulaSettings.NaTypeText)
         {
             case OfficePreferences.NaTypeEnum.NIELSEN_NA:
                 return "#N/A";

@@ -133,7 +133,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
 
         #region Output Properties
 
-        private bool _hasOutputs => Formula.Type == TableFormulaType.CydaDex || Formula.Type == TableFormulaType.FdsReport;
+        private bool _hasOutputs => Formula.Type == TableFormulaType.CydaDex || Formula.Type == TableFormulaType.AlvatecReport;
 
         /// <summary>
         /// Settings for current table

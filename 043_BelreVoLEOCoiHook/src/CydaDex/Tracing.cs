@@ -1,4 +1,3 @@
-using BelreVo.Atlas.Interop.Logging;
 using BelreVo.OpenTracing;
 using BelreVo.Utilities.Atlas;
 using OpenTracing;

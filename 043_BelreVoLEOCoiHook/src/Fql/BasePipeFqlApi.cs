@@ -8,6 +8,7 @@ using Newtonsoft.Json.Linq;
 using System;
 using System.Globalization;
 using System.Linq;
+using Type = System.Type;
 
 namespace BelreVo.LEO.CoiHook.Fql
 {

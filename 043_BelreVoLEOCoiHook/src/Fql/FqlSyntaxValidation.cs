@@ -63,7 +63,7 @@ namespace BelreVo.LEO.CoiHook.Fql
 
 		// Quote validation introduces drastically increased processing time, and per our
 		// contract should support disabling through the registry.
-		private static readonly Lazy<bool> ValidationEnabled = new Lazy<bool>(IsValidationEnabled, LazyThreadSafetyMode.None);
+		private static readonly System.Lazy<bool> ValidationEnabled = new System.Lazy<bool>(IsValidationEnabled, LazyThreadSafetyMode.None);
 
 		/// <summary>
 		/// Check to see if validation is enabled and whether or not the input string provided is able to be parsed.

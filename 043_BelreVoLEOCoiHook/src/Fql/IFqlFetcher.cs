@@ -5,12 +5,12 @@ namespace BelreVo.LEO.CoiHook.Fql
     /// <summary>
     /// Fetches a formula's result now; QueueAsync starts a fetch that completes later.
     /// </summary>
-    IFqlResponse FetchSync(AlvatecFormula formula);
+    IFqlResponse FetchSync(FdsFormula formula);
 
-    void QueueAsync(AlvatecFormula formula);
+    void QueueAsync(FdsFormula formula);
 
-    IFqlResponse FetchAsync(AlvatecFormula formula);
+    IFqlResponse FetchAsync(FdsFormula formula);
 
-    bool IsPending(AlvatecFormula formula);
+    bool IsPending(FdsFormula formula);
   }
 }

@@ -8,7 +8,7 @@ namespace BelreVo.LEO.CoiHook.Fql
     bool GetOnline();
     bool FqlRequestsCanProceed();
     bool HasQueuedRequests();
-    IEnumerable<AlvatecFormula> MakeQueuedRequests();
+    IEnumerable<FdsFormula> MakeQueuedRequests();
 
     event EventHandler<ProgressUpdateEventArgs> ProgressUpdate;
 

@@ -1,9 +1,6 @@
-using BelreVo.Atlas.Settings.CoiAssociations;
-using BelreVo.LeoExcel;
 using BelreVo.Protobuf.Stach.V2;
 using static BelreVo.Protobuf.Stach.V2.RowOrganizedPackage.Types;
 using BelreVo.Utilities.Atlas;
-using BelreVo.Utilities.Excel;
 using Google.Protobuf.WellKnownTypes;
 using System;
 using System.Collections.Generic;

@@ -1,7 +1,6 @@
 using BelreVo.Protobuf.Stach.V2;
 using BelreVo.Protobuf.Stach.V2.Table;
 using BelreVo.Utilities.Atlas;
-using BelreVo.Utilities.Excel;
 using Google.Protobuf.Collections;
 using Google.Protobuf.WellKnownTypes;
 using System;

@@ -170,7 +170,7 @@ namespace BelreVo.Utilities.Office.Excel
          set { this.XLApp.Interactive = value; }
       }
 
-      public XlCalculation Calculation
+      public virtual XlCalculation Calculation
       {
          get { return this.XLApp.Calculation; }
          set { this.XLApp.Calculation = value; }
@@ -921,6 +921,131 @@ namespace BelreVo.Utilities.Office.Excel
          {
             return null;
          }
+      }
+
+      #endregion
+
+      #region Finding formulas
+
+      /// <summary>
+      /// What is done with each cell found; false stops the search.
+      /// </summary>
+      public delegate bool RangeFoundAction(Range range);
+
+      /// <summary>
+      /// The functions a search looks for (a cell is found when its formula calls one of them),
+      /// the functions whose names begin with one of those but are not meant, and whether the
+      /// search may set the workbook's search order from the arrays it finds.
+      /// </summary>
+      public class FormulaFindParams
+      {
+         public FormulaFindParams(string formulaName, List<string> excludedFormulas = null, bool shouldSetSearchOrder = true)
+            : this(new[] { formulaName }, excludedFormulas, shouldSetSearchOrder)
+         {
+         }
+
+         public FormulaFindParams(string[] formulaNames, List<string> excludedFormulas, bool shouldSetSearchOrder)
+         {
+            FormulaNames = formulaNames ?? new string[0];
+            ExcludedFormulas = excludedFormulas ?? new List<string>();
+            ShouldSetSearchOrder = shouldSetSearchOrder;
+         }
+
+         public string[] FormulaNames { get; }
+
+         public List<string> ExcludedFormulas { get; }
+
+         public bool ShouldSetSearchOrder { get; }
+
+         /// <summary>
+         /// True when the formula calls one of the functions: its name (any case) stands at the
+         /// start of a name in the formula and is not the start of an excluded function's name.
+         /// </summary>
+         public bool Matches(string formula)
+         {
+            if (string.IsNullOrEmpty(formula) || !formula.StartsWith("="))
+               return false;
+            var text = formula.ToUpperInvariant();
+            foreach (var name in FormulaNames.Where(n => !string.IsNullOrEmpty(n)).Select(n => n.ToUpperInvariant()))
+            {
+               for (var at = text.IndexOf(name, StringComparison.Ordinal); at >= 0; at = text.IndexOf(name, at + 1, StringComparison.Ordinal))
+               {
+                  if (at > 0 && (char.IsLetterOrDigit(text[at - 1]) || text[at - 1] == '_' || text[at - 1] == '.'))
+                     continue;
+                  var rest = text.Substring(at);
+                  if (ExcludedFormulas.Any(excluded => rest.StartsWith(excluded.ToUpperInvariant(), StringComparison.Ordinal)))
+                     continue;
+                  return true;
+               }
+            }
+            return false;
+         }
+      }
+
+      /// <summary>
+      /// The cells a search found (null when none) and how many formulas they hold (an array
+      /// formula counts once).
+      /// </summary>
+      public class FindResults
+      {
+         public Range CodesFound { get; internal set; }
+
+         public int CodeCount { get; internal set; }
+      }
+
+      /// <summary>
+      /// The size of an array formula.
+      /// </summary>
+      public class ArrayDimensions
+      {
+         public ArrayDimensions(int rowCount, int colCount)
+         {
+            RowCount = rowCount;
+            ColCount = colCount;
+         }
+
+         public int RowCount { get; }
+
+         public int ColCount { get; }
+      }
+
+      /// <summary>
+      /// Finds the cells of the range whose formulas the parameters look for, in the search order,
+      /// and hands each to the action (until it answers false). Array formulas are counted once
+      /// and their sizes kept by address in arrayCount.
+      /// </summary>
+      public FindResults FindFormulasInRange(FormulaFindParams findParams, Range range, RangeFoundAction performAction = null,
+         XlSearchOrder searchOrder = XlSearchOrder.xlByRows, Dictionary<string, ArrayDimensions> arrayCount = null, bool userSelection = false)
+      {
+         var results = new FindResults();
+         if (findParams == null || range == null)
+            return results;
+
+         var cells = range.Cells.Cast<Range>();
+         if (searchOrder == XlSearchOrder.xlByColumns)
+            cells = cells.OrderBy(cell => cell.Column).ThenBy(cell => cell.Row);
+         var arraysSeen = new HashSet<string>();
+         foreach (var cell in cells.ToList())
+         {
+            if (!(bool)cell.HasFormula || !findParams.Matches(Convert.ToString(cell.Formula)))
+               continue;
+
+            if ((bool)cell.HasArray)
+            {
+               Range array = cell.CurrentArray;
+               var address = array.Address[false, false];
+               if (!arraysSeen.Add(address))
+                  continue;
+               if (arrayCount != null)
+                  arrayCount[cell.Worksheet.Name + "!" + address] = new ArrayDimensions(array.Rows.Count, array.Columns.Count);
+            }
+
+            results.CodeCount++;
+            results.CodesFound = results.CodesFound == null ? cell : this.XLApp.Union(results.CodesFound, cell);
+            if (performAction != null && !performAction(cell))
+               break;
+         }
+         return results;
       }
 
       #endregion
