@@ -22,6 +22,9 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The workbook's built-in properties (a DocumentProperties).</summary>
         dynamic BuiltinDocumentProperties { get; }
 
+        /// <summary>The custom XML parts stored in the workbook.</summary>
+        Microsoft.Office.Core.CustomXMLParts CustomXMLParts { get; }
+
         /// <summary>False after a change; Save sets it, as nothing is written to disk here.</summary>
         bool Saved { get; set; }
 
@@ -110,6 +113,7 @@ namespace Microsoft.Office.Interop.Excel
         public Names Names => new NamesClass(this, null);
         public dynamic CustomDocumentProperties { get; private set; } = new Microsoft.Office.Core.DocumentPropertiesClass();
         public dynamic BuiltinDocumentProperties { get; private set; } = new Microsoft.Office.Core.DocumentPropertiesClass();
+        public Microsoft.Office.Core.CustomXMLParts CustomXMLParts { get; } = new Microsoft.Office.Core.CustomXMLPartsClass();
         public bool Saved { get; set; }
         public string Path => _path;
         public Windows Windows { get; } = new WindowsClass();
