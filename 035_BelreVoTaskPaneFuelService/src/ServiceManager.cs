@@ -23,7 +23,9 @@ namespace BelreVo.TaskPane.FuelService
             {
                 Default,
                 AlwaysUpload,
-                NeverUpload
+                NeverUpload,
+                SendErrors = AlwaysUpload,
+                DoNotSendErrors = NeverUpload
             }
 
             /// <summary>
