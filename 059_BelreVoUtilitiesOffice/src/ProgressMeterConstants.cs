@@ -13,6 +13,9 @@ namespace BelreVo.Utilities.Office
             Success = 1,
             Failure,
             Cancel,
+            PM_RESULT_SUCCESS = Success,
+            PM_RESULT_FAIL = Failure,
+            PM_RESULT_CANCEL = Cancel,
         }
 
         public const string ProductName = "ProgressMeter";
