@@ -112,6 +112,30 @@ namespace BelreVo.Utilities.Atlas
 		public static extern bool BringWindowToTop(IntPtr hWnd);
 
 		[DllImport("user32.dll")]
+		public static extern IntPtr GetLastActivePopup(IntPtr hWnd);
+
+		/// <summary>
+		/// Brings the top-level window with the caption, if there is one, to the front.
+		/// </summary>
+		public static void BringWindowToFront(string caption)
+		{
+			var hwnd = FindWindow(null, caption);
+			if (hwnd != IntPtr.Zero)
+			{
+				BringWindowToTop(hwnd);
+				SetForegroundWindow(hwnd);
+			}
+		}
+
+		/// <summary>
+		/// The system's ANSI code page, as kernel32's GetACP gives it: that of the installed culture.
+		/// </summary>
+		public static uint GetACP()
+		{
+			return (uint)System.Globalization.CultureInfo.InstalledUICulture.TextInfo.ANSICodePage;
+		}
+
+		[DllImport("user32.dll")]
 		public static extern IntPtr GetDesktopWindow();
 
 		[DllImport("user32.dll")]

@@ -117,6 +117,7 @@ namespace OpenTracing.Tag
         public static readonly StringTag PeerHostname = new StringTag("peer.hostname");
         public static readonly IntTag PeerPort = new IntTag("peer.port");
         public static readonly StringTag SpanKind = new StringTag("span.kind");
+        public const string SpanKindClient = "client";
     }
 }
 
