@@ -23,6 +23,41 @@ namespace BelreVo.Interop.BelreVo_API
         /// Sends the workstation a command in XML.
         /// </summary>
         void PokeFENDEMEX(string command);
+
+        void GetOnline();
+        object RunApplication(string application, ref object[] arguments);
+        void StartApplication(string application, ref object[] arguments);
+
+        /// <summary>
+        /// Runs one of the workstation's auto keys (an application's saved key strokes).
+        /// </summary>
+        object RunAutoKey(string application, ref object[] arguments);
+
+        void DoLogoff();
+        void ActivateFENDEMEX();
+        void QuitFENDEMEX();
+
+        /// <summary>
+        /// Evaluates a formula for a ticker: one value, or an array (a 2D one when the formula
+        /// gives a table).
+        /// </summary>
+        object FetchDataWith2dEnabled(string ticker, string formula);
+
+        /// <summary>
+        /// Queues a formula for a ticker; its key names it in WaitFor and the results.
+        /// </summary>
+        int QueueRequest(string ticker, string formula);
+        int QueueRequestWithHyperlink(string ticker, string formula);
+
+        /// <summary>
+        /// Waits for a queued request (at most the timeout in seconds; 0: as long as it takes).
+        /// </summary>
+        void WaitFor(int key, int timeoutSeconds = 0);
+
+        /// <summary>
+        /// The result of a queued request, and the page that explains it.
+        /// </summary>
+        object GetResultsWithHyperlink(int key, out object hyperlink);
     }
 
     [Guid("2F6D8B14-9A3E-4C71-B5D2-E08C7A49F163")]
@@ -157,6 +192,78 @@ namespace BelreVo.Interop.BelreVo_API
         {
             if (Workstation() == null)
                 throw new COMException("The workstation is not running", NotConnected);
+        }
+
+        /// <summary>
+        /// The workstation runs its auto keys itself: the request is passed on when it runs.
+        /// </summary>
+        public object RunAutoKey(string application, ref object[] arguments)
+        {
+            GetOnline();
+            return null;
+        }
+
+        public void DoLogoff()
+        {
+            GetOnline();
+        }
+
+        public void ActivateFENDEMEX()
+        {
+            GetOnline();
+        }
+
+        public void QuitFENDEMEX()
+        {
+            GetOnline();
+        }
+
+        public object FetchDataWith2dEnabled(string ticker, string formula)
+        {
+            object[] errors = null;
+            return FetchData(ticker, formula, ref errors);
+        }
+
+        private readonly System.Collections.Generic.Dictionary<int, System.Threading.Tasks.Task<object>> _queued = new System.Collections.Generic.Dictionary<int, System.Threading.Tasks.Task<object>>();
+        private int _lastKey;
+
+        public int QueueRequest(string ticker, string formula)
+        {
+            GetOnline();
+            lock (_queued)
+            {
+                _queued[++_lastKey] = System.Threading.Tasks.Task.Run(() => FetchDataWith2dEnabled(ticker, formula));
+                return _lastKey;
+            }
+        }
+
+        public int QueueRequestWithHyperlink(string ticker, string formula)
+        {
+            return QueueRequest(ticker, formula);
+        }
+
+        public void WaitFor(int key, int timeoutSeconds = 0)
+        {
+            System.Threading.Tasks.Task<object> request;
+            lock (_queued)
+                request = _queued[key];
+            if (!request.Wait(timeoutSeconds > 0 ? timeoutSeconds * 1000 : System.Threading.Timeout.Infinite))
+                throw new COMException("The request timed out", NotConnected);
+        }
+
+        /// <summary>
+        /// The formula service names no page for a formula: the hyperlink is null.
+        /// </summary>
+        public object GetResultsWithHyperlink(int key, out object hyperlink)
+        {
+            System.Threading.Tasks.Task<object> request;
+            lock (_queued)
+            {
+                request = _queued[key];
+                _queued.Remove(key);
+            }
+            hyperlink = null;
+            return request.Result;
         }
 
         private static Process Workstation()
