@@ -11,6 +11,7 @@ namespace BelreVo.Utilities.Atlas
             Failed,
             Completed,
             Refreshing,
+            OpenTaskPaneMessageHidden, // The user opened the Cloud Refresh pane: the notification is seen.
         }
 
         /// <summary>

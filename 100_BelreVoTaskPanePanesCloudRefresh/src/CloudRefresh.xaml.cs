@@ -15,10 +15,9 @@ using BelreVo.Platform.Browser.JavascriptRegistration;
 using BelreVo.Platform.Browser.Settings;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Controls;
-using BelreVo.TaskPane.Lib.Globals;
+using static BelreVo.TaskPane.Lib.Globals;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.Excel;
-using BelreVo.Utilities.Office.OfficeDocument;
 using Microsoft.Office.Core;
 using Microsoft.Win32;
 using Newtonsoft.Json;
@@ -212,7 +211,7 @@ namespace BelreVo.TaskPane.Panes.CloudRefresh
 
                 var eventToRun = RefreshBrowserControl.BrowserWindow.jsEventCallbackRegistry.Get("getFiles", RefreshNamespace);
                 var filesSelectedResultSerialized = JsonConvert.SerializeObject(filesSelectedResult.ToArray());
-                eventToRun.Execute(filesSelectedResultSerialized);
+                eventToRun.Execute(new object[] { filesSelectedResultSerialized });
 
                 TPLogger.Info("Selected files to server side");
             }
@@ -272,7 +271,7 @@ namespace BelreVo.TaskPane.Panes.CloudRefresh
                 var hasWriteAccess = HasWriteAccess(path);
                 var json = JsonConvert.SerializeObject(new { folderPath = path, canWrite = hasWriteAccess });
 
-                eventToRun.Execute(json);
+                eventToRun.Execute(new object[] { json });
 
                 TPLogger.Info($"Folder path {path} sent to server side");
             }
@@ -576,7 +575,7 @@ namespace BelreVo.TaskPane.Panes.CloudRefresh
         {
             try
             {
-                RefreshBrowserControl.BrowserWindow.jsEventCallbackRegistry.Get("ReturnCellRefPickerResults", RefreshNamespace).Execute(JsonConvert.SerializeObject(result));
+                RefreshBrowserControl.BrowserWindow.jsEventCallbackRegistry.Get("ReturnCellRefPickerResults", RefreshNamespace).Execute(new object[] { JsonConvert.SerializeObject(result) });
             }
             catch (Exception ex)
             {

@@ -8,6 +8,8 @@ namespace BelreVo.TaskPane.Popout.Model
         DockLeft,
         DockRight,
         Float,
+        // The sidebar is not shown (the Pitchly pane widens it only when shown).
+        Hidden,
         // The names the docking container and the pane manager use.
         Left = DockLeft,
         Right = DockRight,

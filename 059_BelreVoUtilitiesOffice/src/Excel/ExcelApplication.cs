@@ -246,6 +246,42 @@ namespace BelreVo.Utilities.Office.Excel
          return this.XLApp.Range[address.TrimStart('=')];
       }
 
+      /// <summary>
+      /// GetRange, with null for an address that names no range.
+      /// </summary>
+      public Range SafeGetRange(string address)
+      {
+         try
+         {
+            return GetRange(address);
+         }
+         catch (Exception e)
+         {
+            OfficeLogger.Debug("No range at " + address, e);
+            return null;
+         }
+      }
+
+      /// <summary>
+      /// The address with its sheet ('Sheet 1'!$A$1) of a range given on the active sheet or on
+      /// the sheet it names; null when the address names no range.
+      /// </summary>
+      public string GetFullAddressFromLocalAddress(string address)
+      {
+         var range = SafeGetRange(address);
+         if (range == null)
+         {
+            return null;
+         }
+
+         var sheetName = range.Worksheet.Name;
+         if (!sheetName.All(c => char.IsLetterOrDigit(c) || c == '_'))
+         {
+            sheetName = "'" + sheetName.Replace("'", "''") + "'";
+         }
+         return sheetName + "!" + range.get_Address(true, true, XlReferenceStyle.xlA1, Type.Missing, Type.Missing);
+      }
+
       public void SelectRange(Range range)
       {
          if (range == null)
@@ -666,9 +702,26 @@ namespace BelreVo.Utilities.Office.Excel
       /// <summary>
       /// Opens the workbook file; updateLinks as Excel's Workbooks.Open takes it (0: no update).
       /// </summary>
-      public Workbook OpenWorkbook(string filePath, int updateLinks)
+      public Workbook OpenWorkbook(string filePath, int updateLinks = 0)
       {
          return this.XLApp.Workbooks.Open(filePath, updateLinks);
+      }
+
+      /// <summary>
+      /// Activates the open workbook of that name or full name; false when none is open.
+      /// </summary>
+      public bool ActivateWorkbook(string name)
+      {
+         foreach (Workbook workbook in this.XLApp.Workbooks)
+         {
+            if (string.Equals(workbook.Name, name, StringComparison.OrdinalIgnoreCase) ||
+                string.Equals(workbook.FullName, name, StringComparison.OrdinalIgnoreCase))
+            {
+               workbook.Activate();
+               return true;
+            }
+         }
+         return false;
       }
 
       /// <summary>

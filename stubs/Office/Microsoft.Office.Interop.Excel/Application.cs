@@ -72,6 +72,7 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>FileDialog[Type]: the application's file or folder dialog (office's FileDialog).</summary>
         Microsoft.Office.Core.FileDialogIndexer FileDialog { get; }
+        Microsoft.Office.Core.FileDialog get_FileDialog(Microsoft.Office.Core.MsoFileDialogType Type);
 
         /// <summary>The application's build; the stand-in's is 0.</summary>
         int Build { get; }
@@ -208,6 +209,7 @@ namespace Microsoft.Office.Interop.Excel
 
         public WorksheetFunction WorksheetFunction { get; } = new WorksheetFunctionClass();
         public Microsoft.Office.Core.FileDialogIndexer FileDialog { get; } = new Microsoft.Office.Core.FileDialogIndexer();
+        public Microsoft.Office.Core.FileDialog get_FileDialog(Microsoft.Office.Core.MsoFileDialogType Type) => FileDialog[Type];
         public int Build => 0;
         public string ActivePrinter { get; set; } = "";
         public dynamic SpellingOptions { get; } = new SpellingOptionsClass();
