@@ -1420,7 +1420,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                         }
                         
                         break;
-                    case SyvarelAction.NewChart:
+                    case SyvarelAction.NewChartFromBaseChart:
                         // SYVAREL INJECTION
                         var option = OpenDocumentOptions.None;
                         if (syvarelDirectives.Content.LoadTabOption == NewTabOptions.NewTab)

@@ -62,6 +62,7 @@ namespace BelreVo.Interop.WelleDorUnicode
         GET_TYPE_LEGEND = 0x2000,
         GET_NO_VECTORS = 0x4000,
         GET_CHECK_CHART_AVAILABILITY = 0x8000,
+        GET_BASE_ONLY_VALUE = 0x10000,
     }
 
     public enum ActionFlags
@@ -100,6 +101,10 @@ namespace BelreVo.Interop.WelleDorUnicode
         NoChanges = 0x40000,
         Static = 0x80000,
         NoRedraw = 0x100000,
+        PermanentOverwrite = 0x200000,
+        DoesNotChangeWindow = 0x400000,
+        DoNotUpdateSystemActiveChart = 0x800000,
+        BaseOnlyValue = 0x1000000,
     }
 
     public enum ChildFlags

@@ -12,7 +12,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Documents
     /// <see cref="Serialization.DocumentInfoJsonConverter"/> reads it back.
     /// </summary>
     [JsonObject(MemberSerialization.OptIn)]
-    public class DocumentInfo
+    public class DocumentInfo : BelreVo.Platform.Application.ICS.General.IAsyncRequestForData
     {
         /// <summary>
         /// The format version written with every document info.
@@ -90,5 +90,19 @@ namespace BelreVo.Platform.Application.ICS.Model.Documents
             }
             return DateTime.UtcNow;
         }
+
+        /// <summary>
+        /// Answers the chart panes' copy requests: "FilePath" (the GUI path) and "IsSaved".
+        /// </summary>
+        public void RequestForCopyOfData(string dataName)
+        {
+            object data = dataName == "FilePath" ? GuiFilePathInfo : dataName == nameof(IsSaved) ? (object)IsSaved : null;
+            if (data != null)
+            {
+                PropertyChangedWithData?.Invoke(this, new BelreVo.Platform.Application.ICS.General.PropertyChangedWithDataEventArgs(dataName, data));
+            }
+        }
+
+        public event EventHandler<BelreVo.Platform.Application.ICS.General.PropertyChangedWithDataEventArgs> PropertyChangedWithData;
     }
 }

@@ -61,7 +61,12 @@ namespace BelreVo.Platform.Application.ICS.Exporting
 		/// </summary>
 		[BelreVo.Platform.Application.ICS.General.Optional]
 		[Description("XML")]
-		XML = 8
+		XML = 8,
+		/// <summary>
+		/// A picture for a PowerPoint slide (080's chart spooler renders it as PNG).
+		/// </summary>
+		[Description("PPT")]
+		PowerPoint = 9
 
 	};
 }

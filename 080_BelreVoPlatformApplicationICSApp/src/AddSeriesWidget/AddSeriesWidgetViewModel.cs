@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Diagnostics.CodeAnalysis;
@@ -146,7 +146,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
           {
             if (dataItem.State == ICS_Adapter.Data.SeriesState.SS_NEW)
             {
-              dataItem.State = ICS_Adapter.Data.SeriesState.SS_NEW;
+              dataItem.State = ICS_Adapter.Data.SeriesState.SS_UPDATED;
             }
           }
 

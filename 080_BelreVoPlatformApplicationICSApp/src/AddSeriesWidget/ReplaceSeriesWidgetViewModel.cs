@@ -1,4 +1,4 @@
-#region using statements
+﻿#region using statements
 
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
@@ -171,7 +171,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
                     // take the direct replace path below.
                     foreach (var item in adapter.DataItems)
                     {
-                        if (item.State == ICS_Adapter.Data.SeriesState.SS_UPDATED)
+                        if (item.State == ICS_Adapter.Data.SeriesState.SS_NEW)
                         {
                             item.State = ICS_Adapter.Data.SeriesState.SS_UPDATED;
                         }
@@ -199,7 +199,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
 
             switch (item.State)
             {
-                case ICS_Adapter.Data.SeriesState.SS_UPDATED:
+                case ICS_Adapter.Data.SeriesState.SS_NEW:
                 case ICS_Adapter.Data.SeriesState.SS_UPDATED:
                     {
                         // Builds a numeric series over dates from the item's description, formula,
@@ -217,7 +217,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
 
                         break;
                     }
-                case ICS_Adapter.Data.SeriesState.SS_UPDATED:
+                case ICS_Adapter.Data.SeriesState.SS_UPDATED_SL:
                     {
                         // In the Replacing state the replacement is a different item in
                         // SeriesSelection state, and the first one found wins.
@@ -274,7 +274,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
 
                     foreach (var item in adapter.DataItems)
                     {
-                        if (item.State == ICS_Adapter.Data.SeriesState.SS_UPDATED)
+                        if (item.State == ICS_Adapter.Data.SeriesState.SS_NEW)
                         {
                             item.State = ICS_Adapter.Data.SeriesState.SS_UPDATED;
                         }

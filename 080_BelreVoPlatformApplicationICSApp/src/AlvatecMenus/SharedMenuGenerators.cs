@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AlvatecMenus
         {
             return new MenuEntry(Globals.PeriodDataDictionary[period].DisplayName,
                 Globals.PeriodDataDictionary[period].DisplayName,
-                (ALVATECChartMenuInfo alvatecMenuInfo) =>
+                (FDSChartMenuInfo alvatecMenuInfo) =>
                 {
                     OnSelect(period);
                 },
@@ -207,7 +207,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AlvatecMenus
 
         public static void SeriesLookupEntry(MenuGenerator generator, IDialogServices services, ChartProxy chartProxy, string plotName)
         {
-            generator.AddEntry(new MenuEntry(@"More Series...", AlvatecChartResources.MoreSeries, (ALVATECChartMenuInfo alvatecMenu) =>
+            generator.AddEntry(new MenuEntry(@"More Series...", FdsChartResources.MoreSeries, (FDSChartMenuInfo alvatecMenu) =>
             {
                 // Runs once the chart supplies its adapter. Nothing happens if the lookup dialog
                 // returns any status other than OK.
@@ -219,7 +219,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AlvatecMenus
                     });
 
                     var response = services.LaunchSeriesLookUpDialog(adapter);
-                    if (response.Status == IcsServiceStatus.OK)
+                    if (response.Status == IcsServiceStatus.Success)
                     {
                         // The dialog returns a new adapter as JSON and that replaces the one
                         // passed in.
@@ -228,9 +228,9 @@ namespace BelreVo.Platform.Application.ICS.Application.AlvatecMenus
                         {
                             // Series picked in the dialog are marked ADDED so that
                             // ProcessAdapterAsync adds them to the plot.
-                            if (controlData.State == ICS_Adapter.Data.SeriesState.SELECTED)
+                            if (controlData.State == ICS_Adapter.Data.SeriesState.SS_NEW)
                             {
-                                controlData.State = ICS_Adapter.Data.SeriesState.ADDED;
+                                controlData.State = ICS_Adapter.Data.SeriesState.SS_UPDATED;
                             }
                         }
 

@@ -24,7 +24,6 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchingDialog
     using BelreVo.Platform.Application.ICS.Model.Batching;
     using BelreVo.Platform.Application.ICS.Model.Documents;
     using BelreVo.Platform.Application.ICS.Printing;
-    using BelreVo.Platform.Application.ICS.Resources;
     using BelreVo.Platform.Application.ICS.Service;
     using BelreVo.Platform.Application.ICS.Model.Proxies;
     using System.Windows.Media;

@@ -14,6 +14,7 @@ using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.DocumentsManager;
 using BelreVo.Platform.Presentation;
 using LoggingConstants = BelreVo.Platform.Application.ICS.Application.Logging.LoggingConstants;
+using BelreVo.Platform.Application.ICS.Model.Documents;
 
 namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
 {

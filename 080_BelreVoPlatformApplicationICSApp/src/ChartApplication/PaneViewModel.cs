@@ -1,4 +1,3 @@
-using ICS.Properties;
 using System;
 using System.Diagnostics.CodeAnalysis;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;

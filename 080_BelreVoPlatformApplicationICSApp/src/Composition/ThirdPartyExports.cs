@@ -1,5 +1,4 @@
 using System.ComponentModel.Composition;
-using BelreVo.Platform.ALVATECChart;
 using BelreVo.Platform.WelleDor;
 
 namespace BelreVo.Platform.Application.ICS.Application.Composition

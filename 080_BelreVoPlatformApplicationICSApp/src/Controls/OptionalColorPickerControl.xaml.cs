@@ -1,4 +1,3 @@
-using BelreVo.Platform.ALVATECChart.Formatter.Controls;
 using BelreVo.Platform.WelleDor.Formatter.Controls;
 using System.Collections.Generic;
 using System.Windows;

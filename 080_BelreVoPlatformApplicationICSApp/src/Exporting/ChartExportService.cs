@@ -19,6 +19,7 @@ using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Logging;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
+using BelreVo.Interop.WelleDorUnicode;
 
 namespace BelreVo.Platform.Application.ICS.Application.Exporting
 {
@@ -126,7 +127,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
                                                                     // The XML is read while the temporary document and
                                                                     // attributes are in place; the using block restores
                                                                     // them even if the action throws.
-                                                                    return this._chartWrapper.ObjectAction<string>(string.Empty, ActionFlags.Unspecified, "GetXMLString", string.Empty);
+                                                                    return this._chartWrapper.ObjectAction<string>(string.Empty, ActionFlags.ACTION_NO_FLAGS, "GetXMLString", string.Empty);
                                                                 }
                                                             }, TaskContinuationOptions.OnlyOnRanToCompletion);
 
@@ -179,7 +180,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
                                                             {
                                                                 using(this.SetTemporaryActiveChartState(activeChartDoc, size))
                                                                 {
-                                                                    this._chartWrapper.ObjectAction(string.Empty, ActionFlags.Unspecified, "MENU", "SYS_CLIPOBJECT");
+                                                                    this._chartWrapper.ObjectAction(string.Empty, ActionFlags.ACTION_NO_FLAGS, "MENU", "SYS_CLIPOBJECT");
                                                                 }
                                                             }, TaskContinuationOptions.OnlyOnRanToCompletion);
 
@@ -253,7 +254,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
             // The serialized document is written with PermanentOverwrite and DoesNotChangeWindow;
             // the chart action run inside the using block works on this document until the handle
             // is disposed.
-            this._chartWrapper.SetAttribute(string.Empty, SetFlags.Unspecified | SetFlags.PermanentOverwrite | SetFlags.DoesNotChangeWindow, "IC_DOCUMENT", chartDocument);
+            this._chartWrapper.SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS | SetFlags.PermanentOverwrite | SetFlags.DoesNotChangeWindow, "IC_DOCUMENT", chartDocument);
 
             var returnValue = new DisposableHandle(() =>
                                                    {
@@ -262,7 +263,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
                                                        // the order they were set;
                                                        // DoNotUpdateSystemActiveChart is only passed on
                                                        // this clearing write.
-                                                       this._chartWrapper.SetAttribute(string.Empty, SetFlags.Unspecified | SetFlags.PermanentOverwrite | SetFlags.DoNotUpdateSystemActiveChart | SetFlags.DoesNotChangeWindow, "IC_DOCUMENT", string.Empty);
+                                                       this._chartWrapper.SetAttribute(string.Empty, SetFlags.SET_NO_FLAGS | SetFlags.PermanentOverwrite | SetFlags.DoNotUpdateSystemActiveChart | SetFlags.DoesNotChangeWindow, "IC_DOCUMENT", string.Empty);
                                                        sizeHandle.Dispose();
                                                        seriesInteractionHandle.Dispose();
                                                    });
@@ -276,8 +277,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
         {
             // Every object in the global child list gets InteractivityMode set to None; each
             // handle restores one object, and the composite restores them all together.
-            var interactionList = this._chartWrapper.GetAttribute<IEnumerable<string>>(string.Empty, GetFlags.Unspecified | GetFlags.BaseOnlyValue, "GlobalChildListOfClass")
-                                                    .Select(objectName => this.SetTemporaryAttribute(objectName, "InteractivityMode", (int)SeriesInteractionModes.None)).ToArray();
+            var interactionList = this._chartWrapper.GetAttribute<IEnumerable<string>>(string.Empty, GetFlags.GET_NO_FLAGS | GetFlags.GET_BASE_ONLY_VALUE, "GlobalChildListOfClass")
+                                                    .Select(objectName => this.SetTemporaryAttribute(objectName, "InteractivityMode", (int)BelreVo.Interop.WelleDor.InteractivityMode.INTERACTIVITY_NONE)).ToArray();
 
             var returnValue = new CompositeDisposable(interactionList);
             Contract.Ensures(returnValue != null);
@@ -298,15 +299,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
             // A false base-only value means the attribute has no export override, so the current
             // value is read and put back on dispose. Otherwise the override is cleared by writing
             // 0 to the base-only value.
-            if(!this._chartWrapper.GetAttribute<bool>(objectName, GetFlags.Unspecified | GetFlags.BaseOnlyValue, attributeName))
+            if(!this._chartWrapper.GetAttribute<bool>(objectName, GetFlags.GET_NO_FLAGS | GetFlags.GET_BASE_ONLY_VALUE, attributeName))
             {
-                var oldValue = this._chartWrapper.GetAttribute<T>(objectName, GetFlags.Unspecified, attributeName);
-                this._chartWrapper.SetAttribute(objectName, SetFlags.Unspecified, attributeName, temporaryValue);
-                return new DisposableHandle(() => this._chartWrapper.SetAttribute(objectName, SetFlags.Unspecified, attributeName, oldValue));
+                var oldValue = this._chartWrapper.GetAttribute<T>(objectName, GetFlags.GET_NO_FLAGS, attributeName);
+                this._chartWrapper.SetAttribute(objectName, SetFlags.SET_NO_FLAGS, attributeName, temporaryValue);
+                return new DisposableHandle(() => this._chartWrapper.SetAttribute(objectName, SetFlags.SET_NO_FLAGS, attributeName, oldValue));
             }
             else
             {
-                this._chartWrapper.SetAttribute(objectName, SetFlags.Unspecified, attributeName, temporaryValue);
+                this._chartWrapper.SetAttribute(objectName, SetFlags.SET_NO_FLAGS, attributeName, temporaryValue);
                 return new DisposableHandle(() => this._chartWrapper.SetAttribute(objectName, SetFlags.BaseOnlyValue, attributeName, 0));
             }
         }
@@ -368,7 +369,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Exporting
                 File.WriteAllText(tempSeriesFile, data.CompSeries);
                 // The chart itself writes the data file; this file path is not put into the launch
                 // URL, only the XML file path is.
-                this._chartWrapper.ObjectAction<string>(string.Empty, ActionFlags.Unspecified, "SaveXMLFile", tempDataFile);
+                this._chartWrapper.ObjectAction<string>(string.Empty, ActionFlags.ACTION_NO_FLAGS, "SaveXMLFile", tempDataFile);
             }
             catch(Exception exception)
             {

@@ -1,5 +1,3 @@
-using MSG = global::BelreVo.Platform.Application.ICS.Application.Services.Messaging;
-using SER = global::BelreVo.Platform.Application.ICS.Service.Serialization;
 
 namespace BelreVo.Platform.Application.ICS.Application.FdsChart
 {

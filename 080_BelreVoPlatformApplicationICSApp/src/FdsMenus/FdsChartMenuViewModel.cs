@@ -171,8 +171,8 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus
 
 			generator.AddSeparator();
 
-			generator.AddEntry(new FDSChartSystemMenuEntry("Format", FdsChartResources.Format, "SYS_EDIT"));
-			generator.AddEntry(new FDSChartSystemMenuEntry("Reset Zoom", FdsChartResources.ResetZoom, "SYS_UNZOOM"));
+			generator.AddEntry(new ALVATECChartSystemMenuEntry("Format", FdsChartResources.Format, "SYS_EDIT"));
+			generator.AddEntry(new ALVATECChartSystemMenuEntry("Reset Zoom", FdsChartResources.ResetZoom, "SYS_UNZOOM"));
 
 			generator.AddSeparator();
 

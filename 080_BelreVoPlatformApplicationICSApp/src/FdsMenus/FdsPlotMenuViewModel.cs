@@ -15,6 +15,7 @@ using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using GalaSoft.MvvmLight.Messaging;
+using BelreVo.Platform.Application.ICS.Application.AlvatecMenus;
 
 namespace BelreVo.Platform.Application.ICS.Application.FdsMenus
 {

@@ -36,6 +36,7 @@ using BelreVo.Platform.Application.ICS.Service;
 using BelreVo.Platform.Application.ICS.Utilities;
 using GalaSoft.MvvmLight.Messaging;
 using Period = BelreVo.Platform.Application.ICS.General.Period;
+using BelreVo.Platform.Application.ICS.Application.AlvatecMenus;
 
 #endregion
 
@@ -511,7 +512,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 							));
 						}
 					}
-					generator.AddEntry(new FDSChartSystemMenuEntry("More...", FdsChartResources.More, "SYS_SERIES_DRAWSTYLE", ToggleType.CanToggle, isToggled: drawStyleNameResolved ? IsToggled.Off : IsToggled.On));
+					generator.AddEntry(new ALVATECChartSystemMenuEntry("More...", FdsChartResources.More, "SYS_SERIES_DRAWSTYLE", ToggleType.CanToggle, isToggled: drawStyleNameResolved ? IsToggled.Off : IsToggled.On));
 				}
 			}
 			generator.CloseSubmenu();

@@ -225,7 +225,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         {
             // Only refresh and start-interaction events are handled. Every other ICS_ChartEvent is
             // ignored.
-            RefreshFDSChart refreshChartEvent = args as RefreshFDSChart;
+            RefreshALVATECChart refreshChartEvent = args as RefreshALVATECChart;
             StartInteractionEventArgs startInteractionEventArgs = args as StartInteractionEventArgs;
             if (refreshChartEvent != null)
             {

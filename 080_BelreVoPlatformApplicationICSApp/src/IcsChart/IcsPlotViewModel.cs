@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
 using System.Diagnostics.Contracts;
@@ -179,7 +179,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             _plotProx = plot;
             _chartProx = chartProx;
 
-            _hasPendingOperations = CreateProperty(HasPendingOperationsPropertyName, defaultValue: false);
+            _hasPendingOperations = CreateProperty(HasPendingOperationsPropertyName, initialValue: false);
             _series = TransformCollection<SeriesProxy, IcsSeriesViewModel>(
                 PlotProxy.SeriesPropertyName, plot,
                 TransformSeriesProxyIntoViewModel);
@@ -194,7 +194,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
 
             // Date attributes are first applied only once the chart proxy has initialized; later
             // changes to intraday, tick mode, shading or either date re-run the same method.
-            this.GetServiceOrThrow<ICoordinator>()
+            Services.GetServiceOrThrow<ICoordinator>()
                 .ContinueOnUI(_chartProx.EnsureInitializedAsync(), SetDateAttributes);
 
             _isIntraday.ValueChanged += (_, __) => SetDateAttributes();
@@ -223,7 +223,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // load.
             var axisCrosshairLabelsInitializeTask =
                 _axisCrosshairLabelsEnabled.EnsureInitializedAsync();
-            this.GetServiceOrThrow<ICoordinator>()
+            Services.GetServiceOrThrow<ICoordinator>()
                 .ContinueOnUI(
                     axisCrosshairLabelsInitializeTask,
                     () => ApplyAxisCrosshairsLabelStateImpl(
@@ -231,18 +231,18 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
                         _chartParent.IsCrosshairActivated));
 
             _titleColors = BindProperty<PlotTitleColors>("TitleColors", _plotProx);
-            this.GetServiceOrThrow<ICoordinator>().ContinueOnUI(_titleColors.EnsureInitializedAsync(), OnTitleColorsChange);
+            Services.GetServiceOrThrow<ICoordinator>().ContinueOnUI(_titleColors.EnsureInitializedAsync(), OnTitleColorsChange);
             _titleColors.ValueChanged += (_, __) => OnTitleColorsChange();
 
             _isHidden.ValueChanged += (_, __) => OnDisabledChange();
 
             // The zoom slider sticky mode is written once per plot, keyed by this plot's X axis
             // name.
-            this.GetServiceOrThrow<IChartWrapper>().SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.ZoomSliderStickyMode, 2);
+            Services.GetServiceOrThrow<IChartWrapper>().SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.ZoomSliderStickyMode, 2);
 
             // Visibility is applied after the hidden flag has loaded, and again whenever it
             // changes, as the inverse of IsHidden.
-            this.GetServiceOrThrow<ICoordinator>().ContinueOnUI(_isHidden.EnsureInitializedAsync(), this.OnDisabledChange);
+            Services.GetServiceOrThrow<ICoordinator>().ContinueOnUI(_isHidden.EnsureInitializedAsync(), this.OnDisabledChange);
         }
 
         #endregion
@@ -299,7 +299,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         {
             switch (effectiveMode)
             {
-                case AlternatingBackgroundMode.Auto:
+                case AlternatingBackgroundMode.None:
                 {
                     // DaysSinceEpoch turns alternating shading off on this axis.
                     FdsChartWrapper.SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.AlternatingBackground, false);
@@ -337,16 +337,16 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // info stays null when both dates are relative and the panel is not intraday; every
             // later use is guarded by one of those three conditions.
             ResolvedPeriodInfo info = null;
-            TimeZoneInfo timeZone = this.GetServiceOrThrow<IHostSettingsService>().TimeZone;
-            IChartWrapper localChart = this.GetServiceOrThrow<IChartWrapper>();
+            TimeZoneInfo timeZone = Services.GetServiceOrThrow<IHostSettingsService>().TimeZone;
+            IChartWrapper localChart = Services.GetServiceOrThrow<IChartWrapper>();
 
             // Only need to resolve dates if one of the relative date settings is set to a user defined time or the intraday setting is set to true,
             if (StartDate.IsFixedTime
                 || EndDate.IsFixedTime
                 || IsIntraday)
             {
-                IDateResolutionService dateSvc = this.GetServiceOrThrow<IDateResolutionService>();
-                TimeZoneInfo tzInfo = this.GetServiceOrThrow<IHostSettingsService>().TimeZone;
+                IDateResolutionService dateSvc = Services.GetServiceOrThrow<IDateResolutionService>();
+                TimeZoneInfo tzInfo = Services.GetServiceOrThrow<IHostSettingsService>().TimeZone;
                 info = dateSvc.ResolvePeriodInfo(StartDate, EndDate, tzInfo);
             }
 
@@ -370,7 +370,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // SetDateAttributes resolve the period above.
             if (StartDate.IsFixedTime)
             {
-                double fdsChartTime = info.AbsoluteStartDateTime.ToFdsChartJulianDecimal(timeZone);
+                double fdsChartTime = info.AbsoluteStartDateTime.ToAlvatecChartJulianDecimal(timeZone);
                 localChart.SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.ThreshMin, fdsChartTime);
             }
             else
@@ -382,7 +382,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // be read.
             if (EndDate.IsFixedTime)
             {
-                double fdsChartTime = info.AbsoluteEndDateTime.ToFdsChartJulianDecimal(timeZone);
+                double fdsChartTime = info.AbsoluteEndDateTime.ToAlvatecChartJulianDecimal(timeZone);
                 localChart.SetAttribute(XAxisName, SetFlags.ArrayItem, FdsChartConstants.ThreshMax, fdsChartTime);
             }
             else
@@ -500,7 +500,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
 
         private void OnTitleColorsChange()
         {
-            var fdsChart = this.GetServiceOrThrow<IChartWrapper>();
+            var fdsChart = Services.GetServiceOrThrow<IChartWrapper>();
             foreach (LabelLocation ll in PlotTitleColors.PlotLabelLocations)
             {
                 TitleColorOption option = TitleColors.GetTitleColor(ll);
@@ -514,7 +514,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
                         // Stylesheet colours arrive asynchronously, so this attribute may be
                         // written after the Refresh call below.
                         Task<IList<string>> plotStylsetAttributes = _plotProx.GetPlotStylsetAttributesAsync();
-                        this.GetServiceOrThrow<ICoordinator>().ContinueOnUI(plotStylsetAttributes, attrs =>
+                        Services.GetServiceOrThrow<ICoordinator>().ContinueOnUI(plotStylsetAttributes, attrs =>
                         {
                             var atters = Attributes.GetAttrsAsDictionary(attrs);
                             // The stylesheet key is the location's chart attribute name followed

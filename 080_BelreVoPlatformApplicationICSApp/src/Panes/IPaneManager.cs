@@ -1,6 +1,7 @@
 namespace BelreVo.Platform.Application.ICS.Application.Panes
 {
     using System;
+    using BelreVo.Platform.Application.ICS.Model.Proxies;
 
     /// <summary>
     /// The members of PaneManager that its callers use through the service; PaneManager implements it.

@@ -56,6 +56,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
 
         #endregion
 
+        public ChartCurrencyParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            // A price chart's currency follows the model; other charts have none.
+            if (PriceChart != null)
+                PriceChart.WeakBind(this, c => c.Currency, currency => Currency = currency);
+            Chart.WeakBind(this, c => c.ChartTypeBehavior, UpdateChartBehavior);
+        }
+
+
         protected override System.Threading.Tasks.Task ApplyCoreAsync()
         {
             // Chart type behavior should already have marked this unsupported, so reaching here is

@@ -51,6 +51,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
             set { SetProperty(ref _frequency, value); }
         }
 
+        public ChartEndDateParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            Chart.WeakBind(this, c => c.EndDate, SetEndDateIfNotIgnoringModel);
+            Chart.WeakBind(this, c => c.Frequency, SetFrequencyIfNotIgnoringModel);
+        }
+
+
         protected override System.Threading.Tasks.Task ApplyCoreAsync()
         {
             // A null end date is never sent to the chart; the model-driven setter substitutes

@@ -38,6 +38,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
             set { SetProperty(ref _frequency, value); }
         }
 
+        public ChartFrequencyParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            Chart.WeakBind(this, c => c.IsEmpty, SetIsActiveIfNotIgnoringModel);
+            Chart.WeakBind(this, c => c.Frequency, SetFrequencyIfNotIgnoringModel);
+        }
+
+
         protected override System.Threading.Tasks.Task ApplyCoreAsync()
         {
             if (this.Frequency == null)

@@ -48,6 +48,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
             set { SetProperty(ref _frequency, value); }
         }
 
+        public ChartStartDateParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            Chart.WeakBind(this, c => c.IsEmpty, SetIsActiveIfNotIgnoringModel);
+            Chart.WeakBind(this, c => c.StartDate, SetStartDateIfNotIgnoringModel);
+            Chart.WeakBind(this, c => c.Frequency, SetFrequencyIfNotIgnoringModel);
+        }
+
+
         protected override System.Threading.Tasks.Task ApplyCoreAsync()
         {
             // A null is never sent to the chart; the model-driven setter swaps null for

@@ -84,6 +84,20 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
 
         #endregion
 
+        public ComparisonIdentifierParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            Chart.WeakBind(this, c => c.ChartTypeBehavior, UpdateChartBehavior);
+            if (PriceChart != null)
+            {
+                PriceChart.ComparisonBenchmarks.CollectionChanged += OnIdentifiersChanged;
+                PriceChart.WeakBind(this, c => c.PrimaryActiveIdentifier, _ => UpdateIsActive());
+                OnIdentifiersChanged(this, EventArgs.Empty);
+            }
+            Chart.WeakBind(this, c => c.CanAcceptIdentifiers, _ => UpdateIsActive());
+        }
+
+
         protected override System.Threading.Tasks.Task ApplyCoreAsync()
         {
             // Null is checked before the chart type, so a null collection on a non-price chart

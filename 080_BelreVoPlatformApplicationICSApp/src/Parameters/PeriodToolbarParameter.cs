@@ -82,6 +82,19 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
             }
         }
 
+
+        public PeriodToolbarParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            _startDate = new ChartStartDateParameter(chart);
+            _endDate = new ChartEndDateParameter(chart);
+            _frequency = new ChartFrequencyParameter(chart);
+
+            Chart.WeakBind(this, c => c.IsEmpty, SetIsActiveIfNotIgnoringModel);
+            Chart.WeakBind(this, c => c.StartDate, SetStartDateIfNotIgnoringModel);
+            Chart.WeakBind(this, c => c.EndDate, SetEndDateIfNotIgnoringModel);
+            Chart.WeakBind(this, c => c.Frequency, SetFrequencyIfNotIgnoringModel);
+        }
         /// <summary>
         /// Null dates are logged as errors and not sent to the chart.
         /// </summary>

@@ -58,6 +58,14 @@ using Model.Proxies;
 
         #endregion
 
+        public PriceChangeMonitorParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            Chart.WeakBind(this, c => c.ChartTypeBehavior, UpdateChartBehavior);
+            Chart.WeakBind(this, c => c.DoesUserWantTopPanelOpen, isOpen => IsOpen = isOpen);
+        }
+
+
         protected override System.Threading.Tasks.Task ApplyCoreAsync()
         {
             // This always applies, even when nothing changed, because there is no guard comparing

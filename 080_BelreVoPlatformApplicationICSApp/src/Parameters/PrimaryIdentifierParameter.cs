@@ -105,6 +105,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
             CanGraphAllBypassLocking = !(Chart is SpreadChartProxy);
         }
 
+
+        public PrimaryIdentifierParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            InitializeByChartType();
+            Chart.WeakBind(this, c => c.PrimaryIdentifiersState, UpdateIdentifiers);
+            Chart.WeakBind(this, c => c.ChartTypeBehavior, UpdateChartBehavior);
+            Chart.WeakBind(this, c => c.IsGraphAllMode, isGraphAll => IsGraphAllActive = isGraphAll);
+            Chart.WeakBind(this, c => c.IsIDLocked, isLocked => AreIdentifiersLocked = isLocked);
+        }
         /// <summary>
         /// Applies only what differs from the chart's current state; unlocking and turning Graph
         /// All off run first, locking and turning Graph All on run last, so the identifier change

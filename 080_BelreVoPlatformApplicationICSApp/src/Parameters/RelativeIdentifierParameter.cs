@@ -9,6 +9,7 @@ using BelreVo.Platform.Application.ICS.Model.Benchmarks;
 using BelreVo.Platform.Application.ICS.Model.ChartTypes;
 using log4net;
 using System.Threading.Tasks;
+using BelreVo.Platform.Application.ICS.Model.Proxies;
 
 namespace BelreVo.Platform.Application.ICS.Application.Parameters
 {
@@ -57,6 +58,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
             Identifiers = BenchmarkIdentifierCollection.From(Plot.RelativeBenchmarks);
         }
 
+
+        public RelativeIdentifierParameter(PlotProxy plot)
+            : base(_descriptor, plot)
+        {
+            Plot.WeakBind(this, p => p.ChartTypeBehavior, UpdatePlotBehavior);
+            Plot.RelativeBenchmarks.CollectionChanged += OnRelativeBenchmarksChanged;
+            OnRelativeBenchmarksChanged(this, EventArgs.Empty);
+        }
         /// <summary>
         /// A null collection is logged and ignored; an unchanged list is logged and skipped, so the
         /// plot is only updated on a real difference.

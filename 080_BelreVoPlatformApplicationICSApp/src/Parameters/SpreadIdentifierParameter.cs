@@ -50,6 +50,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
             Identifiers = BenchmarkIdentifierCollection.From(SpreadChart.ComparisonBenchmarks);
         }
 
+
+        public SpreadIdentifierParameter(ChartProxy chart)
+            : base(_descriptor, chart)
+        {
+            if (SpreadChart != null)
+            {
+                SpreadChart.ComparisonBenchmarks.CollectionChanged += OnIdentifiersChanged;
+                OnIdentifiersChanged(this, EventArgs.Empty);
+            }
+        }
         /// <summary>
         /// Skips the chart call when the requested benchmarks already match the chart's, so
         /// repeated applies cause no update.

@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
             // PropertyChanged hooked.
             _propertiesInCategory.Value.CollectionChanged += OnVMPropCollectionChanged;
 
-            foreach (AlvatecChartPropertyProxy prop in _category.Properties)
+            foreach (FdsChartPropertyProxy prop in _category.Properties)
             {
                 // Hidden properties are skipped only here. Later Add and Reset notifications from
                 // the proxy add every property, hidden ones included.
@@ -132,13 +132,13 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
                 case NotifyCollectionChangedAction.Add:
                     // Each added proxy gets a fresh view model, and DoAdd lets subclasses keep
                     // their own structures in step.
-                    foreach (AlvatecChartPropertyProxy prop in args.NewItems)
+                    foreach (FdsChartPropertyProxy prop in args.NewItems)
                     {
                         DoAdd(new FdsChartPropertyVM(prop));
                     }
                     break;
                 case NotifyCollectionChangedAction.Remove:
-                    foreach (AlvatecChartPropertyProxy proxToRemove in args.OldItems)
+                    foreach (FdsChartPropertyProxy proxToRemove in args.OldItems)
                     {
                         // First throws if no view model presents the removed proxy, for example a
                         // hidden one that was never added.
@@ -186,7 +186,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
                 DoRemove(PropertiesInCategory[i]);
             }
 
-            foreach ( AlvatecChartPropertyProxy prop in _category.Properties ) 
+            foreach ( FdsChartPropertyProxy prop in _category.Properties ) 
             {
                 var toAdd = new FdsChartPropertyVM(prop);
                 DoAdd(toAdd);

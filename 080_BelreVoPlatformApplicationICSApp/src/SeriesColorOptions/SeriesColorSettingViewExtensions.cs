@@ -88,7 +88,7 @@ namespace BelreVo.Platform.Application.ICS.Application.SeriesColorOptions
 		{
 			// Only OHLC draw styles get the up colour as a forced outline, and the flag lets the
 			// next reset undo it.
-			if ( seriesPresenter.DrawStyle == Interop.WelleDor.DrawStyle.OHLCHart )
+			if ( seriesPresenter.DrawStyle == Interop.WelleDor.DrawStyle.FC_DRAW_OHLC )
 			{
 				seriesPresenter.SeriesOutlineColor = setting.UpColor;
 				seriesPresenter.IsOutlineColorForced = true;

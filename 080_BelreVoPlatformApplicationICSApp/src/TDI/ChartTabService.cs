@@ -185,7 +185,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
                         case DocumentSaveState.Saved:
                             break;
 
-                        case DocumentSaveState.Dirty:
+                        case DocumentSaveState.New:
                             // don't hide the active tab
                             hide = (Tabs.Active != tab);
 

@@ -3,9 +3,9 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
     using IO;
 
     /// <summary>
-    /// The members of ChartTab that its callers use through the service; ChartTab implements it.
+    /// A tab of the charting application: the chart it shows and how it is shown; ChartTab implements it.
     /// </summary>
-    public interface IChartTab
+    public interface IChartTab : System.ComponentModel.INotifyPropertyChanged
     {
         string Label { get; }
         FilePathInfo Chart { get; }

@@ -2,9 +2,9 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
 {
 
     /// <summary>
-    /// The members of ChartTabCollection that its callers use through the service; ChartTabCollection implements it.
+    /// The application's tabs, in order, with the active one; ChartTabCollection implements it.
     /// </summary>
-    public interface IChartTabCollection
+    public interface IChartTabCollection : System.Collections.Generic.IEnumerable<IChartTab>, System.ComponentModel.INotifyPropertyChanged, System.Collections.Specialized.INotifyCollectionChanged
     {
         bool IsVisible { get; }
         IChartTab Active { get; }

@@ -6,7 +6,6 @@ namespace BelreVo.Platform.Application.ICS.Application.Threading
     using System.Threading;
     using System.Windows.Threading;
     using BelreVo.Platform.Application.ICS.General;
-    using BelreVo.Platform.ALVATECChart;
     using BelreVo.Platform.WelleDor;
 #endregion
 

@@ -13,7 +13,6 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
     using General.Utilities;
     using LabelEditor;
     using Model;
-    using Model.Charts.ChartConfig;
     using Model.Logging;
     using Model.Property.Definition;
     using Model.Proxies;

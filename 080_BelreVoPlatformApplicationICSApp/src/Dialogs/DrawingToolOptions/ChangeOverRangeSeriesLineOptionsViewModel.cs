@@ -8,7 +8,6 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
     using BelreVo.Platform.Application.ICS.General.Composition;
     using BelreVo.Platform.Application.ICS.Model.Drawings;
     using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
-    using BelreVo.Platform.ALVATECChart.Formatter.Controls;
     using BelreVo.Platform.WelleDor.Formatter.Controls;
 
     /// <summary>

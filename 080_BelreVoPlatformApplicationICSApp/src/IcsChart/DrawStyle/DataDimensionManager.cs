@@ -1,4 +1,4 @@
-namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle
+﻿namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle
 {
     using System;
     using System.Collections.Generic;
@@ -240,7 +240,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle
                     case DataOperationType.Append:
                         dataPresenter.AppendData(dataValues);
                         break;
-                    case DataOperationType.Replace:
+                    case DataOperationType.Merge:
                         // Keeps values before FirstAffectedIndex and replaces from that index
                         // onwards.
                         dataPresenter.ReplaceDataStartingAt(dataValues, parameters.FirstAffectedIndex);

@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Linq;
 using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Core;
@@ -96,9 +96,9 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
           string tickerName = PrimaryIdentifierState.ActiveIdentifiers.FirstOrDefault(string.Empty);
           spreadLabel = $"Spread Against: {Services.GetService<TickerMetadataCache>().GetMetadata(tickerName).CompanyName} ({tickerName})"; //spread against idx 0
           break;
+        case YieldCurveSpreadMode.FromEarliest:
+        case YieldCurveSpreadMode.FromLatest:
         case YieldCurveSpreadMode.Sequential:
-        case YieldCurveSpreadMode.Sequential:
-        case YieldCurveSpreadMode.BaseCurve:
           // The nested FDSLabel tag shows the label of the series being spread against.
           spreadLabel = $"Spread: {SpreadMode.SpreadModeType.GetDisplayDescription()} (<FDSProperty name=\"FDSLabel\" object=\"{_spreadAgainstSeriesName.Value}\">)";
           break;

@@ -6,6 +6,8 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
+using BelreVo.Platform.Application.ICS.Model;
+using BelreVo.Platform.Application.ICS.Application.Panes.Projects;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane {
     public partial class CurrentChartlist : UserControl {
@@ -166,7 +168,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane {
                 }
             });
             // Schedule Setting Up Model Property Changed Event Receiving
-            Core.Coordinator.ScheduleOnModel(delegate {
+            Services.GetServiceOrThrow<ICoordinator>().ScheduleOnModel(delegate {
                 _chartsMgr.PropertyChangedWithData += ModelPropertyChanged;
             });
         }
@@ -209,7 +211,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane {
         protected override void Dispose(bool disposing) {
             if (_isDisposed) return;
             if (disposing) {
-                Core.Coordinator.ScheduleOnModel(delegate {
+                Services.GetServiceOrThrow<ICoordinator>().ScheduleOnModel(delegate {
                     _chartsMgr.PropertyChangedWithData -= ModelPropertyChanged;
                 });
             }
@@ -300,7 +302,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane {
                     (System.Collections.Generic.IEnumerable<Model.OnlineFileSystem.OnlineDirectoryInfo>)obj);
             });
             // Schedule Setting Up Model Property Changed Event Receiving
-            Core.Coordinator.ScheduleOnModel(delegate {
+            Services.GetServiceOrThrow<ICoordinator>().ScheduleOnModel(delegate {
                 _fileSystemContent.PropertyChangedWithData += ModelPropertyChanged;
                 _fileSystemContent.RequestForCopyOfData("Children");
                 // Asks for the current chart after the children request, so that the selection is
@@ -331,7 +333,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane {
                 // The base class has its own _isDisposed flag, so each level of the hierarchy
                 // guards its own cleanup separately.
                 base.Dispose(disposing);
-                Core.Coordinator.ScheduleOnModel(delegate {
+                Services.GetServiceOrThrow<ICoordinator>().ScheduleOnModel(delegate {
                     _fileSystemContent.PropertyChangedWithData -= ModelPropertyChanged;
                 });
             }
@@ -395,7 +397,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane {
                 _editCurrentChartlistCommand.RaiseCanExecuteChanged();
             });
             // Schedule Setting Up Model Property Changed Event Receiving
-            Core.Coordinator.ScheduleOnModel(
+            Services.GetServiceOrThrow<ICoordinator>().ScheduleOnModel(
                 delegate {
                     // The chartlist document is cast to ChartlistItemsWithChildren to reach the
                     // data-carrying change events. A document of any other type would throw here
@@ -481,7 +483,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane {
             if (_isDisposed) return;
             if (disposing) {
                 base.Dispose(disposing);
-                Core.Coordinator.ScheduleOnModel(delegate {
+                Services.GetServiceOrThrow<ICoordinator>().ScheduleOnModel(delegate {
                     ((Model.Documents.ChartlistItemsWithChildren)_chartlist).PropertyChangedWithData -= ModelPropertyChanged;
                 });
             }

@@ -7,6 +7,7 @@ using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.DocumentsManager;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
+using BelreVo.Platform.Application.ICS.Model.Documents;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
 {

@@ -10,8 +10,6 @@ using BelreVo.Platform.Application.ICS.General.Composition;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
-using BelreVo.Platform.ALVATECChart.Formatter.Controls;
-using BelreVo.Platform.ALVATECChart.Formatter.Controls.Extensions;
 using BelreVo.Platform.WelleDor.Formatter.Controls;
 using BelreVo.Platform.WelleDor.Formatter.Controls.Extensions;
 

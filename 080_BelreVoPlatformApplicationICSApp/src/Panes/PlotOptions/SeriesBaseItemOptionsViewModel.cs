@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using System.Windows.Input;
-using BelreVo.Interop.ALVATECChartUnicode;
 
 using BelreVo.Interop.WelleDorUnicode;
 using BelreVo.Platform.Application.ICS.Application.Dialogs;

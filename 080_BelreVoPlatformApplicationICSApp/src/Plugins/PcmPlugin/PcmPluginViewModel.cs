@@ -26,6 +26,7 @@ using log4net;
 
 using GalaSoft.MvvmLight.Command;
 using PluginDispatcher = BelreVo.Platform.Application.ICS.Model.PluginDispatcher;
+using FCSliderEventFlags = BelreVo.Interop.WelleDor.FCSliderEventFlags;
 
 // ReSharper disable once CheckNamespace
 namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
@@ -103,7 +104,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             _sliderStable.AddSlider(SliderName0);
             _sliderStable.AddSlider(SliderName1);
             _chart.SetAttribute("", SetFlags.NoChanges, "SliderRasterMode", 6); //6 = second
-            _chart.SetAttribute("", SetFlags.NoChanges, "SliderEventMask", FCSliderEventFlags.CS_DBLCLICK | FCSliderEventFlags.CS_MOVED);
+            _chart.SetAttribute("", SetFlags.NoChanges, "SliderEventMask", FCSliderEventFlags.FC_SLIDEREVENT_PICK | FCSliderEventFlags.FC_SLIDEREVENT_DROP);
             var args = new EnablePcmEventArgs();
             RaiseViewModelEvent(this, args);
             SetPcmMode();
@@ -688,7 +689,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             if (PrimarySeriesProx == null)
                 return;
 
-            var pos = desiredPosition.ToFdsChartJulianDecimal(GetCurrentEffectiveTimeZone());
+            var pos = desiredPosition.ToAlvatecChartJulianDecimal(GetCurrentEffectiveTimeZone());
 
             var xDP = GetPrimarySeriesXDataPresenter();
             if(xDP != null && xDP.TreatDataAsIndexValues)
@@ -741,14 +742,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                     return;
                 }
 
-                UtcStartDate = Math.Min(slider0.Value, slider1.Value).FromFdsChartJulianDecimal(timeZone);
-                UtcEndDate = Math.Max(slider0.Value, slider1.Value).FromFdsChartJulianDecimal(timeZone);
+                UtcStartDate = Math.Min(slider0.Value, slider1.Value).FromAlvatecChartJulianDecimal(timeZone);
+                UtcEndDate = Math.Max(slider0.Value, slider1.Value).FromAlvatecChartJulianDecimal(timeZone);
             }
             // single modes go from start to end
             else
             {
-                UtcStartDate = (slider0 ?? 0).FromFdsChartJulianDecimal(timeZone);
-                UtcEndDate = (slider1 ?? 100000.0).FromFdsChartJulianDecimal(timeZone);
+                UtcStartDate = (slider0 ?? 0).FromAlvatecChartJulianDecimal(timeZone);
+                UtcEndDate = (slider1 ?? 100000.0).FromAlvatecChartJulianDecimal(timeZone);
             }
         }
 
