@@ -251,6 +251,7 @@ namespace LightStep
             }
 
             public ISpanBuilder AsChildOf(ISpanContext parent) { _parent = parent; return this; }
+            public ISpanBuilder AsChildOf(ISpan parent) => AsChildOf(parent?.Context);
             public ISpanBuilder IgnoreActiveSpan() { _ignoreActiveSpan = true; return this; }
             public ISpanBuilder WithTag(string key, string value) { _tags[key] = value; return this; }
             public ISpanBuilder WithTag(string key, bool value) { _tags[key] = value; return this; }

@@ -44,6 +44,8 @@ namespace OpenTracing
     public interface ISpanBuilder
     {
         ISpanBuilder AsChildOf(ISpanContext parent);
+        /// <summary>A child of the span (of its context; none: a root).</summary>
+        ISpanBuilder AsChildOf(ISpan parent);
         ISpanBuilder IgnoreActiveSpan();
         ISpanBuilder WithTag(string key, string value);
         ISpanBuilder WithTag(string key, bool value);
@@ -231,6 +233,7 @@ namespace OpenTracing.Noop
             public IScope Activate(ISpan span, bool finishSpanOnDispose) => this;
 
             public ISpanBuilder AsChildOf(ISpanContext parent) => this;
+            public ISpanBuilder AsChildOf(ISpan parent) => this;
             public ISpanBuilder IgnoreActiveSpan() => this;
             public ISpanBuilder WithTag(string key, string value) => this;
             public ISpanBuilder WithTag(string key, bool value) => this;
