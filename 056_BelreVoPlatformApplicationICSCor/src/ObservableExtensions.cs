@@ -317,6 +317,23 @@ namespace BelreVo.Platform.Application.ICS.Core
             return sourceObject.Bind(sourceProp, (TSourceProperty _) => onPropertyChanged(prop.Name), false);
         }
 
+        /// <summary>
+        /// Forwarding to a property of the target named by a parameterless accessor
+        /// (<c>() => Property</c>), as the application's option view models write it.
+        /// </summary>
+        public static IDisposable ForwardProperty<TSource, TSourceProperty, TTargetProperty>(this TSource sourceObject, object targetObject,
+            System.Linq.Expressions.Expression<Func<TSource, TSourceProperty>> sourceProp,
+            System.Linq.Expressions.Expression<Func<TTargetProperty>> targetProp, Action<string> onPropertyChanged)
+            where TSource : INotifyPropertyChanged
+        {
+            Contract.Requires(sourceObject != null);
+            Contract.Requires(targetProp != null);
+            Contract.Requires(onPropertyChanged != null);
+
+            var prop = (System.Reflection.PropertyInfo)(((System.Linq.Expressions.MemberExpression)targetProp.Body).Member);
+            return sourceObject.Bind(sourceProp, (TSourceProperty _) => onPropertyChanged(prop.Name), false);
+        }
+
         public static IDisposable WeakForwardProperty<TSource, TTarget, TSourceProperty, TTargetProperty>(this TSource sourceObject, ObservableBase targetObject,
             System.Linq.Expressions.Expression<Func<TSource, TSourceProperty>> sourceProp,
             System.Linq.Expressions.Expression<Func<TTarget, TTargetProperty>> targetProp, Action<string> onPropertyChanged)

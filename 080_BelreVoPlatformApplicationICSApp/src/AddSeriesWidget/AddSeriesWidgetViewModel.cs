@@ -219,7 +219,7 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
       _plotOptions = CreateProperty("PlotOptions", new ObservableCollection<PlotOption>());
       _canUseSeriesLookup = CreateProperty("CanUseSeriesLookup", true);
 
-      _plotData = TransformCollection(
+      _plotData = TransformCollection<PlotProxy, PlotData>(
          ChartProxy.PlotProxiesPropertyName,
          _chart,
          p => new PlotData(p));
@@ -254,8 +254,8 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
       else
       {
         // With the "New Plot" option or nothing selected, the browser shows the empty subset.
-        SeriesBrowserVM.SeriesSubset = ChartTypeBehavior.SeriesSubset.Empty;
-        CanUseSeriesLookup = ChartTypeBehavior.SeriesSubset.Empty.CanUseSeriesLookup;
+        SeriesBrowserVM.SeriesSubset = General.ChartTypeBehavior.SeriesSubset.Empty;
+        CanUseSeriesLookup = General.ChartTypeBehavior.SeriesSubset.Empty.CanUseSeriesLookup;
       }
     }
 
@@ -333,9 +333,9 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
       public PlotData(PlotProxy plot)
       {
         _plot = plot;
-        _plotNum = BindProperty("PlotNumber", plot, "PlotNumber");
+        _plotNum = BindProperty<int>("PlotNumber", plot, "PlotNumber");
         // Display name follows the plot number, e.g. 2 gives "Plot 2".
-        _displayName = TransformProperty("DisplayName", this, numToName, "PlotNumber");
+        _displayName = TransformProperty<int, string>("DisplayName", this, numToName, "PlotNumber");
         _canAddSeries = ComputeProperty(CanAddSeriesPropertyName, ComputeCanAddSeries);
       }
 

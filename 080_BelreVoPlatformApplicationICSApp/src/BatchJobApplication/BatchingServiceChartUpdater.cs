@@ -38,7 +38,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchJobApplication {
 			_isTargetingActiveChartDocumentAdapter =
 				ActiveChartDocumentChartlistAdapter.IsAdapter(jobInfo, currentChartDocument.DocumentInfo.GuiFilePathInfo);
 			// The engine is owned here and released in Dispose.
-			this.ChartEngine = new ICS_Engine(this.Services, isSuppressOk: true);
+			this.ChartEngine = new ICS_Engine(this.Services, isBatchMode: true);
 
 
 			IProxyFactory proxyFactory = GetProxyFactory();
@@ -153,7 +153,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchJobApplication {
 			if(IsInteractiveSessionActiveChartDocumentFilePath(chartFilePath)) {
 				openResult = ChartEngine.ChartsManager.OpenDocument(_interactiveSessionActiveChartDocument);
 			} else {
-				openResult = ChartEngine.ChartsManager.OpenDocument(BelreVo.Platform.Application.ICS.Model.DocumentsManager.ChartDocumentFilePath.SinglePath(chartFilePath), OpenDocumentOptions.None);
+				openResult = ChartEngine.ChartsManager.OpenDocument(BelreVo.Platform.Application.ICS.Model.Documents.ChartDocumentFilePath.SinglePath(chartFilePath), OpenDocumentOptions.None);
 			}
 
 			if(!openResult.Succeeded) {

@@ -102,7 +102,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchJobApplication {
 			case ExportFormatType.WMF:
 				outputStream = chart.CreateMetafileStream(outputSize, outputResolution);
 				break;
-			case ExportFormatType.WMF:
+			case ExportFormatType.PowerPoint:
 				// PowerPoint export is rendered as a PNG stream.
 				outputStream = chart.CreatePngStream(outputSize, outputResolution);
 				break;

@@ -45,7 +45,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchingDialog
         }
 
         /// Gets the enum value based on the string.
-        public static BatchingHeaderFooterOptions StringToHeaderFooterOpt(string val)
+        public static BatchingHeaderFooterOptions StringToHeaderFooterOpt(this string val)
         {
             // Reverse lookup by comparing each member's batched string; unknown text and the empty
             // string both give Blank.

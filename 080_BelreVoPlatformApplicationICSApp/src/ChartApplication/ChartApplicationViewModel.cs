@@ -250,8 +250,8 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
 
             // Weak forwarding re-raises the service's change notifications as this view model's
             // own. Because it is weak, the service does not keep this view model alive.
-            BindableProperties.WeakForwardProperty(this, b => b.IsChartLoading, vm => vm.IsChartLoading, OnPropertyChanged);
-            BindableProperties.WeakForwardProperty(this, b => b.UIEnabled, vm => vm.EnableUI, OnPropertyChanged);
+            BindableProperties.WeakForwardProperty(this, b => b.IsChartLoading, (ChartApplicationViewModel vm) => vm.IsChartLoading, OnPropertyChanged);
+            BindableProperties.WeakForwardProperty(this, b => b.UIEnabled, (ChartApplicationViewModel vm) => vm.EnableUI, OnPropertyChanged);
             ManageMessageRegistration(true);
             // The toast manager must exist before the unsaved-tabs check below, because that check
             // can add a toast straight away.

@@ -110,7 +110,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
 
             // _tabs must be assigned before the Active binding below, because that callback reads
             // _tabs to find the matching view model.
-            _tabs = _tabService.Tabs.Bind(t => CreateTabViewModel(t));
+            _tabs = _tabService.Tabs.Bind((IChartTab t) => CreateTabViewModel(t));
             _tabService.Tabs.Bind(t => t.Active, a =>
             {
                 // SingleOrDefault yields null when no view model wraps the active tab, such as
@@ -226,7 +226,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
                 ChartDocumentFilePath path = ChartTab.TabToChartDocumentFilePath(tabViewModel.Tab);
                 // The document opens asynchronously, so the task is timed and the tab-switch log
                 // is flushed here as the overall time of the switch.
-                GetTabSwitchLogger().TimeTaskAndFlush(LoggingConstants.OverallTime, () => _chartService.OpenDocumentAsync(path));
+                GetTabSwitchLogger().TimeTaskAndFlush(LoggingConstants.OverallTime, () => _chartService.OpenDocumentAsync(path, OpenDocumentOptions.None));
             }
         }
 

@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             // Built lazily so the menu view model is only created on the first right-click. It is
             // rebuilt through TransformProperty whenever the engine's current chart changes.
             _rightClickMenuViewModel = new Lazy<TransformedProperty<ChartProxy, FdsChartMenuViewModel>>(
-                () => TransformProperty(ICS_Engine.CurrentChartPropertyName, engine,
+                () => TransformProperty<ChartProxy, FdsChartMenuViewModel>(ICS_Engine.CurrentChartPropertyName, engine,
                                         chart => new FdsChartMenuViewModel(chart, this, Services)));
 
             //Setup PropertyLibrary stuff

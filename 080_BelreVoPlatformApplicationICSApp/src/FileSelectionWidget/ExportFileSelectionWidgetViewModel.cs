@@ -174,7 +174,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FileSelectionWidget
             String directoryPath = splitResult.DirectoryPath;
             // The user data folder is used only when the job has no folder. If that lookup also
             // fails, the folder falls back to empty.
-            if (string.IsNullOrEmpty(directoryPath) && !AlvatecFileLocationsWrapper.TryGetUserDataDirectory(ref directoryPath))
+            if (string.IsNullOrEmpty(directoryPath) && !AlvatecFileLocationsWrapper.TryGetUserDataDirectory(out directoryPath))
             {
                 directoryPath = string.Empty;
             }

@@ -489,7 +489,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             }
             // With notifyOnInit, the current axis position is applied immediately as well as on
             // each later change.
-            chartProxy.Bind(c => c.PrimaryYAxisPosition, FdsChartViewModel.ApplyPrimaryYAxisPosition, notifyOnInit: true);
+            chartProxy.Bind(c => c.PrimaryYAxisPosition, FdsChartViewModel.ApplyPrimaryYAxisPosition, initialize: true);
         }
 
         private void InitFdsChartPresenterEvents()

@@ -3,6 +3,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
 using General;
 using General.ChartTypeBehavior;
 using Model.Proxies;
+using BelreVo.Platform.Application.ICS.Core;
 
     /// <summary>
     /// Provides control over the Price Change Monitor in Interactive Charts

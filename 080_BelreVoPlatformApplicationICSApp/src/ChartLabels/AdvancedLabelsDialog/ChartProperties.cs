@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Diagnostics.CodeAnalysis;
@@ -354,5 +354,14 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
 		private readonly Model.Proxies.PlotProxy _plot;
 		public TitleColorOptionPickerViewModel ColorOptionPicker { get { return _colorOptionPicker; } }
 		public Model.Proxies.PlotProxy Plot { get { return _plot; } }
+
+		/// <summary>
+		/// A title of the plot, its colour picker starting from the plot's colour for that title.
+		/// </summary>
+		public PlotChartLabel( LabelLocation location, Model.Proxies.PlotProxy plot, IServiceProvider services )
+			: base( location, plot.PlotName ) {
+			_plot = plot;
+			_colorOptionPicker = new TitleColorOptionPickerViewModel( plot.TitleColors.GetTitleColor( location ), services );
+		}
 	}
 }

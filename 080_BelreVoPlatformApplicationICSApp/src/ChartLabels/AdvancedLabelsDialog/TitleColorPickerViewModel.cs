@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Diagnostics.CodeAnalysis;
 
 using BelreVo.Platform.Application.ICS.Core;
@@ -164,10 +164,10 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.AdvancedLabel
 
         private void OpenColorDialogCommandHandler()
         {
-            Color color;
+            Color color = default(Color);
             // The color is changed only when the picker reports success, so a cancelled pick keeps
             // the current color.
-            if (_dialogServices.LaunchColorPicker(out color))
+            if (_dialogServices.LaunchColorPicker(ref color))
             {
                 Color = color;
             }

@@ -270,7 +270,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.LabelEditor
             {
                 error = "Name contains invalid character " + UserLabelFileParser.SplitChar;
             }
-            else if (!string.IsNullOrEmpty(Name) && _propertyTree.TryGetValue(Name, out value))
+            else if (!string.IsNullOrEmpty(Name) && _propertyTree.TryGetValue(Name, ref value))
             {
                 // Finding the property being edited under its own name is not a collision. Only a
                 // different instance with that name counts.

@@ -112,7 +112,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
                 // The description text is only a required output argument; just whether one exists
                 // is used.
                 string description = string.Empty;
-                if (fibonacciLabel.TryGetDisplayDescription(ref description))
+                if (fibonacciLabel.TryGetDisplayDescription(out description))
                 {
                     yield return fibonacciLabel;
                 }

@@ -110,7 +110,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartLabels
             };
             // The weak binding does not keep this view model alive through the chart; updateNow
             // sets IsEnabled from the current state immediately.
-            _chartProx.WeakBind(this, c => c.IsEmpty, isEmpty => IsEnabled = !isEmpty, updateNow: true);
+            _chartProx.WeakBind(this, c => c.IsEmpty, isEmpty => IsEnabled = !isEmpty, initialize: true);
         }
 
         /// <summary>

@@ -82,7 +82,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
         {
             // Now that we know we have initialized, set up the binding to active chartlist.
             // Binding should auto-unbind when pane is closed.
-            this._chartlistEngine.WeakBind(this, m => m.ActiveChartlist, this.ComputeCurrentChartlistViewModel, runAction: true);
+            this._chartlistEngine.WeakBind(this, m => m.ActiveChartlist, this.ComputeCurrentChartlistViewModel, initialize: true);
         }
 
         /// <summary>When active chartlist is set, instance the current chartlist observable chart item.</summary>

@@ -8,6 +8,7 @@ using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.DocumentsManager;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using BelreVo.Platform.Application.ICS.Model.Documents;
+using BelreVo.Platform.Application.ICS.Application.Services;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
 {

@@ -106,7 +106,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
             _tabService.Tabs.Where(tab => tab.IsHidden && !FilePathInfo.IsPathEmpty(tab.WorkingChart) && !filesThatExist.Contains(tab.WorkingChart)).ToList().ForEach(_tabService.Delete);
             // Bind builds one UnsavedChartViewModel per tab in the service, visible or hidden; the
             // pane filters on IsHidden.
-            _tabs = _tabService.Tabs.Bind(t => CreateUnsavedChartViewModel(t));
+            _tabs = _tabService.Tabs.Bind((IChartTab t) => CreateUnsavedChartViewModel(t));
             UpdateTabBasedProperties();
 
             // Adding or removing tabs can change whether any hidden tab remains.

@@ -1,4 +1,4 @@
-using BelreVo.Platform.Application.ICS.Application.Infrastructure;
+﻿using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Application.TDI;
 using BelreVo.Platform.Application.ICS.Core;
@@ -85,15 +85,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
 
             // Weak bindings keep this view model from holding on to the tab, and they update Label
             // and IsHidden whenever the tab changes.
-            _tab.Bind(t => t.Label, l =>
+            _tab.WeakBind(this, t => t.Label, l =>
             {
                 Label = l;
-            }, weak: true);
+            });
 
-            _tab.Bind(t => t.IsHidden, h =>
+            _tab.WeakBind(this, t => t.IsHidden, h =>
             {
                 IsHidden = h;
-            }, weak: true);
+            });
         }
 
         #endregion

@@ -24,7 +24,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             _Group = seriesGroup;
             // The series view models mirror the group proxy's collection, with each proxy
             // converted by SeriesProxyToViewModel.
-            _Series = TransformCollection(SeriesPropertyName, _Group, SeriesProxyToViewModel, SeriesPropertyName);
+            _Series = TransformCollection<SeriesProxy, SeriesViewModel>(SeriesPropertyName, _Group, SeriesProxyToViewModel, SeriesPropertyName);
             // The ordinal is derived from the child series. It is recomputed only by the two
             // handlers attached below.
             _Ordinal = ComputeProperty(OrdinalPropertyName, ComputeOrdinal);

@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Diagnostics.Contracts;
@@ -31,6 +31,17 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
     /// view model lives.
     /// </summary>
     private readonly Lazy<IEnumerable<CurrencyItemViewModel>> _secondaryCurrencies;
+
+    public ChartCurrencyParameterViewModel(IServiceProvider services, ChartCurrencyParameter parameter)
+      : base(parameter, services.GetServiceOrThrow<IParameterRegistry>())
+    {
+      _services = services;
+      _currencyItems = new Dictionary<string, ChartCurrencyItemViewModel>();
+      _secondaryCurrencies = new Lazy<IEnumerable<CurrencyItemViewModel>>(() => CreateSecondaryCurrencies().ToList());
+      // The parameter's currency is shown as the selected item.
+      parameter.ForwardProperty(this, p => p.Currency, v => v.Currency, OnPropertyChanged);
+      parameter.ForwardProperty(this, p => p.Currency, v => v.CurrencyItem, OnPropertyChanged);
+    }
 
     public string Currency
     {
@@ -108,6 +119,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
     private class ChartCurrencyItemViewModel : CurrencyItemViewModel
     {
       private ChartCurrencyParameterViewModel _parent;
+
+      public ChartCurrencyItemViewModel(ChartCurrencyParameterViewModel parent, string code, string name)
+        : base(code, name)
+      {
+        _parent = parent;
+      }
 
       protected override void Apply()
       {

@@ -89,11 +89,11 @@ public class ChartEndDateParameterViewModel : ParameterViewModel<ChartEndDatePar
 		Parameter.WeakBind(this, (ChartEndDateParameter p) => p.EndDate, delegate(ContextRelativeDate s)
 		{
 			dateSelector.SetUserSelectedDateTime(s);
-		}, keepIdentity: true);
+		}, initialize: true);
 		Parameter.WeakBind(this, (ChartEndDateParameter p) => p.ChartFrequency, delegate(FrequencySetting freq)
 		{
 			dateSelector.RelevantFrequency = freq;
-		}, keepIdentity: true);
+		}, initialize: true);
 		// Selector changes come back through EndDate, so they are applied the same way as any
 		// other assignment.
 		dateSelector.SelectedDateChanged += delegate

@@ -1,8 +1,9 @@
-using BelreVo.Platform.Application.ICS.Application.Frequency;
+﻿using BelreVo.Platform.Application.ICS.Application.Frequency;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.Model;
 using System;
 using System.Threading.Tasks;
+using BelreVo.Platform.Application.ICS.Core;
 
 #nullable disable
 namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI;
@@ -15,6 +16,14 @@ public class ChartFrequencyParameterViewModel : ParameterViewModel<ChartFrequenc
 	private class FrequencySelectorBridge : ChartFrequencySelectorViewModel
 	{
 		private readonly ChartFrequencyParameterViewModel _parameterViewModel;
+
+		public FrequencySelectorBridge(ChartFrequencyParameterViewModel parameterViewModel, IServiceProvider services)
+			: base(parameterViewModel.Parameter.Chart, services)
+		{
+			_parameterViewModel = parameterViewModel;
+			// The selector shows the parameter's frequency as it changes.
+			parameterViewModel.Parameter.WeakBind(this, p => p.Frequency, OnFrequencyChanged);
+		}
 
 		/// <summary>
 		/// Gets or sets the frequency interval.
@@ -85,6 +94,14 @@ public class ChartFrequencyParameterViewModel : ParameterViewModel<ChartFrequenc
 	private readonly IServiceProvider _services;
 
 	private readonly FrequencySelectorBridge _frequencySelector;
+
+	public ChartFrequencyParameterViewModel(IServiceProvider services, ChartFrequencyParameter parameter)
+		: base(parameter, services.GetServiceOrThrow<IParameterRegistry>())
+	{
+		_services = services;
+		_frequencySelector = new FrequencySelectorBridge(this, services);
+		parameter.ForwardProperty(this, p => p.Frequency, v => v.Frequency, OnPropertyChanged);
+	}
 
 	/// <summary>
 	/// Gets or sets the chart frequency.

@@ -84,7 +84,7 @@ public class ChartStartDateParameterViewModel : ParameterViewModel<ChartStartDat
 		Parameter.WeakBind(this, (ChartStartDateParameter p) => p.StartDate, delegate(ContextRelativeDate s)
 		{
 			dateSelector.SetUserSelectedDateTime(s);
-		}, keepIdentity: true);
+		}, initialize: true);
 		// Here the change handler is attached before the frequency binding, which is the reverse
 		// of the end date view model.
 		dateSelector.SelectedDateChanged += delegate
@@ -94,7 +94,7 @@ public class ChartStartDateParameterViewModel : ParameterViewModel<ChartStartDat
 		Parameter.WeakBind(this, (ChartStartDateParameter p) => p.ChartFrequency, delegate(FrequencySetting freq)
 		{
 			dateSelector.RelevantFrequency = freq;
-		}, keepIdentity: true);
+		}, initialize: true);
 		return dateSelector;
 	}
 

@@ -1,4 +1,4 @@
-using BelreVo.Platform.Application.ICS.Application.Controls;
+﻿using BelreVo.Platform.Application.ICS.Application.Controls;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Application.Services;
 using BelreVo.Platform.Application.ICS.Core;
@@ -12,6 +12,7 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Threading.Tasks;
 using System.Windows.Input;
+using BelreVo.Platform.Application.ICS.Model.Services;
 
 #nullable disable
 namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI;
@@ -120,6 +121,22 @@ public class ComparisonIdentifierParameterViewModel : ParameterViewModel<Compari
 			SetProperty(ref _isOperationInProgress, value, "IsOperationInProgress");
 		}
 	}
+	public ComparisonIdentifierParameterViewModel(IServiceProvider services, ComparisonIdentifierParameter parameter)
+		: base(parameter, services.GetServiceOrThrow<IParameterRegistry>())
+	{
+		_services = services;
+		_setIdentifiersCommand = new StrongRelayCommand<BenchmarkIdentifiersChangedEventArgs>(OnIdentifiersChanged);
+		// The identifier widget follows the host's home exchange.
+		var hostSettings = services.GetServiceOrThrow<IHostSettingsService>();
+		OnLocalExchangeChanged(hostSettings.HomeExchange);
+		hostSettings.Subscribe(nameof(IHostSettingsService.HomeExchange), (s, e) => OnLocalExchangeChanged(hostSettings.HomeExchange), ThreadType.UI);
+		Parameter.WeakBind(this, p => p.Identifiers, OnModelIdentifiersChanged);
+		Parameter.Chart.WeakBind(this, c => c.ChartTypeBehavior, OnChartBehaviorChanged);
+		var operations = services.GetServiceOrThrow<IOperationManager>();
+		operations.BehaviorBegun += OnOperationBehaviorBegun;
+		operations.BehaviorCompleted += OnOperationBehaviorCompleted;
+	}
+
 
 	/// <summary>
 	/// Sets the identifiers.

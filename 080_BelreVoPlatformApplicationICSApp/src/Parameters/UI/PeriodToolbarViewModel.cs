@@ -124,14 +124,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
             Parameter.ForwardProperty(this, p => p.StartDate, v => v.StartDate, OnPropertyChanged);
             // Period depends on the start date and end date, so a change to either must also raise
             // a change for Period.
-            this.ForwardProperty(v => v.StartDate, v => v.Period, OnPropertyChanged);
+            this.ForwardProperty(this, v => v.StartDate, v => v.Period, OnPropertyChanged);
 
             // The parameter's chart frequency is bound to the presenter's private chart frequency field
             Parameter.ForwardProperty(this, p => p.ChartFrequency, v => v.ChartFrequency, OnPropertyChanged);
 
             // The parameter's end date is bound to the presenter's private end date field
             Parameter.ForwardProperty(this, p => p.EndDate, v => v.EndDate, OnPropertyChanged);
-            this.ForwardProperty(v => v.EndDate, v => v.Period, OnPropertyChanged);
+            this.ForwardProperty(this, v => v.EndDate, v => v.Period, OnPropertyChanged);
 
             Parameter.Chart.WeakBind(
                 this,

@@ -1,3 +1,4 @@
+﻿using BelreVo.Platform.Application.ICS.Core;
 namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
 {
     /// <summary>
@@ -5,6 +6,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
     /// </summary>
     public class PriceChangeMonitorParameterViewModel : ParameterViewModel<PriceChangeMonitorParameter>
     {
+        public PriceChangeMonitorParameterViewModel(System.IServiceProvider services, PriceChangeMonitorParameter parameter)
+            : base(parameter, BelreVo.Platform.Application.ICS.Core.ServiceProviderExtensions.GetServiceOrThrow<IParameterRegistry>(services))
+        {
+            parameter.ForwardProperty(this, p => p.IsOpen, v => v.IsOpen, OnPropertyChanged);
+        }
+
         /// <summary>
         /// Gets a value indicating whether this PriceChangeMonitorParameterViewModel is open.
         /// </summary>

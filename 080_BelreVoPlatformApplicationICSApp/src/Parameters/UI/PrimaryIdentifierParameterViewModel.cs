@@ -1,4 +1,4 @@
-namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
+﻿namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
 {
     using System;
     using System.Collections.Generic;
@@ -15,6 +15,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
     using BelreVo.Platform.Application.ICS.General.Utilities;
     using BelreVo.Platform.Application.ICS.Model.Proxies;
     using BelreVo.Platform.Application.ICS.Model.Services;
+    using BelreVo.Platform.Application.ICS.Model;
 
     /// <summary>
     /// View Model (UI Interface) for the <see cref="PrimaryIdentifierParameter"/>.
@@ -47,6 +48,31 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
         #endregion Fields
 
         #region Properties
+
+        public PrimaryIdentifierParameterViewModel(IServiceProvider services, PrimaryIdentifierParameter parameter)
+            : base(parameter, services.GetServiceOrThrow<IParameterRegistry>())
+        {
+            _services = services;
+            InitializeFromChartType();
+
+            // The parameter's values are shown under this view model's names.
+            parameter.ForwardProperty(this, p => p.Identifiers, v => v.Identifiers, OnPropertyChanged);
+            parameter.ForwardProperty(this, p => p.IsGraphAllModeEnabled, v => v.IsGraphAllModeEnabled, OnPropertyChanged);
+            parameter.ForwardProperty(this, p => p.SupportsGraphAllMode, v => v.SupportsGraphAllMode, OnPropertyChanged);
+            parameter.ForwardProperty(this, p => p.IsGraphAllActive, v => v.IsGraphAllActive, OnPropertyChanged);
+            parameter.ForwardProperty(this, p => p.AreIdentifiersLocked, v => v.AreIdentifiersLocked, OnPropertyChanged);
+            parameter.ForwardProperty(this, p => p.CanGraphAllBypassLocking, v => v.CanGraphAllBypassLocking, OnPropertyChanged);
+
+            // The identifier widget follows the host's home exchange and type-ahead setting.
+            var hostSettings = services.GetServiceOrThrow<IHostSettingsService>();
+            OnLocalExchangeChanged(hostSettings.HomeExchange);
+            OnTypeAheadPrimaryOnlyChanged(hostSettings.IsTypeAheadPrimaryOnly);
+            hostSettings.Subscribe(nameof(IHostSettingsService.HomeExchange), (s, e) => OnLocalExchangeChanged(hostSettings.HomeExchange), ThreadType.UI);
+            hostSettings.Subscribe(nameof(IHostSettingsService.IsTypeAheadPrimaryOnly), (s, e) => OnTypeAheadPrimaryOnlyChanged(hostSettings.IsTypeAheadPrimaryOnly), ThreadType.UI);
+
+            parameter.Chart.WeakBind(this, c => c.ChartTypeBehavior, OnChartBehaviorChanged);
+            services.GetServiceOrThrow<BindableInstancePropertiesService>().WeakBind(this, b => b.InstanceWidth, OnInstanceWidthChanged);
+        }
 
         /// <summary>
         /// Gets or sets the identifiers.
@@ -442,7 +468,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
         {
             // Identifiers that arrived through a sync are not sent back out, which stops the
             // selection from echoing around the workspace.
-            if (e.Source == IdentifierSource.Sync) // don't broadcast sync identifiers
+            if (e.Source == IdentifiersChangedSource.Other) // don't broadcast sync identifiers
             {
                 return;
             }

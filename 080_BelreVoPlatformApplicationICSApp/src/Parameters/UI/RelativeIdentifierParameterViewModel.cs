@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Diagnostics.Contracts;
 using System.Windows.Input;
 using BelreVo.Platform.Application.ICS.Application.Controls;
@@ -9,6 +9,8 @@ using BelreVo.Platform.Application.ICS.General.Benchmarks;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
+using BelreVo.Platform.Application.ICS.Model.Services;
+using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 
 namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
 {
@@ -75,6 +77,20 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
         #endregion public UI Properties
 
         #region Public Methods
+        public RelativeIdentifierParameterViewModel(IServiceProvider services, RelativeIdentifierParameter parameter, ChartProxy chart)
+            : base(parameter, services.GetServiceOrThrow<IParameterRegistry>())
+        {
+            _chart = chart;
+            _services = services;
+            _setIdentifiersCommand = new StrongRelayCommand<BenchmarkIdentifiersChangedEventArgs>(e => SetIdentifiersAsync(e));
+            // The identifier widget follows the host's home exchange.
+            var hostSettings = services.GetServiceOrThrow<IHostSettingsService>();
+            LocalExchange = hostSettings.HomeExchange;
+            hostSettings.Subscribe(nameof(IHostSettingsService.HomeExchange), (s, e) => LocalExchange = hostSettings.HomeExchange, ThreadType.UI);
+            Parameter.WeakBind(this, p => p.Identifiers, identifiers => Identifiers = identifiers);
+            _chart.WeakBind(this, c => c.ChartTypeBehavior, UpdateChartBehavior);
+        }
+
 
         /// <summary>
         /// Applies the benchmark identifiers to the parameter.

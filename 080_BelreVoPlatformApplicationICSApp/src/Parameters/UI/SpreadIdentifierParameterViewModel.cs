@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Diagnostics.Contracts;
 using System.Windows.Input;
 using BelreVo.Platform.Application.ICS.Application.Controls;
@@ -9,6 +9,8 @@ using BelreVo.Platform.Application.ICS.General.Benchmarks;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Benchmarks;
+using BelreVo.Platform.Application.ICS.Model.Services;
+using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 
 namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
 {
@@ -72,6 +74,19 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters.UI
         #endregion public UI Properties
 
         #region Public Methods
+        public SpreadIdentifierParameterViewModel(IServiceProvider services, SpreadIdentifierParameter parameter)
+            : base(parameter, services.GetServiceOrThrow<IParameterRegistry>())
+        {
+            _services = services;
+            _setIdentifiersCommand = new StrongRelayCommand<BenchmarkIdentifiersChangedEventArgs>(e => SetIdentifiersAsync(e));
+            // The identifier widget follows the host's home exchange.
+            var hostSettings = services.GetServiceOrThrow<IHostSettingsService>();
+            LocalExchange = hostSettings.HomeExchange;
+            hostSettings.Subscribe(nameof(IHostSettingsService.HomeExchange), (s, e) => LocalExchange = hostSettings.HomeExchange, ThreadType.UI);
+            Parameter.WeakBind(this, p => p.Identifiers, identifiers => Identifiers = identifiers);
+            Parameter.Chart.WeakBind(this, c => c.ChartTypeBehavior, UpdateChartBehavior);
+        }
+
 
         /// <summary>
         /// Applies the benchmark identifiers to the parameter.

@@ -227,7 +227,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars
             _fillEmptyBins = BindProperty<bool>(nameof(FillEmptyBins), _chart);
             _isRightPanelEnabled = BindProperty<bool>(nameof(IsRightPanelEnabled), _chart);
             _chartTypeOptions = BindProperty<ChartBehavior>(nameof(ChartTypeBehavior), _chart);
-            _activeStylesetPath = BindProperty(ActiveStylesetPathPropertyName, _engine, ActiveStylesetPathPropertyName);
+            _activeStylesetPath = BindProperty<FilePathInfo>(ActiveStylesetPathPropertyName, _engine, ActiveStylesetPathPropertyName);
 
             _refreshCommand = new StrongRelayCommand(() =>
                 {
@@ -249,7 +249,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars
             _changeStylesetCommand = new StrongRelayCommand(ChangeStylesetCommandHandler);
             // The binding name differs from the view model property name: the engine key
             // "ICS$SHOW_TOP_TOOLBAR" maps onto IsTopToolbarVisible.
-            _isTopToolbarVisible = BindProperty(IsTopToolbarVisiblePropertyName, engine, "ICS$SHOW_TOP_TOOLBAR");
+            _isTopToolbarVisible = BindProperty<bool>(IsTopToolbarVisiblePropertyName, engine, "ICS$SHOW_TOP_TOOLBAR");
             // Param setup
             PrimaryIdentifierParameter = new PrimaryIdentifierParameterViewModel(services, new PrimaryIdentifierParameter(chart));
             ChartCurrencyParameter = new ChartCurrencyParameterViewModel(services, new ChartCurrencyParameter(chart));

@@ -18,7 +18,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.PriceCh
         {
             // The label is recomputed through SeriesNumberToLabel each time the series number
             // changes, so renumbered series relabel themselves.
-            _IdLabel = TransformProperty(
+            _IdLabel = TransformProperty<int, string>(
                 IdLabelPropertyName, _Series, SeriesNumberToLabel, SeriesProxy.SeriesNumberPropertyName);
         }
     }

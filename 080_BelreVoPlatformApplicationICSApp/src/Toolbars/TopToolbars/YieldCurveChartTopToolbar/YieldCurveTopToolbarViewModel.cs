@@ -66,7 +66,7 @@ public class YieldCurveTopToolbarViewModel : TopToolbarViewModel
             _primaryIdentifiersBinding = BoundSynchronousProperty.Create(_primaryIdentifiers, OnPrimaryIdentifiersChanged);
             // The available identifier types follow the chart's current behavior, so they refresh
             // whenever ChartTypeBehavior changes.
-            _identifierTypes = TransformProperty(nameof(IdentifierTypes), chart, nameof(chart.ChartTypeBehavior), behavior => behavior.PrimaryIdentifierTypes);
+            _identifierTypes = TransformProperty<ChartBehavior, IEnumerable<string>>(nameof(IdentifierTypes), chart, nameof(chart.ChartTypeBehavior), behavior => behavior.PrimaryIdentifierTypes);
         }
 
         /// <summary>
