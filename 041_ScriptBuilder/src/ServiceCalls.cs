@@ -16,7 +16,7 @@ namespace ScriptBuilder
       for(int i = 0; i<10; i++)
       {
         IResponse response = executor.Execute(request);
-        if ((int)response.StatusCode == 200)
+        if ((int)response.StatusLevel == 200)
         {
           output = response.DataAsString;
           return true;

@@ -38,6 +38,10 @@ namespace BelreVo.Interop.AtlasLogging
         ATLOG_WARNING = AtlasLogLevelWarning,
         ATLOG_ERROR = AtlasLogLevelError,
         ERROR = AtlasLogLevelError,
+        atlasDebugLevel = AtlasLogLevelDebug,
+        atlasInfoLevel = AtlasLogLevelInfo,
+        atlasWarningLevel = AtlasLogLevelWarning,
+        atlasErrorLevel = AtlasLogLevelError,
     }
 
     /// <summary>

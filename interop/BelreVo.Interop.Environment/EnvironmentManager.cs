@@ -19,6 +19,7 @@ namespace BelreVo.Interop.Environment
         e_production = 0,
         e_staging = 1,
         EnvironmentType_Staging = e_staging,
+        EnvironmentStaging = e_staging,
     }
 
     [Guid("5E0C7A92-D4B1-4E36-8F27-A93B6C15D8E4")]
@@ -26,6 +27,12 @@ namespace BelreVo.Interop.Environment
     public interface IEnvironmentManager3
     {
         EnvironmentType_t ServiceEnvironment { get; set; }
+
+        /// <summary>True when the user is morphed into another (GetMorphSettings).</summary>
+        bool isMorphed();
+
+        /// <summary>The override of the staging environment in use (setting Environment\ActiveOverride); empty when none.</summary>
+        string ActiveOverride { get; }
     }
 
     [Guid("2B94D6F1-7E3A-4C58-A1B7-0F8E5D3C9A62")]
@@ -72,6 +79,33 @@ namespace BelreVo.Interop.Environment
             }
         }
 
+        public bool isMorphed()
+        {
+            string emailAddress, password;
+            return GetMorphSettings(out emailAddress, out password);
+        }
+
+        public string ActiveOverride
+        {
+            get
+            {
+                var settings = new FDSSettingsClass();
+                try
+                {
+                    settings.open(EnvironmentPath, (int)FDSSettingsConstants.FDS_RA, (int)FDSSettingsConstants.FDS_MP);
+                    if (!System.Array.Exists((string[])settings.getValueNames(), n => n == ActiveOverrideName))
+                        return string.Empty;
+                    settings.getStringValue(ActiveOverrideName, out var value, 0);
+                    return value ?? string.Empty;
+                }
+                finally
+                {
+                    settings.close();
+                }
+            }
+        }
+
+        private const string ActiveOverrideName = "ActiveOverride";
         private const string MorphEmailAddressName = "MorphEmailAddress";
         private const string MorphPasswordName = "MorphPassword";
 

@@ -98,6 +98,8 @@ namespace BelreVo.Interop.DataService
         System.Array DataAsBinary { get; }
         string GetHeaderValue(string name);
         bool RequestSucceeded();
+        /// <summary>The class of the status: its hundreds (200 for 2xx, 500 for 5xx).</summary>
+        uint StatusLevel { get; }
     }
 
     [Guid("B7E24F90-3A6C-4D18-8E5B-0F9D2C7A4E61")]
@@ -115,6 +117,9 @@ namespace BelreVo.Interop.DataService
 
         /// <summary>True once the response has been handed to the callback.</summary>
         bool IsResponseReady();
+
+        /// <summary>The response, once it came within the timeout (milliseconds); null otherwise.</summary>
+        IResponse ReceiveResponse(uint timeout);
     }
 
     /// <summary>The state of a streamed answer: pending while chunks may still come.</summary>

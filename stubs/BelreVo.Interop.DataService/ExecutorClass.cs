@@ -44,8 +44,9 @@ namespace BelreVo.Interop.DataService
             ThreadPool.QueueUserWorkItem(_ =>
             {
                 var response = Answer((Request)request);
+                receiver.Response = response;
                 if (!receiver.Cancelled)
-                    callback.OnResponseReceived(response);
+                    callback?.OnResponseReceived(response);
                 receiver.Ready = true;
             });
             return receiver;
@@ -262,16 +263,27 @@ namespace BelreVo.Interop.DataService
             {
                 return StatusCode == 200;
             }
+
+            public uint StatusLevel => StatusCode / 100 * 100;
         }
 
         private class Receiver : IReceiver, IStreamReceiver
         {
             public volatile bool Cancelled;
             public volatile bool Ready;
+            public volatile IResponse Response;
 
             public bool IsResponseReady()
             {
                 return Ready;
+            }
+
+            public IResponse ReceiveResponse(uint timeout)
+            {
+                var waited = System.Diagnostics.Stopwatch.StartNew();
+                while (!Ready && waited.ElapsedMilliseconds < timeout)
+                    Thread.Sleep(10);
+                return Ready ? Response : null;
             }
 
             public void CancelRequest()
