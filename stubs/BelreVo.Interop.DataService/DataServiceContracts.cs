@@ -118,8 +118,15 @@ namespace BelreVo.Interop.DataService
         /// <summary>True once the response has been handed to the callback.</summary>
         bool IsResponseReady();
 
-        /// <summary>The response, once it came within the timeout (milliseconds); null otherwise.</summary>
+        /// <summary>The response, once it came within the timeout (milliseconds); otherwise a response whose
+        /// status is RequestStatus.PENDING.</summary>
         IResponse ReceiveResponse(uint timeout);
+    }
+
+    /// <summary>The status of a response whose answer has not come yet.</summary>
+    public enum RequestStatus : uint
+    {
+        PENDING = 0,
     }
 
     /// <summary>The state of a streamed answer: pending while chunks may still come.</summary>

@@ -283,7 +283,7 @@ namespace BelreVo.Interop.DataService
                 var waited = System.Diagnostics.Stopwatch.StartNew();
                 while (!Ready && waited.ElapsedMilliseconds < timeout)
                     Thread.Sleep(10);
-                return Ready ? Response : null;
+                return Ready ? Response : new Response((int)RequestStatus.PENDING, "Pending", string.Empty);
             }
 
             public void CancelRequest()
