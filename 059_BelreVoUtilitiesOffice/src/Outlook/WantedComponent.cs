@@ -13,5 +13,7 @@ namespace BelreVo.Utilities.Office.Outlook
         // The names Chronos (063) gives: any window, and the explorer showing a calendar.
         None = Any,
         Calendar = Explorer,
+        // The sidebar's name for any Outlook client window (explorer or inspector).
+        ExifClient = Any,
     }
 }

@@ -14,5 +14,6 @@ namespace BelreVo.Utilities.Office.Outlook
         List = Window,
         // The sidebar's name for it.
         ExplorerContentPanel = Window,
+        All = Any,
     }
 }
