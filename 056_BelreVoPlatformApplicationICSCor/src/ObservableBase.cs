@@ -64,6 +64,13 @@ namespace BelreVo.Platform.Application.ICS.Core {
             }
         }
 
+        /// <summary>
+        /// The same, with the property named by an accessor (<c>() => Property</c>).
+        /// </summary>
+        protected void SetProperty<T>(ref T field, T value, System.Linq.Expressions.Expression<Func<T>> property) {
+            SetProperty(ref field, value, ((System.Linq.Expressions.MemberExpression)property.Body).Member.Name);
+        }
+
         protected void OnPropertyChanged([CallerMemberName]string propertyName = "") {
             Contract.Requires(propertyName != null);
             Contract.Requires(propertyName != String.Empty, "Property name may not be empty; are caller info attributes supported?");

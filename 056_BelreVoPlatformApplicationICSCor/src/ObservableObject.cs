@@ -51,6 +51,14 @@ namespace BelreVo.Platform.Application.ICS.Core
             return CreateProperty<T>(name, default(T), EqualityComparer<T>.Default.Equals);
         }
 
+        /// <summary>
+        /// A property named by an accessor (<c>() => Property</c>).
+        /// </summary>
+        protected ObservableProperty<T> CreateProperty<T>(System.Linq.Expressions.Expression<Func<T>> property, T initialValue)
+        {
+            return CreateProperty<T>(((System.Linq.Expressions.MemberExpression)property.Body).Member.Name, initialValue);
+        }
+
         protected ObservableProperty<T> CreateProperty<T>(string name, T initialValue)
         {
             Requires.NotNull(name, "name");

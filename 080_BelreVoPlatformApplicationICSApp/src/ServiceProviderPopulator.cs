@@ -223,7 +223,7 @@ namespace BelreVo.Platform.Application.ICS.Application
 						true),
 					() => new TimeSalesFetcher(tsServiceWrapper),
 					ConfigFileReader.OnlineConfigDirectory,
-					(a) => coordinator.ScheduleOnModel(a),
+					(a) => ((ICoordinator)coordinator).ScheduleOnModel(a),
 					() => { });
 				batchingServices.Register(dataFetcher);
 

@@ -1222,7 +1222,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                 else
                 {
                     // Active the document explictly from SYVAREL.
-                    returnTask = chartlistsServices.OpenDocumentAsync(path: slistPath, activate: true);
+                    returnTask = chartlistsServices.OpenDocumentAsync(path: slistPath, setAsActive: true);
                 }
             }
 
@@ -1275,7 +1275,7 @@ namespace BelreVo.Platform.Application.ICS.Application
             if (FilePathInfo.IsPathEmpty(filePath))
             {
                 string filePathString = null;
-                if (!_state.TryGetString("ICS_WS_CURRENT_TEMPLATE", out filePathString)
+                if (!_state.TryGetString("ICS_WS_CURRENT_TEMPLATE", ref filePathString)
                     || filePathString == null
                     || !GuiPath.TryParseFilePathInfo(filePathString, ".ICS_CHART", out filePath))
                 {
@@ -1362,7 +1362,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                             NewDocumentAsync(
                                 syvarelDirectives.Content.ChartName,
                                 syvarelDirectives.Content.ChartContent.ChartType,
-                                activate: true,
+                                fromSyvarel: true,
                                 tab: syvarelDirectives.Content.LoadTabOption);
 
                         break;
@@ -1380,7 +1380,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                             actionTask = _uiServiceProvider.GetService<IChartsServices>().NewDocumentFromExistingAsync(
                                 syvarelDirectives.Content.ChartName,
                                 ChartDocumentFilePath.SinglePath(filePath),
-                                activate: true,
+                                fromSyvarel: true,
                                 tab: syvarelDirectives.Content.LoadTabOption);
                         }
                         else
@@ -1388,7 +1388,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                             actionTask = _uiServiceProvider.GetService<IChartsServices>().NewDocumentFromExistingAsync(
                                 syvarelDirectives.Content.ChartName,
                                 documentFromFdsUrl,
-                                activate: true,
+                                fromSyvarel: true,
                                 tab: syvarelDirectives.Content.LoadTabOption);
                         }
                         break;
@@ -1411,12 +1411,12 @@ namespace BelreVo.Platform.Application.ICS.Application
                             actionTask = _uiServiceProvider.GetService<IChartsServices>().OpenDocumentAsync(
                                 ChartDocumentFilePath.SinglePath(loadFilePath),
                                 openOption,
-                                activate: true);
+                                fromSyvarel: true);
                         }
                         else
                         {
                             actionTask =
-                            _uiServiceProvider.GetService<IChartsServices>().OpenDocumentAsync(documentFromFdsUrl, openOption, activate: true);
+                            _uiServiceProvider.GetService<IChartsServices>().OpenDocumentAsync(documentFromFdsUrl, openOption, fromSyvarel: true);
                         }
                         
                         break;
@@ -1432,7 +1432,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                         // the request.
                         actionTask = _uiServiceProvider.GetService<IChartsServices>().OpenDocumentAsync(
                                 ChartDocumentFilePath.SinglePath(_stateWrapper.InitialChartDocument.DocumentInfo.GuiFilePathInfo),
-                                option, activate: true);
+                                option, fromSyvarel: true);
                         break;
                     default:
                         break;

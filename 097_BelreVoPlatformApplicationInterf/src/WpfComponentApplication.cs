@@ -52,6 +52,14 @@ namespace BelreVo.Platform.ApplicationInterface
         /// </summary>
         public IntPtr HostHwnd { get; private set; }
 
+        /// <summary>
+        /// Makes the host's window the owner of a window the component opens (its dialogs).
+        /// </summary>
+        protected void ReparentWindow(Window window)
+        {
+            new WindowInteropHelper(window).Owner = HostHwnd;
+        }
+
         public override IHostedWindow CreateWindow(IntPtr parentHwnd)
         {
             RootVisual = CreateRootVisual();

@@ -446,6 +446,16 @@ namespace BelreVo.Platform.Application.ICS.Model.Documents
             return ChartlistDocumentChartFileVisitor.ExtractChartFilePaths(document);
         }
 
+        /// <summary>
+        /// A copy that shares nothing with the document but its document info.
+        /// </summary>
+        public static ChartlistDocument CopyDocument(ChartlistDocument document)
+        {
+            var copy = FromJson(ToJson(document, Formatting.None));
+            copy.DocumentInfo = document.DocumentInfo;
+            return copy;
+        }
+
         public static ChartlistDocument FromJson(string json)
         {
             return JsonConvert.DeserializeObject<ChartlistDocument>(json) ?? Empty;

@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Threading.Tasks;
@@ -23,6 +23,12 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
         /// Yield Curve Chart label
         /// </summary>
         private readonly BoundProperty<string> _yieldCurveLabel;
+
+        /// <summary>
+        /// The chart's label of its yield curves (their primary identifiers), which the plot's top
+        /// label shows.
+        /// </summary>
+        public string YieldCurveLabel => _yieldCurveLabel.Value;
 
         /// <summary>
         /// The primary identifiers state

@@ -1,4 +1,4 @@
-using BelreVo.Platform.Application.ICS.General;
+﻿using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.FetcherCache.TickerMetadata;
 using BelreVo.Platform.Application.ICS.Model;
@@ -27,6 +27,12 @@ namespace BelreVo.Platform.Application.ICS.Application.AlvatecMenus
     /// </summary>
     static class SharedMenuGenerators
     {
+        /// <summary>
+        /// The periods the chart and series menus offer, in the enum's order (all but Start).
+        /// </summary>
+        public static readonly IEnumerable<Period> PeriodMenuOptions =
+            Enum.GetValues(typeof(Period)).Cast<Period>().Where(period => period != Period.Start).ToList();
+
         /// <summary>
         /// Radio entry for one period; it shows as checked only when it equals the chart's current
         /// period. The period must be a key of Globals.PeriodDataDictionary or the lookup throws.

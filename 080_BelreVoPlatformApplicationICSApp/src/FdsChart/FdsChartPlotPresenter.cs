@@ -115,8 +115,8 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             }
             set
             {
-                SetObjectAttribute(new FdsChartObjectViewModel.Attribute<bool>(
-                    FdsChartObjectViewModel.AttributeType.User,
+                SetObjectAttribute(new Attribute<bool>(
+                    AttributeType.User,
                     FdsChartConstants.ForceEmptyPlotMessageAttributeName,
                     value));
             }

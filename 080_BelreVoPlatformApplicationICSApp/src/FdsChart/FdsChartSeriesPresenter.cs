@@ -50,7 +50,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             
             set
             {
-                SetObjectAttribute(new Model.Attribute<DrawStyle>(AttributeType.User, FdsChartConstants.DrawStyle, value));
+                SetObjectAttribute(new Attribute<DrawStyle>(AttributeType.User, FdsChartConstants.DrawStyle, value));
             }
         }
 
@@ -80,19 +80,19 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         public bool ColorDataContainsSeriesColorIndexValues
         {
             get { return GetObjectAttribute<bool>(FdsChartConstants.ColorIsIndex); }
-            set { SetObjectAttribute(new Model.Attribute<bool>(AttributeType.User, FdsChartConstants.ColorIsIndex, value)); }
+            set { SetObjectAttribute(new Attribute<bool>(AttributeType.User, FdsChartConstants.ColorIsIndex, value)); }
         }
 
         public bool IsDataPointColorBasedOnSeriesColorCycle
         {
             get { return GetObjectAttribute<bool>(FdsChartConstants.CycleColorIndexAttributeName); }
-            set { SetObjectAttribute(new Model.Attribute<bool>(AttributeType.User, FdsChartConstants.CycleColorIndexAttributeName, value)); }
+            set { SetObjectAttribute(new Attribute<bool>(AttributeType.User, FdsChartConstants.CycleColorIndexAttributeName, value)); }
         }
 
         public bool IsHighLowLabelVisible
         {
             get { return GetObjectAttribute<bool>(FdsChartConstants.HighLowLabel); }
-            set { SetObjectAttribute(new Model.Attribute<bool>(AttributeType.User, FdsChartConstants.HighLowLabel, value)); }
+            set { SetObjectAttribute(new Attribute<bool>(AttributeType.User, FdsChartConstants.HighLowLabel, value)); }
         }
 
         public void ResetIsHighLowLabelVisible()
@@ -109,7 +109,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                 // FCPlacement name.
                 return Enum.TryParse(GetObjectAttribute<string>(FdsChartConstants.SeriesValuePlacement), false, out fCPlacement) ? fCPlacement : FCPlacement.FC_PLACEMENT_POINT;
             }
-            set { SetObjectAttribute(new Model.Attribute<FCPlacement>(AttributeType.User, FdsChartConstants.SeriesValuePlacement, value)); }
+            set { SetObjectAttribute(new Attribute<FCPlacement>(AttributeType.User, FdsChartConstants.SeriesValuePlacement, value)); }
         }
 
         public void ResetSeriesValuePlacement()
@@ -142,7 +142,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         public bool IsConditionalColorUpdatedAutomatically
         {
             get { return GetObjectAttribute<bool>(FdsChartConstants.SeriesConditionalColorAutoUpdateAttributeName); }
-            set { SetObjectAttribute(new Model.Attribute<bool>(AttributeType.User, FdsChartConstants.SeriesConditionalColorAutoUpdateAttributeName, value)); }
+            set { SetObjectAttribute(new Attribute<bool>(AttributeType.User, FdsChartConstants.SeriesConditionalColorAutoUpdateAttributeName, value)); }
         }
 
         public void ResetSeriesColor()
@@ -160,7 +160,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             }
             set
             {
-                SetObjectAttribute(new Model.Attribute<int>(AttributeType.User, FdsChartConstants.SeriesColor, FdsChartUtilities.ColorToFdsChartAttributeValue(value)));
+                SetObjectAttribute(new Attribute<int>(AttributeType.User, FdsChartConstants.SeriesColor, FdsChartUtilities.ColorToFdsChartAttributeValue(value)));
             }
         }
 
@@ -177,7 +177,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             }
             set
             {
-                SetObjectAttribute(new Model.Attribute<int>(AttributeType.User, FdsChartConstants.SeriesOutlineColor, FdsChartUtilities.ColorToFdsChartAttributeValue(value)));
+                SetObjectAttribute(new Attribute<int>(AttributeType.User, FdsChartConstants.SeriesOutlineColor, FdsChartUtilities.ColorToFdsChartAttributeValue(value)));
             }
         }
 
@@ -193,14 +193,14 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             get { return GetObjectAttribute<string>(FdsChartConstants.SeriesConditionalColorAttributeName); }
             // Private so the expression is only set through SetConditionalColorExpression, which
             // adjusts the related colouring flags first.
-            private set { SetObjectAttribute(new Model.Attribute<string>(AttributeType.User, FdsChartConstants.SeriesConditionalColorAttributeName, value)); }
+            private set { SetObjectAttribute(new Attribute<string>(AttributeType.User, FdsChartConstants.SeriesConditionalColorAttributeName, value)); }
         }
 
         public bool IsSeriesVisible
         {
             get { return GetObjectAttribute<bool>("Visible"); }
             // Private; callers go through SetSeriesVisibility.
-            private set { SetObjectAttribute(new Model.Attribute<bool>(AttributeType.User, "Visible", value)); }
+            private set { SetObjectAttribute(new Attribute<bool>(AttributeType.User, "Visible", value)); }
         }
 
         public void SetSeriesVisibility(bool visible)

@@ -16,6 +16,7 @@ using BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using GalaSoft.MvvmLight.Messaging;
 using BelreVo.Platform.Application.ICS.Application.AlvatecMenus;
+using static BelreVo.Platform.Application.ICS.Application.AlvatecMenus.SharedMenuGenerators;
 
 namespace BelreVo.Platform.Application.ICS.Application.FdsMenus
 {

@@ -37,6 +37,7 @@ using BelreVo.Platform.Application.ICS.Utilities;
 using GalaSoft.MvvmLight.Messaging;
 using Period = BelreVo.Platform.Application.ICS.General.Period;
 using BelreVo.Platform.Application.ICS.Application.AlvatecMenus;
+using static BelreVo.Platform.Application.ICS.Application.AlvatecMenus.SharedMenuGenerators;
 
 #endregion
 
@@ -450,7 +451,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 					rightClick = "rightClick"
 				});
 				_seriesProx.SetAxisAsync(axis);
-			}), toggleType: ToggleType.CanToggle, isToggled: YAxis == axis ? IsToggled.On : IsToggled.Off);
+			}), isToggleable: ToggleType.CanToggle, toggleByDefault: YAxis == axis ? IsToggled.On : IsToggled.Off);
 		}
 
 		private MenuEntry GenerateYAxisMenuEntry(AxisType axis) {
@@ -459,7 +460,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 
 		// Frequency
 		private void AppendInFrequencyMenu(MenuGenerator generator) {
-			generator.OpenSubmenu("Frequency", FdsChartResources.Frequency, hasCheckMenu: true);
+			generator.OpenSubmenu("Frequency", FdsChartResources.Frequency, IsToggleGroup: true);
 			// OnMenuOpened refreshes the available frequencies; only entries marked valid are
 			// shown.
 			_frequencySelectorViewModel.OnMenuOpened();
@@ -478,7 +479,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 					freq = frequency.LogDescription
 				});
 				_seriesProx.SetFrequencyAsync(frequency);
-			}), toggleType: ToggleType.CanToggle, isToggled: Frequency == frequency ? IsToggled.On : IsToggled.Off);
+			}), isToggleable: ToggleType.CanToggle, toggleByDefault: Frequency == frequency ? IsToggled.On : IsToggled.Off);
 		}
 
 		// Draw Styles
@@ -492,7 +493,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 			long drawStyle = _chartWrapper.GetAttribute<long>(_seriesProx.Name, default(BelreVo.Interop.WelleDorUnicode.GetFlags), "DrawStyle");
 			string drawStyleName = String.Empty;
 			bool drawStyleNameResolved = _chartWrapper.ResolveDrawStyleName(drawStyle, ref drawStyleName);
-			generator.OpenSubmenu("Draw Style", FdsChartResources.DrawStyle, hasCheckMenu: true);
+			generator.OpenSubmenu("Draw Style", FdsChartResources.DrawStyle, IsToggleGroup: true);
 			SeriesBehavior series;
 			if ( Services.GetServiceOrThrow<ISeriesLibrary>().TryGetSeries(SeriesId, out series) ) {
 				IDictionary<long, string> drawStyleNames = null;
@@ -505,14 +506,14 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 							string title = each.Value;
 							// The draw-style action targets the chart that is current when
 							// clicked, addressed by series id, not the captured _chartProx.
-							var action = new Action<FDSChartMenuInfo>(_ => ServiceProviderExtensions.GetServiceOrThrow<IChartingApplication>(Services).ShellViewModel.ChartApplication.Engine.CurrentChartProxy.SetDrawStyleAsync(SeriesId, key));
+							var action = new Action<FDSChartMenuInfo>(_ => ServiceProviderExtensions.GetServiceOrThrow<IChartingApplication>(Services).ShellViewModel.ChartApplication.Engine.CurrentChartProxy.GetSeries(SeriesId).SetDrawStyleAsync(key));
 							generator.AddEntry(new MenuEntry(
-								title, title, action, toggleType: ToggleType.CanToggle,
-								isToggled: drawStyleNameResolved && drawStyleName == title ? IsToggled.On : IsToggled.Off
+								title, title, action, isToggleable: ToggleType.CanToggle,
+								toggleByDefault: drawStyleNameResolved && drawStyleName == title ? IsToggled.On : IsToggled.Off
 							));
 						}
 					}
-					generator.AddEntry(new ALVATECChartSystemMenuEntry("More...", FdsChartResources.More, "SYS_SERIES_DRAWSTYLE", ToggleType.CanToggle, isToggled: drawStyleNameResolved ? IsToggled.Off : IsToggled.On));
+					generator.AddEntry(new ALVATECChartSystemMenuEntry("More...", FdsChartResources.More, "SYS_SERIES_DRAWSTYLE", ToggleType.CanToggle, toggleByDefault: drawStyleNameResolved ? IsToggled.Off : IsToggled.On));
 				}
 			}
 			generator.CloseSubmenu();
@@ -527,14 +528,14 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 			foreach ( string currencyMenuOption in CurrencyMenuOptions ) {
 				generator.AddEntry(GenerateCurrencyEntry(currencyMenuOption));
 			}
-			generator.AddEntry(new MenuEntry("Other...", FdsChartResources.Other, (_ => Services.GetService<IMessenger>().Send(new ChartOptionsDialogMessage(_chartProx, typeof(CurrencyTabViewModel)))), toggleType: ToggleType.CanToggle,
-				isToggled: CurrencyMenuOptions.All(cur => CurrencyTools.GetCodeFromName(cur) != SeriesCurrency) ? IsToggled.On : IsToggled.Off));
+			generator.AddEntry(new MenuEntry("Other...", FdsChartResources.Other, (_ => Services.GetService<IMessenger>().Send(new ChartOptionsDialogMessage(_chartProx, typeof(CurrencyTabViewModel)))), isToggleable: ToggleType.CanToggle,
+				toggleByDefault: CurrencyMenuOptions.All(cur => CurrencyTools.GetCodeFromName(cur) != SeriesCurrency) ? IsToggled.On : IsToggled.Off));
 			generator.CloseSubmenu();
 		}
 
 		private MenuEntry GenerateCurrencyEntry(string currencyName) {
 			string currencyCode = CurrencyTools.GetCodeFromName(currencyName);
-			return new MenuEntry(currencyName, currencyName, ((_) => _seriesProx.SetCurrencyAsync(new CurrencyInfo(currencyCode))), toggleType: ToggleType.CanToggle, isToggled: SeriesCurrency == currencyCode ? IsToggled.On : IsToggled.Off);
+			return new MenuEntry(currencyName, currencyName, ((_) => _seriesProx.SetCurrencyAsync(new CurrencyInfo(currencyCode))), isToggleable: ToggleType.CanToggle, toggleByDefault: SeriesCurrency == currencyCode ? IsToggled.On : IsToggled.Off);
 		}
 
 		// Annotations
@@ -725,7 +726,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 				var thisId = annotId;
 				var newArgs = SharedMenuGenerators.GetAnnotationArgs(thisId, selectedAnnotations, Services);
 				_chartProx.HandleAnnotationAsync(new SelectedAnnotation(thisId, newArgs, Services.GetServiceOrThrow<IStaticResourceManager>()), _seriesProx.Name);
-			}), toggleType: ToggleType.CanToggle, isToggled: selectedAnnotations.Contains(annotId) ? IsToggled.On : IsToggled.Off));
+			}), isToggleable: ToggleType.CanToggle, toggleByDefault: selectedAnnotations.Contains(annotId) ? IsToggled.On : IsToggled.Off));
 		}
 
 		// Comps Menu
@@ -762,7 +763,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 				// IsExtended on any other proxy throws here.
 				var _drawingSeriesProx = _seriesProx as TwoPointDrawingSeriesProxy;
 				generator.AddEntry(new MenuEntry("Stretch Across Chart", FdsChartResources.StretchAcrossChart, (_ => _chartProx.DrawingToolManager.ToggleStretchDrawingToolAsync(_drawingSeriesProx)),
-					toggleType: ToggleType.CanToggle, isToggled: _drawingSeriesProx.IsExtended ? IsToggled.On : IsToggled.Off));
+					isToggleable: ToggleType.CanToggle, toggleByDefault: _drawingSeriesProx.IsExtended ? IsToggled.On : IsToggled.Off));
 			}
 
 			if ( SupportsRemovalTool ) {

@@ -357,11 +357,11 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
                 _isTopPanelActivated = BindProperty<bool>(
                     nameof(IsTopPanelActivated),
                     _chartProxy,
-                    ChartProxy.TopPanelEnabledPropertyName);
+                    nameof(ChartProxy.TopPanelEnabled));
                 _isRightPanelActivated = BindProperty<bool>(
                     nameof(IsRightPanelActivated),
                     _chartProxy,
-                    ChartProxy.IsRightPanelEnabledPropertyName);
+                    nameof(ChartProxy.IsRightPanelPluginEnabled));
                 _isCrosshairActivated = BindProperty<bool>(
                     nameof(IsCrosshairActivated),
                     _chartProxy.DrawingToolManager,

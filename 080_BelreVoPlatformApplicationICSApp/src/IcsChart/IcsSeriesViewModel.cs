@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
 using System.Diagnostics.Contracts;
@@ -272,6 +272,15 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // Also called once after initialization with the initial value, so the presenter
             // matches even when no change event fires.
             _seriesPresenter.SetSeriesVisibility(valueChangedEventArgs.NewValue);
+        }
+
+        /// <summary>
+        /// Once the series proxy holds the model's series, the chart's data attributes are brought
+        /// in line with it.
+        /// </summary>
+        private void OnSeriesProxyInitialized()
+        {
+            ReconcileDataAttributesAsync();
         }
 
         private void OnSeriesProxyLabelChanged(string label)

@@ -293,7 +293,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ScriptBuilderApplication
 
             // Use the "symbol" as the security token for this batch.
             var options = prefs.BatchOptions.With(
-                ids: SingletonEnumerable.Create<String>(ticker));
+                tickers: SingletonEnumerable.Create<String>(ticker));
 
             return options;
         }

@@ -177,7 +177,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                     var completedArgs = new PrintCompletedEventArgs(new ApplicationException(
                         isPrinterConnectedViaIpp
                             ? "Interactive Charting is unable to print to the selected network printer.\n\nIPP printing is not currently supported.\n\nPlease contact your local IT or BelreVo Support for assistance."
-                            : "Failed to prepare print queue."), isCancelled: false);
+                            : "Failed to prepare print queue."), cancelled: false);
 
                     // Completion is reported here directly because no PrintJobManager exists whose
                     // PrintCompleted handler could do it.
@@ -210,7 +210,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                 // failed to start the job if we get this far; notify from a worker thread and touch the TaskCompletionSource here instead of the completed handler.
                 if (printJob.PrintAsync() == false)
                 {
-                    var completedArgs = new PrintCompletedEventArgs(new ApplicationException("Job failed to start."), isCancelled: false);
+                    var completedArgs = new PrintCompletedEventArgs(new ApplicationException("Job failed to start."), cancelled: false);
                     SendBatchJobMessage(BatchJobMessage.CreateCompletedMessage(BatchJobType.Print, jobId, completedArgs));
                     chartUpdater.Dispose();
                     CompleteTask(printTcs, completedArgs);
@@ -380,7 +380,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                 // failed to start the job if we get this far; notify from a worker thread and touch the TaskCompletionSource here instead of the completed handler.
                 if (job.ExportAsync() == false)
                 {
-                    var completedArgs = new ExportCompletedEventArgs(new ApplicationException("Job failed to start."), isCancelled: false);
+                    var completedArgs = new ExportCompletedEventArgs(new ApplicationException("Job failed to start."), cancelled: false);
                     SendBatchJobMessage(BatchJobMessage.CreateCompletedMessage(BatchJobType.Export, jobId, completedArgs));
                     chartUpdater.Dispose();
                     CompleteTask(exportTcs, completedArgs);

@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Collections.Generic;
 using System.ComponentModel.Composition;
 using System.Diagnostics.Contracts;
@@ -415,6 +415,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
         }
 
         /// <summary>
+        /// Lets the user choose a local file and writes the chart document to it, as the chart files keep it (JSON).
+        /// </summary>
+        private void WriteChartDocumentToLocalDisk(ChartDocument document) {
+            WriteFileToLocalDisk(Newtonsoft.Json.JsonConvert.SerializeObject(document, Newtonsoft.Json.Formatting.Indented), new[] { ChooserFileType.ICS_CHART });
+        }
+
+        /// <summary>
         /// Writes the currently active chart document to a local file chosen by the user.
         /// </summary>
         public void SaveChartDocumentToLocalDisk() {
@@ -599,7 +606,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                                           // on the UI side, so the tab stops referring to the
                                                                                           // working copy that failed to load.
                                                                                           _coordinator.ScheduleOnUI(() => _tabService.SetWorkingChart(activeTab, FilePathInfo.Empty));
-                                                                                          loadResult = _chartsMgr.OpenDocument(chartDocumentFilePath);
+                                                                                          loadResult = _chartsMgr.OpenDocument(chartDocumentFilePath, OpenDocumentOptions.None);
                                                                                       }
                                                                                       if (!loadResult.Succeeded) {
                                                                                           // hard error
@@ -612,7 +619,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                                               // loadResult keeps the original failure, so the
                                                                                               // completion callback still reports the user's
                                                                                               // document as failed.
-                                                                                              var defaultDocResult = _chartsMgr.OpenDocument(ChartDocumentFilePath.SinglePath(Globals.DefaultBelreVoPriceVolumeChart));
+                                                                                              var defaultDocResult = _chartsMgr.OpenDocument(ChartDocumentFilePath.SinglePath(Globals.DefaultBelreVoPriceVolumeChart), OpenDocumentOptions.None);
                                                                                               if (!defaultDocResult.Succeeded) {
                                                                                                   // If even the default chart cannot be loaded, the
                                                                                                   // operation faults and nothing further runs.
@@ -808,14 +815,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                   loadResult = _chartsMgr.OpenDocument(initialChartDocument);
                                                               }
                                                               else {
-                                                                  loadResult = _chartsMgr.OpenDocument(chartDocumentFilePath);
+                                                                  loadResult = _chartsMgr.OpenDocument(chartDocumentFilePath, OpenDocumentOptions.None);
                                                               }
                                                               
                                                               // Fallback order is the requested document, then the
                                                               // default chart, then a blank line chart; this
                                                               // method never faults because of a load failure.
                                                               if (!loadResult.Succeeded) {
-                                                                  var defaultDocResult = _chartsMgr.OpenDocument(ChartDocumentFilePath.SinglePath(Globals.DefaultBelreVoPriceVolumeChart));
+                                                                  var defaultDocResult = _chartsMgr.OpenDocument(ChartDocumentFilePath.SinglePath(Globals.DefaultBelreVoPriceVolumeChart), OpenDocumentOptions.None);
                                                                   if (!defaultDocResult.Succeeded) {
                                                                       // If the Default chart can't be loaded, something is very wrong with ICS
                                                                       // Just create a new chart as the last possible resort
@@ -923,7 +930,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                else if (error == null) {
                                                                    IChartTab savedTab = _tabService.Tabs.FirstOrDefault(t => t.Chart == doc.DocumentInfo.GuiFilePathInfo);
                                                                    if (savedTab != null) {
-                                                                       _tabService.RemoveAndDeleteTabWorkingChart(savedTab);
+                                                                       _tabService.RemoveAndDeleteTabWorkingChart(new[] { savedTab });
                                                                    }
                                                                    else {
                                                                        // A missing tab is logged with all open tab paths
@@ -1207,7 +1214,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                     _tabService.SetChart(t, newPath);
                     // A retargeted tab loses its working copy because that copy belonged to the
                     // old path.
-                    _tabService.RemoveAndDeleteTabWorkingChart(t);
+                    _tabService.RemoveAndDeleteTabWorkingChart(new[] { t });
                 }
             }
         }

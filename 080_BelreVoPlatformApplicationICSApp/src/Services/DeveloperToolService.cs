@@ -334,7 +334,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                                                                                      // to a stored file.
                                                                                      ChartDocument
                                                                                          newChartDocument =
-                                                                                             new ChartDocument( new DocumentInfo( new FilePathInfo( "*NEW_CHART:", string.Empty, "ImportedTemplate", ".ICS_CHART" ) ) )
+                                                                                             new ChartDocument( new DocumentInfo( new FilePathInfo { Volume = "*NEW_CHART:", Directory = string.Empty, Name = "ImportedTemplate", Signature = ".ICS_CHART" } ) )
                                                                                              {
                                                                                                  ChartType = preloadchartType,
                                                                                                  Template = fileContent
@@ -665,7 +665,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // The chooser is a WPF dialog, so reading runs on the UI thread.
             return Coordinator.ScheduleOnUI( () =>
                                              {
-                                                 string fileName = Dialogs.LaunchFileChooser( fileTypes );
+                                                 string fileName = Dialogs.LaunchFileChooser( fileTypes, DialogType.Open );
                                                  // A null or empty name means the dialog was
                                                  // cancelled; callers treat the resulting null as "do
                                                  // nothing".
@@ -765,7 +765,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                                                                                                             // subfolders are walked in the scheduled operation
                                                                                                             // below.
                                                                                                             FolderContent folderContent = 
-                                                                                                                 documentInfoService.GetFolderContents(chartFilePath, includeFqlVersion: false);
+                                                                                                                 documentInfoService.GetFolderContents(chartFilePath, invalidateCache: false);
 
                                                                                                             // The flattening runs as a read-only operation named
                                                                                                             // CreateFlattenedChartList.
@@ -819,7 +819,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                             new List<OnlineFileInfo>();
 
             FolderContent folderContent = documentInfoService.GetFolderContents( folder, 
-                                                                                 includeFqlVersion:false );
+                                                                                 invalidateCache:false );
             allItems.AddRange( folderContent.GetAllFiles() );
             foreach ( FilePathInfo f in folderContent.Folders )
             {

@@ -679,10 +679,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // The key is built per dialog id, for example id "X" gives "SuppressDialog_X", so each
             // dialog's suppression is stored separately.
             string suppressionKey = string.Format(SuppressDialogFormat, dialogId);
-            bool shouldSuppress;
+            bool shouldSuppress = false;
             // A key that is missing or unreadable counts as not suppressed, so the box is shown
             // the first time.
-            if (!state.TryGetBool(suppressionKey, out shouldSuppress))
+            if (!state.TryGetBool(suppressionKey, ref shouldSuppress))
             {
                 shouldSuppress = false;
             }

@@ -63,7 +63,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                     using (_services.GetService<Core.IStartupTimer>().CreateSnapshotScopeGuard("Loading default initial stylesets"))
                     {
                         IO.FilePathInfo initialStylesetPath = _state.InitialStylesetPath;
-                        _stylesetsMgr.OpenDocument(initialStylesetPath, err: out error, slient: true);
+                        _stylesetsMgr.OpenDocument(initialStylesetPath, out error);
                         if (error != null)
                         {
                             failbackToDefaultStyleset = true;
@@ -86,7 +86,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                 if (failbackToDefaultStyleset)
                 {
                     Exception defaultError = default(Exception);
-                    _stylesetsMgr.OpenDocument(_state.DefaultStyleset, err: out defaultError, slient: true);
+                    _stylesetsMgr.OpenDocument(_state.DefaultStyleset, out defaultError);
                     if (defaultError != null)
                         failedStylesetPath = _state.DefaultStyleset;
                     else

@@ -206,7 +206,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
         /// <param name="action">The extracted action</param>
         /// <returns>True if there was an action specification</returns>
         /// <exception cref="ArgumentException">Action cannot be recognized</exception>
-        public static bool TryExtractAction(IApplicationState state, out SyvarelAction action)
+        public static bool TryExtractAction(this IApplicationState state, out SyvarelAction action)
         {
             action = SyvarelAction.Unknown;
             string value;
@@ -359,7 +359,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
         ///     True if there was a ChartPath specification.
         ///     If false path equals <see cref="FilePathInfo.Empty" />
         /// </returns>
-        public static bool TryExtractChartPath(IApplicationState state, out FilePathInfo path)
+        public static bool TryExtractChartPath(this IApplicationState state, out FilePathInfo path)
         {
             return TryExtractPath(state, ChartPathKey, ".ICS_CHART", out path);
         }

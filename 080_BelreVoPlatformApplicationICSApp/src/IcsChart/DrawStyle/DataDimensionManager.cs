@@ -231,7 +231,7 @@
                 FdsChartDataPresenter dataPresenter = this.GetDataPresenterOrThrow(dataName);
 
                 IEnumerable<object> dataValues = dataPayload.DataValues;
-                dataValues = dataValues.NormalizeDateTimeValues(dataPresenter.DataType, expectTimeZone);
+                dataValues = FdsChartUtilities.NormalizeDateTimeValues(dataValues, dataPresenter.DataType, expectTimeZone);
                 switch (dataOperation)
                 {
                     case DataOperationType.Replace:

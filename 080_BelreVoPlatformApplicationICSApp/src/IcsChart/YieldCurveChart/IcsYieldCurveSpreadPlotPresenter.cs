@@ -123,14 +123,14 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.YieldCurveChart
 
         //Clear the message on the origional plot (so it doesn't appear outside the columns)
         bool clearEmptyMessage = PrimaryIdentifierState.Identifiers.Count() <= 1;
-        chart.SetAttribute(Name, SetFlags.None, nameof(SpreadPlotProxy.ForceEmptyMessage), clearEmptyMessage);
+        chart.SetAttribute(Name, SetFlags.None, "ForceEmptyMessage", clearEmptyMessage);
       }
       else
       {
         //if mode is off, use default empty message
         RemoveOverrideEmptyMessage(PlotState.Normal);
         // Leaving graph-all mode always turns the forced empty message off.
-        chart.SetAttribute(Name, SetFlags.None, nameof(SpreadPlotProxy.ForceEmptyMessage), false);
+        chart.SetAttribute(Name, SetFlags.None, "ForceEmptyMessage", false);
       }
     }
     #endregion

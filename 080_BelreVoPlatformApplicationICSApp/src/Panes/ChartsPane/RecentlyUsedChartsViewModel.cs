@@ -173,7 +173,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
                 });
 
             _openChartCommand = new GalaSoft.MvvmLight.Command.RelayCommand<FilePathInfo>((path) => 
-               Services.GetService<IChartsServices>().OpenDocumentAsync(ChartDocumentFilePath.SinglePath(path))
+               Services.GetService<IChartsServices>().OpenDocumentAsync(ChartDocumentFilePath.SinglePath(path), OpenDocumentOptions.None)
             );
 
             // The initial copies of the path and save state come in through the same handler as
@@ -247,7 +247,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
                 {
                     _isSelected.Value = true; // optimistically asume this will select our chart
 
-                    var openTask = Services.GetService<IChartsServices>().OpenDocumentAsync(ChartDocumentFilePath.SinglePath(_chartPath));
+                    var openTask = Services.GetService<IChartsServices>().OpenDocumentAsync(ChartDocumentFilePath.SinglePath(_chartPath), OpenDocumentOptions.None);
                     Coordinator.ContinueOnUI(openTask, () => {
                         if (!openTask.Result)
                             _isSelected.Value = false;

@@ -116,11 +116,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
 
             this.Services
                 .GetServiceOrThrow<IHostSettingsService>()
-                .Subscribe("TimeZone", this.OnTimeZoneOrDateFormatChanged);
+                .Subscribe("TimeZone", this.OnTimeZoneOrDateFormatChanged, ThreadType.UI);
 
             this.Services
                 .GetServiceOrThrow<IHostSettingsService>()
-                .Subscribe("DateFormat", this.OnTimeZoneOrDateFormatChanged);
+                .Subscribe("DateFormat", this.OnTimeZoneOrDateFormatChanged, ThreadType.UI);
 
             // The timer is created stopped; it is started elsewhere, and each tick clears the
             // highlight of points collected in _tickedPoints, then stops itself.
@@ -132,10 +132,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
             this._dispatcher.ProcessorEvent -= this.OnProcessorEvent;
             this.Services
                 .GetServiceOrThrow<IHostSettingsService>()
-                .Unsubscribe("TimeZone", this.OnTimeZoneOrDateFormatChanged);
+                .Unsubscribe("TimeZone", this.OnTimeZoneOrDateFormatChanged, ThreadType.UI);
             this.Services
                 .GetServiceOrThrow<IHostSettingsService>()
-                .Unsubscribe("DateFormat", this.OnTimeZoneOrDateFormatChanged);
+                .Unsubscribe("DateFormat", this.OnTimeZoneOrDateFormatChanged, ThreadType.UI);
         }
 
         private void OnProcessorEvent(object sender, ProcessorEventArgs args)

@@ -29,7 +29,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services.FileDialog
                 // The directory and name are joined with no separator, so FileDirectory must
                 // already end with one. Leading dots on the signature are trimmed and one dot is
                 // added, so "xml" and ".xml" both become ".xml".
-                FilePathInfo.TryParse(string.Concat(FileDirectory, FileName), string.Concat(".", FileSignature.TrimStart(new[] { '.' })), out fInfo);
+                GuiPath.TryParseFilePathInfo(string.Concat(FileDirectory, FileName), string.Concat(".", FileSignature.TrimStart(new[] { '.' })), out fInfo);
                 // The result of TryParse is ignored, so a parse failure returns whatever fInfo was
                 // left as. A null FileSignature throws here.
                 return fInfo;

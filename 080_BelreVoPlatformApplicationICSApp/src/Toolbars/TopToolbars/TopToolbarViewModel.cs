@@ -258,7 +258,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars
             _copyAsCommand = new RelayCommand<CopyAs>(CopyAsCommandHandler);
             _exportToExcelCommand = new RelayCommand<ExportToExcel>(ExportToExcelCommandHandler);
             //Chart Type Things
-            _currentBehaviorKeys = ComputeProperty(nameof(CurrentBehaviorKeys), Services.GetService<IStaticResourceManager>().ChartTypeBehaviors.GetAllKeys);
+            _currentBehaviorKeys = ComputeProperty<IEnumerable<string>>(nameof(CurrentBehaviorKeys), Services.GetService<IStaticResourceManager>().ChartTypeBehaviors.GetAllKeys);
 
             // The chart creator is built once per toolbar, and it requires IChartsServices to be
             // registered.

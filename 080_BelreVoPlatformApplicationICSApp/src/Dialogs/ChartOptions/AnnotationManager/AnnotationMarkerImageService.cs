@@ -6,7 +6,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
     using System.IO;
     using System.Windows.Media;
     using System.Windows.Media.Imaging;
-    using BelreVo.Interop.WelleDor;
+    using BelreVo.Interop.WelleDorUnicode;
     using BelreVo.Platform.Application.ICS.Application.Services;
     using BelreVo.Platform.Application.ICS.Application.Threading;
     using BelreVo.Platform.Application.ICS.Core;

@@ -67,16 +67,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.PriceCh
         public PriceChartPlotViewModel(IServiceProvider services, PlotOptionsViewModel parent, PlotProxy plot)
             : base(services, parent, plot)
         {
-            _SupportsDataMode = TransformProperty(
-                SupportsDataModePropertyName, _Plot, PlotProxy.ChartTypeBehaviorPropertyName,
+            _SupportsDataMode = TransformProperty<PlotBehavior, bool>(
+                SupportsDataModePropertyName, _Plot, nameof(PlotProxy.ChartTypeBehavior),
                 pb => pb.CanChangeDataMode);
 
-            _CanDelete = TransformProperty(
-                CanDeletePropertyName, _Plot, PlotProxy.ChartTypeBehaviorPropertyName,
+            _CanDelete = TransformProperty<PlotBehavior, bool>(
+                CanDeletePropertyName, _Plot, nameof(PlotProxy.ChartTypeBehavior),
                 pb => pb.CanBeRemoved);
 
-            _CanAddSeries = TransformProperty(
-                CanAddSeriesPropertyName, _Plot, PlotProxy.ChartTypeBehaviorPropertyName,
+            _CanAddSeries = TransformProperty<PlotBehavior, bool>(
+                CanAddSeriesPropertyName, _Plot, nameof(PlotProxy.ChartTypeBehavior),
                 pb => pb.CanAddSeries);
 
             // The delete command's enabled state depends on CanDelete, so a chart type change that

@@ -62,7 +62,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
             set
             {
                 // The new mode is created from the type alone with null as its second argument.
-                this._plot.SetSpreadModeAsync(Model.ChartTypes.YieldCurve.SpreadMode.Create(value, null));
+                this._plot.SetSpreadModeAsync(global::BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve.SpreadMode.Create(value, null));
             }
         }
         public override bool CanDelete

@@ -107,6 +107,32 @@ namespace BelreVo.Platform.Application.ICS.Printing
         #endregion
 
         /// <summary>
+        /// Starts printing the job's pages on its printer: a batch write to the printer's XPS
+        /// writer, fed one page at a time by the paginator (each written page asks for the next).
+        /// Completion comes through PrintCompleted. False when the job could not start.
+        /// </summary>
+        public bool PrintAsync()
+        {
+            try
+            {
+                var writer = PrintQueue.CreateXpsDocumentWriter(CurrentJob.Printer);
+                writer.WritingProgressChanged += DocumentWriterWritingProgressChanged;
+                writer.WritingCancelled += DocumentWriterWritingCancelled;
+                DocumentWriter = new DocumentWriterDispatcher(writer);
+                DocumentWriter.Invoke(collator => collator.BeginBatchWrite());
+
+                Paginator.GetPageCompleted += OnGetPageCompleted;
+                CurrentPageIndex = 0;
+                StartPrint();
+                return true;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
+        }
+
+        /// <summary>
         /// Handle the <see cref="XpsDocumentWriter.WritingProgressChanged"/> event.
         /// </summary>
         private void DocumentWriterWritingProgressChanged(object sender, WritingProgressChangedEventArgs e)

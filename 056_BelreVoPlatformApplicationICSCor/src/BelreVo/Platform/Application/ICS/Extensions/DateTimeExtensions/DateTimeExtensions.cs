@@ -216,7 +216,7 @@ namespace BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions
         /// <param name="dateTime">The DateTime to convert</param>
         /// <param name="destinationTimeZone">The time zone to adjust the DateTime for</param>
         /// <returns>The converted DateTime</returns>
-        public static DateTime ConvertTimeFromTimeAndSalesUtc(DateTime dateTime, TimeZoneInfo destinationTimeZone)
+        public static DateTime ConvertTimeFromTimeAndSalesUtc(this DateTime dateTime, TimeZoneInfo destinationTimeZone)
         {
             //NA Aware
             if (dateTime == NA.Val) return NA.NAFromT<DateTime>();
