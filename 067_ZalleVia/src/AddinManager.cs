@@ -84,10 +84,10 @@ namespace ZalleVia
         private BinaryRegistryElement GetCheckForDisabledAddinsSetting()
         {
             return new BinaryRegistryElement(
-                shortcut: "Automatically enable missing add-ins", 
-                parentPath: nameof(ZalleVia), 
-                value: "ShouldCheckForDisabledAddins", 
-                defaultChecked: true,
+                content: "Automatically enable missing add-ins", 
+                registryPath: nameof(ZalleVia), 
+                settingName: "ShouldCheckForDisabledAddins", 
+                defaultValue: true,
                 events: _dialogEvents);
         }
 
@@ -106,10 +106,10 @@ namespace ZalleVia
             var parentPath = $@"{Constants.PathToOffice}\{officeVersion}.0\Outlook\Resiliency\DoNotDisableAddinList";
 
             return new DoNotDisableAddinListRegistryElement(
-                shortcut: "Always enable BelreVo add-in in Outlook", 
-                parentPath: parentPath,
-                allowedAddinNames: Constants.BelreVoAddinProgID, 
-                defaultChecked: DoNotDisableAddinList.None,
+                content: "Always enable BelreVo add-in in Outlook", 
+                registryPath: parentPath,
+                settingName: Constants.BelreVoAddinProgID, 
+                defaultValue: DoNotDisableAddinList.None,
                 events: _dialogEvents);
         }
     }

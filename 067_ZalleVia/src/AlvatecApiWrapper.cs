@@ -10,7 +10,7 @@ namespace ZalleVia
         {
             // Forwards to the static Fuel API so callers depending on the interface can substitute
             // a fake.
-            return BelreVo.TaskPane.FuelService.AlvatecApi.IsOnline();
+            return BelreVo.TaskPane.FuelService.FdsApi.IsOnline();
         }
     }
 }

@@ -15,7 +15,7 @@ namespace ZalleVia
         /// <summary>
         /// The provider is created only once per process; later calls reuse the cached answer.
         /// </summary>
-        static readonly Lazy<bool> ResolvedIsOAuthEnabled = new Lazy<bool>(ReadResolvedAuthType);
+        static readonly System.Lazy<bool> ResolvedIsOAuthEnabled = new System.Lazy<bool>(ReadResolvedAuthType);
 
         public static bool HasMismatch()
         {

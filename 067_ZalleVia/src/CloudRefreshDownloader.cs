@@ -1,4 +1,3 @@
-using BelreVo.FuelService.FuelLib;
 using BelreVo.Interop.DataService;
 using BelreVo.Utilities.Atlas;
 using Newtonsoft.Json;
@@ -19,7 +18,7 @@ namespace ZalleVia
     {
         #region Constructors
 
-        internal CloudRefreshDownloader(IFileSystem fileSystem, IExecutor executor, ICloudRefreshStorageHelper storageHelper, IFdsApiWrapper fdsApiWrapper, IAtlasProductValidityWrapper apvWrapper)
+        internal CloudRefreshDownloader(IFileSystem fileSystem, IExecutor executor, ICloudRefreshStorageHelper storageHelper, IAlvatecApiWrapper fdsApiWrapper, IAtlasProductValidityWrapper apvWrapper)
         {
             _executor = executor;
             _fileSystem = fileSystem;
@@ -36,7 +35,7 @@ namespace ZalleVia
             _executor = new Executor();
             _fileSystem = new FileSystem();
             _offlineStorageHelper = new CloudRefreshStorageHelper();
-            _fdsApi = new FdsApiWrapper();
+            _fdsApi = new AlvatecApiWrapper();
             _AtlasProductValidity = new ApvWrapper();
         }
 
@@ -68,7 +67,7 @@ namespace ZalleVia
                 // the pipe or the schedule while downloads were running.
                 while (pollableFiles.Count > 0)
                 {
-                    SetButtonStateEnum(CloudRefreshNotificationEvent.CloudRefreshButtonState.PollingRefresh);
+                    SetButtonStateEnum(CloudRefreshNotificationEvent.CloudRefreshButtonState.Refreshing);
                     
                     await PollAndDownloadFiles();
                     
@@ -76,7 +75,7 @@ namespace ZalleVia
                     pollableFiles = await GetPollableFiles();
                     if(pollableFiles.Count == 0)
                     {
-                        SetButtonStateEnum(CloudRefreshNotificationEvent.CloudRefreshButtonState.OfflineOkay);
+                        SetButtonStateEnum(CloudRefreshNotificationEvent.CloudRefreshButtonState.Completed);
                     }
                 }
 
@@ -250,11 +249,11 @@ namespace ZalleVia
                 MoveFileToFailedFiles(file);
             }
 
-            // Any file that was not downloaded sets the button to NotOfflineOkay, including one
+            // Any file that was not downloaded sets the button to Failed, including one
             // left in place by a 503.
             if(!isFileDownloaded)
             {
-                SetButtonStateEnum(CloudRefreshNotificationEvent.CloudRefreshButtonState.NotOfflineOkay);
+                SetButtonStateEnum(CloudRefreshNotificationEvent.CloudRefreshButtonState.Failed);
             }
             
             return isFileDownloaded;
@@ -824,7 +823,7 @@ namespace ZalleVia
         private static int _pollingInterval = RegistryHelper.GetRegistryIntSetting(RegistryPath, JobPollingSettingName, FiveMinutesInMs);
         private static int _isOnlinePollingInterval = RegistryHelper.GetRegistryIntSetting(RegistryPath, IsOnlinePollingSetting, FiveMinutesInMs);
 
-        private readonly IFdsApiWrapper _fdsApi;
+        private readonly IAlvatecApiWrapper _fdsApi;
         private readonly IFileSystem _fileSystem;
         private readonly IAtlasProductValidityWrapper _AtlasProductValidity;
         private readonly ICloudRefreshStorageHelper _offlineStorageHelper;

@@ -2,7 +2,6 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.IO.Abstractions;
-using System.IO.Abstractions.Wrappers;
 using BelreVo.Utilities.Atlas;
 
 namespace ZalleVia

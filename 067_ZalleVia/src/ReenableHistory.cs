@@ -72,7 +72,7 @@ namespace ZalleVia
 
         internal static string GetRegString()
         {
-            return TestRegString ?? RegistryHelper.GetRegistryStringSetting(Settings.ZalleViaRegistryFolder, HistoryRegValue);
+            return TestRegString ?? RegistryHelper.GetRegistryStringSetting(Settings.ZalleViaRegistryFolder, HistoryRegValue, "");
         }
 
         string ToJson()

@@ -39,7 +39,7 @@ namespace ZalleVia
         /// workstation upgrade to a new version.
         /// </summary>
         public static Mode ModeFromApvForceFetch =>
-            ModeFromStandaloneOffice(AtlasProductValidity.IsAtlasFeatureActive("StandaloneOffice", forceFetch: true));
+            ModeFromStandaloneOffice(AtlasProductValidity.IsAtlasFeatureActive("StandaloneOffice", forceNewValue: true));
 
         /// <summary>
         /// Gets the display name for the given mode.

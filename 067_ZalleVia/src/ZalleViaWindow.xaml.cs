@@ -545,8 +545,8 @@ namespace ZalleVia
         {
             string runningModeDisplayText = WorkstationMode.GetDisplayName(runningMode, true);
             // The configured mode is taken to be the opposite of the running one. With two modes,
-            // a running Web gives Client and any other value gives Web.
-            string configuredModeText = WorkstationMode.GetDisplayName(runningMode == WorkstationMode.Mode.Web ? WorkstationMode.Mode.Client : WorkstationMode.Mode.Web, true);
+            // a running Web gives Desktop and any other value gives Web.
+            string configuredModeText = WorkstationMode.GetDisplayName(runningMode == WorkstationMode.Mode.Web ? WorkstationMode.Mode.Desktop : WorkstationMode.Mode.Web, true);
             // Fills the <ACTIVE_MODE> and <CONFIGURED_MODE> placeholders. Each Replace swaps every
             // occurrence of its placeholder.
             return statusTextTemplate.Replace("<ACTIVE_MODE>", runningModeDisplayText).Replace("<CONFIGURED_MODE>", configuredModeText);
