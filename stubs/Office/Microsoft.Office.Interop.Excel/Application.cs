@@ -60,6 +60,27 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The cells both ranges hold; null when they don't overlap.</summary>
         Range Intersect(Range Arg1, Range Arg2);
 
+        /// <summary>The status bar's text; false: Excel's own.</summary>
+        dynamic StatusBar { get; set; }
+
+        XlEnableCancelKey EnableCancelKey { get; set; }
+
+        /// <summary>The cell whose worksheet function is being calculated (CallFunction); null outside one.</summary>
+        dynamic Caller { get; }
+
+        /// <summary>Lets Excel see whether the user pressed Esc; the stand-in has no keyboard.</summary>
+        void CheckAbort([Optional] object KeepAbort);
+
+        /// <summary>The file name the user gives in a Save As dialog; the stand-in shows none and answers false, as when the user cancels.</summary>
+        dynamic GetSaveAsFilename([Optional] object InitialFilename, [Optional] object FileFilter, [Optional] object FilterIndex, [Optional] object Title, [Optional] object ButtonText);
+
+        /// <summary>A formula's references converted between A1 and R1C1 (relative to A1 unless RelativeTo is given).</summary>
+        dynamic ConvertFormula(object Formula, XlReferenceStyle FromReferenceStyle, [Optional] object ToReferenceStyle, [Optional] object ToAbsolute, [Optional] object RelativeTo);
+
+        /// <summary>The international settings (International[xlListSeparator]): those of the invariant culture.</summary>
+        InternationalIndexer International { get; }
+        dynamic get_International([Optional] object Index);
+
         /// <summary>Recalculation; the stand-in calculates no formulas, so these change nothing.</summary>
         void Calculate();
         void CalculateFull();
@@ -184,6 +205,56 @@ namespace Microsoft.Office.Interop.Excel
         public int MaxIterations { get; set; } = 100;
         public double MaxChange { get; set; } = 0.001;
 
+        public dynamic StatusBar { get; set; } = false;
+        public XlEnableCancelKey EnableCancelKey { get; set; } = XlEnableCancelKey.xlInterrupt;
+
+        private Range _caller;
+        public dynamic Caller => _caller;
+
+        /// <summary>
+        /// Calculates a worksheet function of an add-in for the cell, as Excel calls it while it
+        /// calculates the cell's formula: Caller is the cell while the function runs, and the value
+        /// the function gives becomes the cell's value.
+        /// </summary>
+        public object CallFunction(Range cell, Func<object> function)
+        {
+            var previous = _caller;
+            _caller = cell;
+            try
+            {
+                var value = function();
+                ((RangeClass)cell).Sheet.Peek(((RangeClass)cell).Row1, ((RangeClass)cell).Column1).Constant = value;
+                return value;
+            }
+            finally
+            {
+                _caller = previous;
+            }
+        }
+
+        public void CheckAbort([Optional] object KeepAbort)
+        {
+        }
+
+        public dynamic GetSaveAsFilename([Optional] object InitialFilename, [Optional] object FileFilter, [Optional] object FilterIndex, [Optional] object Title, [Optional] object ButtonText) => false;
+
+        public dynamic ConvertFormula(object Formula, XlReferenceStyle FromReferenceStyle, [Optional] object ToReferenceStyle, [Optional] object ToAbsolute, [Optional] object RelativeTo)
+        {
+            var relativeTo = A1.Given(RelativeTo) as RangeClass;
+            int row = relativeTo?.Row1 ?? 1, column = relativeTo?.Column1 ?? 1;
+            var to = A1.Given(ToReferenceStyle) is XlReferenceStyle style ? style : FromReferenceStyle;
+            var text = Convert.ToString(Formula);
+            if (FromReferenceStyle == to)
+                return text;
+            // A reference alone converts as a formula would.
+            var formula = text.StartsWith("=") ? text : "=" + text;
+            var converted = to == XlReferenceStyle.xlR1C1 ? RangeClass.ToR1C1(formula, row, column) : RangeClass.ToA1(formula, row, column);
+            return text.StartsWith("=") ? converted : converted.Substring(1);
+        }
+
+        public InternationalIndexer International => new InternationalIndexer();
+        public dynamic get_International([Optional] object Index) => International[(XlApplicationInternational)A1.Given(Index)];
+
         public Range Intersect(Range Arg1, Range Arg2)
         {
             var first = (RangeClass)Arg1;
@@ -208,7 +279,11 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public WorksheetFunction WorksheetFunction { get; } = new WorksheetFunctionClass();
-        public Microsoft.Office.Core.FileDialogIndexer FileDialog { get; } = new Microsoft.Office.Core.FileDialogIndexer();
+        public Microsoft.Office.Core.FileDialogIndexer FileDialog { get; } = new Microsoft.Office.Core.FileDialogIndexer(
+            new System.Collections.Generic.KeyValuePair<string, string>("Excel Workbook", "*.xlsx"),
+            new System.Collections.Generic.KeyValuePair<string, string>("Excel Macro-Enabled Workbook", "*.xlsm"),
+            new System.Collections.Generic.KeyValuePair<string, string>("Excel Binary Workbook", "*.xlsb"),
+            new System.Collections.Generic.KeyValuePair<string, string>("Excel 97-2003 Workbook", "*.xls"));
         public Microsoft.Office.Core.FileDialog get_FileDialog(Microsoft.Office.Core.MsoFileDialogType Type) => FileDialog[Type];
         public int Build => 0;
         public string ActivePrinter { get; set; } = "";

@@ -76,11 +76,70 @@ namespace Microsoft.Office.Interop.Excel
         xlCellTypeLastCell = 11,
         xlCellTypeVisible = 12,
         xlCellTypeFormulas = -4123,
-        xlCellTypeComments = -4144
+        xlCellTypeComments = -4144,
+        xlCellTypeAllValidation = -4174
+    }
+
+    /// <summary>What SpecialCells(xlCellTypeConstants or xlCellTypeFormulas) keeps: numbers, text, logical values, errors.</summary>
+    [System.Flags]
+    public enum XlSpecialCellsValue
+    {
+        xlNumbers = 1,
+        xlTextValues = 2,
+        xlLogical = 4,
+        xlErrors = 16
+    }
+
+    public enum XlPasteType
+    {
+        xlPasteAll = -4104,
+        xlPasteFormulas = -4123,
+        xlPasteValues = -4163,
+        xlPasteFormats = -4122,
+        xlPasteComments = -4144,
+        xlPasteColumnWidths = 8
+    }
+
+    public enum XlPasteSpecialOperation
+    {
+        xlPasteSpecialOperationNone = -4142,
+        xlPasteSpecialOperationAdd = 2,
+        xlPasteSpecialOperationSubtract = 3,
+        xlPasteSpecialOperationMultiply = 4,
+        xlPasteSpecialOperationDivide = 5
+    }
+
+    public enum XlFileAccess
+    {
+        xlReadWrite = 2,
+        xlReadOnly = 3
+    }
+
+    public enum XlEnableCancelKey
+    {
+        xlDisabled = 0,
+        xlInterrupt = 1,
+        xlErrorHandler = 2
+    }
+
+    public enum XlCorruptLoad
+    {
+        xlNormalLoad = 0,
+        xlRepairFile = 1,
+        xlExtractData = 2
+    }
+
+    public enum XlApplicationInternational
+    {
+        xlDecimalSeparator = 3,
+        xlThousandsSeparator = 4,
+        xlListSeparator = 5
     }
 
     public enum XlFileFormat
     {
+        xlExcel4 = 33,
+        xlExcel12 = 50,
         xlOpenXMLWorkbook = 51,
         xlOpenXMLWorkbookMacroEnabled = 52,
         xlExcel8 = 56,

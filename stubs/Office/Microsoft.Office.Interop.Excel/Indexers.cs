@@ -83,3 +83,25 @@ namespace Microsoft.Office.Interop.Excel
         public override string ToString() => _range.get_Address();
     }
 }
+
+namespace Microsoft.Office.Interop.Excel
+{
+    /// <summary>Application.International[Index]: the settings of the invariant culture (list separator ",", decimal ".", thousands ",").</summary>
+    public sealed class InternationalIndexer
+    {
+        public object this[XlApplicationInternational Index]
+        {
+            get
+            {
+                var format = System.Globalization.CultureInfo.InvariantCulture;
+                switch (Index)
+                {
+                    case XlApplicationInternational.xlListSeparator: return format.TextInfo.ListSeparator;
+                    case XlApplicationInternational.xlDecimalSeparator: return format.NumberFormat.NumberDecimalSeparator;
+                    case XlApplicationInternational.xlThousandsSeparator: return format.NumberFormat.NumberGroupSeparator;
+                    default: throw A1.Error("The stand-in has no international setting " + Index + ".");
+                }
+            }
+        }
+    }
+}

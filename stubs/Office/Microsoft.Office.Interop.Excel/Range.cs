@@ -105,6 +105,15 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>Marks the cells for recalculation; the stand-in calculates nothing.</summary>
         void Dirty();
+
+        /// <summary>Calculates the cells; the stand-in calculates nothing.</summary>
+        dynamic Calculate();
+
+        /// <summary>Pastes what the clipboard holds; the stand-in has no clipboard, so this fails.</summary>
+        dynamic PasteSpecial([Optional] object Paste, [Optional] object Operation, [Optional] object SkipBlanks, [Optional] object Transpose);
+
+        /// <summary>The table (list object) that holds the range's first cell; null when none does.</summary>
+        ListObject ListObject { get; }
     }
 
     /// <summary>What a range counts and walks through: its cells, or its rows or columns (Range.Rows, Range.Columns).</summary>

@@ -79,6 +79,16 @@ namespace Microsoft.Office.Interop.Excel
         {
         }
 
+        public dynamic Calculate() => true;
+
+        public dynamic PasteSpecial([Optional] object Paste, [Optional] object Operation, [Optional] object SkipBlanks, [Optional] object Transpose)
+        {
+            throw A1.Error("PasteSpecial method of Range class failed: the stand-in has no clipboard.");
+        }
+
+        /// <summary>The stand-in's sheets hold no tables.</summary>
+        public ListObject ListObject => null;
+
         public Font Font => new FontClass(this);
         public Interior Interior => new InteriorClass(this);
         public Borders Borders => new BordersClass(this);

@@ -31,8 +31,16 @@ namespace Microsoft.Office.Interop.Excel
         object TintAndShade { get; set; }
     }
 
+    public partial interface Font
+    {
+        object OutlineFont { get; set; }
+        object Shadow { get; set; }
+    }
+
     public partial class FontClass
     {
+        public object OutlineFont { get => _range.GetFormat("Font.OutlineFont") ?? (object)false; set => _range.SetFormat("Font.OutlineFont", value); }
+        public object Shadow { get => _range.GetFormat("Font.Shadow") ?? (object)false; set => _range.SetFormat("Font.Shadow", value); }
         public object Bold { get => _range.GetFormat("Font.Bold") ?? (object)false; set => _range.SetFormat("Font.Bold", value); }
         public object Italic { get => _range.GetFormat("Font.Italic") ?? (object)false; set => _range.SetFormat("Font.Italic", value); }
         public object ThemeColor { get => _range.GetFormat("Font.ThemeColor"); set => _range.SetFormat("Font.ThemeColor", value); }

@@ -76,6 +76,17 @@ namespace Microsoft.Office.Interop.Excel
         void RunAutoMacros(XlRunAutoMacro Which);
 
         CustomViews CustomViews { get; }
+
+        /// <summary>Whether the workbook's structure (its sheets) is protected; the stand-in protects none.</summary>
+        bool ProtectStructure { get; }
+
+        /// <summary>A workbook shared for editing by several users; the stand-in's are not.</summary>
+        bool MultiUserEditing { get; }
+
+        bool ReadOnlyRecommended { get; set; }
+
+        /// <summary>Opens the workbook read-only or read-write; the stand-in's are always writable.</summary>
+        void ChangeFileAccess(XlFileAccess Mode, [Optional] object WritePassword, [Optional] object Notify);
     }
 
     [ComImport, Guid("C41B45BD-6C99-4C1B-BDEB-148DB090FA4E")]
@@ -145,6 +156,14 @@ namespace Microsoft.Office.Interop.Excel
         public dynamic LinkSources([Optional] object Type) => null;
 
         public void RunAutoMacros(XlRunAutoMacro Which)
+        {
+        }
+
+        public bool ProtectStructure => false;
+        public bool MultiUserEditing => false;
+        public bool ReadOnlyRecommended { get; set; }
+
+        public void ChangeFileAccess(XlFileAccess Mode, [Optional] object WritePassword, [Optional] object Notify)
         {
         }
 

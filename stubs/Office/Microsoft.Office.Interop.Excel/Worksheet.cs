@@ -60,6 +60,9 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>True while the sheet has a filter; false removes it and shows its rows.</summary>
         bool AutoFilterMode { get; set; }
 
+        /// <summary>Whether the sheet's filter hides rows (a column's criteria are set).</summary>
+        bool FilterMode { get; }
+
         /// <summary>A cell whose formula refers to itself; the stand-in calculates nothing, so none.</summary>
         Range CircularReference { get; }
 
@@ -175,6 +178,8 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public AutoFilter AutoFilter => Filter;
+
+        public bool FilterMode => Filter != null && Filter.Filters.Cast<Filter>().Any(filter => filter.On);
 
         public bool AutoFilterMode
         {

@@ -1,6 +1,8 @@
-// Stands in for Office (Office): a document's custom XML parts, and the classes behind them.
+// Stands in for Office (Office): a document's custom XML parts, and the classes behind them. A part
+// added is kept as its XML text, its namespace that of its root element.
 using System.Collections;
 using System.Collections.Generic;
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Core
@@ -13,6 +15,12 @@ namespace Microsoft.Office.Core
 
         /// <summary>Removes the part from its document.</summary>
         void Delete();
+
+        /// <summary>The part's XML.</summary>
+        string XML { get; }
+
+        /// <summary>Office's own parts (the document's properties) can't be deleted; the stand-in keeps none.</summary>
+        bool BuiltIn { get; }
     }
 
     [ComImport, Guid("0388B764-577E-48CF-9603-E5C782CC4DFA")]
@@ -20,6 +28,15 @@ namespace Microsoft.Office.Core
     {
         /// <summary>The document's parts whose root element is in the namespace.</summary>
         CustomXMLParts SelectByNamespace(string NamespaceURI);
+
+        int Count { get; }
+
+        /// <summary>A part by its 1-based position.</summary>
+        [IndexerName("_Default")]
+        CustomXMLPart this[object Index] { get; }
+
+        /// <summary>Adds a part of the XML to the document.</summary>
+        CustomXMLPart Add([Optional] object XML, [Optional] object SchemaCollection);
     }
 
     public class CustomXMLPartClass : CustomXMLPart
@@ -32,7 +49,14 @@ namespace Microsoft.Office.Core
             NamespaceURI = namespaceUri;
         }
 
+        internal CustomXMLPartClass(List<CustomXMLPartClass> document, string namespaceUri, string xml) : this(document, namespaceUri)
+        {
+            XML = xml;
+        }
+
         public string NamespaceURI { get; }
+        public string XML { get; } = "";
+        public bool BuiltIn => false;
 
         public void Delete() => _document.Remove(this);
     }
@@ -55,6 +79,22 @@ namespace Microsoft.Office.Core
 
         public CustomXMLParts SelectByNamespace(string NamespaceURI) =>
             new CustomXMLPartsClass(Document, Document.FindAll(part => part.NamespaceURI == NamespaceURI));
+
+        private List<CustomXMLPartClass> Parts => _selected ?? Document;
+
+        public int Count => Parts.Count;
+
+        [IndexerName("_Default")]
+        public CustomXMLPart this[object Index] => Index is int position && position >= 1 && position <= Parts.Count
+            ? Parts[position - 1] : throw new COMException("No custom XML part " + Index + ".");
+
+        public CustomXMLPart Add([Optional] object XML, [Optional] object SchemaCollection)
+        {
+            var xml = XML as string ?? "";
+            var part = new CustomXMLPartClass(Document, xml.Length == 0 ? "" : System.Xml.Linq.XDocument.Parse(xml).Root.Name.NamespaceName, xml);
+            Document.Add(part);
+            return part;
+        }
 
         /// <summary>A copy, so a part can delete itself while the parts are enumerated.</summary>
         public IEnumerator GetEnumerator() => new List<CustomXMLPartClass>(_selected ?? Document).GetEnumerator();

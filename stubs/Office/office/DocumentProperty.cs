@@ -7,7 +7,7 @@ namespace Microsoft.Office.Core
     public interface DocumentProperty
     {
         string Name { get; set; }
-        object Value { get; set; }
+        dynamic Value { get; set; }
         MsoDocProperties Type { get; set; }
 
         /// <summary>The stand-in's properties hold their own values; none is linked to content.</summary>
@@ -34,7 +34,7 @@ namespace Microsoft.Office.Core
         public string Name { get; set; }
 
         /// <summary>Office stores a property's value as its type: setting converts the value as Office does.</summary>
-        public object Value
+        public dynamic Value
         {
             get => _value;
             set => _value = Convert(value, Type);

@@ -18,6 +18,61 @@ namespace Microsoft.Office.Core
 
         /// <summary>-1 when the user chose, 0 when the dialog was cancelled.</summary>
         int Show();
+
+        /// <summary>The file types the dialog offers.</summary>
+        FileDialogFilters Filters { get; }
+    }
+
+    [ComImport, Guid("1DD46045-B6B7-4E4F-A983-C32E1BC160AD")]
+    public interface FileDialogFilters : IEnumerable
+    {
+        int Count { get; }
+        FileDialogFilter Item(int Index);
+        FileDialogFilter Add(string Description, string Extensions, [Optional] object Position);
+        void Clear();
+    }
+
+    [ComImport, Guid("5F99872C-2D76-4188-847A-F949BFF44273")]
+    public interface FileDialogFilter
+    {
+        string Description { get; }
+        /// <summary>The patterns, such as "*.xlsx".</summary>
+        string Extensions { get; }
+    }
+
+    public class FileDialogFilterClass : FileDialogFilter
+    {
+        public FileDialogFilterClass(string description, string extensions)
+        {
+            Description = description;
+            Extensions = extensions;
+        }
+
+        public string Description { get; }
+        public string Extensions { get; }
+    }
+
+    public class FileDialogFiltersClass : FileDialogFilters
+    {
+        private readonly List<FileDialogFilter> _filters = new List<FileDialogFilter>();
+
+        public int Count => _filters.Count;
+
+        public FileDialogFilter Item(int Index) => Index >= 1 && Index <= _filters.Count ? _filters[Index - 1] : throw new COMException("No filter " + Index + ".");
+
+        public FileDialogFilter Add(string Description, string Extensions, [Optional] object Position)
+        {
+            var filter = new FileDialogFilterClass(Description, Extensions);
+            if (Position is int at && at >= 1 && at <= _filters.Count)
+                _filters.Insert(at - 1, filter);
+            else
+                _filters.Add(filter);
+            return filter;
+        }
+
+        public void Clear() => _filters.Clear();
+
+        public IEnumerator GetEnumerator() => _filters.ToArray().GetEnumerator();
     }
 
     [ComImport, Guid("B87409A8-7723-412F-ADE0-AB5373D70923")]
@@ -43,6 +98,7 @@ namespace Microsoft.Office.Core
         public bool AllowMultiSelect { get; set; }
         public MsoFileDialogType DialogType { get; }
         public FileDialogSelectedItems SelectedItems => this;
+        public FileDialogFilters Filters { get; } = new FileDialogFiltersClass();
 
         public int Show()
         {
@@ -60,6 +116,29 @@ namespace Microsoft.Office.Core
     /// <summary>Application.FileDialog[Type], a property that takes an argument.</summary>
     public sealed class FileDialogIndexer
     {
-        public FileDialog this[MsoFileDialogType Type] => new FileDialogClass(Type);
+        private readonly KeyValuePair<string, string>[] _saveFormats;
+
+        public FileDialogIndexer()
+        {
+            _saveFormats = new KeyValuePair<string, string>[0];
+        }
+
+        /// <summary>An application whose Save As dialog offers its file formats (description, pattern).</summary>
+        public FileDialogIndexer(params KeyValuePair<string, string>[] saveFormats)
+        {
+            _saveFormats = saveFormats;
+        }
+
+        public FileDialog this[MsoFileDialogType Type]
+        {
+            get
+            {
+                var dialog = new FileDialogClass(Type);
+                if (Type == MsoFileDialogType.msoFileDialogSaveAs)
+                    foreach (var format in _saveFormats)
+                        dialog.Filters.Add(format.Key, format.Value);
+                return dialog;
+            }
+        }
     }
 }
