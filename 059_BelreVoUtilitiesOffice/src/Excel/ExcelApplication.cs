@@ -11,7 +11,7 @@ namespace BelreVo.Utilities.Office.Excel
    /// Excel's wrapper, as PowerPointApplication and WordApplication are PowerPoint's and Word's:
    /// the application object of the host and what the program asks of it.
    /// </summary>
-   public class ExcelApplication : OfficeApplication
+   public partial class ExcelApplication : OfficeApplication
    {
       public ExcelApplication(object app) : base(app)
       {

@@ -99,16 +99,16 @@ namespace BelreVo.Utilities.Office.Excel
         /// Gets a range's address in A1 notation.
         /// </summary>
         /// <param name="rng"></param>
-        /// <param name="returnExternalAddress">True - if the original address should include the worksheet name.</param>
+        /// <param name="includeWorkbook">True - if the original address should include the worksheet name.</param>
         /// <returns>The address in A1 notation if rng is not null or empty string.</returns>
         [DebuggerStepThrough]
-        public static string SafeGetAddress(this Excel.Range rng, bool returnExternalAddress)
+        public static string SafeGetAddress(this Excel.Range rng, bool includeWorkbook)
         {
             if (rng == null)
                 return String.Empty;
             // Type.Missing leaves External at Excel's default, which gives a sheet-local address.
             // Passing true adds the workbook and sheet prefix.
-            object actualValue = returnExternalAddress == true ? true : Type.Missing;
+            object actualValue = includeWorkbook == true ? true : Type.Missing;
             try
             {
                 // Both anchors are false, so the address is relative, for example A1 rather than
@@ -215,7 +215,7 @@ namespace BelreVo.Utilities.Office.Excel
         /// <param name="searchOrder">XlSearchOrder.  Denotes whether to search in a row-wise or column-wise fashion.</param>
         /// <param name="matchCase">True - the case of the search string matters when searching.</param>
         /// <returns>True - if the search criteria is found in the Range.</returns>
-        public static bool ContainsString(this Excel.Range searchRange, string what, Excel.XlFindLookIn lookIn, Excel.XlSearchOrder searchOrder, bool matchCase)
+        public static bool ContainsString(this Excel.Range searchRange, string what, Excel.XlFindLookIn lookIn, Excel.XlSearchOrder searchOrder = Excel.XlSearchOrder.xlByRows, bool matchCase = false)
         {
             Excel.Range found = searchRange.FindString(what, lookIn, searchOrder, matchCase);
             // Range.Find keeps its LookIn, LookAt, SearchOrder and MatchCase arguments for the
