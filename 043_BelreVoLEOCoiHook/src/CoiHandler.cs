@@ -10,6 +10,7 @@ using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.DataService;
 using BelreVo.Interop.DMNative;
 using BelreVo.Interop.BelreVo_API;
+using BelreVo.Interop.SSLib;
 using BelreVo.LEO.CoiHook.CydaDex;
 using BelreVo.LEO.CoiHook.CydaDex.Audit;
 using BelreVo.LEO.CoiHook.Fql;
@@ -1122,7 +1123,7 @@ namespace BelreVo.LEO.CoiHook
 			var autoResizePerWrkBk = _excel.AutoResizePerWrkBk;
 			// The server preference applies only when the workbook setting is Auto. Otherwise the
 			// workbook's yes or no decides.
-			if (autoResizePerWrkBk == Constants.AutoResizeSetting.Auto)
+			if (autoResizePerWrkBk == Constants.AutoResizeSetting.AutoResizeNone)
 			{
 				_arrayResize = extractBinaryUserSetting(settingsLocker, "FDSResizeArrays_UserPref", true);
 			}
@@ -1847,6 +1848,7 @@ namespace BelreVo.LEO.CoiHook
 
 		#region Handler State
 
+		private static LeoExcelApp _excel;
 		private static FendemexHolder _fendemex;
 		private static CacheManager _cache;
 		private static ICoiDirectorInternal _director;
@@ -2988,7 +2990,7 @@ namespace BelreVo.LEO.CoiHook
 				// snapshot that is shared for the whole refresh. It is reset to null at the start
 				// and end.
 				return _mode == Constants.UdfMode.Refresh
-					? ExcelNowHandler.ParseWithTimeSnapshot(request, ref truncRequest, ref _timeSnapshot)
+					? ExcelNowHandler.ParseWithTimeSnapshot(request, out truncRequest, ref _timeSnapshot)
 					: ExcelNowHandler.ParseForTimeValue(request, out truncRequest);
 			}
 			catch (Exception ex)
@@ -3600,7 +3602,7 @@ namespace BelreVo.LEO.CoiHook
 		private bool UseFilterSaver()
 		{
 			var workbookSetting = _excel.FilterSaverWorkbook;
-			if (workbookSetting == Constants.FilterSaverSetting.Default)
+			if (workbookSetting == Constants.FilterSaverSetting.None)
 			{
 				return _filterSaverGlobal;
 			}

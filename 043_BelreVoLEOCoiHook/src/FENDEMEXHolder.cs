@@ -47,7 +47,7 @@ namespace BelreVo.LEO.CoiHook
 
         public void RenewReference()
         {
-            FendemexApi.RenewFendemexReference(ref _fdsApi);
+            FendemexApi.RenewFendemexReference(ref _fdsApi, Constants.ProductName);
         }
     }
 }

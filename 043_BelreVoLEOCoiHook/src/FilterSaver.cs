@@ -44,6 +44,7 @@ namespace BelreVo.LEO.CoiHook
     
     internal partial class FilterSaver : IFilterSaver
     {
+            private readonly ExcelApplication _excel;
             private int _filterCount;
             private CustomView _view;
             private const string ViewName = "__FDSREFRESHVIEW__";

@@ -19,6 +19,7 @@ using BelreVo.Utilities.Office.Excel;
 using Microsoft.Office.Core;
 using Microsoft.Office.Interop.Excel;
 using Newtonsoft.Json;
+using static BelreVo.Utilities.Office.Excel.WorkbookPropertyBase<System.Enum>;
 using H = BelreVo.LEO.CoiHook.CacheComparisonUtilities;
 using P = BelreVo.LEO.CoiHook.Properties;
 
@@ -150,9 +151,9 @@ namespace BelreVo.LEO.CoiHook
             _oldAuditCells = new List<Range>();
             _newAuditCells = new List<AuditData>();
 
-            _autoResize = new DeletableWorkbookProperty<Constants.AutoResizeSetting>("BelreVoAutoResize", Constants.AutoResizeSetting.Default, Constants.AutoResizeSetting.Default);
+            _autoResize = new DeletableWorkbookProperty<Constants.AutoResizeSetting>("BelreVoAutoResize", Constants.AutoResizeSetting.AutoResizeNone, Constants.AutoResizeSetting.AutoResizeNone);
             _searchOrder = new WorkbookProperty<Constants.SearchOrderSetting>("=fdsSearchOrder", default(Constants.SearchOrderSetting));
-            _filterSaver = new DeletableWorkbookProperty<Constants.FilterSaverSetting>("=fdsFilterSaver", Constants.FilterSaverSetting.Default, Constants.FilterSaverSetting.Default);
+            _filterSaver = new DeletableWorkbookProperty<Constants.FilterSaverSetting>("=fdsFilterSaver", Constants.FilterSaverSetting.None, Constants.FilterSaverSetting.None);
         }
 
         public bool SaveStateAndSuppressInput()
@@ -2003,7 +2004,7 @@ namespace BelreVo.LEO.CoiHook
             {
                 for (var area = 1; area <= validationCells.Areas.Count; area++)
                 {
-                    var a = validationCells.Areas[area];
+                    var a = validationCells.Areas.Item(area);
                     for (var r = 1; r <= a.Rows.Count; r++)
                     {
                         for (var c = 1; c <= a.Columns.Count; c++)
@@ -2133,7 +2134,7 @@ namespace BelreVo.LEO.CoiHook
                         rowColRange.FormulaArray = formula;
                     else
                     {
-                        rowColRange.AssignRangeFormula(new RangeFormula(formula, IsDynamicArrayAware ? FormulaProperty.RangeFormula : FormulaProperty.Legacy));
+                        rowColRange.AssignRangeFormula(new RangeFormula(formula, IsDynamicArrayAware ? FormulaProperty.Formula2 : FormulaProperty.Formula));
                         // A dynamic array's rowColRange is only the anchor cell, so the full
                         // stored size is resized again here to reach the cells the spill will
                         // cover.

@@ -59,7 +59,7 @@ namespace BelreVo.LEO.CoiHook
             {
                 Log.Warn("Failed to get the active Excel window from Director. Will launch progress-meter without a parent.", exp);
             }
-            var result = _progressMeter.Start(title, status, disableXL: false, parentHandle: parent, showOverOfficeWindow: true);
+            var result = _progressMeter.Start(title, status, indeterminate: false, hwnd: parent, cancelable: true);
             // Start can report ERROR or USER_CANCEL; HandleResult logs the first and raises
             // Canceled for the second, but construction carries on either way.
             HandleResult(result);

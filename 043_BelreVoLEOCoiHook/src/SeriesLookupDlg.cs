@@ -33,7 +33,7 @@ namespace BelreVo.LEO.CoiHook
                 }
                 // The selection is captured before the dialog opens, because the dialog takes
                 // focus and the placement needs the range the user had chosen.
-                DataPlacementHelper.OriginalSelection = excel.Selection;
+                DataPlacementHelper.OriginalSelection = excel.Selection as Excel.Range;
                 var outputData = LaunchHtmlDialog(owner);
                 // A cancelled dialog, unreadable JSON and an empty result all end here with a
                 // warning and nothing written to the sheet.

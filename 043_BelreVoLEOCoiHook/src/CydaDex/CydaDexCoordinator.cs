@@ -29,6 +29,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             "again, contact BelreVo Support for further assistance.";
 
         private readonly OfficeAppInfo _appInfo; // Set in constructor
+        private readonly LeoExcelApp _excel;
 
         private readonly Constants.RefreshScope _scope;
 
@@ -134,7 +135,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
         /// <param name="operationId">Unique Guid retrieved from web </param>
         public void RefreshQueuedTablesTraced(string operationId)
         {
-            using (var rootSpan = InitSpan("cydadex - refresh queued tables").StartActive())
+            using (var rootSpan = "cydadex - refresh queued tables".InitSpan().StartActive())
             {
                 RefreshQueuedTables(operationId);
             }
@@ -165,7 +166,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                     // For example, the second table at "Sheet1!B2" is tagged "Table #2: B2".
                     formula.Tag = $"Table #{++tableNum}: {GetCellPortionOfAddress(formula.Address)}";
                     var tableSpan = Tracing.ForTable(
-                        InitSpan("cydadex - process table").WithTag("cydadex.operation_id", operationId), formula, tableNum)
+                        "cydadex - process table".InitSpan().WithTag("cydadex.operation_id", operationId), formula, tableNum)
                         .Start();
                     FormulaWork work = null;
                     void UpdateNames()
@@ -182,7 +183,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                         }
 
                     }
-                    using (InitSpan("cydadex - prep and clear").AsChildOf(tableSpan).StartActive())
+                    using ("cydadex - prep and clear".InitSpan().AsChildOf(tableSpan).StartActive())
                     {
                         work = new FormulaWork(formula, CancellationToken, this, CallUpdateProgressMeter, tableSpan);
                         // The work must be added to _pendingFormulaWork before Task.Run starts. If
@@ -289,7 +290,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             }
             IStachData stachData = packages[0].StachData;
             IProcessedTable table0 = work.Table;
-            var direction = table0.DataItemsInRow ? FormatInfo.ApplyDirection.Row : FormatInfo.ApplyDirection.Column;
+            var direction = table0.DataItemsInRow ? FormatInfo.ApplyDirection.Rows : FormatInfo.ApplyDirection.Columns;
             var dataItemFormats = StachParser.GetFormatMetadata(stachData, direction);
             Cydadex.Proto.General.DimensionSpec identifiers = CydaDexService.GetIdentifiersData(table0);
             if (dataItemFormats.Length != 1 || identifiers.Values.Count != 1 || dataItemFormats[0].DatalinkIds.Length < 1)
@@ -555,7 +556,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                     result = FormulaMessage(GenericErrorFormulaText, formula);
                 }
             }
-            else if (ex is CydaDexService.FdsReportServiceFailureException)
+            else if (ex is CydaDexService.AlvatecReportServiceFailureException)
             {
                 result = ex.Message;
             }

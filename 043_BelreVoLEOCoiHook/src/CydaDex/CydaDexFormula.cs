@@ -221,7 +221,7 @@ public class CydaDexFormula
     {
         // A range on either axis fixes where output goes, so an explicit anchor conflicts with it.
         // With no range on either axis, an anchor is the only placement and is required.
-        if (this.Identifiers.Type == DynamicInputType.Range || this.DataItems.Type == DynamicInputType.Range)
+        if (this.Identifiers.Type == DynamicInput.InputType.Range || this.DataItems.Type == DynamicInput.InputType.Range)
         {
             // We can infer the ouput anchors
             if (this.HasOutputAnchor)
@@ -231,7 +231,7 @@ public class CydaDexFormula
             }
         }
 
-        if (this.Identifiers.Type != DynamicInputType.Range && this.DataItems.Type != DynamicInputType.Range)
+        if (this.Identifiers.Type != DynamicInput.InputType.Range && this.DataItems.Type != DynamicInput.InputType.Range)
         {
             if (!this.HasOutputAnchor)
             {
@@ -253,11 +253,11 @@ public class CydaDexFormula
             {
                 string.Format("=CYDADEX at {0}", this.FormulaCell.SafeGetAddress()),
                 string.Format(
-                    "Identifiers is {0}", this.Identifiers.Type == DynamicInputType.Range
+                    "Identifiers is {0}", this.Identifiers.Type == DynamicInput.InputType.Range
                     ? string.Format("Range referencing {0}", this.Identifiers.Range.SafeGetAddress())
                     : $"Set with value of `{this.Identifiers.Set}`"),
                 string.Format(
-                    "Data Items is {0}", this.DataItems.Type == DynamicInputType.Range
+                    "Data Items is {0}", this.DataItems.Type == DynamicInput.InputType.Range
                     ? string.Format("Range referencing {0}", this.DataItems.Range.SafeGetAddress())
                     : $"Set with value of `{this.DataItems.Set}`"),
                 string.Format(

@@ -7,6 +7,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
     partial class CydaDexNameHandler
     {
         private readonly Constants.RefreshScope _scope;
+        private readonly LeoExcelApp _excel;
 
         /// <summary>
         /// _excel is declared in the other part of this partial class.

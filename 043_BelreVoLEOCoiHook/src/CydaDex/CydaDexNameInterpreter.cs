@@ -29,7 +29,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                 var ranges = GetRangesFromWorksheetName(cydaDexName, worksheet);
                 // Range areas and cells are 1-based in Excel interop; the formula is taken as the
                 // first cell of the first area, so the union must keep the formula cell first.
-                return ranges[0].Areas[1].Cells[1]; // We are using the assumption that the formula is in the first cell of the Name's first area
+                return ranges[0].Areas.Item(1).Cells[1]; // We are using the assumption that the formula is in the first cell of the Name's first area
             }
             catch (Exception e)
             {

@@ -242,11 +242,11 @@ namespace BelreVo.LEO.CoiHook.CydaDex
         {
             switch (e)
             {
-                case OfficePreferences.LabelsTypeEnum.NoLabels:
+                case OfficePreferences.LabelsTypeEnum.None:
                     return "none";
-                case OfficePreferences.LabelsTypeEnum.Names:
+                case OfficePreferences.LabelsTypeEnum.CompanyNamesOnly:
                     return "companynames";
-                case OfficePreferences.LabelsTypeEnum.DataItems:
+                case OfficePreferences.LabelsTypeEnum.DataItemsOnly:
                     return "dataitems";
                 case OfficePreferences.LabelsTypeEnum.All:
                 // Any unknown preference value maps to "all".

@@ -13,6 +13,7 @@ using System.Linq;
 using System.Threading;
 using Resources = BelreVo.LEO.CoiHook.Properties.Resources;
 using Trace = System.Diagnostics.Trace;
+using Atlas = BelreVo.Utilities.Atlas;
 
 namespace BelreVo.LEO.CoiHook.CydaDex
 {
@@ -24,6 +25,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
         /// </summary>
         enum CydaDexRefreshMode { NotInRefresh, RefreshingTableData, ReturningFormulaText }
         readonly ICoiDirectorInternal _director;
+        readonly LeoExcelApp _excel;
         readonly string _operationId;
         readonly string _actionId;
         readonly bool _isHarmonizedRefresh;

@@ -465,7 +465,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             const uint Array = 0;
             const uint Input = 1;
 
-            return direction == TableAxis.Rows ? Array : Input;
+            return direction == TableAxis.X ? Array : Input;
         }
 
         #endregion

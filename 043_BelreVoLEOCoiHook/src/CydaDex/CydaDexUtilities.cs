@@ -116,11 +116,11 @@ public static class CydaDexUtilities
     {
         switch (OfficePreferences.FdsFormulaSettings.NaTypeText)
         {
-            case OfficePreferences.NaTypeEnum.NIELSEN_NA:
+            case OfficePreferences.NaTypeEnum.PoundNA:
                 return "#N/A";
-            case OfficePreferences.NaTypeEnum.NIELSEN_ZERO:
+            case OfficePreferences.NaTypeEnum.Zero:
                 return "0";
-            case OfficePreferences.NaTypeEnum.EMPTY_CELL:
+            case OfficePreferences.NaTypeEnum.Blank:
                 return null;
             default:
                 return null; // by default, excel stores null as empty so we don't even have to explicitly say N/A a second way

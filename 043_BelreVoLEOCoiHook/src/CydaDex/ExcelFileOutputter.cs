@@ -136,6 +136,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             private RenderImplChoice _renderingChoice;
             private string _excelFilename = "";
             private Workbook _wb;
+            private Utilities.Office.Excel.ExcelApplication _excel;
             private PerformanceMetrics _performanceMetrics;
 
             public Renderer(string excelFilename, IProcessedTable table, CancellationToken token)
@@ -234,7 +235,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                     try
                     {
                         using (new Utilities.Office.Excel.ExcelDisableDisplayAlerts(_excel))
-                        using (new ConditionalExcelDisableEvents(((Utilities.Office.OfficeApplication)_excel).OfficeApp as Application, Settings.DisableExcelEventsOnWbCloseForAlvatecReport))
+                        using (new ConditionalExcelDisableEvents(((Utilities.Office.OfficeApplication)_excel).OfficeApp as Application, Settings.DisableExcelEventsOnWbCloseForFdsReport))
                         {
                             // This line clears the clipboard
                             // Needed according to https://support.microsoft.com/en-us/kb/316889
@@ -408,6 +409,8 @@ namespace BelreVo.LEO.CoiHook.CydaDex
 
             private partial class ConditionalExcelDisableEvents : IDisposable
             {
+                private readonly Utilities.Office.Excel.ExcelDisableEvents _excelDisableEvents;
+
                 /// <summary>
                 /// Events are suppressed only when the flag is set; otherwise this wrapper does
                 /// nothing on dispose.

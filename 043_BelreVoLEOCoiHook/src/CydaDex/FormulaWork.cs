@@ -193,7 +193,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             // Any extension containing "xls" (e.g. .xls, .xlsx, .xlsm) is treated as a workbook;
             // everything else is parsed as JSON into a single package.
             if (fileInfo.Extension.ToLower().Contains("xls"))
-                result = new TableHolder(filename, isCached: false);
+                result = new TableHolder(filename, needCleanUp: false);
             else
             {
                 // Assume json

@@ -18,15 +18,15 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             {
                 // Set inputs place labels three columns left of the data, and are only handled on
                 // the Y axis.
-                if (axis == TableAxis.XAxis)
+                if (axis == TableAxis.X)
                     throw new NotSupportedException("Set input on X axis not supported");
                 else
                     return new Point(-3, 0);
             }
 
             //input calls enough rowGaps
-            int x = axis == TableAxis.XAxis ? 0 : (input.Range.Column - startingCell.Column) - 1;
-            int y = axis == TableAxis.XAxis ? (input.Range.Row - startingCell.Row) - 1 : 0;
+            int x = axis == TableAxis.X ? 0 : (input.Range.Column - startingCell.Column) - 1;
+            int y = axis == TableAxis.X ? (input.Range.Row - startingCell.Row) - 1 : 0;
 
             return new Point(x, y);
         }

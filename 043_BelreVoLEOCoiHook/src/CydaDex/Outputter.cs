@@ -184,7 +184,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
         private static void AdjustAlvatecReportForHeaders(IProcessedTable processedTable, IStachData stach)
         {
             //for ALVATEC reports that have header rows, we need to adjust the body output
-            if (processedTable is ProcessedRefreshableReport && stach.TableType == StachTableType.AlvatecReport)
+            if (processedTable is ProcessedRefreshableReport && stach.TableType == StachType.ColumnOrganized)
             {
                 int numHeaderRows = stach.Headers.GetLength(0);
                 int numHeaderColumns = stach.Headers.GetLength(1);
@@ -201,7 +201,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
 
         private static void TransformAlvatecReportStrings(IProcessedTable processedTable, object[,] outputData)
         {
-            TransformAlvatecReportStrings(processedTable, outputData, Settings.DisableAlvatecReportTextPrefix, Settings.AlvatecReportPrefixNonNumericStrings);
+            TransformAlvatecReportStrings(processedTable, outputData, Settings.DisableFdsReportTextPrefix, Settings.FdsReportPrefixNonNumericStrings);
         }
 
         /// <summary>

@@ -59,10 +59,10 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                 : base(processedTable)
             {
                 // Literal input counts its actual entries; any other input type counts as 1.
-                _identifierCount = processedTable.Formula.Identifiers.Type == InputType.Literal
+                _identifierCount = processedTable.Formula.Identifiers.Type == DynamicInput.InputType.Range
                     ? processedTable.IdentifiersInputData.Count()
                     : 1;
-                _dataItemCount = processedTable.Formula.DataItems.Type == InputType.Literal
+                _dataItemCount = processedTable.Formula.DataItems.Type == DynamicInput.InputType.Range
                     ? processedTable.DataItemsInputData.Count()
                     : 1;
                 _inputWithArguments = GetInputWithArgument(processedTable);

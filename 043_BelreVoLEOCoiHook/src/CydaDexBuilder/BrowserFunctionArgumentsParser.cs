@@ -10,7 +10,7 @@ namespace BelreVo.LEO.CoiHook.CydaDexBuilder
     /// Deserializes only the first argument, read as a JSON string. Extra arguments are ignored,
     /// and an empty array gives default(T).
     /// </summary>
-    public static T Parse<T>(Array arguments)
+    public static T Parse<T>(this Array arguments)
     {
       try
       {

@@ -30,6 +30,13 @@ namespace BelreVo.LEO.CoiHook.CydaDexBuilder
             #region Constructors
             public RangeInfo() { }
 
+            public string Address { get; set; }
+
+            /// <summary>
+            /// The contents of the range's non-empty cells, by their cleaned addresses.
+            /// </summary>
+            public Dictionary<string, string> Values { get; set; }
+
             public RangeInfo(ExcelApplication excel, string address)
             {
                 PopulateProperties(excel, address);
@@ -97,11 +104,41 @@ namespace BelreVo.LEO.CoiHook.CydaDexBuilder
         private partial class LaunchCellRefInput
         {
             public LaunchCellRefInput() { }
+
+            public string Title { get; set; }
+
+            public bool UseRangeSelection { get; set; }
+
+            public bool AllowCrossWorksheetReferences { get; set; }
         }
 
         #endregion
 
         private ManualResetEventSlim _mre = new ManualResetEventSlim();
+
+        /// <summary>
+        /// The namespace of the builder's functions and events in the page's JavaScript API.
+        /// </summary>
+        private const string CydaDexBuilderJsNamespace = "ALVATEC.promise.cydadexBuilder";
+
+        private readonly ExcelApplication _excelApp;
+        private readonly ICoiDirectorInternal _coiDirector;
+        private readonly IntPtr _owner;
+        private readonly BrowserControl _browser;
+        private RangeInfo _getCellContentsResult;
+
+        /// <summary>
+        /// Excel's window as the owner of a WinForms window.
+        /// </summary>
+        private class WindowWrapper : Forms.IWin32Window
+        {
+            public WindowWrapper(IntPtr handle)
+            {
+                Handle = handle;
+            }
+
+            public IntPtr Handle { get; }
+        }
 
         public CydaDexBuilder(ExcelApplication excelApp, ICoiDirectorInternal coiDirector, IntPtr owner) : base(excelApp)
         {
@@ -304,7 +341,7 @@ namespace BelreVo.LEO.CoiHook.CydaDexBuilder
                 }
                 // The selection is recorded before any move to DestinationCell, so placement can
                 // still see what was selected when the dialog closed.
-                DataPlacementHelper.OriginalSelection = _excelApp.Selection;
+                DataPlacementHelper.OriginalSelection = _excelApp.Selection as Range;
 
                 // if specified, move cursor to chosen cell first
                 if (!string.IsNullOrWhiteSpace(results.DestinationCell))

@@ -5,7 +5,7 @@ namespace BelreVo.LEO.CoiHook.Fql
 	/// </summary>
 	internal class FendemexFqlResponse : FqlResponse
 	{
-		public FendemexFqlResponse(object result, object hyperlink)
+		public FendemexFqlResponse(object result = null, object hyperlink = null)
 			: base(ReplaceNaWithNull(result), hyperlink) {}
 
 		private static bool ElementIsNa(object element)

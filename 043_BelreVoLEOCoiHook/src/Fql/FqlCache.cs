@@ -150,6 +150,7 @@ namespace BelreVo.LEO.CoiHook.Fql
     partial class WorkbookCacheCollection
     {
         private readonly Dictionary<Workbook, WorkbookCache> _workbookCache;
+        private readonly LeoExcelApp _excel;
 
         public WorkbookCacheCollection(LeoExcelApp app)
         {
@@ -214,7 +215,7 @@ namespace BelreVo.LEO.CoiHook.Fql
                 }
 
                 // if we're on excel 2016 (non sse), need a non-null, empty, cached sheet so FromCache in CoiFunction code doesn't bypass looking at the in-memory cache
-                var blankCache = _excel.GetBlankCacheSheet();
+                var blankCache = LeoExcelApp.GetBlankCacheSheet(_excel.ActiveWorkbook);
                 return blankCache != null;
             }
             catch (Exception e)
@@ -261,6 +262,7 @@ namespace BelreVo.LEO.CoiHook.Fql
     partial class CacheManager
     {
         private readonly WorkbookCacheCollection _caches;
+        private readonly LeoExcelApp _excel;
 
         public CacheManager(LeoExcelApp excel)
         {
