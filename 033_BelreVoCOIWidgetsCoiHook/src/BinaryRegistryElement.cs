@@ -19,7 +19,8 @@ namespace BelreVo.COIWidgets.CoiHook
         /// <param name="events">SettingEvents instnace from SettingsManagerViewModel.</param>
         /// <param name="toolTip">The checkbox tooltip.</param>
         /// <param name="isSettingEnabled">Whether the setting should be enabled/visible.</param>
-        public BinaryRegistryElement(string content, string registryPath, string settingName, bool defaultValue, SettingEvents events, string toolTip = null, bool isSettingEnabled = true)
+        /// <param name="suppressSave">The setting is written only when the dialog raises Saved, never on a change; every element here does so.</param>
+        public BinaryRegistryElement(string content, string registryPath, string settingName, bool defaultValue, SettingEvents events, string toolTip = null, bool isSettingEnabled = true, bool suppressSave = false)
             : base(content, registryPath, settingName, defaultValue, events, toolTip, isSettingEnabled)
         { }
 

@@ -135,6 +135,15 @@ namespace BelreVo.COIWidgets.CoiHook
             }
         }
 
+        /// <summary>
+        /// The active Office window, which owns the dialogs the handler opens; zero when there is none.
+        /// </summary>
+        private IntPtr GetHwnd()
+        {
+            OfficeWindow.GetActiveOfficeWindow(CoiDirectorInternal, out var hwnd);
+            return hwnd;
+        }
+
         private static void RegEditorClosed(object sender, EventArgs e)
         {
             _regeditLaunched = false;

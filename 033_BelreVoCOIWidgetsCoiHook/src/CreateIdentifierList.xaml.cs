@@ -25,6 +25,7 @@ namespace BelreVo.COIWidgets.CoiHook
     public partial class CreateIdentifierList : Window
     {
         private static readonly Object Optional = Missing.Value;
+        private readonly ExcelApplication _excel;
         private static readonly DependencyProperty IdentifierRangeSelectionProperty = DependencyProperty.Register("IdentifierRangeSelection",
             typeof(string), typeof(CreateIdentifierList), new PropertyMetadata(null));
         private static readonly DependencyProperty SharesRangeSelectionProperty =

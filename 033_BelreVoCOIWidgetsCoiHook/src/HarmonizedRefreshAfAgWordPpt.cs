@@ -17,7 +17,7 @@ namespace BelreVo.COIWidgets.CoiHook
         /// construction throws, and so does construction of CoiHandler, which creates one of these
         /// in a field initializer.
         /// </summary>
-        private readonly ICoiDirectorInternal _coiDirector = (ICoiDirectorInternal) Activator.CreateInstance(Type.GetTypeFromProgID("BelreVo.CoiDirector"));
+        private readonly ICoiDirectorInternal _coiDirector = (ICoiDirectorInternal) Microsoft.VisualBasic.Interaction.CreateObject("BelreVo.CoiDirector");
 
         public void HarmonizedRefreshAllAfAg()
         {

@@ -9,7 +9,7 @@ namespace BelreVo.COIWidgets.CoiHook
 {
     internal partial class ProgressMeterHandler
     {
-        private ThreadSpawner<TitleProgressMeter> _progressMeter;
+        private ISpawner _progressMeter;
         /// <summary>
         /// Decided once per outermost Start and reused by every nested call, so a changed setting
         /// only applies from the next outermost Start.
@@ -22,6 +22,28 @@ namespace BelreVo.COIWidgets.CoiHook
         /// </summary>
         private int _refCount;
         private OfficeApplication _officeApp;
+
+        /// <summary>
+        /// Wraps the host's Office application, whose window the meter is parented to.
+        /// </summary>
+        public void SetApplication(object application)
+        {
+            switch (application)
+            {
+                case Microsoft.Office.Interop.Excel.Application excel:
+                    _officeApp = new Utilities.Office.Excel.ExcelApplication(excel);
+                    break;
+                case Microsoft.Office.Interop.PowerPoint.Application powerPoint:
+                    _officeApp = new Utilities.Office.PowerPoint.PowerPointApplication(powerPoint);
+                    break;
+                case Microsoft.Office.Interop.Word.Application word:
+                    _officeApp = new Utilities.Office.Word.WordApplication(word);
+                    break;
+                case Microsoft.Office.Interop.Outlook.Application outlook:
+                    _officeApp = new OutlookApplication(outlook);
+                    break;
+            }
+        }
 
         /// <summary>
         /// These entry points never throw. Any exception becomes PM_RESULT_FAIL on the event.
@@ -162,7 +184,7 @@ namespace BelreVo.COIWidgets.CoiHook
             // inner callers then hit the zero guard and return FAIL.
             if (pmEvent.Force || _refCount == 0)
             {
-                _progressMeter.Dispose();
+                ((IDisposable)_progressMeter).Dispose();
                 _progressMeter = null;
                 _refCount = 0;
             }

@@ -38,9 +38,10 @@ namespace BelreVo.COIWidgets.CoiHook
         /// <param name="option1Content">A text for the first option in the ComboBox.</param>
         /// <param name="option2Content">A text for the second option in the ComboBox.</param>
         /// <param name="isSettingEnabled">Whether the setting should be enabled/visible.</param>
+        /// <param name="suppressSave">The setting is written only when the dialog raises Saved, never on a change; every element here does so.</param>
         public TernaryRegistryElement(string content, string registryPath, string settingName, SettingEvents events,
             IDictionary<TernaryElementSettings, int> registryMapping,
-            string defaultOptionContent = null, string option1Content = null, string option2Content = null, bool isSettingEnabled = true)
+            string defaultOptionContent = null, string option1Content = null, string option2Content = null, bool isSettingEnabled = true, bool suppressSave = false)
             : base(content, registryPath, settingName, TernaryElementSettings.Default, events, null, isSettingEnabled)
         {
             // The mapping is copied so later changes to the caller's dictionary cannot shift the

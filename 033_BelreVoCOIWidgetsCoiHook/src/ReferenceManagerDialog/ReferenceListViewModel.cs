@@ -65,7 +65,7 @@ namespace BelreVo.COIWidgets.CoiHook.ReferenceManagerDialog
             ReferenceList.Add(referenceVm);
 
             // Send update event to initiate UI refresh as well as store reference, Ref manager dialog and data files will be updated when user selects save.
-            ReferenceUpdateInfo.Updates.Add(new ReferenceUpdate(ReferenceUpdate.UpdateTypes.Add, referenceVm.Reference, null));
+            ReferenceUpdateInfo.Updates.Add(new ReferenceUpdate(ReferenceUpdate.UpdateTypes.Create, referenceVm.Reference, null));
         }
 
         private void DeleteReference(object sender, DeleteEventArgs args)

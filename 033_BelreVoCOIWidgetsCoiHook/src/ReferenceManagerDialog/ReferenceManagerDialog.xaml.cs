@@ -18,6 +18,8 @@ using BelreVo.Utilities.Office.Excel;
 using BelreVo.Utilities.Office.ReferenceManagerWrapper;
 using BelreVo.Utilities.Office.ReferenceManagerWrapper.ViewModels;
 using SyneTia;
+using SelectionChangedEventArgs = System.Windows.Controls.SelectionChangedEventArgs;
+using WindowWrapper = UIExtensions.WindowWrapper;
 
 using FormsApplication = System.Windows.Forms.Application;
 using Binding = System.Windows.Data.Binding;

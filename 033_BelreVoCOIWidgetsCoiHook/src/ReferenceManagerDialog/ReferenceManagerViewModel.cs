@@ -359,7 +359,7 @@ namespace BelreVo.COIWidgets.CoiHook.ReferenceManagerDialog
                 switch (update.ReferenceAction)
                 {
                     // Write out the add to the backing source
-                    case ReferenceUpdate.UpdateTypes.Add:
+                    case ReferenceUpdate.UpdateTypes.Create:
                         _referenceManagerWrapperInstance.AddReference(update.Reference.Name, update.Reference.Value, update.Reference.Description);
                         break;
                     // Write out the deletion to the backing source

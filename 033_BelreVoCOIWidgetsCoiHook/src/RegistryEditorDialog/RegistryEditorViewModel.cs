@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using System.Windows.Controls;
 using BelreVo.Platform.Dialogs;
-using BelreVo.Platform.Dialogs.Controls;
 
 namespace BelreVo.COIWidgets.CoiHook.RegistryEditorDialog
 {

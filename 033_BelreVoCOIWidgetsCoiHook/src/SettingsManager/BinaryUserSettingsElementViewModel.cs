@@ -1,6 +1,7 @@
 using System.Globalization;
 using System.Linq;
 using BelreVo.Utilities.Atlas;
+using BelreVo.COIWidgets.CoiHook.Settings_Manager.ViewModels;
 
 namespace BelreVo.COIWidgets.CoiHook.SettingsManager
 {

@@ -1,15 +1,9 @@
-using BelreVo.Platform.Dialogs.Controls;
 using BelreVo.Utilities.Atlas.Settings;
-using BelreVo.COIWidgets.CoiHook.Logging;
 using System.Windows;
 using BelreVo.Platform.DataServices;
-using BelreVo.Platform.Dialogs.Forms;
-using BelreVo.Platform.Environment.OfficeAppWrapper;
-using BelreVo.COIWidgets.CoiHook.CydaDexs;
 using BelreVo.COIWidgets.CoiHook.Properties;
 using BelreVo.Platform.Dialogs;
 using BelreVo.COIWidgets.CoiHook.RegistryEditorDialog;
-using BelreVo.Platform.Atlas;
 
 namespace BelreVo.COIWidgets.CoiHook.SettingsManager
 {

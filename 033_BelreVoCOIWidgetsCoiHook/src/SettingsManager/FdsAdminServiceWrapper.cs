@@ -1,5 +1,4 @@
 using BelreVo.Platform.DataServices;
-using BelreVo.Platform.Environment;
 using System.Threading.Tasks;
 
 namespace BelreVo.COIWidgets.CoiHook.SettingsManager
@@ -11,8 +10,8 @@ namespace BelreVo.COIWidgets.CoiHook.SettingsManager
 
     public class FdsAdminServiceWrapper : IFdsAdminService
     {
-        private readonly FdsAdminService _fdsadminservice;
-        public FdsAdminServiceWrapper(FdsAdminService admin)
+        private readonly AlvatecAdminService _fdsadminservice;
+        public FdsAdminServiceWrapper(AlvatecAdminService admin)
         {
             _fdsadminservice = admin;
         }

@@ -8,12 +8,12 @@ using BelreVo.COIWidgets.CoiHook.Properties;
 using BelreVo.COIWidgets.CoiHook.Settings_Manager.ViewModels;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
-using BelreVo.Platform.DataServices.Authentication;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Atlas.Settings;
 using BelreVo.Utilities.Office;
 using BelreVo.Utilities.Office.Excel;
-using SettingEvents = BelreVo.COIWidgets.CoiHook.Settings_Manager.ViewModels.SettingEvents;
+using OfficePreferences = BelreVo.Utilities.Office.OfficePreferences;
+using SettingEvents = BelreVo.COIWidgets.CoiHook.SettingEvents;
 
 namespace BelreVo.COIWidgets.CoiHook.SettingsManager
 {
@@ -34,7 +34,7 @@ namespace BelreVo.COIWidgets.CoiHook.SettingsManager
         /// and is not retried for the rest of the process, so every caller must check Value for
         /// null.
         /// </summary>
-        private static readonly Lazy<ICoiDirectorInternal> CoiDirectorInternalPtr = new Lazy<ICoiDirectorInternal>(() =>
+        private static readonly System.Lazy<ICoiDirectorInternal> CoiDirectorInternalPtr = new System.Lazy<ICoiDirectorInternal>(() =>
         {
             try
             {
@@ -58,15 +58,15 @@ namespace BelreVo.COIWidgets.CoiHook.SettingsManager
         /// the same user-settings cache, only the first one to load triggers a fetch.
         /// </summary>
         private readonly SettingElementViewModel<OfficePreferences.LabelsTypeEnum> _outputSettingsForLabelOptions =
-            new AlvatecFormulaSettingsElementViewModel<OfficePreferences.LabelsTypeEnum>(Resources.SettingsManagerDialog_ShowLabels,
+            new FdsFormulaSettingsElementViewModel<OfficePreferences.LabelsTypeEnum>(Resources.SettingsManagerDialog_ShowLabels,
                 "ATLAS_USER_SETTINGS_V1_02_OFFICE", "ShowLabelOptions",
                 default(OfficePreferences.LabelsTypeEnum), DialogEvents);
         private readonly SettingElementViewModel<OfficePreferences.NaTypeEnum> _outputSettingsForNaType =
-            new AlvatecFormulaSettingsElementViewModel<OfficePreferences.NaTypeEnum>(Resources.SettingsManagerDialog_WhenDataIsntAvailableShow,
+            new FdsFormulaSettingsElementViewModel<OfficePreferences.NaTypeEnum>(Resources.SettingsManagerDialog_WhenDataIsntAvailableShow,
                 "ATLAS_USER_SETTINGS_V1_02_OFFICE", "NaTypeText",
                 default(OfficePreferences.NaTypeEnum), DialogEvents);
         private readonly SettingElementViewModel<string> _dataSettingsForIsoCurrencyToUse =
-            new AlvatecFormulaSettingsElementViewModel<string>(Resources.SettingsManagerDialog_IsoCurrencyToUse, "ATLAS_USER_SETTINGS_V1_02_OFFICE",
+            new FdsFormulaSettingsElementViewModel<string>(Resources.SettingsManagerDialog_IsoCurrencyToUse, "ATLAS_USER_SETTINGS_V1_02_OFFICE",
                 "CurrencyCode", "USD", DialogEvents);
 
         /// <summary>
@@ -107,7 +107,7 @@ namespace BelreVo.COIWidgets.CoiHook.SettingsManager
             new LeoBoolSettingViewModel(Resources.SettingsManagerDialog_NowHandlingOption, "Excel Link",
                 "NowHandlingEnabled", true, "SET_NOWHANDLING", DialogEvents)
         };
-        private readonly SettingElementViewModel<bool> _alvatecCodesDeactivationTooltipsSetting = new BinaryRegistryElement(Resources.SettingsManagerDialog_alvatecCodesDeactivationOption, "Excel Link", "DeactivationTooltips", false, DialogEvents);
+        private readonly SettingElementViewModel<bool> _alvatecCodesDeactivationTooltipsSetting = new BinaryRegistryElement(Resources.SettingsManagerDialog_fdsCodesDeactivationOption, "Excel Link", "DeactivationTooltips", false, DialogEvents);
         private readonly SettingElementViewModel<bool> _alvatecCodesAutoRecalcSetting =
             new LeoBoolSettingViewModel(Resources.SettingsManagerDialog_AutoRecalcOption, "Excel Link",
                 "AutoRecalc", false, "SET_AUTOCALC", DialogEvents);
@@ -220,7 +220,7 @@ namespace BelreVo.COIWidgets.CoiHook.SettingsManager
                 // Created on first read. Reading ShowBralaFenSection also constructs
                 // the admin service wrapper.
                 return _accessInfoViewModel ?? (_accessInfoViewModel = new AccessInfoViewModel(
-                           new AlvatecAdminServiceWrapper(new BelreVo.Platform.DataServices.AlvatecAdminService())));
+                           new FdsAdminServiceWrapper(new BelreVo.Platform.DataServices.AlvatecAdminService())));
             }
         }
 

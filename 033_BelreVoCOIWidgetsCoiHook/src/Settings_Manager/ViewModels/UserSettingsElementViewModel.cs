@@ -5,7 +5,6 @@ using BelreVo.COIWidgets.CoiHook.Properties;
 using BelreVo.Interop.DataService;
 using BelreVo.Utilities.Office;
 using BelreVo.Utilities.Office.Excel;
-using BelreVo.Utilities.Office.User;
 using Newtonsoft.Json.Linq;
 
 namespace BelreVo.COIWidgets.CoiHook.Settings_Manager.ViewModels
