@@ -11,7 +11,8 @@
 // each user's recently viewed templates (TemplateLibraryService), the Vault keeps each user's files,
 // urls and tags (VaultService), the user settings service its layers of settings
 // (UserSettingsService), the benchmark resolution service resolves benchmarks per ticker
-// (BenchmarkService). A file's answer carries its bytes
+// (BenchmarkService), the =FDS formula service evaluates formulas on the formula service's
+// stand-in (EqualsFdsFqlService). A file's answer carries its bytes
 // and, as Etag, their MD5.
 using System;
 using System.Collections.Generic;
@@ -96,6 +97,10 @@ namespace BelreVo.Interop.DataService
             Response logoAnswer;
             if (LogoService.TryAnswer(DataDirectory, request.ServiceName, request.Path, request.Parameters, out logoAnswer))
                 return logoAnswer;
+
+            Response fqlAnswer;
+            if (EqualsFdsFqlService.TryAnswer(request.ServiceName, request.Parameters, out fqlAnswer))
+                return fqlAnswer;
 
             Response templateLibraryAnswer;
             if (TemplateLibraryService.TryAnswer(request.ServiceName, request.Path, request.HttpMethod, request.Parameters, out templateLibraryAnswer))
