@@ -19,6 +19,11 @@ namespace BelreVo.TaskPane.Lib
         }
 
         protected abstract object ReadStoredObject<T>(string name, JsonConverter[] jsonConverters);
+
+        /// <summary>
+        /// The text kept under name; null when there is none.
+        /// </summary>
+        public abstract string ReadString(string name);
     }
 
     /// <summary>
@@ -50,7 +55,7 @@ namespace BelreVo.TaskPane.Lib
         /// <summary>
         /// The value at the base path, or null when there is none.
         /// </summary>
-        public virtual string ReadString(string name)
+        public override string ReadString(string name)
         {
             try
             {

@@ -31,7 +31,11 @@ namespace BelreVo.TaskPane.Lib
 
         private static CultureInfo _language;
 
-        public static bool ShowHelpTab => _showHelpTab.Value;
+        public static bool ShowHelpTab
+        {
+            get => _showHelpTab.Value;
+            set => _showHelpTab.Value = value;
+        }
 
         /// <summary>
         /// The language the sidebar shows: the language setting as it was when the sidebar
