@@ -19,6 +19,8 @@ namespace BelreVo.Interop.Environment
         e_production = 0,
         e_staging = 1,
         EnvironmentType_Staging = e_staging,
+        EnvironmentType_t_PRODUCTION = e_production,
+        EnvironmentType_t_STAGING = e_staging,
         EnvironmentStaging = e_staging,
     }
 

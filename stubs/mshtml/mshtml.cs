@@ -4,18 +4,35 @@ namespace mshtml
 {
     public interface IHTMLElement
     {
+        /// <summary>The element's position in the document's elements.</summary>
+        int sourceIndex { get; }
+
+        IHTMLElement parentElement { get; }
+
+        string tagName { get; }
     }
 
     public interface IHTMLElement2
     {
+        int clientWidth { get; }
     }
 
     public interface IHTMLTableCell
     {
     }
 
+    /// <summary>
+    /// A range of a document's text.
+    /// </summary>
     public interface IHTMLTxtRange
     {
+        string text { get; set; }
+
+        /// <summary>Moves the range's start by count units ("character", "word", ...); gives the units moved.</summary>
+        int moveStart(string Unit, int Count = 1);
+
+        /// <summary>Moves the range's end by count units; gives the units moved.</summary>
+        int moveEnd(string Unit, int Count = 1);
     }
 
     /// <summary>
