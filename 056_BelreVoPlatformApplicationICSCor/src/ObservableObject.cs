@@ -101,6 +101,14 @@ namespace BelreVo.Platform.Application.ICS.Core
         }
 
 
+        /// <summary>
+        /// A computed property named by an accessor (<c>() => Property</c>).
+        /// </summary>
+        protected ComputedProperty<T> ComputeProperty<T>(System.Linq.Expressions.Expression<Func<T>> property, Func<T> compute)
+        {
+            return ComputeProperty(((System.Linq.Expressions.MemberExpression)property.Body).Member.Name, compute);
+        }
+
         protected ComputedProperty<T> ComputeProperty<T>(string name, Func<T> compute)
         {
             Requires.NotNull(name, "name");

@@ -1363,7 +1363,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                                 syvarelDirectives.Content.ChartName,
                                 syvarelDirectives.Content.ChartContent.ChartType,
                                 fromSyvarel: true,
-                                tab: syvarelDirectives.Content.LoadTabOption);
+                                tabLocation: syvarelDirectives.Content.LoadTabOption);
 
                         break;
                     case SyvarelAction.SetIdentifiers:
@@ -1381,7 +1381,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                                 syvarelDirectives.Content.ChartName,
                                 ChartDocumentFilePath.SinglePath(filePath),
                                 fromSyvarel: true,
-                                tab: syvarelDirectives.Content.LoadTabOption);
+                                tabLocation: syvarelDirectives.Content.LoadTabOption);
                         }
                         else
                         {
@@ -1389,7 +1389,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                                 syvarelDirectives.Content.ChartName,
                                 documentFromFdsUrl,
                                 fromSyvarel: true,
-                                tab: syvarelDirectives.Content.LoadTabOption);
+                                tabLocation: syvarelDirectives.Content.LoadTabOption);
                         }
                         break;
                     case SyvarelAction.OpenChart:

@@ -107,6 +107,15 @@ namespace BelreVo.Interop.WelleDorUnicode
         BaseOnlyValue = 0x1000000,
     }
 
+    /// <summary>
+    /// How the control's "Print" action prints (080's quick print asks for no print dialog).
+    /// </summary>
+    public enum PrintType
+    {
+        INTERACTIVE = 0,
+        NONINTERACTIVE = 1,
+    }
+
     public enum ChildFlags
     {
         CHILD_NO_FLAGS = 0,

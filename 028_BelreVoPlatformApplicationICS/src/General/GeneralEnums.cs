@@ -964,7 +964,7 @@ namespace BelreVo.Platform.Application.ICS.General {
 
 		/// <summary>
 		///   Dates of other versions that the application's date lists leave out (080's start and
-		///   end date and period toolbars remove them); no list here holds them.
+		///   end date, period toolbars and yield curves leave them out); no list here holds them.
 		/// </summary>
 		SpecificDate,
 		SpecificDateFromYearEnd,
@@ -974,6 +974,7 @@ namespace BelreVo.Platform.Application.ICS.General {
 		FortyTwoWeekLow,
 		FiftyTwoDayHigh,
 		FiftyTwoDayLow,
+		UseBondClientSetting,
 	}
 
 	/// <summary>

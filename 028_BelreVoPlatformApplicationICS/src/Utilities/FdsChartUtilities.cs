@@ -73,7 +73,7 @@ namespace BelreVo.Platform.Application.ICS.Utilities
         /// Returns the distinct colours of the first 16 series. Duplicate colours collapse because
         /// of the HashSet, so fewer than 16 may come back.
         /// </summary>
-        public static IEnumerable<Color> GetSeriesColors(BelreVo.Platform.Application.ICS.General.IChartWrapper chart)
+        public static IEnumerable<Color> GetSeriesColors(this BelreVo.Platform.Application.ICS.General.IChartWrapper chart)
         {
             Contract.Requires(chart != null, "null != chart");
 

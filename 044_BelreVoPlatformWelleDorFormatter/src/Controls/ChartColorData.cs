@@ -66,6 +66,33 @@ namespace BelreVo.Platform.WelleDor.Formatter.Controls
             return retVal;
         }
 
+        /// <summary>
+        /// The same palette, read from the chart control the charting application draws into
+        /// (the WelleDor control): the colour cycle, then black and white when the cycle leaves room.
+        /// </summary>
+        public static IEnumerable<ChartColorData> GetSeriesColorPaletteFromChart(BelreVo.Platform.WelleDor.WelleDorBase chart)
+        {
+            var retVal = new List<ChartColorData>();
+            var converter = new Converters.FDSChartColorConverter();
+            var noFlags = BelreVo.Interop.WelleDorUnicode.GetFlags.GET_NO_FLAGS;
+            int chartColorCycleLength = Convert.ToInt32(chart.GetAttribute(string.Empty, noFlags, "SeriesColorCycle"));
+            for (int i = 0; i < chartColorCycleLength; i++)
+            {
+                int attr = Convert.ToInt32(chart.GetAttribute(string.Empty, noFlags, "SeriesColor" + i));
+                Color c = (Color)converter.Convert(attr, typeof(Color), null, System.Globalization.CultureInfo.CurrentCulture);
+                retVal.Add(c.AsDefinedChartColor());
+            }
+            if (chartColorCycleLength < 16)
+            {
+                retVal.Add(Colors.Black.AsDefinedChartColor());
+            }
+            if (chartColorCycleLength < 15)
+            {
+                retVal.Add(Colors.White.AsDefinedChartColor());
+            }
+            return retVal;
+        }
+
         public static IEnumerable<ChartColorData> GetSeriesColorPaletteFromChart(ALVATECChart chart)
         {
             return getColorPaletteFromChart(chart, "SeriesColor");

@@ -107,7 +107,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Composition
 		{
             // Creates a new HostSettingsService through the getter rather than sharing an imported
             // instance.
-            get { return new SelectionAPICreationService(simple: false, hostSettingsService: HostSettingsService); }
+            get { return new SelectionAPICreationService(forUnitTests: false, hostSettingsService: HostSettingsService); }
         }
 
 		[Export]

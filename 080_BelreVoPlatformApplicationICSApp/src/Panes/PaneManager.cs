@@ -97,7 +97,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes
             _internalPanes = new BulkObservableCollection<PaneInfo>();
             // The projection maps each pane info to its view model, so resetting the internal list
             // updates the public collection too.
-            _panes = new PaneCollection(_internalPanes.Bind(pi => pi.Pane));
+            _panes = new PaneCollection(_internalPanes.Bind((PaneInfo pi) => pi.Pane));
         }
 
         /// <summary>

@@ -1,4 +1,4 @@
-#region Using Directives
+﻿#region Using Directives
 
 using System;
 using System.Collections.Generic;
@@ -113,10 +113,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         /// </summary>
         public Task SaveActiveChartlistDocumentToLocalDiskAsync()
         {
-            // The active chartlist's XML is written as is; the save dialog offers only the XML
-            // file type.
+            // The active chartlist is written as the chart-list files keep it (JSON); the save
+            // dialog offers only that file type.
             return UiServices.GetServiceOrThrow<IChartlistsServices>().GetActiveDocumentAsync()
-                             .Then( doc => WriteFileContentToLocalDiskAsync( new[] { FileType.XML }, doc.Xml ) );
+                             .Then( doc => WriteFileContentToLocalDiskAsync( new[] { FileType.JSON }, ChartlistDocument.ToJson( doc, Newtonsoft.Json.Formatting.Indented ) ) );
         }
 
 
@@ -354,6 +354,18 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                                              TaskContinuationOptions.OnlyOnRanToCompletion );
         }
 
+
+        /// <summary>
+        /// Reads a chart document from a local file and saves it to the user's online charts
+        /// (the charts service's save asks where).
+        /// </summary>
+        public Task SaveChartDocumentToOnline()
+        {
+            return ReadFileContentFromLocalDiskAsync( new[] { FileType.JSON, FileType.ICS_CHART } )
+                .Then( fileContent => fileContent == null
+                                          ? Tasks.NoOp
+                                          : UiServices.GetServiceOrThrow<IChartsServices>().SaveDocumentAsync( ChartDocument.FromJson( fileContent ) ) );
+        }
 
         /// <summary>
         /// Loads the chart document from local disk async.

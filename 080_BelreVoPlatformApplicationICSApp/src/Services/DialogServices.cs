@@ -1,4 +1,4 @@
-namespace BelreVo.Platform.Application.ICS.Application.Services
+﻿namespace BelreVo.Platform.Application.ICS.Application.Services
 {
     using System;
     using System.Collections.Generic;
@@ -42,6 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
     using log4net;
     using Newtonsoft.Json;
     using LoggingConstants = BelreVo.Platform.Application.ICS.Application.Logging.LoggingConstants;
+    using BelreVo.Platform.Application.ICS.Application.Dialogs.SizeSelection;
 
     /// <summary>
     /// Implementation of IDialogService
@@ -972,6 +973,25 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // The chooser starts with an empty initial name. The result is passed through as is.
             string selectedFile = FileChooser.GetFileName(String.Empty, fileTypes, dialogType);
             return selectedFile;
+        }
+
+        /// <summary>
+        /// Asks the user for a size in the shell dialog, starting from the given one.
+        /// </summary>
+        /// <returns>True if the dialog had an OK clicked (size then holds the choice).</returns>
+        public bool LaunchSizeSelectorDialog(string title, string label, ref PhysicalSize size)
+        {
+            var dataContext = new SizeSelectionDialogViewModel(this._services) { Title = title, Label = label };
+            if (size != null)
+            {
+                dataContext.Size = size;
+            }
+            if (!this.LaunchShellDialog(dataContext))
+            {
+                return false;
+            }
+            size = dataContext.Size;
+            return true;
         }
 
         /// <summary>

@@ -1,4 +1,4 @@
-using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
+﻿using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using System.Threading.Tasks;
 
@@ -15,6 +15,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         void ExportAllChartTimeSalesFetchesAsync( ChartProxy chart );
         void ExportAllBenchmarkResolutionsAsync();
         Task LoadTemplateFromLocalDiskAsync();
+        Task SaveChartDocumentToOnline();
         Task LoadChartDocumentFromLocalDiskAsync();
         Task SaveActiveChartDocumentTemplateXmlBeforeLoadingToLocalDiskAsync();
         Task SaveActiveChartDocumentJsonBeforeLoadingToLocalDiskAsync();

@@ -1,4 +1,4 @@
-namespace BelreVo.Platform.Application.ICS.Application.Services
+﻿namespace BelreVo.Platform.Application.ICS.Application.Services
 {
     using BelreVo.Platform.Application.ICS.Application.BatchingDialog;
     using BelreVo.Platform.Application.ICS.Application.Dialogs;
@@ -16,6 +16,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
     using System.Collections.Generic;
     using System.Windows;
     using System;
+    using BelreVo.Platform.Application.ICS.Core;
 
     /// <summary>
     /// The members of DialogServices that its callers use through the service; DialogServices implements it.
@@ -49,6 +50,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         void LaunchEditSeriesChartTypeOptionsDefaults(             ChartTypeDefinitionCollection chartTypeDefCollection,             string key,             ChartProxy chart);
         bool LaunchColorPicker(ref System.Windows.Media.Color outColor);
         string LaunchFileChooser(IEnumerable<FileChooser.FileType> fileTypes, FileChooser.DialogType dialogType);
+        bool LaunchSizeSelectorDialog(string title, string label, ref PhysicalSize size);
         bool LaunchShellDialog(BaseDialogViewModel dataContext);
         bool LaunchEditDrawingToolInstanceOptions(DrawingSeriesProxy drawingSeries, ChartProxy chartProxy);
     }

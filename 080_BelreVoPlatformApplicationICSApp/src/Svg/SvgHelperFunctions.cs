@@ -3,6 +3,7 @@ using System.Windows.Markup;
 using BelreVo.Platform.Application.ICS.Core;
 using log4net;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
+using SharpVectors.Converters;
 
 namespace BelreVo.Platform.Application.ICS.Application.Svg
 {

@@ -44,6 +44,10 @@ namespace BelreVo.Platform.WelleDor.Formatter.Controls.Extensions
 		{
 			return ChartColorData.GetSeriesColorPaletteFromChart(chart);
 		}
+		public static IEnumerable<ChartColorData> GetSeriesColorPalette(this BelreVo.Platform.WelleDor.WelleDorBase chart)
+		{
+			return ChartColorData.GetSeriesColorPaletteFromChart(chart);
+		}
 		public static IEnumerable<ChartColorData> GetSeriesOutlineColorPalette(this BelreVo.Interop.ZendeNia.ALVATECChart chart)
 		{
 			return ChartColorData.GetSeriesOutlineColorPaletteFromChart(chart);

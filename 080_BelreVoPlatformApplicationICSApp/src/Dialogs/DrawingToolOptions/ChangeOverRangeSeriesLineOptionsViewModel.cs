@@ -182,7 +182,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
                 LineStyle));
             // The option is built synchronously and wrapped in a completed task to satisfy the
             // async override.
-            return option.FromResult<ConfigurationOption>();
+            return System.Threading.Tasks.Task.FromResult<ConfigurationOption>(option);
         }
     }
 }

@@ -52,7 +52,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
             // The original descriptor is reused, so only the value differs from the option the
             // editor was built with.
             var option = new ConfigurationOption<DecimalPrecision>(OptionDescriptor, SelectedPrecision);
-            return option.FromResult<ConfigurationOption>();
+            return System.Threading.Tasks.Task.FromResult<ConfigurationOption>(option);
         }
     }
 }

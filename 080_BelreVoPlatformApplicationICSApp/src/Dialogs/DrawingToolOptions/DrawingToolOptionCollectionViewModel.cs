@@ -1,4 +1,4 @@
-namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOptions
+﻿namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOptions
 {
     using System;
     using System.Collections.Generic;
@@ -296,7 +296,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
             this._optionAffinities = optionAffinities;
 
             // Initialize VM properties
-            this._options = this.CreateProperty(OptionsPropertyName, options.ToArray());
+            this._options = this.CreateProperty<IEnumerable<ConfigurationOption>>(OptionsPropertyName, options.ToArray());
             // Both flags start as false, so saving as default stays unavailable until a caller
             // makes the button visible.
             this._shouldSaveToolTypeOptionsAsDefaultSettings = this.CreateProperty(ShouldSaveToolTypeOptionsAsDefaultSettingsPropertyName, false);
@@ -305,7 +305,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
             // The selected category must exist before the categories are computed, since computing
             // them writes SelectedCategory.
             this._selectedCategory = this.CreateProperty<DrawingToolOptionCategoryViewModel>(SelectedCategoryPropertyName);
-            this._categories = this.ComputeProperty(CategoriesPropertyName, this.ComputeOptionCategories);
+            this._categories = this.ComputeProperty<IEnumerable<DrawingToolOptionCategoryViewModel>>(CategoriesPropertyName, this.ComputeOptionCategories);
             // Replacing Options recomputes the categories, which in turn resets the selection to
             // the first category.
             this._categories.AddDependency(this, OptionsPropertyName);
@@ -391,7 +391,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
         private DrawingToolOptionCategoryViewModel[] ComputeCategoryFromStandaloneCompositeOptionForDetailsDrawingToolOptionViewModel()
         {
             // Since there will only be one category supported for type level composite options we directly create the category.
-            return new DrawingToolOptionCategoryViewModel[] { new DrawingToolOptionCategoryViewModel(this.Services, OptionsPropertyName, this._standaloneCompositeOptionForDetailsDrawingTool) };
+            // The composite view model is no tool option of this version: the category lists no
+            // options of its own, and the composite is applied through DrawingToolOptionsViewModel.
+            return new DrawingToolOptionCategoryViewModel[] { new DrawingToolOptionCategoryViewModel(this.Services, OptionsPropertyName, new ToolOptionViewModelBase[0]) };
         }
 
         /// <summary>

@@ -71,7 +71,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
             }
             else
             {
-                this._selectedColor = this.CreateProperty<ChartColorData>("SelectedColor", null);
+                this._selectedColor = this.CreateProperty<ChartColorData>("SelectedColor", (ChartColorData)null);
             }
         }
 

@@ -2,6 +2,7 @@ using System;
 using BelreVo.Platform.Application.ICS.General.Drawings;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
+using BelreVo.Platform.Application.ICS.Core;
 
 namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
 {

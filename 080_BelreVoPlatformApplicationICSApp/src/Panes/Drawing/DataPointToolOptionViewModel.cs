@@ -82,7 +82,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing {
                     // this continuation from running, so Result is never read from a failed task.
                     var dataPointWithDataTypesValue = new DataPointWithDataTypes(xDataValueGeneration.Result,
                                                                                  yDataValueGeneration.Result);
-                    return new ConfigurationOption<DataPointWithDataTypes>(OptionDescriptor, dataPointWithDataTypesValue);
+                    return (ConfigurationOption)new ConfigurationOption<DataPointWithDataTypes>(OptionDescriptor, dataPointWithDataTypesValue);
                 },
                 // We'll use the default scheduler here
                 TaskContinuationOptions.OnlyOnRanToCompletion);

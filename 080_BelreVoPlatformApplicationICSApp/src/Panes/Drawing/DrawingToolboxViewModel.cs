@@ -1,4 +1,4 @@
-namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
+﻿namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
 {
     #region Using Statements
 
@@ -84,6 +84,24 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing
         #endregion Fields
 
         #endregion Fields and Constants
+
+        /// <summary>
+        /// The drawing pane of a chart: its interaction, general and per-series tools, built anew
+        /// when the chart's behavior changes.
+        /// </summary>
+        public DrawingToolboxViewModel(System.IServiceProvider services, ChartProxy chart, bool isChartInteractiveMode)
+            : base(services)
+        {
+            _chart = chart;
+            _ToolManager = chart.DrawingToolManager;
+            _isChartInteractiveMode = isChartInteractiveMode;
+            Title = DrawingResources.DrawingPaneLabel;
+            ImageName = DrawingPaneImageName;
+            _ChartBehavior = BindProperty<ChartBehavior>(nameof(ChartBehavior), chart, nameof(ChartProxy.ChartTypeBehavior));
+            _InteractionTools = CreateProperty(InteractionToolsPropertyName, BuildInteractionCategory());
+            _GeneralTools = ComputeProperty(GeneralToolsPropertyName, BuildGeneralCategory);
+            _PerSeriesTools = ComputeProperty(PerSeriesToolsPropertyName, BuildPerSeriesCategory);
+        }
 
         #region Properties
 

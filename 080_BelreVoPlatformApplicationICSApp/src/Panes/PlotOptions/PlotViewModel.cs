@@ -87,7 +87,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
                     return !( o is SeriesViewModel series ) || series.SeriesGroup == null;
                 }
             };
-            _ItemsView = CreateProperty(ItemsViewPropertyName, itemsView);
+            _ItemsView = CreateProperty<ICollectionView>(ItemsViewPropertyName, itemsView);
             
             // DeletePlotAsync is started and not awaited, so a failure in it is not seen by the
             // command.
@@ -224,7 +224,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
             var series = _Plot.Series.Where( s => s.IsPlotEnumerable );
             var seriesGroups = _Plot.SeriesGroups;
 
-            var items = series.Select( s => ViewModelFactory.CreateSeries( this, s ) )
+            var items = series.Select( s => (SeriesBaseViewModel)ViewModelFactory.CreateSeries( this, s ) )
                               .Concat( seriesGroups.Select( g => ViewModelFactory.CreateSeriesGroup( this, g ) ) );
             _Items.Reset( items );
         }

@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Linq;
 using System.Threading.Tasks;
 using BelreVo.Platform.Application.ICS.Core;
@@ -36,8 +36,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions {
 		/// </summary>
 		public override Task ApplyAsync()
 		{
-			return (from s in this.Group.Series
-			select this.ApplyToAsync(s)).ToArray<Task>().WhenAll();
+			return Task.WhenAll((from s in this.Group.Series
+			select this.ApplyToAsync(s)).ToArray<Task>());
 		}
 	}
 }

@@ -67,7 +67,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions {
 			// them.
 			list.Add(this._Group.SetTechnicalParametersAsync(dictionary));
 			list.Add(base.PrimaryItemOptions.ApplyAsync());
-			return list.ToArray().WhenAll();
+			return Task.WhenAll(list);
 		}
 
 		private void OnItemOptionsPropertyChanged(object sender, PropertyChangedEventArgs e)

@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Projects
             Coordinator.ScheduleOnModel(() =>
             {
                 _chart.PropertyChangedWithData += ModelPropertyChanged;
-                _chart.RequestForCopyOfData(nameof(OnlineFileSystemItemInfo.Path));
+                _chart.RequestForCopyOfData(OnlineFileSystemItemInfo.PathProperty);
             });
         } 
         #endregion //Constructor

@@ -33,6 +33,7 @@ using NativeFontDialog = System.Windows.Forms.FontDialog;
 using NativeFontFamily = System.Drawing.FontFamily;
 using WindowsDialogResult = System.Windows.Forms.DialogResult;
 using WindowsFontStyle = System.Drawing.FontStyle;
+using BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin;
 
 namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
 {

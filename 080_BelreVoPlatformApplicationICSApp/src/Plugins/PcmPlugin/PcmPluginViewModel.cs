@@ -174,7 +174,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             // the comparison mode is chosen again.
             _dataMode.ValueChanged += (_, __) => SetPcmMode();
             _localExchange = BindProperty<string>(LocalExchangePropertyName, _priceChartProxy, ICS_Chart.HomeExchangePropertyName);
-            _pcmActivated = BindProperty<bool>(nameof(PcmActivated), _priceChartProxy, nameof(ICS_PriceChart.TopPanelEnabled));
+            _pcmActivated = BindProperty<bool>(nameof(PcmActivated), _priceChartProxy, nameof(ChartProxy.TopPanelEnabled));
 
             _iDWidgetVisible = ComputeProperty(nameof(IDWidgetVisible), () => PcmActivated && DataMode != DataMode.ABS_MODE);
             _iDWidgetVisible.AddDependency(this, ICS_PriceChart.DataModePropertyName);
@@ -986,7 +986,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
         private void OnBenchmarkUpdatedCommandHandler(BenchmarkIdentifiersChangedEventArgs args)
         {
             // Updates with no source menu are ignored.
-            if (args.Source == BenchmarkMenus.BenchmarkMenuType.Comparison)
+            if (args.Source == BenchmarkIdentifiersChangedSource.Other)
                 return;
 
             var mappedNewValue = args.NewValue.ToInfos().ToList();

@@ -37,7 +37,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing.ZoomTool
                 .ShellViewModel.ChartApplication.Engine.CurrentChartProxy.SupportsZoomPlot();
             _state = new ControllerStateWrapper(
                 Services.GetService<State>(),
-                Services.GetServiceOrThrow<IStaticResourceManager>(services));
+                Services.GetServiceOrThrow<IStaticResourceManager>());
 
             // Starts checked only if the chart supports plot zoom and the saved zoom type is
             // already ZoomOnPlot.

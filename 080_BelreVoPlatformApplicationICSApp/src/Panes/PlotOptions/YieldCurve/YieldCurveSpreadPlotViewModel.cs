@@ -1,4 +1,4 @@
-namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCurve
+﻿namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCurve
 {
     using Core;
     using General;
@@ -97,8 +97,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
             this._plot = plot;
             // A new SpreadModeViewModel is built each time the plot's spread mode changes.
             Func<Model.ChartTypes.YieldCurve.SpreadMode, SpreadModeViewModel> modeToVM = spreadMode => SpreadModeViewModel.Create(spreadMode, this.Services, this._chart, plot);
-            this._spreadMode = CreateTransformedProperty("SpreadModeVM", plot.SpreadMode, modeToVM);
-            this._spreadModeType = CreateTransformedProperty("SpreadModeType", plot.SpreadMode,
+            this._spreadMode = TransformProperty<Model.ChartTypes.YieldCurve.SpreadMode, SpreadModeViewModel>("SpreadModeVM", plot, nameof(plot.SpreadMode), modeToVM);
+            this._spreadModeType = TransformProperty<Model.ChartTypes.YieldCurve.SpreadMode, YieldCurveSpreadMode>("SpreadModeType", plot, nameof(plot.SpreadMode),
                 spreadmode => spreadmode.SpreadModeType);
 
         }

@@ -1,4 +1,4 @@
-using System.Collections.Generic;
+﻿using System.Collections.Generic;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.General;
 using static BelreVo.Platform.Application.ICS.General.ContextRelativeDateEnum;
@@ -18,10 +18,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
             // every other FQL-compatible default is allowed.
             var disallowedCRDTypes = new HashSet<ContextRelativeDateEnum>
             {
-                EnumLastWorkday,
-                ENUMUseBondClientSetting,
-                enumThisWorkday,
-                ENUMYesterday,
+                ContextRelativeDateEnum.Yesterday,
+                ContextRelativeDateEnum.UseBondClientSetting,
+                ContextRelativeDateEnum.Today,
+                ContextRelativeDateEnum.Yesterday,
             };
             ValidCurveDateTypes = Model.ContextRelativeDate
                 .DefaultFQLCompatibleDates

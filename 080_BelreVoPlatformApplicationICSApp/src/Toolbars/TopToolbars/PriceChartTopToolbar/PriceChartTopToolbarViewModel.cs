@@ -18,6 +18,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Toolbars.TopToolbars.Pric
     using GalaSoft.MvvmLight.Command;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.Application.Services;
+    using BelreVo.Platform.Application.ICS.Application.Logging;
 
     /// <summary>
     /// Price chart toolbar: add-series widget, quick frequency, price change monitor and series
