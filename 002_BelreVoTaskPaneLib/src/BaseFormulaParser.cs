@@ -47,7 +47,17 @@ namespace BelreVo.TaskPane.Lib
             ScreeningData,
             DeactivatedEqualsFds,
             ActiveField,
+            // The detail pane's names: FQL and screening formulas, deactivated ALVATEC codes and
+            // company information, which this version's parsers do not set, and the contexts
+            // they set under other names.
+            AuditableFormulaFql,
+            AuditableFormulaScreening,
+            DeactivatedAlvatec,
+            CompanyInformation,
             None = Uninitialized,
+            AuditableFormula = EqualsFds,
+            DynamicArray = Cydadex,
+            DeactivatedEqualsAlvatec = DeactivatedEqualsFds,
         }
 
         #region Public Properties

@@ -8,6 +8,10 @@ namespace BelreVo.TaskPane.Lib
         NA,
         BlankCell,
         Zero,
-        Custom
+        Custom,
+        // The names the detail pane reads.
+        BelreVoDataNA = NA,
+        ZeroValue = Zero,
+        CustomString = Custom
     }
 }

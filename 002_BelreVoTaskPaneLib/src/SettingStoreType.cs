@@ -6,6 +6,8 @@ namespace BelreVo.TaskPane.Lib
         /// GeneralRegistryStore is 0, the default.
         /// </summary>
         GeneralRegistryStore,
-        ApplicationSpecificRegistryStore
+        ApplicationSpecificRegistryStore,
+        // The detail pane's name of the store under BelreVo's own key.
+        BelreVo = GeneralRegistryStore
     }
 }

@@ -38,7 +38,13 @@ namespace BelreVo.TaskPane.Lib
     {
         EqFds,
         FQL,
-        Screening
+        Screening,
+        // The insert pane's names: =FDS in Excel, FQL (the ^ download codes), screening in Excel.
+        EqualsFDS = EqFds,
+        Excel = EqFds,
+        Fql = FQL,
+        CaretFDS = FQL,
+        ScreeningExcel = Screening
     }
 
     public enum OnOff

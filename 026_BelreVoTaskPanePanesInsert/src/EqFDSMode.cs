@@ -7,7 +7,6 @@ using System.Windows.Documents;
 using BelreVo.TaskPane.FuelService.Services;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Excel;
-using BelreVo.TaskPane.Lib.Core;
 using BelreVo.TaskPane.Panes.Insert.ViewModels;
 using BelreVo.Utilities.Office.Excel;
 
@@ -545,15 +544,15 @@ namespace BelreVo.TaskPane.Panes.Insert
             {
                 switch (SidebarSettings.DateFormat.Value)
                 {          
-                    case DateFormatType.MDY:
+                    case DateFormatType.MDYYYY:
                         return "M/d/yyyy";
-                    case DateFormatType.mdY:
+                    case DateFormatType.MMDDYYYY:
                         return "MM/dd/yyyy";
-                    case DateFormatType.Mdy:
+                    case DateFormatType.MMDDYYYY_NEW:
                         return "M/d/yyyy;";
-                    case DateFormatType.dMY:
+                    case DateFormatType.DDMMYYYY:
                         return "dd/MM/yyyy";
-                    case DateFormatType.DMY:
+                    case DateFormatType.DMYYYY:
                         return "d/M/yyyy";
                     default:
                         return "MM/dd/yyyy";

@@ -71,9 +71,7 @@ namespace BelreVo.TaskPane.Panes.Insert
 
                 var ignoreRange = GetIgnoreRange(output);
 
-                // reason is passed by ref and keeps the CanOutput text unless this check replaces
-                // it.
-                if (!output.IsTargetAreaOkayForOutput(ignoreRange, ref reason))
+                if (!output.IsTargetAreaOkayForOutput(ignoreRange, out reason))
                 {
                     DisplayFailureMessage(reason);
                     return false;
@@ -182,19 +180,19 @@ namespace BelreVo.TaskPane.Panes.Insert
 
             if (Globals.ExcelApplication.IsInProtectedView)
             {
-                AlvatecMessageBox.Show(Resources.OutputterProtectedMsg);
+                FdsMessageBox.Show(Resources.OutputterProtectedMsg);
                 return false;
             }
 
             if (!Globals.ExcelApplication.HasActiveWorkbook)
             {
-                AlvatecMessageBox.Show(Resources.OutputterNoWorkbookMsg);
+                FdsMessageBox.Show(Resources.OutputterNoWorkbookMsg);
                 return false;
             }
 
             if (Globals.ExcelApplication.IsActiveSheetProtected)
             {
-                AlvatecMessageBox.Show(Resources.OutputterProtectedActiveSheetMsg);
+                FdsMessageBox.Show(Resources.OutputterProtectedActiveSheetMsg);
                 return false;
             }
 
@@ -212,7 +210,7 @@ namespace BelreVo.TaskPane.Panes.Insert
         {
             if (Globals.ExcelApplication.IsInEditMode)
             {
-                AlvatecMessageBox.Show(Resources.ExitEditMode);
+                FdsMessageBox.Show(Resources.ExitEditMode);
                 Globals.ExcelApplication.GiveExcelFocus();
                 return true;
             }

@@ -40,20 +40,20 @@ namespace BelreVo.TaskPane.Panes.Insert
 		{
 			get
 			{
-				if (PersistSettings.DataPreview.Value == DataPreviewType.CellFormatting
+				if (PersistSettings.DataPreview.Value == DataPreviewType.True
 						&& !(_excelPreviewer is ExcelHighlighter)
-						|| PersistSettings.DataPreview.Value == DataPreviewType.SelectPreview
+						|| PersistSettings.DataPreview.Value == DataPreviewType.False
 						&& !(_excelPreviewer is ExcelOutputSelector)
 						|| PersistSettings.DataPreview.Value == DataPreviewType.NoPreview
 						&& !(_excelPreviewer is ExcelNoPreviewer))
 				{
 					((IDisposable)_excelPreviewer)?.Dispose();
 
-					if (PersistSettings.DataPreview.Value == DataPreviewType.CellFormatting)
+					if (PersistSettings.DataPreview.Value == DataPreviewType.True)
 					{
 						_excelPreviewer = AppDependentObjectFactory.NewExcelHighlighter();
 					}
-					else if (PersistSettings.DataPreview.Value == DataPreviewType.SelectPreview)
+					else if (PersistSettings.DataPreview.Value == DataPreviewType.False)
 					{
 						_excelPreviewer = AppDependentObjectFactory.NewExcelOutputSelector();
 					}

@@ -1,6 +1,5 @@
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Panes.Insert.ViewModels;
-using BelreVo.TaskPane.Panes.Insert.Views;
 
 namespace BelreVo.TaskPane.Panes.Insert
 {
@@ -8,7 +7,6 @@ namespace BelreVo.TaskPane.Panes.Insert
     using System.ComponentModel;
 
     using BelreVo.TaskPane.Panes.Insert.Properties;
-    using BelreVo.TaskPane.Lib.UI;
 
     /// <summary>
     /// The DesignerCategory attribute keeps the Windows Forms designer from opening this class as a
@@ -23,7 +21,7 @@ namespace BelreVo.TaskPane.Panes.Insert
             {
                 // A failure to apply the culture is logged only, so the control still builds with
                 // default resources.
-                Resources.Culture = SidebarSettings.Language;
+                Properties.Resources.Culture = SidebarSettings.Language;
             }
             catch (Exception err)
             {

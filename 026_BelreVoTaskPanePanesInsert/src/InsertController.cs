@@ -6,7 +6,7 @@ using System.Threading;
 using System.Windows.Forms;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.TaskPane.FuelService.Models;
-using BelreVo.TaskPane.FuelService.Services.InsertTabInfoService;
+using static BelreVo.TaskPane.FuelService.Services.InsertTabInfoService;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Panes.Insert.ViewModels;
 using BelreVo.Utilities.Atlas;

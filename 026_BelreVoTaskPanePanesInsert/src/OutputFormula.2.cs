@@ -31,7 +31,10 @@ namespace BelreVo.TaskPane.Panes.Insert
         public enum OrientationType
         {
             Horizontal,
-            Vertical
+            Vertical,
+            // An active field's names: a row of values runs across, a column down.
+            Row = Horizontal,
+            Column = Vertical
         };
 
         #endregion
@@ -52,9 +55,9 @@ namespace BelreVo.TaskPane.Panes.Insert
         {
             switch (dataNA)
             {
-                case DataNAType.Default:
+                case DataNAType.NA:
                     return NaValueType.Default;
-                case DataNAType.Blank:
+                case DataNAType.BlankCell:
                     return NaValueType.Blank;
                 case DataNAType.Zero:
                     return NaValueType.Zero;
@@ -70,9 +73,9 @@ namespace BelreVo.TaskPane.Panes.Insert
             switch (outputFormulaNA)
             {
                 case NaValueType.Default:
-                    return DataNAType.Default;
+                    return DataNAType.NA;
                 case NaValueType.Blank:
-                    return DataNAType.Blank;
+                    return DataNAType.BlankCell;
                 // Nothing is stored in settings as Zero, so a round trip through settings turns
                 // Nothing into Zero.
                 case NaValueType.Nothing:

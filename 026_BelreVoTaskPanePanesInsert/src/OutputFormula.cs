@@ -267,7 +267,7 @@ namespace BelreVo.TaskPane.Panes.Insert
 			Identifier = ExcelOutputFormula.StringValue(id);
 			ExcelFormulaToken firstToken = id[0];
 			// A cell reference must also be a valid range in the current workbook.
-			if (firstToken.Subtype == ExcelFormulaTokenSubtype.Reference)
+			if (firstToken.Subtype == ExcelFormulaTokenSubtype.Range)
 			{
 				IdentifierArgument.Type = ReferenceableArgument.ArgumentType.Reference;
 				IdentifierArgument.Reference = firstToken.Value;
@@ -299,7 +299,7 @@ namespace BelreVo.TaskPane.Panes.Insert
 					case ExcelFormulaTokenSubtype.Text:
 						retStr += t.Value;
 						break;
-					case ExcelFormulaTokenSubtype.Reference:
+					case ExcelFormulaTokenSubtype.Range:
 						t.Tag = Globals.ExcelApplication.SafeEvaluate(t.Value);
 						retStr += t.Tag;
 						break;
@@ -339,7 +339,7 @@ namespace BelreVo.TaskPane.Panes.Insert
 					endArgIndex = i;
 				}
 
-				if (t.Type == ExcelFormulaTokenType.Value && t.Level == firstLevel ) 
+				if (t.Type == ExcelFormulaTokenType.Argument && t.Level == firstLevel ) 
 				{
 					hitComma = true;
 				}
@@ -375,7 +375,7 @@ namespace BelreVo.TaskPane.Panes.Insert
 			result = "";
 			for (int i = startAtIndex; i < pieces.Count; ++i)
 			{
-				if (pieces[i].Type != ExcelFormulaTokenType.Operand && pieces[i].Type != ExcelFormulaTokenType.Operator_Infix)
+				if (pieces[i].Type != ExcelFormulaTokenType.Operand && pieces[i].Type != ExcelFormulaTokenType.OperatorInfix)
 				{
 					return false;
 				}

@@ -1,7 +1,6 @@
 using System;
 using System.Windows;
 
-using BelreVo.Office.Apps.PowerPoint;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Controls;
 using BelreVo.TaskPane.Panes.Insert.Controls;

@@ -34,7 +34,7 @@ namespace BelreVo.TaskPane.Panes.Insert
                 !Globals.PowerPointApplication.IsSelectionInShapeRange || 
                 !Globals.PowerPointApplication.IsInStandardView)
             {
-                AlvatecMessageBox.Show(Res.PleaseSelectTextRange);
+                FdsMessageBox.Show(Res.PleaseSelectTextRange);
                 return false;
             }
 
@@ -42,7 +42,7 @@ namespace BelreVo.TaskPane.Panes.Insert
             // "OK" (index 0), continues.
             return !isPreviewCleared ||
                 !Globals.PowerPointApplication.IsSelectionInNonEmptyTableCell ||
-                AlvatecMessageBox.Show(Res.OutputterPptTableOverwriteMsg, new[] { "OK", "Cancel" }) == 0;
+                FdsMessageBox.Show(Res.OutputterPptTableOverwriteMsg, new[] { "OK", "Cancel" }) == 0;
         }
     }
 }

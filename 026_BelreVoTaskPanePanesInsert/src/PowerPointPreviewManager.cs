@@ -1,6 +1,5 @@
 using System;
 
-using BelreVo.Office.Apps.PowerPoint;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.PowerPoint;
 using BelreVo.TaskPane.Panes.Insert.ViewModels;
@@ -23,7 +22,7 @@ namespace BelreVo.TaskPane.Panes.Insert
             get
             {
                 if (null == _powerPointPreviewer
-                  || (SidebarSettings.PowerPointDataPreview.Value == PowerPointDataPreviewType.DataPreview && !(_powerPointPreviewer is PowerPointTextPreviewer))
+                  || (SidebarSettings.PowerPointDataPreview.Value == PowerPointDataPreviewType.True && !(_powerPointPreviewer is PowerPointTextPreviewer))
                   || (SidebarSettings.PowerPointDataPreview.Value == PowerPointDataPreviewType.NoPreview && !(_powerPointPreviewer is PowerPointNoPreviewer)))
                 {
                     if (null != _powerPointPreviewer)
@@ -31,7 +30,7 @@ namespace BelreVo.TaskPane.Panes.Insert
                         _powerPointPreviewer.Dispose();
                     }
 
-                    if (SidebarSettings.PowerPointDataPreview.Value == PowerPointDataPreviewType.DataPreview)
+                    if (SidebarSettings.PowerPointDataPreview.Value == PowerPointDataPreviewType.True)
                     {
                         _powerPointPreviewer = new PowerPointTextPreviewer();
                     }

@@ -5,11 +5,9 @@ using BelreVo.Utilities.Atlas;
 
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Panes.Insert.ViewModels;
-using BelreVo.Presentation;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.Utilities.Office;
 using BelreVo.Utilities.Office.ReferenceManagerWrapper;
-using BelreVo.Office.Apps.PowerPoint;
 
 namespace BelreVo.TaskPane.Panes.Insert
 {

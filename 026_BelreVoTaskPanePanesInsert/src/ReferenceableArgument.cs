@@ -143,6 +143,8 @@ namespace BelreVo.TaskPane.Panes.Insert
             Reference,
             TextWithReference,
             Formula,
+            // FormulaInstanceSetup's name of a plain text argument, as the parsed formula gives it.
+            Value = Text,
         }
 
         #endregion

@@ -63,7 +63,7 @@ namespace BelreVo.TaskPane.Panes.Insert
                                 // The button order fixes the returned index: 0 is Cancel, 1 is
                                 // Overwrite and 2 is Save As, so the checks below must change if
                                 // this array is reordered.
-                                var msgResult = AlvatecMessageBox.Show(result.Message, new string[] { Resources.Cancel, Resources.Overwrite, Resources.SaveAs }, 0u, 0u);
+                                var msgResult = FdsMessageBox.Show(result.Message, new string[] { Resources.Cancel, Resources.Overwrite, Resources.SaveAs }, 0u, 0u);
                                 if (msgResult == 0u)
                                 {
                                     // cancel out
@@ -89,7 +89,7 @@ namespace BelreVo.TaskPane.Panes.Insert
                             {
                                 // Any other failure shows the service message and skips the
                                 // callback.
-                                AlvatecMessageBox.Show(result.Message);
+                                FdsMessageBox.Show(result.Message);
                                 return;
                             }
                         }
@@ -210,7 +210,7 @@ namespace BelreVo.TaskPane.Panes.Insert
             {
                 // The prompt text is built from two resource strings with the formula name placed
                 // between them.
-                if (AlvatecMessageBox.ShowYesNo((Resources.SaveFormulaManagerDialog1 + customFormulaViewModel.Name + Resources.SaveFormulaManagerDialog2), 1u, 1u) != AlvatecMessageBox.YesNo.Yes)
+                if (FdsMessageBox.ShowYesNo((Resources.SaveFormulaManagerDialog1 + customFormulaViewModel.Name + Resources.SaveFormulaManagerDialog2), 1u, 1u) != FdsMessageBox.YesNo.Yes)
                 {
                     return false;
                 }

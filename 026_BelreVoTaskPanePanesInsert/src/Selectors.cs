@@ -229,7 +229,7 @@ namespace BelreVo.TaskPane.Panes.Insert
 
             // Any setting other than SyntaxView, including values added later, shows the detail
             // view.
-            if (SidebarSettings.ListSyntaxView.Value != ListViewType.SyntaxView)
+            if (SidebarSettings.ListSyntaxView.Value != ListViewType.SyntaxOnly)
             {
                 return DataItemTemplateDetailView;
             }

@@ -2,7 +2,6 @@ using System;
 using System.Windows;
 using System.Windows.Controls;
 
-using BelreVo.Presentation;
 
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Controls;

@@ -35,7 +35,7 @@ namespace BelreVo.TaskPane.Panes.Detail
             {
                 // The resource culture is set before InitializeComponent so the XAML picks up
                 // localized strings.
-                Resources.Culture = SidebarSettings.Language;
+                Properties.Resources.Culture = SidebarSettings.Language;
 
                 InitializeComponent();
 

@@ -80,7 +80,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
                 else
                 {
                     // On failure the user is told and the dialog closes with a negative result.
-                    AlvatecMessageBox.Show(Resources.DeleteDialogError);
+                    FdsMessageBox.Show(Properties.Resources.DeleteDialogError);
                     this.DialogResult = false;
                     this.Close();
                 }

@@ -167,7 +167,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
         {
             if (this._isInitialized) return;
 
-            _wpfIdWidget = BelreVo.TaskPane.Lib.TypeaheadFactory.GetTypeahead(BelreVo.TaskPane.Lib.TypeaheadTypes.IDENTIFIER);
+            _wpfIdWidget = BelreVo.TaskPane.Lib.TypeaheadFactory.GetTypeahead(BelreVo.TaskPane.Lib.TypeaheadTypes.FullFeaturedTypeahead);
 
             if (_wpfIdWidget != null)
             {
@@ -451,7 +451,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
                         // Choosing Yes on the slow-down warning discards the typed entries and
                         // adds none of them.
                         if (insertVm.IsOverIdentifiersThreshold(_wpfIdWidget.GetAllIdents()) &&
-                            AlvatecMessageBox.ShowYesNo(insertVm.IdSlowDownWarningString) == AlvatecMessageBox.YesNo.Yes)
+                            FdsMessageBox.ShowYesNo(insertVm.IdSlowDownWarningString) == FdsMessageBox.YesNo.Yes)
                         {
                             _wpfIdWidget.ClearBox();
                             return;

@@ -31,11 +31,11 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
             DataContext = new SaveFormulaViewModel(customFormulaViewModel, showQuickReportSaveOptions);
             if (mode == Mode.EditProperties)
             {
-                Title = Resources.EditPropertiesTitle;
+                Title = Properties.Resources.EditPropertiesTitle;
                 FormulaTextBox.IsEnabled = false;
-                FormulaTextBox.ToolTip = Resources.EditPropertiesFormulaTT;
+                FormulaTextBox.ToolTip = Properties.Resources.EditPropertiesFormulaTT;
                 LibraryComboBox.IsEnabled = false;
-                LibraryComboBox.ToolTip = Resources.EditPropertiesLibraryTT;
+                LibraryComboBox.ToolTip = Properties.Resources.EditPropertiesLibraryTT;
             }
 
             // The read-only Formula box shows a fixed name chosen by whether the formula is a
@@ -101,7 +101,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
         private void CloseOnError()
         {
             // DialogResult is set before Close so the caller sees a cancelled dialog.
-            AlvatecMessageBox.Show(Resources.SaveFormulaError);
+            FdsMessageBox.Show(Properties.Resources.SaveFormulaError);
             DialogResult = false;
             Close();
         }
@@ -179,16 +179,16 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
                     var res = e1.Result as SaveFormulaResult;
                     if (res == null)
                     {
-                        AlvatecMessageBox.Show(Resources.ErrorSavingFormula);
+                        FdsMessageBox.Show(Properties.Resources.ErrorSavingFormula);
                         return;
                     }
 
                     if (res.ShowOverwriteWarning)
                     {
-                        var options = new[] { Resources.Cancel, Resources.Overwrite };
+                        var options = new[] { Properties.Resources.Cancel, Properties.Resources.Overwrite };
                         // Option 1 is Overwrite; default and cancel both point at option 0, so
                         // Escape or Enter never overwrites.
-                        if (AlvatecMessageBox.Show(res.Message, options, 0, 0) == 1)
+                        if (FdsMessageBox.Show(res.Message, options, 0, 0) == 1)
                         {
                             // Recursive call reruns validation and the prompt before resending
                             // with the overwrite flag.
@@ -202,7 +202,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
                     }
                     else
                     {
-                        AlvatecMessageBox.Show(res.Message);
+                        FdsMessageBox.Show(res.Message);
                     }
                 }
                 catch (Exception e)
@@ -240,19 +240,19 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
             // Checks read the text boxes, not the view model, so they see what is on screen.
             if (string.IsNullOrWhiteSpace(FormulaTextBox.Text))
             {
-                AlvatecMessageBox.Show(Resources.FormulaIsRequired);
+                FdsMessageBox.Show(Properties.Resources.FormulaIsRequired);
                 return false;
             }
             //The Description is actually a title
             if (string.IsNullOrWhiteSpace(DescriptionTextBox.Text))
             {
-                AlvatecMessageBox.Show(Resources.FormulaTitleIsRequired);
+                FdsMessageBox.Show(Properties.Resources.FormulaTitleIsRequired);
                 return false;
             }
             //new regex text that matches anything that is not alphanumeric or an underscore:
             if (System.Text.RegularExpressions.Regex.IsMatch(FormulaTextBox.Text, @"[\W]"))
             {
-                AlvatecMessageBox.Show(Resources.FormulaContainsInvalidChars);
+                FdsMessageBox.Show(Properties.Resources.FormulaContainsInvalidChars);
                 return false;
             }
             return true;

@@ -226,7 +226,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls {
 
         public void SelectOnlyFormula(object sender, EventArgs args) {
             try {
-                if (sender is MenuItem menuItem && menuItem.Parent is ContextMenu menu && menu.PlacementTarget is DockPanel dockPanel) {
+                if (sender is MenuItem menuItem && menuItem.Parent is System.Windows.Controls.ContextMenu menu && menu.PlacementTarget is DockPanel dockPanel) {
                     var item = SidebarUtilities.FindParent<ListBoxItem>(dockPanel);
                     var listbox = SidebarUtilities.FindParent<ListBox>(dockPanel);
                     if (listbox != null && item != null) {

@@ -1269,7 +1269,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
         public bool IsReference { get; private set; }
 
-        public ReferenceValueInputTypes ReferenceValueInputType => FilteredDisplayValues.Count > 0 ? ReferenceValueInputTypes.Enum : ReferenceValueInputTypes.Text;
+        public ReferenceValueInputTypes ReferenceValueInputType => FilteredDisplayValues.Count > 0 ? ReferenceValueInputTypes.List : ReferenceValueInputTypes.RawText;
 
         public string ReferenceValue { get; private set; }
 
@@ -1448,8 +1448,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
             try
             {
                 string[] retVal = HtmlDialogHelper.LaunchHtmlDialog(Definition.LookupDialogUrl,
-                    JsonConvert.SerializeObject(Definition.LookupDialogOptions),
-                    CurrentOutput);
+                    new[] { JsonConvert.SerializeObject(Definition.LookupDialogOptions), CurrentOutput });
                 // Exactly one returned string is expected, holding a JSON array of values; any
                 // other shape is ignored.
                 if (retVal != null && retVal.Length == 1)

@@ -27,7 +27,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
         protected override bool InitializationCheck()
         {
             // Comparing with true lets a null IsDisabled count as enabled.
-            if (AlvatecXlInterface.XllInfo.IsDisabled == true)
+            if (FdsXlInterface.XllInfo.IsDisabled == true)
             {
                 // Setting the status before returning false lets the panel show why initialization
                 // stopped.
@@ -67,6 +67,27 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                     || Globals.ExcelApplication.IsInProtectedView
                     || Globals.ExcelApplication.IsActiveSheetProtected
                     || this.IdentifierListViewModel.HasTooManyIdentifiers;
+            }
+        }
+
+        /// <summary>
+        /// Listens to the context manager's changes; connecting again while connected does nothing.
+        /// </summary>
+        protected override void ConnectToOffice()
+        {
+            try
+            {
+                if (ContextManager == null)
+                {
+                    ContextManager = Globals.ContextManager;
+                    ContextDetector = new EditContextDetector();
+                    ContextDetector.ContextChanged += OnExcelContentsChanged;
+                    ContextDetector.Register(ContextManager);
+                }
+            }
+            catch (Exception ex)
+            {
+                TPLogger.Error(ex);
             }
         }
 
@@ -152,7 +173,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                 return;
             }
 
-            AlvatecXlInterface.PullIntoCache(_identifier, _fql);
+            FdsXlInterface.PullIntoCache(_identifier, _fql);
             ClearPreviousInfo();
         }
 
@@ -172,7 +193,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
             // limit is passed.
             if (this.IdentifierListViewModel.HasTooManyIdentifiers)
             {
-                AlvatecMessageBox.Show(this.IdentifierListViewModel.UserIdentifierLimitWarningString);
+                FdsMessageBox.Show(this.IdentifierListViewModel.UserIdentifierLimitWarningString);
                 return false;
             }
 

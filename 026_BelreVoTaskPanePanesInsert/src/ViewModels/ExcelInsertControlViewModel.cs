@@ -2,7 +2,7 @@ using System;
 using System.Collections.Concurrent;
 
 using BelreVo.TaskPane.Lib;
-using BelreVo.TaskPane.Lib.Excel.AlvatecXlInterface;
+using static BelreVo.TaskPane.Lib.Excel.FdsXlInterface;
 using BelreVo.Utilities.Office.Excel;
 
 namespace BelreVo.TaskPane.Panes.Insert.ViewModels
@@ -84,7 +84,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
             // Over the identifier limit, insertion is blocked with a warning rather than sent.
             if (IdentifierListViewModel.HasTooManyIdentifiers)
             {
-                AlvatecMessageBox.Show(IdentifierListViewModel.UserIdentifierLimitWarningString);
+                FdsMessageBox.Show(IdentifierListViewModel.UserIdentifierLimitWarningString);
                 return false;
             }
             return true;

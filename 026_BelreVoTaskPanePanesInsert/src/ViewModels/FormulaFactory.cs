@@ -123,7 +123,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
         /// <param name="isScreening">Whether or not we are requesting a Screening formula</param>
         /// <param name="requireFullDefinition">Whether or not we need the definition part. If TRUE, REDCaps are supported. Else, most of ATLAS functionality is supported</param>
         /// <returns></returns>
-        public static Formula GetFormula(string name, bool isScreening, bool requireFullDefinition)
+        public static Formula GetFormula(string name, bool isScreening, bool requireFullDefinition = false)
         {
             return GetFormula(name, isScreening, requireFullDefinition, false);
         }
@@ -295,7 +295,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                 List<bool> validationResults = new List<bool>();
                 Dictionary<string, Formula> prefetchedFormulas = new Dictionary<string, Formula>();
                 if (ServiceManager.ValidateFqlCodes(new FqlCodeValidationServiceArgs(toValidate, isScreening),
-                    out validationResults, out prefetchedFormulas))
+                    ref validationResults, ref prefetchedFormulas))
                 {
                     lock (Mutex)
                     {

@@ -7,7 +7,7 @@ using System.Collections.ObjectModel;
 using System.Windows.Input;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.TaskPane.FuelService.Models;
-using BelreVo.TaskPane.FuelService.Models.Formula;
+using static BelreVo.TaskPane.FuelService.Models.Formula;
 using BelreVo.TaskPane.FuelService.Services;
 using BelreVo.TaskPane.Lib;
 using BelreVo.Utilities.Atlas;

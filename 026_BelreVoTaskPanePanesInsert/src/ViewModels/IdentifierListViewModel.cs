@@ -9,6 +9,7 @@ using Newtonsoft.Json;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office;
 using BelreVo.Utilities.Office.Excel;
+using ReferenceManagerWrapper = BelreVo.Utilities.Office.ReferenceManagerWrapper;
 
 using BelreVo.TaskPane.FuelService;
 using BelreVo.TaskPane.Lib;

@@ -634,7 +634,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
         public void UpdateRecentlyUsedList()
         {
             // When offline, the status is set to NotConnected, which also clears the preview.
-            if (!AlvatecApi.IsOnline())
+            if (!FdsApi.IsOnline())
             {
                 Status = StatusHandler.StatusValue.NotConnected;
             }
@@ -646,7 +646,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
         public void UpdateSearchList()
         {
-            if (!AlvatecApi.IsOnline())
+            if (!FdsApi.IsOnline())
             {
                 Status = StatusHandler.StatusValue.NotConnected;
             }
@@ -753,7 +753,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
             [SuppressMessage("Microsoft.Usage", "CA2213:DisposableFieldsShouldBeDisposed",
                 MessageId = "_connectToBelreVo", Justification = "This is a memeber RelayCommand object instance method not a type")]
-            private readonly ICommand _connectToBelreVo = new RelayCommand(o => AlvatecApi.LogOn());
+            private readonly ICommand _connectToBelreVo = new RelayCommand(o => FdsApi.LogOn());
 
             [SuppressMessage("Microsoft.Usage", "CA2213:DisposableFieldsShouldBeDisposed",
                 MessageId = "_revertActiveField", Justification = "This is a memeber RelayCommand object instance method not a type")]
@@ -761,7 +761,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
             [SuppressMessage("Microsoft.Usage", "CA2213:DisposableFieldsShouldBeDisposed",
                 MessageId = "_reEnableXll", Justification = "This is a memeber RelayCommand object instance method not a type")]
-            private readonly ICommand _reEnableXll = new RelayCommand(o => AlvatecXlInterface.ReEnableXll());
+            private readonly ICommand _reEnableXll = new RelayCommand(o => FdsXlInterface.ReEnableXll());
 
             private readonly string DefaultInvalidFormulaMessage = Resources.InsertControlInvalidMsg;
             private readonly string DefaultLoadingMessage = Resources.LoadingElipses;
@@ -903,7 +903,9 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
             public enum StatusValue
             {
-                Uninitialized, Normal, Blank, Message, EditingNotAvailable, Loading, NotConnected, AddInDisabled, ActiveField
+                Uninitialized, Normal, Blank, Message, EditingNotAvailable, Loading, NotConnected, AddInDisabled, ActiveField,
+                // The edit pane's name of a pane that is switched off; no status here sets it.
+                Off
             }
         }
         #endregion

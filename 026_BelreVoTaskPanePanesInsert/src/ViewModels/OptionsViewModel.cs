@@ -2,11 +2,9 @@ using System;
 using System.Collections.ObjectModel;
 using System.Windows.Input;
 using BelreVo.Utilities.Atlas;
-using BelreVo.Utilities.Office.AddinUpdate;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Panes.Insert.Models;
 using static BelreVo.TaskPane.Lib.TPLogger;
-using BelreVo.TaskPane.Lib.FormulaEditor;
 
 namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 {

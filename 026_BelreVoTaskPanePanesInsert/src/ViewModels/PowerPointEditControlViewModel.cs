@@ -56,6 +56,27 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
         /// Everything is detached only when a ContextManager exists; both references are set to
         /// null so a later reconnect starts from a clean state.
         /// </summary>
+        /// <summary>
+        /// Listens to the context manager's changes; connecting again while connected does nothing.
+        /// </summary>
+        protected override void ConnectToOffice()
+        {
+            try
+            {
+                if (ContextManager == null)
+                {
+                    ContextManager = Globals.ContextManager;
+                    ContextDetector = new EditContextDetector();
+                    ContextDetector.ContextChanged += OnPowerPointSelectionChanged;
+                    ContextDetector.Register(ContextManager);
+                }
+            }
+            catch (Exception ex)
+            {
+                TPLogger.Error(ex);
+            }
+        }
+
         protected override void DisconnectFromOffice()
         {
             try
@@ -172,7 +193,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
                 previewer.PreviousFormula = formula.RawFql;
                 previewer.PreviousFormat = formula.FormatString;
-                previewer.PreviousLayout = formula.Orientation == AutoOrientation.OrientationType.Horizontal
+                previewer.PreviousLayout = formula.Orientation == OutputFormula.OrientationType.Horizontal
                     ? "horizontal"
                     : "vertical";
             }

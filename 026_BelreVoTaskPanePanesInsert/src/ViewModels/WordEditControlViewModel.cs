@@ -85,6 +85,27 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
             }
         }
 
+        /// <summary>
+        /// Listens to the context manager's changes; connecting again while connected does nothing.
+        /// </summary>
+        protected override void ConnectToOffice()
+        {
+            try
+            {
+                if (this.ContextManager == null)
+                {
+                    this.ContextManager = Globals.ContextManager;
+                    this.ContextDetector = new WordEditContextDetector();
+                    this.ContextDetector.ContextChanged += this.OnWordSelectionChanged;
+                    this.ContextDetector.Register(this.ContextManager);
+                }
+            }
+            catch (Exception ex)
+            {
+                TPLogger.Error(ex);
+            }
+        }
+
         protected override void DisconnectFromOffice()
         {
             try

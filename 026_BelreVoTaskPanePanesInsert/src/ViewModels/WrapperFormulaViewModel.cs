@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Input;
-using BelreVo.TaskPane.FuelService.Models.Formula;
+using static BelreVo.TaskPane.FuelService.Models.Formula;
 using BelreVo.TaskPane.Lib;
 using BelreVo.Utilities.Atlas;
 

@@ -6,7 +6,11 @@ namespace BelreVo.TaskPane.FuelService.Models
     public enum ChartDataAxis
     {
         XAxisType,
-        YAxisType
+        YAxisType,
+        // The axis the user's formulas of the chart refer to, and the detail pane's names.
+        ReferenceAxis,
+        X = XAxisType,
+        Y = YAxisType
     }
 
     /// <summary>
@@ -16,6 +20,9 @@ namespace BelreVo.TaskPane.FuelService.Models
     {
         FloatType,
         StringType,
-        DateType
+        DateType,
+        // The detail pane's names: the axis (date) column and a value column.
+        Axis = DateType,
+        Y = FloatType
     }
 }

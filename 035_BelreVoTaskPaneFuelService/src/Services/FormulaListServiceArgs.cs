@@ -101,6 +101,11 @@ namespace BelreVo.TaskPane.FuelService.Services
       SearchTerm,
       CommaDelimitedFormulas,
       CustomListing, 
+      // The insert pane's names: a search, the recently used formulas (a list of names), all
+      // formulas of a library (an empty search).
+      Query = SearchTerm,
+      RecentlyUsed = CommaDelimitedFormulas,
+      All = SearchTerm,
     }
 
     public enum DisplayModeEnum
@@ -118,6 +123,14 @@ namespace BelreVo.TaskPane.FuelService.Services
       Screening,
       PowerPointAF,
       WordAF,
+      // The user's library of saved formulas, and its screening part: no insert mode is sent.
+      Library,
+      LibraryScreening,
+      // The insert pane's names of the modes.
+      Fql = EqFds,
+      FqlPublic = DataDownloading,
+      ActiveField = PowerPointAF,
+      ExcelActiveField = WordAF,
     }
 
     /// <summary>

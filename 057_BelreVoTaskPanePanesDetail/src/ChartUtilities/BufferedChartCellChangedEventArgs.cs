@@ -1,5 +1,4 @@
 using System;
-using BelreVo.TaskPane.Utilities;
 
 namespace BelreVo.TaskPane.Panes.Detail.ChartUtilities
 {

@@ -7,7 +7,6 @@ using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Controls;
 using BelreVo.TaskPane.Panes.Detail.ViewModels;
 using BelreVo.TaskPane.FuelService;
-using BelreVo.TaskPane.Panes.Detail.Utilities;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office;
 

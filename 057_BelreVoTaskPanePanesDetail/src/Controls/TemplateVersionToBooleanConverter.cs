@@ -30,7 +30,7 @@ namespace BelreVo.TaskPane.Panes.Detail.Controls
     public override object? ConvertImplementation(object value, Type targetType, object parameter, CultureInfo culture)
     {
       // See if the value equals the parameter.
-      if (value is int && parameter != null && (int)value == Convert.ToInt32(parameter))
+      if (value is int && parameter != null && (int)value == System.Convert.ToInt32(parameter))
       {
         // Only a boxed int can match, so a long or string value returns false even when
         // numerically equal. The parameter may be a string, since "3" converts to match 3. A

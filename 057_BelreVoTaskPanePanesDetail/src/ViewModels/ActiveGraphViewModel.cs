@@ -6,9 +6,11 @@ using BelreVo.TaskPane.FuelService.Models;
 using BelreVo.TaskPane.FuelService.Services;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Excel;
+using BelreVo.TaskPane.Lib.PowerPoint;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.Excel;
 using BelreVo.Utilities.Office;
+using BelreVo.Utilities.Office.PowerPoint;
 
 namespace BelreVo.TaskPane.Panes.Detail.ViewModels
 {
@@ -160,6 +162,33 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
 			}
 			// Reached only when an exception was logged; the help-link message is still shown.
 			SetStatusToNoDetailAvailable();
+			return true;
+		}
+
+		/// <summary>
+		/// Wraps the selected chart (a PowerPoint active graph holding an ALVATEC chart) and starts
+		/// reading its chart information in the background, showing the loading message meanwhile;
+		/// false when the selection holds no such chart.
+		/// </summary>
+		private bool CanDisplayChartInfo(OfficeSelectionInfoBase selectionInfo)
+		{
+			var activeGraph = (selectionInfo as PowerPointActiveObjectSelectionInfo)?.SelectedObject as ActiveGraphSelection;
+			if (activeGraph == null)
+			{
+				return false;
+			}
+
+			var wrapper = new PowerPointALVATECChartSelectionWrapper(activeGraph);
+			if (wrapper.AlvatecChartObject == null)
+			{
+				return false;
+			}
+
+			_currentSelection = selectionInfo;
+			_alvatecChartSelectionWrapper = wrapper;
+			SetStatusMessage(Resources.LoadingEllipses);
+			RefreshChart refresh = SetUpChartInfo;
+			refresh.BeginInvoke(wrapper.GetXmlString(), wrapper.GetXmlTemplate(), wrapper, CurrentQuery, null, null);
 			return true;
 		}
 

@@ -209,7 +209,7 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
 							Resources.ClickHereToLearnMore,
 							LaunchHelpDeactivatedEqualsAlvatec,
 							string.Empty,
-							$"{Resources.DeactivatedFormula}\n{CurrentQuery.DeactivatedEqualsAlvatecFormula}");
+							$"{Resources.DeactivatedFormula}\n{CurrentQuery.DeactivatedEqualsFdsFormula}");
 
 					ResetControls();
 					HasStatusMessage = true;
@@ -613,11 +613,11 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
 		{
 			get
 			{
-				string errorMessage = Resources.DeactivatedALVATECMsg;
+				string errorMessage = Resources.DeactivatedFDSMsg;
 				// A non-empty message from the current service info overrides the resource text.
-				if (ServiceManager.CurrentServiceInfo != null && !string.IsNullOrEmpty(ServiceManager.CurrentServiceInfo.DetailDeactivatedEqAlvatecMsg))
+				if (ServiceManager.CurrentServiceInfo != null && !string.IsNullOrEmpty(ServiceManager.CurrentServiceInfo.DetailDeactivatedEqFdsMsg))
 				{
-					errorMessage = ServiceManager.CurrentServiceInfo.DetailDeactivatedEqAlvatecMsg;
+					errorMessage = ServiceManager.CurrentServiceInfo.DetailDeactivatedEqFdsMsg;
 				}
 				return errorMessage;
 			}

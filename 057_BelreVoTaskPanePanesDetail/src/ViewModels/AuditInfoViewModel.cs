@@ -209,7 +209,7 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                 levelRelatedFormulas = -1;
             AuditTreeViewModelBase root = AuditTreeViewModelBase.CreateNew(null, new AuditPart(), this),
                 last = root;
-            var rootFormulas = new RelatedFormulasViewModel(true, new AuditPart()),
+            RelatedFormulasViewModel rootFormulas = new RelatedFormulasViewModel(true, new AuditPart()),
                 lastFormulas = rootFormulas;
 
             foreach (AuditPart part in Info.Parts)
@@ -246,7 +246,7 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                 root.Label = Info.Formula;
                 root.IsLabelFormula = true;
             }
-            else if (root.HasChildren && InputFormula.IsAlvatecLive)
+            else if (root.HasChildren && InputFormula.IsFdsLive)
             {
                 ((AuditTreeViewModel)AuditBreakdown).Value = string.Empty;
             }
@@ -342,7 +342,7 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
         {
             if (!AppDependentObjectFactory.IsAppAvailable
                 || InputFormula.IsPartOfExpression
-                || InputFormula.IsAlvatecLive)
+                || InputFormula.IsFdsLive)
             {
                 return false;
             }

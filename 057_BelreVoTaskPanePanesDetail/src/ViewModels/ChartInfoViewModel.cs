@@ -350,7 +350,7 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
             {
                 return _referenceCallbackCommand ?? (_referenceCallbackCommand = new RelayCommand(o =>
                 {
-                    HandleReferenceEvent(o as ReferenceManagerWrapper.ReferenceUpdateInformation);
+                    HandleReferenceEvent(o as Utilities.Office.ReferenceManagerWrapper.ReferenceUpdateInformation);
                 }));
             }
         }
@@ -411,7 +411,7 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
             }
         }
 
-        private void HandleReferenceEvent(ReferenceManagerWrapper.ReferenceUpdateInformation referenceUpdateInfo)
+        private void HandleReferenceEvent(Utilities.Office.ReferenceManagerWrapper.ReferenceUpdateInformation referenceUpdateInfo)
         {
             RefreshChart();
         }

@@ -2,7 +2,6 @@ using System;
 using System.Windows.Controls;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.TaskPane.Lib;
-using BelreVo.TaskPane.Panes.Detail.Views;
 using BelreVo.Utilities.Atlas;
 
 namespace BelreVo.TaskPane.Panes.Detail.ViewModels

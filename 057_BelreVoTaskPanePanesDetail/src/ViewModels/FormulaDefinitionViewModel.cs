@@ -6,9 +6,8 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using BelreVo.TaskPane.FuelService.Models;
-using BelreVo.TaskPane.FuelService.Models.Formula;
+using static BelreVo.TaskPane.FuelService.Models.Formula;
 using BelreVo.TaskPane.Lib;
-using BelreVo.TaskPane.Panes.Detail.Views;
 using BelreVo.Utilities.Atlas;
 
 namespace BelreVo.TaskPane.Panes.Detail.ViewModels

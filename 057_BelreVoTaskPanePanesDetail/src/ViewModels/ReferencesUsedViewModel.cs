@@ -114,9 +114,40 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                 return _referenceCallbackCommand ?? (_referenceCallbackCommand = new RelayCommand(o =>
                 {
                     // Anything other than the expected update type is passed on as null.
-                    HandleReferenceEvent(o as ReferenceManagerWrapper.ReferenceUpdateInformation);
+                    HandleReferenceEvent(o as Utilities.Office.ReferenceManagerWrapper.ReferenceUpdateInformation);
                 }));
             }
+        }
+        /// <summary>
+        /// Applies the reference manager's changes to the listed references: a modified reference
+        /// shows its new name and value, a deleted one leaves the list.
+        /// </summary>
+        private void HandleReferenceEvent(Utilities.Office.ReferenceManagerWrapper.ReferenceUpdateInformation referenceUpdateInfo)
+        {
+            if (referenceUpdateInfo == null || ReferenceList == null)
+            {
+                return;
+            }
+
+            var references = ReferenceList.Select(reference => new DetailReference { Name = reference.Name, Value = reference.Value }).ToList();
+            foreach (var update in referenceUpdateInfo.Updates)
+            {
+                string name = (update.OldReference ?? update.Reference).Name;
+                foreach (var reference in references.Where(reference => string.Equals(reference.Name, name, StringComparison.OrdinalIgnoreCase)).ToList())
+                {
+                    if (update.ReferenceAction == Utilities.Office.ReferenceManagerWrapper.ReferenceUpdate.UpdateTypes.Modify)
+                    {
+                        reference.Name = update.Reference.Name;
+                        reference.Value = update.Reference.Value;
+                    }
+                    else if (update.ReferenceAction == Utilities.Office.ReferenceManagerWrapper.ReferenceUpdate.UpdateTypes.Delete)
+                    {
+                        references.Remove(reference);
+                    }
+                }
+            }
+
+            ReferenceList = references.Select(reference => new DetailReferenceViewModel(reference)).ToList();
         }
         #endregion
 

@@ -133,6 +133,231 @@ namespace BelreVo.Utilities.Office.Excel
 
       public Range ActiveCell => this.XLApp.ActiveCell;
 
+      public bool HasActiveCell => this.XLApp.ActiveCell != null;
+
+      /// <summary>The active cell's address on its sheet ($A$1); "" without one.</summary>
+      public string ActiveCellAddress => this.XLApp.ActiveCell?.get_Address(true, true, XlReferenceStyle.xlA1, Type.Missing, Type.Missing) ?? "";
+
+      /// <summary>The active cell's value as text; "" without one.</summary>
+      public string ActiveCellValue => HasActiveCell ? CellValue(ActiveCell) : "";
+
+      /// <summary>Whether the active cell holds the #N/A error value.</summary>
+      public bool IsActiveCellNA => this.XLApp.ActiveCell?.Value2 is int error && error == -2146826246;
+
+      /// <summary>Whether the active cell lies in a range that a name of the active workbook refers to.</summary>
+      public bool IsActiveCellInNamedRange
+      {
+         get
+         {
+            var cell = this.XLApp.ActiveCell;
+            if (cell == null || this.XLApp.ActiveWorkbook == null)
+            {
+               return false;
+            }
+
+            foreach (Name name in this.XLApp.ActiveWorkbook.Names)
+            {
+               try
+               {
+                  var range = name.RefersToRange;
+                  if (range.Worksheet.Name == cell.Worksheet.Name && this.XLApp.Intersect(range, cell) != null)
+                  {
+                     return true;
+                  }
+               }
+               catch (Exception)
+               {
+                  // A name that refers to no range (a constant, a formula, #REF!).
+               }
+            }
+            return false;
+         }
+      }
+
+      /// <summary>Whether the active workbook has a sheet of that name.</summary>
+      public bool WorksheetExists(string name)
+      {
+         if (this.XLApp.ActiveWorkbook == null)
+         {
+            return false;
+         }
+
+         foreach (object sheet in this.XLApp.ActiveWorkbook.Worksheets)
+         {
+            if (string.Equals(((Worksheet)sheet).Name, name, StringComparison.OrdinalIgnoreCase))
+            {
+               return true;
+            }
+         }
+         return false;
+      }
+
+      public void SetActiveCellContents(string contents)
+      {
+         SetCellContents(contents, ActiveCell);
+      }
+
+      /// <summary>The shape of the array (classic or dynamic) a cell belongs to.</summary>
+      public enum ArrayType
+      {
+         xlVertical,
+         xlHorizontal,
+         xl2D,
+         xlSingleArrayValue,
+         xlArrayUnknown
+      }
+
+      /// <summary>The shape of the active cell's array; xlArrayUnknown when it is in none.</summary>
+      public ArrayType ActiveCellArrayType
+      {
+         get
+         {
+            var array = HasActiveCell ? Array(ActiveCell) ?? DynamicArray(ActiveCell) : null;
+            if (array == null)
+            {
+               return ArrayType.xlArrayUnknown;
+            }
+
+            int rows = array.Rows.Count, columns = array.Columns.Count;
+            if (rows > 1 && columns > 1)
+            {
+               return ArrayType.xl2D;
+            }
+            if (rows > 1)
+            {
+               return ArrayType.xlVertical;
+            }
+            return columns > 1 ? ArrayType.xlHorizontal : ArrayType.xlSingleArrayValue;
+         }
+      }
+
+      public string DynamicArrayActiveCellFormula => HasActiveCell ? DynamicArrayAwareFormula(ActiveCell) : "";
+
+      /// <summary>Whether Excel shows a workbook in protected view (read only until enabled).</summary>
+      public bool IsInProtectedView
+      {
+         get
+         {
+            try
+            {
+               return ((dynamic)this.XLApp).ActiveProtectedViewWindow != null;
+            }
+            catch (Exception)
+            {
+               // An Excel without protected view.
+               return false;
+            }
+         }
+      }
+
+      public bool IsActiveSheetProtected => ActiveWorksheet?.ProtectContents ?? false;
+
+      /// <summary>Selects the cell that many rows and columns from the active one.</summary>
+      public void MoveActiveCell(int rows, int columns)
+      {
+         ActiveCell?.get_Offset(rows, columns).Select();
+      }
+
+      /// <summary>Empties the selected range, or the active cell when no range is selected.</summary>
+      public void ClearActiveRangeOrCellContents()
+      {
+         var range = SelectedRange ?? ActiveCell;
+         if (range != null)
+         {
+            ClearRangeOrCellContents(range);
+         }
+      }
+
+      public bool IsMultiCellRange(string address)
+      {
+         var range = SafeGetRange(address);
+         return range != null && range.Cells.Count > 1;
+      }
+
+      /// <summary>
+      /// The addresses of a range's cells, row by row, at most maxCount of them; with their sheet
+      /// when withSheet is set.
+      /// </summary>
+      public List<string> GetRangeAddressList(string address, int maxCount, bool withSheet)
+      {
+         var addresses = new List<string>();
+         var range = SafeGetRange(address);
+         if (range == null)
+         {
+            return addresses;
+         }
+
+         foreach (Range cell in range.Cells)
+         {
+            if (addresses.Count >= maxCount)
+            {
+               break;
+            }
+            addresses.Add(withSheet ? SheetQualifiedAddress(cell) : cell.get_Address(true, true, XlReferenceStyle.xlA1, Type.Missing, Type.Missing));
+         }
+         return addresses;
+      }
+
+      /// <summary>
+      /// Deletes the active workbook's names for which the check holds with one of the strings;
+      /// how many were deleted.
+      /// </summary>
+      public int RemoveNamesFromActiveWorkbook(string[] strings, Func<Name, string, bool> check)
+      {
+         if (this.XLApp.ActiveWorkbook == null)
+         {
+            return 0;
+         }
+
+         var deleted = 0;
+         foreach (var name in this.XLApp.ActiveWorkbook.Names.Cast<Name>().ToList())
+         {
+            if (strings.Any(s => check(name, s)))
+            {
+               name.Delete();
+               deleted++;
+            }
+         }
+         return deleted;
+      }
+
+      /// <summary>
+      /// Enters again the formulas of the sheets' cells that name one of the functions, so that
+      /// Excel resolves them anew (after names that hid them are deleted); wasProtected is set
+      /// when a protected sheet had to be left as it is.
+      /// </summary>
+      public static void ReenterFormulas(IEnumerable<Worksheet> worksheets, string[] functionNames, ref bool wasProtected)
+      {
+         foreach (var sheet in worksheets)
+         {
+            if (sheet.ProtectContents)
+            {
+               wasProtected = true;
+               continue;
+            }
+
+            Range formulas;
+            try
+            {
+               formulas = sheet.UsedRange.SpecialCells(XlCellType.xlCellTypeFormulas);
+            }
+            catch (Exception)
+            {
+               // No formulas on the sheet.
+               continue;
+            }
+
+            foreach (Range cell in formulas.Cells)
+            {
+               var formula = Convert.ToString(cell.Formula);
+               if (functionNames.Any(function => formula.IndexOf(function, StringComparison.OrdinalIgnoreCase) >= 0))
+               {
+                  cell.Formula = formula;
+               }
+            }
+         }
+      }
+
       public Chart ActiveChart => this.XLApp.ActiveChart;
 
       /// <summary>
@@ -274,6 +499,11 @@ namespace BelreVo.Utilities.Office.Excel
             return null;
          }
 
+         return SheetQualifiedAddress(range);
+      }
+
+      private static string SheetQualifiedAddress(Range range)
+      {
          var sheetName = range.Worksheet.Name;
          if (!sheetName.All(c => char.IsLetterOrDigit(c) || c == '_'))
          {

@@ -59,6 +59,41 @@ namespace BelreVo.Utilities.Office.Excel
             Parse();
         }
 
+        private ExcelFormula(IEnumerable<ExcelFormulaToken> tokens)
+        {
+            _tokens.AddRange(tokens);
+            var text = new StringBuilder();
+            foreach (var token in _tokens)
+            {
+                if (token.Type == ExcelFormulaTokenType.Operand && token.Subtype == ExcelFormulaTokenSubtype.Text)
+                {
+                    text.Append('"').Append(token.Value.Replace("\"", "\"\"")).Append('"');
+                }
+                else if (token.Subtype == ExcelFormulaTokenSubtype.Start)
+                {
+                    text.Append(token.Type == ExcelFormulaTokenType.Function ? token.Value + "(" : "(");
+                }
+                else if (token.Subtype == ExcelFormulaTokenSubtype.Stop)
+                {
+                    text.Append(')');
+                }
+                else
+                {
+                    text.Append(token.Type == ExcelFormulaTokenType.Argument ? "," : token.Value);
+                }
+            }
+            Formula = text.ToString();
+        }
+
+        /// <summary>
+        /// The count tokens from start on, as a formula of their own (an argument of a function,
+        /// say), whose text is written again from them.
+        /// </summary>
+        public ExcelFormula SubFormula(int start, int count)
+        {
+            return new ExcelFormula(_tokens.GetRange(start, count));
+        }
+
         public string Formula { get; }
 
         #region IList

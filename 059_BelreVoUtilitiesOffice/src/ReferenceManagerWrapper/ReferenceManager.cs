@@ -986,7 +986,16 @@ namespace BelreVo.Utilities.Office.ReferenceManagerWrapper
             /// <summary>
             /// Represents that a reference has been selected.
             /// </summary>
-            Select
+            Select,
+            /// <summary>
+            /// The value a reference refers to changed (the insert pane's name; this widget reports
+            /// such changes as a Modify).
+            /// </summary>
+            RefersToChanged,
+            /// <summary>
+            /// The insert pane's name of a Modify.
+            /// </summary>
+            Renamed = Modify
         }
 
         /// <summary>
