@@ -628,6 +628,14 @@ failed:
     ''' The path with its mapped drive letter replaced by the network path the drive stands for
     ''' ("Z:\Decks" may give "\\server\share\Decks"); other paths come back as given.
     ''' </summary>
+    ''' <summary>
+    ''' Whether two paths name the same file or folder: case and the kind of slash aside.
+    ''' </summary>
+    Public Function PathsMatch(vPathA As String, vPathB As String) As Boolean
+        Dim normal = Function(p As String) If(p, "").Replace("/"c, "\"c).TrimEnd("\"c)
+        Return String.Equals(normal(vPathA), normal(vPathB), StringComparison.OrdinalIgnoreCase)
+    End Function
+
     Public Shared Function UseUNCs(ByVal vPath As String) As String
         If String.IsNullOrEmpty(vPath) OrElse vPath.Length < 2 OrElse vPath(1) <> ":"c Then Return vPath
         Dim unc As String = ""

@@ -34,6 +34,15 @@ Partial Public Class iRegistry
     End Function
      
     ''' <summary>
+    ''' A value under the root (vHKey) as text, "" when there is none.
+    ''' </summary>
+    Public Shared Function GetValue(vHKey As Integer, vKey As String, vValueName As String) As String
+        Using regKey = OpenRegistryKey(vHKey, vKey)
+            Return CStr(If(regKey?.GetValue(vValueName), ""))
+        End Using
+    End Function
+
+    ''' <summary>
     ''' Maps a root handle constant to the matching RegistryKey. Any other value returns Nothing,
     ''' which every caller has to check before use.
     ''' </summary>

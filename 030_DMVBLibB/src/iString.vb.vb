@@ -26,6 +26,48 @@ Partial Public Class iString
     ''' For a string, a Boolean literal is tried first. Then any number counts, with nonzero meaning
     ''' True, e.g. "0.5" is True and "0" is False. The number is parsed with the current culture.
     ''' </summary>
+    ''' <summary>
+    ''' Splits a sheet-level address ('Sheet 1'!A1 or a shape's Sheet1!Name) into the part after
+    ''' the sheet (returned) and the sheet's name (rWksName, without its quotes when vUnquote).
+    ''' </summary>
+    Public Shared Function StripWksName(vAddress As String, ByRef rWksName As String, vUnquote As Boolean) As String
+        Dim bang = InStrRev(vAddress, "!")
+        If bang = 0 Then
+            rWksName = ""
+            Return vAddress
+        End If
+        rWksName = Left(vAddress, bang - 1)
+        If vUnquote AndAlso rWksName.Length > 1 AndAlso rWksName.StartsWith("'") AndAlso rWksName.EndsWith("'") Then
+            rWksName = rWksName.Substring(1, rWksName.Length - 2).Replace("''", "'")
+        End If
+        Return Mid(vAddress, bang + 1)
+    End Function
+
+    ''' <summary>
+    ''' An OLE colour (&amp;HBBGGRR) as the opaque 32-bit hex colour AARRGGBB that the ribbon's
+    ''' colour swatches read.
+    ''' </summary>
+    Public Shared Function RGBTo32BitHex(vOleColor As Integer) As String
+        Dim color = Drawing.ColorTranslator.FromOle(vOleColor)
+        Return "FF" & color.R.ToString("X2") & color.G.ToString("X2") & color.B.ToString("X2")
+    End Function
+
+    ''' <summary>
+    ''' Like InStr from vStart, but finds vFind only outside text enclosed in vQuoteChr (string
+    ''' literals of a formula); 0 when it is not there.
+    ''' </summary>
+    Public Shared Function InStrNotWithinChr(vStart As Integer, vString As String, vFind As String, vQuoteChr As String) As Integer
+        Dim quoted As Boolean = False
+        For i = 1 To Len(vString)
+            If Mid(vString, i, Len(vQuoteChr)) = vQuoteChr Then
+                quoted = Not quoted
+            ElseIf Not quoted AndAlso i >= vStart AndAlso Mid(vString, i, Len(vFind)) = vFind Then
+                Return i
+            End If
+        Next
+        Return 0
+    End Function
+
     Public Function ConvertToBool(value As Object) As Boolean
         Dim result As Boolean = False
         If TypeOf value Is String Then

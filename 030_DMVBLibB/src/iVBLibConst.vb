@@ -101,6 +101,14 @@ Imports C = DMVBLibB.iVBLibConst
     Public Function BelreVoAppNames(ByVal vOriginalname As String) As String
         BelreVoAppNames = mConst.BelreVoAppNames(vOriginalname)
     End Function
+    ''' <summary>
+    ''' The current user's registry root, as the products' settings calls take it.
+    ''' </summary>
+    Public ReadOnly Property HKEY_CURRENT_USER As Integer
+        Get
+            Return iWinAPI.HKEY_CURRENT_USER
+        End Get
+    End Property
     'End mConst Support
 
     ''' <summary>

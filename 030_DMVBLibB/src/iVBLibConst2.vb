@@ -4,6 +4,12 @@
 ''' </summary>
 Public Class iVBLibConst2
 
+Public ReadOnly Property dmColorUnchanged() As Integer
+        Get
+            Return mConst.dmColorUnchanged
+        End Get
+    End Property
+
 #Region "Locate"
     Public ReadOnly Property dmLocateInvalidVersionPowerPointTable() As Integer
         Get

@@ -106,6 +106,50 @@ Partial Public Class iVBLibProduct
     End Sub
 
     ''' <summary>
+    ''' A product's value under SOFTWARE\BelreVo\RalroMex\vProduct of the root (vHKey), Nothing
+    ''' when there is none. vIsNumber: the value is read as a number.
+    ''' </summary>
+    Public Function DMProductGetRegKeyValue(vValueName As String, Optional vIsNumber As Boolean = False, Optional vProduct As String = "", Optional vHKey As Integer = 0) As Object
+        Dim value As Object = Nothing
+        If Not DMProductRegKeyValueExists(vValueName, value, vIsNumber, vProduct, vHKey) Then Return Nothing
+        Return value
+    End Function
+
+    ''' <summary>
+    ''' The product's value as text, "" when there is none.
+    ''' </summary>
+    Public Function DMProductGetRegKeyValueStr(vValueName As String, Optional vIsNumber As Boolean = False, Optional vProduct As String = "", Optional vHKey As Integer = 0) As String
+        Return CStr(If(DMProductGetRegKeyValue(vValueName, vIsNumber, vProduct, vHKey), ""))
+    End Function
+
+    ''' <summary>
+    ''' Whether the product's value is there; rValue gets it. No product ("") is this product's own
+    ''' (its code name), no root (0) the current user's.
+    ''' </summary>
+    Public Function DMProductRegKeyValueExists(vValueName As String, ByRef rValue As Object, Optional vIsNumber As Boolean = False, Optional vProduct As String = "", Optional vHKey As Integer = 0) As Boolean
+        If vProduct = "" Then vProduct = gCodeName
+        Dim root = iRegistry.GetRegistryKeyFromHkey(If(vHKey = 0, iWinAPI.HKEY_CURRENT_USER, vHKey))
+        If root Is Nothing Then Return False
+        Using key = root.OpenSubKey(gcRegProductKey & vProduct)
+            Dim value As Object = key?.GetValue(vValueName)
+            If value Is Nothing Then Return False
+            rValue = If(vIsNumber, CObj(CInt(value)), value)
+            Return True
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Whether the library's events are on (iDMState turns them off while it works).
+    ''' </summary>
+    Public Function EventsOn(Optional vProduct As String = "") As Boolean
+        Return mDOM.GlobalEventsOn
+    End Function
+
+    Public Sub EnableEvents(vOn As Boolean, Optional vProduct As String = "")
+        mDOM.GlobalEventsOn = vOn
+    End Sub
+
+    ''' <summary>
     ''' Keeps the active template in the user's PresLink settings too, where the other Office
     ''' applications read it.
     ''' </summary>

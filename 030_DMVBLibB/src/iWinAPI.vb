@@ -122,6 +122,17 @@ PROC_ERR:
         End Get
     End Property
 
+    ''' <summary>
+    ''' The names of the printers installed on this machine.
+    ''' </summary>
+    Public Function AvailablePrinters() As Collection
+        Dim printers As New Collection
+        For Each printerName As String In Drawing.Printing.PrinterSettings.InstalledPrinters
+            printers.Add(printerName)
+        Next
+        Return printers
+    End Function
+
     Public Shared Function GetForegroundWindowCaption() As String
         'Gets the title of the current foreground window
         Dim vForegroundWindow As IntPtr

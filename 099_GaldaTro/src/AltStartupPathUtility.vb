@@ -17,7 +17,7 @@ Public Class AltStartupPathUtility
             Dim excelVersions = New List(Of Integer)
             For i = 14 To 16
                 ' Check for 14, 15 or 16 version. Please note that excel versions start with 14 NOT 13!
-                If (DMVBLibB.iRegistry.KeyExists(HKEY_CURRENT_USER.ToInt32, "Software\Microsoft\Office\" & i & ".0\Excel")) Then
+                If (DMVBLibB.iRegistry.KeyExists(Win.HKEY_CURRENT_USER.ToInt32, "Software\Microsoft\Office\" & i & ".0\Excel")) Then
                     excelVersions.Add(i)
                 End If
             Next

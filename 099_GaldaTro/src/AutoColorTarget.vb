@@ -149,6 +149,14 @@ Public Class AutoColorDirectTarget
         HasFormula = CType(vCell.HasFormula, Boolean)
     End Sub
 
+
+    ''' <summary>
+    ''' The cell's font colour; a cell of several colours reads as 0.
+    ''' </summary>
+    Private Shared Function FontColorFromCell(vCell As Range) As Integer
+        Dim color As Object = vCell.Font.Color
+        Return If(IsNumeric(color), CInt(color), 0)
+    End Function
     ''' <summary>
     ''' Because it is Shared, setting this replaces oRange.ApplyFontColor for every instance
     ''' until it is cleared.

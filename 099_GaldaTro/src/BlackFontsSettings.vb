@@ -64,7 +64,7 @@ Public Class BlackFontsSettings
         MACStr = mDOM.BlackFontsProduct.DMProductGetRegKeyValueStr("PictureFontColorMAC", False, "", &H80000002)
 
         If MACStr = "" Then
-            PictureFontColorMAC = ColorTranslator.ToOle(Drawing.Color.Black)
+            PictureFontColorMAC = Drawing.ColorTranslator.ToOle(Drawing.Color.Black)
         Else
             PictureFontColorMAC = CInt(MACStr)
         End If

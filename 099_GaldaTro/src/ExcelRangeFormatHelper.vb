@@ -66,7 +66,7 @@ Public Class ExcelRangeFormatHelper
 
             Return format
         Catch ex As Exception
-            Logger.LogError("Failed to obtain range format from Native (C++) layer", Nothing)
+            Logger.LogError("Failed to obtain range format from Native (C++) layer")
             Return Nothing
         End Try
     End Function

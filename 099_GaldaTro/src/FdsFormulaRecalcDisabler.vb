@@ -17,6 +17,24 @@ Public Class FdsFormulaRecalcDisabler
     Private ReadOnly _range As Microsoft.Office.Interop.Excel.Range
 
     ''' <summary>
+    ''' Tells the director's FDS formulas to cache their auto colours while the range's formulas
+    ''' are set (LEO.Macro SET_AUTOCOLORCACHING); in manual calculation the range is calculated when
+    ''' done.
+    ''' </summary>
+    Public Sub New(calculationMode As Microsoft.Office.Interop.Excel.XlCalculation, range As Microsoft.Office.Interop.Excel.Range)
+        _manualMode = (calculationMode = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationManual)
+        _range = range
+        Try
+            _coiDir = CType(CreateObject("BelreVo.CoiDirector"), ICoiDirectorInternal)
+            _coiEvent = CType(CreateObject(ExcelRangeFormatHelper.CoiEventProgId), ICoiEvent)
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return
+        End Try
+        PostCacheEvent()
+    End Sub
+
+    ''' <summary>
     ''' NAME and ActionID are set once here; disposal reuses the same event and changes only
     ''' PARAMETERS.
     ''' </summary>

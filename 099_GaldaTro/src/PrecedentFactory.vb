@@ -1,4 +1,4 @@
-Imports iFormula
+Imports GaldaTro.iFormula
 Imports EvtaTra.Utilities
 
 Imports System.Globalization

@@ -79,7 +79,7 @@ Public Module SwitchPrinter
         End If
 
         If String.IsNullOrEmpty(virtualPrinter) Then
-            Logger.LogError("Unable to find Microsoft's XPS printer or Image Writer printer in the list of installed printers. Active printer will not be changed.", Nothing)
+            Logger.LogError("Unable to find Microsoft's XPS printer or Image Writer printer in the list of installed printers. Active printer will not be changed.")
             Return ""
         End If
 
@@ -101,7 +101,7 @@ Public Module SwitchPrinter
         If String.IsNullOrEmpty(virtualPrinter) _
         OrElse HostApp.ActivePrinter = virtualPrinter Then
 
-            Logger.LogError("Unable to get port number for virtual printer. Active printer will not be changed.", Nothing)
+            Logger.LogError("Unable to get port number for virtual printer. Active printer will not be changed.")
             Return ""
         End If
 

@@ -170,6 +170,68 @@ Partial Friend Class cUndoRedoUnit
     End Sub
 #End Region 'Comments
 
+
+#Region "Cells"
+    ''' <summary>
+    ''' The columns of the defined names' info that BinarySort sorts by.
+    ''' </summary>
+    Friend Const iUndoSortDefinedNamesByCharIndex As Integer = 1
+    Friend Const iUndoSortDefinedNamesByCellIndex As Integer = 2
+
+    ''' <summary>
+    ''' Records the range's cells as they are now: what the flags name (Default: contents, number
+    ''' formats, font and cell colours), one entry per cell.
+    ''' </summary>
+    Friend Sub Capture(vRange As Microsoft.Office.Interop.Excel.Range, vFlags As iUndoRedo.dmCaptureFlagType)
+        Dim all = (vFlags = iUndoRedo.dmCaptureFlagType.Default_Renamed)
+        bUndoFormula = all OrElse vFlags.HasFlag(iUndoRedo.dmCaptureFlagType.CellContents)
+        bUndoNumberFormat = all OrElse vFlags.HasFlag(iUndoRedo.dmCaptureFlagType.NumberFormat)
+        bUndoFontColor = all OrElse vFlags.HasFlag(iUndoRedo.dmCaptureFlagType.FontColor)
+        bUndoCellColor = all OrElse vFlags.HasFlag(iUndoRedo.dmCaptureFlagType.BackColor)
+        UndoRange = vRange
+        ReadCells(UndoFormulasR1C1, UndoNumberFormats, UndoChrColors, UndoCellColor)
+    End Sub
+
+    ''' <summary>
+    ''' Puts the cells back as recorded, after recording them as they are for Redo; a comments'
+    ''' unit gives the comments back their sizes.
+    ''' </summary>
+    Public Sub Undo() Implements GaldaTro.Interfaces.IUndoRedoUnit.Undo
+        If UndoCommentResizing IsNot Nothing Then CommentUndo()
+        If UndoRange Is Nothing Then Return
+        RedoRange = UndoRange
+        ReadCells(RedoFormulasR1C1, RedoNumberFormats, RedoChrColors, RedoCellColor)
+        WriteCells(UndoFormulasR1C1, UndoNumberFormats, UndoChrColors, UndoCellColor)
+    End Sub
+
+    Public Sub Redo() Implements GaldaTro.Interfaces.IUndoRedoUnit.Redo
+        If RedoRange Is Nothing Then Return
+        WriteCells(RedoFormulasR1C1, RedoNumberFormats, RedoChrColors, RedoCellColor)
+    End Sub
+
+    Private Sub ReadCells(ByRef rFormulas As Object, ByRef rNumberFormats As Object, ByRef rFontColors As Object, ByRef rCellColors As Object)
+        Dim count = UndoRange.Count
+        Dim formulas(count - 1) As Object, numberFormats(count - 1) As Object, fontColors(count - 1) As Object, cellColors(count - 1) As Object
+        For i = 1 To count
+            Dim cell As Microsoft.Office.Interop.Excel.Range = UndoRange.Item(i)
+            If bUndoFormula Then formulas(i - 1) = cell.FormulaR1C1
+            If bUndoNumberFormat Then numberFormats(i - 1) = cell.NumberFormat
+            If bUndoFontColor Then fontColors(i - 1) = cell.Font.Color
+            If bUndoCellColor Then cellColors(i - 1) = cell.Interior.Color
+        Next
+        rFormulas = formulas : rNumberFormats = numberFormats : rFontColors = fontColors : rCellColors = cellColors
+    End Sub
+
+    Private Sub WriteCells(vFormulas As Object, vNumberFormats As Object, vFontColors As Object, vCellColors As Object)
+        For i = 1 To UndoRange.Count
+            Dim cell As Microsoft.Office.Interop.Excel.Range = UndoRange.Item(i)
+            If bUndoFormula Then cell.FormulaR1C1 = vFormulas(i - 1)
+            If bUndoNumberFormat Then cell.NumberFormat = vNumberFormats(i - 1)
+            If bUndoFontColor Then cell.Font.Color = vFontColors(i - 1)
+            If bUndoCellColor Then cell.Interior.Color = vCellColors(i - 1)
+        Next
+    End Sub
+#End Region
     Private Function GetRangeFormatFilter() As DMUtilities.ExcelAccess.ExcelCpp.RangeFormatFilter
         Try
             ' The filter starts with nothing allowed. Each set bUndo flag opens only its own

@@ -23,4 +23,39 @@ Public Class diDMVBLib
     Dim gXML As DMVBLibB.iXML
     Dim gFilelocations As DMVBLibB.iFileLocations
 
+    Public Function iConst(Optional vNew As Boolean = False) As DMVBLibB.iVBLibConst
+        If vNew OrElse gConst Is Nothing Then gConst = New DMVBLibB.iVBLibConst
+        Return gConst
+    End Function
+
+    Public Function iConst2(Optional vNew As Boolean = False) As DMVBLibB.iVBLibConst2
+        If vNew OrElse gConst2 Is Nothing Then gConst2 = New DMVBLibB.iVBLibConst2
+        Return gConst2
+    End Function
+
+    Public Function iFile(Optional vNew As Boolean = False) As DMVBLibB.iFile
+        If vNew OrElse gFile Is Nothing Then gFile = New DMVBLibB.iFile
+        Return gFile
+    End Function
+
+    Public Function iProduct(Optional vNew As Boolean = False) As DMVBLibB.iVBLibProduct
+        If vNew OrElse gProduct Is Nothing Then gProduct = New DMVBLibB.iVBLibProduct
+        Return gProduct
+    End Function
+
+    Public Function iSort(Optional vNew As Boolean = False) As DMVBLibB.iSort
+        If vNew OrElse gSort Is Nothing Then gSort = New DMVBLibB.iSort
+        Return gSort
+    End Function
+
+    Public Function iString(Optional vNew As Boolean = False) As DMVBLibB.iString
+        If vNew OrElse gString Is Nothing Then gString = New DMVBLibB.iString
+        Return gString
+    End Function
+
+    Public Function iWinAPI(Optional vNew As Boolean = False) As DMVBLibB.iWinAPI
+        If vNew OrElse gWinAPI Is Nothing Then gWinAPI = New DMVBLibB.iWinAPI
+        Return gWinAPI
+    End Function
+
 End Class

@@ -48,7 +48,7 @@ Partial Public Class iAutoColor
                 If newColor.HasValue Then
                     ' The colour is decided from the top-left cell only but is applied to the
                     ' whole entry range.
-                    FontColorApplier(entryRange, newColor.Value)
+                    FontColorApplier.Invoke(entryRange, newColor.Value)
                 End If
             End If
         Catch ex As Exception
@@ -319,6 +319,37 @@ Partial Public Class iAutoColor
 
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' Whether the formula calls one of BelreVo's data functions (FDS(, FDSC(, ... ; the ^= and ^%
+    ''' markers), in any case.
+    ''' </summary>
+    Friend Shared Function HasBelreVoFormulas(vFormula As String) As Boolean
+        If String.IsNullOrEmpty(vFormula) Then Return False
+        Return dmDefaultExternalLinkFunctions.Any(Function(f) vFormula.IndexOf(f, StringComparison.OrdinalIgnoreCase) >= 0)
+    End Function
+
+    ''' <summary>
+    ''' Whether the formula (after its "=") only guards references against errors the standard
+    ''' way, IFERROR(..., constant) or IF(ISERROR(...), constant, ...): its constant is then no input.
+    ''' </summary>
+    Friend Shared Function HasStandardErrorFormula(vFormula As String) As Boolean
+        Dim text = If(vFormula, "").TrimStart().ToUpperInvariant()
+        Return text.StartsWith("IFERROR(") OrElse text.StartsWith("IF(ISERROR(") OrElse text.StartsWith("IF(ISERR(") OrElse text.StartsWith("IFNA(")
+    End Function
+
+    ''' <summary>
+    ''' Sets Excel's OnEntry macro to the library's (DMOnEntry_NET, which calls mDOM.DMOnEntry) while
+    ''' AutoColor on entry is on (the AutoColor product's SetDMOnEntry), else clears it.
+    ''' </summary>
+    Private Sub SetupAutoColorOn(ByVal vHostApp As Excel.Application)
+        Try
+            Dim onEntry As Boolean = mDOM.oDMVBLib.iString.ConvertToBool(mDOM.AutoColorProduct.DMProductGetRegKeyValueStr(dmRegSetDMOnEntry, False, "", DMVBLibB.iWinAPI.HKEY_CURRENT_USER))
+            vHostApp.OnEntry = If(onEntry, dmOnEntryFunction, "")
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Returns whether AutoColor should add color to sheets or workbooks when opened.

@@ -67,6 +67,42 @@ Partial Public Class iChartXL2
         Private _isWkbHidden As Boolean
         Private _isWkbSaved As Boolean
 
+        ''' <summary>
+        ''' Shows the chart's workbook, remembers what was selected there and activates the chart
+        ''' (its outside border hidden when asked), for a picture of it.
+        ''' </summary>
+        Public Sub New(chartToCopy As Excel.Chart, shouldRemoveOutsideBorder As Boolean)
+            _chartToCopy = chartToCopy
+            _shouldRemoveOutsideBorder = shouldRemoveOutsideBorder
+            Dim parent As Object = chartToCopy.Parent
+            _wkb = If(TypeOf parent Is Excel.Workbook, parent, parent.Parent.Parent)
+            _isWkbHidden = iWorkbook.WkbIsHidden(_wkb)
+            _isWkbSaved = _wkb.Saved
+            If iRange.IsSelectionTypeRange(Nothing) Then _originalInactiveRange = HostApp.Selection
+            _originalInactiveChart = HostApp.ActiveChart
+            If _isWkbHidden Then oWorkbook.WkbHide(_wkb, False)
+            If TypeOf parent Is Excel.ChartObject Then
+                CType(parent, Excel.ChartObject).Activate()
+            Else
+                chartToCopy.Activate()
+            End If
+            _selectedChart = HostApp.ActiveChart
+            If shouldRemoveOutsideBorder Then
+                _borderLineStyle = chartToCopy.ChartArea.Border.LineStyle
+                chartToCopy.ChartArea.Border.LineStyle = Excel.XlLineStyle.xlLineStyleNone
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Puts the border, the selection and the workbook's hidden and saved state back.
+        ''' </summary>
+        Protected Overrides Sub OnDispose()
+            If _shouldRemoveOutsideBorder Then _chartToCopy.ChartArea.Border.LineStyle = _borderLineStyle
+            If _originalInactiveRange IsNot Nothing Then _originalInactiveRange.Select()
+            If _isWkbHidden Then oWorkbook.WkbHide(_wkb, True)
+            _wkb.Saved = _isWkbSaved
+        End Sub
+
     End Class
 
     ''' <summary>

@@ -101,6 +101,61 @@ contin1:
     End Function
 
 
+    Private Shared ReadOnly PieceParser As New Text.RegularExpressions.Regex(
+        "\G(?<space>\s*)(?:" &
+        "(?<text>""(?:[^""]|"""")*"")" &
+        "|(?<error>#(?:NULL!|DIV/0!|VALUE!|REF!|NAME\?|NUM!|N/A|SPILL!|CALC!|GETTING_DATA))" &
+        "|(?<function>(?:_xlfn\.)?[A-Za-z_][A-Za-z0-9_.]*)(?=\s*\()" &
+        "|(?<range>(?:(?:'(?:[^']|'')+'|\[[^\]]+\][^!(),;]*|[A-Za-z_][A-Za-z0-9_.]*)!)?(?:\$?[A-Za-z]{1,3}\$?\d+(?::\$?[A-Za-z]{1,3}\$?\d+)?|\$?[A-Za-z]{1,3}:\$?[A-Za-z]{1,3}|\$?\d+:\$?\d+|R(?:\[-?\d+\]|\d+)?C(?:\[-?\d+\]|\d+)?(?::R(?:\[-?\d+\]|\d+)?C(?:\[-?\d+\]|\d+)?)?|R(?:\[-?\d+\]|\d+)|C(?:\[-?\d+\]|\d+))(?![A-Za-z0-9_(]))" &
+        "|(?<value>(?:\d+\.?\d*|\.\d+)(?:[Ee][+-]?\d+)?|TRUE\b|FALSE\b)" &
+        "|(?<key>(?:'(?:[^']|'')+'|\[[^\]]+\][^!(),;]*|[A-Za-z_\\][A-Za-z0-9_.\\]*)(?:![A-Za-z_\\][A-Za-z0-9_.\\]*)?(?:\[[^\]]*\])?)" &
+        "|(?<operator><>|<=|>=|[-+*/^&=<>%:(),;{}!]))",
+        Text.RegularExpressions.RegexOptions.IgnoreCase)
+
+    ''' <summary>
+    ''' Splits a cell's formula into its pieces: functions (the name, then "(" ... ")"), ranges (A1
+    ''' or R1C1, on another sheet or workbook too), values (numbers, TRUE, FALSE), text in quotes,
+    ''' names (object keys) and operators, "(", ")" and separators. Each piece keeps the spaces
+    ''' before it, so the pieces join back to the formula, unless vTrimPieces. The separator is the
+    ''' user's list separator when vUseLocalSeparator, else ",". Each piece names the operator
+    ''' before it (upper case, no spaces).
+    ''' </summary>
+    Public Shared Sub ParseCellFormula(vFormula As String, ByRef rFmlaPieces() As FmlaPiece, vUseLocalSeparator As Boolean, vTrimPieces As Boolean)
+        Dim sep As String = If(vUseLocalSeparator, CStr(HostApp.International(Excel.XlApplicationInternational.xlListSeparator)), ",")
+        Dim pieces As New List(Of FmlaPiece)
+        Dim precedingOperator As String = ""
+        Dim position As Integer = 0
+        vFormula = If(vFormula, "")
+        While position < vFormula.Length
+            Dim match = PieceParser.Match(vFormula, position)
+            Dim piece As New FmlaPiece With {.StartPos = position + 1, .PrecedingOperator = precedingOperator}
+            If Not match.Success Then
+                ' A character that starts no piece (or trailing spaces) stands alone, as an operator.
+                piece.ThePiece = vFormula.Substring(position)
+                If piece.ThePiece.Trim() <> "" Then piece.ThePiece = piece.ThePiece.Substring(0, 1)
+                piece.IsOperator = True
+            Else
+                piece.ThePiece = match.Value
+                piece.IsSimpleText = match.Groups("text").Success
+                piece.IsFunction = match.Groups("function").Success
+                piece.IsRange = match.Groups("range").Success
+                piece.IsValue = match.Groups("value").Success AndAlso IsNumeric(match.Groups("value").Value)
+                piece.IsObjectKey = match.Groups("key").Success
+                piece.IsOperator = Not (piece.IsSimpleText OrElse piece.IsFunction OrElse piece.IsRange OrElse piece.IsValue OrElse piece.IsObjectKey)
+            End If
+            position += piece.ThePiece.Length
+            If vTrimPieces Then piece.ThePiece = piece.ThePiece.Trim()
+            If piece.IsOperator Then
+                Dim op = piece.ToTrimmedUpperString()
+                precedingOperator = If(op = sep, ",", op)
+            Else
+                precedingOperator = ""
+            End If
+            pieces.Add(piece)
+        End While
+        rFmlaPieces = pieces.ToArray()
+    End Sub
+
     Public Structure FmlaPiece
 
         Public ThePiece As String

@@ -1,7 +1,7 @@
 Imports Microsoft.Office.Interop
 Imports System.Reflection
 Imports EvtaTra.Utilities
-Imports DMXLLibB.iXLLibPublic
+Imports GaldaTro.iXLLibPublic
 
 ''' <summary>
 ''' Looks up built-in command bar controls, such as the undo and redo lists, by control id.
@@ -35,6 +35,13 @@ Public Class iMenu
             Return Nothing
         End Try
     End Function
+    ''' <summary>
+    ''' Excel's Undo list (its items are the captions of what can be undone), Nothing without it.
+    ''' </summary>
+    Public Function UndoButton() As Microsoft.Office.Core.CommandBarComboBox
+        Return GetUndoOrRedoButton(gcUndoBtnID)
+    End Function
+
     <DebuggerStepThrough()> _
     Public Function GetTextFromComboBox(ByVal combo As Microsoft.Office.Core.CommandBarComboBox, ByVal index As Integer) As String
         Try

@@ -141,6 +141,50 @@ ErrHandle:
         End If
     End Sub
 
+    ''' <summary>
+    ''' Whether Excel's selection is a range (not a shape or chart).
+    ''' </summary>
+    Public Shared Function IsSelectionTypeRange(vSelection As Object) As Boolean
+        Return TypeOf If(vSelection, HostApp?.Selection) Is Excel.Range
+    End Function
+
+    ''' <summary>
+    ''' What the cell holds: empty, text, a truth value, an error, a date, date-time or time (by its
+    ''' number format), or a number.
+    ''' </summary>
+    Public Function CellType(range As Excel.Range) As iXLLibConst.DMCellType
+        Dim value As Object = range.Value2
+        If value Is Nothing OrElse (TypeOf value Is String AndAlso CStr(value) = "") Then Return iXLLibConst.DMCellType.CellEmpty
+        If TypeOf value Is String Then Return iXLLibConst.DMCellType.CellText
+        If TypeOf value Is Boolean Then Return iXLLibConst.DMCellType.CellBool
+        If TypeOf value Is Integer Then Return iXLLibConst.DMCellType.CellErr
+        If Not IsNumeric(value) Then Return iXLLibConst.DMCellType.CellUnknown
+        Dim format = CStr(range.NumberFormat).ToLowerInvariant()
+        Dim withoutText = Text.RegularExpressions.Regex.Replace(format, """[^""]*""|\[[^\]]*\]", "")
+        Dim hasDate = withoutText.IndexOfAny({"d"c, "y"c}) >= 0 OrElse (withoutText.Contains("m") AndAlso Not withoutText.Contains("h") AndAlso Not withoutText.Contains("s"))
+        Dim hasTime = withoutText.IndexOfAny({"h"c, "s"c}) >= 0
+        If hasDate AndAlso hasTime Then Return iXLLibConst.DMCellType.CellDateTime
+        If hasDate Then Return iXLLibConst.DMCellType.CellDate
+        If hasTime Then Return iXLLibConst.DMCellType.CellTime
+        Return iXLLibConst.DMCellType.CellNumeric
+    End Function
+
+    ''' <summary>
+    ''' Gives the cells the font colour.
+    ''' </summary>
+    Public Sub ApplyFontColor(range As Excel.Range, color As Integer)
+        range.Font.Color = color
+    End Sub
+
+    ''' <summary>
+    ''' Whether a cell of the colour is recoloured: not when it is one of the exception colours
+    ''' (vExceptionColors) that mark a link's failure.
+    ''' </summary>
+    Public Shared Function ShouldApplyColor(vFontColor As Object, vExceptionColors As Object) As Boolean
+        If Not IsNumeric(vFontColor) Then Return True
+        Return Not CType(vExceptionColors, IEnumerable(Of Integer)).Contains(CInt(vFontColor))
+    End Function
+
     Friend Delegate Function CellTypeGetter(range As Excel.Range) As iXLLibConst.DMCellType
     Friend Delegate Sub FontColorApplier(range As Excel.Range, color As Integer)
 

@@ -58,6 +58,71 @@ Partial Public Class iRange2
     End Function
 
 
+    ''' <summary>
+    ''' Copies a picture of the range to the clipboard (with the printer's appearance when
+    ''' vXLPrinter) with its fonts in vFontColor and its cells filled with vFillColor unless either
+    ''' is dmColorUnchanged; the colours are put back afterwards. The picture is of the range as
+    ''' Excel lays it out: its outside border and PowerPoint's sizes are left as they are.
+    ''' </summary>
+    Private Function TakeRangePicture6Impl(ByVal vRange As Excel.Range,
+                                           ByVal vFontColor As Integer,
+                                           ByVal vFillColor As Integer,
+                                           ByVal vRemoveOSBorder As Boolean,
+                                           ByVal vXLPrinter As Boolean,
+                                           ByVal vForPPT As Object,
+                                           ByVal vHeightWidthRatio As Double) As Boolean
+        If vRange Is Nothing Then Return False
+        Dim unchanged As Integer = mDOM.oDMVBLib.iConst2.dmColorUnchanged
+        Dim address As String = vRange.Address(External:=True)
+        Dim origFontColors As Object() = Nothing
+        Dim origFillColors As New List(Of Object)
+        Try
+            If vFontColor <> unchanged Then
+                origFontColors = ExcelRangeFormatHelper.GetExcelRangePropertyCollection(address, ExcelPropertyArrayOperation.colorFont, True)
+                FixExcelBugWhenColoringCellWithMixedFonts(vRange)
+                ColorRangeFont(vRange, origFontColors, vFontColor)
+                For Each cell As Excel.Range In vRange.Cells
+                    ColorCellWithRedNegativeNumberFormat(cell)
+                Next
+            End If
+            If vFillColor <> unchanged Then
+                For Each cell As Excel.Range In vRange.Cells
+                    origFillColors.Add(cell.Interior.Color)
+                Next
+                vRange.Interior.Color = vFillColor
+            End If
+            Return mDOM.CopyPictureAvoidError(vRange,
+                                              If(vXLPrinter, Excel.XlPictureAppearance.xlPrinter, Excel.XlPictureAppearance.xlScreen),
+                                              Excel.XlCopyPictureFormat.xlPicture,
+                                              Excel.XlPictureAppearance.xlScreen,
+                                              vXLPrinter)
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return False
+        Finally
+            If origFontColors IsNot Nothing Then ExcelRangeFormatHelper.SetExcelRangePropertyCollection(address, ExcelPropertyArrayOperation.colorFont, origFontColors, True)
+            Dim i = 0
+            For Each color In origFillColors
+                i += 1
+                vRange.Cells(i).Interior.Color = color
+            Next
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Gives the whole cell the font of its first character (name, size, style and colour).
+    ''' </summary>
+    Private Shared Sub ReapplyFontPropsOfFirstCharacterInCell(cell As Excel.Range)
+        Dim first = cell.Characters(1, 1).Font
+        With cell.Font
+            .Name = first.Name
+            .Size = first.Size
+            .Bold = first.Bold
+            .Italic = first.Italic
+            .Color = first.Color
+        End With
+    End Sub
+
     Private Shared Sub FixExcelBugWhenColoringCellWithMixedFonts(selectedRange As Excel.Range)
 
         ' Throws before iterating, so a Nothing range never reaches the COM loop.
@@ -522,6 +587,22 @@ Partial Public Class iUndoRedo
 
 #End Region
 
+    ''' <summary>
+    ''' The undo and redo stacks (mDOM's), empty at first.
+    ''' </summary>
+    Private Sub Class_Initialize_Renamed()
+        If mDOM.UndoStack Is Nothing Then mDOM.UndoStack = New Collection
+        If mDOM.RedoStack Is Nothing Then mDOM.RedoStack = New Collection
+    End Sub
+
+    ''' <summary>
+    ''' Records the range for undo as CaptureGenericUndo does, only what the flags
+    ''' (dmCaptureFlagType) name.
+    ''' </summary>
+    Public Sub CaptureGenericUndo2(vGenericRange As Excel.Range, vUndoRedoDisplayName As String, vCaptureFlags As Integer)
+        _undoRedoCore.CaptureGenericUndo(vGenericRange, vUndoRedoDisplayName, CType(vCaptureFlags, dmCaptureFlagType))
+    End Sub
+
 #Region "Interface IDMUndoRedo Implementation"
 
     Private Sub DMInterfaces_IRedoUndoController_CaptureGenericUndo(range As Object, undoEntryText As String) Implements DMInterfaces.IRedoUndoController.CaptureGenericUndo
@@ -600,6 +681,41 @@ Partial Public Class iWorkbook
     End Function
 
 #End Region
+
+    ''' <summary>
+    ''' Hides (vHide) or shows the workbook's windows.
+    ''' </summary>
+    Public Sub WkbHide(ByVal vWkb As Excel.Workbook, ByVal vHide As Boolean)
+        For Each window As Excel.Window In vWkb.Windows
+            window.Visible = Not vHide
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Whether none of the workbook's windows is visible.
+    ''' </summary>
+    Public Shared Function WkbIsHidden(ByVal vWkb As Excel.Workbook) As Boolean
+        For Each window As Excel.Window In vWkb.Windows
+            If window.Visible Then Return False
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Sets Excel's calculation mode (an XlCalculation) and gives the one before it; 0 when it
+    ''' could not be set (no workbook open).
+    ''' </summary>
+    Public Function ApplyCalculationSetting(ByVal vCalculation As Integer) As Integer
+        Try
+            If mDOM.HostApp.Workbooks.Count = 0 Then Return 0
+            Dim before As Integer = mDOM.HostApp.Calculation
+            mDOM.HostApp.Calculation = CType(vCalculation, Excel.XlCalculation)
+            Return before
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return 0
+        End Try
+    End Function
 
     Friend Function IsWorkbookAlreadyOpen(ByRef lWkb As Excel.Workbook,
                                           ByVal vApp As Excel.Application,
@@ -687,6 +803,41 @@ Partial Public Class iWorkbook2
             Return If(TestIsDmsLibInitialized.HasValue, TestIsDmsLibInitialized.Value, mDOM.IsDmsLibInitialized)
         End Get
     End Property
+
+    ''' <summary>
+    ''' The workbook saved to the DMS is open already: it is found by its name.
+    ''' </summary>
+    Private Function GetDmsWkb(ByRef rWkbName As String, ByVal path As String, ByVal fileId As Object, ByVal readOnlyOk As Boolean,
+                               ByVal getWkbMetadata As WkbData.GetSourceWkbMetadata, ByVal xlStateData As WkbData.XlStateData, ByVal editable As Boolean) As Excel.Workbook
+        getWkbMetadata.Opened = False
+        Return SafeXLCalls.TryGetWorkbook(mDOM.HostApp, rWkbName)
+    End Function
+
+    ''' <summary>
+    ''' The source workbook: the one open already from that folder, else opened from its file (read
+    ''' only when that will do and it needs no editing), alerts off while it opens. Another open
+    ''' workbook of the same name is a conflict: Nothing.
+    ''' </summary>
+    Private Function GetNonDmsWkb(ByRef rWkbName As String, ByVal path As String, ByVal fileId As Object, ByVal readOnlyOk As Boolean,
+                                  ByVal getWkbMetadata As WkbData.GetSourceWkbMetadata, ByVal xlStateData As WkbData.XlStateData, ByVal editable As Boolean) As Excel.Workbook
+        Dim fullName As String = DMVBLibB.iString.MakeFullName(rWkbName, path)
+        Dim wkb As Excel.Workbook = Nothing
+        Dim conflict As Boolean
+        If If(mDOM.oWorkbook, New iWorkbook).IsWorkbookAlreadyOpen(wkb, mDOM.HostApp, rWkbName, fullName, path, conflict) Then Return wkb
+        getWkbMetadata.IsConflictFileOpen = conflict
+        If conflict Then Return Nothing
+
+        xlStateData.DisplayAlerts = mDOM.HostApp.DisplayAlerts
+        mDOM.HostApp.DisplayAlerts = False
+        Try
+            wkb = mDOM.HostApp.Workbooks.Open(fullName, UpdateLinks:=0, ReadOnly:=readOnlyOk AndAlso Not editable)
+            getWkbMetadata.Opened = True
+            rWkbName = wkb.Name
+            Return wkb
+        Finally
+            mDOM.HostApp.DisplayAlerts = xlStateData.DisplayAlerts
+        End Try
+    End Function
 
     Friend Function GetWkbMethod(ByVal fileId As Object) As GetWkbDelegate
         ' If the DmsLib is initialized, a fileId is present (in GAL save to DMS case)

@@ -1,6 +1,7 @@
 Imports DMVBLibB.iString
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.Excel
+Imports ShapeRange = Microsoft.Office.Interop.Excel.ShapeRange
 Imports DMVBLibB
 Imports DMXLLibB.GroupShapes
 Imports EvtaTra.Utilities
@@ -235,6 +236,29 @@ Partial Public Class iShapeXL
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A shape whose name another shape of the workbook has already (the index, by name) is
+    ''' renamed "name (2)", "name (3)" ... to the first name still free.
+    ''' </summary>
+    Private Sub RenameShapeIfNeeded(vIdxUniqueNames As Object, vShape As Shape)
+        Dim index = CType(vIdxUniqueNames, DMVBLibB.iCollection)
+        Dim name As String = ShapeNameNoBang(vShape)
+        If Not HasKey(index, name) Then Return
+        Dim number = 2
+        While HasKey(index, name & " (" & number & ")")
+            number += 1
+        End While
+        vShape.Name = name & " (" & number & ")"
+    End Sub
+
+    Private Shared Function HasKey(vIndex As DMVBLibB.iCollection, vKey As String) As Boolean
+        Try
+            Return vIndex.Item(vKey) IsNot Nothing
+        Catch
+            Return False
+        End Try
+    End Function
+
     Private Partial Class TemporaryShapeActivator
         Inherits EvtaTra.DisposableBase
 
@@ -251,6 +275,40 @@ Partial Public Class iShapeXL
         Private _isWkbHidden As Boolean
         Private _isWkbSaved As Boolean
 
+
+        ''' <summary>
+        ''' Shows the shape's workbook, remembers what was selected there and selects the shape
+        ''' (its outside line hidden when asked), for a picture of it.
+        ''' </summary>
+        Public Sub New(shapeToCopy As Shape, shouldRemoveOutsideBorder As Boolean)
+            _shapeToCopy = shapeToCopy
+            _shouldRemoveOutsideBorder = shouldRemoveOutsideBorder
+            _wkb = GetWorksheetFromShape(shapeToCopy).Parent
+            _isWkbHidden = iWorkbook.WkbIsHidden(_wkb)
+            _isWkbSaved = _wkb.Saved
+            If iRange.IsSelectionTypeRange(Nothing) Then _originalInactiveRange = HostApp.Selection
+            _originalInactiveChart = HostApp.ActiveChart
+            _originalInactiveShapeRange = SafeXLCalls.TryGetSelectedShapeRange(HostApp)
+            ShapeActivate(shapeToCopy, _selectedRange, _selectedChart, _selectedShapeRange)
+            If shouldRemoveOutsideBorder Then
+                _isBorderVisible = shapeToCopy.Line.Visible
+                shapeToCopy.Line.Visible = MsoTriState.msoFalse
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Puts the line, the selection and the workbook's hidden and saved state back.
+        ''' </summary>
+        Protected Overrides Sub OnDispose()
+            If _shouldRemoveOutsideBorder Then _shapeToCopy.Line.Visible = _isBorderVisible
+            If _originalInactiveShapeRange IsNot Nothing Then
+                _originalInactiveShapeRange.Select()
+            ElseIf _originalInactiveRange IsNot Nothing Then
+                _originalInactiveRange.Select()
+            End If
+            If _isWkbHidden Then oWorkbook.WkbHide(_wkb, True)
+            _wkb.Saved = _isWkbSaved
+        End Sub
 
     End Class
 

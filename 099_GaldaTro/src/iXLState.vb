@@ -143,6 +143,39 @@ ErrHandler:
         Logger.LogError(Err.Description)
     End Function
 
+    ''' <summary>
+    ''' Turns off (or on, for the lock) each setting the flags name, keeping how it was, until the
+    ''' state is disposed (RestoreState).
+    ''' </summary>
+    Public Sub SaveState(ByVal vFlags As dmSaveFlags)
+        If vFlags.HasFlag(dmSaveFlags.dmSaveXLEvents) Then StartSaver(ordSetting.ordXLEvents)
+        If vFlags.HasFlag(dmSaveFlags.dmSaveScreenUpdating) Then StartSaver(ordSetting.ordScreenUpdating)
+        If vFlags.HasFlag(dmSaveFlags.dmSaveDMEvents) Then StartSaver(ordSetting.ordDMEvents)
+        If vFlags.HasFlag(dmSaveFlags.dmSaveDisplayAlerts) Then StartSaver(ordSetting.ordDisplayAlerts)
+        If vFlags.HasFlag(dmSaveFlags.dmSaveCalculation) Then StartSaver(ordSetting.ordCalculation)
+        If vFlags.HasFlag(dmSaveFlags.dmSaveLockUpdating) Then StartSaver(ordSetting.ordLockUpdating)
+        If vFlags.HasFlag(dmSaveFlags.dmCalculateBeforeSave) Then StartSaver(ordSetting.ordCalculateBeforeSave)
+    End Sub
+
+    ''' <summary>
+    ''' Puts back every setting saved, the last saved first.
+    ''' </summary>
+    Protected Overrides Sub OnDispose()
+        For i = gActiveSavers.Length - 1 To 0 Step -1
+            If gActiveSavers(i) Then
+                ApplyAppSetting(CType(i, ordSetting), gSavedValues(i))
+                gActiveSavers(i) = False
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The handle of Excel's main window (0 when it has none).
+    ''' </summary>
+    Private Function ExcelHwnd() As Integer
+        Return If(gSavedHostApp, mDOM.HostApp).Hwnd
+    End Function
+
     Public Sub RestoreState()
         MyBase.Dispose()
     End Sub

@@ -77,6 +77,87 @@ Module mDOM
     End Property
 #End Region
 
+#Region " Library objects made on first use "
+    Private _dmCoiCom As DMCoiCom.DMCoiLib
+    ''' <summary>
+    ''' The COI library that hands the library's events to the director.
+    ''' </summary>
+    Public ReadOnly Property DMCoiCom As DMCoiCom.DMCoiLib
+        Get
+            If _dmCoiCom Is Nothing Then _dmCoiCom = New DMCoiCom.DMCoiLib
+            Return _dmCoiCom
+        End Get
+    End Property
+#End Region
+
+#Region " Pictures "
+    ''' <summary>
+    ''' The machine's default for black fonts in pictures (HKLM), False when none is set.
+    ''' </summary>
+    Public ReadOnly Property BlackFontsMAC As Boolean
+        Get
+            Return oDMVBLib.iString.ConvertToBool(BlackFontsProduct.DMProductGetRegKeyValueStr(dmRegBlackFontsMAC, False, "", iWinAPI.HKEY_LOCAL_MACHINE))
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Whether pictures of charts (groups) are taken on the image writer printer, for their
+    ''' printer appearance.
+    ''' </summary>
+    Public Function ChartsImgWriter() As Boolean
+        Return oDMVBLib.iString.ConvertToBool(oDMVBLib.iProduct.DMProductGetRegKeyValueStr(dmRegChartsImgWriter, False, oDMVBLib.iConst.dmProductCodeNamesPresLinkXL, iWinAPI.HKEY_CURRENT_USER))
+    End Function
+
+    Public Function GroupsImgWriter() As Boolean
+        Return oDMVBLib.iString.ConvertToBool(oDMVBLib.iProduct.DMProductGetRegKeyValueStr(dmRegGroupsImgWriter, False, oDMVBLib.iConst.dmProductCodeNamesPresLinkXL, iWinAPI.HKEY_CURRENT_USER))
+    End Function
+
+    ''' <summary>
+    ''' Empties the clipboard, so what a copy leaves there is its own.
+    ''' </summary>
+    Public Sub ClearoutClipboard()
+        Try
+            System.Windows.Forms.Clipboard.Clear()
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Copies a picture of a range, chart or shape to the clipboard (CopyPicture): with the
+    ''' printer's appearance on the image writer printer when vUseImgWriter; when that copy
+    ''' fails, once more with vFallbackAppearance. False when no copy was made.
+    ''' </summary>
+    Public Function CopyPictureAvoidError(vObject As Object, vAppearance As Excel.XlPictureAppearance, vFormat As Excel.XlCopyPictureFormat, vFallbackAppearance As Excel.XlPictureAppearance, vUseImgWriter As Boolean) As Boolean
+        If vUseImgWriter Then SwitchPrinterIfNeeded()
+        Try
+            vObject.CopyPicture(vAppearance, vFormat)
+            Return True
+        Catch ex As Exception
+            Logger.LogWarning($"CopyPicture as {vAppearance} failed, trying {vFallbackAppearance}: {ex.Message}")
+            Try
+                vObject.CopyPicture(vFallbackAppearance, vFormat)
+                Return True
+            Catch ex2 As Exception
+                Logger.LogError(ex2)
+                Return False
+            End Try
+        Finally
+            If vUseImgWriter Then RestorePrinterIfNeeded()
+        End Try
+    End Function
+#End Region
+
+    ''' <summary>
+    ''' Excel's OnEntry macro (DMOnEntry_NET) after the user entered cells: AutoColor colours them.
+    ''' </summary>
+    Private Sub DMOnEntryImpl()
+        Dim entered = TryCast(HostApp?.Selection, Excel.Range)
+        If entered Is Nothing Then Return
+        If oAutoColor Is Nothing Then oAutoColor = New iAutoColor
+        oAutoColor.AutoColorOnEntry(entered)
+    End Sub
+
     Public IsDmsLibInitialized As Boolean
     Public TriedDMS As Boolean
 

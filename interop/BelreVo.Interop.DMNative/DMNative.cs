@@ -11,7 +11,13 @@ namespace BelreVo.Interop.DMNative
         Formula,
         FormulaR1C1,
         Formula2,
-        Formula2R1C1
+        Formula2R1C1,
+        // The names 099's AutoColor gives them: its formula read for a cell of a dynamic array
+        // (fpForASMT) and in the R1C1 array of a range (formulaR1C1FromArray) are Formula2's, the
+        // plain one (fpNone) is the R1C1 formula.
+        fpForASMT = Formula2R1C1,
+        formulaR1C1FromArray = Formula2R1C1,
+        fpNone = FormulaR1C1
     }
 
     /// <summary>
@@ -55,6 +61,37 @@ namespace BelreVo.Interop.DMNative
         PrefixCharacter,
         Hidden,
         Name = Address,
-        Rows = RowCount
+        Rows = RowCount,
+        // The names 099's undo filter gives the same slots: a formula's Formula2 form and its
+        // dynamic array travel in its R1C1 formula (SerializableRangeFormula names the property).
+        idxR1C1Formula = FormulaR1C1,
+        idxR1C1Formula2 = FormulaR1C1,
+        idxR1C1DynamicArrayBaseCell = FormulaR1C1,
+        idxDynamicArray = FormulaR1C1,
+        idxMultiCellDynamicArray = FormulaR1C1,
+        idxNumberFormats = NumberFormat,
+        idxFontColors = Font,
+        idxFontName = Font,
+        idxHorizAlign = HorizontalAlignment,
+        idxVertAlign = VerticalAlignment,
+        idxOrientation = Orientation,
+        idxIndents = IndentLevel,
+        idxShrinkToFit = ShrinkToFit,
+        idxWrapText = WrapText,
+        idxCellColors = Interior,
+        idxPerimeter = Borders
+    }
+
+    /// <summary>
+    /// The per-cell property a range's property array carries (099's ExcelRangeFormatHelper: 1 no
+    /// value, 2 has a formula, 3 font colour; the AutoColor flags the native side keeps).
+    /// </summary>
+    public enum ExcelPropertyArrayOperation
+    {
+        colorFont = 3,
+        ExcelPropertyFontColor = colorFont,
+        globalAutoColorProtect = 4,
+        globalAutoColorProtectInput = 5,
+        globalAutoColorLinkedInputs = 6
     }
 }

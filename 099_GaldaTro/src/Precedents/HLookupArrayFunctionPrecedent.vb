@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports Microsoft.Office.Interop.Excel
 Imports EvtaTra.Utilities
 Imports EvtaTra.Utilities.ExtensionMethods
-Imports DMXLLibB.iFormula
+Imports GaldaTro.iFormula
 
 Namespace Precedents
 Public Class HLookupArrayFunctionPrecedent

@@ -1,4 +1,4 @@
-Imports DMXLLibB.iFormula
+Imports GaldaTro.iFormula
 
 Namespace Precedents
 Public Class IndexAndMatchArrayFunctionPrecedent

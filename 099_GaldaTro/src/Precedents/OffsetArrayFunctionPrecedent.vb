@@ -1,6 +1,6 @@
 Imports Microsoft.Office.Interop.Excel
 Imports EvtaTra.Utilities
-Imports DMXLLibB.iFormula
+Imports GaldaTro.iFormula
 
 Namespace Precedents
 Public Class OffsetArrayFunctionPrecedent

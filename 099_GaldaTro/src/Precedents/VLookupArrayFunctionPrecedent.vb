@@ -1,4 +1,4 @@
-Imports iFormula
+Imports GaldaTro.iFormula
 Imports EvtaTra.Utilities
 Imports EvtaTra.Utilities.ExtensionMethods
 Imports Excel = Microsoft.Office.Interop.Excel

@@ -43,7 +43,19 @@ namespace Microsoft.Office.Interop.Excel
         int Hwnd { get; }
 
         /// <summary>The cells of both ranges, when together they make one area of one sheet.</summary>
-        Range Union(Range Arg1, Range Arg2);
+        /// <summary>The ranges (two to thirty) as one; the stand-in's ranges hold one block of cells.</summary>
+        Range Union(Range Arg1, Range Arg2, [Optional] object Arg3, [Optional] object Arg4, [Optional] object Arg5, [Optional] object Arg6, [Optional] object Arg7, [Optional] object Arg8, [Optional] object Arg9, [Optional] object Arg10, [Optional] object Arg11, [Optional] object Arg12, [Optional] object Arg13, [Optional] object Arg14, [Optional] object Arg15, [Optional] object Arg16, [Optional] object Arg17, [Optional] object Arg18, [Optional] object Arg19, [Optional] object Arg20, [Optional] object Arg21, [Optional] object Arg22, [Optional] object Arg23, [Optional] object Arg24, [Optional] object Arg25, [Optional] object Arg26, [Optional] object Arg27, [Optional] object Arg28, [Optional] object Arg29, [Optional] object Arg30);
+
+        /// <summary>A name or reference evaluated: the range it names; the stand-in calculates no formulas.</summary>
+        dynamic Evaluate(object Name);
+
+        Microsoft.Office.Core.CommandBars CommandBars { get; }
+
+        /// <summary>Whether workbooks are calculated before they are saved (manual calculation).</summary>
+        bool CalculateBeforeSave { get; set; }
+
+        /// <summary>The macro Excel runs after the user enters data in a cell; the stand-in runs none.</summary>
+        string OnEntry { get; set; }
 
         /// <summary>The chart being edited; this stand-in activates none.</summary>
         Chart ActiveChart { get; }
@@ -180,7 +192,33 @@ namespace Microsoft.Office.Interop.Excel
         public int Hwnd => 0;
         public Chart ActiveChart => null;
 
-        public Range Union(Range Arg1, Range Arg2)
+        public Range Union(Range Arg1, Range Arg2, [Optional] object Arg3, [Optional] object Arg4, [Optional] object Arg5, [Optional] object Arg6, [Optional] object Arg7, [Optional] object Arg8, [Optional] object Arg9, [Optional] object Arg10, [Optional] object Arg11, [Optional] object Arg12, [Optional] object Arg13, [Optional] object Arg14, [Optional] object Arg15, [Optional] object Arg16, [Optional] object Arg17, [Optional] object Arg18, [Optional] object Arg19, [Optional] object Arg20, [Optional] object Arg21, [Optional] object Arg22, [Optional] object Arg23, [Optional] object Arg24, [Optional] object Arg25, [Optional] object Arg26, [Optional] object Arg27, [Optional] object Arg28, [Optional] object Arg29, [Optional] object Arg30)
+        {
+            Range union = Union(Arg1, Arg2);
+            foreach (object more in new[] { Arg3, Arg4, Arg5, Arg6, Arg7, Arg8, Arg9, Arg10, Arg11, Arg12, Arg13, Arg14, Arg15, Arg16, Arg17, Arg18, Arg19, Arg20, Arg21, Arg22, Arg23, Arg24, Arg25, Arg26, Arg27, Arg28, Arg29, Arg30 })
+                if (A1.Given(more) is Range next)
+                    union = Union(union, next);
+            return union;
+        }
+
+        public dynamic Evaluate(object Name)
+        {
+            string text = Convert.ToString(Name).TrimStart('=');
+            try
+            {
+                return ActiveWorksheetOrFail.Resolve(text, null, null);
+            }
+            catch (COMException)
+            {
+                throw A1.Error("The stand-in calculates no formulas: " + text + ".");
+            }
+        }
+
+        public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBarsClass();
+        public bool CalculateBeforeSave { get; set; } = true;
+        public string OnEntry { get; set; } = "";
+
+        private Range Union(Range Arg1, Range Arg2)
         {
             var first = (RangeClass)Arg1;
             var second = (RangeClass)Arg2;

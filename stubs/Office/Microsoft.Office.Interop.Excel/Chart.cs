@@ -31,6 +31,14 @@ namespace Microsoft.Office.Interop.Excel
 
         PageSetup PageSetup { get; }
 
+        /// <summary>The chart's sheet's workbook, or the ChartObject that holds it on a worksheet.</summary>
+        dynamic Parent { get; }
+
+        /// <summary>The chart's area (its Border).</summary>
+        dynamic ChartArea { get; }
+
+        void Activate();
+
         /// <summary>The drawing objects on the chart.</summary>
         Shapes Shapes { get; }
 

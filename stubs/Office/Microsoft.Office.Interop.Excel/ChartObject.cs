@@ -11,5 +11,6 @@ namespace Microsoft.Office.Interop.Excel
         Chart Chart { get; }
         ShapeRange ShapeRange { get; }
         object Delete();
+        void Activate();
     }
 }

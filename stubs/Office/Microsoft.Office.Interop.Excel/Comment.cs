@@ -18,6 +18,9 @@ namespace Microsoft.Office.Interop.Excel
         string Text([Optional] object Text, [Optional] object Start, [Optional] object Overwrite);
 
         void Delete();
+
+        /// <summary>The note's box, a drawing object on the sheet.</summary>
+        Shape Shape { get; }
     }
 
     public class CommentClass : Comment
@@ -36,6 +39,8 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public string Author { get; }
+        private ShapeClass _shape;
+        public Shape Shape => _shape ?? (_shape = new ShapeClass(0, "Comment " + Row + "," + Column, Microsoft.Office.Core.MsoShapeType.msoComment, (RangeClass)Parent, 108, 59.25f));
         public dynamic Parent => new RangeClass(Sheet, Row, Column, Row, Column);
 
         public string Text([Optional] object Text, [Optional] object Start, [Optional] object Overwrite)

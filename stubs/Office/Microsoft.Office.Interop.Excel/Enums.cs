@@ -133,7 +133,8 @@ namespace Microsoft.Office.Interop.Excel
     {
         xlDecimalSeparator = 3,
         xlThousandsSeparator = 4,
-        xlListSeparator = 5
+        xlListSeparator = 5,
+        xlGeneralFormatName = 26
     }
 
     public enum XlFileFormat

@@ -99,6 +99,7 @@ namespace Microsoft.Office.Interop.Excel
                     case XlApplicationInternational.xlListSeparator: return format.TextInfo.ListSeparator;
                     case XlApplicationInternational.xlDecimalSeparator: return format.NumberFormat.NumberDecimalSeparator;
                     case XlApplicationInternational.xlThousandsSeparator: return format.NumberFormat.NumberGroupSeparator;
+                    case XlApplicationInternational.xlGeneralFormatName: return "General";
                     default: throw A1.Error("The stand-in has no international setting " + Index + ".");
                 }
             }

@@ -33,6 +33,14 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>Selects the shape, adding it to the selected shapes when Replace is false.</summary>
         void Select([Optional] object Replace);
+
+        /// <summary>The picture behind the shape (a Picture: its Formula).</summary>
+        dynamic DrawingObject { get; }
+
+        /// <summary>The group the shape is in; the stand-in groups no shapes.</summary>
+        Shape ParentGroup { get; }
+
+        LineFormat Line { get; }
     }
 
     public class ShapeClass : Shape
@@ -67,6 +75,9 @@ namespace Microsoft.Office.Interop.Excel
         public dynamic OLEFormat => throw A1.Error("This member can only be accessed for an OLE object.");
         public dynamic TextFrame2 => throw A1.Error("This shape has no text frame.");
         public dynamic TextFrame => throw A1.Error("This shape has no text frame.");
+        public dynamic DrawingObject { get; } = new PictureClass();
+        public Shape ParentGroup => throw A1.Error("This member can only be accessed for a group item.");
+        public LineFormat Line { get; } = new LineFormatClass();
 
         public void Select([Optional] object Replace)
         {

@@ -12,6 +12,11 @@ namespace Microsoft.Office.Interop.Excel
         int ID { get; }
         string Name { get; }
 
+        /// <summary>The group that holds the shapes.</summary>
+        Shape ParentGroup { get; }
+
+        void Select([Optional] object Replace);
+
         [System.Runtime.CompilerServices.IndexerName("_Default")]
         Shape this[object Index] { get; }
     }

@@ -12,6 +12,8 @@ namespace Microsoft.Office.Interop.Excel
         [System.Runtime.CompilerServices.IndexerName("_Default")]
         Shape this[object Index] { get; }
 
+        Shape Item(object Index);
+
         /// <summary>A picture of the image file at Left and Top (points), on the cell there; -1 for Width or Height
         /// takes the image's. The stand-in keeps the picture's size, not its pixels.</summary>
         Shape AddPicture(string Filename, Microsoft.Office.Core.MsoTriState LinkToFile, Microsoft.Office.Core.MsoTriState SaveWithDocument,
@@ -56,6 +58,8 @@ namespace Microsoft.Office.Interop.Excel
         public int Count => _shapes.Count;
 
         /// <summary>A shape by its 1-based position or its name.</summary>
+        public Shape Item(object Index) => this[Index];
+
         [System.Runtime.CompilerServices.IndexerName("_Default")]
         public Shape this[object Index]
         {

@@ -87,6 +87,9 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>Opens the workbook read-only or read-write; the stand-in's are always writable.</summary>
         void ChangeFileAccess(XlFileAccess Mode, [Optional] object WritePassword, [Optional] object Notify);
+
+        /// <summary>A colour of the workbook's palette by its index; the stand-in's workbooks keep no palette.</summary>
+        dynamic Colors([Optional] object Index);
     }
 
     [ComImport, Guid("C41B45BD-6C99-4C1B-BDEB-148DB090FA4E")]
@@ -128,6 +131,7 @@ namespace Microsoft.Office.Interop.Excel
         public bool Saved { get; set; }
         public string Path => _path;
         public Windows Windows { get; } = new WindowsClass();
+        public dynamic Colors([Optional] object Index) => throw A1.Error("The workbook has no colour palette.");
         public Styles Styles { get; } = new StylesClass();
         public bool ReadOnly => false;
         public XlFileFormat FileFormat => XlFileFormat.xlOpenXMLWorkbook;

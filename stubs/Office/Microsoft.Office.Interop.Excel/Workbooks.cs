@@ -16,6 +16,8 @@ namespace Microsoft.Office.Interop.Excel
         [IndexerName("_Default")]
         Workbook this[object Index] { get; }
 
+        Workbook Item(object Index);
+
         /// <summary>A new workbook with one sheet, made the active one; from a template file, it is named
         /// after the template ("Report1" of Report.xlsx), as Excel names it, and holds the template's sheets
         /// when the stand-in saved it (see Open).</summary>
@@ -56,6 +58,8 @@ namespace Microsoft.Office.Interop.Excel
                 return book ?? throw A1.Error("No workbook " + index + ".");
             }
         }
+
+        public Workbook Item(object Index) => this[Index];
 
         public Workbook Add([Optional] object Template)
         {

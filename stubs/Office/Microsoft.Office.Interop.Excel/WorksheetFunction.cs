@@ -11,10 +11,16 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>TEXT(value, format): a number shown in a number format ("0.00", "#,##0", "0%") or a date
         /// format ("m/d/yyyy"); text, and the General format, come back as they are.</summary>
         string Text(object Arg1, object Arg2);
+
+        /// <summary>ISERROR(value): whether the value is one of Excel's error values (an ErrorWrapper, or the
+        /// Int32 code of #NULL! to #N/A that a cell's value holds).</summary>
+        bool IsError(object Arg1);
     }
 
     public class WorksheetFunctionClass : WorksheetFunction
     {
+        public bool IsError(object Arg1) => Arg1 is ErrorWrapper || (Arg1 is int code && code >= -2146826288 && code <= -2146826246);
+
         public string Text(object Arg1, object Arg2)
         {
             string format = Convert.ToString(A1.Given(Arg2), CultureInfo.InvariantCulture) ?? "";

@@ -15,7 +15,7 @@ namespace DMUtilities.ExcelAccess
     {
         private readonly List<RangeFormula> _formulaList;
 
-        public Formulas(Range range, FormulaProperty formulaProperty)
+        public Formulas(Range range, FormulaProperty formulaProperty = FormulaProperty.FormulaR1C1)
         {
             _formulaList = new List<RangeFormula>();
             try {
