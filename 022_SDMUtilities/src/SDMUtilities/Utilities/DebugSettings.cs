@@ -1,5 +1,4 @@
 using System.Diagnostics;
-using SDMUtilities.Utilities.SettingsProviders;
 
 namespace SDMUtilities.Utilities
 {

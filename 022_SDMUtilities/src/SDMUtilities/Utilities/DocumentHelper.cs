@@ -13,6 +13,7 @@ using SDMUtilities.Models;
 using SDMUtilities.Properties;
 using EvtaTra.Utilities;
 using EvtaTra.Utilities.ExtensionMethods;
+using Logger = EvtaTra.Utilities.Logger;
 
 namespace SDMUtilities.Utilities
 {

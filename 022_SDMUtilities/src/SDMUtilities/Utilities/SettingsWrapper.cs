@@ -74,7 +74,7 @@ namespace SDMUtilities.Utilities
 		/// Gets the setting value of the given key-value pair from the subKey. If any value is
 		/// null or empty or the setting is not found, the default value is used. 
 		/// </summary>
-		public string GetStringValue(string keyName, string valueName, string defaultValue)
+		public string GetStringValue(string keyName, string valueName, string defaultValue = null)
 		{
 			try
 			{
@@ -91,7 +91,7 @@ namespace SDMUtilities.Utilities
 		/// Gets the setting value of the given key-value pair from the subKey. If any value is
 		/// null or empty or the setting is not found, the default value is used. 
 		/// </summary>
-		public bool GetBooleanValue(string keyName, string valueName, bool defaultValue)
+		public bool GetBooleanValue(string keyName, string valueName, bool defaultValue = false)
 		{
 			try
 			{

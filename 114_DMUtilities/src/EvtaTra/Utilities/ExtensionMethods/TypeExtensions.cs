@@ -707,7 +707,7 @@ public static class TypeExtensions
 		return source.IndexOf(content, StringComparison.OrdinalIgnoreCase) >= 0;
 	}
 
-	public static string ToStringUsingInvariantCulture(object source)
+	public static string ToStringUsingInvariantCulture(this object source)
 	{
 		if (source is null)
 		{
