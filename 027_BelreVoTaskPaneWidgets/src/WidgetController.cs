@@ -219,7 +219,7 @@ namespace BelreVo.TaskPane.Widgets
                     break;
 
                 case Mode.Screening:
-                    _optionsViewModel.FormulaMode = ModeType.Screen;
+                    _optionsViewModel.FormulaMode = ModeType.Screening;
                     break;
             }
         }
@@ -294,7 +294,7 @@ namespace BelreVo.TaskPane.Widgets
                 case ModeType.Fql:
                     return Mode.Fql;
 
-                case ModeType.Screen:
+                case ModeType.Screening:
                     return Mode.Screening;
 
                 default:
@@ -341,11 +341,11 @@ namespace BelreVo.TaskPane.Widgets
             Output output = new Output();
 
             string error = "";
-            if (_optionsViewModel.Mode.CanOutput(IdentifierList.ViewModel, FormulaWorkspace.ViewModel, ref error))
+            if (_optionsViewModel.Mode.CanOutput(IdentifierList.ViewModel, FormulaWorkspace.ViewModel, out error))
             {
                 output.IsValid = true;
 
-                foreach(IExcelOutputArea excelArea in _optionsViewModel.Mode.GenerateExcelOutput(IdentifierList.ViewModel, FormulaWorkspace.ViewModel, _optionsViewModel))
+                foreach(IExcelOutputArea excelArea in ((IExcelOutputGenerator)_optionsViewModel.Mode).GenerateExcelOutput(IdentifierList.ViewModel, FormulaWorkspace.ViewModel, _optionsViewModel))
                 {
                     // Assumes each area's Contents is an object array whose first element is a
                     // string; an empty or null string skips the area.
