@@ -1191,6 +1191,12 @@ namespace BelreVo.Utilities.Office.Excel
       public bool HasNewChartCrashFix => OfficeAppInfo.ExtractMajorVersion(this.XLApp.Version) >= 16;
 
       /// <summary>
+      /// True from Excel 15 on, which shows each workbook in its own window: the floating sidebar is
+      /// reparented as workbooks switch and can come back blank.
+      /// </summary>
+      public bool HasSidebarBlankOnReparentBug => OfficeAppInfo.ExtractMajorVersion(this.XLApp.Version) >= 15;
+
+      /// <summary>
       /// Whether the rows or columns of the range at the address are hidden; null when it can't be read.
       /// </summary>
       public bool? IsRangeHidden(string address)
