@@ -48,7 +48,7 @@ namespace EvtaTra.UIControls
 		/// </summary>
 		protected virtual void ApplySorting()
 		{
-			ICollectionView view = CollectionViewSource.GetDefaultView(ItemsSource ?? Items);
+			ICollectionView view = ItemsSource != null ? CollectionViewSource.GetDefaultView(ItemsSource) : Items;
 			using (view.DeferRefresh())
 			{
 				view.SortDescriptions.Clear();
