@@ -131,11 +131,12 @@ namespace Microsoft.Office.Interop.Excel
                 Book.ActivateSheet(Book.SheetList[Math.Min(index, Book.SheetList.Count) - 1]);
         }
 
+        /// <summary>The cells that hold a value, a formula or a note.</summary>
         public Range UsedRange
         {
             get
             {
-                var cells = UsedCells().ToList();
+                var cells = UsedCells().Concat(NoteList.Select(note => (note.Row, note.Column))).ToList();
                 return cells.Count == 0 ? new RangeClass(this, 1, 1, 1, 1)
                     : new RangeClass(this, cells.Min(c => c.Row), cells.Min(c => c.Column), cells.Max(c => c.Row), cells.Max(c => c.Column));
             }

@@ -1,0 +1,106 @@
+using System;
+using System.IO;
+using System.Runtime.InteropServices;
+using BelreVo.Interop.BelreVoUserInfo;
+using BelreVo.Interop.CoiAddin;
+using BelreVo.Interop.CoiDirector;
+using BelreVo.Interop.CoiEvent;
+using Extensibility;
+using Microsoft.Win32;
+using Xunit;
+using Excel = Microsoft.Office.Interop.Excel;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace BelreVo.LEO.CoiHook.Tests
+{
+    /// <summary>
+    /// LEO in Excel as Office runs it: OfficeHost's add-in and director load it from HookKeys.reg,
+    /// the signed-in user's menus route its actions. The test plays the =FDS worksheet functions'
+    /// host: Excel calculates a cell's =FDS(...) by calling the function (the stand-in's
+    /// CallFunction), which posts LEO.UDF and gives its result.
+    /// </summary>
+    public class LeoTests : IDisposable
+    {
+        private const string ExcelLink = @"Software\BelreVo\Excel Link";
+
+        /// <summary>The error value of a formula LEO has not calculated (#Calc).</summary>
+        private const int ErrorCalc = -2147007993;
+        private readonly OfficeAddinClass _addin = new OfficeAddinClass();
+        private readonly Excel.Application _excel = new Excel.Application();
+        private Array _custom = new object[0];
+
+        public LeoTests()
+        {
+            StandInSignIn.SignIn("jdoe", "123456");
+            using (var settings = Registry.CurrentUser.CreateSubKey(@"Software\BelreVo\OfficeIntegration"))
+                settings.SetValue("DisableOfficeCache", 1);
+            global::OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"));
+            _addin.OnConnection(_excel, ext_ConnectMode.ext_cm_Startup, _addin, ref _custom);
+            _excel.Workbooks.Add();
+        }
+
+        public void Dispose()
+        {
+            _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, ref _custom);
+            Registry.CurrentUser.DeleteSubKeyTree(ExcelLink, false);
+            StandInSignIn.SignOut();
+        }
+
+        private static ICoiDirectorInternal Director => new CoiDirectorClass();
+
+        private static CoiEventImplClass Post(string actionId, params object[] properties)
+        {
+            var coiEvent = new CoiEventImplClass { ActionID = actionId };
+            for (int i = 0; i < properties.Length; i += 2)
+                coiEvent.SetProperty((string)properties[i], properties[i + 1]);
+            Assert.True(Director.PostEventIfComponentLoaded(coiEvent), actionId + " reached no component");
+            return coiEvent;
+        }
+
+        private static object Macro(string name, object parameters = null) =>
+            Post("LEO.Macro", "NAME", name, "PARAMETERS", parameters).GetProperty("RESULT");
+
+        /// <summary>Excel calculates =FDS(symbol, request) in the cell.</summary>
+        private object Fds(string address, string symbol, string request)
+        {
+            Excel.Range cell = ((Excel.Worksheet)_excel.ActiveSheet).Range[address];
+            cell.Formula = "=FDS(\"" + symbol + "\",\"" + request + "\")";
+            return ((Excel.ApplicationClass)_excel).CallFunction(cell,
+                () => Post("LEO.UDF", "NAME", "FDS", "SYMBOL", symbol, "REQUEST", request).GetProperty("RESULT"));
+        }
+
+        [Fact]
+        public void AFormulaIsFetchedFromTheFormulaServiceOnceAutoRecalcIsOnAndThenAnsweredFromTheCache()
+        {
+            // Auto recalc is off by default: a formula not cached stays uncalculated.
+            Assert.Equal(ErrorCalc, Assert.IsType<ErrorWrapper>(Fds("A1", "ACME-US", "P_PRICE(0)")).ErrorCode);
+
+            Macro("SET_AUTOCALC", true);
+            Assert.Equal(105.18, Fds("A1", "ACME-US", "P_PRICE(0)"));
+
+            Macro("SET_AUTOCALC", false);
+            Assert.Equal(105.18, Fds("A2", "acme-us", "p_price(0)"));
+        }
+
+        [Fact]
+        public void SavingTheCacheWritesTheResultsToTheCacheSheetAndTheXmlPartWhichTheWorkbookAnswersFromLater()
+        {
+            Macro("SET_AUTOCALC", true);
+            Assert.Equal(105.18, Fds("A1", "ACME-US", "P_PRICE(0)"));
+
+            Assert.Equal(true, Macro("SAVECACHE"));
+
+            var workbook = _excel.ActiveWorkbook;
+            Excel.Worksheet cacheSheet = workbook.Worksheets["__FDSCACHE__"];
+            Assert.StartsWith("This sheet contains BelreVo XML data", (string)cacheSheet.Range["B1"].Value2);
+            Assert.Contains("ACME-US^P_PRICE(0)", cacheSheet.Range["A1"].Comment.Text());
+            Assert.Equal(1, workbook.CustomXMLParts.SelectByNamespace("urn:fdsformulacache").Count);
+
+            // The results kept in memory are dropped: the workbook's own cache answers.
+            Macro("REMOVE_MEM_CACHE");
+            Macro("SET_AUTOCALC", false);
+            Assert.Equal(105.18, Fds("B1", "ACME-US", "P_PRICE(0)"));
+        }
+    }
+}
