@@ -84,9 +84,13 @@ namespace BelreVo.Interop.FDSSettingsDLL
             value = Convert.ToInt32(Read(name));
         }
 
+        /// <summary>
+        /// A missing string setting reads as none (null), as the program's callers take it; a
+        /// missing number fails (getDWORDValue).
+        /// </summary>
         public void getStringValue(string name, out string value, int expandType)
         {
-            value = Convert.ToString(Read(name));
+            value = Keys().Select(key => key.GetValue(name)).Where(found => found != null).Select(Convert.ToString).FirstOrDefault();
         }
 
         public void setDWORDValue(string name, int value)
