@@ -32,10 +32,13 @@ results=$(mktemp -d)
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   [ -e "$dll" ] || continue
   xml="$results/$(basename "$dll").xml"
-  out=$(timeout 900 mono "$runner" "$dll" -nologo -noshadow -parallel none -xml "$xml" 2>&1)
+  # Mono at times aborts its timer thread while an assembly's run shuts down, before the result
+  # file is written; such a run is run once more.
+  for attempt in 1 2; do
+    out=$(timeout 900 mono "$runner" "$dll" -nologo -noshadow -parallel none -xml "$xml" 2>&1)
+    [ -s "$xml" ] && break
+  done
   echo "$out" | grep -E '^\s*\[FAIL\]|^\s+(Assert|Expected|Actual|at )|Total:' | head -200
-  # The result file is written when the assembly's run ends, so a crash of Mono at shut-down after
-  # that does not lose the results.
   counts=$(python3 -c 'import sys, xml.etree.ElementTree as T
 a = T.parse(sys.argv[1]).getroot().find("assembly")
 print(int(a.get("passed")), int(a.get("failed")) + int(a.get("errors", "0")))' "$xml" 2>/dev/null)

@@ -14,7 +14,7 @@ using Microsoft.Office.Core;
 namespace BelreVo.Interop.CoiAddin
 {
     [ComVisible(true), ProgId("BelreVo.OfficeAddin.1")]
-    public partial class OfficeAddinClass : IDTExtensibility2, IRibbonExtensibility
+    public partial class OfficeAddinClass : IDTExtensibility2, IRibbonExtensibility, ICustomTaskPaneConsumer
     {
         /// <summary>
         /// Name of the event property that carries the clicked control's tag.
@@ -130,9 +130,14 @@ namespace BelreVo.Interop.CoiAddin
         public virtual partial void WordCommandEventTrigger(WordEventTrigger trigger) => OnWordCommandEvent?.Invoke(trigger);
 
         /// <summary>
-        /// Office hands this add-in no task pane factory (it is no ICustomTaskPaneConsumer), so there is none.
+        /// The task pane factory Office handed the add-in: one for the process, so every instance
+        /// answers it, as every director acts on the one session.
         /// </summary>
-        public virtual partial object GetCustomTaskPaneFactory() => null;
+        private static ICTPFactory _customTaskPaneFactory;
+
+        public void CTPFactoryAvailable(ICTPFactory CTPFactoryInst) => _customTaskPaneFactory = CTPFactoryInst;
+
+        public virtual partial object GetCustomTaskPaneFactory() => _customTaskPaneFactory;
 
         private object Setting(object control, string what)
         {

@@ -1,8 +1,8 @@
 // Stands in for Office, the host: the one short example that does Office's part. It makes the
 // stand-in Application named on its command line, registers the program's COI components from
-// HookKeys.reg as the installer would, connects the program's add-in, loads the ribbon the add-in
-// gives, lists its commands, then reads ribbon commands or ActionIDs typed on standard input, one a
-// line, and prints what each did. OneNote (onenote) loads the program's OneNote add-in instead.
+// HookKeys.reg as the installer would, connects the program's add-in (and hands it the task pane
+// factory), loads the ribbon the add-in gives, lists its commands, then reads ribbon commands or
+// ActionIDs typed on standard input, one a line, and prints what each did. OneNote (onenote) loads the program's OneNote add-in instead.
 using System;
 using System.IO;
 using BelreVo.Interop.CoiAddin;
@@ -38,6 +38,7 @@ namespace OfficeHost
             var addin = new OfficeAddinClass();
             Array custom = new object[0];
             addin.OnConnection(application, ext_ConnectMode.ext_cm_Startup, addin, ref custom);
+            addin.CTPFactoryAvailable(new Microsoft.Office.Core.CTPFactoryClass());
             var director = (ICoiDirectorInternal)addin.GetCoiDirector();
             output.WriteLine("OfficeHost: " + director.Context.AppName + " " + director.Context.AppVersion + " connected the add-in");
             var ribbon = new Ribbon(addin, addin.GetCustomUI(RibbonId(args[0].ToLowerInvariant())), output);

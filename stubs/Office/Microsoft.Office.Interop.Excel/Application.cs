@@ -49,6 +49,9 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>A name or reference evaluated: the range it names; the stand-in calculates no formulas.</summary>
         dynamic Evaluate(object Name);
 
+        /// <summary>Runs a workbook's macro; the stand-in holds no macros and refuses, as Excel does for a macro it cannot find.</summary>
+        object Run([Optional] object Macro);
+
         Microsoft.Office.Core.CommandBars CommandBars { get; }
 
         /// <summary>Whether workbooks are calculated before they are saved (manual calculation).</summary>
@@ -199,6 +202,11 @@ namespace Microsoft.Office.Interop.Excel
                 if (A1.Given(more) is Range next)
                     union = Union(union, next);
             return union;
+        }
+
+        public object Run([Optional] object Macro)
+        {
+            throw A1.Error("Cannot run the macro '" + A1.Given(Macro) + "'. The macro may not be available in this workbook.");
         }
 
         public dynamic Evaluate(object Name)

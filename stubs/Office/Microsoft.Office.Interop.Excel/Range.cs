@@ -100,6 +100,12 @@ namespace Microsoft.Office.Interop.Excel
         dynamic MergeCells { get; set; }
         Range MergeArea { get; }
 
+        /// <summary>Merges the cells; the stand-in merges none and refuses, as MergeCells does.</summary>
+        void Merge([Optional] object Across);
+
+        /// <summary>The range's conditional formats (the stand-in keeps none).</summary>
+        FormatConditions FormatConditions { get; }
+
         /// <summary>Empties the cells' values and formulas; their formats stay.</summary>
         object ClearContents();
 

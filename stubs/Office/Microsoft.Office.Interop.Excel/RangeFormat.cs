@@ -4,6 +4,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
@@ -66,6 +67,21 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public Range MergeArea => this;
+
+        public void Merge([Optional] object Across)
+        {
+            if (Row1 != Row2 || Column1 != Column2)
+                throw A1.Error("The stand-in merges no cells.");
+        }
+
+        public FormatConditions FormatConditions => new FormatConditionsClass();
+
+        /// <summary>How many of the range's cells hold a value (COUNTA).</summary>
+        internal int CountNonEmpty()
+        {
+            return Sheet.UsedCells().Count(cell => Row1 <= cell.Row && cell.Row <= Row2 && Column1 <= cell.Column && cell.Column <= Column2
+                                                   && Sheet.Peek(cell.Row, cell.Column).GetValue(false) != null);
+        }
 
         public object ClearContents()
         {

@@ -15,11 +15,16 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>ISERROR(value): whether the value is one of Excel's error values (an ErrorWrapper, or the
         /// Int32 code of #NULL! to #N/A that a cell's value holds).</summary>
         bool IsError(object Arg1);
+
+        /// <summary>COUNTA(value): the cells of a range that hold a value; another value given counts one.</summary>
+        double CountA(object Arg1);
     }
 
     public class WorksheetFunctionClass : WorksheetFunction
     {
         public bool IsError(object Arg1) => Arg1 is ErrorWrapper || (Arg1 is int code && code >= -2146826288 && code <= -2146826246);
+
+        public double CountA(object Arg1) => Arg1 is RangeClass range ? range.CountNonEmpty() : A1.Given(Arg1) == null ? 0 : 1;
 
         public string Text(object Arg1, object Arg2)
         {
