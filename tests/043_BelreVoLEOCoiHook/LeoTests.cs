@@ -102,5 +102,31 @@ namespace BelreVo.LEO.CoiHook.Tests
             Macro("SET_AUTOCALC", false);
             Assert.Equal(105.18, Fds("B1", "ACME-US", "P_PRICE(0)"));
         }
+
+        [Fact]
+        public void ACellIsPartOfACydaDexTableWhenASheetNameOfTheTableCoversIt()
+        {
+            Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveSheet;
+            sheet.Range["A1"].Formula = "=CYDADEX(\"ACME-US\",\"P_PRICE\",0,B2)";
+            _excel.ActiveWorkbook.Names.Add("Sheet1!_cydadex.table1", "=Sheet1!$A$1:$C$3");
+
+            var inside = Post("LEO.CheckCydaDexBody", "SELECTED_CELL", sheet.Range["B2"]);
+            Assert.Equal(true, inside.GetProperty("RESULT"));
+            Assert.Equal("Sheet1!_cydadex.table1", ((Excel.Name)inside.GetProperty("CYDADEX_NAME")).Name);
+
+            var outside = Post("LEO.CheckCydaDexBody", "SELECTED_CELL", sheet.Range["D4"]);
+            Assert.Equal(false, outside.GetProperty("RESULT"));
+            Assert.Null(outside.GetProperty("CYDADEX_NAME"));
+        }
+
+        [Fact]
+        public void OfficeHostsExcelShowsLeosRibbonAndPassesItsCommandsToLeo()
+        {
+            var output = new StringWriter();
+            global::OfficeHost.Program.Run(new[] { "excel" }, new StringReader("LEO.RecalcAll\n"), output);
+
+            Assert.Contains("button LEO.RecalcAll \"Refresh Workbook\" (command)", output.ToString());
+            Assert.Contains("LEO.RecalcAll: clicked", output.ToString());
+        }
     }
 }
