@@ -4,7 +4,7 @@ using System.Collections.Generic;
 using BelreVo.Utilities.Atlas;
 
 namespace BelreVo.BelroRen.LinkedItemWizardForm {
-  using static SDMUtilities.Utilities;
+  using SDMUtilities.Utilities;
 
   internal static class SettingsStore
   {
