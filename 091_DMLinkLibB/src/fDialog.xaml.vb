@@ -35,4 +35,52 @@ Partial Public Class fDialog
     Private Sub EnableAlways()
         QAchkboxAlways.IsEnabled = True
     End Sub
+
+    ''' <summary>
+    ''' Keeps the option chosen (and the operator to append with); with "Always" the replacing is
+    ''' remembered, so the export stops asking.
+    ''' </summary>
+    Private Sub QAbtnOK_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        If QArbtnReplace.IsChecked Then
+            gResult = iLinkLibPublic.dmTransferOptions.Replace
+        ElseIf QArbtnAppend.IsChecked Then
+            gResult = iLinkLibPublic.dmTransferOptions.Append
+            gOperator = CStr(QAcmbOperator.SelectedItem)
+        ElseIf QArbtnContext.IsChecked Then
+            gResult = iLinkLibPublic.dmTransferOptions.CreateContextLink
+        End If
+        If QAchkboxAlways.IsChecked Then
+            ReplaceTargetOnExport = "True"
+            ExportToOccupiedCellOption = CStr(CInt(gResult))
+        End If
+        DialogResult = True
+    End Sub
+
+    Private Sub QAbtnCancel_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        gResult = iLinkLibPublic.dmTransferOptions.None
+        DialogResult = False
+    End Sub
+
+    ''' <summary>
+    ''' Only replacing can be done always; the operator is chosen for appending.
+    ''' </summary>
+    Private Sub QArbtnContext_Changed(sender As Object, e As System.Windows.RoutedEventArgs)
+        DisableAlways()
+        QAcmbOperator.IsEnabled = False
+    End Sub
+
+    Private Sub QArbtnReplace_Checked(sender As Object, e As System.Windows.RoutedEventArgs)
+        EnableAlways()
+        QAcmbOperator.IsEnabled = False
+    End Sub
+
+    Private Sub QArbtnAppend_Checked(sender As Object, e As System.Windows.RoutedEventArgs)
+        DisableAlways()
+        QAcmbOperator.IsEnabled = True
+    End Sub
+
+    Private Sub QAcmbOperator_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
+        gOperator = CStr(QAcmbOperator.SelectedItem)
+        QArbtnAppend.IsChecked = True
+    End Sub
 End Class
