@@ -17,7 +17,7 @@ namespace BelreVo.Fuel.Jag
         /// <summary>
         /// Instance of the chart ActiveX control from the FDSChart interop library.
         /// </summary>
-        private ChartLib.FDSChart chartObject;
+        private ChartLib.WelleDor chartObject;
 
         /// <summary>
         /// Constructor
@@ -25,11 +25,11 @@ namespace BelreVo.Fuel.Jag
         public AGChart()
         {
             // create the chart object
-            chartObject = new ChartLib.FDSChart();
+            chartObject = new ChartLib.WelleDor();
 
             // set up chart event handling
             chartObject.ChartEvent +=
-                new _DFDSChartEvents_ChartEventEventHandler(ChartEventHandler);
+                new ChartLib._DWelleDorEvents_ChartEventEventHandler(ChartEventHandler);
         }
 
         
@@ -49,7 +49,7 @@ namespace BelreVo.Fuel.Jag
         /// </summary>
         /// <param name="sender">The object the event originated from</param>
         /// <param name="e">Event Args</param>
-        private void ChartEventHandler(object sender, _DFDSChartEvents_ChartEventEvent e)
+        private void ChartEventHandler(object sender, _DWelleDorEvents_ChartEventEvent e)
         {
             // Only the event name is forwarded, with this wrapper as the sender.
             ChartEvent(this, new ChartObjectEventArgs(e.eventName));
@@ -111,7 +111,7 @@ namespace BelreVo.Fuel.Jag
         {
             // Chart-wide commands go through ObjectAction with an empty object name and modifier
             // and the command name as the parameter.
-            chartObject.ObjectAction("", ActionFlags.Default, "Refresh", "");
+            chartObject.ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "Refresh", "");
         }
 
         /// <summary>
@@ -121,7 +121,7 @@ namespace BelreVo.Fuel.Jag
         public string GetXml()
         {
             // A null result from ObjectAction makes ToString throw NullReferenceException.
-            return chartObject.ObjectAction("", ActionFlags.Default, "GetXMLString", "").ToString();
+            return chartObject.ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "GetXMLString", "").ToString();
         }
 
         /// <summary>
@@ -130,7 +130,7 @@ namespace BelreVo.Fuel.Jag
         /// <param name="xml">Chart xml to interpret as a string</param>
         public void SetXml(string xml)
         {
-            chartObject.ObjectAction("", ActionFlags.Default, "SetXMLString", xml);
+            chartObject.ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "SetXMLString", xml);
         }
 
         /// <summary>
@@ -142,7 +142,7 @@ namespace BelreVo.Fuel.Jag
         {
             // KeepCaption is passed on every delete, and the control's success flag is returned
             // unchanged.
-            return chartObject.DeleteObject(seriesName, DeleteFlags.KeepCaption);
+            return chartObject.DeleteObject(seriesName, DeleteFlags.DELETE_NO_FLAGS);
         }
 
         /// <summary>

@@ -31,7 +31,7 @@ namespace BelreVo.Fuel.Jag
 
             // set up chart event handling
             chartObject.ChartEvent +=
-                new _DFDSChartEvents_ChartEventEventHandler(ChartEventHandler);
+                new ChartLib._DFDSChartEvents_ChartEventEventHandler(ChartEventHandler);
         }
 
         
@@ -113,7 +113,7 @@ namespace BelreVo.Fuel.Jag
         {
             // Chart-wide commands go through ObjectAction with an empty object name and modifier
             // and the command name as the parameter.
-            chartObject.ObjectAction("", ActionFlags.Default, "Refresh", "");
+            chartObject.ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "Refresh", "");
         }
 
         /// <summary>
@@ -123,7 +123,7 @@ namespace BelreVo.Fuel.Jag
         public string GetXml()
         {
             // A null result from ObjectAction makes ToString throw NullReferenceException.
-            return chartObject.ObjectAction("", ActionFlags.Default, "GetXMLString", "").ToString();
+            return chartObject.ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "GetXMLString", "").ToString();
         }
 
         /// <summary>
@@ -132,7 +132,7 @@ namespace BelreVo.Fuel.Jag
         /// <param name="xml">Chart xml to interpret as a string</param>
         public void SetXml(string xml)
         {
-            chartObject.ObjectAction("", ActionFlags.Default, "SetXMLString", xml);
+            chartObject.ObjectAction("", ActionFlags.ACTION_NO_FLAGS, "SetXMLString", xml);
         }
 
         /// <summary>
@@ -144,7 +144,7 @@ namespace BelreVo.Fuel.Jag
         {
             // KeepCaption is passed on every delete, and the control's success flag is returned
             // unchanged.
-            return chartObject.DeleteObject(seriesName, DeleteFlags.KeepCaption);
+            return chartObject.DeleteObject(seriesName, DeleteFlags.DELETE_NO_FLAGS);
         }
 
         /// <summary>

@@ -6,12 +6,6 @@ using System.Windows.Forms.Integration;
 
 namespace BelreVo.Fuel.Jag
 {
-    /// <summary>
-    /// Carries no data, so handlers learn only that the chart raised an event.
-    /// </summary>
-    public class ChartObjectEventArgs : EventArgs
-    {
-    }
     public delegate void ChartHandler(object sender, ChartObjectEventArgs e);
 
     public interface IFDSChartWrapper

@@ -5,7 +5,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
-using BelreVo.Fuel.Jag.Settings;
 using BelreVo.Interop.Browser;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
@@ -20,6 +19,8 @@ using CancelEventHandler = System.EventHandler<System.ComponentModel.CancelEvent
 
 namespace BelreVo.Fuel.Jag
 {
+    using BrowserWindow = BelreVo.Platform.Browser.BrowserWindow;
+
     public partial class JagMainWindow : UserControl, INotifyPropertyChanged
     {
         #region Variables

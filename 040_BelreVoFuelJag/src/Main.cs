@@ -85,7 +85,7 @@ namespace BelreVo.Fuel.Jag
         {
             // This is true when the host's name is anything other than "Microsoft Excel". That
             // case runs modally.
-            bool isExcel = OfficeApplication.GetMicrosoftApplication().Name != "Microsoft Excel";
+            bool isExcel = ((dynamic)OfficeApplication.GetMicrosoftApplication()).Name != "Microsoft Excel";
             
             // 765 x 844 is the logical size, scaled for DPI before centring.
             CenterWindow(win, parent, 765f, 844f);
@@ -155,7 +155,7 @@ namespace BelreVo.Fuel.Jag
                 else
                 {
                     // This is a COI to AG with the results of user interaction with the modal
-                    var coiDirector = Activator.CreateInstance(Type.GetTypeFromProgID("BelreVo.CoiDirector")) as ICoiDirectorInternal;
+                    var coiDirector = Microsoft.VisualBasic.Interaction.CreateObject("BelreVo.CoiDirector") as ICoiDirectorInternal;
 
                     if (coiDirector == null)
                     {

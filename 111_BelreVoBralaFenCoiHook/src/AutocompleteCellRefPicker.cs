@@ -1,5 +1,6 @@
 using BelreVo.Interop.Browser;
 using BelreVo.Utilities.Office.CellRefPicker;
+using BelreVo.Utilities.Office.Excel;
 
 namespace BelreVo.BralaFen.CoiHook
 {
@@ -9,6 +10,10 @@ namespace BelreVo.BralaFen.CoiHook
     /// </summary>
     internal class AutocompleteCellRefPicker : DefaultCellRefPickerForm
     {
+        public AutocompleteCellRefPicker(ExcelApplication excel) : base(excel, true)
+        {
+        }
+
         protected override bool ShouldReturnActiveCellWhenAllCellsAreSelected => true;
     }
 }

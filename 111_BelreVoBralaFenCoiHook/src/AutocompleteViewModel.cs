@@ -15,6 +15,7 @@ namespace BelreVo.BralaFen.CoiHook
         private Visibility _windowVisibility = Visibility.Collapsed;
         private double _windowWidth;
         private readonly IOfficeBrowserControlWrapper _browserControl;
+        private readonly ExcelApplication _excel;
         private CellRefPickerLaunchProperties _cellRefPickerLaunchProperties;
 
         public bool CellRefPickerWasLaunched { get; set; }
@@ -273,7 +274,7 @@ namespace BelreVo.BralaFen.CoiHook
                 coi.ActionID = "BralaFen.Launch";
                 coi.SetProperty("CursorPositionX", _cellRefPickerLaunchProperties.CaretPosition.X);
                 coi.SetProperty("CursorPositionY", _cellRefPickerLaunchProperties.CaretPosition.Y);
-                coi.SetProperty("ALVATECFormula", _cellRefPickerLaunchProperties.AlvatecFormula);
+                coi.SetProperty("FDSFormula", _cellRefPickerLaunchProperties.AlvatecFormula);
                 CoiHandler.Director.PostCoiEvent(coi);
             }
             else

@@ -29,6 +29,7 @@ namespace BelreVo.BralaFen.CoiHook
         private const string RealtimeFDSFormulas = "RealtimeFormulas";
         private CellRefPickerLaunchProperties _cellRefPickerLaunchProperties;
         private bool _closedBecasueOfCellRefPicker;
+        private ExcelApplication _excel;
 
         /// <summary>
         /// CoiDirector object we can use in our handler
@@ -280,7 +281,7 @@ namespace BelreVo.BralaFen.CoiHook
             try
             {
                 IntPtr activeWindow = IntPtr.Zero;
-                OfficeWindow.GetActiveOfficeWindow(Director, ref activeWindow);
+                OfficeWindow.GetActiveOfficeWindow(Director, out activeWindow);
                 
                 var scaleFactor = DpiHelper.GetDpiScaleFactors(activeWindow);
                 float xInPixels = x * scaleFactor.X;

@@ -410,6 +410,9 @@ namespace BelreVo.Interop.BrowserMp {
         BT_FORCE_RELOAD = 6,
         
         BT_OAUTH_REDIRECT = 7,
+        
+        /// <summary>A navigation of the top window, which the chart editor (040) cancels.</summary>
+        BrowseTypeTopNavigate = 8,
     }
 
     /// <summary>

@@ -556,6 +556,17 @@ namespace BelreVo.Utilities.Office.Excel
       }
 
       /// <summary>
+      /// Writes a formula, or a value, into the cell at that address.
+      /// </summary>
+      public void SetCellContents(string contents, string address)
+      {
+         SetCellContents(contents, SafeGetRange(address));
+      }
+
+      /// <summary>The macro Excel runs when a cell is entered (Application.OnEntry).</summary>
+      public string OnEntry => XLApp.OnEntry;
+
+      /// <summary>
       /// The whole array when the cell is part of an array formula, otherwise null.
       /// </summary>
       public Range Array(Range cell)
