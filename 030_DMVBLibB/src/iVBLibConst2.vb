@@ -4,6 +4,17 @@
 ''' </summary>
 Public Class iVBLibConst2
 
+    ' The library's constants that the add-ins read from here (mConst).
+    Public Const dmLocateFoundWrongPath As Integer = mConst.dmLocateFoundWrongPath
+    Public Const dmLocateSrcAppNA As Integer = mConst.dmLocateSrcAppNA
+    Public Const dmSrcAppTypeXL As Integer = mConst.dmSrcAppTypeXL
+    Public Const dmSrcAppTypePPTOpen As Integer = mConst.dmSrcAppTypePPTOpen
+    Public Const dmSrcFileTypeUnchanged As Integer = mConst.dmSrcFileTypeUnchanged
+    Public Const dmSrcFileTypeXLRanges As Integer = mConst.dmSrcFileTypeXLRanges
+    Public Const dmSrcFileTypeXLCharts As Integer = mConst.dmSrcFileTypeXLCharts
+    Public Const dmSrcFileTypePPTOpen As Integer = mConst.dmSrcFileTypePPTOpen
+    Public Const dmDestEmbWord As Integer = mConst.dmDestEmbWord
+
 Public ReadOnly Property dmColorUnchanged() As Integer
         Get
             Return mConst.dmColorUnchanged

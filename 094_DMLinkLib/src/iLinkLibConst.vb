@@ -60,6 +60,15 @@ Public Class iLinkLibConst
 		End Get
 	End Property
 
+	''' <summary>
+	''' The font colour of imported pictures (SetPictureFontColor), dmColorUnchanged when none was set.
+	''' </summary>
+	Public Function PictureFontColor() As Integer
+		Dim lValue = DMVBLibB.DefaultSettingsConnector.Instance.GetValue("RalroMex/PresLink", dmRegPictureFontColor)
+		If IsNumeric(lValue) Then Return CInt(lValue)
+		Return DMVBLibB.mConst.dmColorUnchanged
+	End Function
+
 	Public Sub SetPictureFontColor(vVal As String)
 		Call DMVBLibB.DefaultSettingsConnector.Instance.SetValue("RalroMex/PresLink", dmRegPictureFontColor, vVal)
 	End Sub

@@ -8,6 +8,13 @@ Public Class iLinkLibPublic
     End Function
 
     ''' <summary>
+    ''' Takes a product (an add-in using the library) off the library's products, when it unloads.
+    ''' </summary>
+    Public Sub RemoveProduct(vCodeName As String)
+        If mDom.LinkLibProducts IsNot Nothing AndAlso mDom.LinkLibProducts.Contains(vCodeName) Then mDom.LinkLibProducts.Remove(vCodeName)
+    End Sub
+
+    ''' <summary>
     ''' Connects the library to the DMS library once, as the link healing needs it.
     ''' </summary>
     Public Sub New()

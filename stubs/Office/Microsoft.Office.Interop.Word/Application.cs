@@ -37,6 +37,9 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The application's build; the stand-in's is 0.</summary>
         string Build { get; }
+
+        /// <summary>A length in points as inches (72 points an inch).</summary>
+        float PointsToInches(float Points);
     }
 
     [ComImport, Guid("085C7E77-015C-4278-8E63-1B7B3B06AA98"), CoClass(typeof(ApplicationClass))]
@@ -57,6 +60,7 @@ namespace Microsoft.Office.Interop.Word
         internal DocumentClass Active { get; set; }
 
         public string Name => "Microsoft Word";
+        public float PointsToInches(float Points) => Points / 72f;
         public string Version => "16.0";
         public bool Visible { get; set; }
         public Documents Documents => _documents;

@@ -30,6 +30,9 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>Writes the document's text to a file; as HTML, each paragraph is a p element.</summary>
         void SaveAs(object FileName, object FileFormat);
+
+        /// <summary>The object that holds an embedded document; the stand-in's documents stand alone, so this fails.</summary>
+        object Container { get; }
     }
 
     [ComImport, Guid("813B2BA3-E267-4E96-8AD7-D075E54C170B")]
@@ -84,6 +87,8 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public Tables Tables { get; }
+
+        public object Container => throw new COMException("This document is not embedded in another.");
 
         public void Activate()
         {

@@ -4,7 +4,8 @@ namespace Microsoft.Office.Interop.Word
     public enum WdInformation
     {
         wdHorizontalPositionRelativeToPage = 5,
-        wdVerticalPositionRelativeToPage = 6
+        wdVerticalPositionRelativeToPage = 6,
+        wdWithInTable = 12
     }
 
     public enum WdInlineShapeType
@@ -29,7 +30,15 @@ namespace Microsoft.Office.Interop.Word
     {
         wdNoSelection = 0,
         wdSelectionIP = 1,
-        wdSelectionNormal = 2
+        wdSelectionNormal = 2,
+        wdSelectionInlineShape = 7,
+        wdSelectionShape = 8
+    }
+
+    public enum WdUnderline
+    {
+        wdUnderlineNone = 0,
+        wdUnderlineSingle = 1
     }
 
     public enum WdSaveFormat

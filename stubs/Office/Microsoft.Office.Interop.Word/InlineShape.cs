@@ -10,6 +10,9 @@ namespace Microsoft.Office.Interop.Word
         string AlternativeText { get; set; }
         OLEFormat OLEFormat { get; }
         Range Range { get; }
+
+        /// <summary>The picture's border; the stand-in's pictures have none.</summary>
+        LineFormat Line { get; }
     }
 
     /// <summary>A picture in a document's text.</summary>
@@ -37,5 +40,7 @@ namespace Microsoft.Office.Interop.Word
                 return _document.Range(ref start, ref end);
             }
         }
+
+        public LineFormat Line => throw new COMException("This picture has no border to format.");
     }
 }

@@ -33,6 +33,35 @@ namespace Microsoft.Office.Interop.Word
         Paragraphs Paragraphs { get; }
 
         Fields Fields { get; }
+
+        /// <summary>The text frames in the range; the stand-in's documents hold none.</summary>
+        Frames Frames { get; }
+
+        /// <summary>The document's tables put within the range; a table cell's text holds none.</summary>
+        Tables Tables { get; }
+
+        /// <summary>The table cells of the range: the stand-in's ranges of a document's text are in none.</summary>
+        dynamic Cells { get; }
+
+        Document Document { get; }
+
+        /// <summary>The length of the range's story (the whole text with its mark).</summary>
+        int StoryLength { get; }
+
+        void SetRange(int Start, int End);
+
+        /// <summary>Makes the range the document's selection.</summary>
+        void Select();
+
+        /// <summary>The font of the range's text (the stand-in keeps it per range object).</summary>
+        Font Font { get; }
+
+        int Bold { get; set; }
+        int Italic { get; set; }
+        WdUnderline Underline { get; set; }
+
+        /// <summary>The paragraphs' format (the stand-in keeps it per range object).</summary>
+        ParagraphFormat ParagraphFormat { get; }
     }
 
     /// <summary>
@@ -78,6 +107,32 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public Fields Fields => new FieldsClass();
+        public Frames Frames => new FramesClass();
+        public Tables Tables => new TablesClass(_document == null ? new System.Collections.Generic.List<TableClass>() : ((TablesClass)_document.Tables).Within(_start, _end));
+        public dynamic Cells => throw new COMException("The range is not in a table.");
+        public Document Document => _document ?? throw new COMException("This range belongs to no document.");
+        public int StoryLength => All.Length;
+
+        public void SetRange(int Start, int End)
+        {
+            if (Start < 0 || End < Start || End > All.Length)
+                throw new COMException("The range " + Start + " to " + End + " is outside the text.");
+            _start = Start;
+            _end = End;
+        }
+
+        public void Select()
+        {
+            if (_document == null)
+                throw new COMException("This range belongs to no document.");
+            _document.Window.SelectionObject.SetRange(_start, Math.Min(_end, _document.Text.Length));
+        }
+
+        public Font Font { get; } = new FontClass();
+        public int Bold { get; set; }
+        public int Italic { get; set; }
+        public WdUnderline Underline { get; set; }
+        public ParagraphFormat ParagraphFormat { get; } = new ParagraphFormatClass();
 
         public string Text
         {

@@ -14,5 +14,9 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The shapes of a group.</summary>
         dynamic GroupItems { get; }
+
+        LineFormat Line { get; }
+
+        void Select([Optional] object Replace);
     }
 }

@@ -22,7 +22,19 @@ namespace Microsoft.Office.Interop.Word
     /// <summary>The tables in document order: by where each was put.</summary>
     public class TablesClass : Tables
     {
-        private readonly List<TableClass> _tables = new List<TableClass>();
+        private readonly List<TableClass> _tables;
+
+        public TablesClass() : this(new List<TableClass>())
+        {
+        }
+
+        internal TablesClass(List<TableClass> tables)
+        {
+            _tables = tables;
+        }
+
+        /// <summary>The tables put between two character positions.</summary>
+        internal List<TableClass> Within(int start, int end) => _tables.FindAll(t => t.Position >= start && t.Position <= end);
 
         public int Count => _tables.Count;
 

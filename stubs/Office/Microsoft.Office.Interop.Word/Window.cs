@@ -27,6 +27,8 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The range at a point of the screen; none (null) in the stand-in, whose windows are not shown.</summary>
         dynamic RangeFromPoint(int x, int y);
+
+        bool Visible { get; set; }
     }
 
     [ComImport, Guid("06B48773-7E6A-436E-AC74-4198D51FF1BF")]
@@ -58,6 +60,9 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>Selects from Start to End of the document's text.</summary>
         void SetRange(int Start, int End);
+
+        /// <summary>The tables in the selection.</summary>
+        Tables Tables { get; }
     }
 
     public class WindowClass : Window, Pane
@@ -86,6 +91,8 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public dynamic RangeFromPoint(int x, int y) => null;
+
+        public bool Visible { get; set; } = true;
     }
 
     public class WindowsClass : Windows
@@ -128,6 +135,7 @@ namespace Microsoft.Office.Interop.Word
         public Document Document => _document;
         public InlineShapes InlineShapes => new InlineShapesClass(_document, Start, End);
         public ShapeRange ShapeRange => throw new COMException("Nothing floating is selected.");
+        public Tables Tables => Range.Tables;
 
         public void SetRange(int Start, int End)
         {
