@@ -114,6 +114,11 @@ namespace BelreVo.Utilities.Atlas
 		[DllImport("user32.dll")]
 		public static extern IntPtr GetLastActivePopup(IntPtr hWnd);
 
+		public delegate bool EnumWindowsProc(IntPtr hWnd, IntPtr lParam);
+
+		[DllImport("user32.dll")]
+		public static extern bool EnumWindows(EnumWindowsProc lpEnumFunc, IntPtr lParam);
+
 		/// <summary>
 		/// Brings the top-level window with the caption, if there is one, to the front.
 		/// </summary>

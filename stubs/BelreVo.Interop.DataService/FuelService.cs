@@ -3,7 +3,8 @@
 // the request's body); the answer is the call's envelope {Status, StatusCode, StatusMessage, Result},
 // Result being the call's own JSON. The formula library is FuelSecure/formulas.json (the codes of the
 // formula stand-in, stubs/data/fql); the service information (routing of the calls) is
-// FuelSecure/service_information.json with the signed-in user; any other call answers the file
+// FuelSecure/service_information.json with the signed-in user; the quick reports' HTML states are
+// FuelSecure/html_info.json; any other call answers the file
 // FuelSecure/<service_id>.json where there is one, and is unimplemented otherwise.
 using System;
 using System.Collections.Generic;
@@ -64,6 +65,15 @@ namespace BelreVo.Interop.DataService
                     break;
                 case "get_formula_list":
                     answer = Envelope("Ok", 0, "", FormulaList(Formulas(folder), args).ToString(Formatting.None));
+                    break;
+                case "get_html_info":
+                    // The quick reports' HTML states (html_info.json) of the report keywords asked for.
+                    var states = JObject.Parse(File.ReadAllText(Path.Combine(folder, "html_info.json")));
+                    var asked = new JObject();
+                    foreach (var keyword in (args["ReportKeywords"] as JArray ?? new JArray()).Select(k => (string)k))
+                        if (states[keyword] != null)
+                            asked[keyword] = states[keyword];
+                    answer = Envelope("Ok", 0, "", asked.ToString(Formatting.None));
                     break;
                 default:
                     var file = Path.Combine(folder, (serviceId ?? "") + ".json");

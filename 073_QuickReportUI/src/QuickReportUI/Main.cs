@@ -20,8 +20,6 @@ using BelreVo.QRLib.Report;
 using BelreVo.Platform.ApplicationInterface;
 using BelreVo.Platform.Browser.JavascriptRegistration;
 
-using BelreVo.UiAtlas.TaskPane;
-using BelreVo.UiAtlas.TaskPane.OpenTaskPane;
 
 namespace QuickReportUI
 {
@@ -182,7 +180,7 @@ namespace QuickReportUI
             if (dlg != null)
             {
                 // Window properties must be set on the dialog's own dispatcher thread.
-                dlg.Dispatcher.Invoke(new Action(() =>
+                dlg.Dispatcher.Invoke(new System.Action(() =>
                 {
                     dlg.ShowInTaskbar = false;
 
@@ -374,7 +372,7 @@ namespace QuickReportUI
             if (app == null)
             {
                 app = new QRUIAppImpl();
-                forwardCommand = new RelayCommand((param) => app.Forward(param));
+                forwardCommand = new BelreVo.QRLib.Report.RelayCommand((param) => app.Forward(param));
             }
 
             app.FctCommand(stCommand, out stResult);
