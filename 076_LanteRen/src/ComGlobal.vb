@@ -18,7 +18,7 @@ Imports System.Runtime.InteropServices
 ''' for COM callers.
 ''' </summary>
 <ComVisible(True), Guid("e42645ff-6823-4716-afb2-5d1315538fd4"), ClassInterface(ClassInterfaceType.AutoDual), ProgId("CalnoNor.iGlobalDontUseMe")>
-Public Class iGlobalBase
+Partial Public Class iGlobalBase
 
     Private gAbortLinkTransfer As Boolean
 
@@ -48,7 +48,7 @@ Public Class iGlobalBase
 End Class
 
 <ComVisible(True), Guid("7498cf6a-a5b2-4c99-aac5-54e26f008313"), ClassInterface(ClassInterfaceType.AutoDual), ProgId("CalnoNor.iPublic")>
-Public Class iPublic
+Partial Public Class iPublic
     Implements ICoiComponent
 
 #Region " Member Variables "

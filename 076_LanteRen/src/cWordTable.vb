@@ -10,7 +10,7 @@ Friend Class cWordTable
     ''' </summary>
     Public DMCells As cWordCells
     Public DMRows As cWordRows
-    Dim gHasFootnotes As BrataRex.mConst.dmYesNoNull
+    Dim gHasFootnotes As mConst.dmYesNoNull
 
     Public SkipRule As cSkipRule
     Public Large As Boolean

@@ -8,7 +8,7 @@ Friend Class cXLRow
     Public DMRowIdx As Integer
     Public WordRow As cWordRow
     Dim gFinalizedGrid As Boolean
-    Dim gIsBlank As BrataRex.mConst.dmYesNoNull    't if every cell is empty
+    Dim gIsBlank As mConst.dmYesNoNull    't if every cell is empty
 
     Public Sub New()
         MyBase.New()

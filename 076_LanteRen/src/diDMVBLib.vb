@@ -26,6 +26,26 @@ Friend Class diDMVBLib
     Dim gXML As DMVBLibB.iXML
     Dim gFileLocations As DMVBLibB.iFileLocations
 
+    Public Function iConst(Optional vNew As Boolean = False) As DMVBLibB.iVBLibConst
+        If vNew OrElse gConst Is Nothing Then gConst = New DMVBLibB.iVBLibConst
+        Return gConst
+    End Function
+
+    Public Function iConst2(Optional vNew As Boolean = False) As DMVBLibB.iVBLibConst2
+        If vNew OrElse gConst2 Is Nothing Then gConst2 = New DMVBLibB.iVBLibConst2
+        Return gConst2
+    End Function
+
+    Public Function iFile(Optional vNew As Boolean = False) As DMVBLibB.iFile
+        If vNew OrElse gFile Is Nothing Then gFile = New DMVBLibB.iFile
+        Return gFile
+    End Function
+
+    Public Function iProduct(Optional vNew As Boolean = False) As DMVBLibB.iVBLibProduct
+        If vNew OrElse gProduct Is Nothing Then gProduct = New DMVBLibB.iVBLibProduct
+        Return gProduct
+    End Function
+
     Protected Overrides Sub OnDispose()
         Try
             ' Removes the same "PresLink" product name that diDMLinkLib uses. If gPublic was never

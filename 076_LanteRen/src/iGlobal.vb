@@ -19,6 +19,7 @@ Imports BrataRex
 Imports BelreVo.Utilities.Office
 Imports BelreVo.Utilities.Atlas
 Imports BelreVo.Utilities
+Imports Logger = EvtaTra.Utilities.Logger
 
 Imports System.Windows
 Imports System.Windows.Controls

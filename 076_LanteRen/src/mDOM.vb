@@ -92,4 +92,14 @@ Friend Module mDOM
         Return DMVBLibB.iApp.FindWindowByApp(HostApp)
     End Function
 
+    ''' <summary>The Excel add-in's handler, in the Excel that runs (mXLA).</summary>
+    Public Function CallXL(ByVal vStartXL As Boolean) As Object
+        Return mXLA.CallXLHandler(vStartXL)
+    End Function
+
+    ''' <summary>The COI library of the Visual Basic add-ins, through which events go to the director.</summary>
+    Public Function DMCoiCom() As Global.DMCoiCom.DMCoiLib
+        Return Global.DMCoiCom.Globals.CoiLib
+    End Function
+
 End Module

@@ -18,18 +18,18 @@ Friend Module mMenus
     ''' <summary>
     ''' The &amp; in each caption marks the access-key letter shown underlined in the menu.
     ''' </summary>
-    Private Const gcQuickXLImportCaption = "Import from E&xcel"
+    Friend Const gcQuickXLImportCaption = "Import from E&xcel"
 
-    Private Const gcBuildWordTableCaption = "&Build Table from Excel"
-    Private Const gcImportTableAsPictureCaption = "&Table as Picture"
-    Private Const gcImportTableAsWordTableCaption = "Table as &Word Table"
-    Private Const gcImportTableAsTabbedTableCaption = "Table as Ta&bbed Table"
-    Private Const gcImportChartAsPictureCaption = "C&hart as Picture"
-    Private Const gcImportCellAsTextCaption = "Ce&ll as Text"
-    Private Const gcImportByNameCaption = "Import By &Name..."
-    Private Const gcUpdateCaption = "&Update"
+    Friend Const gcBuildWordTableCaption = "&Build Table from Excel"
+    Friend Const gcImportTableAsPictureCaption = "&Table as Picture"
+    Friend Const gcImportTableAsWordTableCaption = "Table as &Word Table"
+    Friend Const gcImportTableAsTabbedTableCaption = "Table as Ta&bbed Table"
+    Friend Const gcImportChartAsPictureCaption = "C&hart as Picture"
+    Friend Const gcImportCellAsTextCaption = "Ce&ll as Text"
+    Friend Const gcImportByNameCaption = "Import By &Name..."
+    Friend Const gcUpdateCaption = "&Update"
 
-    Private Const gcToFitPageColumnWidthCaption = "To &Fit Page/Column Width"
+    Friend Const gcToFitPageColumnWidthCaption = "To &Fit Page/Column Width"
 
     Private Const gcScaleShapeUpCompleteCaption = "RalroMex.ScaleShapeUp.CompleteCaption"
     Private Const gcScaleShapeDownCompleteCaption = "RalroMex.ScaleShapeDown.CompleteCaption"

@@ -12,6 +12,16 @@ Imports DMLinkLib
 ''' </summary>
 Friend Module mPL
 
+    ''' <summary>
+    ''' Whether a link's source version is to be resolved (asked of the user); once asked, the
+    ''' link healing sets it off so the question is not asked again.
+    ''' </summary>
+    Public ResolveVersion As Boolean = True
+
+    Public Sub SetResolveVersion(ByVal vVal As Boolean)
+        ResolveVersion = vVal
+    End Sub
+
     'the name of the active template
     Public Function ActiveTemplateName() As String
 

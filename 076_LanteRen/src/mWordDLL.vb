@@ -25,12 +25,20 @@ Friend Module mWordDLL
 
         Try
             ' The meter is parented to Word's main window, which is looked up fresh on each call.
-            oProgressMeter.Start(mConst.dmPlainCaption, "Refreshing Linked Items", False, CType(mDOM.WordHWnd(), Integer), True)
+            oProgressMeter.Start(DMVBLibB.mConst.dmPlainCaption, "Refreshing Linked Items", False, CType(mDOM.WordHWnd(), Integer), True)
             UpdateLinkedShapesItems(oProgressMeter, vLinkObjects, vAdjustRanges, vFromXL, rShowErrs, rCancelled, rRestoreFullScale, rOKs, vSilent)
         Finally
             ' Complete sits in Finally so the meter closes even when the refresh throws.
             oProgressMeter.Complete(False)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Refreshes the linked items from their sources: the Word linking engine, which is not in the
+    ''' first commit.
+    ''' </summary>
+    Private Sub UpdateLinkedShapesItems(vProgressMeter As BelreVo.Utilities.OfficeProgressMeter.ProgressMeter, vLinkObjects As iCollection, vAdjustRanges As Object, vFromXL As Boolean, ByRef rShowErrs As Boolean, ByRef rCancelled As Boolean, ByRef rRestoreFullScale As Boolean, ByRef rOKs As Integer, vSilent As Boolean)
+        Throw New NotImplementedException("UpdateLinkedShapesItems: the Word linking engine is not in the first commit")
     End Sub
 
     ''' <summary>
@@ -50,7 +58,7 @@ Friend Module mWordDLL
         ' success with no updates.
         If vSrcLM.IsDmsFile AndAlso Not isSharePointOnlineLinkHealingEnabled Then
             ' DMS files have an ID, don't need to resolve version (unless we're using SharePoint Online)
-            Return (False, LinkHealingResultType.Success, Nothing)
+            Return (False, LinkHealingResultType.ContinueOperation, Nothing)
         End If
 
         Try

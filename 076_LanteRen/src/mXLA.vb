@@ -44,6 +44,35 @@ Friend Module mXLA
 
     End Function
 
+    ''' <summary>
+    ''' The Excel that runs, asked once (gXLQueried); Nothing when none runs, rError True when the
+    ''' question failed.
+    ''' </summary>
+    Private Function GetOpenXL(ByRef rError As Boolean) As Object
+        If Not gXLQueried Then
+            gXLQueried = True
+            Try
+                gOpenXL = GetObject(, "Excel.Application")
+            Catch ex As Exception
+                gOpenXL = Nothing
+                rError = True
+            End Try
+        End If
+        Return gOpenXL
+    End Function
+
+    ''' <summary>
+    ''' The Excel add-in's handler (through the director), in the Excel that runs; with vStartXL,
+    ''' Excel is started when none runs.
+    ''' </summary>
+    Public Function CallXLHandler(ByVal vStartXL As Boolean) As Object
+        Dim lError As Boolean
+        Dim lXL As Object = GetOpenXL(lError)
+        If lXL Is Nothing AndAlso vStartXL Then lXL = CreateObject("Excel.Application")
+        If lXL Is Nothing Then Return Nothing
+        Return mDOM.DMCoiCom().GetDMCoiHandler(lXL)
+    End Function
+
     Public Sub ClearRedoStack()
 
         Try

@@ -1,0 +1,579 @@
+Option Explicit On
+
+Imports DMVBLibB
+Imports Microsoft.Office.Interop.Word
+Imports Word = Microsoft.Office.Interop.Word
+
+''' <summary>
+''' The members that iGlobal overrides (each run on an STA thread, a failure logged). The captions
+''' come from mMenus; the customization hooks (NoDM, OnDM, Suppress, Hide) answer "no customization"
+''' here, for a derived product to override. The Word linking engine behind the other members is not
+''' in the first commit: they raise NotImplementedException, which iGlobal logs.
+''' </summary>
+Partial Public Class iGlobalBase
+
+    Public Overridable Sub CreateDMMenus()
+        Throw New NotImplementedException("CreateDMMenus: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub DeleteDMMenus()
+        Throw New NotImplementedException("DeleteDMMenus: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub DMMenuState()
+        Throw New NotImplementedException("DMMenuState: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function GetLinkedItems(vSelection As Word.Selection) As Object
+        Throw New NotImplementedException("GetLinkedItems: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function LinkedItemsInSel(Optional vSel As Word.Selection = Nothing, Optional vLoad As Boolean = False, Optional vLoadEmptyIfNone As Boolean = False, Optional ByRef rLoadedEmpty As Boolean = False, Optional vOnlyTextTables As Boolean = False, Optional vEvenIfNoLinks As Boolean = False, Optional vHTTPOnly As Boolean = False, Optional vWarn As Boolean = False, Optional vPrompt As Boolean = False, Optional vForceUnlinkIfUnchecked As Boolean = False, Optional ByRef rCancel As Boolean = False) As iCollection
+        Throw New NotImplementedException("LinkedItemsInSel: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function QuickSendPPT(vFromPPT As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vAskedReScaling As Boolean = False, Optional vRestoreFullScale As Boolean = False, Optional vOKToReplaceSel As Boolean = False) As Integer
+        Throw New NotImplementedException("QuickSendPPT: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function QuickGrab(vFromXL As Boolean, Optional vNameToUse As String = "", Optional vAutoKillBMs As Boolean = False, Optional vAskedReScaling As Boolean = False, Optional vRestoreFullScale As Boolean = False, Optional vOKToReplaceSel As Boolean = False, Optional vForceShapeType As Integer = 0) As Integer
+        Throw New NotImplementedException("QuickGrab: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub ImportTableFromXLAsPicture()
+        Throw New NotImplementedException("ImportTableFromXLAsPicture: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ImportChartFromXLAsPicture()
+        Throw New NotImplementedException("ImportChartFromXLAsPicture: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ImportCellFromXLAsText()
+        Throw New NotImplementedException("ImportCellFromXLAsText: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function BuildWordTable(vFromXL As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False, Optional vForPPT As Boolean = False, Optional ByRef rSrcLMVar As Object = Nothing, Optional ByRef rTableWidthPixels As Integer = 0, Optional ByRef rTableHeightPixels As Integer = 0) As Integer
+        Throw New NotImplementedException("BuildWordTable: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function BuildTabbedTable(vFromXL As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False, Optional vForPPT As Boolean = False) As Integer
+        Throw New NotImplementedException("BuildTabbedTable: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub CheckLinkedText()
+        Throw New NotImplementedException("CheckLinkedText: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ImportByName()
+        Throw New NotImplementedException("ImportByName: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub EditSource()
+        Throw New NotImplementedException("EditSource: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ChangeTableProps(vTable As Word.Table, vStetRowsAtTop As Integer, vStetRowsAtBottom As Integer, vStetBlankRows As Boolean, vStetBlankCols As Boolean, Optional vOtherProps As Object = Nothing)
+        Throw New NotImplementedException("ChangeTableProps: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub FetchTableProps(vTable As Word.Table, ByRef rStetRowsAtTop As Integer, ByRef rStetRowsAtBottom As Integer, ByRef rStetBlankRows As Boolean, ByRef rStetBlankCols As Boolean, Optional ByRef rOtherProps As Object = Nothing)
+        Throw New NotImplementedException("FetchTableProps: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub TableProps()
+        Throw New NotImplementedException("TableProps: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ViewSource()
+        Throw New NotImplementedException("ViewSource: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ViewSourceForLinkObject(vLinkObject As cLinkObject)
+        Throw New NotImplementedException("ViewSourceForLinkObject: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub UpdateShape()
+        Throw New NotImplementedException("UpdateShape: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function UpdateAllSilent()
+        Throw New NotImplementedException("UpdateAllSilent: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub UpdateAll()
+        Throw New NotImplementedException("UpdateAll: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ShowWizard()
+        Throw New NotImplementedException("ShowWizard: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub Unlink()
+        Throw New NotImplementedException("Unlink: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ShapeFlip()
+        Throw New NotImplementedException("ShapeFlip: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ScaleShapeToFit()
+        Throw New NotImplementedException("ScaleShapeToFit: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ManageVersion()
+        Throw New NotImplementedException("ManageVersion: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub EditSettings()
+        Throw New NotImplementedException("EditSettings: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ShowHelp()
+        Throw New NotImplementedException("ShowHelp: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub CleanUpDocProps(vDoc As Word.Document)
+        Throw New NotImplementedException("CleanUpDocProps: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub CutEvent()
+        Throw New NotImplementedException("CutEvent: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub CopyEvent()
+        Throw New NotImplementedException("CopyEvent: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub BeforePasteEvent()
+        Throw New NotImplementedException("BeforePasteEvent: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function PasteWillChangeTables() As Boolean
+        Throw New NotImplementedException("PasteWillChangeTables: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub AfterPasteEvent()
+        Throw New NotImplementedException("AfterPasteEvent: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function LinkedItemsInDoc(Optional vDoc As Word.Document = Nothing, Optional vForPaste As Boolean = False, Optional vLoad As Boolean = False, Optional vOnlyTextTables As Boolean = False, Optional vPrompt As Boolean = False, Optional ByRef rCancel As Boolean = False) As iCollection
+        Throw New NotImplementedException("LinkedItemsInDoc: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function ViewSourceCaption() As String
+        Throw New NotImplementedException("ViewSourceCaption: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function UpdateCaption() As String
+        Return mMenus.gcUpdateCaption
+    End Function
+
+    Public Overridable Function NoDMOpenEvent() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function NoDMSaveEvent() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function NoDMSaveAsEvent() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function NoDMPrintEvent() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function NoDMCutEvent() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function NoDMCopyEvent() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function NoDMPasteEvent() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function OnDMOpen1() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMOpen2() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMOpen3() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMOpen4() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMSave1() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMSave2() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMSave3() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMSave4() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMSaveAs1() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMSaveAs2() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMSaveAs3() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMSaveAs4() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMPrint1() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMPrint2() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMPrint3() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMPrint4() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMCut1() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMCut2() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMCut3() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMCut4() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMCopy1() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMCopy2() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMCopy3() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMCopy4() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMPaste1() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMPaste2() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMPaste3() As String
+        Return ""
+    End Function
+
+    Public Overridable Function OnDMPaste4() As String
+        Return ""
+    End Function
+
+    Public Overridable Function SuppressOpen() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function SuppressSave() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function SuppressSaveAs() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function SuppressPrint() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function SuppressCut() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function SuppressCopy() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function SuppressPaste() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Sub RunMacros(vMacros As String)
+        Throw New NotImplementedException("RunMacros: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function AutoFormatTable() As Boolean
+        Throw New NotImplementedException("AutoFormatTable: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function AutoFormatLargeTable() As Boolean
+        Throw New NotImplementedException("AutoFormatLargeTable: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub AutoFitTableStep2()
+        Throw New NotImplementedException("AutoFitTableStep2: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function BreakOutImportMenus() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideQuickXLImport() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HidePPTImport() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideWordTables() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideTabbedTables() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideImportTableAsPicture() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideImportChartAsPicture() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideImportCellAsText() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideImportTableAsEmbXLS() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideImportTableAsEmbXLC() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideImportTableAsEmbMSGraph() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideAutoFormatTable() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideRotateShape() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function HideScaleShape() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function QuickXLImportCaption() As String
+        Return mMenus.gcQuickXLImportCaption
+    End Function
+
+    Public Overridable Function BuildWordTableCaption() As String
+        Return mMenus.gcBuildWordTableCaption
+    End Function
+
+    Public Overridable Function ImportTableAsPictureCaption() As String
+        Return mMenus.gcImportTableAsPictureCaption
+    End Function
+
+    Public Overridable Function ImportTableAsWordTableCaption() As String
+        Return mMenus.gcImportTableAsWordTableCaption
+    End Function
+
+    Public Overridable Function ImportTableAsTabbedTableCaption() As String
+        Return mMenus.gcImportTableAsTabbedTableCaption
+    End Function
+
+    Public Overridable Function ImportChartAsPictureCaption() As String
+        Return mMenus.gcImportChartAsPictureCaption
+    End Function
+
+    Public Overridable Function ImportCellAsTextCaption() As String
+        Return mMenus.gcImportCellAsTextCaption
+    End Function
+
+    Public Overridable Function ImportByNameCaption() As String
+        Return mMenus.gcImportByNameCaption
+    End Function
+
+    Public Overridable Function ScaleShapeToFitCaption() As String
+        Return mMenus.gcToFitPageColumnWidthCaption
+    End Function
+
+    Public Overridable Sub ResizeTableFirstColumn()
+        Throw New NotImplementedException("ResizeTableFirstColumn: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function FormatTableMac() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function EmbWordTableSrcXMLFromDOT(vDocArray As Object) As String
+        Throw New NotImplementedException("EmbWordTableSrcXMLFromDOT: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function EmbWordTableSrcXML(vDoc As Word.Document) As String
+        Throw New NotImplementedException("EmbWordTableSrcXML: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function RebuildEmbWordTable(vVar As Object) As Object
+        Throw New NotImplementedException("RebuildEmbWordTable: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function UpdateEmbWordTable(vVar As Object) As Object
+        Throw New NotImplementedException("UpdateEmbWordTable: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub ToggleHighlightLinks()
+        Throw New NotImplementedException("ToggleHighlightLinks: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function HighlightLinks() As Boolean
+        Throw New NotImplementedException("HighlightLinks: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function HighlightLinksEventsOn() As Boolean
+        Throw New NotImplementedException("HighlightLinksEventsOn: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub SetHighlightLinks(vVal As Boolean)
+        Throw New NotImplementedException("SetHighlightLinks: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub HighlightFileLinks(Optional vDoc As Document = Nothing, Optional vLinkedItems As Object = Nothing)
+        Throw New NotImplementedException("HighlightFileLinks: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ScaleShape(Optional vRange As Range = Nothing, Optional vUp As Boolean = True)
+        Throw New NotImplementedException("ScaleShape: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function dmHotKeyPrefix() As String
+        Throw New NotImplementedException("dmHotKeyPrefix: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function ScalePictureUpKey() As String
+        Throw New NotImplementedException("ScalePictureUpKey: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function ScalePictureDownKey() As String
+        Throw New NotImplementedException("ScalePictureDownKey: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function WarnHaltTrackChanges() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function QuickGrabFromXL(Optional vArgs As Object = Nothing) As Integer
+        Throw New NotImplementedException("QuickGrabFromXL: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function ImportXLRangeAsXLS(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "") As Integer
+        Throw New NotImplementedException("ImportXLRangeAsXLS: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function ImportXLRangeAsXLC(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False) As Integer
+        Throw New NotImplementedException("ImportXLRangeAsXLC: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function ImportXLRangeAsMSGraph(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "") As Integer
+        Throw New NotImplementedException("ImportXLRangeAsMSGraph: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function BuildWordTableCalledFromXL(Optional vArgs As Object = Nothing) As Integer
+        Throw New NotImplementedException("BuildWordTableCalledFromXL: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function BuildTabbedTableCalledFromXL(Optional vArgs As Object = Nothing) As Integer
+        Throw New NotImplementedException("BuildTabbedTableCalledFromXL: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Function BuildWordTableCalledFromPPT(Optional vArgs As Object = Nothing)
+        Throw New NotImplementedException("BuildWordTableCalledFromPPT: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub BuildWordTableCalledFromWord()
+        Throw New NotImplementedException("BuildWordTableCalledFromWord: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub BuildTabbedTableCalledFromWord()
+        Throw New NotImplementedException("BuildTabbedTableCalledFromWord: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub QuickSendPPTFromWord()
+        Throw New NotImplementedException("QuickSendPPTFromWord: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ScaleShapeUp()
+        Throw New NotImplementedException("ScaleShapeUp: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ScaleShapeDown()
+        Throw New NotImplementedException("ScaleShapeDown: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Function QuickSendPPTFromPPT(Optional vArgs As Object = Nothing) As Integer
+        Throw New NotImplementedException("QuickSendPPTFromPPT: the Word linking engine is not in the first commit")
+    End Function
+
+    Public Overridable Sub ApplyFillColor(Optional vColor As Integer = -1)
+        Throw New NotImplementedException("ApplyFillColor: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ApplyBorderColor(Optional vColor As Integer = -1)
+        Throw New NotImplementedException("ApplyBorderColor: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub ApplyTextColor(Optional vColor As Integer = -1)
+        Throw New NotImplementedException("ApplyTextColor: the Word linking engine is not in the first commit")
+    End Sub
+
+    Public Overridable Sub PopulateDMColorMenu(Optional vWhichMenu As Integer = 0, Optional vPopup As Microsoft.Office.Core.CommandBarPopup = Nothing, Optional vClearExisting As Boolean = False)
+        Throw New NotImplementedException("PopulateDMColorMenu: the Word linking engine is not in the first commit")
+    End Sub
+
+End Class
