@@ -20,6 +20,23 @@ namespace Microsoft.Office.Interop.Excel
         public Range this[object Cell1, [Optional] object Cell2] => _get(Cell1, Cell2);
     }
 
+    /// <summary>Range.Item[RowIndex, ColumnIndex]: as the range's default property.</summary>
+    public sealed class ItemIndexer
+    {
+        private readonly RangeClass _range;
+
+        internal ItemIndexer(RangeClass range)
+        {
+            _range = range;
+        }
+
+        public dynamic this[object RowIndex, [Optional] object ColumnIndex]
+        {
+            get => _range[RowIndex, ColumnIndex];
+            set => _range[RowIndex, ColumnIndex] = value;
+        }
+    }
+
     /// <summary>Range.Offset[RowOffset, ColumnOffset].</summary>
     public sealed class OffsetIndexer
     {

@@ -38,6 +38,8 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Cells[row, column] counted from this range's top-left cell; one index counts across the rows.</summary>
         [IndexerName("_Default")]
         dynamic this[object RowIndex, [Optional] object ColumnIndex] { get; set; }
+        ItemIndexer Item { get; }
+        dynamic get_Item(object RowIndex, [Optional] object ColumnIndex);
 
         object Select();
         object Activate();
@@ -214,6 +216,10 @@ namespace Microsoft.Office.Interop.Excel
             string prefix = "[" + book + "]" + sheet;
             return (A1.NeedsQuotes(book) || A1.NeedsQuotes(sheet) ? "'" + prefix.Replace("'", "''") + "'" : prefix) + "!" + address;
         }
+
+        public ItemIndexer Item => new ItemIndexer(this);
+
+        public dynamic get_Item(object RowIndex, [Optional] object ColumnIndex) => this[RowIndex, ColumnIndex];
 
         public OffsetIndexer Offset => new OffsetIndexer(this);
 
