@@ -15,7 +15,7 @@ namespace RtdServer
 		/// </summary>
 		public static IEnumerable<Tuple<string, Constants.FieldMapElement>> GetCodesFromXml()
 		{
-			var officeWrapper = new OfficeService();
+			var officeWrapper = new OfficeServiceClass();
 			string onlineXml = officeWrapper.Get("txtfile:clive_online_codes_v2", false);
 			officeWrapper.AsyncExecute("txtfile:clive_online_codes_v2", true);
 			return GetCodesFromXml(onlineXml);

@@ -20,8 +20,8 @@ namespace RtdServer
 			{
                 var executor = new Executor();
                 var workStationRequest = executor.CreateRequest("UserSettings", "settings");
-				workStationRequest.HttpMethod = HttpMethod_t.HttpGetMethod;
-				workStationRequest.SetParameter(ParameterType_t.QueryStringParameter, "section", "_MARQUEE_SETTINGS");
+				workStationRequest.HttpMethod = HttpMethod_t.kHttpMethodGet;
+				workStationRequest.SetParameter(ParameterType_t.PT_QUERYSTRING, "section", "_MARQUEE_SETTINGS");
 
 				IResponse response = executor.Execute(workStationRequest);
 

@@ -131,8 +131,8 @@ namespace RtdServer
 				case RtHelper.CurrencyAdjustment.State.Yes:
 				case RtHelper.CurrencyAdjustment.State.No:
 					break;
-				case RtHelper.CurrencyAdjustment.State.CurrencyUnknown:
-				case RtHelper.CurrencyAdjustment.State.NoCurrencyRequested:
+				case RtHelper.CurrencyAdjustment.State.ErrorSecurityTypeMissing:
+				case RtHelper.CurrencyAdjustment.State.ErrorCurrencyMissing:
 					Log.Error(String.Format(CultureInfo.InvariantCulture, 
 						"Currency conversion unknown for ticker {0} because {1}", 
 						priceTopic.Ticker, result.AdjustmentNeeded));

@@ -32,7 +32,7 @@ namespace RtdServer
         {
             // Lazily creates the director from its ProgID on first read, so reading this property
             // never yields null unless a caller assigns null.
-            get { return _coiDirectorInternalPtr ?? (_coiDirectorInternalPtr = (ICoiDirectorInternal)Activator.CreateInstance(Type.GetTypeFromProgID("BelreVo.CoiDirector"))); }
+            get { return _coiDirectorInternalPtr ?? (_coiDirectorInternalPtr = (ICoiDirectorInternal)Microsoft.VisualBasic.Interaction.CreateObject("BelreVo.CoiDirector")); }
             set
             {
                 try

@@ -49,59 +49,40 @@ namespace BelreVo.Interop.EvdaRex
     }
 
     /// <summary>
-    /// The COM coclass is imported, so the runtime creates the native object and routes its events
-    /// through the event interface named in ComSourceInterfaces.
+    /// The feed's coclass. This program has no COM runtime: the class is managed and hands each
+    /// call to the feed server registered for it on this machine (the stand-in feed,
+    /// BelreVo.Interop.EvdaRex.Feed), as COM would hand it to the native server.
     /// </summary>
-    [ComImport, ComSourceInterfaces(typeof(_IFDFEvents)),
-        Guid("7CA1482D-CE46-49EB-8BEC-63481DC21F58"), ClassInterface(ClassInterfaceType.None),
+    [Guid("7CA1482D-CE46-49EB-8BEC-63481DC21F58"), ClassInterface(ClassInterfaceType.None),
         TypeLibType(TypeLibTypeFlags.FCanCreate)]
     public partial class FDFClass : IFDF, FDF, _IFDFEvents_Event
     {
-        /// <summary>
-        /// Each DispId has to match the native dispatch member. Renumbering one sends calls to a
-        /// different native method.
-        /// </summary>
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(2)]
-        public virtual extern void connect([In] bool async_connect = false);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(3)]
-        public virtual extern void disconnect([In] bool keep_registration = false);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(4)]
-        public virtual extern bool is_connected();
+        private const string FeedServer = "BelreVo.Interop.EvdaRex.Feed.StandInFeed, BelreVo.Interop.EvdaRex.Feed";
+        private readonly FDF _server = (FDF)System.Activator.CreateInstance(System.Type.GetType(FeedServer, true));
+
+        public virtual void connect(bool async_connect = false) => _server.connect(async_connect);
+        public virtual void disconnect(bool keep_registration = false) => _server.disconnect(keep_registration);
+        public virtual bool is_connected() => _server.is_connected();
         /// <summary>
         /// The returned int is the tag that cancel takes. When is_pending is set, the data arrives
         /// later through OnMessage instead of right away.
         /// </summary>
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(5)]
-        public virtual extern int request([In, MarshalAs(UnmanagedType.BStr)] string service, [In, MarshalAs(UnmanagedType.BStr)] string key, [In, Optional, DefaultParameterValue(false)] bool snapshot_only, [In, Optional, DefaultParameterValue(""), MarshalAs(UnmanagedType.BStr)] string options, [Optional, DefaultParameterValue(false)] out bool is_pending);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(6)]
-        public virtual extern void cancel([In] int tag);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(7)]
-        public virtual extern void load_field_map([In, MarshalAs(UnmanagedType.BStr)] string filename);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(8)]
-        [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string get_field_name([In] int fid);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(9)]
-        public virtual extern FieldType get_field_type([In] int fid);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(10)]
-        public virtual extern void load_properties([In, MarshalAs(UnmanagedType.BStr)] string uri, [In] bool append = false);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(11)]
-        [return: MarshalAs(UnmanagedType.BStr)]
-        public virtual extern string get_property([In, MarshalAs(UnmanagedType.BStr)] string name, [In, MarshalAs(UnmanagedType.BStr)] string def_val = "");
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(12)]
-        public virtual extern void set_property([In, MarshalAs(UnmanagedType.BStr)] string name, [In, MarshalAs(UnmanagedType.BStr)] string value);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(13)]
-        public virtual extern void log_open([In, MarshalAs(UnmanagedType.BStr)] string file, [In] bool append = false);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(14)]
-        public virtual extern void log_close();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(15)]
-        public virtual extern RT_LogLevel log_level([In] RT_LogLevel new_level);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x10)]
-        public virtual extern void log([In] RT_LogLevel severity, [In, MarshalAs(UnmanagedType.BStr)] string msg);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x11)]
-        [return: MarshalAs(UnmanagedType.Interface)]
-        public virtual extern RT_Message get_services();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x12)]
-        public virtual extern void workstation_connect([In, MarshalAs(UnmanagedType.BStr)] string user, [In, MarshalAs(UnmanagedType.BStr)] string passwd = "", [In] bool async_connect = false);
+        public virtual int request(string service, string key, bool snapshot_only, string options, out bool is_pending) =>
+            _server.request(service, key, snapshot_only, options, out is_pending);
+        public virtual void cancel(int tag) => _server.cancel(tag);
+        public virtual void load_field_map(string filename) => _server.load_field_map(filename);
+        public virtual string get_field_name(int fid) => _server.get_field_name(fid);
+        public virtual FieldType get_field_type(int fid) => _server.get_field_type(fid);
+        public virtual void load_properties(string uri, bool append = false) => _server.load_properties(uri, append);
+        public virtual string get_property(string name, string def_val = "") => _server.get_property(name, def_val);
+        public virtual void set_property(string name, string value) => _server.set_property(name, value);
+        public virtual void log_open(string file, bool append = false) => _server.log_open(file, append);
+        public virtual void log_close() => _server.log_close();
+        public virtual RT_LogLevel log_level(RT_LogLevel new_level) => _server.log_level(new_level);
+        public virtual void log(RT_LogLevel severity, string msg) => _server.log(severity, msg);
+        public virtual RT_Message get_services() => _server.get_services();
+        public virtual void workstation_connect(string user, string passwd = "", bool async_connect = false) =>
+            _server.workstation_connect(user, passwd, async_connect);
     }
 
     internal sealed partial class _IFDFEvents_EventProvider : _IFDFEvents_Event, IDisposable

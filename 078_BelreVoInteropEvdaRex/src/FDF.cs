@@ -30,13 +30,22 @@ namespace BelreVo.Interop.EvdaRex
     }
 
     /// <summary>
-    /// The events of the source interface on the coclass, forwarded by the runtime like its
+    /// The events of the source interface on the coclass, forwarded to the feed server like its
     /// methods.
     /// </summary>
     public partial class FDFClass
     {
-        public virtual extern event _IFDFEvents_OnMessageEventHandler OnMessage;
-        public virtual extern event _IFDFEvents_OnControlEventHandler OnControl;
+        public virtual event _IFDFEvents_OnMessageEventHandler OnMessage
+        {
+            add { _server.OnMessage += value; }
+            remove { _server.OnMessage -= value; }
+        }
+
+        public virtual event _IFDFEvents_OnControlEventHandler OnControl
+        {
+            add { _server.OnControl += value; }
+            remove { _server.OnControl -= value; }
+        }
     }
 
     internal sealed partial class _IFDFEvents_EventProvider

@@ -13,6 +13,9 @@ namespace BelreVo.Interop.AtlasResourceHelper
     public interface IOfficeService
     {
         string Get(string resourceName, bool forceNewValue);
+
+        /// <summary>Fetches the resource afresh in the background; a later Get reads it.</summary>
+        void AsyncExecute(string resourceName, bool forceNewValue);
     }
 
     [Guid("A4D81B6E-27C3-4F95-8E0A-3B6F1C9D2E47")]
@@ -29,6 +32,14 @@ namespace BelreVo.Interop.AtlasResourceHelper
 
             var file = Path.Combine(new FDSFileLocationsClass().getFileLocationsDirectory("ResourceDir"), resourceName);
             return File.Exists(file) ? File.ReadAllText(file) : string.Empty;
+        }
+
+        /// <summary>
+        /// The resources are the files themselves, which Get always reads afresh: there is nothing
+        /// to fetch ahead.
+        /// </summary>
+        public void AsyncExecute(string resourceName, bool forceNewValue)
+        {
         }
     }
 }

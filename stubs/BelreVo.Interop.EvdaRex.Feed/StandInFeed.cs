@@ -1,9 +1,9 @@
 // Stand-in for the maker's real-time feed (the FDF of EvdaRex), which this program cannot reach.
-// It connects for a signed-in user only. A subscription to a ticker is answered with the ticker's
+// It connects for a signed-in user only (control messages CONNECTED, DISCONNECTED). A subscription to a ticker is answered with the ticker's
 // quote as the initial image, computed by the stand-in snapshot service (DFSnapshot) from the
 // trades in stubs/data/DataService/ticks; an unknown ticker gets an error message. The feed's
-// field map (name and type of each field) is stubs/data/realtime/fieldmap.csv, or the file given
-// to load_field_map when it has that form.
+// field map (name and type of each field) is stubs/data/realtime/fieldmap.csv (also when none was
+// loaded), or the file given to load_field_map when it has that form.
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
@@ -53,7 +53,7 @@ namespace BelreVo.Interop.EvdaRex.Feed
         private void SetConnected(bool connected)
         {
             _connected = connected;
-            OnControl?.Invoke(connected, new StandInMessage(string.Empty, new Dictionary<int, string>(), false, string.Empty));
+            OnControl?.Invoke(connected, new StandInMessage(connected ? "CONNECTED" : "DISCONNECTED", new Dictionary<int, string>(), false, string.Empty));
         }
 
         public int request(string service, string key, bool snapshot_only, string options, out bool is_pending)
@@ -90,6 +90,10 @@ namespace BelreVo.Interop.EvdaRex.Feed
         /// </summary>
         private StandInMessage Quote(string key)
         {
+            if (_fieldTypes.Count == 0)
+            {
+                load_field_map(null);
+            }
             var names = Enum.GetNames(typeof(FIDS)).Where(n => _fieldTypes.ContainsKey((int)Enum.Parse(typeof(FIDS), n))).ToList();
             var executor = new Executor();
             var snapshot = executor.CreateRequest("DFSnapshot", string.Empty);

@@ -9,13 +9,23 @@ namespace BelreVo.Interop.FQLDLL
     public enum ResponseStatus
     {
         responseStatusGood,
-        responseStatusBad
+        responseStatusBad,
+        Unexpected,
+        ServerError
     }
 
     public enum ResultStatus
     {
         resultStatusGood,
-        resultStatusFailed
+        resultStatusFailed,
+        UnexpectedError
+    }
+
+    /// <summary>What the server may leave out of a batch's answers (flags, as the caller combines them).</summary>
+    [System.Flags]
+    public enum SuppressionMode
+    {
+        None = 0
     }
 
     public interface IRequestBase
@@ -43,6 +53,13 @@ namespace BelreVo.Interop.FQLDLL
         {
             Items.Add(new KeyValuePair<string, string>(ids, formula));
         }
+
+        public SuppressionMode SuppressionMode { get; private set; }
+
+        public void SetSuppressionMode(SuppressionMode mode)
+        {
+            SuppressionMode = mode;
+        }
     }
 
     public interface IRow
@@ -57,6 +74,10 @@ namespace BelreVo.Interop.FQLDLL
         ResultStatus Status { get; }
 
         string Message { get; }
+
+        int Count { get; }
+
+        IRow this[int row] { get; }
     }
 
     public interface IResponse
@@ -66,6 +87,9 @@ namespace BelreVo.Interop.FQLDLL
         int Count { get; }
 
         IResult get_Item(int index);
+
+        [System.Runtime.CompilerServices.IndexerName("Result")]
+        IResult this[int index] { get; }
 
         string get_Metadata(string name);
     }
@@ -99,6 +123,10 @@ namespace BelreVo.Interop.FQLDLL
 
         public string Message { get; }
 
+        public int Count => _rows.Count;
+
+        public IRow this[int row] => _rows[row];
+
         public IEnumerator GetEnumerator() => _rows.GetEnumerator();
     }
 
@@ -119,6 +147,9 @@ namespace BelreVo.Interop.FQLDLL
         public int Count => _results.Count;
 
         public IResult get_Item(int index) => _results[index];
+
+        [System.Runtime.CompilerServices.IndexerName("Result")]
+        public IResult this[int index] => _results[index];
 
         public string get_Metadata(string name)
         {

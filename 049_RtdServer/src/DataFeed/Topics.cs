@@ -60,15 +60,15 @@ namespace RtdServer.DataFeed
                 {
                     switch (msg.errno)
                     {
-                        case rt_errno.ERRNO_NOT_ENTITLED:
+                        case rt_errno.RT_E_ACCESS:
                             TypedValue = new TopicValue<T>(TopicErrorType.NotEntitled);
                             Unsubscribe();
                             break;
-                        case rt_errno.ERRNO_SECURITY_RENAMED:
+                        case rt_errno.RT_E_RENAME:
                             TypedValue = new TopicValue<T>(TopicErrorType.TickerRenamed);
                             Unsubscribe();
                             break;
-                        case rt_errno.ERRNO_NO_REALTIME:
+                        case rt_errno.RT_E_NO_SERV:
                             TypedValue = new TopicValue<T>(TopicErrorType.RealtimeMissing);
                             Unsubscribe();
                             break;
@@ -280,8 +280,8 @@ namespace RtdServer.DataFeed
         {
             // Both cached fields are refreshed on every message, so the date always uses the
             // latest offset and trade time.
-            _gmtOffset = new CachedField<TimeSpan>(FIDS.NET_DATA_EXCHANGE_GMT_OFFSET_TIMES, RtTimeHelper.TryParseGmtOffset);
-            _lastTradedTime = new CachedField<TimeSpan>(FIDS.TIME_TODAY, Parser.TryParseTime);
+            _gmtOffset = new CachedField<TimeSpan>(FIDS.GMT_OFFSET, RtTimeHelper.TryParseGmtOffset);
+            _lastTradedTime = new CachedField<TimeSpan>(FIDS.LAST_TIME_1, Parser.TryParseTime);
         }
 
         protected override void StoreSupplimentaryData(IRT_Message msg)

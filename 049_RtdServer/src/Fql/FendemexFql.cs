@@ -61,9 +61,8 @@ namespace RtdServer.Fql
 
 		public override void MakeAsyncFqlRequest(IFqlSubscription subscription)
 		{
-			object[] errors = null;
 			// The id returned by QueueRequest is kept to wait on and fetch this query's result.
-			var request = new FendemexFqlRequest(_fdsApi.QueueRequest(subscription.Ticker, subscription.Query, ref errors), subscription.CancelToken, subscription.OnResponseReceived);
+			var request = new FendemexFqlRequest(_fdsApi.QueueRequest(subscription.Ticker, subscription.Query), subscription.CancelToken, subscription.OnResponseReceived);
 			_asyncRequests.Add(request);
 		}
 
@@ -80,7 +79,7 @@ namespace RtdServer.Fql
 						// The worker blocks here until the result is ready, so requests are
 						// handled one at a time in queue order.
 						_fdsApi.WaitFor(request.RequestId, 0);
-						var result = new FendemexFqlResponse(_fdsApi.GetResults(request.RequestId));
+						var result = new FendemexFqlResponse(_fdsApi.GetResultsWithHyperlink(request.RequestId, out _));
 						// SetResult fires the callback only if the request is still pending, so a
 						// late cancel still drops the result.
 						request.SetResult(result);
