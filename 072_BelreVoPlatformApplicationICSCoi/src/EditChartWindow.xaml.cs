@@ -69,7 +69,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
         /// <param name="window">The window to reparent.</param>
         public void ReparentWindow(Window window)
         {
-            Contract.Requires<ArgumentNullException>(window != null);
+            Contract.Requires(window != null);
             // Owned windows stay above this window and close with it.
             window.Owner = this;
         }
@@ -138,7 +138,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             set
             {
                 // Negative sizes are rejected before they reach the WPF property.
-                Contract.Requires<ArgumentOutOfRangeException>(value >= 0);
+                Contract.Requires(value >= 0);
                 this.Width = value;
             }
         }
@@ -152,7 +152,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             }
             set
             {
-                Contract.Requires<ArgumentOutOfRangeException>(value >= 0);
+                Contract.Requires(value >= 0);
                 this.Height = value;
             }
         }
@@ -167,7 +167,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             }
             set
             {
-                Contract.Requires<ArgumentNullException>(value != null);
+                Contract.Requires(value != null);
                 this.Title = value;
             }
         }

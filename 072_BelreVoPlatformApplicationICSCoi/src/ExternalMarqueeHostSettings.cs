@@ -156,7 +156,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
 
         private DateFormatInfo GenerateDateFormatInfo(IBelreVoAppInternal app)
         {
-            Contract.Requires<ArgumentNullException>(app != null);
+            Contract.Requires(app != null);
 
             // Each of the five entries must be present and a string; the first one missing or of
             // another type makes the whole format fall back to the default, so a partly defined

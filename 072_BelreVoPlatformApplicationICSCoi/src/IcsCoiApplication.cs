@@ -15,7 +15,6 @@ namespace BelreVo.Platform.Application.ICS.Coi
     using BelreVo.Platform.Application.ICS.Application.Services;
     using BelreVo.Platform.Application.ICS.Application.Shell;
     using BelreVo.Platform.Application.ICS.Application.TDI;
-    using BelreVo.Platform.Application.ICS.Coi.Eventing;
     using BelreVo.Platform.Application.ICS.Coi.Referencing;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.General;
@@ -151,10 +150,10 @@ namespace BelreVo.Platform.Application.ICS.Coi
         /// <param name="hostSettings">The settings provided by the host</param>
         internal IcsCoiApplication(IStartupTimer startupTimer, IApplicationWindow window, IServiceProviderPopulator serviceProviderPopulator, IHostApplicationSettings hostSettings)
         {
-            Contract.Requires<ArgumentNullException>(startupTimer != null);
-            Contract.Requires<ArgumentNullException>(window != null);
-            Contract.Requires<ArgumentNullException>(serviceProviderPopulator != null);
-            Contract.Requires<ArgumentNullException>(hostSettings != null);
+            Contract.Requires(startupTimer != null);
+            Contract.Requires(window != null);
+            Contract.Requires(serviceProviderPopulator != null);
+            Contract.Requires(hostSettings != null);
 
             this._activeSymbols = Enumerable.Empty<string>();
 
@@ -291,8 +290,8 @@ namespace BelreVo.Platform.Application.ICS.Coi
 
         public Task LoadChartAsync(string activeChartJson, string checkpointXml)
         {
-            Contract.Requires<ArgumentNullException>(activeChartJson != null);
-            Contract.Requires<ArgumentNullException>(checkpointXml != null);
+            Contract.Requires(activeChartJson != null);
+            Contract.Requires(checkpointXml != null);
             Contract.Ensures(Contract.Result<Task>() != null);
 
             // The services are only assigned once StartupAsync's task has completed, so loading
@@ -318,7 +317,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
                 .ContinueOnUI(taskContinuationOnUI,
                     () => this.ApplyCheckpointChangesToChart(checkpointXml),
                     TaskContinuationOptions.OnlyOnRanToCompletion)
-                .Then(() => this._engineProxy.CurrentChartProxy.ApplyAlvatecChartChangeCheckpointXmlAsync(checkpointXml, false));
+                .Then(() => this._engineProxy.CurrentChartProxy.ApplyFdsChartChangeCheckpointXmlAsync(checkpointXml, false));
 
             // Reference data loading and result preparation both branch from the checkpoint task,
             // so the returned task does not wait for reference data to load.
@@ -338,9 +337,9 @@ namespace BelreVo.Platform.Application.ICS.Coi
 
             IStylesetsServices stylesetService = this._services.GetServiceOrThrow<IStylesetsServices>();
 
-            // The styleset stored in the document is used only in Ccsnc mode and only if present;
+            // The styleset stored in the document is used only in Current mode and only if present;
             // otherwise the explicit path from controller state is opened.
-            if (controllerState.ActiveChartStyleset.Mode == ActiveChartStylesetMode.Ccsnc)
+            if (controllerState.ActiveChartStyleset.Mode == ActiveChartStylesetMode.Current)
             {
                 StylesetDocument sceneDoc = activeChartDoc.Styleset;
 
@@ -353,7 +352,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
 
         private void ApplyCheckpointChangesToChart(string checkpointXml)
         {
-            Contract.Requires<ArgumentNullException>(checkpointXml != null);
+            Contract.Requires(checkpointXml != null);
 
             // Recursively find all the attribute changes from checkpoint XML.
             ChartStateCheckpointParser parser = new ChartStateCheckpointParser(checkpointXml);
@@ -369,7 +368,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
         /// </summary>
         private void ApplyCheckpointChangesToChart(ChartStateCheckpointParser.ObjectR obj)
         {
-            Contract.Requires<ArgumentNullException>(obj != null);
+            Contract.Requires(obj != null);
 
             IChartWrapper chart = this._services.GetServiceOrThrow<IChartWrapper>();
 
@@ -383,7 +382,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
 
             // Templates and styles are not reapplied so the recorded values are not overwritten by
             // the styleset.
-            chart.SetAttributes(obj.name, BelreVo.Interop.ALVATECChartUnicode.SetFlags.sf_DoNotApplyTemplateAndStyles, attrDict);
+            chart.SetAttributes(obj.name, BelreVo.Interop.WelleDorUnicode.SetFlags.sf_DoNotApplyTemplateAndStyles, attrDict);
 
             foreach (ChartStateCheckpointParser.ObjectR child in obj.Children)
             {
@@ -403,7 +402,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
 
             var state = this._services.GetServiceOrThrow<State>();
             // Set at user level so the engine does not ask to save while the host owns the result.
-            state.SetBool("ICS$PROMPT_TO_SAVE", false, General.Globals.SettingsLevel_t.slUser);
+            state.SetBool("ICS$PROMPT_TO_SAVE", false, General.Globals.SettingsLevel_t.APP_LEVEL);
         }
 
         public void ClearDataFetcherCache()
@@ -449,7 +448,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
 
         private void OnClosing(ClosingEventArgs e)
         {
-            Contract.Requires<ArgumentNullException>(e != null);
+            Contract.Requires(e != null);
 
             // Handlers may set Cancel to keep the application open.
             if (this.Closing != null)

@@ -17,17 +17,16 @@ using BelreVo.Interop.apwReferenceManager;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
 using BelreVo.Platform.Application.ICS.Application;
-using BelreVo.Platform.Application.ICS.Application.External;
 using BelreVo.Platform.Application.ICS.Application.Services;
-using BelreVo.Platform.Application.ICS.Application.Settings.Standard;
 using BelreVo.Platform.Application.ICS.Core;
 
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.General.StartupTimingManager;
 using BelreVo.Platform.Application.ICS.General.Utilities;
-using BelreVo.Platform.Application.ICS.Model.ApiClients;
 using BelreVo.Platform.Application.ICS.Model.Logging;
 using BelreVo.Utilities.Atlas;
+using NotNullAttribute = JetBrains.Annotations.NotNullAttribute;
+using CanBeNullAttribute = JetBrains.Annotations.CanBeNullAttribute;
 
 
 namespace BelreVo.Platform.Application.ICS.Coi
@@ -186,7 +185,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             // The output property is cleared first so that an event that is ignored, rejected or
             // canceled never carries stale chart XML back to the host.
             Log.InfoFormat(format: "Received event '{0}'", arg0: evt.ActionID);
-            evt.SetProperty(propertyName: OutputChartXmlPropertyName, propVal: null);
+            evt.SetProperty(OutputChartXmlPropertyName, null);
             // Handlers pump a nested dispatcher frame, so the host can re-enter ProcessCommand on
             // the same thread while an event is still running. A second event is dropped instead
             // of nested.
@@ -222,7 +221,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
         {
             // The output is cleared again so that DispatchEvent also leaves no stale result when
             // it is called on its own.
-            evt.SetProperty(propertyName: OutputChartXmlPropertyName, propVal: null);
+            evt.SetProperty(OutputChartXmlPropertyName, null);
 
             Func<string, string, IcsCoiResult> dispatch = null;
             // Action IDs are matched ordinally and case-sensitively. Any other ID, including null,
@@ -248,7 +247,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             {
                 // GetProperty throws when the property is absent, so absence and wrong type are
                 // reported separately. A non-string value becomes null through the "as" cast.
-                document = evt.GetProperty(propertyName: InputDocumentPropertyName) as string;
+                document = evt.GetProperty(InputDocumentPropertyName) as string;
             }
             catch (Exception error)
             {
@@ -260,7 +259,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             }
             try
             {
-                stateCheckpoint = evt.GetProperty(propertyName: InputStateCheckpointPropertyName) as string;
+                stateCheckpoint = evt.GetProperty(InputStateCheckpointPropertyName) as string;
             }
             catch (Exception error)
             {
@@ -293,7 +292,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
 
             // Return the updated chart XML.
             Log.InfoFormat(format: "'{0}' operation completed; returning the updated chart", arg0: evt.ActionID);
-            evt.SetProperty(propertyName: OutputChartXmlPropertyName, propVal: result.ChartXml);
+            evt.SetProperty(OutputChartXmlPropertyName, result.ChartXml);
         }
 
         /// <summary>
@@ -321,15 +320,15 @@ namespace BelreVo.Platform.Application.ICS.Coi
             
             // The host director is handed to the service populator, which exports it to MEF so
             // that composed parts can reach host services.
-            var app = new IcsCoiApplication(timer: timer, shell: window, serviceProviderPopulator: new OfficeServiceProviderPopulator(timer: timer, coiDirector: CoiDirectorInternal),
-                externalMarqueeHostSettings: new ExternalMarqueeHostSettings());
+            var app = new IcsCoiApplication(startupTimer: timer, window: window, serviceProviderPopulator: new OfficeServiceProviderPopulator(timer: timer, coiDirector: CoiDirectorInternal),
+                hostSettings: new ExternalMarqueeHostSettings());
 
             // Bind the shell view model to the window.
             app.Bind<IcsCoiApplication, Application.Shell.ShellViewModel>(a => a.ShellViewModel, a => window.DataContext = a, true);
             
             // Start the application and wait until it returns before using the
             // session.
-            app.StartupAsync().Then(() => app.LoadChartAsync(documentXml: document, stateCheckpoint: stateCheckpoint));
+            app.StartupAsync().Then(() => app.LoadChartAsync(activeChartJson: document, checkpointXml: stateCheckpoint));
 
             // Present the UI and wait for the user to close the window.
             bool? result;
@@ -364,7 +363,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             }
 
             // Dispose and return the output.
-            app.Close(isSuccessful: result.GetValueOrDefault());
+            app.Close(acceptChanges: result.GetValueOrDefault());
             app.ClearDataFetcherCache();
 
             IcsCoiResult ret = app.Result;
@@ -384,19 +383,19 @@ namespace BelreVo.Platform.Application.ICS.Coi
             Contract.Requires(stateCheckpoint != null);
             Contract.Ensures(Contract.Result<IcsCoiResult>() != null);
 
-            LogUsageUtilities.TryLogAsJsonValue(loggingKey: LoggingConstants.UsageLogging, tableName: "CoiRefreshChart", logAction: () => true);
+            LogUsageUtilities.TryLogAsJsonValue(eventName: LoggingConstants.UsageLogging, propertyName: "CoiRefreshChart", propertyValueGetter: () => true);
             IStartupTimer timer = CreateStartupTimer(startupReason: RefreshStartupReason);
 
             // A headless shell lets the same application pipeline run with no visible window
             // during a refresh.
             var shell = new NullApplicationWindow();
 
-            var app = new IcsCoiApplication(timer: timer, shell: shell, serviceProviderPopulator: new OfficeServiceProviderPopulator(timer: timer, coiDirector: CoiDirectorInternal),
-         externalMarqueeHostSettings: new ExternalMarqueeHostSettings());
+            var app = new IcsCoiApplication(startupTimer: timer, window: shell, serviceProviderPopulator: new OfficeServiceProviderPopulator(timer: timer, coiDirector: CoiDirectorInternal),
+         hostSettings: new ExternalMarqueeHostSettings());
 
             // Start the application and wait until it returns before using the
             // session.
-            Task task = app.StartupAsync().Then(() => app.LoadChartAsync(documentXml: document, stateCheckpoint: stateCheckpoint));
+            Task task = app.StartupAsync().Then(() => app.LoadChartAsync(activeChartJson: document, checkpointXml: stateCheckpoint));
 
             // The main event loop is blocked, servicing the COI call, so pump
             // until we're done with the chart load.
@@ -410,7 +409,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             Mouse.OverrideCursor = null;
 
             // Dispose and return the output.
-            app.Close(isSuccessful: true);
+            app.Close(acceptChanges: true);
 
             IcsCoiResult ret = app.Result;
             return ret;
@@ -433,13 +432,13 @@ namespace BelreVo.Platform.Application.ICS.Coi
             Contract.Requires(startupReason != null);
             // The table name includes the assembly version, so startup timings from different
             // builds stay separate.
-            var tokenTimerDatabase = new TokenTimerDatabase(tableName: $"IC (COI) - {AssemblyInfo.Version} - Startup");
-            var tokenTimer = new TokenTimer(database: tokenTimerDatabase, id: StartupTimingManager.Instance.GetNewInstanceId(),
-                                            sessionGuid: StartupTimingManager.Instance.GetCurrentSessionGuid());
+            var tokenTimerDatabase = new TokenTimerDatabase(name: $"IC (COI) - {AssemblyInfo.Version} - Startup");
+            var tokenTimer = new TokenTimer(database: tokenTimerDatabase, instanceId: StartupTimingManager.Instance.GetNewInstanceId(),
+                                            guid: StartupTimingManager.Instance.GetCurrentSessionGuid());
             // The token is checked in with the process-wide StartupTimingManager before being
             // wrapped, so it joins the current session.
-            StartupTimingManager.Instance.CheckIn(token: tokenTimer);
-            IStartupTimer timer = BelreVo.Platform.Application.ICS.General.StartupTimer.Create(timer: tokenTimer);
+            StartupTimingManager.Instance.CheckIn(timer: tokenTimer);
+            IStartupTimer timer = BelreVo.Platform.Application.ICS.General.StartupTimer.Create(tokenTimer: tokenTimer);
             timer.StartupReason = startupReason;
             // The Process handle is disposed right after reading its name. The lowercase name
             // records which host process loaded the component.

@@ -1,5 +1,7 @@
 using System;
 using System.Diagnostics.Contracts;
+using NotNullAttribute = JetBrains.Annotations.NotNullAttribute;
+using CanBeNullAttribute = JetBrains.Annotations.CanBeNullAttribute;
 
 namespace BelreVo.Platform.Application.ICS.Coi
 {

@@ -1,4 +1,4 @@
-using System.Diagnostics.Contracts;
+﻿using System.Diagnostics.Contracts;
 using System.Linq;
 using System.ComponentModel.Composition;
 using System.ComponentModel.Composition.Hosting;
@@ -7,6 +7,8 @@ using BelreVo.Interop.CoiDirector;
 using BelreVo.Platform.Application.ICS.Application;
 using BelreVo.Platform.Application.ICS.Coi.Referencing;
 using BelreVo.Platform.Application.ICS.Core;
+using NotNullAttribute = JetBrains.Annotations.NotNullAttribute;
+using CanBeNullAttribute = JetBrains.Annotations.CanBeNullAttribute;
 
 
 namespace BelreVo.Platform.Application.ICS.Coi
@@ -62,8 +64,8 @@ namespace BelreVo.Platform.Application.ICS.Coi
             // secondary catalog, so its parts supplement the base parts rather than displacing
             // them.
             ComposablePartCatalog ret =
-                new ShadowCatalog(secondaryCatalog: new OptimizedAssemblyCatalog(assembly: typeof(IcsCoiApplication).Assembly),
-                                  primaryCatalog: baseCatalog);
+                new ShadowCatalog(baseCatalog: new OptimizedAssemblyCatalog(assembly: typeof(IcsCoiApplication).Assembly),
+                                  catalog: baseCatalog);
             return ret;
         }
 

@@ -19,6 +19,15 @@ namespace BelreVo.Platform.ApplicationInterface
         private const int WS_CLIPCHILDREN = 0x02000000;
 
         /// <summary>
+        /// Gives a component's window the text options of the components: text laid out for the
+        /// display, as the chart control's text host draws it.
+        /// </summary>
+        public static void SetDefaultTextOptions(DependencyObject element)
+        {
+            TextOptions.SetTextFormattingMode(element, TextFormattingMode.Display);
+        }
+
+        /// <summary>
         /// The application of each root visual that is shown.
         /// </summary>
         private static readonly Dictionary<Visual, WpfComponentApplication> Applications = new Dictionary<Visual, WpfComponentApplication>();

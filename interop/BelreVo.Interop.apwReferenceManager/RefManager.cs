@@ -24,7 +24,7 @@ namespace BelreVo.Interop.apwReferenceManager
     /// compared without regard to case and kept in the order they were added.
     /// </summary>
     [ComVisible(true), Guid("8F1D3A62-5C0B-4E97-A3D4-61B2E8F0C57A"), ProgId("apwReferenceManager.RefManager"), ClassInterface(ClassInterfaceType.None)]
-    public class RefManagerClass : IRefManager
+    public class RefManagerClass : IRefManager, apw.ReferenceManager.IReferenceManager
     {
         private sealed class Reference
         {
@@ -131,6 +131,37 @@ namespace BelreVo.Interop.apwReferenceManager
             }
         }
 
+        /// <summary>
+        /// Names, values and descriptions as one flat array: name, value, description, name...
+        /// </summary>
+        public Array GetAll()
+        {
+            return All(r => r.Value);
+        }
+
+        /// <summary>
+        /// As GetAll, with each value resolved as GetAllRefNamesAndResolvedValues resolves it.
+        /// </summary>
+        public Array GetAllAndResolveRefValue()
+        {
+            return All(Resolve);
+        }
+
+        private static string[] All(Func<Reference, string> value)
+        {
+            lock (Sync)
+            {
+                var all = new string[References.Count * 3];
+                for (int i = 0; i < References.Count; i++)
+                {
+                    all[3 * i] = References[i].Name;
+                    all[3 * i + 1] = value(References[i]);
+                    all[3 * i + 2] = References[i].Description;
+                }
+                return all;
+            }
+        }
+
         private static string Resolve(Reference reference)
         {
             var seen = new HashSet<string>(StringComparer.OrdinalIgnoreCase) { reference.Name };
@@ -142,5 +173,19 @@ namespace BelreVo.Interop.apwReferenceManager
             }
             return value;
         }
+    }
+}
+
+namespace BelreVo.Interop.apw.ReferenceManager
+{
+    /// <summary>
+    /// The reference manager as the charting application's COI component (072) reads it: each
+    /// reference as a triple of name, value and description.
+    /// </summary>
+    [ComVisible(true), Guid("29107E1C-0596-4432-843A-8969B683EA49"), InterfaceType(ComInterfaceType.InterfaceIsDual)]
+    public interface IReferenceManager
+    {
+        Array GetAll();
+        Array GetAllAndResolveRefValue();
     }
 }

@@ -1,6 +1,7 @@
 // Stand-in for the workstation program's internal API (BelreVoApp): the workstation, which hosts
 // the components and passes messages between them, is not rebuilt. The components the user may
 // open, and their fact search shortcuts, are read from stubs/data/BelreVoApp/components.json;
+// the user's settings (currency unit, home exchange, time zone, date format) from settings.json;
 // launched components, the messages sent, the identifiers broadcast and the scripts handed to its
 // script engine (which runs nothing here) are kept in the process (StandInWorkstation).
 using System;
@@ -28,6 +29,43 @@ namespace BelreVo.Interop.BelreVoApp
         /// Makes the identifier the current one of the workstation's components.
         /// </summary>
         void BroadcastIdentifier(string identifier);
+
+        /// <summary>
+        /// The user's settings in the workstation (stubs/data/BelreVoApp/settings.json).
+        /// </summary>
+        BritishCurrencies_t BritishCurrencyMode { get; }
+
+        string LocalExchange { get; }
+
+        bool IsUsingLocalTimeZone { get; }
+
+        /// <summary>
+        /// The id of the user's time zone (a Windows id).
+        /// </summary>
+        string TimeZone { get; }
+
+        bool TypeAheadPrimaryOnly { get; }
+
+        /// <summary>
+        /// The user's date format: its parts read by name.
+        /// </summary>
+        IBelreVoAppPreference CurrentDateFormatPreference { get; }
+    }
+
+    /// <summary>
+    /// The unit British prices are shown in.
+    /// </summary>
+    public enum BritishCurrencies_t
+    {
+        gbp,
+    }
+
+    /// <summary>
+    /// A preference of the workstation's user, whose values are read by name (null: not set).
+    /// </summary>
+    public interface IBelreVoAppPreference
+    {
+        object Read(string name);
     }
 
     [Guid("9A6E3C17-5B84-4D2F-8E09-F1B7C4A2D653")]
@@ -140,6 +178,38 @@ namespace BelreVo.Interop.BelreVoApp
                 StandInWorkstation.Scripts[scriptId] = new KeyValuePair<string, IBelreVoAppScriptingClient>(script.Key, null);
             }
             script.Value.OnScriptError((int)scriptId, "Script Execution Terminated");
+        }
+
+        public BritishCurrencies_t BritishCurrencyMode => (BritishCurrencies_t)Enum.Parse(typeof(BritishCurrencies_t), (string)Settings()["BritishCurrencyMode"]);
+
+        public string LocalExchange => (string)Settings()["LocalExchange"];
+
+        public bool IsUsingLocalTimeZone => (bool)Settings()["IsUsingLocalTimeZone"];
+
+        public string TimeZone => (string)Settings()["TimeZone"];
+
+        public bool TypeAheadPrimaryOnly => (bool)Settings()["TypeAheadPrimaryOnly"];
+
+        public IBelreVoAppPreference CurrentDateFormatPreference => new Preference((JObject)Settings()["CurrentDateFormatPreference"]);
+
+        private sealed class Preference : IBelreVoAppPreference
+        {
+            private readonly JObject _values;
+
+            public Preference(JObject values)
+            {
+                _values = values ?? new JObject();
+            }
+
+            public object Read(string name)
+            {
+                return (_values[name] as JValue)?.Value;
+            }
+        }
+
+        private static JObject Settings()
+        {
+            return JObject.Parse(File.ReadAllText(Path.Combine(StandInWorkstation.DataDirectory, "settings.json")));
         }
 
         private static IDictionary<string, JToken> Components()

@@ -105,6 +105,8 @@ namespace BelreVo.Interop.WelleDorUnicode
         DoesNotChangeWindow = 0x400000,
         DoNotUpdateSystemActiveChart = 0x800000,
         BaseOnlyValue = 0x1000000,
+        // The name 072 sets a checkpoint's attributes with (templates and styles not applied again).
+        sf_DoNotApplyTemplateAndStyles = 0x2000000,
     }
 
     /// <summary>

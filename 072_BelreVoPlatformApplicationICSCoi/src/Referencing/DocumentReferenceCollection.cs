@@ -4,7 +4,8 @@ using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Linq;
 
-using BelreVo.Platform.Application.ICS.Model.Charting;
+using NotNullAttribute = JetBrains.Annotations.NotNullAttribute;
+using CanBeNullAttribute = JetBrains.Annotations.CanBeNullAttribute;
 
 
 namespace BelreVo.Platform.Application.ICS.Coi.Referencing
@@ -130,6 +131,20 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
             return ret;
         }
 
+        /// <summary>
+        /// Gets the resolved value of the given name, if the collection holds it.
+        /// </summary>
+        /// <param name="name">Name of the reference.</param>
+        /// <param name="value">The value; <c>null</c> when the name is not there.</param>
+        /// <returns><c>true</c> if the collection contains the name; otherwise, <c>false</c>.</returns>
+        [Pure]
+        public bool TryGetValue([NotNull] string name, out DocumentReferenceValue value)
+        {
+            Contract.Requires(name != null);
+            bool ret = _references.TryGetValue(key: name, value: out value);
+            return ret;
+        }
+
         #region IEnumerable implementation
 
         /// <summary>
@@ -186,8 +201,6 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
             {
                 DocumentReferenceValue first = this[referenceName: name];
                 DocumentReferenceValue second;
-                // TryGetValue is not declared in this file. It is expected from another part of
-                // this partial class.
                 if (!other.TryGetValue(name: name, out second))
                 {
                     return false;

@@ -2,7 +2,8 @@ using System;
 using System.Diagnostics.CodeAnalysis;
 using System.Diagnostics.Contracts;
 
-using BelreVo.Platform.Application.ICS.Model.Charting;
+using NotNullAttribute = JetBrains.Annotations.NotNullAttribute;
+using CanBeNullAttribute = JetBrains.Annotations.CanBeNullAttribute;
 
 
 namespace BelreVo.Platform.Application.ICS.Coi.Referencing

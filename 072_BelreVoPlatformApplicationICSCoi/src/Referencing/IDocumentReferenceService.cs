@@ -1,9 +1,7 @@
 using BelreVo.Interop.apw.ReferenceManager;
 using BelreVo.Platform.Application.ICS.Application.Parameters;
-using BelreVo.Platform.Application.ICS.Coi.Authentication;
 using BelreVo.Platform.Application.ICS.Core;
 using BelreVo.Platform.Application.ICS.Core.Logging;
-using BelreVo.Platform.Application.ICS.Model.Analysis;
 using BelreVo.Platform.Application.ICS.Model.Proxies;
 using System;
 using System.Diagnostics.Contracts;

@@ -1,5 +1,7 @@
 using System;
 using System.ComponentModel.Composition;
+using NotNullAttribute = JetBrains.Annotations.NotNullAttribute;
+using CanBeNullAttribute = JetBrains.Annotations.CanBeNullAttribute;
 
 namespace BelreVo.Platform.Application.ICS.Coi.Referencing
 {

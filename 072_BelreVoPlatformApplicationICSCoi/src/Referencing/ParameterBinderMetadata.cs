@@ -1,6 +1,8 @@
 using System.ComponentModel.Composition;
 using System.Diagnostics.Contracts;
 using BelreVo.Platform.Application.ICS.Application.Parameters;
+using NotNullAttribute = JetBrains.Annotations.NotNullAttribute;
+using CanBeNullAttribute = JetBrains.Annotations.CanBeNullAttribute;
 
 
 namespace BelreVo.Platform.Application.ICS.Coi.Referencing

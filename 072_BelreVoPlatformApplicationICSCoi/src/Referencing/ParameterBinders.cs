@@ -1,14 +1,12 @@
 using System;
 using log4net;
 
+using BelreVo.Platform.Application.ICS.Application;
 using BelreVo.Platform.Application.ICS.Application.Controls;
 using BelreVo.Platform.Application.ICS.Application.Parameters;
-using BelreVo.Platform.Application.ICS.Coi.AddIn;
 using BelreVo.Platform.Application.ICS.General;
-using BelreVo.Platform.Application.ICS.General.Extensions;
 using BelreVo.Platform.Application.ICS.Model;
 using BelreVo.Platform.Application.ICS.Model.Benchmarks;
-using BelreVo.Platform.ApplicationInterface.SDK.Extensions;
 
 
 namespace BelreVo.Platform.Application.ICS.Coi.Referencing
@@ -45,7 +43,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
             }
             identifierParameter.Identifiers = identifierCollection;
             //If we ever can have more than one Benchmark this should be refactored to some kind of decision tree for mixing or not mixing Actives/Dimensions/Statics.
-            identifierParameter.RemovalMode = TickersChangedRemovalType.Everything;
+            identifierParameter.RemovalMode = TickersChangedRemovalType.TickerDeletion;
             identifierParameter.ApplyAsync();
         }
 
@@ -60,7 +58,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
 			}
 			identifierParameter.Identifiers = identifierCollection;
 			//If we ever can have more than one Benchmark this should be refactored to some kind of decision tree for mixing or not mixing Actives/Dimensions/Statics.
-			identifierParameter.RemovalMode = TickersChangedRemovalType.Everything;
+			identifierParameter.RemovalMode = TickersChangedRemovalType.TickerDeletion;
 			identifierParameter.ApplyAsync();
 		}
 

@@ -80,8 +80,8 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
 
             // Weak wrappers let this binder be collected while the engine and provider still hold
             // the subscriptions.
-            _engine.CurrentChartProxyChanged += WeakEventHandler.Wrap(this, OnChartChanged);
-            _refProvider.ReferencesChanged += WeakEventHandler.Wrap(this, OnReferencesChanged);
+            _engine.CurrentChartProxyChanged += WeakEventHandler.Wrap<ValueChangedEventArgs<ChartProxy>>(this, OnChartChanged);
+            _refProvider.ReferencesChanged += WeakEventHandler.Wrap(this, new EventHandler(OnReferencesChanged));
 
             // Replays the saved state onto the current chart so every bound parameter picks up the
             // latest resolved reference values.

@@ -53,11 +53,11 @@ namespace BelreVo.Platform.Application.ICS.Coi.Panes.References
 
             // Event handlers are hooked only after the initial selection, so that selection does
             // not trigger Bind or Unbind.
-            _refEngine.Provider.ReferencesChanged += this.Wrap(OnReferencesChanged);
-            _refEngine.Binder.BindingChanged += this.Wrap<ReferenceBindingEventArgs>(OnBindingChanged);
+            _refEngine.Provider.ReferencesChanged += WeakEventHandler.Wrap(this, new EventHandler(OnReferencesChanged));
+            _refEngine.Binder.BindingChanged += WeakEventHandler.Wrap<ReferenceBindingEventArgs>(this, OnBindingChanged);
 
             // We don't trigger onChange since the above call to Select has already set SelectedReference.
-            this.Bind(v => v.SelectedReference, _ => Update(), onChange: false);
+            this.Bind(v => v.SelectedReference, _ => Update(), initialize: false);
         }
 
         private void CreateItems() {

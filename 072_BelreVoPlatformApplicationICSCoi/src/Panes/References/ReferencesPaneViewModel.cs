@@ -1,4 +1,4 @@
-using BelreVo.Platform.Application.ICS.Application.ChartApplication;
+﻿using BelreVo.Platform.Application.ICS.Application.ChartApplication;
 using BelreVo.Platform.Application.ICS.Application.Infrastructure;
 using BelreVo.Platform.Application.ICS.Application.Parameters;
 using BelreVo.Platform.Application.ICS.Coi.Referencing;
@@ -55,13 +55,13 @@ namespace BelreVo.Platform.Application.ICS.Coi.Panes.References
 
       // Evaluated at bind time too, so the pane starts disabled when the chart is already empty.
       _chart.WeakBind(
-        obs: this,
-        property: c => c.IsEmpty,
-        action: isEmpty =>
+        owner: this,
+        source: c => c.IsEmpty,
+        target: isEmpty =>
         {
           IsEnabled = !isEmpty;
         },
-        evalOnBind: true
+        initialize: true
       );
 
       // Any change to the plot list, including a reorder, rebuilds the plot groups through
