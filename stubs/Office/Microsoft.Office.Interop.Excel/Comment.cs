@@ -40,7 +40,7 @@ namespace Microsoft.Office.Interop.Excel
 
         public string Author { get; }
         private ShapeClass _shape;
-        public Shape Shape => _shape ?? (_shape = new ShapeClass(0, "Comment " + Row + "," + Column, Microsoft.Office.Core.MsoShapeType.msoComment, (RangeClass)Parent, 108, 59.25f));
+        public Shape Shape => _shape ?? (_shape = new ShapeClass(0, "Comment " + Row + "," + Column, Microsoft.Office.Core.MsoShapeType.msoComment, (RangeClass)Parent, 108, 59.25f) { NoteFrame = new TextFrameClass(this) });
         public dynamic Parent => new RangeClass(Sheet, Row, Column, Row, Column);
 
         public string Text([Optional] object Text, [Optional] object Start, [Optional] object Overwrite)

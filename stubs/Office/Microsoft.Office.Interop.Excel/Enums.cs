@@ -134,6 +134,7 @@ namespace Microsoft.Office.Interop.Excel
         xlDecimalSeparator = 3,
         xlThousandsSeparator = 4,
         xlListSeparator = 5,
+        xlCurrencyCode = 25,
         xlGeneralFormatName = 26
     }
 

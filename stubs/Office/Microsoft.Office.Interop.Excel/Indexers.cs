@@ -103,7 +103,7 @@ namespace Microsoft.Office.Interop.Excel
 
 namespace Microsoft.Office.Interop.Excel
 {
-    /// <summary>Application.International[Index]: the settings of the invariant culture (list separator ",", decimal ".", thousands ",").</summary>
+    /// <summary>Application.International[Index]: the settings of the invariant culture (list separator ",", decimal ".", thousands ",", currency "¤").</summary>
     public sealed class InternationalIndexer
     {
         public object this[XlApplicationInternational Index]
@@ -117,6 +117,7 @@ namespace Microsoft.Office.Interop.Excel
                     case XlApplicationInternational.xlDecimalSeparator: return format.NumberFormat.NumberDecimalSeparator;
                     case XlApplicationInternational.xlThousandsSeparator: return format.NumberFormat.NumberGroupSeparator;
                     case XlApplicationInternational.xlGeneralFormatName: return "General";
+                    case XlApplicationInternational.xlCurrencyCode: return format.NumberFormat.CurrencySymbol;
                     default: throw A1.Error("The stand-in has no international setting " + Index + ".");
                 }
             }

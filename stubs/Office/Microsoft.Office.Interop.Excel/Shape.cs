@@ -74,7 +74,8 @@ namespace Microsoft.Office.Interop.Excel
         public Chart Chart => throw A1.Error("This member can only be accessed for a chart object.");
         public dynamic OLEFormat => throw A1.Error("This member can only be accessed for an OLE object.");
         public dynamic TextFrame2 => throw A1.Error("This shape has no text frame.");
-        public dynamic TextFrame => throw A1.Error("This shape has no text frame.");
+        internal TextFrame NoteFrame;
+        public dynamic TextFrame => NoteFrame ?? throw A1.Error("This shape has no text frame.");
         public dynamic DrawingObject { get; } = new PictureClass();
         public Shape ParentGroup => throw A1.Error("This member can only be accessed for a group item.");
         public LineFormat Line { get; } = new LineFormatClass();
