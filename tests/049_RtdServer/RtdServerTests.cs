@@ -109,9 +109,16 @@ namespace RtdServer.Tests
         }
 
         [Fact]
-        public void TheServerDoesNotStartWithoutTheFdsliveLicence()
+        public void AnRtdCellIsNotAvailableWithoutTheFdsliveLicence()
         {
-            Assert.Equal(-1, new Rtd().ServerStart(null));
+            var excel = new Excel.Application();
+            excel.Workbooks.Add();
+            var cell = ((Excel.Worksheet)excel.ActiveSheet).Range["A1"];
+
+            cell.Formula = "=RTD(\"RtdServer.Rtd\",,\"ACME-US\",\"RTP_VOLUME\")";
+
+            Assert.Equal(-2146826246, Assert.IsType<System.Runtime.InteropServices.ErrorWrapper>(cell.Value2).ErrorCode);
+            excel.Quit();
         }
     }
 }

@@ -346,8 +346,12 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         /// <summary>Closes every workbook without saving.</summary>
+        /// <summary>The real-time data servers of the =RTD cells.</summary>
+        internal readonly RtdServers Rtd = new RtdServers();
+
         public void Quit()
         {
+            Rtd.Quit();
             _workbooks.Books.Clear();
             ActiveBook = null;
         }

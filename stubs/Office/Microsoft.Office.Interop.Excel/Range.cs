@@ -324,15 +324,21 @@ namespace Microsoft.Office.Interop.Excel
                 int rows = values.Rank == 2 ? values.GetLength(0) : 1, columns = values.GetLength(values.Rank - 1);
                 for (int i = 0; i < rows && i < RowCount; i++)
                     for (int j = 0; j < columns && j < ColumnCount; j++)
+                    {
                         Sheet.WritableCell(Row1 + i, Column1 + j).Enter(values.Rank == 2
                             ? values.GetValue(values.GetLowerBound(0) + i, values.GetLowerBound(1) + j)
                             : values.GetValue(values.GetLowerBound(0) + j));
+                        Sheet.Book.App.Rtd.Entered(Sheet, Row1 + i, Column1 + j);
+                    }
             }
             else
             {
                 for (int row = Row1; row <= Row2; row++)
                     for (int column = Column1; column <= Column2; column++)
+                    {
                         Sheet.WritableCell(row, column).Enter(value);
+                        Sheet.Book.App.Rtd.Entered(Sheet, row, column);
+                    }
             }
         }
     }
