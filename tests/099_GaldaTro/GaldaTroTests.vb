@@ -46,6 +46,30 @@ Public Class GaldaTroTests
     End Sub
 
     <Fact>
+    Public Sub AChangeCapturedForUndoIsUndoneAndRedone()
+        Dim undo = _lib.iUndoRedo()
+        undo.ClearUndoStack()
+        undo.ClearRedoStack()
+        _sheet.Range("A1").Formula = "=B1*2"
+        _sheet.Range("A2").Value = 3
+
+        undo.CaptureGenericUndo(_sheet.Range("A1:A2"), "Smart Fill")
+        undo.SetGenericUndo()
+        _sheet.Range("A1").Formula = "=B1*3"
+        _sheet.Range("A2").Value = 4
+        Dim caption As String = Nothing
+
+        Assert.True(undo.DMUndoSet(caption))
+        Assert.Contains("Smart Fill", caption)
+        undo.DMUndo()
+        Assert.Equal("=B1*2", CStr(_sheet.Range("A1").Formula))
+        Assert.Equal(3, CInt(_sheet.Range("A2").Value))
+        undo.DMRedo()
+        Assert.Equal("=B1*3", CStr(_sheet.Range("A1").Formula))
+        Assert.Equal(4, CInt(_sheet.Range("A2").Value))
+    End Sub
+
+    <Fact>
     Public Sub FontColoursAreReadAndWrittenAsPropertyCollections()
         _sheet.Range("A1").Font.Color = 255
         _sheet.Range("B1").Font.Color = 65280
