@@ -1,6 +1,6 @@
 using BelreVo.Interop.CoiEvent;
 using BelreVo.TaskPane.Lib;
-using BelreVo.TaskPane.Lib.Excel.FdsXlInterface;
+using static BelreVo.TaskPane.Lib.Excel.FdsXlInterface;
 using BelreVo.TaskPane.Panes.Troubleshooting.Controls;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.Excel;

@@ -1,4 +1,5 @@
 using BelreVo.Interop.CoiDirector;
+using BelreVo.Interop.CoiEvent;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.Utilities.Atlas;
@@ -84,7 +85,9 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting.ViewModel
                 ICoiDirectorBatcher batcher = Globals.CoiDirector as ICoiDirectorBatcher;
                 if (batcher != null)
                 {
-                    batcher.SubmitAction(actionId);
+                    ICoiEvent coiEvent = new CoiEventImplClass();
+                    coiEvent.ActionID = actionId;
+                    batcher.SubmitEvent(coiEvent);
                 }
                 else
                 {

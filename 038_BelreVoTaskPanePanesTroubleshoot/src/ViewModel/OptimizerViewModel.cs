@@ -1,4 +1,3 @@
-using BelreVo.TaskPane.Lib.Helpers;
 using BelreVo.TaskPane.Panes.Troubleshooting.Controls;
 using BelreVo.TaskPane.Panes.Troubleshooting.Model;
 using BelreVo.Utilities.Atlas;

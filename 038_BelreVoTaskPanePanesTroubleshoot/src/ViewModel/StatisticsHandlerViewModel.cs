@@ -2,7 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using BelreVo.TaskPane.Lib;
-using BelreVo.TaskPane.Lib.Excel.FdsXlInterface;
+using static BelreVo.TaskPane.Lib.Excel.FdsXlInterface;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.Excel;
 using Microsoft.Office.Interop.Excel;

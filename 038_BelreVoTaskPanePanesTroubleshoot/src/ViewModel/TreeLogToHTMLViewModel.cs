@@ -1,5 +1,5 @@
 using BelreVo.TaskPane.Lib;
-using BelreVo.TaskPane.Lib.Excel.FdsXlInterface;
+using static BelreVo.TaskPane.Lib.Excel.FdsXlInterface;
 using BelreVo.TaskPane.Panes.Troubleshooting;
 using BelreVo.TaskPane.Panes.Troubleshooting.ViewModel;
 using BelreVo.Utilities.Atlas;

@@ -1,9 +1,5 @@
 using System;
 using BelreVo.TaskPane.Lib;
-using BelreVo.TaskPane.Panes.Differencing.ViewModel;
-using BelreVo.TaskPane.Panes.LocateDifferencesLib.Optimizer;
-using BelreVo.TaskPane.Panes.MergeInProgress.ViewModel;
-using BelreVo.TaskPane.Panes.Troubleshooting.Diagnostics;
 using BelreVo.Utilities.Atlas;
 
 namespace BelreVo.TaskPane.Panes.Troubleshooting.ViewModel
