@@ -2,11 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 
-using BelreVo.QRLib.Frequency;
 using BelreVo.QRLib.Data;
 using BelreVo.QRLib.Report;
 using System.ComponentModel;
-using BelreVo.QRLib.Util;
 using System.Collections.ObjectModel;
 using BelreVo.QRLib.Service;
 using System.Windows.Threading;

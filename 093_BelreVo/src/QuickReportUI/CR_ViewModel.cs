@@ -8,15 +8,13 @@ using System.Windows.Threading;
 using BelreVo.QRLib.Data;
 using BelreVo.QRLib.Service;
 using BelreVo.QRLib.UI;
-using BelreVo.QRLib.UI.Commands;
 using BelreVo.QRLib.UI.Controls;
-using BelreVo.Platform.Presentation.Controls;
 using BelreVo.QRLib.Report;
-using BelreVo.TaskPane.Widgets.Output;
+using static BelreVo.TaskPane.Widgets.Output;
 
 using BelreVo.TaskPane.Widgets;
-using BelreVo.Utilities.tpCommon;
 using Formula = BelreVo.QRLib.Data.Formula;
+using Identifier = BelreVo.QRLib.Data.Identifier;
 
 
 namespace QuickReportUI
@@ -303,7 +301,7 @@ namespace QuickReportUI
                }
             }
             var query = new Query();
-            query.Add(new Action { action = "qr_query", parameters = new Parameters(new Request
+            query.Add(new BelreVo.QRLib.Service.Action { action = "qr_query", parameters = new Parameters(new Request
             {
                id = id,
                periodFrom = sFrom,

@@ -91,14 +91,14 @@ namespace QuickReportUI
                 // The count that is edited depends on the period type: annual uses NbEstimateY,
                 // semester uses NbEstimateH, and anything else uses NbEstimateQ. For example, with
                 // NbEstimateQ at 0, a decrement gives -1, which is clamped back to 0.
-                var fltnbest =  CR_ViewModel.settings.periodType == PeriodType.eAnnual    ? CR_ViewModel.settings.NbEstimateY :
+                var fltnbest =  CR_ViewModel.settings.periodType == PeriodType.eYear    ? CR_ViewModel.settings.NbEstimateY :
                                 CR_ViewModel.settings.periodType == PeriodType.eSemester  ? CR_ViewModel.settings.NbEstimateH : 
                                                                                             CR_ViewModel.settings.NbEstimateQ;
                 fltnbest += incdec;
                 if (fltnbest < 0)
                     fltnbest = 0;
 
-                if (CR_ViewModel.settings.periodType == PeriodType.eAnnual)
+                if (CR_ViewModel.settings.periodType == PeriodType.eYear)
                     CR_ViewModel.settings.NbEstimateY = fltnbest;
                 else if (CR_ViewModel.settings.periodType == PeriodType.eSemester)
                     CR_ViewModel.settings.NbEstimateH = fltnbest;

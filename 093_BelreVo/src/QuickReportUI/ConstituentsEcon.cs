@@ -19,7 +19,7 @@ namespace QuickReportUI
       static public AllOptEconRpt Fetch(string Diesename_, RemoteFctParams remotefctparams) // take only first
       {
          var query = new Query();
-         query.Add(new Action
+         query.Add(new BelreVo.QRLib.Service.Action
          {
             action = "qr_query",
             parameters = new Parameters(new RequestEcon{Diesename = Diesename_}, "GETECONOPTIONOFDB")

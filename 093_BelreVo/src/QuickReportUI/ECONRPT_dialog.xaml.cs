@@ -3,7 +3,6 @@ using System.Windows;
 using System.Windows.Controls;
 using BelreVo.QRLib.Report;
 using BelreVo.QRLib.UI.Controls;
-using BelreVo.QRLib.Util;
 using BelreVo.QRLib.Service;
 
 // used for the ViewModel:

@@ -32,7 +32,8 @@ namespace QuickReportUI
     enum MERBasedOnType
     {
         eFixed,
-        eAsOfDate
+        eAsOfDate,
+        eNone
     }
 
     /// <summary>

@@ -4,7 +4,8 @@ using System.ComponentModel;
 using System.Linq;
 using System.Windows;
 using BelreVo.QRLib.Report;
-using BelreVo.QRLib.UI.Controls.FormulaBar;
+using BelreVo.QRLib.UI.Controls;
+using static BelreVo.QRLib.UI.Controls.FormulaBar;
 using System;
 using System.Timers;
 using BelreVo.QRLib.Data;
@@ -124,7 +125,7 @@ namespace QuickReportUI
             LsColumns.Clear();
 
             // The rank column exists only in table output, so indices shift by one there.
-            if (settings.excelOutput == ExcelOutput.Table && Grouping.HasRank())
+            if (settings.excelOutput == ExcelOutput.Report && Grouping.HasRank())
                 LsColumns.Add(new IDXBColumn() { Rank = true });
 
             foreach (var f in idxb.LsColumn)
@@ -134,7 +135,7 @@ namespace QuickReportUI
                 // Add stat method name to column label
                 if (settings.codeOr == eCodeOr.eCompany)
                 {
-                    if (column.Formula.statsmethod != FQLStatsMethod.eNone)
+                    if (column.Formula.statsmethod != eStatsMethod.eNone)
                     {
                         string statslabel = BelreVo.QRLib.UI.FormulaSelectionState.Metadata.StatisticsLabel(column.Formula.statsmethod, false);
                         // Skips the append when the label already contains the statistic name, so
@@ -146,7 +147,7 @@ namespace QuickReportUI
             }
 
             // Table output stores the Equity and Compare to hidden in the formula bar so that the proper currency can be fetched
-            if (settings.excelOutput == ExcelOutput.Table)
+            if (settings.excelOutput == ExcelOutput.Report)
             {
                 LsColumns.Add(new IDXBColumn() { Identifier = settings.equity, HasGrouping = !(Grouping.CodeOr == eCodeOr.eCompany) });
                 if (Identifier.IsValid(settings.reference))
@@ -182,7 +183,7 @@ namespace QuickReportUI
             {
                 if (column.Formula != null)
                 {
-                    if (column.Formula.type != eFormulaType.empty)
+                    if (column.Formula.type != Formula.eFormulatype.eUndefined)
                     {
                         optIndexBreakdown.LsColumn.Add(column.Formula);
                         if (bFixLabel && (Grouping.CodeOr == eCodeOr.eCompany))
@@ -213,7 +214,7 @@ namespace QuickReportUI
         public bool FillLsLines()
         {
             LsIdentifiers.Clear();
-            if (settings.excelOutput != ExcelOutput.Table)
+            if (settings.excelOutput != ExcelOutput.Report)
             {
                 LsIdentifiers.Add(settings.equity);
                 if (Identifier.IsValid(settings.reference))
@@ -449,7 +450,7 @@ namespace QuickReportUI
         {
             get
             {
-                if (settings.excelOutput == ExcelOutput.Table)
+                if (settings.excelOutput == ExcelOutput.Report)
                     return "";
 
                 if (!Identifier.IsValid(settings.equity))
@@ -484,17 +485,17 @@ namespace QuickReportUI
         }
 
         public double CanvasHeight
-        { get { return ((settings.excelOutput == ExcelOutput.Table ? 230 : 280) - (40)); } }
+        { get { return ((settings.excelOutput == ExcelOutput.Report ? 230 : 280) - (40)); } }
         public double CanvasWidth
         { get { return 450; } }
         public double CanvasTop
-        { get { return settings.excelOutput == ExcelOutput.Table ? 10 : -40; } }
+        { get { return settings.excelOutput == ExcelOutput.Report ? 10 : -40; } }
         public double CanvasLeft
         { get { return 20; } }
         public bool FormulaBarEnabled
-        { get { return (settings.excelOutput == ExcelOutput.Table || (Grouping.CodeOr == eCodeOr.eCustom)); } }
+        { get { return (settings.excelOutput == ExcelOutput.Report || (Grouping.CodeOr == eCodeOr.eCustom)); } }
         public bool StatisticsEnabled
-        { get { return settings.excelOutput != ExcelOutput.Table ? Grouping.CodeOr != eCodeOr.eCustom : Grouping.CodeOr != eCodeOr.eCompany; } }
+        { get { return settings.excelOutput != ExcelOutput.Report ? Grouping.CodeOr != eCodeOr.eCustom : Grouping.CodeOr != eCodeOr.eCompany; } }
         private void SettingsPropertyChanged(object sender, PropertyChangedEventArgs e)
         {
             // Output mode and compare-to both change which columns and lines exist, so both lists

@@ -4,7 +4,6 @@ using BelreVo.QRLib.Report;
 using BelreVo.QRLib.Service;
 using BelreVo.QRLib.UI;
 using BelreVo.QRLib.UI.Controls;
-using BelreVo.QRLib.Util;
 using BelreVo.TaskPane.Widgets;
 using log4net;
 using System;
@@ -162,7 +161,7 @@ namespace QuickReportUI
                 // Elapsed runs on a thread-pool thread, so the restore has to go through the
                 // Dispatcher. Disabling the timer inside the callback makes it fire only once,
                 // about 2000 ms after the red flash.
-                restoreColorTimer.Elapsed += delegate { this.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Normal, new Action(() => { tbCustomGrouping.Foreground = brushGroupingSaved; tbCustomGrouping.FontWeight = fontweightGroupingSaved; restoreColorTimer.Enabled = false; })); };
+                restoreColorTimer.Elapsed += delegate { this.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Normal, new System.Action(() => { tbCustomGrouping.Foreground = brushGroupingSaved; tbCustomGrouping.FontWeight = fontweightGroupingSaved; restoreColorTimer.Enabled = false; })); };
                 restoreColorTimer.Enabled = true;
             }
         }
@@ -183,7 +182,7 @@ namespace QuickReportUI
         {
             if (e.PropertyName == "excelOutput")
             {
-                if (IDXB_ViewModel.settings.excelOutput == ExcelOutput.Off)
+                if (IDXB_ViewModel.settings.excelOutput == ExcelOutput.Report)
                 {
                     idxbColumns.ItemTemplate = null;
                     idxbColumns.ItemContainerStyle = null;
@@ -571,7 +570,7 @@ namespace QuickReportUI
                 if (Formula != null)
                 {
                     // With the default statistics method, the formula label is used as is.
-                    if (Formula.statsmethod != eStatMethod.eDefault)
+                    if (Formula.statsmethod != eStatsMethod.eNone)
                     {
                         // We need to build a label with a "...Member Mean" and one without
                         var stat = FormulaSelectionState.Metadata.StatisticsLabel(Formula.statsmethod, false);

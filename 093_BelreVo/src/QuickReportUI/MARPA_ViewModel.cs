@@ -8,7 +8,6 @@ using BelreVo.QRLib.Report;
 using Newtonsoft.Json;
 using BelreVo.QRLib.Data;
 
-using eReportMode = QuickReportUI.eQRMode;
 
 namespace QuickReportUI
 {

@@ -7,8 +7,8 @@ using BelreVo.QRLib.UI;
 using BelreVo.QRLib.Report;
 using Newtonsoft.Json;
 using BelreVo.QRLib.Data;
+using BelreVo.TaskPane.Widgets;
 
-using eReportMode = QuickReportUI.eQRMode;
 using System.Windows.Markup;
 
 namespace QuickReportUI
@@ -136,14 +136,12 @@ namespace QuickReportUI
         {
             switch (e)
             {
-                case eFQLMode.ModeAdvanced:
-                    return WidgetController.Mode.Advanced;
-                case eFQLMode.ModeText:
-                case eFQLMode.ModeTextApply:
-                // ModeText, ModeTextApply and any unlisted value all map to Simple; only
-                // ModeAdvanced maps to Advanced.
+                case eFQLMode.eScreening:
+                    return WidgetController.Mode.Screening;
+                // eFql, eEqualFDS and any unlisted value all map to Fql; only eScreening maps to
+                // Screening.
                 default:
-                    return WidgetController.Mode.Simple;
+                    return WidgetController.Mode.Fql;
             }
         }
     }

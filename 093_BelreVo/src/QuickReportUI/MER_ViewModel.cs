@@ -13,10 +13,10 @@ using BelreVo.QRLib;
 using BelreVo.QRLib.Data;
 using BelreVo.QRLib.Report;
 using BelreVo.QRLib.Service;
-using BelreVo.QRLib.CommonTools;
 using BelreVo.QRLib.UI;
 using BelreVo.QRLib.UI.Controls;
 using BelreVo.TaskPane.Widgets;
+using Options = BelreVo.QRLib.Data.Options;
 
 namespace QuickReportUI
 {
@@ -80,7 +80,7 @@ namespace QuickReportUI
 			if (oldWidgetMode != newWidgetMode)
 			{
 				Options opt = new Options();
-				opt.targetMode = (newMode == eFQLMode.eEqualFDS ? Options.eTargetMode.eTargetFactor : Options.eTargetMode.eTargetFormula);
+				opt.targetMode = (newMode == eFQLMode.eScreening ? Options.eTargetMode.eScreening : Options.eTargetMode.eFql);
 				opt.ls_formula = _ls_columns;
 				opt.serviceType = RemoteFctCommandFactory.ServiceType.eFuelService;
 				Magic.Convert(opt);

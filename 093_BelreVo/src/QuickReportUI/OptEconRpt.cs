@@ -1,6 +1,5 @@
 using System;
 
-using BelreVo.QRLib.Frequency;
 using BelreVo.QRLib.Data;
 using BelreVo.QRLib.Report;
 using System.ComponentModel;

@@ -19,7 +19,7 @@ namespace QuickReportUI
             /// </summary>
             public Identifier currency { get; set; }
 
-            private PeriodSlice _periodSlice = null;
+            private PeriodSlice _periodSlice;
             public PeriodSlice periodSlice
             {
                 get { return _periodSlice; }
@@ -29,7 +29,7 @@ namespace QuickReportUI
                     NotifyPropertyChanged("periodSlice");
                 }
             }
-            private DateSlice _dateSlice = null;
+            private DateSlice _dateSlice;
             [Newtonsoft.Json.JsonConverter(typeof(DateSliceConverter))]
             public DateSlice dateSlice
             {

@@ -1,5 +1,4 @@
 using BelreVo.QRLib.Data;
-using BelreVo.QRLib.Formula;
 using BelreVo.Interop.DataService;
 using BelreVo.Platform.ApplicationInterface;
 using BelreVo.Platform.Presentation;

@@ -1,5 +1,4 @@
 using BelreVo.QRLib.Data;
-using BelreVo.QRLib.Formula;
 using BelreVo.QRLib.Report;
 using BelreVo.QRLib.Service;
 using BelreVo.QRLib.UI;
@@ -163,7 +162,7 @@ namespace QuickReportUI
 
                 new SyneTia.ItemCategory();
                 new BelreVo.Interop.LorraNexAPI.LorraNexAPIClass();
-                new BelreVo.Platform.Presentation.BooleanToVisibilityConverter();
+                new BelreVo.Platform.Presentation.Converters.BooleanToVisibilityConverter();
 
                 SidebarUtilities.LoadAssemblyFromGuidOrHeader(GuidForFDSTaskPaneFuelService);
                 SidebarUtilities.LoadAssemblyFromGuidOrHeader(GuidForFDSTaskPaneLib);

@@ -5,10 +5,8 @@ using System.Collections.ObjectModel;
 using BelreVo.QRLib.Data;
 using BelreVo.QRLib.Report;
 using BelreVo.QRLib.Service;
-using BelreVo.QRLib.Obj;
 using BelreVo.QRLib.UI.Controls;
-using BelreVo.QRLib.UI.Controls.FormulaBar;
-using BelreVo.QRLib.Help;
+using static BelreVo.QRLib.UI.Controls.FormulaBar;
 using System.Windows;
 using System.Windows.Interop;
 

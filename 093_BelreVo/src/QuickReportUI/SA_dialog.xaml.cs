@@ -1,13 +1,8 @@
-using CommonLibDotNet.FQLModeModel;
 using BelreVo.QRLib.Data;
-using BelreVo.QRLib.Log.Client.Framework;
 using BelreVo.QRLib.Service;
 using BelreVo.QRLib.UI;
 using BelreVo.QRLib.UI.Controls;
-using BelreVo.QRLib.Utility;
-using BelreVo.QuickReport;
 using Newtonsoft.Json;
-using RefreshHelper;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Xml.Serialization;
 
-using BelreVo.TaskPane.WidgetsBase;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.Utilities.Office;
 
@@ -11,7 +10,6 @@ using log4net;
 using log4net.Appender;
 using log4net.Config;
 using log4net.Layout;
-using BelreVo.TaskPane.WidgetsBase.WPF;
 using System.Media;
 
 

@@ -6,10 +6,8 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Data;
 using System.Windows.Documents;
 using System.Windows.Markup;
-using BelreVo.QRLib.Localization;
 using BelreVo.QRLib.UI;
 using BelreVo.QRLib.UI.Controls;
-using BelreVo.QRLib.Events;
 using System.Globalization;
 using Microsoft.Windows.Controls;
 using System.ComponentModel;
@@ -19,7 +17,6 @@ using Newtonsoft.Json.Linq;
 using Newtonsoft.Json;
 using BelreVo.QRLib.Data;
 using BelreVo.QRLib;
-using Microsoft.Windows.Controls.Primitives;
 
 
 namespace QuickReportUI

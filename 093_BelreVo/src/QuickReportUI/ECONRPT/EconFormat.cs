@@ -1,7 +1,6 @@
 using BelreVo.QRLib.Data;
 using BelreVo.QRLib.Report;
 using BelreVo.QRLib.UI.Controls;
-using BelreVo.QRLib.UI.Windows;
 using System.Collections.Generic;
 using System.Windows;
 

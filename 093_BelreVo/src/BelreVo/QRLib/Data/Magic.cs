@@ -17,7 +17,7 @@ namespace BelreVo.QRLib.Data
         {
             Query query = new Query();
 
-            query.Add(new Action { action = "qr_query", parameters = new Parameters(options, "FQLSCRCONVERT") });
+            query.Add(new Service.Action { action = "qr_query", parameters = new Parameters(options, "FQLSCRCONVERT") });
 
             IRemoteFctCommand.Result result = RemoteFctCommandFactory.RemoteFctService(options.serviceType).Execute(query);
 

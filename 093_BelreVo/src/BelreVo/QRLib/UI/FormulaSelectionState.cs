@@ -1,7 +1,7 @@
 using BelreVo.QRLib.UI.Controls;
 using BelreVo.QRLib.Data;
 using BelreVo.QRLib.Service;
-using BelreVo.TaskPane.Widgets.Output;
+using static BelreVo.TaskPane.Widgets.Output;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using System;
@@ -10,6 +10,7 @@ using System.Linq;
 using System.Text;
 using System.Globalization;
 using Formula = BelreVo.TaskPane.Widgets.Output.Formula;
+using Identifier = BelreVo.QRLib.Data.Identifier;
 
 namespace BelreVo.QRLib.UI
 {
@@ -350,7 +351,7 @@ namespace BelreVo.QRLib.UI
             Query query = new Query();
 
             // Send formulalist to QR.
-            query.Add(new Action { action = "qr_query", parameters = new Parameters(this, "GETFORMULAMETADATA") });
+            query.Add(new Service.Action { action = "qr_query", parameters = new Parameters(this, "GETFORMULAMETADATA") });
 
             // Create command and execute on remotefct panel.
             IRemoteFctCommand.Result result = RemoteFctCommandFactory.RemoteFctService(remotefctparams.serviceType).Execute(query);

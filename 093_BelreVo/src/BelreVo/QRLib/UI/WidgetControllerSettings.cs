@@ -23,11 +23,11 @@ namespace BelreVo.QRLib.UI {
 
         public WidgetControllerSettings()
         {
-            Mode = Mode.Default;
+            Mode = Mode.Fql;
             IsMergeDatesEnabled = true;
             Recommended = true;
-            Favorites = Favorites.BelreVo;
-            DisplayMode = FormulaListDisplayMode.FormulaEditor;
+            Favorites = Favorites.None;
+            DisplayMode = FormulaListDisplayMode.List;
         }
 
         public void Set(WidgetController controller)

@@ -121,7 +121,7 @@ namespace BelreVo.QRLib.UI.Controls
                 isfdschart = value;
                 NotifyPropertyChanged("IsFDSChart");
                 NotifyPropertyChanged("SelContent");
-                ChartMode = isfdschart ? QuickReportUI.eChartMode.eFDSChart : QuickReportUI.eChartMode.eExcelChart;
+                ChartMode = isfdschart ? QuickReportUI.eChartMode.eFDSChart : QuickReportUI.eChartMode.eXLChart;
             }
         }
 

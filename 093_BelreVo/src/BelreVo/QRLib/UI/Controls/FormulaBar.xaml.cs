@@ -439,7 +439,7 @@ namespace BelreVo.QRLib.UI.Controls
                 functionTimerAMF.Elapsed += (object o, ElapsedEventArgs e) =>
                 {
                     this.Dispatcher.Invoke(
-                            DispatcherPriority.Normal, new Action(
+                            DispatcherPriority.Normal, new System.Action(
                                 delegate ()
                                 {
                                     // Runs on the UI thread because System.Timers.Timer raises
@@ -501,7 +501,7 @@ namespace BelreVo.QRLib.UI.Controls
                 functionTimerAMF.Elapsed += (object o, ElapsedEventArgs e) =>
                 {
                     this.Dispatcher.Invoke(
-                            DispatcherPriority.Normal, new Action(
+                            DispatcherPriority.Normal, new System.Action(
                                 delegate ()
                                 {
                                     functionTimerAMF.Enabled = false;
@@ -681,7 +681,7 @@ namespace BelreVo.QRLib.UI.Controls
                 functionTimerOOC.Elapsed += (object o, ElapsedEventArgs e) =>
                 {
                     this.Dispatcher.Invoke(
-                            DispatcherPriority.Normal, new Action(
+                            DispatcherPriority.Normal, new System.Action(
                                 delegate ()
                                 {
                                     functionTimerOOC.Enabled = false;
@@ -805,10 +805,10 @@ namespace BelreVo.QRLib.UI.Controls
             switch (type)
             {
                 case BelreVo.QRLib.Data.Formula.eFormulatype.eFql:
-                    SetMode(BelreVo.TaskPane.Widgets.WidgetController.Mode.Advanced);
+                    SetMode(BelreVo.TaskPane.Widgets.WidgetController.Mode.Fql);
                     break;
                 case BelreVo.QRLib.Data.Formula.eFormulatype.eScreening:
-                    SetMode(BelreVo.TaskPane.Widgets.WidgetController.Mode.ScreeningBasic);
+                    SetMode(BelreVo.TaskPane.Widgets.WidgetController.Mode.Screening);
                     break;
             }
         }

@@ -314,7 +314,7 @@ namespace BelreVo.QRLib.UI.Controls
             // On click, update the ddown text box and close the list box.
             _idwViewModel.popupTypeaheadOpen = false;
             _idwViewModel.popupLRUOpen = false;
-            Action act = () =>
+            System.Action act = () =>
             {
                 RaiseIDWEventArgs(new IDWEventArgs(IDWEventArgs.Operation.AddItem, _idwViewModel.TAItem, null));
             };
@@ -332,7 +332,7 @@ namespace BelreVo.QRLib.UI.Controls
 
             _idwViewModel.popupTypeaheadOpen = false;
             _idwViewModel.popupLRUOpen = false;
-            Action act = () =>
+            System.Action act = () =>
             {
                 RaiseIDWEventArgs(new IDWEventArgs(op, _idwViewModel.TAItem, null));
             };
@@ -489,7 +489,7 @@ namespace BelreVo.QRLib.UI.Controls
                         e.Handled = true;
                         _idwViewModel.popupTypeaheadOpen = false;
 
-                        Action act = () =>
+                        System.Action act = () =>
                         {
                             RaiseIDWEventArgs(new IDWEventArgs(IDWEventArgs.Operation.AddItem, _idwViewModel.TAItem, null));
                         };
@@ -562,7 +562,7 @@ namespace BelreVo.QRLib.UI.Controls
                         // The selected position is the Operation value. Rows 0 to 2 correspond to
                         // AddItem, AddContent and SwapContent.
                         IDWEventArgs.Operation op = (IDWEventArgs.Operation)currentIndex;
-                        Action act = () =>
+                        System.Action act = () =>
                         {
                             RaiseIDWEventArgs(new IDWEventArgs(op, _idwViewModel.TAItem, null));
                         };
@@ -741,7 +741,7 @@ namespace BelreVo.QRLib.UI.Controls
 
             // The lookup runs after the popup closes, and the unselect lets the same entry fire
             // Selected again.
-            Action act = () =>
+            System.Action act = () =>
             {
                 listboxTools.UnselectAll();
                 switch (eMode)
