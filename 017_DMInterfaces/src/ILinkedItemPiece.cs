@@ -4,7 +4,7 @@ namespace DMInterfaces
     /// Defines an interface for Excel cells that have been referenced by
     /// DM applications in workbooks. 
     /// </summary>
-    public interface ILinkedItemPiece : ICreatorAwareContent
+    public interface ILinkedItemPiece : ICreatorAwareContent, ICommentExportable
     {
         /// <summary>
         /// Gets the name of the class type for ILinkedItemPiece implementor.
@@ -49,15 +49,7 @@ namespace DMInterfaces
         string CellCol { get; }
         string CellRow { get; }
         string FullAddress { get; }
-        /// <summary>
-        /// Takes an Excel range as object to avoid a hard interop dependency.
-        /// </summary>
-        bool IsWithinRange(object range);
-        /// <summary>
-        /// Settable flag, so an item can be marked deleted in place rather than removed.
-        /// </summary>
-        bool Deleted { get; set; }
-        string ExternalAddress { get; }
+        int PieceStart { get; set; }
         object ParentCell { get; }
         object ParentLinkedItem { get; }
         bool IsCommentOrContext { get; }

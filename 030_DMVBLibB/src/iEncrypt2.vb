@@ -53,4 +53,11 @@ Partial Public Class iEncrypt2
             gKeyLen = gKey.Length
         End Set
     End Property
+
+    ''' <summary>
+    ''' Decodes text that DM encoded with the key (the hex form of its bytes).
+    ''' </summary>
+    Public Function DMDecodeString(ByVal vText As String, Optional ByVal vKey As String = "") As String
+        Return DMDecodeOldString(vText, vKey, True)
+    End Function
 End Class

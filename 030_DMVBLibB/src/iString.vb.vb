@@ -44,6 +44,28 @@ Partial Public Class iString
     End Function
 
     ''' <summary>
+    ''' Takes the workbook's name out of an external address ([Book1.xlsx]Sheet1!$A$1 gives
+    ''' Sheet1!$A$1, with rBookOrWksName Book1.xlsx); an address without one is returned as it is.
+    ''' With vUnquote, quotes that only the workbook's name needed go too.
+    ''' </summary>
+    Public Function StripWkbName(vAddress As String, ByRef rBookOrWksName As String, vUnquote As Boolean) As String
+        Dim open = InStr(vAddress, "[")
+        Dim close = InStr(vAddress, "]")
+        If open = 0 OrElse close < open Then
+            rBookOrWksName = ""
+            Return vAddress
+        End If
+        rBookOrWksName = Mid(vAddress, open + 1, close - open - 1)
+        Dim stripped = Left(vAddress, open - 1) & Mid(vAddress, close + 1)
+        If vUnquote AndAlso stripped.StartsWith("'") Then
+            Dim sheet As String = ""
+            Dim cell = StripWksName(stripped, sheet, True)
+            If sheet.All(Function(c) Char.IsLetterOrDigit(c) OrElse c = "_"c) Then stripped = sheet & "!" & cell
+        End If
+        Return stripped
+    End Function
+
+    ''' <summary>
     ''' An OLE colour (&amp;HBBGGRR) as the opaque 32-bit hex colour AARRGGBB that the ribbon's
     ''' colour swatches read.
     ''' </summary>

@@ -131,6 +131,11 @@ Implements ILinkedItemComment
         End Set
     End Property
 
+    ''' <summary>
+    ''' A comment stands for no piece of the cell's formula: nothing reads its start.
+    ''' </summary>
+    Public Property PieceStart() As Integer Implements ILinkedItemComment.PieceStart
+
     Public ReadOnly Property FullItemText() As String Implements ILinkedItemComment.FullItemText
         Get
             Return _parentLinkedItem(False)

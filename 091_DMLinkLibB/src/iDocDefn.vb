@@ -171,4 +171,28 @@ ErrHandler:
         End If
         Return True
     End Function
+
+    Public ReadOnly Property SourceApp() As iLinkLibConst.dmSourceApp
+        Get
+            Return gSourceApp
+        End Get
+    End Property
+
+    Public Property FdsDocName() As String
+        Get
+            Return gFdsDocName
+        End Get
+        Set(value As String)
+            gFdsDocName = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The document's locations as one text, separated by semicolons.
+    ''' </summary>
+    Public ReadOnly Property LocationsStr() As String
+        Get
+            Return String.Join(";", DocLocations.Cast(Of Object).Select(Function(l) CStr(l)))
+        End Get
+    End Property
 End Class

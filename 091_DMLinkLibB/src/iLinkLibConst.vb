@@ -80,6 +80,10 @@ Public Class iLinkLibConst
         dmSourceAppDocMgrPdf = 9
         dmSourceAppDocMgrHtmlOnline = 10
         dmSourceAppDocMgrPdfOnline = 11
+        ''' <summary>The document manager's own PDF (named by its FDS document name).</summary>
+        dmSrcPDFX = dmSourceAppDocMgrPdf
+        ''' <summary>A PDF linked by its address (the linked item wizard).</summary>
+        dmSrcWebLink = dmSourceAppDocMgrPdfOnline
     End Enum
 
     ''' <summary>

@@ -35,4 +35,18 @@ Public Class iLinkLibPublic
     Public Sub SetSetting(key As String, value As String) Implements IStringSettingsStorage.SetSetting
         mDom.SetBasicSetting(key, value)
     End Sub
+
+    ''' <summary>
+    ''' Takes a product (by its name) off the library's products, where it stands.
+    ''' </summary>
+    Public Sub RemoveProduct(vProductName As String)
+        If LinkLibProducts IsNot Nothing AndAlso LinkLibProducts.Contains(vProductName) Then LinkLibProducts.Remove(vProductName)
+    End Sub
+
+    ''' <summary>
+    ''' True for the document manager's PDF sources (its own PDF, or one linked by address).
+    ''' </summary>
+    Public Function IsSrcDocMgrPdfApp(vSourceApp As iLinkLibConst.dmSourceApp) As Boolean
+        Return vSourceApp = iLinkLibConst.dmSourceApp.dmSrcPDFX OrElse vSourceApp = iLinkLibConst.dmSourceApp.dmSrcWebLink
+    End Function
 End Class

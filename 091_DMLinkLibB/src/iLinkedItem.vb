@@ -252,4 +252,14 @@ LoadFromXMLStrExit:
             Logger.LogError("Failed to store the link info of the linked item", ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Takes the link off the host's item: its parts and comments go, and its stored link info is
+    ''' cleared.
+    ''' </summary>
+    Public Sub Unlink()
+        LinkedParts = New CompatibleCollection
+        _comments.Clear()
+        If AppLinkedItem IsNot Nothing Then AppLinkedItem.LinkInfo = ""
+    End Sub
 End Class

@@ -15,6 +15,8 @@ Partial Public Class iLinkedPart
 		Normal
 		Context
 		Limbo
+		''' <summary>A comment's or context link's part: the context part.</summary>
+		dmCommentOrContextPart = Context
 	End Enum
 
 	Public CurrentValue As Object

@@ -98,6 +98,38 @@ Partial Public Class iSource
     Private gUpdateTime As Date
 
 
+    ''' <summary>When the link to the source was made, and last updated (as stored).</summary>
+    Public ReadOnly Property CreateTime() As Date
+        Get
+            Return gCreateTime
+        End Get
+    End Property
+
+    Public ReadOnly Property UpdateTime() As Date
+        Get
+            Return gUpdateTime
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The fresh value the document gave for the source (vRefresh: as the last update left it).
+    ''' </summary>
+    Public ReadOnly Property UpdateValue(Optional vRefresh As Boolean = False) As Object
+        Get
+            Return gUpdateValue
+        End Get
+    End Property
+
+    ''' <summary>The PDF page of the source (0 is the first page).</summary>
+    Public Property PDFPageNumber() As Integer
+        Get
+            Return gPDFPageNumber
+        End Get
+        Set(value As Integer)
+            gPDFPageNumber = value
+        End Set
+    End Property
+
     Public Property Context() As String
         Get
             Context = _context
@@ -174,8 +206,11 @@ LoadFromXMLStrExit:
         SourceApp = CType(CInt(Val(xml.GAttr(gcSourceApp, vNode))), iLinkLibConst.dmSourceApp)
         SyvarelUrl = xml.GAttr(gcSourceSyvarel, vNode)
         _context = xml.GAttr(gcContext, vNode)
+        Date.TryParse(xml.GAttr(gcCreateTime, vNode), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, gCreateTime)
+        Date.TryParse(xml.GAttr(gcUpdateTime, vNode), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, gUpdateTime)
         gUpdateValue = xml.GAttr(gcUpdateValue, vNode)
         gLastValue = xml.GAttr(gcLastValue, vNode)
+        gPDFPageNumber = CInt(Val(xml.GAttr(gcPDFPageNumber, vNode)))
         Dim docDefnNode = vNode.Element(iDocDefn.gcDocDefn)
         If docDefnNode IsNot Nothing Then
             DocDefn = New iDocDefn

@@ -51,7 +51,7 @@ Public Class LinkItemPieceCollection
             If linkedItem IsNot Nothing Then
                 ' An item with empty text is unlinked as a side effect and left out. Nothing
                 ' entries are skipped.
-                If String.IsNullOrEmpty(linkedItem.FullItemText) Then
+                If String.IsNullOrEmpty(linkedItem.FullItemText(False)) Then
                     linkedItem.Unlink()
                 Else
                     AddLinkPartsToCollection(linkedItem, pieces, docDefns)

@@ -33,4 +33,10 @@ Friend Class cLinkDataItem
                 DocPropName)
         End Get
     End Property
+
+    Friend Sub New(vDocPropName As String, vValue As String, vDocDefnPtrLength As Integer)
+        gDocPropName = vDocPropName
+        gDocDefnIndexData = Left(vValue, vDocDefnPtrLength)
+        gLinkXMLEncrytped = Mid(vValue, vDocDefnPtrLength + 1)
+    End Sub
 End Class

@@ -152,4 +152,101 @@ Public Class cLinkInfo
         End If
     End Sub
 
+    Public ReadOnly Property DocDefns As iDocDefns
+        Get
+            Return gDocDefns
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Takes the linked item's part at vPartPosition (1-based): its source, the source's document
+    ''' definition, the item's cell, and the part's current value as the piece.
+    ''' </summary>
+    Public Sub Init(vLinkedItem As iLinkedItem, vPartPosition As Integer, Optional vDocDefns As iDocDefns = Nothing)
+        LinkedItem = vLinkedItem
+        PartPosition = vPartPosition
+        gDocDefns = vDocDefns
+        LinkedPart = vLinkedItem.LinkedParts.Item(vPartPosition)
+        Source = LinkedPart.Source
+        If Source IsNot Nothing Then Defn = Source.DocDefn
+        XLItem = TryCast(vLinkedItem.AppLinkedItem, iLinkedItemXL)
+        _pieceValue = If(LinkedPart.CurrentValue Is Nothing, "", LinkedPart.CurrentValue.ToString())
+    End Sub
+
+    ''' <summary>
+    ''' The piece's class, as the comment export and the task pane tell links from comments.
+    ''' </summary>
+    Public ReadOnly Property LinkClass As String Implements DMInterfaces.ILinkedItemPiece.LinkClass
+        Get
+            Return TypeName(Me)
+        End Get
+    End Property
+
+    Public ReadOnly Property FullItemText As String Implements DMInterfaces.ILinkedItemPiece.FullItemText
+        Get
+            Return LinkedItem(False)
+        End Get
+    End Property
+
+    Public ReadOnly Property SourceFileFullName As String Implements DMInterfaces.ILinkedItemPiece.SourceFileFullName
+        Get
+            If Defn Is Nothing OrElse Defn.DocLocations.Count = 0 Then Return ""
+            Return CStr(Defn.DocLocations(1))
+        End Get
+    End Property
+
+    Public ReadOnly Property SourceFileName As String Implements DMInterfaces.ILinkedItemPiece.SourceFileName
+        Get
+            Return System.IO.Path.GetFileName(SourceFileFullName)
+        End Get
+    End Property
+
+    Public ReadOnly Property SourceContext As String Implements DMInterfaces.ILinkedItemPiece.SourceContext
+        Get
+            Return If(Source Is Nothing, "", Source.Context)
+        End Get
+    End Property
+
+    Public ReadOnly Property Created As String Implements DMInterfaces.ILinkedItemPiece.Created
+        Get
+            Return If(Source Is Nothing, "", Source.CreateTime.ToString())
+        End Get
+    End Property
+
+    Public ReadOnly Property Updated As String Implements DMInterfaces.ILinkedItemPiece.Updated
+        Get
+            Return If(Source Is Nothing, "", Source.UpdateTime.ToString())
+        End Get
+    End Property
+
+    Public ReadOnly Property SheetName As String Implements DMInterfaces.ILinkedItemPiece.SheetName
+        Get
+            Return XLItem.SheetName
+        End Get
+    End Property
+
+    Public ReadOnly Property CellAddress As String Implements DMInterfaces.ILinkedItemPiece.CellAddress
+        Get
+            Return XLItem.CellAddress
+        End Get
+    End Property
+
+    Public ReadOnly Property CellCol As String Implements DMInterfaces.ILinkedItemPiece.CellCol
+        Get
+            Return XLItem.CellColumn
+        End Get
+    End Property
+
+    Public ReadOnly Property CellRow As String Implements DMInterfaces.ILinkedItemPiece.CellRow
+        Get
+            Return XLItem.CellRow
+        End Get
+    End Property
+
+    Public ReadOnly Property FullAddress As String Implements DMInterfaces.ILinkedItemPiece.FullAddress
+        Get
+            Return SheetName & "!" & CellAddress
+        End Get
+    End Property
+
 End Class

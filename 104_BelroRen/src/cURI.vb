@@ -41,6 +41,15 @@ ErrHandler:
 
 #End Region
 
+    ''' <summary>
+    ''' A web address, a UNC path (\\server\share...), else a path of the file system.
+    ''' </summary>
+    Private Shared Function GetURIType(ByVal vURI As String) As dmURIType
+        If DMUtilities.Win.PathIsURL(vURI) Then Return dmURIType.dmURITypeURL
+        If DMUtilities.Win.PathIsUNC(vURI) Then Return dmURIType.dmURITypeUNC
+        Return dmURIType.dmURITypeWinFS
+    End Function
+
     Public Enum dmURIType
         dmURITypeWinFS
         dmURITypeUNC

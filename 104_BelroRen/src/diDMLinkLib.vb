@@ -17,4 +17,14 @@ Friend Class diDMLinkLib
 		gPublic.RemoveProduct("SourceDocumentManager")
 	End Sub
 
+    Public Sub New()
+        gPublic = New iLinkLibPublic
+    End Sub
+
+    ''' <summary>The link library's public object (its settings storage, its products).</summary>
+    Public ReadOnly Property iPublic As iLinkLibPublic
+        Get
+            Return gPublic
+        End Get
+    End Property
 End Class

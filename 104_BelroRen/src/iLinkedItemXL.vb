@@ -43,4 +43,39 @@ Partial Public Class iLinkedItemXL : Implements IExcelCellInfo
       LogError(ex)
     End Try
   End Sub
+
+  ''' <summary>The cell the linked item stands in.</summary>
+  Public Property XLRange As Excel.Range
+    Get
+      Return gRange
+    End Get
+    Set(value As Excel.Range)
+      gRange = value
+    End Set
+  End Property
+
+  Public ReadOnly Property SheetName As String Implements IExcelCellInfo.SheetName
+    Get
+      Return XLRange.Worksheet.Name
+    End Get
+  End Property
+
+  Public ReadOnly Property CellAddress As String Implements IExcelCellInfo.CellAddress
+    Get
+      Return XLRange.Address(False, False)
+    End Get
+  End Property
+
+  ''' <summary>The cell's column letters, for example "AB" of AB12.</summary>
+  Public ReadOnly Property CellColumn As String Implements IExcelCellInfo.CellColumn
+    Get
+      Return CellAddress.TrimEnd("0123456789".ToCharArray())
+    End Get
+  End Property
+
+  Public ReadOnly Property CellRow As String Implements IExcelCellInfo.CellRow
+    Get
+      Return CStr(XLRange.Row)
+    End Get
+  End Property
 End Class

@@ -23,11 +23,11 @@ Partial Public Class iXlinkedItems : Implements IXLinkItemsEventHandlersEnhanced
 
   Private gLinkedItemWizardForm As New XLinkedItems
 
-  Public Sub SaveFormState(ByVal vTop As Integer, ByVal vLeft As Integer, ByVal vHeight As Integer, ByVal vWidth As Integer)
+  Public Sub SaveFormState(ByVal vTop As Integer, ByVal vLeft As Integer, ByVal vHeight As Integer, ByVal vWidth As Integer) Implements IXLinkItemsEventHandlers.SaveFormState
 
   End Sub
 
-  Public Sub RestoreFormState()
+  Public Sub RestoreFormState() Implements IXLinkItemsEventHandlers.RestoreFormState
 
   End Sub
 
@@ -41,7 +41,7 @@ Partial Public Class iXlinkedItems : Implements IXLinkItemsEventHandlersEnhanced
   ''' Unlink is offered only when at least one item is selected and none is a CommentEntry. An empty
   ''' selection or any error gives False.
   ''' </summary>
-  Public ReadOnly Property SelectionSupportsUnlinkOperation As Boolean Implements IXLinkItemsEventHandlers.SelectionSupportsUnlinkOperation
+  Public ReadOnly Property SelectionSupportsUnlinkOperation As Boolean Implements IXLinkItemsEventHandlersEnhanced.SelectionSupportsUnlinkOperation
     Get
       Try
         Dim linkItems As Collection = SelLinkObjects(False)
@@ -209,4 +209,116 @@ Partial Public Class iXlinkedItems : Implements IXLinkItemsEventHandlersEnhanced
 
     Return result
   End Function
+
+  ''' <summary>
+  ''' The pieces (link parts and comments) of the rows selected in the form, by their keys (the
+  ''' pieces' 1-based positions in the list); vAll takes every piece listed.
+  ''' </summary>
+  Private Function SelLinkObjects(vAll As Boolean) As Collection
+    Dim result As New Collection
+    If gLinkObjects Is Nothing Then Return result
+    If vAll Then
+      For Each piece In gLinkObjects
+        result.Add(piece)
+      Next
+      Return result
+    End If
+    For Each key In gLinkedItemWizardForm.GetSelectedItemKeys()
+      Dim index As Integer
+      If Integer.TryParse(key, index) AndAlso index >= 1 AndAlso index <= gLinkObjects.Count Then result.Add(gLinkObjects(index - 1))
+    Next
+    Return result
+  End Function
+
+  ''' <summary>
+  ''' Lists the pieces of the linked items given (one row a piece, numbered from 1).
+  ''' </summary>
+  Public Sub ShowLinkObjects(vLinkObjects As LinkItemPieceCollection)
+    gLinkObjects = vLinkObjects
+    UpdateList()
+  End Sub
+
+  Public Sub UpdateList() Implements IXLinkItemsEventHandlers.UpdateList
+    gLinkedItemWizardForm.ClearLinkedItemList()
+    If gLinkObjects Is Nothing Then Return
+    For i = 1 To gLinkObjects.Count
+      Dim subItems = SDMUtilities.Utilities.LinkedItemHelper.GetPropertyList(gLinkObjects(i - 1)).ToArray()
+      gLinkedItemWizardForm.AddListItem(i, subItems)
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' Selects the cell of the one item selected in the list.
+  ''' </summary>
+  Public Sub ItemClicked(updateFormulaBar As Boolean) Implements IXLinkItemsEventHandlers.ItemClicked
+    Dim linkItems = SelLinkObjects(False)
+    If linkItems.Count <> 1 Then Return
+    Dim cell As Microsoft.Office.Interop.Excel.Range = CType(linkItems(1), ILinkedItemPiece).ParentCell
+    If cell IsNot Nothing Then cell.Select()
+  End Sub
+
+  Public Sub ViewSource(updateFormulaBar As Boolean) Implements IXLinkItemsEventHandlers.ViewSource
+    ItemClicked(updateFormulaBar)
+  End Sub
+
+  Public Sub EditSource() Implements IXLinkItemsEventHandlers.EditSource
+    ItemClicked(False)
+  End Sub
+
+  ''' <summary>
+  ''' Marks the selected link pieces deleted and lists the rest.
+  ''' </summary>
+  Public Sub UnLink() Implements IXLinkItemsEventHandlers.UnLink
+    If Not SelectionSupportsUnlinkOperation Then Return
+    For Each piece As ILinkedItemPiece In SelLinkObjects(False)
+      piece.Deleted = True
+      gLinkObjects.Remove(piece)
+    Next
+    UpdateList()
+  End Sub
+
+  ''' <summary>
+  ''' True when every selected piece has lost its source (its source file is unknown).
+  ''' </summary>
+  Public Function OnlyLimboSelected() As Boolean Implements IXLinkItemsEventHandlers.OnlyLimboSelected
+    Dim linkItems = SelLinkObjects(False)
+    If linkItems.Count = 0 Then Return False
+    For Each piece As ILinkedItemPiece In linkItems
+      If piece.IsCommentOrContext OrElse piece.SourceFileFullName <> "" Then Return False
+    Next
+    Return True
+  End Function
+
+  Public Function FileFullName() As String Implements IXLinkItemsEventHandlers.FileFullName
+    Dim linkItems = SelLinkObjects(False)
+    If linkItems.Count = 0 Then Return ""
+    Return CType(linkItems(1), ILinkedItemPiece).SourceFileFullName
+  End Function
+
+  Public Sub Approve() Implements IXLinkItemsEventHandlers.Approve
+    CloseForm()
+  End Sub
+
+  Public Sub CloseLiw() Implements IXLinkItemsEventHandlers.CloseLiw
+    CloseForm()
+  End Sub
+
+  Public Sub EditDocDefn(fileIndex As Integer) Implements IXLinkItemsEventHandlers.EditDocDefn
+    gLinkedItemWizardForm.SetEditDocDefnState()
+  End Sub
+
+  Public Sub HelpClick(winHwnd As Integer) Implements IXLinkItemsEventHandlers.HelpClick
+  End Sub
+
+  Public Sub SelectAll() Implements IXLinkItemsEventHandlers.SelectAll
+    gLinkedItemWizardForm.SelectAllItems(True)
+  End Sub
+
+  Public Sub AutoFit() Implements IXLinkItemsEventHandlers.AutoFit
+    gLinkedItemWizardForm.AutosizeColumns()
+  End Sub
+
+  Public Sub MaxMinWidth() Implements IXLinkItemsEventHandlers.MaxMinWidth
+    gLinkedItemWizardForm.AutosizeColumns()
+  End Sub
 End Class

@@ -59,6 +59,14 @@ Module mConst
     Workbook
   End Enum
 
+  ''' <summary>
+  ''' A linked part's kind as the link XML stores it (its T attribute): the link library's part types.
+  ''' </summary>
+  Enum LinkType
+    Link = DMLinkLibB.iLinkedPart.LinkedPartType.Normal
+    Context = DMLinkLibB.iLinkedPart.LinkedPartType.Context
+  End Enum
+
   'Backup DM Ink/Paste Keywords
   Public Const dmBDM As String = "_bdm."
   Public Const dmEDM As String = ".edm"

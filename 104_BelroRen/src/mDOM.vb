@@ -22,5 +22,25 @@ Module mDOM
       'Application-specific initialization.
       CommandeerNativeExcelOps(False) = ReplaceNativeExcelOps()
    End Sub
+   Public oDMXLLib As GaldaTro.iXLLibPublic 'DMXLLibB object
 
+   ''' <summary>
+   ''' Whether the DM cut, copy and paste stand in for Excel's own (the user setting
+   ''' ReplaceNativeExcelOps; off unless set).
+   ''' </summary>
+   Public Function ReplaceNativeExcelOps() As Boolean
+      Return String.Equals(GetBasicSetting(dmRegReplaceNativeExcelOps, "False"), "True", StringComparison.OrdinalIgnoreCase)
+   End Function
+
+   ''' <summary>
+   ''' The product's user settings (the options form's, the number formats), kept where the link
+   ''' library keeps its own.
+   ''' </summary>
+   Public Function GetBasicSetting(vName As String, Optional vFactoryDefault As String = "") As String
+      Return CType(SDMUtilities.Utilities.SettingsWrapper.Online, SDMUtilities.Utilities.BaseSettings).GetStringValue("RalroMex/SourceDocumentManager/UserSettings", vName, vFactoryDefault)
+   End Function
+
+   Public Sub SetBasicSetting(vName As String, vValue As String)
+      CType(SDMUtilities.Utilities.SettingsWrapper.Online, SDMUtilities.Utilities.BaseSettings).SetStringValue("RalroMex/SourceDocumentManager/UserSettings", vName, vValue)
+   End Sub
 End Module
