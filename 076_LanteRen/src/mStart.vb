@@ -13,6 +13,8 @@ Friend Module mStart
     Public Sub NewPublic(ByRef rOK As Boolean, ByVal vApp As Microsoft.Office.Interop.Word.Application, Optional ByVal vSilent As Boolean = False)
         rOK = False
         If vApp Is Nothing Then Exit Sub
+        ' iGlobal's members run through the main thread's dispatcher: Word's thread, which starts the add-in.
+        EvtaTra.Utilities.MainThreadExecutor.Init(New DMVBLibB.iIntl.RegionStateSaver())
         mDOM.HostApp = vApp
         If mDOM.oDMVBLib Is Nothing Then mDOM.oDMVBLib = New diDMVBLib
         If mDOM.oDMLinkLib Is Nothing Then mDOM.oDMLinkLib = New diDMLinkLib
