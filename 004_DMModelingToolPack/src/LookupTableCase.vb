@@ -83,6 +83,19 @@ Partial Public Class LookupTableCase
     End Sub
 
     ''' <summary>
+    ''' The remove button of a case in the list: vItemSource (the list's items) loses this case and
+    ''' the cases after it move up one.
+    ''' </summary>
+    Private Sub RemoveItemAndRearrangeItemSource(vItemSource As Object)
+        Dim itemSource = TryCast(vItemSource, ObservableCollection(Of LookupTableCase))
+        If itemSource Is Nothing Then Return
+        Dim position As Integer = itemSource.IndexOf(Me)
+        If position < 0 Then Return
+        itemSource.RemoveAt(position)
+        FixIndexes(position, itemSource)
+    End Sub
+
+    ''' <summary>
     ''' Shifts Index down by one for each item from vIndexRemoved to the end. Call it after the
     ''' removal. Example: removing position 2 from five items leaves four, and Index 3 and 4 become
     ''' 2 and 3.

@@ -35,4 +35,22 @@ Partial Public Class Replicate
     Private Const dmRegSpacerRows = "SpacerRows"
     Private Const dmRegSumCopies = "SumCopies"
     Private Const dmRegIdentifyUnused = "IdentifyUnused"
+    ''' <summary>
+    ''' Copies on separate sheets are named from the base name; copies on the source's sheet go
+    ''' above or below it with spacer rows between them: each choice enables what it uses.
+    ''' </summary>
+    Private Sub QArbtnCopyLocation_Click() Handles QArbtnSeparateSheets.Click, QArbtnAbove.Click, QArbtnBelow.Click
+        lblSheet.IsEnabled = SeparateSheets
+        QAcmbBaseName.IsEnabled = SeparateSheets
+        lblSpacerRows.IsEnabled = Not SeparateSheets
+        QAcmbSpacerRows.IsEnabled = Not SeparateSheets
+    End Sub
+
+    ''' <summary>
+    ''' Summing the copies asks which rows are summed (the rows list).
+    ''' </summary>
+    Private Sub QAchkboxSum_Click() Handles QAchkboxSum.Click
+        lblRows.IsEnabled = QAchkboxSum.Value
+        QAlstRows.IsEnabled = QAchkboxSum.Value
+    End Sub
 End Class

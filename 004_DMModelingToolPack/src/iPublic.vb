@@ -15,6 +15,22 @@ Public Class iPublic
     Inherits EvtaTra.ProductBase
 
     ''' <summary>
+    ''' Connects the product to Excel and the two libraries. rOK is True when it may go on.
+    ''' </summary>
+    Public Sub NewPublic(ByRef rOK As Boolean, ByVal vApp As Microsoft.Office.Interop.Excel.Application, ByVal vVBLibPublic As DMVBLibB.iVBLibPublic, ByVal vXLLibPublic As GaldaTro.iXLLibPublic)
+        rOK = False
+        If vApp Is Nothing Then Exit Sub
+        mShared.HostApp = vApp
+        mShared.oDMVBLib = vVBLibPublic
+        mShared.oDMXLLib = vXLLibPublic
+        rOK = True
+    End Sub
+
+    Public Function NewGlobal() As iGlobal
+        Return New iGlobal
+    End Function
+
+    ''' <summary>
     ''' ProductBase dispose hook; it never throws, because every error from Terminate is caught.
     ''' </summary>
     Protected Overrides Sub OnDispose()

@@ -1,10 +1,37 @@
-Module mToolpack
+Imports Excel = Microsoft.Office.Interop.Excel
+
+Public Module mToolpack
 
     ''' <summary>
     ''' When the CAGR window closes, a generic undo entry is recorded.
     ''' </summary>
     Private Sub OnInsertOrConvertCAGRWindowClosed(sender As Object, e As EventArgs)
         oDMXLLib.iUndoRedo().SetGenericUndo()
+    End Sub
+
+    ''' <summary>
+    ''' Builds a lookup table at vOutput (its top-left cell) over vCaseCount cases, stacked one row
+    ''' each from vFirstCase (a case's row of periods): a row linking to each case, then the bottom
+    ''' row choosing, period by period, the case the trigger cell (vTrigger) names by its number.
+    ''' The anchor row (vAnchor, the line item), when given, links to the bottom row.
+    ''' </summary>
+    Public Sub AddLookupTable(ByVal vOutput As Excel.Range, ByVal vCaseCount As Integer, ByVal vFirstCase As Excel.Range, ByVal vTrigger As Excel.Range, ByVal vAnchor As Excel.Range)
+        Dim periods As Integer = vFirstCase.Columns.Count
+        Dim trigger As String = vTrigger.Cells(1, 1).Address(True, True, Excel.XlReferenceStyle.xlA1, True)
+        For column As Integer = 1 To periods
+            Dim choices As New List(Of String)
+            For caseRow As Integer = 1 To vCaseCount
+                Dim caseCell As Excel.Range = vFirstCase.Cells(caseRow, column)
+                Dim tableCell As Excel.Range = vOutput.Cells(caseRow, column)
+                tableCell.Formula = "=" & caseCell.Address(False, False, Excel.XlReferenceStyle.xlA1, caseCell.Worksheet IsNot vOutput.Worksheet)
+                choices.Add(tableCell.Address(False, False))
+            Next
+            Dim bottomCell As Excel.Range = vOutput.Cells(vCaseCount + 1, column)
+            bottomCell.Formula = "=CHOOSE(" & trigger & "," & String.Join(",", choices) & ")"
+            If vAnchor IsNot Nothing Then
+                vAnchor.Cells(1, column).Formula = "=" & bottomCell.Address(False, False, Excel.XlReferenceStyle.xlA1, bottomCell.Worksheet IsNot vAnchor.Worksheet)
+            End If
+        Next
     End Sub
 
 End Module

@@ -20,6 +20,15 @@ Partial Public Class iCollection
     End Sub
 
 
+    ''' <summary>
+    ''' The Visual Basic collection underneath, indexed from 1.
+    ''' </summary>
+    Public ReadOnly Property Collection As Collection
+        Get
+            Return gCollection
+        End Get
+    End Property
+
     Public Function Count() As Integer
         Return gCollection.Count
     End Function

@@ -103,6 +103,16 @@ Partial Public Class iFileLocations
         Return If(vForDisplay, iString.FormatPath(folder, True), folder)
     End Function
 
+    ''' <summary>
+    ''' The modeling tool pack's own files (its auxiliary folder): RalroMex\ModelingToolPack in the
+    ''' user's data folder, created when missing.
+    ''' </summary>
+    Public Function ToolPackAuxFolderPath() As String
+        Dim folder As String = Path.Combine(RalroMexRootPath, "RalroMex", "ModelingToolPack")
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
     Public ReadOnly Property AppDataLocation As String Implements Interfaces.ITemplatesFileLocations.AppDataLocation
         Get
             Return Path.Combine(RalroMexRootPath, "RalroMex")
