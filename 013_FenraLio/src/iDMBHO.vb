@@ -202,7 +202,7 @@ Block_Err:
     End Property
 
     Friend ReadOnly Property LinkStyleToSendWithSpecifiedTextRange(Optional ByVal vIsContext As Boolean = False, Optional ByVal rDMTR As iDMTextRange = Nothing,
-                                                                   Optional ByVal vTryToStyleAsDate = True)
+                                                                   Optional ByVal vTryToStyleAsDate As Boolean = True)
         Get
             On Error GoTo Block_Err
             Dim theTextRange As iDMTextRange
@@ -2066,7 +2066,7 @@ block_err:
     End Function
 
     Public Function SendXlinkSource(ByVal vSource As iSource, _
-                                    ByVal vStyle, _
+                                    ByVal vStyle As Object, _
                                     Optional ByVal vNewOperator As String = "", _
                                     Optional ByVal vAllTheWay As Boolean = False, Optional ByVal vIsContext As Boolean = False, _
                                     Optional ByVal vNavigationMode As Integer = 0, Optional vNextHWnd As Integer = 0, Optional vDoNotPromptActiveWindow As Boolean = False, _

@@ -51,4 +51,24 @@ namespace mshtml
     {
         string name { get; set; }
     }
+
+    /// <summary>A table of a page.</summary>
+    public interface IHTMLTable
+    {
+    }
+
+    /// <summary>A row of a table.</summary>
+    public interface IHTMLTableRow
+    {
+    }
+
+    /// <summary>The page's body.</summary>
+    public interface IHTMLBodyElement
+    {
+    }
+
+    /// <summary>An event of the page, as its handlers get it.</summary>
+    public interface IHTMLEventObj
+    {
+    }
 }
