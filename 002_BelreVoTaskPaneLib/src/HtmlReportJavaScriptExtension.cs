@@ -439,7 +439,7 @@ namespace BelreVo.TaskPane.Lib
     /// The method passed in must carry the event attribute; otherwise this throws, though only once
     /// a callback registry has been set.
     /// </summary>
-    public void FireEvent(MethodBase methodInfo, object[] parameters)
+    public void FireEvent(MethodBase methodInfo, params object[] parameters)
     {
       // if there is no registered event callback registry, abort
       if (this._eventCallbackRegistry is null)

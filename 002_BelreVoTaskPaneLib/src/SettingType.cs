@@ -22,7 +22,13 @@ namespace BelreVo.TaskPane.Lib
     {
         Last,
         Blank,
-        Custom
+        Custom,
+        // The names the Outlook pane (019) gives them: its last or custom command (SYVAREL link).
+        None = Blank,
+        LastCommand = Last,
+        LastSYVARELLink = Last,
+        CustomCommand = Custom,
+        CustomSYVAREL = Custom
     }
 
     public enum LanguageType
@@ -72,7 +78,13 @@ namespace BelreVo.TaskPane.Lib
         /// </summary>
         None,
         Manual,
-        Auto
+        Auto,
+        // The names the Outlook pane (019) gives them: no parsing (none permitted, or no pane
+        // active), and automatic parsing, which starts at once (transparently).
+        Disabled = None,
+        NotActive = None,
+        Automatic = Auto,
+        Transparent = Auto
     }
 
     public enum PowerPointDataPreviewType

@@ -9,7 +9,6 @@ using Microsoft.Win32;
 using BelreVo.TaskPane.FuelService;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Controls;
-using BelreVo.TaskPane.Lib.Models;
 using BelreVo.TaskPane.Panes.OutlookMain.Controls;
 using BelreVo.TaskPane.Panes.OutlookMain.Models;
 using BelreVo.TaskPane.Panes.OutlookMain.Utilities;

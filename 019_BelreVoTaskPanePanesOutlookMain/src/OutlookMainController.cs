@@ -6,7 +6,6 @@ using BelreVo.TaskPane.FuelService.Services;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Panes.OutlookMain.Models;
 using BelreVo.Utilities.Atlas;
-using BelreVo.Utilities.Atlas.Extensions;
 
 namespace BelreVo.TaskPane.Panes.OutlookMain
 {

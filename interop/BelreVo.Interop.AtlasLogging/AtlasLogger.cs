@@ -17,6 +17,8 @@ namespace BelreVo.Interop.AtlasLogging
     /// </summary>
     public enum AtlasLoggingLevel
     {
+        // No logging (the Outlook pane's (019) name): every level above it logs.
+        LogNone = 0,
         AtlasLogLevelDebug = 1,
         AtlasLogLevelInfo = 2,
         AtlasLogLevelWarning = 3,

@@ -3,7 +3,6 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Controls {
 	using System.Windows;
 	using System.Windows.Controls;
 
-	using BelreVo.TaskPane.Lib.ExtensionMethods;
 	using BelreVo.TaskPane.Panes.OutlookMain.Models;
 	using BelreVo.TaskPane.Panes.OutlookMain.ViewModels;
 

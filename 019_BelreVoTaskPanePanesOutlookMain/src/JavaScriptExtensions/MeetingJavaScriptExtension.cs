@@ -11,6 +11,7 @@ using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Outlook;
 using BelreVo.TaskPane.Panes.OutlookMain.Interfaces;
 using BelreVo.TaskPane.Panes.OutlookMain.Models;
+using BelreVo.Utilities.Atlas;
 using BelreVo.Utilities.Office.Outlook;
 using Newtonsoft.Json;
 using Convert = System.Convert;
@@ -1016,14 +1017,14 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.JavaScriptExtensions
                                             OutlookAppointmentSnapshot.Modified.UNMODIFIED)
                                             // whatever was changed in the unsaved items requires being sent, so Outlook simulates a send to trigger the sender confirmation
                                             // NOTE: new meetings and meeting updates that had previously been saved will not require a send because the IsMeetingChanged will be false
-                                            item.ReportEvent(OutlookAppointmentEventType.ACTION_ACCEPT, ignoreConflicts:true);
+                                            item.ReportEvent(OutlookAppointmentEventType.ACTION_ACCEPT, true);
                                         else
                                             // whatever was changed in the unsaved item does not require being sent, so we only save the item
                                             item.Save();
                                     }
                                     else
                                         // try to save the item and let Outlook cancel the save if it is necessary
-                                        item.ReportEvent(OutlookAppointmentEventType.ACTION_ACCEPT, ignoreConflicts:true);
+                                        item.ReportEvent(OutlookAppointmentEventType.ACTION_ACCEPT, true);
                                 }
                                 else
                                 {

@@ -168,7 +168,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Models
                     // Message windows read the inspector keys and all other accepted windows read
                     // the normal keys; either array must hold at least as many entries as there
                     // are report classes or the indexer throws.
-                    string[] entityReportKeys = key.WindowType == OutlookHandleType.MESSAGE_WINDOW_TYPE ? entityInfo.InspectorReportKey : entityInfo.ReportKey;
+                    var entityReportKeys = key.WindowType == OutlookHandleType.MESSAGE_WINDOW_TYPE ? entityInfo.InspectorReportKey : entityInfo.ReportKey;
                     string entityReportKey = entityReportKeys[index];
                     
                     // Some entities aren't required to supply all report classes
@@ -253,7 +253,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Models
                 return null;
             }
 
-            string[] entityKeys = key.WindowType == OutlookHandleType.MESSAGE_WINDOW_TYPE ? entityInfo.InspectorReportKey : entityInfo.ReportKey;
+            var entityKeys = key.WindowType == OutlookHandleType.MESSAGE_WINDOW_TYPE ? entityInfo.InspectorReportKey : entityInfo.ReportKey;
 
             // The report class index doubles as the position in the entity's key array, matching
             // the layout used when building the flags.

@@ -10,6 +10,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Models
     [Flags]
     public enum SidebarInOutlookEventType
     {
+        None = 0,
         ItemDelete = 1 << 6,
         ItemWrite = 1 << 7,
         Send = 1 << 8,

@@ -36,6 +36,8 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
     [System.Flags]
     public enum CipEvaluatorFact
     {
+        None = 0,
+
         /// <summary>
         /// This is the first decision.
         /// The item/selection is a valid target for deriving context.

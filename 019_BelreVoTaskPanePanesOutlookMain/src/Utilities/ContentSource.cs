@@ -20,7 +20,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
     /// Base class for message content whose checksum changes are raised through
     /// CheckSumChangedHandler.
     /// </summary>
-    public abstract class ContentSource
+    public abstract partial class ContentSource
     {
         #region Events
 

@@ -159,7 +159,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
         /// Leaves contextMenu null when no menu applies, for example after disposal or when the
         /// range is unknown.
         /// </summary>
-        public void LeftMenuTrigger(int rangeStart, out ContextMenu contextMenu)
+        public void LeftMenuTrigger(int rangeStart, out System.Windows.Controls.ContextMenu contextMenu)
         {
             contextMenu = null;
             if (Disposed)

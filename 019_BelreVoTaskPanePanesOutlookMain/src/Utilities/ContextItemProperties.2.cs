@@ -27,5 +27,10 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
         IsUnsupported = 0x00000080,				// IF we can't compute anything in Outlook, we'll enhance IsUnsupported to no search parent
         WasCreatedThere = 0x00000100,
         OnWritableCalendar = 0x00000200,
+
+        None = 0,
+        // The context manager's names: research data may be added, and a request to add it.
+        DataAdditionAllowed = CanAddResearchData,
+        DataAdditionRequestAvailable = SubjectOfRequestDataAdditionRequest,
     }
 }

@@ -318,8 +318,8 @@ public class CipEvaluator
         try
         {
             int tmpVal = (int)_loggingLevel;
-            fdsSettings.open(DebugSettingPath, (int)FDSSettingsKeyMode.KEYMODE_READ, (int)FDSSettingsKeyOpeningOption.OPEN_ANY);
-            fdsSettings.getDWORDValue(DebugSettingKeyName, ref tmpVal);
+            fdsSettings.open(DebugSettingPath, (int)FDSSettingsConstants.FDS_RA, (int)FDSSettingsConstants.FDS_MP);
+            fdsSettings.getDWORDValue(DebugSettingKeyName, out tmpVal);
             fdsSettings.close();
             _loggingLevel = (AtlasLoggingLevel)tmpVal;
         }

@@ -1022,13 +1022,13 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
                         Debug.WriteLine(
                             String.Format(
                                 "_outlook.CurrentSelectedItemKey:{0}/{1}",
-                                _selectionItemKey != null ? _selectionItemKey.EntryId : "null",
-                                _selectionItemKey != null ? _selectionItemKey.StoreId : "null"));
+                                _selectionItemKey != null ? _selectionItemKey.EntryID : "null",
+                                _selectionItemKey != null ? _selectionItemKey.StoreID : "null"));
                         Debug.WriteLine(
                             String.Format(
                                 "contextSnapshot.ObjKey:{0}/{1}",
-                                contentRelevantSnapshot.ObjKey.EntryId,
-                                contentRelevantSnapshot.ObjKey.StoreId));
+                                contentRelevantSnapshot.ObjKey.EntryID,
+                                contentRelevantSnapshot.ObjKey.StoreID));
                         // The editor window is used as the text source only when the snapshot's
                         // item is the current selection; otherwise the item's plain text is read.
                         applyDefaultContentSource = (_selectionItemKey != null) && _selectionItemKey.Equals(contentRelevantSnapshot.ObjKey);

@@ -1,4 +1,3 @@
-using BelreVo.TaskPane.Panes.OutlookMain.Contracts;
 using BelreVo.TaskPane.Panes.OutlookMain.Utilities;
 
 namespace BelreVo.TaskPane.Panes.OutlookMain.ViewModels

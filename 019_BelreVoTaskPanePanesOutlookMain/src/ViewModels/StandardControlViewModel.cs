@@ -22,6 +22,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.ViewModels
     using Controls;
     using Models;
     using Platform.Browser;
+    using HttpUtilities = BelreVo.TaskPane.Lib.Outlook.HttpUtilities;
     using Platform.Presentation.Typeahead;
     using Properties;
     using System.Windows.Forms;

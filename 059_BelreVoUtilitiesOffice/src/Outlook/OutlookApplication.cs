@@ -38,6 +38,8 @@ namespace BelreVo.Utilities.Office.Outlook
         {
             ExplorerEvents = 1,
             InspectorEvents = 2,
+            // The Outlook pane's (019) name: an inspector closing is one of the inspector's events.
+            InspectorClose = InspectorEvents,
         };
 
         public bool LaunchedProgrammatically { get; private set; }

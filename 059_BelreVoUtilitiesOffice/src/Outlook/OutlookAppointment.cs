@@ -977,6 +977,11 @@ namespace BelreVo.Utilities.Office.Outlook {
             CaptureUncaughtClose = 0x00020000,
             /// <summary>A meeting being cancelled sends its cancellation and closes: the sink takes both.</summary>
             MeetingCanceled = CaptureUserSend | CaptureUserClose,
+            // The names the Outlook pane (019) gives them: its own action's events reported as
+            // the user's (nothing captured), its send captured, no alert for a close not handled.
+            ReportEvents = None,
+            Send = CaptureUserSend,
+            DisableItemNotHandledAlert = CaptureUncaughtClose,
         }
         private enum OutlookAppointmentAction {
             Unknown,

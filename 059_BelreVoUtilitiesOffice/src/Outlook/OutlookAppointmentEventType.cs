@@ -28,6 +28,9 @@ namespace BelreVo.Utilities.Office.Outlook
         OutlookAppointmentEventCancelerInvitation = 1024,
         // The names the sidebar gives a meeting's cancellation and its forwarding.
         MeetingCancelled = OutlookAppointmentEventCancelerInvitation,
-        MeetingForwarded = 2048
+        MeetingForwarded = 2048,
+        // The Outlook pane's (019) names: no event, and a meeting accepted and sent.
+        None = Unknown,
+        ACTION_ACCEPT = Send
     }
 }

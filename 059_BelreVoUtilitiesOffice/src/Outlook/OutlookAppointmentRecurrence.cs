@@ -13,5 +13,7 @@ namespace BelreVo.Utilities.Office.Outlook
         // The names Chronos (063) gives a single appointment.
         OutlookAppointmentNotARecurringEvent = NonRecurring,
         NotRecurring = NonRecurring,
+        // The Outlook pane's (019) name.
+        None = NonRecurring,
     }
 }

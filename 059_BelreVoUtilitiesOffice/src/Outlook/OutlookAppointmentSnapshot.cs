@@ -21,6 +21,8 @@ namespace BelreVo.Utilities.Office.Outlook
 			/// Values are distinct powers of two so several changes can be combined in one field; a
 			/// new member must take the next free bit, 32.
 			/// </summary>
+			// Nothing changed (the Outlook pane's (019) name).
+			UNMODIFIED = 0,
 			Location = 1,
 			StartTime = 2,
 			EndTime = 4,

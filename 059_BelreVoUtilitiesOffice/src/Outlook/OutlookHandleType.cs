@@ -32,5 +32,12 @@ namespace BelreVo.Utilities.Office.Outlook
         // The names the sidebar (002, 019) gives them.
         Explorer = ExplorerWindow,
         Inspector = InspectorWindow,
+        // The names the Outlook pane (019) gives them: a mail's window in the explorer or its
+        // own (message) window, Word's editor in either, the Outlook window holding an editor.
+        EMAIL_WINDOW_TYPE = ExplorerWindow,
+        MESSAGE_WINDOW_TYPE = InspectorWindow,
+        WordExplorer = ExplorerWordEditor,
+        WordInspector = InspectorWordEditor,
+        Outlook = InspectorWindow,
     }
 }

@@ -15,5 +15,15 @@ namespace BelreVo.Utilities.Office.Outlook
         Appointment,
 
         Folder,
+
+        // An item open in an editor (a mail being written).
+        Editor,
+
+        // The names the Outlook pane (019) gives these.
+        UNKNOWN = Invalid,
+        None = Invalid,
+        Unclassified = Invalid,
+        Message = Mail,
+        olAppointment = Appointment,
     }
 }

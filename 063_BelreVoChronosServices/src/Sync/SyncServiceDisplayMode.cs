@@ -10,6 +10,8 @@ namespace BelreVo.Chronos.Services.Sync
         NotificationIconWithBalloon,
         ProgressBar,
         // The name the COI handler (001) gives the progress bar, a meter that blocks nothing.
-        Modeless = ProgressBar
+        Modeless = ProgressBar,
+        // The Outlook pane's (019) name: the sidebar's page shows the progress, so no icon.
+        SIDEBAR = Stealth
     }
 }

@@ -1,0 +1,49 @@
+using BelreVo.TaskPane.Lib;
+using BelreVo.TaskPane.Panes.OutlookMain.Models;
+using BelreVo.TaskPane.Panes.OutlookMain.Utilities;
+using Xunit;
+
+namespace BelreVo.TaskPane.Panes.OutlookMain.Tests
+{
+    /// <summary>
+    /// The Outlook main pane: how a mail's content is parsed (the mode the user set, lowered to the
+    /// parsing the user's features permit) and what the context items' facts make of the selected
+    /// item's properties.
+    /// </summary>
+    public class ContextTests
+    {
+        private static ParsingModeType ActualMode(ParsingModeType setting, bool manualPermitted, bool autoPermitted)
+        {
+            var mode = ParsingModeType.None;
+            Sta.Run(() =>
+            {
+                Globals.InitializeOfficeApplication(new Microsoft.Office.Interop.Outlook.ApplicationClass());
+                OutlookSidebarSettings.ParsingMode.Value = setting;
+                mode = new ParsingModeSetting(manualPermitted, autoPermitted).ActualMode;
+            });
+            return mode;
+        }
+
+        [Fact]
+        public void TheParsingModeIsLoweredToWhatTheFeaturesPermit()
+        {
+            Assert.Equal(ParsingModeType.Automatic, ActualMode(ParsingModeType.Automatic, true, true));
+            Assert.Equal(ParsingModeType.Manual, ActualMode(ParsingModeType.Automatic, true, false));
+            Assert.Equal(ParsingModeType.Disabled, ActualMode(ParsingModeType.Automatic, false, false));
+            Assert.Equal(ParsingModeType.Manual, ActualMode(ParsingModeType.Manual, true, false));
+            Assert.Equal(ParsingModeType.Disabled, ActualMode(ParsingModeType.Manual, false, true));
+        }
+
+        [Fact]
+        public void TheContextFactsGiveTheSelectedItemsPropertiesMemberByMember()
+        {
+            var evaluator = new CipEvaluator(null);
+
+            var properties = evaluator.SetPropertiesFromFacts(
+                CipEvaluatorFact.ItemCanBeAnalysed | CipEvaluatorFact.ItemIsSubjectOfEditor | CipEvaluatorFact.MeetingCanBeAdded);
+
+            Assert.Equal(ContextItemProperties.CanBeAnalysed | ContextItemProperties.IsSubjectOfEditor | ContextItemProperties.CanAddResearchData, properties);
+            Assert.Equal(ContextItemProperties.None, evaluator.SetPropertiesFromFacts(CipEvaluatorFact.None));
+        }
+    }
+}
