@@ -32,6 +32,39 @@ Public Class LinkedPiecesTests
 End Class
 
 ''' <summary>
+''' The linked item wizard's handlers (048's form on Xvfb): the pieces listed, what the selection allows.
+''' </summary>
+Public Class LinkedItemWizardTests
+
+    <Fact>
+    Public Sub AllPiecesSelectedAllowUnlinkButNoSourceOperationAndUnlinkEmptiesTheList()
+        Dim app As New Excel.Application
+        Dim sheet As Excel.Worksheet = app.Workbooks.Add().Worksheets(1)
+        Dim item As New iLinkedItem
+        Assert.True(item.LoadFromXMLStr(
+            "<Data vendor=""BelreVo""><Itm Full=""=120+35""><Prts><Prt V=""120"" T=""0"" /><Prt V=""35"" T=""1"" /></Prts></Itm></Data>"))
+        item.AppLinkedItem = New iLinkedItemXL With {.XLRange = sheet.Range("B4")}
+        Dim wizard As New iXlinkedItems
+        Try
+            wizard.ShowLinkObjects(LinkItemPieceCollection.CreateFromLinkItem(item))
+            wizard.SelectAll()
+
+            Assert.False(wizard.SelectionSupportsSourceOperation)
+            Assert.True(wizard.AnyCommentsOrContextLinksSelected)
+            Assert.False(wizard.OnlyCommentsOrContextLinksSelected)
+            Assert.True(wizard.SelectionSupportsUnlinkOperation)
+
+            wizard.UnLink()
+            wizard.SelectAll()
+            Assert.False(wizard.SelectionSupportsUnlinkOperation)
+            Assert.False(wizard.AnyCommentsOrContextLinksAvailable)
+        Finally
+            wizard.CloseLiw()
+        End Try
+    End Sub
+End Class
+
+''' <summary>
 ''' Which links a cell holds, as the undo and redo of the product ask (diUndoRedo).
 ''' </summary>
 Public Class LinkItemInfoTests
