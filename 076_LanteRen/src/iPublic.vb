@@ -28,8 +28,8 @@ Partial Public Class iPublic
 
     ''' <summary>
     ''' The event's ActionID (RalroMexWord.X) names iGlobal's method X, its button tag the argument;
-    ''' the method's result goes back as the event's dm.RetVal, its error number (0: done) as
-    ''' dm.ErrNumber. GetDMCoiHandler answers iGlobal itself, as the Word add-in's DM handler.
+    ''' the method's result goes back as the event's dm.RetVal (an error is logged). GetDMCoiHandler
+    ''' answers iGlobal itself, as the Word add-in's DM handler.
     ''' </summary>
     Public Sub ProcessCommand(coiEvent As ICoiEvent) Implements BelreVo.Interop.CoiDirector.ICoiComponent.ProcessCommand
         Dim lRetVal As Object = Nothing
@@ -43,7 +43,6 @@ Partial Public Class iPublic
         End If
         If lErr <> 0 Then Logger.LogError("LanteRen: " & coiEvent.ActionID & " failed (" & lErr & ")")
         coiEvent.SetProperty("dm.RetVal", lRetVal)
-        coiEvent.SetProperty("dm.ErrNumber", lErr)
     End Sub
 
 End Class
