@@ -9,6 +9,14 @@ namespace EvtaTra
     /// </summary>
     public class DMModalWindow : CompatibleWindow
     {
+        public DMModalWindow() : this(System.IntPtr.Zero)
+        {
+        }
+
+        public DMModalWindow(System.IntPtr parentWindowHandle) : base(parentWindowHandle)
+        {
+        }
+
         /// <summary>The dialog's registry key: one per dialog class.</summary>
         public virtual string SettingsKey => @"Software\BelreVo\RalroMex\Dialogs\" + GetType().Name;
 
