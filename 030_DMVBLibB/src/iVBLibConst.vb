@@ -15,6 +15,7 @@ Imports C = DMVBLibB.iVBLibConst
     Public Const dmProductVersion As String = "2013.1"
     Public Const dmProductBuild As String = "1"
     Public Const dmSelection As String = "Active Selection"
+    Public Const dmOfficeAppPPT As String = mConst.dmOfficeAppPPT
 
     'Start mConst Support
     Public Function dmBelreVo() As String

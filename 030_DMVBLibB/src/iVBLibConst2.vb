@@ -14,6 +14,19 @@ Public Class iVBLibConst2
     Public Const dmSrcFileTypeXLCharts As Integer = mConst.dmSrcFileTypeXLCharts
     Public Const dmSrcFileTypePPTOpen As Integer = mConst.dmSrcFileTypePPTOpen
     Public Const dmDestEmbWord As Integer = mConst.dmDestEmbWord
+    Public Const dmLocateOK As Integer = mConst.dmLocateOK
+    Public Const dmLocateOKButOldVers As Integer = mConst.dmLocateOKButOldVers
+    Public Const dmLocateLandmarkNA As Integer = mConst.dmLocateLandmarkNA
+    Public Const dmLocateReadOnly As Integer = mConst.dmLocateReadOnly
+    Public Const dmLocateOnHiddenWks As Integer = mConst.dmLocateOnHiddenWks
+    Public Const dmLocateSingleCellSel As Integer = mConst.dmLocateSingleCellSel
+    Public Const dmSrcFileTypeXLGroups As Integer = mConst.dmSrcFileTypeXLGroups
+    Public Const dmDestDMShape As Integer = mConst.dmDestDMShape
+    Public Const dmDestEmbXLS As Integer = mConst.dmDestEmbXLS
+    Public Const dmDestEmbXLC As Integer = mConst.dmDestEmbXLC
+    Public Const dmDestMSGraph As Integer = mConst.dmDestMSGraph
+    Public Const dmDestText As Integer = mConst.dmDestText
+    Public Const dmDestPowerPointTable As Integer = mConst.dmDestPowerPointTable
 
 Public ReadOnly Property dmColorUnchanged() As Integer
         Get
