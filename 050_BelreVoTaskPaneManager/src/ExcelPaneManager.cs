@@ -3,7 +3,7 @@ using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Manager.Containers;
 using BelreVo.TaskPane.Lib.Controls;
 using BelreVo.TaskPane.Manager.Controls;
-using BelreVo.TaskPane.Lib.Globals;
+using static BelreVo.TaskPane.Lib.Globals;
 
 namespace BelreVo.TaskPane.Manager
 {
@@ -17,7 +17,7 @@ namespace BelreVo.TaskPane.Manager
         /// </summary>
         /// <param name="suppressLoadOnInit">Flag to prevent loading the manager after reading the settings.json file.</param>
         internal ExcelPaneManager(bool suppressLoadOnInit)
-            : base(suppressLoadOnInit, SidebarSettings.Language, iterateManagersToSyncForRightToLeft: true)
+            : base(suppressLoadOnInit, SidebarSettings.Language, shouldLoadHotKeys: true)
         {
         }
 

@@ -8,14 +8,15 @@ using System.Windows;
 using System.Windows.Media;
 using BelreVo.Platform.Browser;
 using BelreVo.TaskPane.FuelService;
-using BelreVo.TaskPane.FuelService.Services.InsertTabInfoService;
+using static BelreVo.TaskPane.FuelService.Services.InsertTabInfoService;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Controls;
-using BelreVo.TaskPane.Lib.Globals;
+using static BelreVo.TaskPane.Lib.Globals;
 using BelreVo.TaskPane.Popout;
 using BelreVo.Utilities.Office;
 using BelreVo.Utilities.Office.PowerPoint;
-using Globals = BelreVo.TaskPane.Lib.Globals.Globals;
+using Globals = BelreVo.TaskPane.Lib.Globals;
+using Constants = BelreVo.TaskPane.Lib.Globals.Constants;
 
 #endregion
 
@@ -206,20 +207,20 @@ namespace BelreVo.TaskPane.Manager
                     TimeFlag.Time, () => InitializeTab(ServiceManager.InitializeService)),
                 new ActionIDCaller("ShowInsertTab", () => { ActivateTab(Constants.TabIdInsert, true); }, LoadFlag.Load,
                     TimeFlag.Time, () => InitializeTab(() => ServiceManager.GetInsertTabInfo(
-                        new InsertTabInfoArgsBase(OfficeAppInfo.Name), false))),
+                        new InsertTabInfoArgsBase(Globals.OfficeAppInfo.Name), false))),
                 new ActionIDCaller("ShowEditTab",
-                    () => { ActivateTab(Constants.TabIdEdit, OfficeAppInfo.Name == "Microsoft Excel"); }, LoadFlag.Load,
+                    () => { ActivateTab(Constants.TabIdEdit, Globals.OfficeAppInfo.Name == "Microsoft Excel"); }, LoadFlag.Load,
                     TimeFlag.Time, () => InitializeTab(()
-                        => ServiceManager.GetInsertTabInfo(new InsertTabInfoArgsBase(OfficeAppInfo.Name), false))),
+                        => ServiceManager.GetInsertTabInfo(new InsertTabInfoArgsBase(Globals.OfficeAppInfo.Name), false))),
                 new StringArgActionIDCaller("ShowOiRemoteTab", featureId => { ActivateTab(featureId,
-                    OfficeAppInfo.Name == "Microsoft Excel" || OfficeAppInfo.Name == "Microsoft PowerPoint" || OfficeAppInfo.Name == "Microsoft Word"); }, LoadFlag.Load,
+                    Globals.OfficeAppInfo.Name == "Microsoft Excel" || Globals.OfficeAppInfo.Name == "Microsoft PowerPoint" || Globals.OfficeAppInfo.Name == "Microsoft Word"); }, LoadFlag.Load,
                     TimeFlag.Time, () => InitializeTab(ServiceManager.InitializeService)),
-                new ActionIDCaller("ShowPitchlyTab", () => { ActivateTab(Constants.TabIdPitchly, OfficeAppInfo.Name == "Microsoft PowerPoint"); }, LoadFlag.Load,
+                new ActionIDCaller("ShowPitchlyTab", () => { ActivateTab(Constants.TabIdPitchly, Globals.OfficeAppInfo.Name == "Microsoft PowerPoint"); }, LoadFlag.Load,
                     TimeFlag.Time, () => InitializeTab(() => ServiceManager.GetInsertTabInfo(
-                        new InsertTabInfoArgsBase(OfficeAppInfo.Name), false))),
-                new ActionIDCaller("ShowCloudRefreshTab", () => { ActivateTab(Constants.TabIdCloudRefresh, OfficeAppInfo.Name == "Microsoft Excel"); }, LoadFlag.Load,
+                        new InsertTabInfoArgsBase(Globals.OfficeAppInfo.Name), false))),
+                new ActionIDCaller("ShowCloudRefreshTab", () => { ActivateTab(Constants.TabIdCloudRefresh, Globals.OfficeAppInfo.Name == "Microsoft Excel"); }, LoadFlag.Load,
                     TimeFlag.Time, () => InitializeTab(() => ServiceManager.GetInsertTabInfo(
-                        new InsertTabInfoArgsBase(OfficeAppInfo.Name), false))),
+                        new InsertTabInfoArgsBase(Globals.OfficeAppInfo.Name), false))),
                 new ActionIDCaller("FdsCodeRecalc_StartNotification", () => { OfficeMonitor.IsPollingPaused = true; },
                     LoadFlag.DoNotLoad, TimeFlag.DoNotTime),
                 new ActionIDCaller("FdsCodeRecalc_EndNotification", () => { OfficeMonitor.IsPollingPaused = false; },

@@ -4,7 +4,7 @@ using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Manager.Containers;
 using BelreVo.TaskPane.Lib.Controls;
 using BelreVo.TaskPane.Manager.Controls;
-using BelreVo.TaskPane.Lib.Globals;
+using static BelreVo.TaskPane.Lib.Globals;
 
 namespace BelreVo.TaskPane.Manager
 {
@@ -18,7 +18,7 @@ namespace BelreVo.TaskPane.Manager
         /// </summary>
         /// <param name="suppressLoadOnInit">Flag to prevent loading the manager after reading the settings.json file.</param>
         internal WordPaneManager(bool suppressLoadOnInit)
-            : base(suppressLoadOnInit, new CultureInfo("en-US"), iterateManagersToSyncForRightToLeft: false)
+            : base(suppressLoadOnInit, new CultureInfo("en-US"), shouldLoadHotKeys: false)
         {
             
         }

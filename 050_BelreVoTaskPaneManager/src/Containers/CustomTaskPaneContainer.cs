@@ -1,6 +1,8 @@
 using System;
 using System.Diagnostics.CodeAnalysis;
 using System.Drawing;
+using System.Globalization;
+using BelreVo.Interop.TaskPaneManager;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Lib.Controls;
 using Office = Microsoft.Office.Core;
@@ -181,6 +183,62 @@ namespace BelreVo.TaskPane.Manager.Containers
         {
             // Create a new CustomTaskPane in the propper window.
             EnsureCustomTaskPaneInCurrentWindow();
+        }
+
+        public override void ReparentToCurrentWindow(string newWindowTitle)
+        {
+            ReparentToCurrentWindow(_activeWindowDelegate());
+        }
+
+        /// <summary>
+        /// A width in pixels ("412.5" rounds); the docked pane takes it at once.
+        /// </summary>
+        public override void SetDockedWidth(string width)
+        {
+            if (_customTaskPane == null || !double.TryParse(width, NumberStyles.Float, CultureInfo.InvariantCulture, out var dockedWidth))
+                return;
+
+            _dockSettings.DockedWidth = (int)Math.Round(dockedWidth);
+            if (Docked)
+                _customTaskPane.Width = _dockSettings.DockedWidth;
+        }
+
+        /// <summary>
+        /// Keeps the pane of the active window; a pane of another window is removed and a new,
+        /// hidden one made in the active window with the stored settings.
+        /// </summary>
+        private void EnsureCustomTaskPaneInCurrentWindow()
+        {
+            var activeWindow = _activeWindowDelegate();
+            if (_customTaskPane != null && activeWindow == _activeWindowHandle)
+                return;
+
+            using (new VisibilitySink(this) { IsEnabled = true })
+            {
+                RemoveCustomTaskPane();
+
+                _customTaskPane = CustomTaskPaneHandler.CreateCustomTaskPane();
+                _customTaskPaneId = ((IWinformAxHost)_customTaskPane.ContentControl).GetID();
+                _activeWindowHandle = activeWindow;
+                _isVisible = false;
+
+                _customTaskPane.VisibleStateChange += CustomTaskPane_OnVisibleStateChange;
+                _customTaskPane.DockPositionStateChange += CustomTaskPane_OnDockPositionStateChange;
+                ApplySettings();
+            }
+        }
+
+        private void RemoveCustomTaskPane()
+        {
+            if (_customTaskPane == null)
+                return;
+
+            DetachControlFromHost();
+            _customTaskPane.VisibleStateChange -= CustomTaskPane_OnVisibleStateChange;
+            _customTaskPane.DockPositionStateChange -= CustomTaskPane_OnDockPositionStateChange;
+            _customTaskPane.Delete();
+            WinformAxHostRegister.DeRegister(_customTaskPaneId);
+            _customTaskPane = null;
         }
 
         private void AttachControlToHost(int id)

@@ -147,7 +147,7 @@ public class OutlookSidebarSettingsDialogViewModel : ViewModelBase
         LastFdsuplink = OutlookSidebarSettings.LastSyvarelLink.Value;
         CustomSyvarelLink = OutlookSidebarSettings.CustomSyvarelLink.Value;
 
-        CustomHomePageSelected = OutlookSidebarSettings.OnStartup.Value == OnStartupType.CustomHomePage;
+        CustomHomePageSelected = OutlookSidebarSettings.OnStartup.Value == OnStartupType.Custom;
 
         // Changes to the start-up choice must refresh CustomHomePageSelected, so the dialog
         // listens for them.

@@ -53,7 +53,7 @@ namespace BelreVo.TaskPane.Manager.ViewModel
 				// The message is looked up in the newly chosen language, so the user reads it in
 				// the language that takes effect.
 				var text = rm.GetString("LanguageChangedMsg", new CultureInfo(selectedLanguage.ToString()));
-				AlvatecMessageBox.Show(text);
+				FdsMessageBox.Show(text);
 			}
 		}
 		#endregion

@@ -20,7 +20,7 @@ namespace BelreVo.TaskPane.Manager.ViewModel
 		/// Built once per process and shared by all dialogs; a failed construction is logged and
 		/// cached as null, and callers then fall back to defaults.
 		/// </summary>
-		private static readonly Lazy<IPaneOrderSettings> _paneOrderSettings = new Lazy<IPaneOrderSettings>(() =>
+		private static readonly System.Lazy<IPaneOrderSettings> _paneOrderSettings = new System.Lazy<IPaneOrderSettings>(() =>
 		{
 			try
 			{
@@ -61,7 +61,7 @@ namespace BelreVo.TaskPane.Manager.ViewModel
 			DataNACustomString = SidebarSettings.DataNACustomString.Value;
 			IsDataNACustomized = DataNAType.Custom == SidebarSettings.DataNA.Value;
 			// Outside Insert mode the Custom entry is removed from the DataNA choices.
-			UpdateDataNAComboItems(Mode.SelectedComboBoxIndex != (int)ModeType.Insert); // remove when this is not Insert mode
+			UpdateDataNAComboItems(Mode.SelectedComboBoxIndex != (int)ModeType.EqFds); // remove when this is not Insert mode
 			DataPreview = new ComboBoxSettingViewModel(currentCulture, SidebarSettings.DataPreview.Value);
 			PowerPointDataPreview =
 				new ComboBoxSettingViewModel(currentCulture, SidebarSettings.PowerPointDataPreview.Value);
@@ -108,16 +108,14 @@ namespace BelreVo.TaskPane.Manager.ViewModel
 		{
 			get
 			{
-				// Insert and Pitchly both show the Insert tab; only Insert enables date and
-				// decimal formatting.
-				return Mode.SelectedComboBoxIndex == (int)ModeType.Insert ||
-				       Mode.SelectedComboBoxIndex == (int)ModeType.Pitchly;
+				// The Insert mode (EqFds) alone shows the advanced options.
+				return Mode.SelectedComboBoxIndex == (int)ModeType.EqFds;
 			}
 		}
 
 		public bool IsDataFormattingSupported
 		{
-			get { return Mode.SelectedComboBoxIndex == (int)ModeType.Insert; }
+			get { return Mode.SelectedComboBoxIndex == (int)ModeType.EqFds; }
 		}
 
 		public bool IsDbOrderLinkVisible
@@ -235,7 +233,7 @@ namespace BelreVo.TaskPane.Manager.ViewModel
 		{
 			try
 			{
-				UpdateDataNAComboItems(Mode.SelectedComboBoxIndex != (int)ModeType.Insert);
+				UpdateDataNAComboItems(Mode.SelectedComboBoxIndex != (int)ModeType.EqFds);
 				OnPropertyChanged(nameof(IsAdvancedOptionsSupported));
 				OnPropertyChanged(nameof(IsDataFormattingSupported));
 			}

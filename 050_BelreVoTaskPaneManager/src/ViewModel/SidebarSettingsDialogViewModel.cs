@@ -3,6 +3,7 @@ using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Drawing;
 using System.Globalization;
+using System.Linq;
 using System.Reflection;
 using System.Resources;
 using BelreVo.TaskPane.Lib;
@@ -59,10 +60,12 @@ public class ComboBoxSettingViewModel : ViewModelBase
 
         var type = comboBoxEnum.GetType();
 
-        // Starts at 1 because an enum's first field is its hidden value field, so n members give n
-        // items; item i is looked up for member value i-1, which assumes values run 0, 1, 2 and so
-        // on.
-        for (int i = 1; i < type.GetFields().Length; i++)
+        // One item per value, under the name that comes first (the panes' other names for a value
+        // are not shown again); item i is looked up for member value i-1, which assumes values run
+        // 0, 1, 2 and so on.
+        var names = type.GetFields(BindingFlags.Public | BindingFlags.Static)
+            .GroupBy(field => field.GetRawConstantValue()).Select(group => group.First().Name).ToList();
+        for (int i = 1; i <= names.Count; i++)
         {
             var item = new SettingItemViewModel(""); //item.Display is set below.
 
@@ -70,7 +73,7 @@ public class ComboBoxSettingViewModel : ViewModelBase
             var lastIndex = name.LastIndexOf(".", StringComparison.Ordinal) + 1;
             name = name.Substring(lastIndex);
             // Resource keys take the form "EnumTypeName_MemberName", e.g. "OnOff_Off".
-            var key = string.Format("{0}_{1}", name, Enum.GetName(comboBoxEnum.GetType(), i - 1));
+            var key = string.Format("{0}_{1}", name, names[i - 1]);
             // A missing key yields null, and the item shows blank.
             item.Display = TaskPaneResourceManager.GetString(key, languageCultureInfo);
             comboBoxItems.Add(item);
