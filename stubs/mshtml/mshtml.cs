@@ -10,15 +10,42 @@ namespace mshtml
         IHTMLElement parentElement { get; }
 
         string tagName { get; }
+
+        /// <summary>The document the element belongs to (an HTMLDocument).</summary>
+        object document { get; }
+
+        string innerText { get; set; }
+
+        /// <summary>The element's child elements (an IHTMLElementCollection).</summary>
+        object children { get; }
+    }
+
+    /// <summary>A list of a page's elements.</summary>
+    public interface IHTMLElementCollection : System.Collections.IEnumerable
+    {
+        int length { get; }
+
+        /// <summary>The element by name or id, or by its index.</summary>
+        object item(object name = null, object index = null);
     }
 
     public interface IHTMLElement2
     {
         int clientWidth { get; }
+
+        int clientTop { get; }
+
+        int clientLeft { get; }
+
+        int scrollTop { get; set; }
+
+        int scrollLeft { get; set; }
     }
 
     public interface IHTMLTableCell
     {
+        /// <summary>The cell's position in its row.</summary>
+        int cellIndex { get; }
     }
 
     /// <summary>
@@ -33,6 +60,36 @@ namespace mshtml
 
         /// <summary>Moves the range's end by count units; gives the units moved.</summary>
         int moveEnd(string Unit, int Count = 1);
+
+        /// <summary>Moves the whole range (collapsed) by count units; gives the units moved.</summary>
+        int move(string Unit, int Count = 1);
+
+        /// <summary>Makes the range empty at its start (true) or its end.</summary>
+        void collapse(bool Start = true);
+
+        /// <summary>Widens the range to take in the whole unit it is in.</summary>
+        bool expand(string Unit);
+
+        /// <summary>
+        /// Finds the text within count characters from the range (backward when count is negative);
+        /// the range becomes the text found.
+        /// </summary>
+        bool findText(string String, int count = 1073741823, int Flags = 0);
+
+        /// <summary>Sets one end of the range to an end of another ("StartToEnd", "EndToEnd", ...).</summary>
+        void setEndPoint(string how, IHTMLTxtRange SourceRange);
+
+        IHTMLTxtRange duplicate();
+
+        /// <summary>The element that holds the whole range.</summary>
+        IHTMLElement parentElement();
+
+        bool execCommand(string cmdID, bool showUI = false, object value = null);
+
+        /// <summary>The range's position from its document's top and left.</summary>
+        int offsetTop { get; }
+
+        int offsetLeft { get; }
     }
 
     /// <summary>
@@ -42,6 +99,21 @@ namespace mshtml
     {
         /// <summary>The window (or frame) that shows the document.</summary>
         IHTMLWindow2 parentWindow { get; }
+
+        IHTMLElement body { get; }
+
+        /// <summary>What the user selected on the page.</summary>
+        IHTMLSelectionObject selection { get; }
+    }
+
+    /// <summary>A page's selection.</summary>
+    public interface IHTMLSelectionObject
+    {
+        /// <summary>"None", "Text" or "Control".</summary>
+        string type { get; }
+
+        /// <summary>The selected text as a range (an IHTMLTxtRange).</summary>
+        object createRange();
     }
 
     /// <summary>
@@ -55,20 +127,42 @@ namespace mshtml
     /// <summary>A table of a page.</summary>
     public interface IHTMLTable
     {
+        object border { get; set; }
+
+        object borderColor { get; set; }
+
+        /// <summary>The table's header section, if any.</summary>
+        object tHead { get; }
+
+        IHTMLElementCollection rows { get; }
     }
 
     /// <summary>A row of a table.</summary>
     public interface IHTMLTableRow
     {
+        /// <summary>The row's position in its table.</summary>
+        int rowIndex { get; }
+
+        IHTMLElementCollection cells { get; }
     }
 
     /// <summary>The page's body.</summary>
     public interface IHTMLBodyElement
     {
+        IHTMLTxtRange createTextRange();
     }
 
     /// <summary>An event of the page, as its handlers get it.</summary>
     public interface IHTMLEventObj
     {
+        IHTMLElement srcElement { get; }
+
+        /// <summary>Where the event happened, in the window.</summary>
+        int x { get; }
+
+        int y { get; }
+
+        /// <summary>True stops the event from reaching the page's other handlers.</summary>
+        bool cancelBubble { get; set; }
     }
 }
