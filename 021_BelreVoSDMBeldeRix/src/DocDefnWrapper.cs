@@ -43,7 +43,7 @@ namespace BelreVo.SDM.BeldeRix
 
         public SdmSourceApp SourceApp
         {
-            set => DocDefn.SourceApp = value;
+            set => DocDefn.SourceApp = (iLinkLibConst.dmSourceApp)value;
         }
 
         public string ID => DocDefn.ID;

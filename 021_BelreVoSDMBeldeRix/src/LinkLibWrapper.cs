@@ -84,12 +84,12 @@ namespace BelreVo.SDM.BeldeRix
 
         public bool IsFdstpSourceApp(SdmSourceApp sourceApp)
         {
-            return LinkLibPublic.IsFdstpSourceApp(sourceApp);
+            return LinkLibPublic.IsFdstpSourceApp((DMLinkLibB.iLinkLibConst.dmSourceApp)sourceApp);
         }
 
         public bool IsSrcDocMgrOnlineApp(SdmSourceApp sourceApp)
         {
-            return LinkLibPublic.IsSrcDocMgrOnlineApp(sourceApp);
+            return LinkLibPublic.IsSrcDocMgrOnlineApp((DMLinkLibB.iLinkLibConst.dmSourceApp)sourceApp);
         }
 
         public SourceWrapper NewSourceFromXML(string xmlString, string decryptionKey, bool unicodeReadable)
@@ -110,7 +110,7 @@ namespace BelreVo.SDM.BeldeRix
         /// </summary>
         public bool IsSrcDocMgrPdfApp(SdmSourceApp vSourceApp)
         {
-            return LinkLibPublic.IsSrcDocMgrPdfApp(vSourceApp);
+            return LinkLibPublic.IsSrcDocMgrPdfApp((DMLinkLibB.iLinkLibConst.dmSourceApp)vSourceApp);
         }
 
         public void DMActivateWindow(IntPtr handleWindow)

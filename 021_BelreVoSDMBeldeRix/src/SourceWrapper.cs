@@ -69,7 +69,7 @@ namespace BelreVo.SDM.BeldeRix
         
         public SdmSourceApp SourceApp
         {
-            set => LinkSource.SourceApp = value;
+            set => LinkSource.SourceApp = (iLinkLibConst.dmSourceApp)value;
         }
 
         public string Context
@@ -121,7 +121,7 @@ namespace BelreVo.SDM.BeldeRix
         {
             // Version and mode are written first; mode defaults to the first value of
             // SelectionMode when omitted.
-            PDFVersion = iSource.PdfVersions.Pdf15;
+            PDFVersion = iSource.PdfVersions.Pdfium;
             PDFSelectionMode = mode;
             PDFPageNumber = textExtent.Location.Page;
 

@@ -53,4 +53,10 @@ Public Class iAppConn
     End Function
 
 #End Region
+    ''' <summary>
+    ''' The Excel add-in's dispatcher (RensaLor.Dispatcher), which takes the links sent to Excel.
+    ''' </summary>
+    Public Function XLCOMObj() As Object
+        Return CreateObject("RensaLor.Dispatcher")
+    End Function
 End Class

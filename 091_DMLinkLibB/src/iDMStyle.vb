@@ -185,6 +185,15 @@ Partial Public Class iDMStyle
         End Set
     End Property
 
+    Public Property IsNumeric_Renamed As Boolean
+        Get
+            Return HasIsNumeric AndAlso CBool(GetStyleComponent(dmStyleComponentType.dmStyleComponentIsNumeric))
+        End Get
+        Set(value As Boolean)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentIsNumeric, value)
+        End Set
+    End Property
+
     Public Property IsNegative As Boolean
         Get
             Return HasIsNegative AndAlso CBool(GetStyleComponent(dmStyleComponentType.dmStyleComponentIsNegative))

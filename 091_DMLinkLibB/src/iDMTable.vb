@@ -126,6 +126,88 @@ ErrHandler:
 #End Region
 
 
+    ''' <summary>
+    ''' The cell at a row and column (both from 1), made on first use; Nothing outside the table.
+    ''' </summary>
+    Public ReadOnly Property Cell(vRowIndex As Integer, vColIndex As Integer) As iDMTableCell
+        Get
+            If gTableCellMatrix Is Nothing OrElse vRowIndex < 1 OrElse vColIndex < 1 OrElse vRowIndex > UBound(gTableCellMatrix, 1) OrElse vColIndex > UBound(gTableCellMatrix, 2) Then Return Nothing
+            Dim lCell = TryCast(gTableCellMatrix(vRowIndex, vColIndex), iDMTableCell)
+            If lCell Is Nothing Then
+                lCell = New iDMTableCell
+                lCell.Place(Me, vRowIndex, vColIndex)
+                gTableCellMatrix(vRowIndex, vColIndex) = lCell
+            End If
+            Return lCell
+        End Get
+    End Property
+
+    ''' <summary>Takes every cell out of the table; its size stays.</summary>
+    Public Sub Clear()
+        If gTableCellMatrix Is Nothing Then Return
+        ReDim gTableCellMatrix(UBound(gTableCellMatrix, 1), UBound(gTableCellMatrix, 2))
+    End Sub
+
+    ''' <summary>Row headers from the cells' text ranges; no column headers.</summary>
+    Public Sub StoreCellContextInfo()
+        StoreCellContextInfo(GetRowHeadersFromTextRange(), Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' A cell holding only a currency sign is joined to the number on its right, one holding
+    ''' only "%" or ")" to the number on its left; the sign's cell is left empty.
+    ''' </summary>
+    Public Sub ConsolidateFormatChars()
+        If gTableCellMatrix Is Nothing Then Return
+        For Each lCell In Cells()
+            Dim lChar = Trim(lCell.Text)
+            Dim lRow = lCell.RowIndex, lCol = lCell.ColIndex
+            If lChar = "$" OrElse lChar = "€" OrElse lChar = "£" Then
+                If lCol < UBound(gTableCellMatrix, 2) AndAlso IsCellNumeric(lRow, lCol + 1) Then
+                    Cell(lRow, lCol + 1).Text = lChar & Trim(Cell(lRow, lCol + 1).Text)
+                    lCell.Text = ""
+                End If
+            ElseIf lChar = "%" OrElse lChar = ")" Then
+                If lCol > 1 AndAlso IsCellNumeric(lRow, lCol - 1) Then
+                    Cell(lRow, lCol - 1).Text = Trim(Cell(lRow, lCol - 1).Text) & lChar
+                    lCell.Text = ""
+                End If
+            End If
+        Next
+    End Sub
+
+    Private Function IsCellNumeric(vRowIndex As Integer, vColIndex As Integer) As Boolean
+        Dim lCell = TryCast(gTableCellMatrix(vRowIndex, vColIndex), iDMTableCell)
+        Return lCell IsNot Nothing AndAlso IsNumeric(Replace(Replace(lCell.Text, "(", ""), ",", ""))
+    End Function
+
+    ''' <summary>Removes the rows whose cells are all empty; the rows below move up.</summary>
+    Public Sub DeleteBlankRows()
+        If gTableCellMatrix Is Nothing Then Return
+        Dim lKeep = Enumerable.Range(1, UBound(gTableCellMatrix, 1)).Where(Function(r) Cells().Any(Function(c) c.RowIndex = r AndAlso Trim(c.Text) <> "")).ToList()
+        Rebuild(lKeep, Enumerable.Range(1, UBound(gTableCellMatrix, 2)).ToList())
+    End Sub
+
+    ''' <summary>Removes the columns whose cells are all empty; the columns on the right move left.</summary>
+    Public Sub DeleteBlankColumns()
+        If gTableCellMatrix Is Nothing Then Return
+        Dim lKeep = Enumerable.Range(1, UBound(gTableCellMatrix, 2)).Where(Function(col) Cells().Any(Function(c) c.ColIndex = col AndAlso Trim(c.Text) <> "")).ToList()
+        Rebuild(Enumerable.Range(1, UBound(gTableCellMatrix, 1)).ToList(), lKeep)
+    End Sub
+
+    Private Sub Rebuild(vRows As List(Of Integer), vCols As List(Of Integer))
+        Dim lOld = gTableCellMatrix
+        Dim lNew(vRows.Count, vCols.Count) As Object
+        For r As Integer = 1 To vRows.Count
+            For c As Integer = 1 To vCols.Count
+                Dim lCell = TryCast(lOld(vRows(r - 1), vCols(c - 1)), iDMTableCell)
+                If lCell IsNot Nothing Then lCell.Place(Me, r, c) : lNew(r, c) = lCell
+            Next
+        Next
+        gTableCellMatrix = lNew
+        gRowCount = vRows.Count
+    End Sub
+
     Public ReadOnly Property RowCount As Integer
         Get
             Return gRowCount

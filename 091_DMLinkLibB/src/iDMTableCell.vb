@@ -173,6 +173,31 @@ Partial Public Class iDMTableCell
     ''' <summary>
     ''' What the cell's value means: the headers of its row and its column.
     ''' </summary>
+    ''' <summary>The cell's text: the text it was given, else its text range's.</summary>
+    Public Property Text As String
+        Get
+            If gText IsNot Nothing Then Return gText
+            If HasTextRange Then Return TextRange.Text
+            Return ""
+        End Get
+        Set(value As String)
+            gText = value
+        End Set
+    End Property
+
+    Public ReadOnly Property Style As iDMStyle
+        Get
+            If gDMStyle Is Nothing Then gDMStyle = New iDMStyle
+            Return gDMStyle
+        End Get
+    End Property
+
+    Friend Sub Place(vTable As iDMTable, vRowIndex As Integer, vColIndex As Integer)
+        gParentTable = vTable
+        gRowIndex = vRowIndex
+        gColIndex = vColIndex
+    End Sub
+
     Public Sub SetCellContext(ByVal vRowHeader As String, ByVal vColumnHeader As String)
         gContext = Trim(vRowHeader & " " & vColumnHeader)
         gContextSet = True

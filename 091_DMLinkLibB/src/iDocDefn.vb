@@ -172,11 +172,56 @@ ErrHandler:
         Return True
     End Function
 
-    Public ReadOnly Property SourceApp() As iLinkLibConst.dmSourceApp
+    Public Property SourceApp() As iLinkLibConst.dmSourceApp
         Get
             Return gSourceApp
         End Get
+        Set(value As iLinkLibConst.dmSourceApp)
+            gSourceApp = value
+        End Set
     End Property
+
+    Public WriteOnly Property FdsSerial() As String
+        Set(value As String)
+            gSerial = value
+        End Set
+    End Property
+
+    Public WriteOnly Property FdsUsername() As String
+        Set(value As String)
+            gUsername = value
+        End Set
+    End Property
+
+    Public ReadOnly Property ID() As String
+        Get
+            Return gID
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Defines the document as a PDF at vLocation: where its body starts, its size (pages) and its
+    ''' file size; the location becomes its only one.
+    ''' </summary>
+    Public Sub LoadFromPDFDoc(vLocation As String, vDocBodyStart As String, vDocSize As Integer, vFileSize As Integer)
+        DocLocations = New Collection
+        DocLocations.Add(vLocation)
+        gDocBodyStart = vDocBodyStart
+        DocSize = vDocSize
+        gFileSize = vFileSize
+    End Sub
+
+    ''' <summary>
+    ''' Where the document may be: its locations, then its alternative path, each once.
+    ''' </summary>
+    Public Function PossibleDocLocations() As Collection
+        Dim lResult As New Collection
+        For Each lLocation In DocLocations
+            If Not lResult.Contains(CStr(lLocation)) Then lResult.Add(lLocation, CStr(lLocation))
+        Next
+        If Not String.IsNullOrEmpty(AltPath) AndAlso Not lResult.Contains(AltPath) Then lResult.Add(AltPath, AltPath)
+        Return lResult
+    End Function
 
     Public Property FdsDocName() As String
         Get

@@ -49,4 +49,112 @@ Public Class iLinkLibPublic
     Public Function IsSrcDocMgrPdfApp(vSourceApp As iLinkLibConst.dmSourceApp) As Boolean
         Return vSourceApp = iLinkLibConst.dmSourceApp.dmSrcPDFX OrElse vSourceApp = iLinkLibConst.dmSourceApp.dmSrcWebLink
     End Function
+    ''' <summary>
+    ''' Loads the library for this caller (its products list), once; vLoaded tells whether it is loaded.
+    ''' </summary>
+    Public Sub NewPublic(ByRef vLoaded As Boolean)
+        If Not LinkLibLoaded Then
+            If LinkLibProducts Is Nothing Then LinkLibProducts = New Microsoft.VisualBasic.Collection
+            LinkLibLoaded = True
+        End If
+        vLoaded = LinkLibLoaded
+    End Sub
+
+    Public Function NewSource() As iSource
+        Return New iSource
+    End Function
+
+    Public Function NewDocDefn() As iDocDefn
+        Return New iDocDefn
+    End Function
+
+    Public Function NewDMTable(vRowCount As Integer, vColCount As Integer) As iDMTable
+        Dim lTable As New iDMTable
+        lTable.Create(vRowCount, vColCount)
+        Return lTable
+    End Function
+
+    Public Function NewAppConn() As iAppConn
+        Return New iAppConn
+    End Function
+
+    ''' <summary>
+    ''' A source read from its stored XML (the Src element); Nothing when the XML does not load.
+    ''' </summary>
+    Public Function NewSourceFromXML(vXML As String, vDecryptionKey As String, vUnicodeReadable As Boolean) As iSource
+        Dim lSource As New iSource
+        If lSource.LoadFromXMLStr(vXML) Then Return lSource
+        Return Nothing
+    End Function
+
+    Public Function NewLinkedPart(vSource As iSource, vCurrentValue As Object, vInstance As Integer) As iLinkedPart
+        Return New iLinkedPart With {.Source = vSource, .CurrentValue = vCurrentValue, .Instance = vInstance}
+    End Function
+
+    ''' <summary>
+    ''' The linked parts as one array, in their order, as the target application takes them.
+    ''' </summary>
+    Public Function VarFromLinkedParts(vLinkedParts As DMUtilities.CompatibleCollection, vKey As String, vUnicodeReadable As Boolean, vIgnoreStored As Boolean) As Object
+        If vLinkedParts Is Nothing Then Return Nothing
+        Return vLinkedParts.Cast(Of Object).ToArray()
+    End Function
+
+    ''' <summary>True for the workstation's own documents.</summary>
+    Public Function IsFdstpSourceApp(vSourceApp As iLinkLibConst.dmSourceApp) As Boolean
+        Return vSourceApp = iLinkLibConst.dmSourceApp.dmSourceAppBelreVo
+    End Function
+
+    Public Function IsSrcDocMgrOnlineApp(vSourceApp As iLinkLibConst.dmSourceApp) As Boolean
+        Return vSourceApp = iLinkLibConst.dmSourceApp.dmSourceAppDocMgrHtmlOnline OrElse vSourceApp = iLinkLibConst.dmSourceApp.dmSourceAppDocMgrPdfOnline
+    End Function
+
+    Public Sub DMActivateWindow(vHwnd As Integer)
+        DMVBLibB.iWinAPI.ReallySetForegroundWindow(New IntPtr(vHwnd))
+    End Sub
+
+    Public Function GetBasicSetting(vName As String, Optional vFactoryDefault As String = "") As String
+        Return mDom.GetBasicSetting(vName, vFactoryDefault)
+    End Function
+
+    Public Sub SetBasicSetting(vName As String, vValue As String)
+        mDom.SetBasicSetting(vName, vValue)
+    End Sub
+
+    ''' <summary>The text appended to a linked formula in Excel (e.g. "*1000").</summary>
+    Public Property AdjustmentXL As String
+        Get
+            Return GetBasicSetting("AdjustmentXL", "")
+        End Get
+        Set(value As String)
+            SetBasicSetting("AdjustmentXL", value)
+        End Set
+    End Property
+
+    Public Property Factor As String
+        Get
+            Return GetBasicSetting("Factor", "1")
+        End Get
+        Set(value As String)
+            SetBasicSetting("Factor", value)
+        End Set
+    End Property
+
+    ''' <summary>1 activates the target application after an export, 2 leaves it.</summary>
+    Public Property ActivateTargetAppOnExport As Short
+        Get
+            Return CShort(Val(GetBasicSetting("ActivateTargetAppOnExport", "1")))
+        End Get
+        Set(value As Short)
+            SetBasicSetting("ActivateTargetAppOnExport", CStr(value))
+        End Set
+    End Property
+
+    Public Property MoveDownXL As Boolean
+        Get
+            Return CBool(GetBasicSetting("MoveDownXL", "True"))
+        End Get
+        Set(value As Boolean)
+            SetBasicSetting("MoveDownXL", CStr(value))
+        End Set
+    End Property
 End Class

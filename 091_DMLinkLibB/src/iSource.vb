@@ -114,10 +114,24 @@ Partial Public Class iSource
     ''' <summary>
     ''' The fresh value the document gave for the source (vRefresh: as the last update left it).
     ''' </summary>
-    Public ReadOnly Property UpdateValue(Optional vRefresh As Boolean = False) As Object
+    ''' Setting it stores the text as a number where vAttemptNumeric and it parses in
+    ''' vCultureForParsing (with vOnlyNumeric, text that does not parse is not kept), with who
+    ''' updated it and when.
+    Public Property UpdateValue(Optional vAttemptNumeric As Boolean = False, Optional vOnlyNumeric As Boolean = False, Optional vUpdateUser As String = "", Optional vUpdateTime As Date = Nothing, Optional vCultureForParsing As Globalization.CultureInfo = Nothing) As Object
         Get
             Return gUpdateValue
         End Get
+        Set(value As Object)
+            Dim lNumber As Double
+            Dim lText As String = If(value Is Nothing, "", value.ToString())
+            If vAttemptNumeric AndAlso Double.TryParse(lText, Globalization.NumberStyles.Any, If(vCultureForParsing, Globalization.CultureInfo.CurrentCulture), lNumber) Then
+                gUpdateValue = lNumber
+            Else
+                gUpdateValue = If(vOnlyNumeric, Nothing, value)
+            End If
+            gUpdateUser = vUpdateUser
+            gUpdateTime = vUpdateTime
+        End Set
     End Property
 
     ''' <summary>The PDF page of the source (0 is the first page).</summary>
@@ -127,6 +141,70 @@ Partial Public Class iSource
         End Get
         Set(value As Integer)
             gPDFPageNumber = value
+        End Set
+    End Property
+
+    Public Property PDFVersion() As PdfVersions
+        Get
+            Return CType(gPDFVersion, PdfVersions)
+        End Get
+        Set(value As PdfVersions)
+            gPDFVersion = value
+        End Set
+    End Property
+
+    Public Property PDFSelectionMode() As SelectionMode
+        Get
+            Return ConvertToSelectionMode(gPDFSelectionMode)
+        End Get
+        Set(value As SelectionMode)
+            gPDFSelectionMode = value
+        End Set
+    End Property
+
+    ''' <summary>The selection's rectangle on the PDF page, and the page's rotation.</summary>
+    Public Property PDFRectLeft() As Integer
+        Get
+            Return gRectLeft
+        End Get
+        Set(value As Integer)
+            gRectLeft = value
+        End Set
+    End Property
+
+    Public Property PDFRectTop() As Integer
+        Get
+            Return gRectTop
+        End Get
+        Set(value As Integer)
+            gRectTop = value
+        End Set
+    End Property
+
+    Public Property PDFRectRight() As Integer
+        Get
+            Return gRectRight
+        End Get
+        Set(value As Integer)
+            gRectRight = value
+        End Set
+    End Property
+
+    Public Property PDFRectBottom() As Integer
+        Get
+            Return gRectBottom
+        End Get
+        Set(value As Integer)
+            gRectBottom = value
+        End Set
+    End Property
+
+    Public Property PDFRectRotation() As Integer
+        Get
+            Return gRectRotation
+        End Get
+        Set(value As Integer)
+            gRectRotation = value
         End Set
     End Property
 

@@ -15,7 +15,21 @@ namespace BelreVo.SDM.Lib.Models
             Text = string.Empty;
         }
 
+        public TextExtent(string text, PageRect location, int pageRotation)
+        {
+            Text = text ?? string.Empty;
+            Location = location;
+            PageRotation = pageRotation;
+        }
+
         public string Text { get; private set; }
+
+        /// <summary>Where the text stands: its page and its rectangle on that page.</summary>
+        public PageRect Location { get; private set; }
+
+        public int PageRotation { get; private set; }
+
+        public int PageNumber => Location.Page;
 
         public string CultureDependentContent => Text;
 
