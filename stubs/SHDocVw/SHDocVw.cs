@@ -10,6 +10,9 @@ namespace SHDocVw
     {
         /// <summary>The page's document (mshtml's HTMLDocument).</summary>
         object Document { get; }
+
+        /// <summary>The browser's window handle.</summary>
+        int HWND { get; }
     }
 
     /// <summary>

@@ -40,6 +40,11 @@ namespace mshtml
         int scrollTop { get; set; }
 
         int scrollLeft { get; set; }
+
+        int clientHeight { get; }
+
+        /// <summary>The height of the element's content, scrolled or not.</summary>
+        int scrollHeight { get; }
     }
 
     public interface IHTMLTableCell
@@ -80,6 +85,17 @@ namespace mshtml
         void setEndPoint(string how, IHTMLTxtRange SourceRange);
 
         IHTMLTxtRange duplicate();
+
+        /// <summary>The range covers the text of the element (and nothing else).</summary>
+        void moveToElementText(IHTMLElement element);
+
+        bool isEqual(IHTMLTxtRange range);
+
+        /// <summary>
+        /// Compares an end of this range with an end of another ("StartToEnd": this start with its
+        /// end): -1 before, 0 at, 1 after.
+        /// </summary>
+        int compareEndPoints(string how, IHTMLTxtRange SourceRange);
 
         /// <summary>The element that holds the whole range.</summary>
         IHTMLElement parentElement();
