@@ -1,3 +1,5 @@
+using System.Linq;
+using BelreVo.Interop.BelreVoUserInfo;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Panes.OutlookMain.Models;
 using BelreVo.TaskPane.Panes.OutlookMain.Utilities;
@@ -44,6 +46,28 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Tests
 
             Assert.Equal(ContextItemProperties.CanBeAnalysed | ContextItemProperties.IsSubjectOfEditor | ContextItemProperties.CanAddResearchData, properties);
             Assert.Equal(ContextItemProperties.None, evaluator.SetPropertiesFromFacts(CipEvaluatorFact.None));
+        }
+
+        [Fact]
+        public void AMailsTextIsSplitIntoWordsAndItsProperNounsFound()
+        {
+            StandInSignIn.SignIn("jdoe", "123456");
+            try
+            {
+                var words = WordSplitter.Process("Met Jane Smith of ACME Corp (London) today with J. R. Jones.");
+
+                Assert.Equal(new[] { "Met", "Jane", "Smith", "of", "ACME", "Corp", null, "London", null, "today", "with", "J.", "R.", "Jones" },
+                    words.Entries.Select(word => word.Contents));
+
+                var nouns = new EnglishNounIdentifier().Process(words);
+
+                Assert.Equal(new[] { "Jane Smith", "ACME Corp", "London", "J. R. Jones" }, nouns.Select(noun => noun.Contents));
+                Assert.Equal(4, nouns[0].Index);
+            }
+            finally
+            {
+                StandInSignIn.SignOut();
+            }
         }
     }
 }
