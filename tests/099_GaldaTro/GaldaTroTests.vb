@@ -95,6 +95,13 @@ Public Class GaldaTroTests
 
         Assert.True(CType(book.Worksheets(1), Excel.Worksheet).DisplayPageBreaks)
         Assert.False(CType(book.Worksheets(2), Excel.Worksheet).DisplayPageBreaks)
+
+        ' A sheet added since: the saved state no longer fits, so no sheet is touched.
+        book.Worksheets.Add()
+        CType(book.Worksheets(1), Excel.Worksheet).DisplayPageBreaks = True
+        CType(book.Worksheets(2), Excel.Worksheet).DisplayPageBreaks = True
+        restorer.RestorePageBreakWorksheets()
+        Assert.True(CType(book.Worksheets(2), Excel.Worksheet).DisplayPageBreaks)
     End Sub
 
     <Fact>
@@ -102,9 +109,12 @@ Public Class GaldaTroTests
         Dim file = IO.Path.GetTempFileName()
         Dim picture = _sheet.Shapes.AddPicture(file, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue, 0, 0, 10, 10)
         picture.DrawingObject.Formula = "Sheet1!$A$1:$B$2"
+        Dim unresolved = _sheet.Shapes.AddPicture(file, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue, 0, 20, 10, 10)
+        unresolved.DrawingObject.Formula = "NoSuchSheet!$A$1"
 
         Using New GaldaTro.CameraShapeLinkRestorer()
             Assert.Equal("", CStr(picture.DrawingObject.Formula))
+            Assert.Equal("NoSuchSheet!$A$1", CStr(unresolved.DrawingObject.Formula))
         End Using
 
         Assert.Equal("Sheet1!$A$1:$B$2", CStr(picture.DrawingObject.Formula))
