@@ -24,6 +24,9 @@ namespace BelreVo.Interop.OfficeProgressMeter
         PROGRESSMETER_SUCCESSFUL = PROGRESSMETER_RESULT_SUCCESS,
         PROGRESSMETER_USERCANCELLED = PROGRESSMETER_RESULT_CANCEL,
 
+        // The name 051's silent meter answers every call with.
+        PROGRESSMETER_RESULT_S_OK = PROGRESSMETER_RESULT_SUCCESS,
+
         // The names LEO's meter (043) gives them.
         OK = PROGRESSMETER_RESULT_SUCCESS,
         USER_CANCEL = PROGRESSMETER_RESULT_CANCEL,
