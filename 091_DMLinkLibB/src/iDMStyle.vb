@@ -22,6 +22,10 @@ Partial Public Class iDMStyle
         dmNumberTypeDate = 4
         dmNumberTypeYearOnly = 5
         dmNumberTypebp = 6
+        dmCurrency = dmNumberTypeCurrency
+        dmPercent = dmNumberTypePercent
+        dmDate = dmNumberTypeYearOnly
+        dmFullDate = dmNumberTypeDate
     End Enum
 
     Public Enum dmStyleAlignHorizontalType
@@ -211,4 +215,9 @@ Partial Public Class iDMStyle
             SetStyleComponent(dmStyleComponentType.dmStyleComponentDecimalPlaces, value)
         End Set
     End Property
+
+    ''' <summary>The style as one value (a row per component: whether it is set, and its value).</summary>
+    Public Function GetVar() As Object
+        Return gStyleVar
+    End Function
 End Class

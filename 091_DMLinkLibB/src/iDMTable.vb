@@ -228,4 +228,20 @@ ErrHandler:
         Next
         Return result
     End Function
+
+    ''' <summary>The table's cell texts as one array (rows and columns from 1), as the target application takes it.</summary>
+    Public Function GetVar() As Object
+        If gTableCellMatrix Is Nothing Then Return Nothing
+        Dim lVar(UBound(gTableCellMatrix, 1), UBound(gTableCellMatrix, 2)) As Object
+        For Each lCell In Cells()
+            lVar(lCell.RowIndex, lCell.ColIndex) = lCell.Text
+        Next
+        Return lVar
+    End Function
+
+    ''' <summary>A header's text as a context: line breaks and runs of spaces made single spaces, trimmed.</summary>
+    Public Shared Function CleanStringForContext(ByVal vText As String) As String
+        If vText Is Nothing Then Return ""
+        Return Trim(System.Text.RegularExpressions.Regex.Replace(vText, "[\s\u00A0]+", " "))
+    End Function
 End Class

@@ -173,6 +173,12 @@ Partial Public Class iDMTableCell
     ''' <summary>
     ''' What the cell's value means: the headers of its row and its column.
     ''' </summary>
+    Public ReadOnly Property Context As String
+        Get
+            Return gContext
+        End Get
+    End Property
+
     ''' <summary>The cell's text: the text it was given, else its text range's.</summary>
     Public Property Text As String
         Get

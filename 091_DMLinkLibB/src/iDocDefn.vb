@@ -240,4 +240,42 @@ ErrHandler:
             Return String.Join(";", DocLocations.Cast(Of Object).Select(Function(l) CStr(l)))
         End Get
     End Property
+
+    ''' <summary>
+    ''' The definition as one value (its fields in a fixed order), to copy it into another
+    ''' definition.
+    ''' </summary>
+    Public Property Var() As Object
+        Get
+            Return New Object() {DocLocations, FdsDocUrl, AltPath, LocationMarkup, DocSize, CompanyName, DocClass, PeriodEnd,
+                MosInPeriod, FriendlyName, Description, LastModifiedBy, LastModifiedWhen, COrder, Version, gFileSize,
+                gDocBodyStart, gSourceApp, gUsername, gSerial, gFdsDocName, gID}
+        End Get
+        Set(ByVal vVar As Object)
+            Dim v = CType(vVar, Object())
+            DocLocations = New Collection
+            For Each lLocation In CType(v(0), Collection)
+                DocLocations.Add(lLocation)
+            Next
+            FdsDocUrl = v(1) : AltPath = v(2) : LocationMarkup = v(3) : DocSize = v(4) : CompanyName = v(5)
+            DocClass = v(6) : PeriodEnd = v(7) : MosInPeriod = v(8) : FriendlyName = v(9) : Description = v(10)
+            LastModifiedBy = v(11) : LastModifiedWhen = v(12) : COrder = v(13) : Version = v(14) : gFileSize = v(15)
+            gDocBodyStart = v(16) : gSourceApp = v(17) : gUsername = v(18) : gSerial = v(19) : gFdsDocName = v(20) : gID = v(21)
+        End Set
+    End Property
+
+    ''' <summary>Where a copy of the document's page is kept on this machine (by the definition's ID).</summary>
+    Public ReadOnly Property LocationCache() As String
+        Get
+            Return IO.Path.Combine(IO.Path.GetTempPath(), "DMCache_" & gID & ".htm")
+        End Get
+    End Property
+
+    ''' <summary>Defines the document as the page vHTMLDoc shows: its address, where its body starts and its size.</summary>
+    Public Sub LoadFromHTMLDoc(ByVal vHTMLDoc As mshtml.HTMLDocument)
+        Dim lLocation As New iLocation
+        DocLocations = New Collection
+        DocLocations.Add(lLocation.GetURLUnencoded(vHTMLDoc))
+        lLocation.HTMLDocInfo(vHTMLDoc, gDocBodyStart, DocSize)
+    End Sub
 End Class

@@ -58,6 +58,13 @@ Public Class iLinkLibConst
         dmLocateFileFoundButReadOnly = 45
         dmLocateDMSNA = 46
         dmLocateContentsDontMatch = 47
+        dmNoCacheExists = 48
+        dmSourceOpened = dmLocateOK
+        dmDocNotOpen = dmLocateNoHTMLDoc
+        dmDMTextRangeNoLongerExists = dmLocateNoHTMLTxtRange
+        dmDMElementNoLongerExists = dmLocateNoHTMLElement
+        dmUnKnownNavmethod = dmLocateWrongMethodSourceApp
+        dmBadSourceObject = dmLocateNoSourceObject
         'change the following value so we can throw the exception
         dmLocateUserAbortNoMsg = 100
     End Enum
@@ -84,6 +91,11 @@ Public Class iLinkLibConst
         dmSrcPDFX = dmSourceAppDocMgrPdf
         ''' <summary>A PDF linked by its address (the linked item wizard).</summary>
         dmSrcWebLink = dmSourceAppDocMgrPdfOnline
+        ''' <summary>The workstation's own documents (the browser add-on inside it).</summary>
+        dmFDSTPEXEC = dmSourceAppBelreVo
+        dmSrcDocMgr = dmSourceAppDocMgrHtml
+        dmPortfolio = 12
+        dmWatchlist = 13
     End Enum
 
     ''' <summary>
@@ -97,6 +109,10 @@ Public Class iLinkLibConst
         dmMethodHTMLTxtRangeByCharPos = 5
         dmMethodBasicDelimitedList = 6
         dmMethodHTMLTableCellTxtRange = 7
+        dmElementByTagIdx = dmMethodHTMLElementByTagIdx
+        dmTxtRangeByCharPos = dmMethodHTMLTxtRangeByCharPos
+        ''' <summary>A text range made from a whole element.</summary>
+        dmDMTxtRange = dmMethodHTMLTableCellTxtRange
     End Enum
 
     Public Enum dmTargetControlType

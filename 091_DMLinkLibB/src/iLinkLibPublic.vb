@@ -18,6 +18,9 @@ Public Class iLinkLibPublic
         Replace
         Append
         CreateContextLink
+        dmExportFail = None
+        dmReplaceCell = Replace
+        dmExportContextAndLink = CreateContextLink
     End Enum
 
     Private gParseLib As iParseLib

@@ -63,4 +63,42 @@ Public Class iLocation
 
 #End Region
 
+
+#Region " URLs "
+
+    ''' <summary>The page's address with its escapes (%20 ...) decoded.</summary>
+    Public Function GetURLUnencoded(ByVal vHTMLDoc As HTMLDocument) As String
+        If vHTMLDoc Is Nothing Then Return ""
+        Return Uri.UnescapeDataString(CStr(CObj(vHTMLDoc).url))
+    End Function
+
+    ''' <summary>Two addresses of one page: http and https, case, a trailing "/" and the "#" part aside.</summary>
+    Public Shared Function URLsMatch(ByVal vURL1 As String, ByVal vURL2 As String) As Boolean
+        Return String.Equals(CanonicalURL(vURL1), CanonicalURL(vURL2), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Private Shared Function CanonicalURL(ByVal vURL As String) As String
+        Dim lURL As String = NormalizeToHttp(If(vURL, ""))
+        Dim lHash = lURL.IndexOf("#"c)
+        If lHash >= 0 Then lURL = lURL.Substring(0, lHash)
+        Return lURL.TrimEnd("/"c)
+    End Function
+
+    ''' <summary>
+    ''' Shows vLocation (an address or a cached file) in the browser and gives its document; with
+    ''' vWait, once the browser has loaded it.
+    ''' </summary>
+    Public Function NavToHTMLDoc2(ByVal vBrowser As Object, ByVal vLocation As String, ByVal vWait As Boolean,
+                                  ByVal vSourceApp As iLinkLibConst.dmSourceApp, ByVal vFdsDocUrl As String) As HTMLDocument
+        vBrowser.Navigate(vLocation)
+        If vWait Then
+            Dim lUntil = Now.AddSeconds(30)
+            Do While CBool(vBrowser.Busy) AndAlso Now < lUntil
+                System.Windows.Forms.Application.DoEvents()
+            Loop
+        End If
+        Return TryCast(vBrowser.Document, HTMLDocument)
+    End Function
+
+#End Region
 End Class

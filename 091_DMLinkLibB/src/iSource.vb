@@ -304,4 +304,9 @@ LoadFromXMLStrExit:
         End If
         Return True
     End Function
+
+    ''' <summary>Adds a step to the ones that lead to the source.</summary>
+    Public Sub AddLMStep(ByVal vStep As iStep)
+        LMSteps.Add(vStep)
+    End Sub
 End Class
