@@ -92,5 +92,76 @@ namespace DMInterfaces.Pitchbook
         /// </summary>
         /// <returns>SelectedPowerPoint shapes.</returns>
         IEnumerable<IPowerPointShapeInfo> GetSelectedShapes();
+
+        // The commands PowerPoint's add-in (051 iGlobal) runs for its menus and shape tools.
+        bool LicenseCheck();
+
+        void DMMenuState();
+
+        void UpdateSmartComponentDynamicMenu();
+
+        void ReplaceSmartComponent(string vTag);
+
+        void UpdateSlideAssistantDynamicMenu();
+
+        void ImportGroupFromXLAsPicture();
+
+        void PickupFormats();
+
+        void ApplyBulletTemplate(string vShapeName);
+
+        void OpenPreslinkColorSettings();
+
+        void EditSettings();
+
+        void ToggleBlackFontsSetting();
+
+        void ImportCSV(string csv);
+
+        object GetLinkedItems(Microsoft.Office.Interop.PowerPoint.Shape vShape);
+
+        void GetShapesAndSwapTopAndLeftPositions();
+
+        void GetShapesAndSwapCenterPositions();
+
+        void GetShapesAndSwapPositionAndSize();
+
+        void GetShapesAndShiftTopLeftPositions();
+
+        void GetShapesAndShiftCenterPositions();
+
+        void GetTombstonesAndShiftCenterPositions();
+
+        void AlignShapesToTable();
+
+        void AlignShapesToChart();
+
+        void AutoFormatShapesToGrid();
+
+        void StackShapesUp();
+
+        void StackShapesDown();
+
+        void StackShapesRight();
+
+        void StackShapesLeft();
+
+        void LaunchPitchly();
+
+        void InsertLogos();
+
+        void UpdateLogos();
+
+        void UpdateAllLogos();
+
+        void GetPlaceholderToPitchlyExport(System.Action<IPowerPointShapeInfo> placeholderSelectedHandler);
+
+        DMInterfaces.Pitchly.IPitchlyViewModel CreatePitchlyControlViewModel();
+
+        void PitchFlair();
+
+        void SmartPaste();
+
+        void ReslideSelectedShapes(string newContent);
     }
 }
