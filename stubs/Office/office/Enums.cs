@@ -818,4 +818,25 @@ namespace Microsoft.Office.Core
         msoFileDialogFilePicker = 3,
         msoFileDialogFolderPicker = 4
     }
+
+    public enum MsoPresetGradientType
+    {
+        msoPresetGradientMixed = -2
+    }
+
+    public enum MsoTextCaps
+    {
+        msoCapsMixed = -2,
+        msoNoCaps = 0,
+        msoSmallCaps = 1,
+        msoAllCaps = 2
+    }
+
+    public enum MsoTextStrike
+    {
+        msoStrikeMixed = -2,
+        msoNoStrike = 0,
+        msoSingleStrike = 1,
+        msoDoubleStrike = 2
+    }
 }
