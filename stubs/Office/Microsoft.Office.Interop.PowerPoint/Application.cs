@@ -38,8 +38,17 @@ namespace Microsoft.Office.Interop.PowerPoint
         string Build { get; }
     }
 
+    public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
+
+    /// <summary>The application's events: PresentationClose is raised as a presentation closes.</summary>
+    [ComImport, Guid("0657D944-67D6-427D-884B-2A29710327DF")]
+    public interface EApplication_Event
+    {
+        event EApplication_PresentationCloseEventHandler PresentationClose;
+    }
+
     [ComImport, Guid("2EF52CBC-C16A-4C44-BED3-8843404B6C70"), CoClass(typeof(ApplicationClass))]
-    public interface Application : _Application
+    public interface Application : _Application, EApplication_Event
     {
     }
 
@@ -54,6 +63,10 @@ namespace Microsoft.Office.Interop.PowerPoint
         }
 
         internal PresentationClass Active { get; set; }
+
+        public event EApplication_PresentationCloseEventHandler PresentationClose;
+
+        internal void OnPresentationClose(Presentation presentation) => PresentationClose?.Invoke(presentation);
 
         public string Name => "Microsoft PowerPoint";
         public string Version => "16.0";

@@ -365,4 +365,14 @@ namespace Microsoft.Office.Interop.PowerPoint
     public enum XlTimeUnit { xlDays }
     public enum XlChartSplitType { xlSplitByPosition }
     public enum XlSizeRepresents { xlSizeIsArea }
+
+    public enum PpShapeFormat
+    {
+        ppShapeFormatGIF = 0,
+        ppShapeFormatJPG = 1,
+        ppShapeFormatPNG = 2,
+        ppShapeFormatBMP = 3,
+        ppShapeFormatWMF = 4,
+        ppShapeFormatEMF = 5
+    }
 }

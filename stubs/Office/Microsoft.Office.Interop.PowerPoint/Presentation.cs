@@ -162,6 +162,7 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public void Close()
         {
+            App.OnPresentationClose(this);
             ((PresentationsClass)App.Presentations).Remove(this);
         }
     }

@@ -839,4 +839,10 @@ namespace Microsoft.Office.Core
         msoSingleStrike = 1,
         msoDoubleStrike = 2
     }
+
+    public enum MsoDistributeCmd
+    {
+        msoDistributeHorizontally = 0,
+        msoDistributeVertically = 1
+    }
 }
