@@ -614,4 +614,16 @@ ProcError:
         Loop
         Return digits
     End Function
+
+    ''' <summary>vText with every vFind replaced by vReplace (case as given).</summary>
+    Public Function QuickReplace(vText As String, vFind As String, vReplace As String) As String
+        If String.IsNullOrEmpty(vText) OrElse String.IsNullOrEmpty(vFind) Then Return vText
+        Return vText.Replace(vFind, vReplace)
+    End Function
+
+    ''' <summary>True for a year alone: four digits from 1900 to 2099 (spaces around aside).</summary>
+    Public Function IsYear(vValue As String) As Boolean
+        Dim lText = Trim(vValue)
+        Return lText.Length = 4 AndAlso lText.All(AddressOf Char.IsDigit) AndAlso CInt(lText) >= 1900 AndAlso CInt(lText) <= 2099
+    End Function
 End Class

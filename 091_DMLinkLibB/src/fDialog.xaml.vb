@@ -83,4 +83,11 @@ Partial Public Class fDialog
         gOperator = CStr(QAcmbOperator.SelectedItem)
         QArbtnAppend.IsChecked = True
     End Sub
+
+    ''' <summary>Asks what to do with cells that hold vContents; vChooseOperator offers appending with an operator.</summary>
+    Public Sub New(vContents As String, vChooseOperator As Boolean)
+        InitializeComponent()
+        lblMessage.Text = vContents
+        QArbtnAppend.IsEnabled = vChooseOperator
+    End Sub
 End Class

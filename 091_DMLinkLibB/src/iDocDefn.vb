@@ -278,4 +278,25 @@ ErrHandler:
         DocLocations.Add(lLocation.GetURLUnencoded(vHTMLDoc))
         lLocation.HTMLDocInfo(vHTMLDoc, gDocBodyStart, DocSize)
     End Sub
+
+    ''' <summary>The definition as its DocDefn element, as LoadFromXMLNode reads it.</summary>
+    Public Function ToXMLNode() As System.Xml.Linq.XElement
+        Dim lLocations As New System.Xml.Linq.XElement(gcDocLocations)
+        If DocLocations IsNot Nothing Then
+            For Each lLocation In DocLocations
+                lLocations.Add(New System.Xml.Linq.XElement("L", CStr(lLocation)))
+            Next
+        End If
+        Dim lAttributes = New Object(,) {{gcLocationMarkup, LocationMarkup}, {gcDocSize, DocSize}, {gcFileSize, gFileSize},
+            {gcDocBodyStart, gDocBodyStart}, {gcCompanyName, CompanyName}, {gcDocClass, DocClass}, {gcPeriodEnd, PeriodEnd},
+            {gcMosInPeriod, MosInPeriod}, {gcFriendlyName, FriendlyName}, {gcDescription, Description},
+            {gcLastModifiedBy, LastModifiedBy}, {gcLastModifiedWhen, LastModifiedWhen}, {gcLastAltPath, AltPath},
+            {gcSourceApp, CInt(gSourceApp)}, {gcFdsUsername, gUsername}, {gcFdsSerial, gSerial}, {gcFdsDocName, gFdsDocName},
+            {gcFdsDocUrl, FdsDocUrl}, {gcID, gID}, {gcCOrder, COrder}, {gcVersion, Version}, {gcIsPointer, gIsPointer}}
+        Dim lNode As New System.Xml.Linq.XElement(gcDocDefn, lLocations)
+        For i = 0 To lAttributes.GetUpperBound(0)
+            lNode.SetAttributeValue(CStr(lAttributes(i, 0)), If(lAttributes(i, 1), "").ToString())
+        Next
+        Return lNode
+    End Function
 End Class

@@ -123,4 +123,20 @@ Public Class iLinkLibConst
 
 #End Region
 
+
+    ''' <summary>What a locate result tells the user.</summary>
+    Public Function LocateResultMsg(vResult As dmLocateResult) As String
+        Select Case vResult
+            Case dmLocateResult.dmLocateOK : Return "The source was found"
+            Case dmLocateResult.dmLocateNoHTMLDoc : Return "The source document is not open"
+            Case dmLocateResult.dmLocateNoHTMLElement : Return "The source's part of the page no longer exists"
+            Case dmLocateResult.dmLocateNoHTMLTxtRange : Return "The source's text no longer exists in the page"
+            Case dmLocateResult.dmLocateNoSourceObject : Return "The link holds no valid source"
+            Case dmLocateResult.dmLocateWrongMethodSourceApp : Return "The source cannot be found this way"
+            Case dmLocateResult.dmNoCacheExists : Return "The source page has changed and no cached copy of it was kept"
+            Case dmLocateResult.dmLocateContentsDontMatch : Return "The source document has changed"
+            Case dmLocateResult.dmLocateBrowserNotOpen : Return "The browser is not open"
+            Case Else : Return "The source could not be found"
+        End Select
+    End Function
 End Class

@@ -84,7 +84,7 @@ Public Class iLinkLibPublic
     ''' <summary>
     ''' A source read from its stored XML (the Src element); Nothing when the XML does not load.
     ''' </summary>
-    Public Function NewSourceFromXML(vXML As String, vDecryptionKey As String, vUnicodeReadable As Boolean) As iSource
+    Public Function NewSourceFromXML(vXML As String, Optional vDecryptionKey As String = "", Optional vUnicodeReadable As Boolean = False) As iSource
         Dim lSource As New iSource
         If lSource.LoadFromXMLStr(vXML) Then Return lSource
         Return Nothing
@@ -160,4 +160,16 @@ Public Class iLinkLibPublic
             SetBasicSetting("MoveDownXL", CStr(value))
         End Set
     End Property
+
+    ''' <summary>The library's parser of numbers and dates.</summary>
+    Public ReadOnly Property iParseLib() As iParseLib
+        Get
+            If gParseLib Is Nothing Then gParseLib = New iParseLib
+            Return gParseLib
+        End Get
+    End Property
+
+    Public Function NewDMStyle() As iDMStyle
+        Return New iDMStyle
+    End Function
 End Class

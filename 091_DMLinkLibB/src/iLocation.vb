@@ -101,4 +101,10 @@ Public Class iLocation
     End Function
 
 #End Region
+
+    ''' <summary>An address of a "page not found" answer (the browser's own or a server's 404 page).</summary>
+    Public Function Is404URL(vURL As String) As Boolean
+        If String.IsNullOrEmpty(vURL) Then Return False
+        Return Regex.IsMatch(vURL, "^res://.*(http_404|dnserror|navcancl)|[/=]404(\.html?)?($|[?#])", RegexOptions.IgnoreCase)
+    End Function
 End Class

@@ -231,4 +231,33 @@ Partial Public Class iParseLib
     Private Shared Function IsFootnoteChar(ByVal vChar As String) As Boolean
         Return Not String.IsNullOrEmpty(vChar) AndAlso DefaultFootnoteSymbols.Contains(vChar)
     End Function
+
+    ''' <summary>A date in the current culture (a year alone is not one).</summary>
+    Public Function IsValidDate(vText As String) As Boolean
+        Dim lDate As Date
+        Return Trim(vText).Length > 4 AndAlso Date.TryParse(vText, Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.AllowWhiteSpaces, lDate)
+    End Function
+
+    ''' <summary>
+    ''' A number as a cell shows it: digits with separators, a currency sign before, "%" after,
+    ''' "-" or parentheses for negatives. rStyle, when given, is told the sign and the kind of number.
+    ''' </summary>
+    Public Function IsValidNumber(vText As String, Optional vAllowFootnotes As Boolean = False, Optional vCulture As Globalization.CultureInfo = Nothing, Optional rStyle As iDMStyle = Nothing) As Boolean
+        Dim lText = Trim(vText)
+        If lText = "" Then Return False
+        Dim lNegative = lText.StartsWith("-") OrElse (lText.StartsWith("(") AndAlso lText.EndsWith(")"))
+        lText = lText.Trim("("c, ")"c, "-"c, " "c)
+        Dim lCurrency = lText <> "" AndAlso InStr(CurrencySymbols(), Left(lText, 1)) > 0
+        If lCurrency Then lText = Mid(lText, 2)
+        Dim lPercent = lText.EndsWith(PercentSymbols)
+        If lPercent Then lText = Left(lText, Len(lText) - 1)
+        Dim lNumber As Double
+        If Not Double.TryParse(lText, Globalization.NumberStyles.Number, If(vCulture, Globalization.CultureInfo.CurrentCulture), lNumber) Then Return False
+        If rStyle IsNot Nothing Then
+            rStyle.IsNegative = lNegative
+            If lCurrency Then rStyle.NumberType = iDMStyle.dmStyleNumberType.dmNumberTypeCurrency
+            If lPercent Then rStyle.NumberType = iDMStyle.dmStyleNumberType.dmNumberTypePercent
+        End If
+        Return True
+    End Function
 End Class

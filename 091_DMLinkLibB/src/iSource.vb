@@ -309,4 +309,26 @@ LoadFromXMLStrExit:
     Public Sub AddLMStep(ByVal vStep As iStep)
         LMSteps.Add(vStep)
     End Sub
+
+    ''' <summary>
+    ''' The source as the XML that NewSourceFromXML reads back (its Src element in a DMLinkLib
+    ''' document). The text is not encrypted: no key is applied on either side.
+    ''' </summary>
+    Public Function EncryptedXML(Optional vKey As String = "", Optional vUnicodeReadable As Boolean = False) As String
+        Dim lSteps As New System.Xml.Linq.XElement(gcLMSteps)
+        For Each lStep As iStep In LMSteps
+            lSteps.Add(lStep.ToXMLNode())
+        Next
+        Dim lNode As New System.Xml.Linq.XElement(gcSource, lSteps)
+        If DocDefn IsNot Nothing Then lNode.AddFirst(DocDefn.ToXMLNode())
+        lNode.SetAttributeValue(gcSourceApp, CInt(SourceApp))
+        lNode.SetAttributeValue(gcSourceSyvarel, If(SyvarelUrl, ""))
+        lNode.SetAttributeValue(gcContext, If(_context, ""))
+        lNode.SetAttributeValue(gcCreateTime, gCreateTime.ToString(Globalization.CultureInfo.InvariantCulture))
+        lNode.SetAttributeValue(gcUpdateTime, gUpdateTime.ToString(Globalization.CultureInfo.InvariantCulture))
+        lNode.SetAttributeValue(gcUpdateValue, If(gUpdateValue, "").ToString())
+        lNode.SetAttributeValue(gcLastValue, If(gLastValue, "").ToString())
+        lNode.SetAttributeValue(gcPDFPageNumber, gPDFPageNumber)
+        Return New System.Xml.Linq.XElement("DMLinkLib", lNode).ToString()
+    End Function
 End Class

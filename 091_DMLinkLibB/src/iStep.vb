@@ -56,4 +56,13 @@ LoadFromXMLStrExit:
         End If
         Return True
     End Function
+
+    ''' <summary>The step as its Stp element (its method, its dimensions' values under Dims), as LoadFromXMLNode reads it.</summary>
+    Public Function ToXMLNode() As System.Xml.Linq.XElement
+        Dim lDims As New System.Xml.Linq.XElement(gcDims)
+        For Each lDimension In Dimensions
+            lDims.Add(New System.Xml.Linq.XElement("Dim", CStr(If(TypeOf lDimension Is iDimension, CType(lDimension, iDimension).Value, lDimension))))
+        Next
+        Return New System.Xml.Linq.XElement("Stp", New System.Xml.Linq.XAttribute(gcMethod, StepMethod), lDims)
+    End Function
 End Class

@@ -120,6 +120,11 @@ namespace mshtml
 
         /// <summary>What the user selected on the page.</summary>
         IHTMLSelectionObject selection { get; }
+
+        /// <summary>The element that has the focus.</summary>
+        IHTMLElement activeElement { get; }
+
+        void focus();
     }
 
     /// <summary>A page's selection.</summary>

@@ -88,6 +88,30 @@ namespace DMUtilities
         [DllImport("user32.dll", CharSet = CharSet.Unicode)]
         public static extern IntPtr FindWindow(string lpClassName, string lpWindowName);
 
+        /// <summary>The top window of a class, whatever its title.</summary>
+        public static IntPtr FindWindow(string lpClassName) => FindWindow(lpClassName, null);
+
+        /// <summary>A hook procedure (keyboard hook: the key's virtual code and its flags).</summary>
+        public delegate int HookProc(int nCode, IntPtr wParam, IntPtr lParam);
+
+        /// <summary>The hook code of a message the hook procedure acts on.</summary>
+        public const int HC_ACTION = 0;
+
+        [DllImport("user32.dll")]
+        public static extern IntPtr SetWindowsHookEx(int idHook, HookProc lpfn, IntPtr hMod, int dwThreadId);
+
+        [DllImport("user32.dll")]
+        public static extern bool UnhookWindowsHookEx(IntPtr hhk);
+
+        [DllImport("user32.dll")]
+        public static extern int CallNextHookEx(IntPtr hhk, int nCode, IntPtr wParam, IntPtr lParam);
+
+        [DllImport("user32.dll")]
+        public static extern bool PostMessage(int hWnd, int Msg, int wParam, int lParam);
+
+        [DllImport("user32.dll")]
+        public static extern bool IsChild(IntPtr hWndParent, IntPtr hWnd);
+
         [DllImport("user32.dll", CharSet = CharSet.Unicode)]
         public static extern IntPtr FindWindowEx(IntPtr hwndParent, IntPtr hwndChildAfter, string lpszClass, string lpszWindow);
 
