@@ -30,5 +30,8 @@ namespace Microsoft.Office.Interop.Excel
         dynamic Border { get; }
         dynamic MajorGridlines { get; }
         dynamic MinorGridlines { get; }
+
+        /// <summary>Selects the axis.</summary>
+        dynamic Select();
     }
 }

@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 namespace Microsoft.Office.Interop.Excel
 {
     [ComImport, Guid("1D66D3C4-4A8D-4D92-89C3-BDF11E43F7B9")]
-    public interface Chart
+    public interface Chart : _Chart
     {
         string Name { get; set; }
 
@@ -26,9 +26,6 @@ namespace Microsoft.Office.Interop.Excel
         bool ShowReportFilterFieldButtons { get; set; }
         bool ShowValueFieldButtons { get; set; }
 
-        /// <summary>The chart's series (a SeriesCollection), or one by its 1-based index.</summary>
-        dynamic SeriesCollection([Optional] object Index);
-
         PageSetup PageSetup { get; }
 
         /// <summary>The chart's sheet's workbook, or the ChartObject that holds it on a worksheet.</summary>
@@ -44,5 +41,13 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>An axis (an Axis) by its type and group, or the axes.</summary>
         dynamic Axes([Optional] object Type, XlAxisGroup AxisGroup = XlAxisGroup.xlPrimary);
+    }
+
+    /// <summary>The chart's own members, which Chart extends.</summary>
+    [ComImport, Guid("E5A03696-C382-4F71-94DB-397C6B768A66")]
+    public interface _Chart
+    {
+        /// <summary>The chart's series (a SeriesCollection), or one by its 1-based index.</summary>
+        dynamic SeriesCollection([Optional] object Index);
     }
 }

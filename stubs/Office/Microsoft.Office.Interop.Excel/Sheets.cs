@@ -15,6 +15,9 @@ namespace Microsoft.Office.Interop.Excel
         [IndexerName("_Default")]
         dynamic this[object Index] { get; }
 
+        /// <summary>A sheet by its 1-based position or its name.</summary>
+        dynamic Item(object Index);
+
         /// <summary>Adds Count new sheets before Before, after After, or before the active sheet, and activates the last.</summary>
         dynamic Add([Optional] object Before, [Optional] object After, [Optional] object Count, [Optional] object Type);
 
@@ -45,6 +48,8 @@ namespace Microsoft.Office.Interop.Excel
                 return sheet ?? throw A1.Error("No sheet " + index + ".");
             }
         }
+
+        public dynamic Item(object Index) => this[Index];
 
         public dynamic Add([Optional] object Before, [Optional] object After, [Optional] object Count, [Optional] object Type)
         {
