@@ -55,4 +55,21 @@ Public Class iChartXL
             Return False
         End Try
     End Function
+
+    ''' <summary>
+    ''' A chart can be sent to vTargetApp when one chart is active and it is not part of a group
+    ''' (the group is sent instead); otherwise the user is told and the result is False.
+    ''' </summary>
+    Public Shared Function IsSelectionValid(ByVal vTargetApp As String) As Boolean
+        Dim vChart As Excel.Chart = mDOM.HostApp.ActiveChart
+        If vChart Is Nothing Then
+            DMVBLibB.iScreen.DMMsgBox("", "Please select a chart to send to " & vTargetApp & ".", MsgBoxStyle.OkOnly, "", Nothing, 0UI)
+            Return False
+        End If
+        If IsChartPartOfAGroup(vChart) Then
+            DMVBLibB.iScreen.DMMsgBox("", "The selected chart is part of a group. Please select the group to send it to " & vTargetApp & ".", MsgBoxStyle.OkOnly, "", Nothing, 0UI)
+            Return False
+        End If
+        Return True
+    End Function
 End Class

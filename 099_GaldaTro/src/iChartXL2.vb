@@ -230,4 +230,16 @@ Partial Public Class iChartXL2
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' The workbook that holds the chart: a chart sheet's parent, or the workbook of the sheet
+    ''' that holds an embedded chart's chart object.
+    ''' </summary>
+    Public Function ParentWorkbook(ByVal vChart As Excel.Chart) As Excel.Workbook
+        Dim vParent As Object = vChart.Parent
+        While vParent IsNot Nothing AndAlso Not TypeOf vParent Is Excel.Workbook
+            vParent = vParent.Parent
+        End While
+        Return DirectCast(vParent, Excel.Workbook)
+    End Function
 End Class

@@ -650,6 +650,13 @@ End Class
 
 Partial Public Class iWorkbook
 
+    ''' <summary>
+    ''' Whether the workbook is open read only.
+    ''' </summary>
+    Public Function FileIsReadOnly(ByVal vWkb As Excel.Workbook) As Boolean
+        Return vWkb.ReadOnly
+    End Function
+
 #Region "Try Get From Color Index"
 
     <DebuggerStepThrough()>
@@ -836,6 +843,20 @@ Partial Public Class iWorkbook2
             Return wkb
         Finally
             mDOM.HostApp.DisplayAlerts = xlStateData.DisplayAlerts
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A link's source workbook, found open or opened as GetWkbMethod decides (read only where
+    ''' vReadOnlyOk); Nothing when it cannot be had. vGetSrcWkbMD says whether it was opened and
+    ''' whether another workbook of its name was in the way.
+    ''' </summary>
+    Public Function GetSourceWkb(ByVal vFileName As String, ByVal vPath As String, ByVal vFileUID As Object, ByVal vReadOnlyOk As Boolean, ByVal vGetSrcWkbMD As WkbData.GetSourceWkbMetadata, Optional ByVal vEditable As Boolean = False) As Excel.Workbook
+        Try
+            Return GetWkbMethod(vFileUID)(vFileName, vPath, vFileUID, vReadOnlyOk, vGetSrcWkbMD, New WkbData.XlStateData, vEditable)
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return Nothing
         End Try
     End Function
 

@@ -57,4 +57,16 @@ Public Class iWorksheet
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' The worksheet's DM name, kept in the hidden sheet-level name vTagName so that it outlives a
+    ''' renaming of the sheet; a sheet without one gets its present name.
+    ''' </summary>
+    Public Function AssignDMWksName(ByVal vWks As Excel.Worksheet, ByVal vTagName As String) As String
+        For Each vName As Excel.Name In vWks.Names
+            If vName.Name.EndsWith("!" & vTagName) OrElse vName.Name = vTagName Then Return CStr(vName.RefersTo).Trim("="c, """"c)
+        Next
+        vWks.Names.Add(vTagName, "=""" & vWks.Name & """", False)
+        Return vWks.Name
+    End Function
 End Class
