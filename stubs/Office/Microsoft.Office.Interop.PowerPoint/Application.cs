@@ -40,11 +40,16 @@ namespace Microsoft.Office.Interop.PowerPoint
 
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
 
-    /// <summary>The application's events: PresentationClose is raised as a presentation closes.</summary>
+    public delegate void EApplication_WindowSelectionChangeEventHandler(Selection Sel);
+
+    /// <summary>The application's events: PresentationClose is raised as a presentation closes,
+    /// WindowSelectionChange as a window's selection changes.</summary>
     [ComImport, Guid("0657D944-67D6-427D-884B-2A29710327DF")]
     public interface EApplication_Event
     {
         event EApplication_PresentationCloseEventHandler PresentationClose;
+
+        event EApplication_WindowSelectionChangeEventHandler WindowSelectionChange;
     }
 
     [ComImport, Guid("2EF52CBC-C16A-4C44-BED3-8843404B6C70"), CoClass(typeof(ApplicationClass))]
@@ -67,6 +72,10 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_PresentationCloseEventHandler PresentationClose;
 
         internal void OnPresentationClose(Presentation presentation) => PresentationClose?.Invoke(presentation);
+
+        public event EApplication_WindowSelectionChangeEventHandler WindowSelectionChange;
+
+        internal void OnWindowSelectionChange(Selection selection) => WindowSelectionChange?.Invoke(selection);
 
         public string Name => "Microsoft PowerPoint";
         public string Version => "16.0";

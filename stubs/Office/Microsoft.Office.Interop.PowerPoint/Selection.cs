@@ -56,6 +56,12 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public void Unselect()
         {
+            Clear();
+            App?.OnWindowSelectionChange(this);
+        }
+
+        private void Clear()
+        {
             _shapes.Clear();
             _slides.Clear();
         }
@@ -64,15 +70,17 @@ namespace Microsoft.Office.Interop.PowerPoint
         {
             // Shapes are selected on one slide at a time.
             if (replace || _shapes.Any(s => s.Slide != shape.Slide))
-                Unselect();
+                Clear();
             if (!_shapes.Contains(shape))
                 _shapes.Add(shape);
+            App?.OnWindowSelectionChange(this);
         }
 
         internal void SelectSlide(SlideClass slide)
         {
-            Unselect();
+            Clear();
             _slides.Add(slide);
+            App?.OnWindowSelectionChange(this);
         }
 
         internal void Forget(object deleted)
