@@ -32,10 +32,10 @@ results=$(mktemp -d)
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   [ -e "$dll" ] || continue
   xml="$results/$(basename "$dll").xml"
-  # Mono at times aborts its timer thread while an assembly's run shuts down, before the result
-  # file is written; such a run is run once more.
-  for attempt in 1 2; do
-    out=$(timeout 900 mono "$runner" "$dll" -nologo -noshadow -parallel none -xml "$xml" 2>&1)
+  # Mono at times aborts its timer thread, or hangs, while it unloads an assembly's test domain,
+  # before the result file is written (a whole assembly runs in seconds here); such a run is run again.
+  for attempt in 1 2 3; do
+    out=$(timeout 300 mono "$runner" "$dll" -nologo -noshadow -parallel none -xml "$xml" 2>&1)
     [ -s "$xml" ] && break
   done
   echo "$out" | grep -E '^\s*\[FAIL\]|^\s+(Assert|Expected|Actual|at )|Total:' | head -200
