@@ -25,4 +25,11 @@ Partial Public Class iSrcLMs
     Private Sub Class_Initialize_Renamed()
         gCollection = New Collection
     End Sub
+
+    ''' <summary>
+    ''' Adds a source landmark at the end.
+    ''' </summary>
+    Public Sub Add(ByVal vSrcLM As iSrcLM)
+        gCollection.Add(vSrcLM)
+    End Sub
 End Class
