@@ -16,6 +16,9 @@ Public Interface ITextRange
     Function TableElement() As mshtml.IHTMLTable
     Function Duplicate() As ITextRange
     Function GetContext(Optional wordLength As Integer = 5) As String
+    ReadOnly Property InnerText As String
+    ReadOnly Property TagName As String
+    ReadOnly Property IsSingleRange As Boolean
     ''' <summary>
     ''' ByRef so an implementation can hand the parent element back to the caller.
     ''' </summary>

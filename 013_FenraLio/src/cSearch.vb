@@ -10,4 +10,18 @@ Public Class cSearch
     Nevers = Nothing
   End Sub
 
+
+  ''' <summary>The terms to look for, joined by "|"; Nevers are not part of it.</summary>
+  Public Function GetOrString() As String
+    If Ors Is Nothing Then Return ""
+    Return Join(CType(Ors, Object()).Select(Function(o) CStr(o)).ToArray(), "|")
+  End Function
+
+  Public Sub SetOrString(ByVal vOrString As String)
+    If vOrString = "" Then
+      Ors = Nothing
+    Else
+      Ors = Split(vOrString, "|").Cast(Of Object).ToArray()
+    End If
+  End Sub
 End Class

@@ -8,6 +8,31 @@ Class diDMVBLib
     gHTTP As iHTTP, gRegistry As iRegistry, gScreen As iScreen, gSort As iSort, gSort2 As iSort2, gString As iString, gString2 As iString2, _
     gWinAPI As iWinAPI, gWinEnum As iWinEnum, gXML As iXML, gFileLocations As iFileLocations
 
+  Public Sub New()
+    gPublic = New iVBLibPublic2
+    gFile = New iFile
+    gString = New iString
+    gWinEnum = New iWinEnum
+  End Sub
+
+  Public ReadOnly Property iFile() As iFile
+    Get
+      Return gFile
+    End Get
+  End Property
+
+  Public ReadOnly Property iString() As iString
+    Get
+      Return gString
+    End Get
+  End Property
+
+  Public ReadOnly Property iWinEnum() As iWinEnum
+    Get
+      Return gWinEnum
+    End Get
+  End Property
+
 
   ''' <summary>
   ''' Unregisters the same product name that diDMLinkLib removes; gPublic must already be set,

@@ -3,7 +3,7 @@ Imports EvtaTra.Utilities
 Imports SDMUtilities.Utilities
 
 Partial Public Class iDMTextRange
-    Inherits DMLinkLibB.IDMTableCellTextRange
+    Implements DMLinkLibB.IDMTableCellTextRange
     Implements ITextRange
 
 
@@ -589,13 +589,13 @@ ErrHand:
         End Try
     End Sub
 
-    Public ReadOnly Property IsSingleRange As Boolean
+    Public ReadOnly Property IsSingleRange As Boolean Implements ITextRange.IsSingleRange
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property RowContext As String
+    Public ReadOnly Property RowContext As String Implements DMLinkLibB.IDMTableCellTextRange.RowContext
         Get
             Try
                 ' The row's first cell is taken as the row header; with no row element the access

@@ -79,4 +79,37 @@ BHOKeyListener_Error:
 
 #End Region
 
+
+    ''' <summary>
+    ''' Makes the shared state once per process: the BHO, hook and timer lists and the two libraries.
+    ''' False, with the reason in rResult, when a library cannot be made.
+    ''' </summary>
+    Public Function Init(ByRef rResult As String) As Boolean
+        Try
+            If gCollBHO Is Nothing Then gCollBHO = New Collection
+            If gCollHook Is Nothing Then gCollHook = New Collection
+            If gCollTimer Is Nothing Then gCollTimer = New Collection
+            If oDMVBLib Is Nothing Then oDMVBLib = New diDMVBLib
+            If oDMLinkLib Is Nothing Then oDMLinkLib = New diDMLinkLib
+            Return True
+        Catch ex As Exception
+            rResult = "FenraLio failed to load its libraries: " & ex.Message
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>A message box over the window vHwnd.</summary>
+    Public Function MsgBoxHelper(ByVal vHwnd As Integer, ByVal vMsg As String, Optional ByVal vButtons As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal vCaption As String = "") As MsgBoxResult
+        Dim lOwner As New System.Windows.Forms.NativeWindow
+        If vHwnd <> 0 Then lOwner.AssignHandle(New IntPtr(vHwnd))
+        Try
+            Return CType(System.Windows.Forms.MessageBox.Show(lOwner, vMsg, vCaption, CType(vButtons And 7, System.Windows.Forms.MessageBoxButtons)), MsgBoxResult)
+        Finally
+            If vHwnd <> 0 Then lOwner.ReleaseHandle()
+        End Try
+    End Function
+
+    Public Function DMCoiCom() As Global.DMCoiCom.DMCoiLib
+        Return Global.DMCoiCom.Globals.CoiLib
+    End Function
 End Module

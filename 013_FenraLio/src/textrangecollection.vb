@@ -17,7 +17,7 @@ Public Class TextRangeCollection
     End Sub
 
 
-    Public ReadOnly Property IsSingleRange As Boolean
+    Public ReadOnly Property IsSingleRange As Boolean Implements ITextRange.IsSingleRange
         Get
             Return Me.Count = 1
         End Get
@@ -36,7 +36,7 @@ Public Class TextRangeCollection
     ''' Each range is trimmed and followed by one space, so the result ends with a space. For
     ''' example, " 12 " and "34" give "12 34 ". An empty collection gives "".
     ''' </summary>
-    Public ReadOnly Property InnerText As String
+    Public ReadOnly Property InnerText As String Implements ITextRange.InnerText
         Get
             Dim retVal As New StringBuilder
 
@@ -102,7 +102,7 @@ Public Class TextRangeCollection
         Return FirstChildDMTextRange.GetContext(wordLength)
     End Function
 
-    Public ReadOnly Property TagName As String
+    Public ReadOnly Property TagName As String Implements ITextRange.TagName
         Get
             Return FirstChildDMTextRange.TagName
         End Get
