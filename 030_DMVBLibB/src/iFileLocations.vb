@@ -113,6 +113,16 @@ Partial Public Class iFileLocations
         Return folder
     End Function
 
+    ''' <summary>
+    ''' TalviDex's own files (its auxiliary folder): RalroMex\FastTrack in the user's data folder,
+    ''' created when missing.
+    ''' </summary>
+    Public Function FastTrackAuxFolderPath() As String
+        Dim folder As String = Path.Combine(RalroMexRootPath, "RalroMex", "FastTrack")
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
     Public ReadOnly Property AppDataLocation As String Implements Interfaces.ITemplatesFileLocations.AppDataLocation
         Get
             Return Path.Combine(RalroMexRootPath, "RalroMex")

@@ -20,6 +20,15 @@ Public Class iHotKeys
 
 
     ''' <summary>
+    ''' The name the user sees for the action (the hot key's friendly name), "" when no hot key has
+    ''' that ActionID.
+    ''' </summary>
+    Public Function ActionNameByActionID(vActionID As String) As String
+        Dim hkMacro As HotkeyModel = (New HotkeyCollection).GetHotkeyModelByActionID(vActionID)
+        Return If(hkMacro Is Nothing, "", hkMacro.FriendlyName)
+    End Function
+
+    ''' <summary>
     ''' The key definitions of the user's region, read once.
     ''' </summary>
     Public Function GetKeys() As iKeyCollection
