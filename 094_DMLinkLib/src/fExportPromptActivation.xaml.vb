@@ -13,4 +13,14 @@ Partial Public Class fExportPromptActivation
     End Sub
 
 
+    Private Sub QAbtnYes_Click() Handles QAbtnYes.Click
+        bYes = True
+        Me.Close()
+    End Sub
+
+    Private Sub QAbtnNo_Click() Handles QAbtnNo.Click
+        bYes = False
+        Me.Close()
+    End Sub
+
 End Class
