@@ -27,6 +27,25 @@ namespace BelreVo.Utilities.Office.Excel
          }
       }
 
+      /// <summary>
+      /// Whether this Excel has the option FormatStaleValues (newer versions only).
+      /// </summary>
+      public bool HasStaleValuesFeature
+      {
+         get
+         {
+            try
+            {
+               object unused = ((dynamic)this.OfficeApp).FormatStaleValues;
+               return true;
+            }
+            catch
+            {
+               return false;
+            }
+         }
+      }
+
       public Application GetApp()
       {
          return XLApp;
