@@ -266,15 +266,16 @@ Partial Public Class cDMHTMLPage
   End Sub
 
   ''' <summary>
-  ''' Whether the page is the document the definition describes: the same size of text
-  ''' (rMatchCRC: at least its text starts the same).
+  ''' Whether the page is the document the definition describes: its text is as long as the
+  ''' definition says (rMatchCRC tells the same).
   ''' </summary>
   Public Function ContentsMatchDefn(ByVal vDocDefn As DMLinkLibB.iDocDefn, ByRef rMatchCRC As Boolean) As Boolean
     rMatchCRC = False
     If gHTMLDoc Is Nothing OrElse gHTMLDoc.body Is Nothing Then Return False
-    Dim lText = If(gHTMLDoc.body.innerText, "")
-    rMatchCRC = vDocDefn.DocBodyStartVar <> "" AndAlso lText.StartsWith(vDocDefn.DocBodyStartVar)
-    Return rMatchCRC AndAlso Len(lText) = vDocDefn.DocSize
+    Dim lDocSize As Integer
+    oDMLinkLib.iLocation.HTMLDocInfo(gHTMLDoc, , lDocSize)
+    rMatchCRC = lDocSize = vDocDefn.DocSize
+    Return rMatchCRC
   End Function
 
 #End Region

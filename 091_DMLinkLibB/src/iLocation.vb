@@ -58,7 +58,12 @@ Public Class iLocation
                            Optional ByRef rDocSize As Integer = 0,
                            Optional ByRef rFullInnerText As String = "",
                            Optional ByRef rLenOfDocBodyStart As Integer = 0)
-        HTMLDocInfo(vHTMLDoc, rDocBodyStart, rDocSize, rFullInnerText, rLenOfDocBodyStart)
+        ' The body's text (spaces collapsed); its first 100 characters mark where the body starts.
+        rFullInnerText = ""
+        If vHTMLDoc IsNot Nothing AndAlso vHTMLDoc.body IsNot Nothing Then rFullInnerText = Trim(Regex.Replace(If(vHTMLDoc.body.innerText, ""), "\s+", " "))
+        rDocSize = Len(rFullInnerText)
+        rDocBodyStart = Left(rFullInnerText, 100)
+        rLenOfDocBodyStart = Len(rDocBodyStart)
     End Sub
 
 #End Region

@@ -51,7 +51,12 @@ LoadFromXMLStrExit:
         Dim dims = vNode.Element(gcDims)
         If dims IsNot Nothing Then
             For Each dimNode In dims.Elements()
-                Dimensions.Add(dimNode.Value)
+                Dim lDimension = iDimension.FromXMLNode(dimNode)
+                If lDimension Is Nothing Then
+                    Dimensions.Add(dimNode.Value)
+                Else
+                    Dimensions.Add(lDimension, lDimension.Name)
+                End If
             Next
         End If
         Return True
@@ -61,7 +66,7 @@ LoadFromXMLStrExit:
     Public Function ToXMLNode() As System.Xml.Linq.XElement
         Dim lDims As New System.Xml.Linq.XElement(gcDims)
         For Each lDimension In Dimensions
-            lDims.Add(New System.Xml.Linq.XElement("Dim", CStr(If(TypeOf lDimension Is iDimension, CType(lDimension, iDimension).Value, lDimension))))
+            lDims.Add(If(TypeOf lDimension Is iDimension, CType(lDimension, iDimension).ToXMLNode(), New System.Xml.Linq.XElement("Dim", CStr(lDimension))))
         Next
         Return New System.Xml.Linq.XElement("Stp", New System.Xml.Linq.XAttribute(gcMethod, StepMethod), lDims)
     End Function

@@ -29,6 +29,6 @@ Public Class LinkSourceTests
         Assert.Equal(1200, lRead.DocDefn.DocSize)
         Dim lReadStep As iStep = lRead.LMSteps(1)
         Assert.Equal(CInt(iLinkLibConst.dmStepMethod.dmMethodHTMLElementByTagIdx), lReadStep.StepMethod)
-        Assert.Equal("TABLE", CStr(lReadStep.Dimensions(1)))
+        Assert.Equal("TABLE", CStr(lReadStep.Dimensions("Tag").Value))
     End Sub
 End Class
