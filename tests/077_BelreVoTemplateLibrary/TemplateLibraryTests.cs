@@ -53,8 +53,12 @@ namespace BelreVo.TemplateLibrary.Tests
             }
             Registry.CurrentUser.DeleteSubKeyTree(EnvironmentSettings, false);
             StandInSignIn.SignOut();
-            if (Directory.Exists(_cache))
-                Directory.Delete(_cache, true);
+            // A download the menu started may still be writing into the cache.
+            for (int attempt = 0; Directory.Exists(_cache); attempt++)
+            {
+                try { Directory.Delete(_cache, true); }
+                catch (IOException) when (attempt < 50) { Thread.Sleep(100); }
+            }
         }
 
         private static ICoiDirectorInternal Director => new CoiDirectorClass();
