@@ -40,6 +40,15 @@ namespace BrataRex
         protected virtual bool ShowMinimizeMaximize => true;
 
         /// <summary>
+        /// The window's content under the chrome's control bars, as a view names it in markup.
+        /// </summary>
+        public object ContentPanel
+        {
+            get { return Content; }
+            set { Content = value; }
+        }
+
+        /// <summary>
         /// Font size of the title text
         /// </summary>
         public double TitleFontSize
