@@ -55,6 +55,72 @@ namespace BrataRex.TypeaheadSearch
             }
         }
 
+        public static readonly DependencyProperty PlaceholderTextProperty =
+            DependencyProperty.Register("PlaceholderText", typeof(string), typeof(TypeaheadSearch),
+                new PropertyMetadata(string.Empty, (d, e) => ((TypeaheadSearch)d).ShowPlaceholder()));
+
+        /// <summary>
+        /// Shown, greyed, in the search box while it is empty.
+        /// </summary>
+        public string PlaceholderText
+        {
+            get => (string)GetValue(PlaceholderTextProperty);
+            set => SetValue(PlaceholderTextProperty, value);
+        }
+
+        public static readonly DependencyProperty SearchResultsProperty =
+            DependencyProperty.Register("SearchResults", typeof(System.Collections.IEnumerable), typeof(TypeaheadSearch),
+                new PropertyMetadata(null, (d, e) => ((TypeaheadSearch)d).ResultsListView.ItemsSource = e.NewValue as System.Collections.IEnumerable));
+
+        /// <summary>
+        /// The results the host found, listed under the search box.
+        /// </summary>
+        public System.Collections.IEnumerable SearchResults
+        {
+            get => (System.Collections.IEnumerable)GetValue(SearchResultsProperty);
+            set => SetValue(SearchResultsProperty, value);
+        }
+
+        public static readonly DependencyProperty SearchTextProperty =
+            DependencyProperty.Register("SearchText", typeof(string), typeof(TypeaheadSearch),
+                new FrameworkPropertyMetadata(string.Empty, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, OnSearchTextChanged));
+
+        /// <summary>
+        /// The text in the search box, both ways.
+        /// </summary>
+        public string SearchText
+        {
+            get => (string)GetValue(SearchTextProperty);
+            set => SetValue(SearchTextProperty, value);
+        }
+
+        static void OnSearchTextChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+        {
+            var self = (TypeaheadSearch)d;
+            var text = e.NewValue as string ?? string.Empty;
+            if (self.SearchTextBox.Text != text)
+            {
+                self.SearchTextBox.Text = text;
+            }
+        }
+
+        void SearchTextBox_TextChanged(object sender, TextChangedEventArgs e)
+        {
+            SetCurrentValue(SearchTextProperty, SearchTextBox.Text);
+            ShowPlaceholder();
+        }
+
+        void ShowPlaceholder()
+        {
+            SearchTextBox.Background = string.IsNullOrEmpty(SearchTextBox.Text) && !string.IsNullOrEmpty(PlaceholderText)
+                ? new System.Windows.Media.VisualBrush(new TextBlock { Text = PlaceholderText, Foreground = System.Windows.Media.Brushes.Gray })
+                {
+                    Stretch = System.Windows.Media.Stretch.None,
+                    AlignmentX = System.Windows.Media.AlignmentX.Left
+                }
+                : null;
+        }
+
         public TypeaheadSearch()
         {
             InitializeComponent();
@@ -89,6 +155,7 @@ namespace BrataRex.TypeaheadSearch
 
             Loaded += TypeaheadSearch_OnLoaded;
             SearchTextBox.PreviewKeyDown += SearchTextBox_OnPreviewKeyDown;
+            SearchTextBox.TextChanged += SearchTextBox_TextChanged;
 
             GotFocus += TypeaheadSearch_GotFocus;
             LostKeyboardFocus += TypeaheadSearch_LostKeyboardFocus;
