@@ -153,10 +153,29 @@ Partial Public Class iDMBHO
         If vSelected Then RaiseEvent SelectedTextChange(vText)
     End Sub
 
-    ''' <summary>Sends the selected or highlighted value to the destination application.</summary>
+    ''' <summary>
+    ''' Sends the selected or highlighted value to the destination application, its numbers read in
+    ''' the culture the selection suggests (the machine's when it suggests none).
+    ''' </summary>
     Friend Function SendHtmlSource(ByVal vNewOperator As String, ByVal vAllTheWay As Boolean, ByVal vIsContext As Boolean) As Boolean
-        Return SendHTMLSourceToDestApp(Nothing, vNewOperator, , , vIsContext)
+        Return SendHTMLSourceToDestApp(New SelectionCultureResolver(Me), vNewOperator, , , vIsContext)
     End Function
+
+    Private Class SelectionCultureResolver
+        Implements SDMUtilities.Models.ICultureResolver
+
+        Private ReadOnly gBHO As iDMBHO
+
+        Public Sub New(ByVal vBHO As iDMBHO)
+            gBHO = vBHO
+        End Sub
+
+        Public Function ResolveCulture() As Globalization.CultureInfo Implements SDMUtilities.Models.ICultureResolver.ResolveCulture
+            Dim lCultures = gBHO.GuessCultureUnderCellMode()
+            If lCultures Is Nothing OrElse lCultures.Count = 0 Then Return Globalization.CultureInfo.CurrentCulture
+            Return lCultures(0)
+        End Function
+    End Class
 
     ''' <summary>Leaves every mode: no highlight, no selection.</summary>
     Friend Sub EnterNoneMode()

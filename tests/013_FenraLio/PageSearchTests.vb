@@ -63,6 +63,30 @@ Public Class PageSearchTests
         Assert.Null(mHTML.CellDown(lDMTR.CellElement(), _bho, False, lDMTR))
     End Sub
 
+    ''' <summary>The document viewer's chosen culture.</summary>
+    Private Class InvariantCultureResolver
+        Implements SDMUtilities.Models.ICultureResolver
+        Public Function ResolveCulture() As Globalization.CultureInfo Implements SDMUtilities.Models.ICultureResolver.ResolveCulture
+            Return Globalization.CultureInfo.InvariantCulture
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ASelectedNumberBecomesALinkSourceThatFindsItAgain()
+        Dim lNumber = mHTML.FirstNumericValue(Paragraph(0), _bho, False)
+        _bho.ActiveDMHTMLPage.SelectDMTR2(lNumber)
+
+        Dim lSource = _bho.LinkSourceToSend(New InvariantCultureResolver)
+
+        Assert.NotNull(lSource)
+        Assert.Equal("http://example.test/report.htm", CStr(lSource.DocDefn.DocLocations(1)))
+        Assert.Equal("Revenue grew to", lSource.Context)
+        ' The first step finds the number by its place in its paragraph's text.
+        Dim lStep As DMLinkLibB.iStep = lSource.LMSteps(1)
+        Assert.Equal(CInt(DMLinkLibB.iLinkLibConst.dmStepMethod.dmTxtRangeByCharPos), lStep.StepMethod)
+        Assert.Equal(16, CInt(lStep.Dimensions("Beg").Value))
+    End Sub
+
     <Fact>
     Public Sub SearchTermsAreCountedAndMarkedInThePage()
         Assert.Equal(2, _bho.SearchTerms("sales"))
