@@ -3,15 +3,25 @@ namespace EvtaTra.UIControls.VBCompatibleControls
     using System.Windows;
     using System.Windows.Controls;
     using System.Windows.Input;
+    using System.Windows.Markup;
 
+    /// <summary>
+    /// A group box that holds the controls its view lists in it (one or several), stacked in order.
+    /// </summary>
+    [ContentProperty(nameof(Children))]
     public class CompatibleGroupBox : GroupBox
     {
+        private readonly StackPanel _panel = new StackPanel();
+
         public CompatibleGroupBox()
         {
+            Content = _panel;
             // Local tab navigation keeps Tab cycling inside the group box and stops it from
             // running on into sibling controls.
             KeyboardNavigation.SetTabNavigation(this, KeyboardNavigationMode.Local);
         }
+
+        public UIElementCollection Children => _panel.Children;
 
         public string Caption
         {
