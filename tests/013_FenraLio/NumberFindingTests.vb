@@ -5,6 +5,7 @@ Imports Xunit
 ''' The rules the page's number search rests on: where a number starts (first or last) and where
 ''' it ends, with or without its unit.
 ''' </summary>
+<Collection("The add-on's shared libraries")>
 Public Class NumberFindingTests
     Implements IDisposable
 

@@ -6,6 +6,7 @@ Imports Xunit
 ''' The add-on over a page's text: the numbers of a paragraph (with their units), the tables and
 ''' their cells in order, and the search terms marked in the page.
 ''' </summary>
+<Collection("The add-on's shared libraries")>
 Public Class PageSearchTests
     Implements IDisposable
 
