@@ -80,4 +80,19 @@ Partial Public Class ChartDataLabelFormatting
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Keeps where the labels sit and whether they show the category name and the value.
+    ''' </summary>
+    Private Sub SaveVisibleDataLabelFormatting(ByVal dataLabels As Object)
+        _chartDataLabelPosition = CType(dataLabels.Position, Excel.XlDataLabelPosition)
+        _chartDataLabelShowCategoryName = CBool(dataLabels.ShowCategoryName)
+        _chartDataLabelShowValue = CBool(dataLabels.ShowValue)
+    End Sub
+
+    Private Sub ApplyVisibleDataLabelFormatting(ByVal dataLabels As Object)
+        If _chartDataLabelShowCategoryName.HasValue Then dataLabels.ShowCategoryName = _chartDataLabelShowCategoryName.Value
+        If _chartDataLabelShowValue.HasValue Then dataLabels.ShowValue = _chartDataLabelShowValue.Value
+        If _chartDataLabelPosition.HasValue Then dataLabels.Position = _chartDataLabelPosition.Value
+    End Sub
+
 End Class

@@ -107,6 +107,13 @@ Partial Public MustInherit Class ExternalCalls
     End Function
 
     ''' <summary>
+    ''' Ends the nested frame that DoExternalCall pushed, so its PushFrame returns.
+    ''' </summary>
+    Private Shared Sub UnblockDispatcher(frame As System.Windows.Threading.DispatcherFrame)
+        frame.Continue = False
+    End Sub
+
+    ''' <summary>
     ''' Carries the frame, the call and its result between the dispatcher thread and the worker.
     ''' Result is written by the worker and read only after PushFrame returns.
     ''' </summary>

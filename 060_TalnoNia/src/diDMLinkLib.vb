@@ -10,6 +10,26 @@ Friend Class diDMLinkLib
     Dim gSettings As DMLinkLib.iSettings
     Dim gTools As DMLinkLib.iTools
 
+    Public Sub New()
+        gPublic = New DMLinkLib.iLinkLibPublic
+        gConst = New DMLinkLib.iLinkLibConst
+        gTools = New DMLinkLib.iTools
+    End Sub
+
+    ''' <summary>The link library's messages.</summary>
+    Public ReadOnly Property iConst As DMLinkLib.iLinkLibConst
+        Get
+            Return gConst
+        End Get
+    End Property
+
+    ''' <summary>The link library's prompts.</summary>
+    Public ReadOnly Property iTools As DMLinkLib.iTools
+        Get
+            Return gTools
+        End Get
+    End Property
+
     ''' <summary>
     ''' Unregisters the product on dispose. Any exception is ignored, so disposal still completes.
     ''' </summary>

@@ -14,6 +14,11 @@ Partial Public Class fNameChart
     Dim gLMVar As Object
     Dim gCulledDetailList As Object
 
+    ''' <summary>
+    ''' The embedded chart (its chart object) whose title is edited; the caller sets it.
+    ''' </summary>
+    Public CurrentChartSheet As Object
+
     Public Sub New(parentHWnd As IntPtr)
         MyBase.New(parentHWnd)
 
@@ -69,6 +74,13 @@ Partial Public Class fNameChart
 
 #Region "Utilities"
 
+    ''' <summary>
+    ''' The name is the primary and the details joined by a space; OK needs a name.
+    ''' </summary>
+    Private Sub UpdateControls(ByVal vChanged As Object)
+        Me.QAtxtName.Text = Trim(Me.QAcmbPrimary.Text & " " & Me.QAcmbDetails.Text)
+        Me.QAbtnOK.IsEnabled = (Me.QAtxtName.Text <> "")
+    End Sub
 
 #End Region
 

@@ -40,4 +40,15 @@ Partial Public Class fNameRange
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' The name is the primary and the details joined by a space, as the user types them.
+    ''' </summary>
+    Private Sub cmbPrimary_TextChange(sender As Object, e As System.Windows.Controls.TextChangedEventArgs)
+        txtName.Text = Trim(cmbPrimary.Text & " " & cmbDetails.Text)
+    End Sub
+
+    Private Sub cmbDetails_TextChange(sender As Object, e As System.Windows.Controls.TextChangedEventArgs)
+        txtName.Text = Trim(cmbPrimary.Text & " " & cmbDetails.Text)
+    End Sub
 End Class

@@ -283,6 +283,53 @@ Partial Public Class iGlobal
         End Try
     End Function
 
+    ''' <summary>
+    ''' A new event manager for one task; the caller disposes it.
+    ''' </summary>
+    Private Shared Function NewEventMgr() As GaldaTro.iEventMgr
+        Return New GaldaTro.iEventMgr()
+    End Function
+
+    ''' <summary>
+    ''' Several Excel windows give the last Excel error code; a range selection is judged by
+    ''' vEvaluate; anything else, or an error, gives dmLocateNoRangeSel.
+    ''' </summary>
+    Private Function TestImportTableBase(vEvaluate As EvaluateValidRangeCode) As Integer
+        Using vEvntMgr As GaldaTro.iEventMgr = NewEventMgr()
+            Try
+                If mXLDLL.CheckForMultipleWnds Then Return mXLDLL.LastXLErrLocateResult
+                Dim vRange = TryCast(HostApp.Selection, Microsoft.Office.Interop.Excel.Range)
+                If vRange IsNot Nothing Then Return vEvaluate(vRange)
+            Catch ex As Exception
+                Logger.LogError("TestImportTableBase failed.", ex)
+            End Try
+        End Using
+        Return DMVBLibB.mConst.dmLocateNoRangeSel
+    End Function
+
+    ''' <summary>
+    ''' Sends the selected range to PowerPoint as vDestinationType once the windows, the range and
+    ''' PowerPoint pass their checks; each failed check tells the user.
+    ''' </summary>
+    Private Sub SendXlRangeToPPT(vDestinationType As Integer, vTypeName As String, vValidateRange As ValidRangeCountDelegate)
+        Try
+            If mXLDLL.CheckForMultipleWnds() Then
+                DMVBLibB.iScreen.DMMsgBox("", mPL.LocateResultMsg(mXLDLL.LastXLErrLocateResult, mDOM.oDMVBLib.iConst2(False).dmSrcAppTypeXL, False, "", "", False, "", -1, False, False, ""), , mConst.dmPlainCaption())
+                Exit Sub
+            End If
+            Dim vRange = TryCast(HostApp.Selection, Microsoft.Office.Interop.Excel.Range)
+            If vRange Is Nothing Then
+                DMVBLibB.iScreen.DMMsgBox("", "Please select a range to send to Microsoft PowerPoint as " & vTypeName & ".", , mConst.dmPlainCaption())
+                Exit Sub
+            End If
+            If Not vValidateRange(vRange, vTypeName) Then Exit Sub
+            If Not CanExportToPPT() Then Exit Sub
+            mXLDLL.QuickGrab("", False, False, vDestinationType, False)
+        Catch ex As Exception
+            Logger.LogError("SendXlRangeToPPT failed.", ex)
+        End Try
+    End Sub
+
     Private Function CanExportToPPT() As Boolean
         ' Only this check shows a message. When TargetAppReady fails, this method just returns
         ' False.

@@ -8,6 +8,23 @@ Public Class iPublic : Inherits EvtaTra.ProductBase
     End Sub
 
     ''' <summary>
+    ''' Connects the product to Excel and the two libraries, as the dispatcher loads a product. rOK
+    ''' is True when it may go on.
+    ''' </summary>
+    Public Sub NewPublic(ByRef rOK As Boolean, ByVal vApp As Microsoft.Office.Interop.Excel.Application, ByVal vVBLibPublic As DMVBLibB.iVBLibPublic, ByVal vXLLibPublic As GaldaTro.iXLLibPublic)
+        rOK = False
+        If vApp Is Nothing Then Exit Sub
+        mDOM.HostApp = vApp
+        mDOM.oDMVBLib = vVBLibPublic
+        mDOM.oDMXLLib = vXLLibPublic
+        rOK = True
+    End Sub
+
+    Public Function NewGlobal() As iGlobal
+        Return New iGlobal
+    End Function
+
+    ''' <summary>
     ''' An error while updating settings is logged, and instantiation goes on.
     ''' </summary>
     Public Overrides Sub OnInstantiate()

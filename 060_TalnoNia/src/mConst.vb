@@ -403,4 +403,15 @@ Public Module mConst
     'PPT link send
     Public Const dmPowerpointIsUnavailableMsg As String = "PowerPoint is busy or not open or has no open slides."
 
+    ''' <summary>
+    ''' Caption of the add-in's message boxes.
+    ''' </summary>
+    Public Function dmPlainCaption() As String
+        Return dmProductFullName
+    End Function
+    ''' <summary>
+    ''' Name of the tag that marks a worksheet the add-in has named, so a later save knows it changed.
+    ''' </summary>
+    Public Const DirtyTagName As String = "DMDirty"
+
 End Module

@@ -22,6 +22,7 @@ Friend Module mDOM
 
     Public oDMVBLib As iVBLibPublic
     Public oDMLinkLib As diDMLinkLib
+    Public oDMXLLib As GaldaTro.iXLLibPublic
     Public StdTags As DMVBLibB.iStdTags
     Public bCancel As Boolean
     Public CapitalizeHeaders As Boolean
@@ -63,7 +64,7 @@ Friend Module mDOM
     ''' </summary>
     Public Sub OneTimeDisableStaleValuesFeature()
         Try
-            Dim haveDisabled As Boolean = BelreVo.Utilities.Atlas.RegistryHelper.GetRegistryBoolSetting("OfficeIntegration", "HaveUncheckedStaleValues")
+            Dim haveDisabled As Boolean = BelreVo.Utilities.Atlas.RegistryHelper.GetRegistryBoolSetting("OfficeIntegration", "HaveUncheckedStaleValues", False)
 
             Dim xlApp = DMUtilities.Globals.ExcelApplication
 
@@ -87,5 +88,32 @@ Friend Module mDOM
     Public Function CallWord() As WordExternalCalls
         Return New WordExternalCalls
     End Function
+
+    ''' <summary>
+    ''' Whether the Office application a send goes to can take it; only PowerPoint is checked.
+    ''' </summary>
+    Public Function TargetAppReady(vOfficeApp As String) As Boolean
+        If vOfficeApp = oDMVBLib.iConst(False).dmOfficeAppPPT Then Return mPPA.CanSendToPPT(mPPA.GetOpenPPT)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Product start, after NewPublic: makes the link library and switches off Excel's stale values once.
+    ''' </summary>
+    Public Sub UpdateCOISettings()
+        If oDMLinkLib Is Nothing Then oDMLinkLib = New diDMLinkLib
+        OneTimeDisableStaleValuesFeature()
+    End Sub
+
+    ''' <summary>
+    ''' Product end: lets the libraries go; the link library unregisters the product.
+    ''' </summary>
+    Public Sub Terminate()
+        If oDMLinkLib IsNot Nothing Then oDMLinkLib.Dispose()
+        oDMLinkLib = Nothing
+        oDMXLLib = Nothing
+        oDMVBLib = Nothing
+        HostApp = Nothing
+    End Sub
 
 End Module

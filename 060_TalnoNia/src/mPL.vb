@@ -34,5 +34,22 @@ Friend Module mPL
         mDOM.oDMVBLib.iProduct.SetLastTextColor(vVal, mDOM.SettingsMgr, "RalroMex.XLLastTextColor")
     End Sub
 
+
+    ''' <summary>
+    ''' The user's message for a locate result; the other arguments name the source for messages that
+    ''' show it.
+    ''' </summary>
+    Public Function LocateResultMsg(vResult As Integer, vSrcAppType As Integer, vShowName As Boolean, vFileName As String, vAddr As String, vEmbedded As Boolean, vFriendly As String, vIndex As Integer, vIsChart As Boolean, vIsGroup As Boolean, vExtra As String) As String
+        Select Case vResult
+            Case DMVBLibB.mConst.dmLocateOK : Return "The source was found"
+            Case DMVBLibB.mConst.dmLocateXLMultiWnds : Return "More than one Excel is running. Close the others and try again"
+            Case DMVBLibB.mConst.dmLocateXLHiddenWnds : Return "A hidden Excel is running. Close it and try again"
+            Case DMVBLibB.mConst.dmLocateNoRangeSel : Return "No range is selected"
+            Case Else
+                If vShowName AndAlso vFileName <> "" Then Return "The source " & vFileName & " could not be located (" & vResult & ")"
+                Return "The source could not be located (" & vResult & ")"
+        End Select
+    End Function
+
 #End Region
 End Module

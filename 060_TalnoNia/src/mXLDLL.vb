@@ -97,4 +97,30 @@ Module mXLDLL
     End Function
 
 
+    ''' <summary>
+    ''' True when Excel runs more than once: then it is unclear which instance holds the selection.
+    ''' LastXLErrLocateResult and LastXLErrMsg then say whether the other instances show windows.
+    ''' </summary>
+    Public Function CheckForMultipleWnds() As Boolean
+        LastXLErrLocateResult = DMVBLibB.mConst.dmLocateOK
+        LastXLErrMsg = ""
+        If DMUtilities.ExcelUtils.GetProcessCount() <= 1 Then Return False
+        If DMUtilities.ExcelUtils.NumberOfUIProcesses() > 1 Then
+            LastXLErrLocateResult = DMVBLibB.mConst.dmLocateXLMultiWnds
+        Else
+            LastXLErrLocateResult = DMVBLibB.mConst.dmLocateXLHiddenWnds
+        End If
+        LastXLErrMsg = BuildMultipleUIProcessesErrorMessage()
+        Logger.LogWarning(LastXLErrMsg)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Hands the selection to PowerPoint, which imports it as rDestinationType. The arguments travel
+    ''' to PowerPoint's QuickGrabFromXL in the order they are given here.
+    ''' </summary>
+    Public Function QuickGrab(ByRef rOrigSelectionDir As String, ByRef rShowGraphAlert As Boolean, ByRef rTimeoutSkip As Boolean, ByRef rDestinationType As Integer, ByRef rSkipPrompt As Boolean) As Integer
+        Return CInt(CallPPT().QuickGrabFromXL(New Object() {rOrigSelectionDir, rShowGraphAlert, rTimeoutSkip, rDestinationType, rSkipPrompt}))
+    End Function
+
 End Module

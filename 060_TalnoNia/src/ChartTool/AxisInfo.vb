@@ -6,7 +6,7 @@ Namespace ChartTool
 ''' Holds the formatting of one axis. Fields are ReadOnly, so they are fixed once the object is
 ''' built.
 ''' </summary>
-Public Class AxisInfo
+Partial Public Class AxisInfo
     Public ReadOnly Fill As FillInfo
     Public ReadOnly Line As LineInfo
     Public ReadOnly AxisTitle As AxisTitleInfo

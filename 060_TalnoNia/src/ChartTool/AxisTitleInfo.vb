@@ -7,7 +7,7 @@ Namespace ChartTool
     ''' <summary>
     ''' Formatting taken from one axis title so it can be applied to other charts.
     ''' </summary>
-    Public Class AxisTitleInfo
+    Partial Public Class AxisTitleInfo
         Public ReadOnly Fill As FillInfo
         Public ReadOnly Font As FontInfo
         Public ReadOnly Line As LineInfo

@@ -6,7 +6,7 @@ Namespace ChartTool
     ''' <summary>
     ''' Outer chart area formatting: size, corner style, fill and border.
     ''' </summary>
-    Public Class ChartAreaInfo
+    Partial Public Class ChartAreaInfo
         Public ReadOnly Height As Double
         Public ReadOnly Width As Double
         Public ReadOnly RoundedCorners As Boolean

@@ -6,7 +6,7 @@ Namespace ChartTool
 ''' Holds the formatting captured from the copied chart. Axis and part fields are Nothing when the
 ''' source lacked that element.
 ''' </summary>
-Public Class ChartInfo
+Partial Public Class ChartInfo
     Public ReadOnly ChartArea As ChartAreaInfo
     Public ReadOnly ChartTitle As ChartTitleInfo
     Public ReadOnly PlotArea As PlotAreaInfo

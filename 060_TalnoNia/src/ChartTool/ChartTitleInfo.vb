@@ -6,7 +6,7 @@ Namespace ChartTool
     ''' <summary>
     ''' Chart title fill, font and border, held for copying to other charts.
     ''' </summary>
-    Public Class ChartTitleInfo
+    Partial Public Class ChartTitleInfo
         Public ReadOnly Fill As FillInfo
         Public ReadOnly Font As FontInfo
         Public ReadOnly Line As LineInfo

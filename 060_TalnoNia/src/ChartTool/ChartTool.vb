@@ -119,6 +119,78 @@ Partial Public Class ChartTool
         Return False
     End Function
 
+
+    ''' <summary>
+    ''' Copies the formatting of the one selected chart, for the paste tools to apply to others.
+    ''' </summary>
+    Public Shared Sub CopyChartInfo()
+        Dim vCharts = SelectedCharts()
+        If vCharts.Count > 1 Then
+            CopyMultipleChartInfoMessage()
+        ElseIf vCharts.Count = 0 Then
+            NoChartSelectedMessage()
+        Else
+            _chartInfo = New ChartInfo(vCharts(0))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Applies one paste step to each selected chart, then tells the user what could not be
+    ''' applied and puts back a selection that the step moved.
+    ''' </summary>
+    Private Shared Sub RunTask(ByVal vTask As Task)
+        If Not ChartInfoExists() Then Exit Sub
+        Dim vCharts = SelectedCharts()
+        If vCharts.Count = 0 Then
+            NoChartSelectedMessage()
+            Exit Sub
+        End If
+        _chartInfo.NumberOfCharts = vCharts.Count
+        _chartInfo.ChartResult = New OperationContext
+        _chartInfo.OriginalSelection = mDOM.HostApp.Selection
+        For Each vChart In vCharts
+            Try
+                vTask(vChart)
+            Catch ex As Exception
+                Logger.LogError(ex)
+            End Try
+        Next
+        Dim vResult = _chartInfo.ChartResult
+        If vResult.IncompatibleChartTypesCompared Then
+            DMVBLibB.iScreen.DMMsgBox("", If(_chartInfo.NumberOfCharts > 1, ChartToolConst.MultipleChartsAxisAndGridlines, ChartToolConst.IncompatibleChartTypes), MsgBoxStyle.OkOnly, mConst.dmPlainCaption, Nothing, 0UI)
+        End If
+        If vResult.ChartDoesntContainAxisAndGridlines Then DMVBLibB.iScreen.DMMsgBox("", ChartToolConst.ChartDoesntContainAxisAndGridlines, MsgBoxStyle.OkOnly, mConst.dmPlainCaption, Nothing, 0UI)
+        If vResult.IsChartSheet Then DMVBLibB.iScreen.DMMsgBox("", ChartToolConst.ChartSheetSizeLockedMessage, MsgBoxStyle.OkOnly, mConst.dmPlainCaption, Nothing, 0UI)
+        If vResult.HaveChangedSelection AndAlso _chartInfo.OriginalSelection IsNot Nothing Then
+            Try
+                _chartInfo.OriginalSelection.Select()
+            Catch ex As Exception
+                Logger.LogError(ex)
+            End Try
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The active chart, or else the charts of the selected chart objects.
+    ''' </summary>
+    Private Shared Function SelectedCharts() As List(Of Excel.Chart)
+        Dim vCharts As New List(Of Excel.Chart)
+        If IsActiveChartSelected() Then
+            vCharts.Add(mDOM.HostApp.ActiveChart)
+            Return vCharts
+        End If
+        Try
+            Dim vSelection As Object = mDOM.HostApp.Selection
+            If vSelection Is Nothing Then Return vCharts
+            For Each vShape In vSelection.ShapeRange
+                If vShape.HasChart Then vCharts.Add(vShape.Chart)
+            Next
+        Catch
+            ' A selection without shapes (a range) holds no chart.
+        End Try
+        Return vCharts
+    End Function
+
 End Class
 
 End Namespace

@@ -7,7 +7,7 @@ Namespace ChartTool
     ''' <summary>
     ''' One packed RGB integer: red + green*256 + blue*65536, so pure blue is 16711680.
     ''' </summary>
-    Public Class ColorFormatInfo
+    Partial Public Class ColorFormatInfo
         Public ReadOnly RGB As Integer
     End Class
 End Namespace

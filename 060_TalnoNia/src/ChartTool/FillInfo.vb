@@ -4,7 +4,7 @@ Imports EvtaTra.Utilities
 
 Namespace ChartTool
 
-Public Class FillInfo
+Partial Public Class FillInfo
     Public ReadOnly ForeColor As ColorFormatInfo
     Public ReadOnly BackColor As ColorFormatInfo
     Public ReadOnly GradientStops As GradientStopsInfo

@@ -3,7 +3,7 @@ Imports Microsoft.Office.Core
 
 Namespace ChartTool
 
-Public Class FontInfo
+Partial Public Class FontInfo
     Public ReadOnly Fill As FillInfo
     Public ReadOnly Size As Single
     Public ReadOnly Name As String

@@ -2,7 +2,7 @@ Imports Microsoft.Office.Core
 
 Namespace ChartTool
 
-Public Class GradientStopInfo
+Partial Public Class GradientStopInfo
     Public ReadOnly Position As Single
     Public ReadOnly Transparency As Single
     Public ReadOnly Color As ColorFormatInfo

@@ -6,7 +6,7 @@ Namespace ChartTool
     ''' <summary>
     ''' Count is read-only but Stops can be replaced, so editing the list does not update Count.
     ''' </summary>
-    Public Class GradientStopsInfo
+    Partial Public Class GradientStopsInfo
         Public ReadOnly Count As Integer
         Public Stops As List(Of GradientStopInfo)
     End Class

@@ -7,7 +7,7 @@ Namespace ChartTool
     ''' <summary>
     ''' Legend fill, font and border, held for copying between charts.
     ''' </summary>
-    Public Class LegendInfo
+    Partial Public Class LegendInfo
         Public ReadOnly Fill As FillInfo
         Public ReadOnly Font As FontInfo
         Public ReadOnly Line As LineInfo

@@ -8,7 +8,7 @@ Namespace ChartTool
     ''' Line or border settings. Weight is in points, and Transparency runs from 0 (opaque) to 1
     ''' (clear).
     ''' </summary>
-    Public Class LineInfo
+    Partial Public Class LineInfo
         Public ReadOnly Weight As Single
         Public ReadOnly Style As MSO.MsoLineStyle
         Public ReadOnly DashStyle As MSO.MsoLineDashStyle

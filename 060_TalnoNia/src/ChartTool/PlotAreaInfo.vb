@@ -6,7 +6,7 @@ Namespace ChartTool
     ''' <summary>
     ''' Plot area fill and border only. Unlike ChartAreaInfo, no size is held here.
     ''' </summary>
-    Public Class PlotAreaInfo
+    Partial Public Class PlotAreaInfo
         Public ReadOnly Fill As FillInfo
         Public ReadOnly Line As LineInfo
     End Class

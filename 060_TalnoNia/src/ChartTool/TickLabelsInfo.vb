@@ -8,7 +8,7 @@ Namespace ChartTool
     ''' When NumberFormatLinked is True, the labels follow the source cells' format rather than
     ''' NumberFormat.
     ''' </summary>
-    Public Class TickLabelsInfo
+    Partial Public Class TickLabelsInfo
         Public ReadOnly Offset As Integer
         Public ReadOnly NumberFormat As String
         Public ReadOnly NumberFormatLinked As Boolean

@@ -1,0 +1,44 @@
+Imports Microsoft.Office.Interop
+Imports Xunit
+
+''' <summary>
+''' TalnoNia on the stand-in Excel, loaded as the dispatcher loads a product (iPublic.NewPublic
+''' with the two libraries, then NewGlobal).
+''' </summary>
+Public Class TalnoNiaTests
+    Private ReadOnly _excel As New Excel.Application()
+    Private ReadOnly _sheet As Excel.Worksheet
+    Private ReadOnly _global As TalnoNia.iGlobal
+    Private ReadOnly _const As New DMVBLibB.iVBLibConst2()
+
+    Public Sub New()
+        _excel.Workbooks.Add()
+        _sheet = CType(_excel.ActiveSheet, Excel.Worksheet)
+        Dim xlLib As New GaldaTro.iXLLibPublic()
+        xlLib.Init(_excel)
+        Dim ok As Boolean
+        Dim product As New TalnoNia.iPublic()
+        product.NewPublic(ok, _excel, New DMVBLibB.iVBLibPublic(), xlLib)
+        Assert.True(ok)
+        _global = product.NewGlobal()
+    End Sub
+
+    <Fact>
+    Public Sub ATableGoesToPowerPointAsATableFromTwoRowsAndAsAPictureFromTwoCells()
+        _sheet.Range("A1:C1").Select()
+        Assert.Equal(_const.dmLocateSingleRowSel, _global.TestImportTableAsPptTable())
+        Assert.Equal(DMVBLibB.iVBLibConst2.dmLocateOK, _global.TestImportTableAsPicture())
+
+        _sheet.Range("A1:C2").Select()
+        Assert.Equal(DMVBLibB.iVBLibConst2.dmLocateOK, _global.TestImportTableAsPptTable())
+
+        _sheet.Range("B2").Select()
+        Assert.Equal(DMVBLibB.iVBLibConst2.dmLocateSingleCellSel, _global.TestImportTableAsPicture())
+    End Sub
+
+    <Fact>
+    Public Sub ARangeIsNoGroupToSendAsAPicture()
+        _sheet.Range("A1:B2").Select()
+        Assert.Equal(_const.dmLocateNoGroupSel, _global.TestImportGroupAsPicture())
+    End Sub
+End Class
