@@ -4,7 +4,7 @@ Partial Public MustInherit Class ExternalCalls
 
     ''' <summary>
     ''' Declared as Object so every call on it is late-bound and resolved at run time against the
-    ''' Word or PowerPoint object that CallWord or CallPPT returns.
+    ''' Word or PowerPoint add-in's global object (LanteRen's iGlobal, PresLink PPT's iGlobalExternal).
     ''' </summary>
     Protected MustOverride ReadOnly Property Target As Object
 
@@ -145,7 +145,7 @@ Partial Public Class WordExternalCalls
 
     Protected Overrides ReadOnly Property Target As Object
         Get
-            Return CallWord()
+            Return CreateObject("LanteRen_NET.iGlobal")
         End Get
     End Property
 
@@ -166,7 +166,7 @@ Partial Public Class PowerPointExternalCalls
 
     Protected Overrides ReadOnly Property Target As Object
         Get
-            Return CallPPT()
+            Return CreateObject("DMPresLinkPPT_NET.iGlobalExternal")
         End Get
     End Property
 
