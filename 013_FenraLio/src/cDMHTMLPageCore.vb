@@ -50,6 +50,31 @@ Partial Public Class cDMHTMLPage
     End Get
   End Property
 
+  ''' <summary>A click on a number selects it (its paragraph highlighted); elsewhere the selection stays.</summary>
+  Public Sub NotifyDocumentClick()
+    If Not BhoCanHandleEvent() Then Exit Sub
+    Dim lEventObj = Me.EventObject
+    If lEventObj Is Nothing OrElse Not OnText(lEventObj) Then Exit Sub
+    SelectAppropriate(lEventObj, True, True)
+  End Sub
+
+  ''' <summary>The number under the mouse is shown in the hover colour; the one shown before loses it.</summary>
+  Public Sub NotifyDocumentMouseMove()
+    If Not BhoCanHandleEvent() Then Exit Sub
+    Dim lEventObj = Me.EventObject
+    If lEventObj Is Nothing Then Exit Sub
+    Dim lDMTR = EventDMTR(lEventObj)
+    If gHoveredDMTR IsNot Nothing AndAlso (lDMTR Is Nothing OrElse Not gHoveredDMTR.IsEqual(lDMTR)) Then
+      gHoveredDMTR.RevertHighlighting()
+      gHoveredDMTR = Nothing
+    End If
+    If lDMTR Is Nothing OrElse gHoveredDMTR IsNot Nothing Then Exit Sub
+    gHoveredDMTR = lDMTR
+    gHoveredDMTR.Highlight(dmNumberHoverColor, False)
+  End Sub
+
+  Private gHoveredDMTR As iDMTextRange
+
   Private Function BhoCanHandleEvent() As Boolean
     Return gDMBHO IsNot Nothing AndAlso gDMBHO.XLinkOnForWindow
   End Function
@@ -229,6 +254,15 @@ Partial Public Class cDMHTMLPage
       CType(SearchTermTxtRangeCollection(1), IHTMLTxtRange).execCommand("BackColor", False, dmSearchTermSelectColor)
     End If
     Return gTermTotalCount
+  End Function
+
+  ''' <summary>Selects the search term found vStep places on (round the page); gives its number from 1, 0 with none.</summary>
+  Public Function StepSearchTerm(ByVal vStep As Integer) As Integer
+    If gTermTotalCount = 0 Then Return 0
+    CType(SearchTermTxtRangeCollection(gTermCurrentPos), IHTMLTxtRange).execCommand("BackColor", False, dmSearchTermHighlightColor)
+    gTermCurrentPos = ((gTermCurrentPos - 1 + vStep) Mod gTermTotalCount + gTermTotalCount) Mod gTermTotalCount + 1
+    CType(SearchTermTxtRangeCollection(gTermCurrentPos), IHTMLTxtRange).execCommand("BackColor", False, dmSearchTermSelectColor)
+    Return gTermCurrentPos
   End Function
 
   Public Sub ResetSearchTermTxtRangeCollection()

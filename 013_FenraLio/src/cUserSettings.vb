@@ -155,4 +155,17 @@ Public Class cUserSettings
       Return Utilities.SettingsWrapper.Online.GetStringValue(gcSettingsKey, gcBorderHighlightColor, gcDefaultBorderHighlightColor)
     End Get
   End Property
+
+  Public ReadOnly Property HomepageUrl() As String
+    Get
+      Return Utilities.SettingsWrapper.Online.GetStringValue(gcSettingsKey, gcRegHomePage, "")
+    End Get
+  End Property
+
+  ''' <summary>A table's text (not only its numbers) can be linked.</summary>
+  Public ReadOnly Property LinkTableText() As Boolean
+    Get
+      Return Utilities.SettingsWrapper.Online.GetBooleanValue(gcSettingsKey, gcLinkTableText, False)
+    End Get
+  End Property
 End Class

@@ -114,7 +114,7 @@ Block_Err:
 
     End Function
 
-    Default Public ReadOnly Property LinkSourceToSend(cultureResolver As SDMUtilities.Models.ICultureResolver, Optional vIsContext As Boolean = False) As iSource
+    Public ReadOnly Property LinkSourceToSend(cultureResolver As SDMUtilities.Models.ICultureResolver, Optional vIsContext As Boolean = False) As iSource
         Get
             Try
 
@@ -261,9 +261,13 @@ Block_Err:
         End Get
     End Property
 
-    Public WriteOnly Property IEEventsOn() As Boolean
+    Public Property IEEventsOn() As Boolean
+        Get
+            Return gIEEventsOn
+        End Get
         Set(ByVal vOn As Boolean)
             On Error GoTo Block_Err
+            gIEEventsOn = vOn
 
             If vOn Then
                 ' Assigning gEventsIE attaches this class's WithEvents handlers to the browser;

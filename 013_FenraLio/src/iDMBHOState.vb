@@ -9,6 +9,7 @@ Imports mshtml
 Partial Public Class iDMBHO
 
     Private gActiveHwnd As IntPtr
+    Private gIEEventsOn As Boolean
 
     ''' <summary>The window that shows the page (keys are taken when it is in the foreground).</summary>
     Public Property ActiveHwnd() As IntPtr
@@ -178,7 +179,7 @@ Partial Public Class iDMBHO
     End Class
 
     ''' <summary>Leaves every mode: no highlight, no selection.</summary>
-    Friend Sub EnterNoneMode()
+    Public Sub EnterNoneMode()
         If Not ActiveDMHTMLPage Is Nothing Then ActiveDMHTMLPage.ClearSelectionAndHighlights()
         NavigationMode = dmNavigationMode.dmNone
     End Sub

@@ -89,6 +89,17 @@ Public Class PageSearchTests
     End Sub
 
     <Fact>
+    Public Sub ParagraphModeHighlightsTheFirstParagraphAndGoesOffAgain()
+        Assert.True(_bho.ToggleParagraphMode())
+        Assert.Equal(Paragraph(0).innerText, _bho.ActiveDMHTMLPage.HighlightedDMTR.InnerText)
+        Assert.Equal(CInt(dmNavigationMode.dmText), _bho.NavigationMode)
+
+        Assert.False(_bho.ToggleParagraphMode())
+        Assert.Null(_bho.ActiveDMHTMLPage.HighlightedDMTR)
+        Assert.Equal(CInt(dmNavigationMode.dmNone), _bho.NavigationMode)
+    End Sub
+
+    <Fact>
     Public Sub SearchTermsAreCountedAndMarkedInThePage()
         Assert.Equal(2, _bho.SearchTerms("sales"))
         Assert.Equal(1, _bho.SearchTerms("Sales outlook", False, True))
