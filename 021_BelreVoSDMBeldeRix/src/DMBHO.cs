@@ -112,8 +112,8 @@ namespace BelreVo.SDM.BeldeRix
 
         public SdmSourceApp SourceApp
         {
-            get => _bho.SourceApp;
-            set => _bho.SourceApp = value;
+            get => (SdmSourceApp)_bho.SourceApp;
+            set => _bho.SourceApp = (DMLinkLibB.iLinkLibConst.dmSourceApp)value;
         }
 
         public ISrcDocMgrLinkNavigator SrcDocMgrLinkNavigator
