@@ -66,6 +66,12 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The active workbook's window; this stand-in opens none.</summary>
         Window ActiveWindow { get; }
 
+        /// <summary>The built-in dialogs; the stand-in's are cancelled at once.</summary>
+        Dialogs Dialogs { get; }
+
+        /// <summary>Sends keys to the active window; the stand-in has no window to take them.</summary>
+        void SendKeys(object Keys, [Optional] object Wait);
+
         WorksheetFunction WorksheetFunction { get; }
 
         /// <summary>The active sheet's rows and columns.</summary>
@@ -245,6 +251,12 @@ namespace Microsoft.Office.Interop.Excel
             return union;
         }
         public Window ActiveWindow => null;
+        public Dialogs Dialogs { get; } = new DialogsClass();
+
+        public void SendKeys(object Keys, [Optional] object Wait)
+        {
+        }
+
         public Range Rows => ActiveWorksheetOrFail.Rows;
         public Range Columns => ActiveWorksheetOrFail.Columns;
         public bool Iteration { get; set; }

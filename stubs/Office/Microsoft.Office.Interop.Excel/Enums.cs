@@ -135,7 +135,13 @@ namespace Microsoft.Office.Interop.Excel
         xlThousandsSeparator = 4,
         xlListSeparator = 5,
         xlCurrencyCode = 25,
-        xlGeneralFormatName = 26
+        xlGeneralFormatName = 26,
+        xlDateOrder = 32
+    }
+
+    public enum XlBuiltInDialog
+    {
+        xlDialogSaveAs = 5
     }
 
     public enum XlFileFormat

@@ -118,6 +118,7 @@ namespace Microsoft.Office.Interop.Excel
                     case XlApplicationInternational.xlThousandsSeparator: return format.NumberFormat.NumberGroupSeparator;
                     case XlApplicationInternational.xlGeneralFormatName: return "General";
                     case XlApplicationInternational.xlCurrencyCode: return format.NumberFormat.CurrencySymbol;
+                    case XlApplicationInternational.xlDateOrder: return 0; // month-day-year, as the invariant culture writes dates
                     default: throw A1.Error("The stand-in has no international setting " + Index + ".");
                 }
             }

@@ -21,6 +21,10 @@ namespace Microsoft.Office.Interop.Excel
         dynamic Parent { get; }
 
         bool Visible { get; set; }
+
+        /// <summary>The name and its formula in the user's language: the stand-in's one language.</summary>
+        string NameLocal { get; }
+        dynamic RefersToLocal { get; set; }
     }
 
     public class NameClass : Name
@@ -44,6 +48,13 @@ namespace Microsoft.Office.Interop.Excel
         public string Name => Scope == null ? _name : A1.QuoteSheet(Scope.Name) + "!" + _name;
         public dynamic Parent => (object)Scope ?? _book;
         public bool Visible { get; set; } = true;
+        public string NameLocal => Name;
+
+        public dynamic RefersToLocal
+        {
+            get => RefersTo;
+            set => RefersTo = value;
+        }
 
         public dynamic RefersTo
         {

@@ -221,6 +221,9 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public Characters this[[Optional] object Start, [Optional] object Length] => new CharactersClass(_range, A1.ToInt(Start, 1), A1.Given(Length) == null ? -1 : A1.ToInt(Length, -1));
+
+        /// <summary>Range.Characters.Font without arguments: the font of all the characters.</summary>
+        public Font Font => _range.Font;
     }
 
     /// <summary>Characters of a cell's text; they share the cell's font, as the stand-in keeps one font a cell.</summary>
@@ -270,6 +273,8 @@ namespace Microsoft.Office.Interop.Excel
 
         [IndexerName("_Default")]
         Window this[object Index] { get; }
+
+        Window Item(object Index);
     }
 
     /// <summary>The stand-in opens no windows on its workbooks.</summary>
@@ -279,6 +284,8 @@ namespace Microsoft.Office.Interop.Excel
 
         [IndexerName("_Default")]
         public Window this[object Index] => throw A1.Error("No window " + Index + ".");
+
+        public Window Item(object Index) => this[Index];
 
         public IEnumerator GetEnumerator() => new Window[0].GetEnumerator();
     }

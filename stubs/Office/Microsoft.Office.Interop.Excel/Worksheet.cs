@@ -22,6 +22,11 @@ namespace Microsoft.Office.Interop.Excel
         Range Columns { get; }
         Names Names { get; }
         void Activate();
+        void Select([Optional] object Replace);
+
+        /// <summary>Removes the tracer arrows; the stand-in draws none.</summary>
+        void ClearArrows();
+        XlSheetType Type { get; }
 
         /// <summary>The hyperlinks of the sheet's cells.</summary>
         Hyperlinks Hyperlinks { get; }
@@ -248,6 +253,14 @@ namespace Microsoft.Office.Interop.Excel
             Book.Activate();
             Book.ActivateSheet(this);
         }
+
+        public void Select([Optional] object Replace) => Activate();
+
+        public void ClearArrows()
+        {
+        }
+
+        public XlSheetType Type => XlSheetType.xlWorksheet;
 
         /// <summary>The cell as it stands, empty where nothing was entered.</summary>
         internal Cell Peek(int row, int column)
