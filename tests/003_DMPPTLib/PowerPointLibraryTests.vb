@@ -70,7 +70,7 @@ Public Class PowerPointLibraryTests
             _pres.SaveAs(fullName)
             File.Copy(fullName, Path.Combine(folder, "Copy", "Deck.pptx"))
             _pres.Close()
-            Dim presentations As New RalroRex.iPres
+            Dim presentations As New DMPPTLib.iPres
             Dim wasOpened, hasConflict As Boolean
 
             Dim opened = presentations.GetPresB("Deck.pptx", folder, "", New DMDMSLib.OpenDocumentOptions(isReadOnly:=True), wasOpened, hasConflict, 0, "", "", 0, "")

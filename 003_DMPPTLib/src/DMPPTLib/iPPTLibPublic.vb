@@ -14,9 +14,9 @@ Public Class iPPTLibPublic
     Public Function Init(ByVal vHostApp As Microsoft.Office.Interop.PowerPoint.Application) As Boolean
         If vHostApp Is Nothing Then Return False
         mDom.HostApp = vHostApp
-        mDom.oPres = New RalroRex.iPres
-        mDom.oSlide = New RalroRex.iSlide
-        mDom.oPPTShape = New RalroRex.iPPTShape
+        mDom.oPres = New iPres
+        mDom.oSlide = New iSlide
+        mDom.oPPTShape = New iPPTShape
         mDom.PPTLibLoaded = True
         Return True
     End Function

@@ -3,7 +3,6 @@ Imports BelreVo.Utilities.Office
 Imports EvtaTra.Utilities
 Imports EvtaTra
 Imports BelreVo.Utilities.Office.PowerPoint
-Imports RalroRex
 
 Namespace DMPPTLib
 ''' <summary>

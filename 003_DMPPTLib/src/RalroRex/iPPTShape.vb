@@ -10,7 +10,7 @@ Imports Microsoft.Office.Interop.PowerPoint
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 Imports ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange
 
-Namespace RalroRex
+Namespace DMPPTLib
 Partial Public Class iPPTShape
     Public Shape As Microsoft.Office.Interop.PowerPoint.Shape
     Public BestMatch As iPPTShape

@@ -4,7 +4,7 @@ Imports DMDMSLib
 Imports EvtaTra
 Imports EvtaTra.Utilities
 
-Namespace RalroRex
+Namespace DMPPTLib
 Partial Public Class iPres
 
     Public Shared Function IsHidden(ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation) As Boolean

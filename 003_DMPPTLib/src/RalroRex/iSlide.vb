@@ -1,7 +1,7 @@
 Imports DMPPTLib
 Imports System.Runtime.CompilerServices
 
-Namespace RalroRex
+Namespace DMPPTLib
 Partial Public Class iSlide
 
     <DebuggerStepThrough()> _
