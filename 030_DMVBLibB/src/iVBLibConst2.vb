@@ -27,6 +27,16 @@ Public Class iVBLibConst2
     Public Const dmDestMSGraph As Integer = mConst.dmDestMSGraph
     Public Const dmDestText As Integer = mConst.dmDestText
     Public Const dmDestPowerPointTable As Integer = mConst.dmDestPowerPointTable
+    Public Const dmLocateNoPres As Integer = mConst.dmLocateNoPres
+    Public Const dmLocateNoLinks As Integer = mConst.dmLocateNoLinks
+    Public Const dmLocateFileNA As Integer = mConst.dmLocateFileNA
+    Public Const dmLocateUnknownError As Integer = mConst.dmLocateUnknownError
+    Public Const dmLocateXLClosed As Integer = mConst.dmLocateXLClosed
+    Public Const dmLocateNoDMSWriteAccess As Integer = mConst.dmLocateNoDMSWriteAccess
+    Public Const dmSrcFileTypePPTStd As Integer = mConst.dmSrcFileTypePPTStd
+    Public Const dmSrcFileTypeHTML As Integer = mConst.dmSrcFileTypeHTML
+    Public Const dmWarningSelectingLinkedTextInPowerPointTable As String = mConst.dmWarningSelectingLinkedTextInPowerPointTable
+    Public Const dmWarningExportingCellAsTextToPowerPointTable As String = mConst.dmWarningExportingCellAsTextToPowerPointTable
 
 Public ReadOnly Property dmColorUnchanged() As Integer
         Get
