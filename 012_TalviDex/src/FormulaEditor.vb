@@ -44,4 +44,13 @@ Module FormulaEditor
 			Return numLockState <> 0
 		End Function
 	End Class
+
+    ''' <summary>
+    ''' Puts Excel's active cell into edit mode (F2), with Num Lock left as the user had it.
+    ''' </summary>
+    Public Sub OpenFormulaEdit()
+        Using numLock As New NumLockHandler()
+            mDOM.HostApp.SendKeys("{F2}")
+        End Using
+    End Sub
 End Module

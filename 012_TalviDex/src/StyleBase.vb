@@ -38,4 +38,22 @@ Partial Friend MustInherit Class StyleBase
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' The 1-based position of this style in the collection, 0 when it is not there.
+    ''' </summary>
+    Public Function Index(ByVal vStyles As Collection) As Integer
+        For i As Integer = 1 To vStyles.Count
+            If vStyles(i) Is Me Then Return i
+        Next i
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The style of vUserSettings with the same name as vStyle, Nothing for Nothing.
+    ''' </summary>
+    Protected Shared Function StyleNamed(ByVal vUserSettings As cUserSettings, ByVal vStyle As cStyle) As cStyle
+        If vStyle Is Nothing Then Return Nothing
+        Return vUserSettings.Styles.Item(vStyle.FriendlyName)
+    End Function
 End Class

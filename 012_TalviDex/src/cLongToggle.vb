@@ -58,4 +58,9 @@ Partial Friend Class cLongToggle
     Public Sub New()
         Class_Initialize_Renamed()
     End Sub
+
+    Private Sub Class_Initialize_Renamed()
+        Settings = New DMVBLibB.iCollection
+        LookFors = New DMVBLibB.iCollection
+    End Sub
 End Class

@@ -76,4 +76,37 @@ Partial Friend Class cRowColumnStyle
         Return visibleRanges
     End Function
 
+
+    ''' <summary>
+    ''' The visible rows (or columns) of the range, by the orientation, take the first and the second
+    ''' style in turn, starting with the first.
+    ''' </summary>
+    Public Overrides Sub Apply(ByVal vStyleInformation As StyleInformation)
+        Dim vLines As List(Of Excel.Range) = RetrieveVisibleRanges(Lines(vStyleInformation))
+        If vLines Is Nothing Then Return
+        For i As Integer = 0 To vLines.Count - 1
+            Dim vStyle As cStyle = If(i Mod 2 = 0, FirstStyle, SecondStyle)
+            If vStyle IsNot Nothing Then vStyle.Apply(vLines(i))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Whether the first visible line has the first style and the second, if any, the second.
+    ''' </summary>
+    Public Overrides Function IsApplied(ByVal vStyleInformation As StyleInformation) As Boolean
+        Dim vLines As List(Of Excel.Range) = RetrieveVisibleRanges(Lines(vStyleInformation))
+        If vLines Is Nothing OrElse FirstStyle Is Nothing OrElse Not FirstStyle.IsApplied(vLines(0)) Then Return False
+        Return vLines.Count = 1 OrElse SecondStyle Is Nothing OrElse SecondStyle.IsApplied(vLines(1))
+    End Function
+
+    ''' <summary>
+    ''' The same style with its two cell styles taken by name from vUserSettings.
+    ''' </summary>
+    Public Overrides Function Copy(ByVal vUserSettings As cUserSettings) As StyleBase
+        Return New cRowColumnStyle(Name, StyleNamed(vUserSettings, FirstStyle), StyleNamed(vUserSettings, SecondStyle), AccessLevel)
+    End Function
+
+    Private Shared Function Lines(ByVal vStyleInformation As StyleInformation) As Excel.Range
+        Return If(vStyleInformation.Orientation = cRowColumnStyleToggle.Orientation.Row, vStyleInformation.Range.Rows, vStyleInformation.Range.Columns)
+    End Function
 End Class

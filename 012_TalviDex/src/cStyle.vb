@@ -159,4 +159,52 @@ Public Class cStyle
     <JsonProperty("Category")>
     Public Category As mConst.DMStyleCategory
 
+
+    ''' <summary>
+    ''' Gives the range this style's formats; a part marked transparent (bTrans...) is left as the
+    ''' range has it, and the borders are drawn on the sides the style names.
+    ''' </summary>
+    Public Sub Apply(ByVal vRange As Excel.Range)
+        If Not bTransNumberFormat Then vRange.NumberFormat = NumberFormat
+        If Not bTransFontSetting Then vRange.Font.Name = FontName
+        If Not bTransFontSize Then vRange.Font.Size = Size
+        If Not bTransFontStyle Then vRange.Font.Bold = Bold : vRange.Font.Italic = Italics
+        If Not bTransUnderline Then vRange.Font.Underline = Underline
+        If Not bTransFontColor Then vRange.Font.Color = FontColor
+        If Not bTransStrikeThrough Then vRange.Font.Strikethrough = FontStrikeThrough
+        If Not bTransCellColor Then vRange.Interior.Color = CellColor
+        If Not bTransHorizontalAlignment Then vRange.HorizontalAlignment = HorizontalAlignment
+        If Not bTransVerticalAlignment Then vRange.VerticalAlignment = VerticalAlignment
+        If Not bTransOrientation Then vRange.Orientation = Orientation
+        If Not bTransIndents Then vRange.IndentLevel = Indents
+        If Not bTransShrinkToFit Then vRange.ShrinkToFit = ShrinkToFit
+        If Not bTransWrapText Then vRange.WrapText = WrapText
+        If bTransBorders Then Return
+        Dim vSides As New Dictionary(Of Excel.XlBordersIndex, Boolean) From {
+            {Excel.XlBordersIndex.xlEdgeTop, bBorderTop}, {Excel.XlBordersIndex.xlEdgeBottom, bBorderBottom},
+            {Excel.XlBordersIndex.xlEdgeLeft, bBorderLeft}, {Excel.XlBordersIndex.xlEdgeRight, bBorderRight},
+            {Excel.XlBordersIndex.xlInsideHorizontal, bBordersInternal}, {Excel.XlBordersIndex.xlInsideVertical, bBordersInternal}}
+        For Each vSide In vSides
+            If vSide.Value Then
+                vRange.Borders(vSide.Key).LineStyle = BorderStyle
+                vRange.Borders(vSide.Key).Weight = BorderWeight
+                vRange.Borders(vSide.Key).Color = BorderColor
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Whether the range's first cell has this style's number format, font and cell colour (the
+    ''' parts that are not transparent).
+    ''' </summary>
+    Public Function IsApplied(ByVal vRange As Excel.Range) As Boolean
+        Dim vCell As Excel.Range = vRange.Cells(1, 1)
+        If Not bTransNumberFormat AndAlso CStr(vCell.NumberFormat) <> NumberFormat Then Return False
+        If Not bTransFontSetting AndAlso CStr(vCell.Font.Name) <> FontName Then Return False
+        If Not bTransFontSize AndAlso CInt(vCell.Font.Size) <> Size Then Return False
+        If Not bTransFontStyle AndAlso (CBool(vCell.Font.Bold) <> Bold OrElse CBool(vCell.Font.Italic) <> Italics) Then Return False
+        If Not bTransFontColor AndAlso CInt(vCell.Font.Color) <> FontColor Then Return False
+        If Not bTransCellColor AndAlso CInt(vCell.Interior.Color) <> CellColor Then Return False
+        Return True
+    End Function
 End Class

@@ -64,4 +64,8 @@ Partial Friend Class cStyleToggle
         Styles = vStyles
         AccessLevel = vAccessLevel
     End Sub
+
+    Private Sub Class_Initialize_Renamed()
+        Styles = New cStyles
+    End Sub
 End Class

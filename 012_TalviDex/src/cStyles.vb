@@ -119,4 +119,25 @@ Partial Public Class cStyles
     End Function
 
 
+
+    ''' <summary>
+    ''' Adds the style under its name, the key Item(name) finds it by.
+    ''' </summary>
+    Public Sub Add(ByVal vStyle As cStyle)
+        gStyles.Add(vStyle, vStyle.FriendlyName)
+    End Sub
+
+    ''' <summary>
+    ''' The style of that name, or Nothing when there is none.
+    ''' </summary>
+    Public Function Item(ByVal vName As String) As cStyle
+        If vName IsNot Nothing AndAlso gStyles.Contains(vName) Then Return gStyles(vName)
+        Return Nothing
+    End Function
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return gStyles.Count
+        End Get
+    End Property
 End Class

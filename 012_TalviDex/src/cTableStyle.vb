@@ -1,6 +1,7 @@
 Imports EvtaTra
 Imports DMVBLibB.iEnum
 Imports Newtonsoft.Json
+Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Friend Class cTableStyle
     Inherits StyleBase
@@ -95,5 +96,37 @@ Partial Friend Class cTableStyle
     Public Function MyIndex(vTableStyles As StyleBaseCollection) As Integer
 
         MyIndex = Index(vTableStyles.Styles)
+    End Function
+
+    ''' <summary>
+    ''' The table's inside takes the interior style, then its left and right columns and its top and
+    ''' bottom rows take theirs; a part without a style keeps its formats.
+    ''' </summary>
+    Public Overrides Sub Apply(ByVal vStyleInformation As StyleInformation)
+        Dim vTable As Excel.Range = vStyleInformation.Range
+        Dim vRows As Integer = vTable.Rows.Count, vColumns As Integer = vTable.Columns.Count
+        If InteriorStyle IsNot Nothing AndAlso vRows > 2 AndAlso vColumns > 2 Then InteriorStyle.Apply(vTable.Range(vTable.Cells(2, 2), vTable.Cells(vRows - 1, vColumns - 1)))
+        If LeftColumnStyle IsNot Nothing Then LeftColumnStyle.Apply(vTable.Columns(1))
+        If RightColumnStyle IsNot Nothing Then RightColumnStyle.Apply(vTable.Columns(vColumns))
+        If TopRowStyle IsNot Nothing Then TopRowStyle.Apply(vTable.Rows(1))
+        If BottomRowStyle IsNot Nothing Then BottomRowStyle.Apply(vTable.Rows(vRows))
+    End Sub
+
+    ''' <summary>
+    ''' Whether the top row and the bottom row have their styles (those that are set).
+    ''' </summary>
+    Public Overrides Function IsApplied(ByVal vStyleInformation As StyleInformation) As Boolean
+        Dim vTable As Excel.Range = vStyleInformation.Range
+        If TopRowStyle IsNot Nothing AndAlso Not TopRowStyle.IsApplied(vTable.Rows(1)) Then Return False
+        If BottomRowStyle IsNot Nothing AndAlso Not BottomRowStyle.IsApplied(vTable.Rows(vTable.Rows.Count)) Then Return False
+        Return TopRowStyle IsNot Nothing OrElse BottomRowStyle IsNot Nothing
+    End Function
+
+    ''' <summary>
+    ''' The same table style with its part styles taken by name from vUserSettings.
+    ''' </summary>
+    Public Overrides Function Copy(ByVal vUserSettings As cUserSettings) As StyleBase
+        Return New cTableStyle(Name, StyleNamed(vUserSettings, TopRowStyle), StyleNamed(vUserSettings, BottomRowStyle), StyleNamed(vUserSettings, LeftColumnStyle),
+                               StyleNamed(vUserSettings, RightColumnStyle), StyleNamed(vUserSettings, InteriorStyle), AccessLevel)
     End Function
 End Class

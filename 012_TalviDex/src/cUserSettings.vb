@@ -172,6 +172,15 @@ Partial Friend Class cUserSettings
     End Sub
 
     ''' <summary>
+    ''' Starts with empty style collections, which the settings' readers fill.
+    ''' </summary>
+    Private Sub Class_Initialize_Renamed()
+        Styles = New cStyles
+        TableStyles = New StyleBaseCollection
+        RowColumnStyles = New StyleBaseCollection
+    End Sub
+
+    ''' <summary>
     ''' Saved dates apply only when they are marked available and were saved for the same unit as
     ''' requested. If dates were saved for one unit and another is asked for, that unit's defaults
     ''' are returned. The comparison uses VB string equality.

@@ -392,7 +392,7 @@ Public Class fExportSheet: Inherits CompatibleWindow
             ' For workbook "Book1.xlsx" the path is the iFileLocations() directory, then
             ' Templates, then Book1.txt. On failure the error is only logged and the field stays
             ' empty.
-            QAtxtFileName.Value = $"{Path.Combine(mDOM.oDMVBLib.iFileLocations().BelreVoDirPath(), "Templates", Path.GetFileNameWithoutExtension(ExcelApplication.GetActiveApplication().ActiveWorkbookName))}.txt"
+            QAtxtFileName.Value = $"{Path.Combine(mDOM.oDMVBLib.iFileLocations().RalroMexRootPath, "Templates", Path.GetFileNameWithoutExtension(ExcelApplication.GetActiveApplication().ActiveWorkbookName))}.txt"
         Catch ex As Exception
             Logger.LogError($"Failed to Initialize {NameOf(QAtxtFileName)}.", ex)
         End Try

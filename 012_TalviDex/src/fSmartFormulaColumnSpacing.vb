@@ -46,4 +46,9 @@ Public Class fSmartFormulaColumnSpacing
         ' Saved to the column-specific show setting, kept apart from the row form's setting.
         UserSettings.bSmartFmlaColSpacingShow = QAchkboxShow.Value
     End Sub
+
+    Protected Overrides Sub SetFormulaAndReferenceFields()
+        UserSettings.SmartFmlaColSpacingFmlaCols = QAcmbFormulaSpacing.ListIndex + 1
+        UserSettings.SmartFmlaColSpacingReferenceCols = QAcmbReferenceSpacing.ListIndex + 1
+    End Sub
 End Class

@@ -46,4 +46,9 @@ Public Class fSmartFormulaRowSpacing
         ' Saved to the row-specific show setting, kept apart from the column form's setting.
         UserSettings.bSmartFmlaRowSpacingShow = QAchkboxShow.Value
     End Sub
+
+    Protected Overrides Sub SetFormulaAndReferenceFields()
+        UserSettings.SmartFmlaRowSpacingFmlaRows = QAcmbFormulaSpacing.ListIndex + 1
+        UserSettings.SmartFmlaRowSpacingReferenceRows = QAcmbReferenceSpacing.ListIndex + 1
+    End Sub
 End Class

@@ -1,6 +1,25 @@
+''' <summary>
+''' The product's public object, which the dispatcher (108) creates by its name and starts with
+''' NewPublic, then NewGlobal; the rest comes from EvtaTra.ProductBase.
+''' </summary>
 Public Class iPublic
     Inherits EvtaTra.ProductBase
 
+    ''' <summary>
+    ''' Connects the product to Excel and the two libraries. rOK is True when it may go on.
+    ''' </summary>
+    Public Sub NewPublic(ByRef rOK As Boolean, ByVal vApp As Microsoft.Office.Interop.Excel.Application, ByVal vVBLibPublic As DMVBLibB.iVBLibPublic, ByVal vXLLibPublic As GaldaTro.iXLLibPublic)
+        rOK = False
+        If vApp Is Nothing Then Exit Sub
+        mDOM.HostApp = vApp
+        mDOM.oDMVBLib = vVBLibPublic
+        mDOM.oDMXLLib = vXLLibPublic
+        rOK = True
+    End Sub
+
+    Public Function NewGlobal() As iGlobal
+        Return New iGlobal
+    End Function
 
     ''' <summary>
     ''' Errors from Terminate are swallowed so disposal always completes.

@@ -4,6 +4,7 @@ Module mDOM
     ''' StyleCategories in mConst are used, since those read them directly.
     ''' </summary>
     Public HostApp As Microsoft.Office.Interop.Excel.Application, oDMVBLib As DMVBLibB.iVBLibPublic
+    Public oDMXLLib As GaldaTro.iXLLibPublic
     Public UserSettings As cUserSettings
     Public Bookmarks As Collection
     Public BookmarkTracker As Integer
@@ -12,7 +13,7 @@ Module mDOM
     Public AccessLevel As DMVBLibB.iEnum.ConstAccessLevel   'Keep in module for eventual cloud-based activation
     Public bRespond As Boolean
 
-    Public currentUserSettingForm As VbaForms.fUserSettings
+    Public currentUserSettingForm As Object   ' the open VbaForms.fUserSettings; Object, as Mono loads no WPF type
     Public Function DebugMode() As Boolean
         Static bMode As Boolean
         Static bDelete As Boolean
@@ -39,4 +40,20 @@ Module mDOM
             Return If(HostApp Is Nothing, IntPtr.Zero, New IntPtr(HostApp.Hwnd))
         End Get
     End Property
+    ''' <summary>
+    ''' Lets go of Excel and the two libraries when the product is disposed.
+    ''' </summary>
+    ''' <summary>
+    ''' Excel's selection; with vRangeOnly, Nothing when something other than cells is selected.
+    ''' </summary>
+    Public Function DMSelection(Optional vRangeOnly As Boolean = True) As Object
+        If vRangeOnly Then Return TryCast(HostApp.Selection, Microsoft.Office.Interop.Excel.Range)
+        Return HostApp.Selection
+    End Function
+
+    Public Sub Terminate()
+        HostApp = Nothing
+        oDMVBLib = Nothing
+        oDMXLLib = Nothing
+    End Sub
 End Module

@@ -4,7 +4,7 @@ Imports VB = Microsoft.VisualBasic
 Imports xlb = GaldaTro
 Imports ISR = DMXLLibB.iXLLibConst.dmInternalSaveRestoreConst
 Imports OC = DMXLLibB.iXLLibConst.dmXLCellLevel
-Imports DT = DMXLLibB.iXLLibConst.DMCellType
+Imports DT = GaldaTro.iXLLibConst.DMCellType
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports BelreVo.Utilities.Office.Excel
 Imports BelreVo.Utilities.Office.Excel.ExcelExtensionMethods
@@ -372,4 +372,38 @@ Err_Handler:
         End If
     End Function
 
+
+    ''' <summary>
+    ''' Sets the cell's formula; a formula Excel refuses is logged and False is returned.
+    ''' </summary>
+    Private Function TrySetFormula(ByVal vCell As Excel.Range, ByVal vFormula As String) As Boolean
+        Try
+            vCell.Formula = vFormula
+            Return True
+        Catch ex As Exception
+            Logger.LogError($"Could not set the formula {vFormula}", ex)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The range's special cells of that type, Nothing when there are none (Excel throws then).
+    ''' </summary>
+    Private Function TryGetSpecialCells(ByVal vRange As Excel.Range, ByVal vType As Excel.XlCellType) As Excel.Range
+        Try
+            Return vRange.SpecialCells(vType)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Cycles the selection through the user's row (or column) style toggle.
+    ''' </summary>
+    Private Sub ApplyRowColumnStyleToggle(ByVal vOrientation As cRowColumnStyleToggle.Orientation, ByVal vToggleIndex As Integer)
+        Dim vToggle As cRowColumnStyleToggle = If(vOrientation = cRowColumnStyleToggle.Orientation.Row, UserSettings.RowStyleToggle1, UserSettings.ColumnStyleToggle1)
+        Dim vSelection As Excel.Range = TryCast(HostApp.Selection, Excel.Range)
+        If vToggle Is Nothing OrElse vSelection Is Nothing Then Return
+        vToggle.Apply(New StyleInformation(vSelection, vToggleIndex, vOrientation, vToggle.Styles))
+    End Sub
 End Module

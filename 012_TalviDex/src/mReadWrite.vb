@@ -235,7 +235,7 @@ Module mReadWrite
             Else
                 'If the user never logged in since we started tracking whether the user had auto color on BelreVo formulas, set this
                 'new property to the default value from the Excel add-in constant.
-                vUserSettings.bAutoColorBelreVoFormula = (oDMXLLib.iConst.dmDefaultAuditableBelreVoFormulaColor() <> 0)
+                vUserSettings.bAutoColorBelreVoFormula = (GaldaTro.mConst.dmDefaultAuditableBelreVoFormulaColor() <> 0)
             End If
 
             vUserSettings.InputColor = CInt(oDMVBLib.iXML(0).GNode(dmInputColorNode).NodeTypedValue)
@@ -257,7 +257,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTemp = vTempNode.NodeTypedValue
             Else
-                vTemp = oDMXLLib.iConst.dmDefaultWkbLinkColor
+                vTemp = GaldaTro.mConst.dmDefaultWkbLinkColor
             End If
             vUserSettings.WkbLinkColor = CInt(vTemp)
             'DM Links
@@ -266,7 +266,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTemp = vTempNode.NodeTypedValue
             Else
-                vTemp = oDMXLLib.iConst.dmDefaultHyperLinkColor
+                vTemp = GaldaTro.mConst.dmDefaultHyperLinkColor
             End If
             vUserSettings.HyperLinkColor = CInt(vTemp)
             ' context Link()
@@ -274,7 +274,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTemp = vTempNode.NodeTypedValue
             Else
-                vTemp = oDMXLLib.iConst.dmDefaultContextLinkColor
+                vTemp = GaldaTro.mConst.dmDefaultContextLinkColor
             End If
             vUserSettings.ContextLinkColor = CInt(vTemp)
             ' PartialInputColor
@@ -282,7 +282,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTemp = vTempNode.NodeTypedValue
             Else
-                vTemp = oDMXLLib.iConst.dmDefaultPartialInputColor
+                vTemp = GaldaTro.mConst.dmDefaultPartialInputColor
             End If
             vUserSettings.PartialInputColor = CInt(vTemp)
             ' DummyNumberColor
@@ -290,7 +290,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTemp = vTempNode.NodeTypedValue
             Else
-                vTemp = oDMXLLib.iConst.dmDefaultDummyNumberColor
+                vTemp = GaldaTro.mConst.dmDefaultDummyNumberColor
             End If
             vUserSettings.DummyNumberColor = CInt(vTemp)
 
@@ -299,7 +299,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTemp = vTempNode.NodeTypedValue
             Else
-                vTemp = oDMXLLib.iConst.dmDefaultAuditableBelreVoFormulaColor
+                vTemp = GaldaTro.mConst.dmDefaultAuditableBelreVoFormulaColor
             End If
             vUserSettings.AuditableBelreVoFormulaColor = CInt(vTemp)
 
@@ -308,7 +308,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTemp = vTempNode.NodeTypedValue
             Else
-                vTemp = oDMXLLib.iConst.dmDefaultOtherBelreVoFormulaColor
+                vTemp = GaldaTro.mConst.dmDefaultOtherBelreVoFormulaColor
             End If
             vUserSettings.OtherBelreVoFormulaColor = CInt(vTemp)
             'UndoCellMax
@@ -317,7 +317,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempInt = CInt(vTempNode.NodeTypedValue)
             Else
-                vTempInt = oDMXLLib.iConst.dmDefaultUndoCellMax
+                vTempInt = GaldaTro.mConst.dmDefaultUndoCellMax
             End If
             vUserSettings.UndoCellMax = vTempInt
             'UndoFontName
@@ -330,7 +330,7 @@ Module mReadWrite
                 ' dmDefaultUndo constant.
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoFontName
+                vTempBool = GaldaTro.mConst.dmDefaultUndoFontName
             End If
             vUserSettings.bUndoFontName = vTempBool
 
@@ -339,7 +339,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoFontSize
+                vTempBool = GaldaTro.mConst.dmDefaultUndoFontSize
             End If
             vUserSettings.bUndoFontSize = vTempBool
             'Undofontcolor
@@ -347,7 +347,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoFontColor
+                vTempBool = GaldaTro.mConst.dmDefaultUndoFontColor
             End If
             vUserSettings.bUndoFontColor = vTempBool
             'UndoFontStyle
@@ -355,7 +355,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoFontStyle
+                vTempBool = GaldaTro.mConst.dmDefaultUndoFontStyle
             End If
             vUserSettings.bUndoFontStyle = vTempBool
             'UndoUnderline
@@ -363,7 +363,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoUnderline
+                vTempBool = GaldaTro.mConst.dmDefaultUndoUnderline
             End If
             vUserSettings.bUndoUnderline = vTempBool
             'UndoStrikeThrough
@@ -371,7 +371,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoStrikethrough
+                vTempBool = GaldaTro.mConst.dmDefaultUndoStrikethrough
             End If
             vUserSettings.bUndoStrikethrough = vTempBool
             'UndoScripts
@@ -379,7 +379,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoScripts
+                vTempBool = GaldaTro.mConst.dmDefaultUndoScripts
             End If
             vUserSettings.bUndoScripts = vTempBool
             'UndoHorizAlign
@@ -387,7 +387,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoHorizAlign
+                vTempBool = GaldaTro.mConst.dmDefaultUndoHorizAlign
             End If
             vUserSettings.bUndoHorizAlign = vTempBool
             'UndoVertAlign
@@ -395,7 +395,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoVertAlign
+                vTempBool = GaldaTro.mConst.dmDefaultUndoVertAlign
             End If
             vUserSettings.bUndoVertAlign = vTempBool
             'UndoOrientation
@@ -403,7 +403,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoOrientation
+                vTempBool = GaldaTro.mConst.dmDefaultUndoOrientation
             End If
             vUserSettings.bUndoOrientation = vTempBool
             'UndoIndents
@@ -411,7 +411,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoIndents
+                vTempBool = GaldaTro.mConst.dmDefaultUndoIndents
             End If
             vUserSettings.bUndoIndents = vTempBool
             'UndoShrinkToFit
@@ -419,7 +419,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoShrinkToFit
+                vTempBool = GaldaTro.mConst.dmDefaultUndoShrinkToFit
             End If
             vUserSettings.bUndoShrinkToFit = vTempBool
             'UndoWrapText
@@ -427,7 +427,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoWrapText
+                vTempBool = GaldaTro.mConst.dmDefaultUndoWrapText
             End If
             vUserSettings.bUndoWrapText = vTempBool
             'UndoNumberFormat
@@ -435,7 +435,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoNumberFormat
+                vTempBool = GaldaTro.mConst.dmDefaultUndoNumberFormat
             End If
             vUserSettings.bUndoNumberFormat = vTempBool
             'UndoBorders
@@ -443,7 +443,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoBorders
+                vTempBool = GaldaTro.mConst.dmDefaultUndoBorders
             End If
             vUserSettings.bUndoBorders = vTempBool
             'UndoCellColor
@@ -451,7 +451,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoCellColor
+                vTempBool = GaldaTro.mConst.dmDefaultUndoCellColor
             End If
             vUserSettings.bUndoCellColor = vTempBool
             'UndoFormula
@@ -459,7 +459,7 @@ Module mReadWrite
             If vTempNode IsNot Nothing Then
                 vTempBool = CBool(vTempNode.NodeTypedValue)
             Else
-                vTempBool = oDMXLLib.iConst.dmDefaultUndoFormula
+                vTempBool = GaldaTro.mConst.dmDefaultUndoFormula
             End If
             vUserSettings.bUndoFormula = vTempBool
 
@@ -500,7 +500,7 @@ Module mReadWrite
             vUserSettings.bSmartCopyRightFormat = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Format"))
             vUserSettings.bSmartCopyRightAdjust = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Adjust"))
             vUserSettings.bSmartCopyRightShow = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Show"))
-            oDMVBLib.iXML(0).WNode("", True)
+            oDMVBLib.iXML(0).WNode("", vUp:=True)
             'SMARTCOPYDOWN
             oDMVBLib.iXML(0).WNode("SmartCopyDown")
             vUserSettings.SmartCopyDownIntervals = oDMVBLib.iXML(0).GAttr("Intervals")
@@ -521,7 +521,7 @@ Module mReadWrite
             ' As with Text, an empty StopAtSum is read as True.
             If vTemp = "" Then vTemp = True
             vUserSettings.bSmartCopyDownStopAtSum = oDMVBLib.iString.ConvertToBool(vTemp)
-            oDMVBLib.iXML(0).WNode("", True)
+            oDMVBLib.iXML(0).WNode("", vUp:=True)
             'SMARTFILLDATES
             oDMVBLib.iXML(0).WNode("SmartFillDates")
             ' Both dates must be present. If either is empty, the flag is set to False and the two
@@ -541,7 +541,7 @@ Module mReadWrite
             vUserSettings.bSmartFillDatesAcross = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Across"))
             vUserSettings.SmartFillDatesSpacing = CInt(oDMVBLib.iXML(0).GAttr("Spacing"))
             vUserSettings.bSmartFillDatesShow = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Show"))
-            oDMVBLib.iXML(0).WNode("", True)
+            oDMVBLib.iXML(0).WNode("", vUp:=True)
             'SMARTFILLNUMBERS
             oDMVBLib.iXML(0).WNode("SmartFillNumbers")
             vUserSettings.SmartFillNumbersStartValue = CInt(oDMVBLib.iXML(0).GAttr("StartValue"))
@@ -555,19 +555,19 @@ Module mReadWrite
             vUserSettings.bSmartFillNumbersAcross = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Across"))
             vUserSettings.SmartFillNumbersSpacing = CInt(oDMVBLib.iXML(0).GAttr("Spacing"))
             vUserSettings.bSmartFillNumbersShow = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Show"))
-            oDMVBLib.iXML(0).WNode("", True)
+            oDMVBLib.iXML(0).WNode("", vUp:=True)
             'SMARTFMLAROWSPACING
             oDMVBLib.iXML(0).WNode("SmartFmlaRowSpacing")
             vUserSettings.SmartFmlaRowSpacingFmlaRows = CInt(oDMVBLib.iXML(0).GAttr("FmlaRows"))
             vUserSettings.SmartFmlaRowSpacingReferenceRows = CInt(oDMVBLib.iXML(0).GAttr("ReferenceRows"))
             vUserSettings.bSmartFmlaRowSpacingShow = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Show"))
-            oDMVBLib.iXML(0).WNode("", True)
+            oDMVBLib.iXML(0).WNode("", vUp:=True)
             'SMARTFMLACOLSPACING
             oDMVBLib.iXML(0).WNode("SmartFmlaColSpacing")
             vUserSettings.SmartFmlaColSpacingFmlaCols = CInt(oDMVBLib.iXML(0).GAttr("FmlaCols"))
             vUserSettings.SmartFmlaColSpacingReferenceCols = CInt(oDMVBLib.iXML(0).GAttr("ReferenceCols"))
             vUserSettings.bSmartFmlaColSpacingShow = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Show"))
-            oDMVBLib.iXML(0).WNode("", True)
+            oDMVBLib.iXML(0).WNode("", vUp:=True)
             Dim vPasteRowColInfoNode As Xml.Linq.XElement
             vPasteRowColInfoNode = oDMVBLib.iXML(0).GNode("PasteRowColInfo")
             ' PasteRowColInfo is the only section here that gets defaults when it is absent
@@ -580,14 +580,14 @@ Module mReadWrite
                 'PASTEROWCOLINFO
                 vUserSettings.bPasteRowInfo = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Rows", vPasteRowColInfoNode))
                 ' Only the Rows read above passes the element. This and the following GAttr calls,
-                ' and the closing WNode("", True), rely on PasteRowColInfo having become the
+                ' and the closing WNode("", vUp:=True), rely on PasteRowColInfo having become the
                 ' current node, the same pattern the toggle loaders below use.
                 vUserSettings.bPasteColInfo = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Cols"))
                 vUserSettings.bPasteRowColSize = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr(dmSize))
                 vUserSettings.bPasteRowColHiddenState = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Hidden"))
                 vUserSettings.bPasteRowColGroupedState = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Grouped"))
                 vUserSettings.bPasteRowColInfoShow = oDMVBLib.iString.ConvertToBool(oDMVBLib.iXML(0).GAttr("Show"))
-                oDMVBLib.iXML(0).WNode("", True)
+                oDMVBLib.iXML(0).WNode("", vUp:=True)
                 vPasteRowColInfoNode = Nothing
             End If
 
@@ -674,6 +674,36 @@ Module mReadWrite
     End Function
 
     ''' <summary>
+    ''' A style toggle element: its Name and AccessLevel, and the Style elements under it naming its
+    ''' styles, resolved through vStyles in document order; a name vStyles lacks is skipped.
+    ''' </summary>
+    Private Function LoadStyleToggleFromXML(ByVal vNode As Xml.Linq.XElement, ByVal vStyles As cStyles) As cStyleToggle
+        Dim vStyleToggle As New cStyleToggle(oDMVBLib.iString.TranslateIntoSymbol(oDMVBLib.iXML(0).GAttr("Name", vNode)), CInt(oDMVBLib.iXML(0).GAttr("AccessLevel", vNode)))
+        For Each vStyleNode As Xml.Linq.XElement In vNode.Descendants("Style")
+            Dim vStyle As cStyle = vStyles.Item(vStyleNode.Value)
+            If vStyle IsNot Nothing Then vStyleToggle.Styles.Add(vStyle)
+        Next
+        Return vStyleToggle
+    End Function
+
+    ''' <summary>
+    ''' A number toggle element (indents, row heights, colours): its Name and AccessLevel, the
+    ''' Setting elements it cycles through and the LookFor elements it matches, in document order.
+    ''' </summary>
+    Private Function LoadLongToggleFromXML(ByVal vNode As Xml.Linq.XElement) As cLongToggle
+        Dim vLongToggle As New cLongToggle
+        vLongToggle.Name = oDMVBLib.iString.TranslateIntoSymbol(oDMVBLib.iXML(0).GAttr("Name", vNode))
+        vLongToggle.AccessLevel = CInt(Val(oDMVBLib.iXML(0).GAttr("AccessLevel", vNode)))
+        For Each vSettingNode As Xml.Linq.XElement In vNode.Descendants("Setting")
+            vLongToggle.Settings.Add(CInt(vSettingNode.Value))
+        Next
+        For Each vLookForNode As Xml.Linq.XElement In vNode.Descendants("LookFor")
+            vLongToggle.LookFors.Add(CInt(vLookForNode.Value))
+        Next
+        Return vLongToggle
+    End Function
+
+    ''' <summary>
     ''' Builds a table style toggle from the element named vNodeName. If that element does not
     ''' exist, an ApplicationException is thrown, and the caller turns it into a failed load. Each
     ''' TableStyle child under TableStyles holds a name that is resolved through vTableStyles, in
@@ -698,8 +728,8 @@ Module mReadWrite
         End If
         ' Two steps up: one balances the WNode into TableStyles and one balances the move onto the
         ' toggle element. This lets the next toggle lookup start from the same place.
-        oDMVBLib.iXML(0).WNode("", True)
-        oDMVBLib.iXML(0).WNode("", True)
+        oDMVBLib.iXML(0).WNode("", vUp:=True)
+        oDMVBLib.iXML(0).WNode("", vUp:=True)
 
         Return vTableStyleToggle
 
@@ -738,11 +768,293 @@ Module mReadWrite
                 Next
             End If
 
-            oDMVBLib.iXML(0).WNode("", True)
-            oDMVBLib.iXML(0).WNode("", True)
+            oDMVBLib.iXML(0).WNode("", vUp:=True)
+            oDMVBLib.iXML(0).WNode("", vUp:=True)
 
             Return rowColumnStyleToggle
         End If
+    End Function
+
+    ''' <summary>
+    ''' A long toggle with no settings or look-fors yet.
+    ''' </summary>
+    Private Function NewLongToggle(ByVal vName As String, ByVal vAccessLevel As DMVBLibB.iEnum.ConstAccessLevel) As cLongToggle
+        Dim vLongToggle As New cLongToggle
+        vLongToggle.Name = vName
+        vLongToggle.AccessLevel = vAccessLevel
+        Return vLongToggle
+    End Function
+
+    ''' <summary>
+    ''' The Styles element: one Style element a style, holding the style as JSON (its JsonProperty
+    ''' names), as the settings store keeps it.
+    ''' </summary>
+    Private Function LoadStylesFromXML() As cStyles
+        Dim vStyles As New cStyles
+        For Each vNode As Xml.Linq.XElement In oDMVBLib.iXML(0).GNode(dmStylesNode).Elements(dmStyleTag)
+            vStyles.Add(Newtonsoft.Json.JsonConvert.DeserializeObject(Of cStyle)(vNode.Value))
+        Next
+        Return vStyles
+    End Function
+
+    ''' <summary>
+    ''' The TableStyles element: one TableStyle element a table style, its part styles named in
+    ''' attributes and found in vUserSettings.Styles.
+    ''' </summary>
+    Private Function LoadTableStylesFromXML(ByVal vUserSettings As cUserSettings) As StyleBaseCollection
+        Dim vTableStyles As New StyleBaseCollection
+        Dim vXML = oDMVBLib.iXML(0)
+        For Each vNode As Xml.Linq.XElement In vXML.GNode(dmTableStylesNode).Elements("TableStyle")
+            vTableStyles.Add(New cTableStyle(oDMVBLib.iString.TranslateIntoSymbol(vXML.GAttr("Name", vNode)),
+                                             StyleFromXMLAttribute(vUserSettings, vNode, "TopRowStyle"),
+                                             StyleFromXMLAttribute(vUserSettings, vNode, "BottomRowStyle"),
+                                             StyleFromXMLAttribute(vUserSettings, vNode, "LeftColumnStyle"),
+                                             StyleFromXMLAttribute(vUserSettings, vNode, "RightColumnStyle"),
+                                             StyleFromXMLAttribute(vUserSettings, vNode, "InteriorStyle"),
+                                             CInt(Val(vXML.GAttr("AccessLevel", vNode)))))
+        Next
+        Return vTableStyles
+    End Function
+
+    ''' <summary>
+    ''' The RowColumnStyles element: one RowColumnStyle element a style, its two styles named in
+    ''' attributes and found in vUserSettings.Styles.
+    ''' </summary>
+    Private Function LoadRowColumnStylesFromXML(ByVal vUserSettings As cUserSettings) As StyleBaseCollection
+        Dim vRowColumnStyles As New StyleBaseCollection
+        Dim vXML = oDMVBLib.iXML(0)
+        For Each vNode As Xml.Linq.XElement In vXML.GNode("RowColumnStyles").Elements("RowColumnStyle")
+            vRowColumnStyles.Add(New cRowColumnStyle(oDMVBLib.iString.TranslateIntoSymbol(vXML.GAttr("Name", vNode)),
+                                                     StyleFromXMLAttribute(vUserSettings, vNode, "FirstStyle"),
+                                                     StyleFromXMLAttribute(vUserSettings, vNode, "SecondStyle"),
+                                                     CInt(Val(vXML.GAttr("AccessLevel", vNode)))))
+        Next
+        Return vRowColumnStyles
+    End Function
+
+    Private Function StyleFromXMLAttribute(ByVal vUserSettings As cUserSettings, ByVal vNode As Xml.Linq.XElement, ByVal vAttribute As String) As cStyle
+        Dim vName As String = oDMVBLib.iXML(0).GAttr(vAttribute, vNode)
+        Return If(vName = "", Nothing, vUserSettings.Styles.Item(vName))
+    End Function
+
+    ''' <summary>
+    ''' Writes the settings into iXML(0) in the layout LoadUserSettingsFromXML reads: a UserSettings
+    ''' element under the document's root, holding the styles, one element a value, one element a
+    ''' tool with its values in attributes, and the toggles.
+    ''' </summary>
+    Private Sub BuildUserSettingsXML(ByVal vUserSettings As cUserSettings)
+        Dim vXML = oDMVBLib.iXML(0)
+        vXML.ClearAll()
+        vXML.DMHeader()
+        vXML.OElem("UserSettings")
+
+        vXML.OElem(dmStylesNode)
+        For Each vStyle As cStyle In vUserSettings.Styles
+            vXML.Elem(dmStyleTag, Newtonsoft.Json.JsonConvert.SerializeObject(vStyle))
+        Next
+        vXML.CElem(dmStylesNode)
+        vXML.OElem(dmTableStylesNode)
+        For Each vTableStyle As cTableStyle In vUserSettings.TableStyles
+            vXML.OElem("TableStyle")
+            vXML.Attr("Name", vTableStyle.Name)
+            vXML.Attr("AccessLevel", CStr(vTableStyle.AccessLevel))
+            vXML.Attr("TopRowStyle", StyleName(vTableStyle.TopRowStyle))
+            vXML.Attr("BottomRowStyle", StyleName(vTableStyle.BottomRowStyle))
+            vXML.Attr("LeftColumnStyle", StyleName(vTableStyle.LeftColumnStyle))
+            vXML.Attr("RightColumnStyle", StyleName(vTableStyle.RightColumnStyle))
+            vXML.Attr("InteriorStyle", StyleName(vTableStyle.InteriorStyle))
+            vXML.CElem("TableStyle")
+        Next
+        vXML.CElem(dmTableStylesNode)
+        vXML.OElem("RowColumnStyles")
+        For Each vRowColumnStyle As cRowColumnStyle In vUserSettings.RowColumnStyles
+            vXML.OElem("RowColumnStyle")
+            vXML.Attr("Name", vRowColumnStyle.Name)
+            vXML.Attr("AccessLevel", CStr(vRowColumnStyle.AccessLevel))
+            vXML.Attr("FirstStyle", StyleName(vRowColumnStyle.FirstStyle))
+            vXML.Attr("SecondStyle", StyleName(vRowColumnStyle.SecondStyle))
+            vXML.CElem("RowColumnStyle")
+        Next
+        vXML.CElem("RowColumnStyles")
+
+        vXML.Elem("DMPaintbrushStyle", StyleName(vUserSettings.DMPaintbrushStyle))
+        vXML.Elem("SheetStyle", StyleName(vUserSettings.SheetStyle))
+        vXML.Elem("ErrorMsg", vUserSettings.ErrorMsg)
+        vXML.Elem("QuickMultiplyDefaultValue", CStr(vUserSettings.QuickMultiplyDefaultValue))
+        vXML.Elem("QuickDivideDefaultValue", CStr(vUserSettings.QuickDivideDefaultValue))
+        vXML.Elem("ZoomInterval", CStr(vUserSettings.ZoomInterval))
+        BuildModelingToolsUserSettingsXml(vUserSettings.ModelingToolsUserSettings)
+        vXML.Elem("ClearConditionalFormats", CStr(vUserSettings.bClearConditionalFormats))
+        vXML.Elem("SameNumFormatOnIncDecDecimal", CStr(vUserSettings.bSameNumFormatOnIncDecDecimal))
+        vXML.Elem("UseIfError", CStr(vUserSettings.bUseIfError))
+        vXML.Elem("bAutoColorOn", CStr(vUserSettings.bAutoColorOn))
+        vXML.Elem(dmAutoColorHyperlinksNode, CStr(vUserSettings.bAutoColorHyperlinks))
+        vXML.Elem(dmAutoColorTextNode, CStr(vUserSettings.bAutoColorText))
+        vXML.Elem(dmAutoColorDateNode, CStr(vUserSettings.bAutoColorDate))
+        vXML.Elem(dmAutoColorBelreVoFormulaNode, CStr(vUserSettings.bAutoColorBelreVoFormula))
+        vXML.Elem(dmInputColorNode, CStr(vUserSettings.InputColor))
+        vXML.Elem(dmFormulaColorNode, CStr(vUserSettings.FormulaColor))
+        vXML.Elem(dmWksLinkColorNode, CStr(vUserSettings.WksLinkColor))
+        vXML.Elem(dmWkbLinkColorNode, CStr(vUserSettings.WkbLinkColor))
+        vXML.Elem(dmHyperLinkColorNode, CStr(vUserSettings.HyperLinkColor))
+        vXML.Elem(dmContextLinkColorNode, CStr(vUserSettings.ContextLinkColor))
+        vXML.Elem(dmPartialInputColorNode, CStr(vUserSettings.PartialInputColor))
+        vXML.Elem(dmDummyNumberColorNode, CStr(vUserSettings.DummyNumberColor))
+        vXML.Elem(dmAuditableBelreVoFormulaColorNode, CStr(vUserSettings.AuditableBelreVoFormulaColor))
+        vXML.Elem(dmOtherBelreVoFormulaColorNode, CStr(vUserSettings.OtherBelreVoFormulaColor))
+        vXML.Elem("UndoCellMax", CStr(vUserSettings.UndoCellMax))
+        vXML.Elem(dmFontName, CStr(vUserSettings.bUndoFontName))
+        vXML.Elem("FontSize", CStr(vUserSettings.bUndoFontSize))
+        vXML.Elem(dmFontColor, CStr(vUserSettings.bUndoFontColor))
+        vXML.Elem("FontStyle", CStr(vUserSettings.bUndoFontStyle))
+        vXML.Elem(dmUnderLine, CStr(vUserSettings.bUndoUnderline))
+        vXML.Elem("Strikethrough", CStr(vUserSettings.bUndoStrikethrough))
+        vXML.Elem("Scripts", CStr(vUserSettings.bUndoScripts))
+        vXML.Elem("HorizAlign", CStr(vUserSettings.bUndoHorizAlign))
+        vXML.Elem("VertAlign", CStr(vUserSettings.bUndoVertAlign))
+        vXML.Elem(dmOrientation, CStr(vUserSettings.bUndoOrientation))
+        vXML.Elem(dmIndents, CStr(vUserSettings.bUndoIndents))
+        vXML.Elem(dmShrinkToFit, CStr(vUserSettings.bUndoShrinkToFit))
+        vXML.Elem(dmWrapText, CStr(vUserSettings.bUndoWrapText))
+        vXML.Elem(dmNumberFormat, CStr(vUserSettings.bUndoNumberFormat))
+        vXML.Elem("Borders", CStr(vUserSettings.bUndoBorders))
+        vXML.Elem(dmCellColor, CStr(vUserSettings.bUndoCellColor))
+        vXML.Elem("Formula", CStr(vUserSettings.bUndoFormula))
+        vXML.Elem("DisableF1", CStr(vUserSettings.bDisableF1))
+        vXML.Elem("BloatedXLBWarning", CStr(vUserSettings.bBloatedXLBWarning))
+
+        vXML.OElem("SmartCopyRight")
+        vXML.Attr("Intervals", vUserSettings.SmartCopyRightIntervals)
+        vXML.Attr("IntervalValues", CStr(vUserSettings.SmartCopyRightIntervalValue))
+        vXML.Attr("Rule", vUserSettings.SmartCopyRightRule)
+        vXML.Attr("Skip", CStr(vUserSettings.bSmartCopyRightSkip))
+        vXML.Attr("Formulas", CStr(vUserSettings.bSmartCopyRightFormulas))
+        vXML.Attr("Values", CStr(vUserSettings.bSmartCopyRightValues))
+        vXML.Attr("Text", CStr(vUserSettings.bSmartCopyRightText))
+        vXML.Attr("OP", vUserSettings.SmartCopyRightOp)
+        vXML.Attr("Value", vUserSettings.SmartCopyRightValue)
+        vXML.Attr("Format", CStr(vUserSettings.bSmartCopyRightFormat))
+        vXML.Attr("Adjust", CStr(vUserSettings.bSmartCopyRightAdjust))
+        vXML.Attr("Show", CStr(vUserSettings.bSmartCopyRightShow))
+        vXML.CElem("SmartCopyRight")
+        vXML.OElem("SmartCopyDown")
+        vXML.Attr("Intervals", vUserSettings.SmartCopyDownIntervals)
+        vXML.Attr("IntervalValues", CStr(vUserSettings.SmartCopyDownIntervalValue))
+        vXML.Attr("Rule", vUserSettings.SmartCopyDownRule)
+        vXML.Attr("Skip", CStr(vUserSettings.bSmartCopyDownSkip))
+        vXML.Attr("Formulas", CStr(vUserSettings.bSmartCopyDownFormulas))
+        vXML.Attr("Values", CStr(vUserSettings.bSmartCopyDownValues))
+        vXML.Attr("Text", CStr(vUserSettings.bSmartCopyDownText))
+        vXML.Attr("OP", vUserSettings.SmartCopyDownOp)
+        vXML.Attr("Value", vUserSettings.SmartCopyDownValue)
+        vXML.Attr("Format", CStr(vUserSettings.bSmartCopyDownFormat))
+        vXML.Attr("Adjust", CStr(vUserSettings.bSmartCopyDownAdjust))
+        vXML.Attr("Show", CStr(vUserSettings.bSmartCopyDownShow))
+        vXML.Attr("StopAtSum", CStr(vUserSettings.bSmartCopyDownStopAtSum))
+        vXML.CElem("SmartCopyDown")
+        vXML.OElem("SmartFillDates")
+        If vUserSettings.SmartFillDatesSettingAvailable Then
+            vXML.Attr("StartDate", vUserSettings.SmartFillDatesStartDate.ToShortDateString())
+            vXML.Attr("EndDate", vUserSettings.SmartFillDatesEndDate.ToShortDateString())
+        End If
+        vXML.Attr("DateUnit", vUserSettings.SmartFillDatesDateUnit)
+        vXML.Attr(dmStyleTag, StyleName(vUserSettings.SmartFillDatesStyle))
+        vXML.Attr("Across", CStr(vUserSettings.bSmartFillDatesAcross))
+        vXML.Attr("Spacing", CStr(vUserSettings.SmartFillDatesSpacing))
+        vXML.Attr("Show", CStr(vUserSettings.bSmartFillDatesShow))
+        vXML.CElem("SmartFillDates")
+        vXML.OElem("SmartFillNumbers")
+        vXML.Attr("StartValue", CStr(vUserSettings.SmartFillNumbersStartValue))
+        vXML.Attr("EndValue", CStr(vUserSettings.SmartFillNumbersEndValue))
+        vXML.Attr("Interval", CStr(vUserSettings.SmartFillNumbersInterval))
+        vXML.Attr("Type", CStr(CShort(vUserSettings.SmartFillNumbersType)))
+        vXML.Attr(dmStyleTag, StyleName(vUserSettings.SmartFillNumbersStyle))
+        vXML.Attr("Across", CStr(vUserSettings.bSmartFillNumbersAcross))
+        vXML.Attr("Spacing", CStr(vUserSettings.SmartFillNumbersSpacing))
+        vXML.Attr("Show", CStr(vUserSettings.bSmartFillNumbersShow))
+        vXML.CElem("SmartFillNumbers")
+        vXML.OElem("SmartFmlaRowSpacing")
+        vXML.Attr("FmlaRows", CStr(vUserSettings.SmartFmlaRowSpacingFmlaRows))
+        vXML.Attr("ReferenceRows", CStr(vUserSettings.SmartFmlaRowSpacingReferenceRows))
+        vXML.Attr("Show", CStr(vUserSettings.bSmartFmlaRowSpacingShow))
+        vXML.CElem("SmartFmlaRowSpacing")
+        vXML.OElem("SmartFmlaColSpacing")
+        vXML.Attr("FmlaCols", CStr(vUserSettings.SmartFmlaColSpacingFmlaCols))
+        vXML.Attr("ReferenceCols", CStr(vUserSettings.SmartFmlaColSpacingReferenceCols))
+        vXML.Attr("Show", CStr(vUserSettings.bSmartFmlaColSpacingShow))
+        vXML.CElem("SmartFmlaColSpacing")
+        vXML.OElem("PasteRowColInfo")
+        vXML.Attr("Rows", CStr(vUserSettings.bPasteRowInfo))
+        vXML.Attr("Cols", CStr(vUserSettings.bPasteColInfo))
+        vXML.Attr(dmSize, CStr(vUserSettings.bPasteRowColSize))
+        vXML.Attr("Hidden", CStr(vUserSettings.bPasteRowColHiddenState))
+        vXML.Attr("Grouped", CStr(vUserSettings.bPasteRowColGroupedState))
+        vXML.Attr("Show", CStr(vUserSettings.bPasteRowColInfoShow))
+        vXML.CElem("PasteRowColInfo")
+
+        For Each vToggle In {("IndentToggle", vUserSettings.IndentToggle), ("RightIndentToggle", vUserSettings.RightIndentToggle),
+                             ("RowHeightToggle", vUserSettings.RowHeightToggle), ("ColWidthToggle", vUserSettings.ColWidthToggle),
+                             ("MyColorToggle1", vUserSettings.MyColorToggle1), ("MyColorToggle2", vUserSettings.MyColorToggle2),
+                             ("MyColorToggle3", vUserSettings.MyColorToggle3), ("MyColorToggle4", vUserSettings.MyColorToggle4),
+                             ("MyColorToggle5", vUserSettings.MyColorToggle5)}
+            If vToggle.Item2 Is Nothing Then Continue For
+            vXML.OElem(vToggle.Item1)
+            vXML.Attr("Name", vToggle.Item2.Name)
+            vXML.Attr("AccessLevel", CStr(CInt(vToggle.Item2.AccessLevel)))
+            For Each vSetting In vToggle.Item2.Settings
+                vXML.Elem("Setting", CStr(vSetting))
+            Next
+            For Each vLookFor In vToggle.Item2.LookFors
+                vXML.Elem("LookFor", CStr(vLookFor))
+            Next
+            vXML.CElem(vToggle.Item1)
+        Next
+        For Each vToggle In {("GeneralStyleToggle", vUserSettings.GeneralStyleToggle), ("CurrencyStyleToggle", vUserSettings.CurrencyStyleToggle),
+                             ("PercentStyleToggle", vUserSettings.PercentStyleToggle), ("MultipleSTyleToggle", vUserSettings.MultipleStyleToggle),
+                             ("DateStyleToggle", vUserSettings.DateStyleToggle), ("BinaryStyleToggle", vUserSettings.BinaryStyleToggle),
+                             ("UnderlineStyleToggle", vUserSettings.UnderlineStyleToggle), ("CenterStyleToggle", vUserSettings.CenterStyleToggle),
+                             ("HAlignStyleToggle", vUserSettings.HAlignStyleToggle), ("VAlignStyleToggle", vUserSettings.VAlignStyleToggle),
+                             ("BorderStyleToggle", vUserSettings.BorderStyleToggle), ("CellColorStyleToggle", vUserSettings.CellColorStyleToggle),
+                             ("MyStyleToggle1", vUserSettings.MyStyleToggle1), ("MyStyleToggle2", vUserSettings.MyStyleToggle2),
+                             ("MyStyleToggle3", vUserSettings.MyStyleToggle3), ("MyStyleToggle4", vUserSettings.MyStyleToggle4),
+                             ("MyStyleToggle5", vUserSettings.MyStyleToggle5), ("MyStyleToggle6", vUserSettings.MyStyleToggle6),
+                             ("MyStyleToggle7", vUserSettings.MyStyleToggle7), ("MyStyleToggle8", vUserSettings.MyStyleToggle8),
+                             ("MyStyleToggle9", vUserSettings.MyStyleToggle9), ("MyStyleToggle10", vUserSettings.MyStyleToggle10),
+                             ("MyStyleToggle11", vUserSettings.MyStyleToggle11), ("MyStyleToggle12", vUserSettings.MyStyleToggle12),
+                             ("MyStyleToggle13", vUserSettings.MyStyleToggle13), ("MyStyleToggle14", vUserSettings.MyStyleToggle14),
+                             ("MyStyleToggle15", vUserSettings.MyStyleToggle15)}
+            If vToggle.Item2 Is Nothing Then Continue For
+            vXML.OElem(vToggle.Item1)
+            vXML.Attr("Name", vToggle.Item2.Name)
+            vXML.Attr("AccessLevel", CStr(CInt(vToggle.Item2.AccessLevel)))
+            For Each vStyle As cStyle In vToggle.Item2.Styles
+                vXML.Elem(dmStyleTag, vStyle.FriendlyName)
+            Next
+            vXML.CElem(vToggle.Item1)
+        Next
+        For Each vToggle In {("MyTableStyleToggle1", dmTableStylesNode, "TableStyle", CType(vUserSettings.MyTableStyleToggle1, StyleToggleBase)),
+                             ("MyTableStyleToggle2", dmTableStylesNode, "TableStyle", CType(vUserSettings.MyTableStyleToggle2, StyleToggleBase)),
+                             ("MyTableStyleToggle3", dmTableStylesNode, "TableStyle", CType(vUserSettings.MyTableStyleToggle3, StyleToggleBase)),
+                             ("MyTableStyleToggle4", dmTableStylesNode, "TableStyle", CType(vUserSettings.MyTableStyleToggle4, StyleToggleBase)),
+                             ("MyTableStyleToggle5", dmTableStylesNode, "TableStyle", CType(vUserSettings.MyTableStyleToggle5, StyleToggleBase)),
+                             ("RowStyleToggle1", "RowColumnStyles", "RowColumnStyle", CType(vUserSettings.RowStyleToggle1, StyleToggleBase)),
+                             ("ColumnStyleToggle1", "RowColumnStyles", "RowColumnStyle", CType(vUserSettings.ColumnStyleToggle1, StyleToggleBase))}
+            If vToggle.Item4 Is Nothing Then Continue For
+            vXML.OElem(vToggle.Item1)
+            vXML.Attr("Name", vToggle.Item4.Name)
+            vXML.Attr("AccessLevel", CStr(CInt(vToggle.Item4.AccessLevel)))
+            vXML.OElem(vToggle.Item2)
+            For Each vStyle As StyleBase In vToggle.Item4.Styles
+                vXML.Elem(vToggle.Item3, vStyle.Name)
+            Next
+            vXML.CElem(vToggle.Item2)
+            vXML.CElem(vToggle.Item1)
+        Next
+        vXML.CElem("UserSettings")
+    End Sub
+
+    Private Function StyleName(ByVal vStyle As cStyle) As String
+        Return If(vStyle Is Nothing, "", vStyle.FriendlyName)
     End Function
 
 End Module

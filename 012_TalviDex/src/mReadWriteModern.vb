@@ -282,6 +282,62 @@ Partial Module mReadWriteModern
     ''' Defaults are restored before loading, so the returned settings reflect the reset store
     ''' rather than the previous user values.
     ''' </summary>
+    ''' <summary>
+    ''' The user settings from the settings store: the styles first, as the tools' settings and the
+    ''' toggles name them, then each tool's settings and the toggles. What the store can't give
+    ''' keeps cUserSettings' own value.
+    ''' </summary>
+    Public Function LoadUserSettingsFromDatabase() As cUserSettings
+        Dim vUserSettings As New cUserSettings
+        vUserSettings.Styles = LoadStylesFromDatabase()
+        vUserSettings.TableStyles = LoadTableStylesFromDatabase()
+        vUserSettings.RowColumnStyles = LoadRowColumnStylesFromDatabase()
+        RetrieveSmartCopyRightSettings(vUserSettings)
+        RetrieveSmartCopyDownSettings(vUserSettings)
+        RetrieveSmartFillDatesSettings(vUserSettings)
+        RetrieveSmartFillNumbersSettings(vUserSettings)
+        RetrieveSmartFormulaRowSpacingSettings(vUserSettings)
+        RetrieveSmartFormulaColumnSpacingSettings(vUserSettings)
+        RetrievePasteRowColumnInfoSettings(vUserSettings)
+        vUserSettings.IndentToggle = LoadLongToggleFromDatabase("IndentToggle")
+        vUserSettings.RightIndentToggle = LoadLongToggleFromDatabase("RightIndentToggle")
+        vUserSettings.RowHeightToggle = LoadLongToggleFromDatabase("RowHeightToggle")
+        vUserSettings.ColWidthToggle = LoadLongToggleFromDatabase("ColWidthToggle")
+        vUserSettings.MyColorToggle1 = LoadLongToggleFromDatabase("MyColorToggle1")
+        vUserSettings.MyColorToggle2 = LoadLongToggleFromDatabase("MyColorToggle2")
+        vUserSettings.MyColorToggle3 = LoadLongToggleFromDatabase("MyColorToggle3")
+        vUserSettings.MyColorToggle4 = LoadLongToggleFromDatabase("MyColorToggle4")
+        vUserSettings.MyColorToggle5 = LoadLongToggleFromDatabase("MyColorToggle5")
+        vUserSettings.GeneralStyleToggle = LoadStyleToggleFromDatabase("GeneralStyleToggle")
+        vUserSettings.CurrencyStyleToggle = LoadStyleToggleFromDatabase("CurrencyStyleToggle")
+        vUserSettings.PercentStyleToggle = LoadStyleToggleFromDatabase("PercentStyleToggle")
+        vUserSettings.MultipleStyleToggle = LoadStyleToggleFromDatabase("MultipleStyleToggle")
+        vUserSettings.DateStyleToggle = LoadStyleToggleFromDatabase("DateStyleToggle")
+        vUserSettings.BinaryStyleToggle = LoadStyleToggleFromDatabase("BinaryStyleToggle")
+        vUserSettings.UnderlineStyleToggle = LoadStyleToggleFromDatabase("UnderlineStyleToggle")
+        vUserSettings.CenterStyleToggle = LoadStyleToggleFromDatabase("CenterStyleToggle")
+        vUserSettings.HAlignStyleToggle = LoadStyleToggleFromDatabase("HAlignStyleToggle")
+        vUserSettings.VAlignStyleToggle = LoadStyleToggleFromDatabase("VAlignStyleToggle")
+        vUserSettings.BorderStyleToggle = LoadStyleToggleFromDatabase("BorderStyleToggle")
+        vUserSettings.CellColorStyleToggle = LoadStyleToggleFromDatabase("CellColorStyleToggle")
+        vUserSettings.MyTableStyleToggle1 = LoadTableStyleToggleFromDatabase("MyTableStyleToggle1")
+        vUserSettings.MyTableStyleToggle2 = LoadTableStyleToggleFromDatabase("MyTableStyleToggle2")
+        vUserSettings.MyTableStyleToggle3 = LoadTableStyleToggleFromDatabase("MyTableStyleToggle3")
+        vUserSettings.MyTableStyleToggle4 = LoadTableStyleToggleFromDatabase("MyTableStyleToggle4")
+        vUserSettings.MyTableStyleToggle5 = LoadTableStyleToggleFromDatabase("MyTableStyleToggle5")
+        vUserSettings.RowStyleToggle1 = LoadRowColumnStyleToggleFromDatabase("RowStyleToggle1")
+        vUserSettings.ColumnStyleToggle1 = LoadRowColumnStyleToggleFromDatabase("ColumnStyleToggle1")
+        Return vUserSettings
+    End Function
+
+    ''' <summary>
+    ''' The paste row and column info settings as the settings store gives them: its defaults
+    ''' until the user saves his own.
+    ''' </summary>
+    Friend Sub LoadDefaultPasteRowColumnInfoSettings(vUserSettings As cUserSettings)
+        RetrievePasteRowColumnInfoSettings(vUserSettings)
+    End Sub
+
     Public Function RestoreDefaultsAndLoadSettings() As cUserSettings
         RestoreDefaults()
         Return LoadUserSettingsFromDatabase()

@@ -222,4 +222,74 @@ ErrHandler:
 
     End Sub
 
+
+    ''' <summary>
+    ''' Whether the cell selected in a smart auditing window is highlighted; written back to the
+    ''' product's registry key when set.
+    ''' </summary>
+    Public Property HighlightSelectedPrecedentDependent As Boolean
+        Get
+            Return _highlightSelectedPrecedentDependent
+        End Get
+        Set(value As Boolean)
+            _highlightSelectedPrecedentDependent = value
+            oDMVBLib.iProduct().DMProductSetRegKeyValue("HighlightSelectedPrecedentDependent", value, False, "", -2147483647)
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Selects the range in Excel, behind the smart auditing window (its workbook and sheet are
+    ''' activated first); with vFocusExcel, Excel's window takes the focus from vWindow.
+    ''' </summary>
+    Friend Sub SelectAndFocusOnRangeBehindSAWindow(ByVal vRange As Excel.Range, ByVal vWindow As System.Windows.Window, ByVal vFocusExcel As Boolean)
+        CType(vRange.Worksheet.Parent, Excel.Workbook).Activate()
+        vRange.Worksheet.Activate()
+        vRange.Select()
+        If vFocusExcel Then HostApp.ActiveWindow.Activate()
+    End Sub
+
+    ''' <summary>
+    ''' The trace runs Excel's own Trace Dependents command (control 486 of the command bars); it
+    ''' is kept in _traceDependents, and the tools run only where Excel offers it enabled.
+    ''' </summary>
+    Private Function IsNativeExcelFormulaAuditingEnabled() As Boolean
+        _traceDependents = HostApp.CommandBars.FindControl(Id:=486)
+        Return _traceDependents IsNot Nothing AndAlso _traceDependents.Enabled
+    End Function
+
+    ''' <summary>
+    ''' Shows every sheet of the workbook; rVisibility keeps how each stood, for
+    ''' RestoreWorksheetVisibility.
+    ''' </summary>
+    Private Sub MakeAllWorksheetsVisible(vWkb As Excel.Workbook, ByRef rVisibility As Object)
+        If vWkb Is Nothing Then Return
+        Dim states As New Dictionary(Of Excel.Worksheet, Excel.XlSheetVisibility)
+        For Each sheet As Excel.Worksheet In vWkb.Worksheets
+            states(sheet) = sheet.Visible
+            If sheet.Visible <> Excel.XlSheetVisibility.xlSheetVisible Then sheet.Visible = Excel.XlSheetVisibility.xlSheetVisible
+        Next
+        rVisibility = states
+    End Sub
+
+    Private Sub RestoreWorksheetVisibility(vWkb As Excel.Workbook, vVisibility As Object)
+        Dim states = TryCast(vVisibility, Dictionary(Of Excel.Worksheet, Excel.XlSheetVisibility))
+        If states Is Nothing Then Return
+        For Each state In states
+            If state.Key.Visible <> state.Value Then state.Key.Visible = state.Value
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The dependents of each cell of the selection, traced one cell at a time; cells without
+    ''' dependents are left out.
+    ''' </summary>
+    Private Function CalculateDependents(vSheet As Excel.Worksheet, vSelection As Excel.Range, vTimeLogger As OperationTimeLogger) As List(Of OriginCellDependentsModel)
+        Dim dependents As New List(Of OriginCellDependentsModel)
+        Dim dependentsCount As Long = 0
+        For Each cell As Excel.Range In vSelection.Cells
+            Dim model = AddDependents(vSheet, cell, dependentsCount)
+            If model IsNot Nothing Then dependents.Add(model)
+        Next
+        Return dependents
+    End Function
 End Module

@@ -7,6 +7,7 @@ Public Class iEnum
         UserLevel = 0   '"User"
         AdminLevel = 1   '"Administrator"
         DMLevel = 2  '"RalroMex"
+        [Public] = UserLevel   'open to every user
     End Enum
 
     Public Enum dmTrueFalseUninit

@@ -172,6 +172,21 @@ Partial Public Class iVBLibPublic
         Return gSort
     End Function
 
+    ''' <summary>The library's public switches (DMEventsOn): this object itself.</summary>
+    Public Function iPublic() As iVBLibPublic
+        Return Me
+    End Function
+
+    ''' <summary>Whether the program's own event handlers run (the library's global events flag).</summary>
+    Public Property DMEventsOn As Boolean
+        Get
+            Return mDOM.GlobalEventsOn
+        End Get
+        Set(value As Boolean)
+            mDOM.GlobalEventsOn = value
+        End Set
+    End Property
+
     Public Function iScreen(Optional vNew As Boolean = False) As iScreen
         If vNew OrElse gScreen Is Nothing Then gScreen = New iScreen
         Return gScreen

@@ -570,6 +570,35 @@ ProcError:
         Return If(vReturnName, rFileName, folder)
     End Function
 
+    ''' <summary>
+    ''' Loads string vID of the program's numbered string table. That table is not part of this
+    ''' checkout, so every lookup fails and gives an empty string.
+    ''' </summary>
+    Public Function DMLoadString(vID As Integer, Optional vNumStrings As Integer = 1) As String
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' The text up to the parenthesis that closes one opened before it: "A1/B1),0,A1/B1)" gives
+    ''' "A1/B1". Parentheses inside quotes don't count; with none unmatched the whole text returns.
+    ''' </summary>
+    Public Function ShaveParenContentsRight(vText As String) As String
+        Dim depth As Integer = 0
+        Dim inQuotes As Boolean = False
+        For i As Integer = 0 To If(vText, "").Length - 1
+            Select Case vText(i)
+                Case """"c : inQuotes = Not inQuotes
+                Case "("c : If Not inQuotes Then depth += 1
+                Case ")"c
+                    If Not inQuotes Then
+                        If depth = 0 Then Return vText.Substring(0, i)
+                        depth -= 1
+                    End If
+            End Select
+        Next
+        Return If(vText, "")
+    End Function
+
     Private Sub Class_Initialize_Renamed()
     End Sub
 

@@ -583,6 +583,7 @@ Partial Public Class iUndoRedo
         Borders = 2 ^ 7
         RowColInfo = 2 ^ 8
         Metadata = 2 ^ 9
+        CaptureAll = CellContents Or NumberFormat Or FontColor Or FontOther Or FontEffects Or Alignment Or BackColor Or Borders Or RowColInfo Or Metadata
     End Enum
 
 #End Region
@@ -649,6 +650,16 @@ End Class
 
 
 Partial Public Class iWorkbook
+
+    ''' <summary>
+    ''' Adds a new workbook with Excel's and the program's events off while it opens.
+    ''' </summary>
+    Public Function NoEventsAddWkb() As Excel.Workbook
+        Using lXLState As New iXLState
+            lXLState.SaveState(iXLState.dmSaveFlags.dmSaveXLEvents Or iXLState.dmSaveFlags.dmSaveDMEvents)
+            Return mDOM.HostApp.Workbooks.Add()
+        End Using
+    End Function
 
     ''' <summary>
     ''' Whether the workbook is open read only.

@@ -26,6 +26,9 @@ Public Class iXLLibConst
         CellDateTime
         CellTime
         CellNumeric
+        ''' <summary>The names the macros test: a number, and a formula (CellType reads values, so a formula gives its value's type).</summary>
+        xlNumber = CellNumeric
+        xlFormula
     End Enum
 
 

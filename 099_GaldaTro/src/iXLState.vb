@@ -18,6 +18,8 @@ Partial Public Class iXLState
         dmSaveCalculation = 16
         dmSaveLockUpdating = 32
         dmCalculateBeforeSave = 64
+        xlsaveTurnOffEvents = dmSaveXLEvents
+        xlsaveTurnOffAlerts = dmSaveDisplayAlerts
     End Enum
 
     ''' <summary>

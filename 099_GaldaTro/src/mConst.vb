@@ -235,6 +235,17 @@ Public Module mConst
     Public dmDefaultInputColor As Integer = Drawing.ColorTranslator.ToOle(Color.Blue)
     Public dmDefaultPartialInputColor As Integer = Drawing.ColorTranslator.ToOle(Color.Red)
     Public dmDefaultFormulaColor As Integer = Drawing.ColorTranslator.ToOle(Color.Black)
+
+    ''' <summary>
+    ''' BelreVo formulas start in the formula colour, as the colour settings cache reads them.
+    ''' </summary>
+    Public Function dmDefaultAuditableBelreVoFormulaColor() As Integer
+        Return dmDefaultFormulaColor
+    End Function
+
+    Public Function dmDefaultOtherBelreVoFormulaColor() As Integer
+        Return dmDefaultFormulaColor
+    End Function
     Public Const dmDefaultHyperLinkColor As Integer = dmAqua
     Public dmDefaultWksLinkColor As Integer = Drawing.ColorTranslator.ToOle(Color.Black)
     Public dmDefaultWkbLinkColor As Integer = Drawing.ColorTranslator.ToOle(Color.Red)

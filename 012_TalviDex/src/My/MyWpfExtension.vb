@@ -12,7 +12,7 @@ Namespace My
         ''' My.Log differ across threads. A FootnoteSuperscriptCellInfo set through My.User on one
         ''' thread is not seen on another.
         ''' </summary>
-        Private s_User As New ThreadSafeObjectProvider(Of Global.DMFastTrack.FootnoteSuperscriptCellInfo)
+        Private s_User As New ThreadSafeObjectProvider(Of Global.TalviDex.FootnoteSuperscriptCellInfo)
         Private s_Computer As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Devices.Computer)
         Private s_Windows As New ThreadSafeObjectProvider(Of MyWindows)
         Private s_Log As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Logging.Log)
@@ -21,11 +21,11 @@ Namespace My
         ''' Returns information about the current application.
         ''' </summary>
         <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
-        Friend ReadOnly Property Application() As Global.DMFastTrack.Application
+        Friend ReadOnly Property Application() As Global.TalviDex.Application
             Get
                 ' This returns Nothing when no WPF Application is running in the process. It fails
                 ' with a cast error if the current application is of another type.
-                Return CType(Global.System.Windows.Application.Current, Global.DMFastTrack.Application)
+                Return CType(Global.System.Windows.Application.Current, Global.TalviDex.Application)
             End Get
         End Property
 
@@ -43,7 +43,7 @@ Namespace My
         ''' Returns information for the current Web user.
         ''' </summary>
         <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
-        Friend ReadOnly Property User() As Global.DMFastTrack.FootnoteSuperscriptCellInfo
+        Friend ReadOnly Property User() As Global.TalviDex.FootnoteSuperscriptCellInfo
             Get
                 Return s_User.GetInstance()
             End Get
@@ -76,7 +76,6 @@ Namespace My
         ''' Provides access to WPF Windows added to this project.
         ''' </summary>
         <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         <Global.System.Runtime.CompilerServices.CompilerGenerated()> _
         Friend NotInheritable Class MyWindows
@@ -178,25 +177,26 @@ Namespace My
             ''' <summary>
             ''' Same lazy create-and-cache rule. This form is in DMFastTrack, not VbaForms.
             ''' </summary>
-            Public Property fExportSheet() As Global.DMFastTrack.fExportSheet
+            Public Property fExportSheet() As Global.TalviDex.fExportSheet
                 Get
                     ' The first read runs the form's constructor, which must not read this
                     ' property.
-                    Me.m_fExportSheet = Create__Instance__(Of Global.DMFastTrack.fExportSheet)(Me.m_fExportSheet)
+                    Me.m_fExportSheet = Create__Instance__(Of Global.TalviDex.fExportSheet)(Me.m_fExportSheet)
                     Return Me.m_fExportSheet
                 End Get
-                Set(value As Global.DMFastTrack.fExportSheet)
+                Set(value As Global.TalviDex.fExportSheet)
                     If value Is Me.m_fExportSheet Then Return
                     If value Is Nothing Then
-                        Me.Dispose__Instance__(Of Global.DMFastTrack.fExportSheet)(Me.m_fExportSheet)
+                        Me.Dispose__Instance__(Of Global.TalviDex.fExportSheet)(Me.m_fExportSheet)
                         Return
                     End If
                     Throw New ArgumentException("Property can only be set to Nothing")
                 End Set
             End Property
-            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fExportSheet As Global.DMFastTrack.fExportSheet
+            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fExportSheet As Global.TalviDex.fExportSheet
 
 
+#If False Then ' fLabeledTable is left out of the build (README)
             ''' <summary>
             ''' Same rule. Only Nothing or the cached instance may be assigned.
             ''' </summary>
@@ -217,8 +217,10 @@ Namespace My
                 End Set
             End Property
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fLabeledTable As Global.TalviDex.VbaForms.fLabeledTable
+#End If
 
 
+#If False Then ' fPasteRowColInfo is left out of the build (README)
             ''' <summary>
             ''' Same rule. Reading constructs the form without showing it.
             ''' </summary>
@@ -237,6 +239,7 @@ Namespace My
                 End Set
             End Property
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fPasteRowColInfo As Global.TalviDex.VbaForms.fPasteRowColInfo
+#End If
 
 
             ''' <summary>
@@ -259,6 +262,7 @@ Namespace My
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fSmartDependents As Global.TalviDex.VbaForms.fSmartDependents
 
 
+#If False Then ' fSmartFillDates is left out of the build (README)
             ''' <summary>
             ''' Same rule. Only Nothing or the cached instance may be assigned.
             ''' </summary>
@@ -277,8 +281,10 @@ Namespace My
                 End Set
             End Property
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fSmartFillDates As Global.TalviDex.VbaForms.fSmartFillDates
+#End If
 
 
+#If False Then ' fSmartFillNumbers is left out of the build (README)
             ''' <summary>
             ''' Same rule. Reading constructs the form without showing it.
             ''' </summary>
@@ -297,46 +303,47 @@ Namespace My
                 End Set
             End Property
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fSmartFillNumbers As Global.TalviDex.VbaForms.fSmartFillNumbers
+#End If
 
 
             ''' <summary>
             ''' Same rule. This form is in DMFastTrack, not VbaForms.
             ''' </summary>
-            Public Property fSmartFormulaColumnSpacing() As Global.DMFastTrack.fSmartFormulaColumnSpacing
+            Public Property fSmartFormulaColumnSpacing() As Global.TalviDex.fSmartFormulaColumnSpacing
                 Get
-                    Me.m_fSmartFormulaColumnSpacing = Create__Instance__(Of Global.DMFastTrack.fSmartFormulaColumnSpacing)(Me.m_fSmartFormulaColumnSpacing)
+                    Me.m_fSmartFormulaColumnSpacing = Create__Instance__(Of Global.TalviDex.fSmartFormulaColumnSpacing)(Me.m_fSmartFormulaColumnSpacing)
                     Return Me.m_fSmartFormulaColumnSpacing
                 End Get
-                Set(value As Global.DMFastTrack.fSmartFormulaColumnSpacing)
+                Set(value As Global.TalviDex.fSmartFormulaColumnSpacing)
                     If value Is Me.m_fSmartFormulaColumnSpacing Then Return
                     If value Is Nothing Then
-                        Me.Dispose__Instance__(Of Global.DMFastTrack.fSmartFormulaColumnSpacing)(Me.m_fSmartFormulaColumnSpacing)
+                        Me.Dispose__Instance__(Of Global.TalviDex.fSmartFormulaColumnSpacing)(Me.m_fSmartFormulaColumnSpacing)
                         Return
                     End If
                     Throw New ArgumentException("Property can only be set to Nothing")
                 End Set
             End Property
-            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fSmartFormulaColumnSpacing As Global.DMFastTrack.fSmartFormulaColumnSpacing
+            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fSmartFormulaColumnSpacing As Global.TalviDex.fSmartFormulaColumnSpacing
 
 
             ''' <summary>
             ''' Same rule. This form is in DMFastTrack, not VbaForms.
             ''' </summary>
-            Public Property fSmartFormulaRowSpacing() As Global.DMFastTrack.fSmartFormulaRowSpacing
+            Public Property fSmartFormulaRowSpacing() As Global.TalviDex.fSmartFormulaRowSpacing
                 Get
-                    Me.m_fSmartFormulaRowSpacing = Create__Instance__(Of Global.DMFastTrack.fSmartFormulaRowSpacing)(Me.m_fSmartFormulaRowSpacing)
+                    Me.m_fSmartFormulaRowSpacing = Create__Instance__(Of Global.TalviDex.fSmartFormulaRowSpacing)(Me.m_fSmartFormulaRowSpacing)
                     Return Me.m_fSmartFormulaRowSpacing
                 End Get
-                Set(value As Global.DMFastTrack.fSmartFormulaRowSpacing)
+                Set(value As Global.TalviDex.fSmartFormulaRowSpacing)
                     If value Is Me.m_fSmartFormulaRowSpacing Then Return
                     If value Is Nothing Then
-                        Me.Dispose__Instance__(Of Global.DMFastTrack.fSmartFormulaRowSpacing)(Me.m_fSmartFormulaRowSpacing)
+                        Me.Dispose__Instance__(Of Global.TalviDex.fSmartFormulaRowSpacing)(Me.m_fSmartFormulaRowSpacing)
                         Return
                     End If
                     Throw New ArgumentException("Property can only be set to Nothing")
                 End Set
             End Property
-            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fSmartFormulaRowSpacing As Global.DMFastTrack.fSmartFormulaRowSpacing
+            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fSmartFormulaRowSpacing As Global.TalviDex.fSmartFormulaRowSpacing
 
 
             ''' <summary>
@@ -359,18 +366,19 @@ Namespace My
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fSmartPrecedents As Global.TalviDex.VbaForms.fSmartPrecedents
 
 
+#If False Then ' fWarningBloatedXlb is left out of the build (README)
             ''' <summary>
             ''' Same rule. Merely checking this property constructs the warning form.
             ''' </summary>
-            Public Property fWarningBloatedXlb() As Global.DMFastTrack.fWarningBloatedXlb
+            Public Property fWarningBloatedXlb() As Global.TalviDex.fWarningBloatedXlb
                 Get
-                    Me.m_fWarningBloatedXlb = Create__Instance__(Of Global.DMFastTrack.fWarningBloatedXlb)(Me.m_fWarningBloatedXlb)
+                    Me.m_fWarningBloatedXlb = Create__Instance__(Of Global.TalviDex.fWarningBloatedXlb)(Me.m_fWarningBloatedXlb)
                     Return Me.m_fWarningBloatedXlb
                 End Get
-                Set(value As Global.DMFastTrack.fWarningBloatedXlb)
+                Set(value As Global.TalviDex.fWarningBloatedXlb)
                     If value Is Me.m_fWarningBloatedXlb Then Return
                     If value Is Nothing Then
-                        Me.Dispose__Instance__(Of Global.DMFastTrack.fWarningBloatedXlb)(Me.m_fWarningBloatedXlb)
+                        Me.Dispose__Instance__(Of Global.TalviDex.fWarningBloatedXlb)(Me.m_fWarningBloatedXlb)
                         Return
                     End If
                     Throw New ArgumentException("Property can only be set to Nothing")
@@ -379,7 +387,8 @@ Namespace My
             ''' <summary>
             ''' Reading this field directly avoids constructing the form.
             ''' </summary>
-            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fWarningBloatedXlb As Global.DMFastTrack.fWarningBloatedXlb
+            <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> Public m_fWarningBloatedXlb As Global.TalviDex.fWarningBloatedXlb
+#End If
         End Class
     End Module
 End Namespace

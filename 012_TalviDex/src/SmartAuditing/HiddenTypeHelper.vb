@@ -1,6 +1,7 @@
 Imports TalviDex.SmartAuditing
 Imports EvtaTra.Utilities
 Imports BelreVo.Utilities.Atlas
+Imports Logger = EvtaTra.Utilities.Logger
 Imports Microsoft.Office.Interop.Excel
 Namespace SmartAuditing
 Partial Public Class HiddenTypeHelper
@@ -204,7 +205,7 @@ Partial Public Class HiddenTypeHelper
     ''' We don't need to hide those hidden ranges because they will still be visible when the user selects the range
     ''' </summary>
     Private Class VisibilityContext
-        Public ReadOnly Property TargetApplication As Application
+        Public ReadOnly Property TargetApplication As Microsoft.Office.Interop.Excel.Application
         Public ReadOnly Property TargetWorksheet As Worksheet
         Public ReadOnly Property TargetRange As Range
         ''' <summary>
@@ -343,5 +344,35 @@ Partial Public Class HiddenTypeHelper
         Function Unhide() As Boolean
         Function Rehide(Optional keepVisibleContext As VisibilityContext = Nothing) As Boolean
     End Interface
+
+    ''' <summary>
+    ''' The smart auditing setting AlwaysUnhideHidden, read once from the product's registry key and written
+    ''' back there when set.
+    ''' </summary>
+    Friend Shared Property AlwaysUnhideHiddenSetting As Boolean
+        Get
+            If Not _cachedAlwaysUnhideHidden.HasValue Then _cachedAlwaysUnhideHidden = oDMVBLib.iString(False).ConvertToBool(oDMVBLib.iProduct().DMProductGetRegKeyValue("AlwaysUnhideHidden", False, "", -2147483647))
+            Return _cachedAlwaysUnhideHidden.Value
+        End Get
+        Set(value As Boolean)
+            _cachedAlwaysUnhideHidden = value
+            oDMVBLib.iProduct().DMProductSetRegKeyValue("AlwaysUnhideHidden", value, False, "", -2147483647)
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The smart auditing setting AlwaysRehideUnhidden, read once from the product's registry key and written
+    ''' back there when set.
+    ''' </summary>
+    Friend Shared Property AlwaysRehideUnhiddenSetting As Boolean
+        Get
+            If Not _cachedAlwaysRehideUnhidden.HasValue Then _cachedAlwaysRehideUnhidden = oDMVBLib.iString(False).ConvertToBool(oDMVBLib.iProduct().DMProductGetRegKeyValue("AlwaysRehideUnhidden", False, "", -2147483647))
+            Return _cachedAlwaysRehideUnhidden.Value
+        End Get
+        Set(value As Boolean)
+            _cachedAlwaysRehideUnhidden = value
+            oDMVBLib.iProduct().DMProductSetRegKeyValue("AlwaysRehideUnhidden", value, False, "", -2147483647)
+        End Set
+    End Property
 End Class
 End Namespace

@@ -46,6 +46,15 @@ Partial Public Class fSmartAuditingSettings
         QAchkboxAlwaysRehideUnhidden.IsChecked = HiddenTypeHelper.AlwaysRehideUnhiddenSetting
     End Sub
 
+    Private Sub QAbtnSave_Click(parameter As Object)
+        SaveSettings()
+        Close()
+    End Sub
+
+    Private Sub QAbtnCancel_Click(parameter As Object)
+        Close()
+    End Sub
+
     Private Sub SaveSettings()
         ' IsChecked.Value needs each box to be checked or unchecked. A null IsChecked throws, and
         ' the settings after it are not written.

@@ -1,3 +1,4 @@
+Imports BrataRex
 Imports System.Collections.ObjectModel
 Imports TalviDex.SmartAuditing
 Imports EvtaTra.UIControls.VBCompatibleControls
@@ -122,6 +123,94 @@ Namespace VbaForms
 
             Return rangeAddress
         End Function
+
+#End Region
+
+#Region "Handlers"
+
+        ''' <summary>
+        ''' The dependent chosen in the grid, Nothing when none is.
+        ''' </summary>
+        Private ReadOnly Property SelectedDependent() As Range
+            Get
+                If QAcmbOriginCells.ListIndex < 0 OrElse QAdatagridTracedCells.SelectedIndex < 0 Then Return Nothing
+                Return SelectedOriginCell.Dependents(QAdatagridTracedCells.SelectedIndex)
+            End Get
+        End Property
+
+        Private Sub fSmartDependents_Loaded(sender As Object, e As System.Windows.RoutedEventArgs)
+            QAcmbOriginCells.SetFocus()
+        End Sub
+
+        Private Sub fSmartDependents_Closed(sender As Object, e As EventArgs)
+            CellHighlighter.RemoveHighlightAndRestoreSelection()
+        End Sub
+
+        Private Sub QAcmbOriginCells_Enter(sender As Object, e As System.Windows.Input.KeyboardFocusChangedEventArgs)
+            _lastSelectedOriginCellIndex = QAcmbOriginCells.ListIndex
+        End Sub
+
+        ''' <summary>
+        ''' Lists the dependents of the origin cell chosen in the combo.
+        ''' </summary>
+        Private Sub QAcmbOriginCells_Change(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
+            If QAcmbOriginCells.ListIndex < 0 Then Return
+            _lastSelectedOriginCellIndex = QAcmbOriginCells.ListIndex
+            QAdatagridTracedCells.ItemsSource = SelectedOriginCell.Dependents.Select(
+                Function(dependent) New CellModel(GetDependentDisplayAddress(dependent, _sourceWorkbook), dependent.Address(External:=True), CStr(dependent.Text))).ToList()
+        End Sub
+
+        Private Sub QAdatagridTracedCells_Change(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
+            If SelectedDependent IsNot Nothing AndAlso mSmartDepsPrecs.HighlightSelectedPrecedentDependent Then CellHighlighter.TryHighlightRange(SelectedDependent)
+        End Sub
+
+        ''' <summary>
+        ''' Goes to the chosen dependent and closes.
+        ''' </summary>
+        Protected Overrides Sub QAbtnOK_Click()
+            GoToDependent()
+            Close()
+        End Sub
+
+        ''' <summary>
+        ''' Puts the user's selection back and closes.
+        ''' </summary>
+        Protected Overrides Sub QAbtnCancel_Click()
+            Close()
+            _originalSelection.Worksheet.Activate()
+            _originalSelection.Select()
+        End Sub
+
+        Protected Overrides Sub QAbtnEdit_Click()
+            EditClick(QAdatagridTracedCells.SelectedIndex)
+        End Sub
+
+        Protected Overrides Sub QAbtnSettings_Click()
+            mSmartDepsPrecs.ShowSmartAuditingSettings(New System.Windows.Interop.WindowInteropHelper(Me).Handle)
+        End Sub
+
+        Protected Overrides Sub QAdatagridTracedCells_MouseDoubleClick()
+            EditCell()
+        End Sub
+
+        ''' <summary>
+        ''' Goes to the chosen dependent, closes and opens its formula for editing.
+        ''' </summary>
+        Protected Overrides Sub EditCell()
+            If SelectedDependent Is Nothing Then Return
+            GoToDependent()
+            Close()
+            FormulaEditor.OpenFormulaEdit()
+        End Sub
+
+        Private Sub GoToDependent()
+            Dim dependent As Range = SelectedDependent
+            If dependent Is Nothing Then Return
+            CellHighlighter.RemoveHighlightAndRestoreSelection()
+            CType(dependent.Worksheet.Parent, Workbook).Activate()
+            dependent.Worksheet.Activate()
+            dependent.Select()
+        End Sub
 
 #End Region
 

@@ -2,7 +2,7 @@ Imports EvtaTra
 Imports EvtaTra.clsFormat
 Imports EvtaTra.clsGlobals
 Imports EvtaTra.UIControls.VBCompatibleControls
-Imports DMVBLibB_NET.DMVBColor
+Imports DMVBLibB.DMVBColor
 
 Namespace VbaForms
 Partial Public MustInherit Class fSmartFmlaSpacing
@@ -30,6 +30,28 @@ Partial Public MustInherit Class fSmartFmlaSpacing
         ' run.
         InitializeFields()
 
+    End Sub
+
+    ''' <summary>
+    ''' Fills the dialog from the subclass: its captions and the stored spacings (1 is the first item
+    ''' of each list).
+    ''' </summary>
+    Private Sub InitializeFields()
+        Title = FormCaption
+        Label2.Caption = LabelCaption
+        QAchkboxShow.Caption = CheckBoxCaption
+        QAcmbFormulaSpacing.ListIndex = Math.Max(CInt(Val(FormulaSpacing)) - 1, 0)
+        QAcmbReferenceSpacing.ListIndex = Math.Max(CInt(Val(ReferenceSpacing)) - 1, 0)
+    End Sub
+
+    Private Sub QAbtnOK_Click() Handles QAbtnOK.Click
+        SetFormulaAndReferenceFields()
+        SetFormulaSpacingCheckBox()
+        DialogResult = True
+    End Sub
+
+    Private Sub QAbtnCancel_Click() Handles QAbtnCancel.Click
+        DialogResult = False
     End Sub
 
 End Class

@@ -1,6 +1,6 @@
 Namespace VbaForms
     Partial Public Class fSmartPrecedents
-        Inherits EvtaTra.UIControls.VBCompatibleControls.SmartAuditingBase
+        Inherits BrataRex.SmartAuditingBase
 
         Friend WithEvents LayoutRoot As System.Windows.Controls.Grid
 
@@ -10,7 +10,7 @@ Namespace VbaForms
 
         Friend WithEvents lblText As EvtaTra.UIControls.VBCompatibleControls.CompatibleLabel
 
-        Friend WithEvents QAdatagridTracedCells As EvtaTra.UIControls.VBCompatibleControls.SmartAuditingDataGrid
+        Friend WithEvents QAdatagridTracedCells As BrataRex.SmartAuditingDataGrid
 
         Private _contentLoaded As Boolean
 
@@ -45,7 +45,7 @@ Namespace VbaForms
             System.Windows.Controls.Grid.SetRow(Me.lblText, 2)
             Me.LayoutRoot.Children.Add(Me.lblText)
 
-            Me.QAdatagridTracedCells = New EvtaTra.UIControls.VBCompatibleControls.SmartAuditingDataGrid()
+            Me.QAdatagridTracedCells = New BrataRex.SmartAuditingDataGrid()
             Me.QAdatagridTracedCells.Name = "QAdatagridTracedCells"
             System.Windows.Controls.Grid.SetRow(Me.QAdatagridTracedCells, 3)
             Me.LayoutRoot.Children.Add(Me.QAdatagridTracedCells)

@@ -1,3 +1,4 @@
+Imports BrataRex
 Imports DMUtilities
 
 Imports EvtaTra.Utilities.ExtensionMethods
@@ -9,7 +10,7 @@ Imports TalviDex.SmartAuditing
 Imports EvtaTra.Utilities
 Imports GaldaTro
 Imports GaldaTro.Precedents
-Imports DMXLLibB.iFormula
+Imports GaldaTro.iFormula
 Imports DMUtilities.RensaLorUtils.XmlUtils
 Imports System.Windows.Controls
 Imports System.Windows
@@ -30,6 +31,9 @@ Partial Public Class fSmartPrecedents
     Private _pieceColors As Dictionary(Of String, Brush)
 
     Private _colors As FormulaColors
+
+    Private _precedents As List(Of PrecedentBase)
+    Private _arrayFunctions As List(Of FunctionPrecedentBase)
 
     Private ReadOnly _hiddenTypeHelper As HiddenTypeHelper
 
@@ -150,6 +154,79 @@ Partial Public Class fSmartPrecedents
         FormulaEditor.OpenFormulaEdit()
     End Sub
 
+    ''' <summary>
+    ''' The precedent chosen in the grid (the cell references, then the array functions), Nothing
+    ''' when none is.
+    ''' </summary>
+    Private ReadOnly Property SelectedPrecedent() As PrecedentBase
+        Get
+            Dim index As Integer = QAdatagridTracedCells.SelectedIndex
+            If index < 0 Then Return Nothing
+            If index < _precedents.Count Then Return _precedents(index)
+            index -= _precedents.Count
+            Return If(index < _arrayFunctions.Count, _arrayFunctions(index), Nothing)
+        End Get
+    End Property
+
+    Private Sub fSmartPrecedents_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        QAdatagridTracedCells.Focus()
+    End Sub
+
+    Private Sub fSmartPrecedents_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        CellHighlighter.RemoveHighlightAndRestoreSelection()
+    End Sub
+
+    ''' <summary>
+    ''' Highlights the chosen precedent's cells (when the user wants it) and its piece of the formula.
+    ''' </summary>
+    Private Sub QAdatagridTracedCells_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles QAdatagridTracedCells.SelectionChanged
+        Dim precedent As PrecedentBase = SelectedPrecedent
+        UnHighlightFormulaPiece()
+        If precedent Is Nothing Then Return
+        If mSmartDepsPrecs.HighlightSelectedPrecedentDependent AndAlso precedent.Range IsNot Nothing Then CellHighlighter.TryHighlightRange(precedent.Range)
+    End Sub
+
+    Protected Overrides Sub QAbtnOK_Click()
+        Dim precedent As PrecedentBase = SelectedPrecedent
+        If precedent IsNot Nothing AndAlso precedent.Range IsNot Nothing Then SelectAndFocusOnRangeBehindSAWindow(precedent.Range, Me, False)
+        Close()
+    End Sub
+
+    Protected Overrides Sub QAbtnCancel_Click()
+        Close()
+        _hiddenTypeHelper.RehideUnhiddenItemsIfDesired()
+    End Sub
+
+    Protected Overrides Sub QAbtnEdit_Click()
+        EditClick(QAdatagridTracedCells.SelectedIndex)
+    End Sub
+
+    Protected Overrides Sub QAbtnSettings_Click()
+        mSmartDepsPrecs.ShowSmartAuditingSettings(New System.Windows.Interop.WindowInteropHelper(Me).Handle)
+    End Sub
+
+    Protected Overrides Sub QAdatagridTracedCells_MouseDoubleClick()
+        EditCell()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the chosen precedent's formula for editing: an array function through its own edit, a
+    ''' cell by going to it first.
+    ''' </summary>
+    Protected Overrides Sub EditCell()
+        Dim precedent As PrecedentBase = SelectedPrecedent
+        If precedent Is Nothing OrElse precedent.Range Is Nothing Then Return
+        Dim functionPrecedent = TryCast(precedent, FunctionPrecedentBase)
+        If functionPrecedent IsNot Nothing Then
+            EditFunctionPrecedent(functionPrecedent)
+            Return
+        End If
+        SelectAndFocusOnRangeBehindSAWindow(precedent.Range, Me, True)
+        Close()
+        _hiddenTypeHelper.RehideUnhiddenItemsIfDesired(precedent.Range)
+        FormulaEditor.OpenFormulaEdit()
+    End Sub
+
     Private Sub UnHighlightFormulaPiece()
         Try
             ' Collapsing the selection to the document start leaves no formula piece selected.
@@ -170,7 +247,7 @@ Partial Public Class fSmartPrecedents
         Private Shared Function InitializeColors() As SolidColorBrush()
             Dim _colorOptions() As SolidColorBrush
 
-            If VersionUtility.IsOffice2010(mDOM.HostApp.Version) Then
+            If DMVBLibB.VersionUtility.IsOffice2010(mDOM.HostApp.Version) Then
                 _colorOptions = New SolidColorBrush() {
                        New SolidColorBrush(Color.FromRgb(0, 0, 255)),
                        New SolidColorBrush(Color.FromRgb(0, 128, 0)),

@@ -25,5 +25,14 @@ Partial Public Class fUserSettings
 
         System.Windows.Application.LoadComponent(Me, resourceLocater)
     End Sub
+
+    ''' <summary>
+    ''' Hooks the view's named elements to the fields; the view (vbaforms/fusersettings.xaml) is not
+    ''' in the first commit, so no element comes with a connection id.
+    ''' </summary>
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>
+    Public Sub Connect(connectionId As Integer, target As Object) Implements Global.System.Windows.Markup.IComponentConnector.Connect
+        _contentLoaded = True
+    End Sub
 End Class
 End Namespace

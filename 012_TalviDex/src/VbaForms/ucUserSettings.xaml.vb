@@ -1,5 +1,6 @@
 Imports DMADAL.Extensions
 Imports System.Windows.Markup
+Imports DMVBLibB
 
 Namespace VbaForms
 

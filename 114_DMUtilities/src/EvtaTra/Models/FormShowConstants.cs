@@ -10,6 +10,8 @@ namespace EvtaTra.Models
         /// <summary>Modal, as the Visual Basic forms name it.</summary>
         VbModal = Modal,
         VariableOwnerModal = 2,
-        NonBlockingModal = 3
+        NonBlockingModal = 3,
+        /// <summary>Shown above the other windows; CompatibleWindow shows it plainly.</summary>
+        STAY_ON_TOP = 4
     }
 }

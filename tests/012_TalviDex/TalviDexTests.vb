@@ -1,0 +1,46 @@
+Imports Microsoft.Office.Interop
+Imports Xunit
+
+''' <summary>
+''' TalviDex's macros on the stand-in Excel, loaded as the dispatcher loads a product
+''' (iPublic.NewPublic with the two libraries).
+''' </summary>
+Public Class TalviDexTests
+    Private ReadOnly _excel As New Excel.Application()
+    Private ReadOnly _sheet As Excel.Worksheet
+
+    Public Sub New()
+        _excel.Workbooks.Add()
+        _sheet = CType(_excel.ActiveSheet, Excel.Worksheet)
+        Dim ok As Boolean
+        Call New TalviDex.iPublic().NewPublic(ok, _excel, New DMVBLibB.iVBLibPublic(), New GaldaTro.iXLLibPublic())
+        Assert.True(ok)
+        TalviDex.mDOM.UserSettings = New TalviDex.cUserSettings With {.QuickDivideDefaultValue = 10, .QuickMultiplyDefaultValue = 10}
+    End Sub
+
+    <Fact>
+    Public Sub ToggleSignNegatesTheSelectedNumbersBothWays()
+        _sheet.Range("A1").Value = 5
+        _sheet.Range("A2").Value = -3
+        _sheet.Range("A1:A2").Select()
+
+        Call New TalviDex.iGlobal().ToggleSign()
+        Assert.Equal(-5.0, CDbl(_sheet.Range("A1").Value))
+        Assert.Equal(3.0, CDbl(_sheet.Range("A2").Value))
+
+        Call New TalviDex.iGlobal().ToggleSign()
+        Assert.Equal(5.0, CDbl(_sheet.Range("A1").Value))
+    End Sub
+
+    <Fact>
+    Public Sub QuickDivideAndMultiplyWrapTheCellAndUndoEachOther()
+        _sheet.Range("B1").Value = 100
+
+        TalviDex.mMacros.QuickDivide(_sheet.Range("B1"), 4)
+        Assert.Equal(25.0, CDbl(_sheet.Range("B1").Value))
+
+        TalviDex.mMacros.QuickMultiply(_sheet.Range("B1"), 4)
+        Assert.Equal(100.0, CDbl(_sheet.Range("B1").Value))
+    End Sub
+
+End Class
