@@ -43,4 +43,24 @@ Public Class TalviDexTests
         Assert.Equal(100.0, CDbl(_sheet.Range("B1").Value))
     End Sub
 
+    <Fact>
+    Public Sub FootnoteSuperscriptRaisesATrailingMarkerAndTogglesItOff()
+        _sheet.Range("A5").Value = "Revenue (1)"
+        _sheet.Range("A6").Value = "Revenue"
+
+        TalviDex.mMacros.FootnoteSuperscript(_sheet.Range("A5"))
+        TalviDex.mMacros.FootnoteSuperscript(_sheet.Range("A6"))
+        Assert.True(CBool(_sheet.Range("A5").Font.Superscript))
+        Assert.False(CBool(_sheet.Range("A6").Font.Superscript))
+
+        TalviDex.mMacros.FootnoteSuperscript(_sheet.Range("A5"))
+        Assert.False(CBool(_sheet.Range("A5").Font.Superscript))
+    End Sub
+
+    <Fact>
+    Public Sub TheFootnoteMarkerIsTheTrailingNumberWithItsBracketsButNotAColon()
+        Assert.Equal({7, 8, 9, 10}, TalviDex.FootnoteSuperscriptOperations.FindIndexesToSuperscript("Revenue (1)").ToArray())
+        Assert.Equal({7, 8}, TalviDex.FootnoteSuperscriptOperations.FindIndexesToSuperscript("Revenue 1:").ToArray())
+        Assert.Empty(TalviDex.FootnoteSuperscriptOperations.FindIndexesToSuperscript("Revenue 1)"))
+    End Sub
 End Class
