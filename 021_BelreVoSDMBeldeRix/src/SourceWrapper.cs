@@ -105,6 +105,12 @@ namespace BelreVo.SDM.BeldeRix
             }
         }
 
+        /// <summary>The value stored in the source, as it was set.</summary>
+        public object UpdateValue => get_UpdateValue(false, false, "", default(DateTime));
+
+        /// <summary>The source's value as text (empty when none is stored).</summary>
+        public string Text => UpdateValue?.ToString() ?? string.Empty;
+
         public object get_UpdateValue(bool attemptNumeric, bool onlyNumeric, string updateUser, DateTime updateTime) => 
             LinkSource.get_UpdateValue(attemptNumeric, onlyNumeric, updateUser, updateTime);
         public void set_UpdateValue(bool attemptNumeric, bool onlyNumeric, string updateUser, DateTime updateTime, CultureInfo cultreForParsing, object __p5) => 

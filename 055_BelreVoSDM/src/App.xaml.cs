@@ -3,12 +3,10 @@ namespace BelreVo.SDM {
     using System.Linq;
     using System.Windows;
 
-    using BelreVo.SDM.WPF.Views;
     using BelreVo.SDM.Lib;
     using EvtaTra.Utilities;
     using BelreVo.SDM.Lib.Models;
     using BelreVo.SDM.WPF;
-    using BelreVo.SDM.WPF.Dwh;
     using BelreVo.SDM.Lib.Utilities;
     using SDMUtilities.Utilities;
     using Application = System.Windows.Application;

@@ -1,4 +1,5 @@
 namespace BelreVo.SDM {
+    using SDMUtilities.Models;
     using System;
     using System.Windows;
     using System.ComponentModel;
@@ -6,19 +7,14 @@ namespace BelreVo.SDM {
     using SDMUtilities.Utilities;
     using EvtaTra.Utilities;
     using BelreVo.SDM.WPF.Controls.General;
-    using BelreVo.SDM.WPF.Controls.ContentPane.Private;
 
     using BelreVo.SDM.WPF;
     using BelreVo.SDM.WPF.Controls;
     using BelreVo.SDM.WPF.Model.Interface;
     using BelreVo.SDM.WPF.Utilities;
-    using BelreVo.SDM.WPF.Controls.Compositions.ManualSearch;
-    using PropertyChanged;
     using System.Windows.Interop;
     using System.Windows.Controls;
     using System.Windows.Controls.Primitives;
-    using BelreVo.SDM.WPF.EventCenter;
-    using BelreVo.SDM.WPF.Views;
     using WindowState = System.Windows.WindowState;
     using System.Windows.Media.Animation;
     using BelreVo.SDM.WPF.ViewModels.Specialized;

@@ -12,6 +12,7 @@ Partial Public Class iDMStyle
         dmUnderlineNone = 0
         dmUnderlineSingle = 1
         dmUnderlineDouble = 2
+        dmStyleUnderlineSingle = dmUnderlineSingle
     End Enum
 
     Public Enum dmStyleNumberType
@@ -26,6 +27,10 @@ Partial Public Class iDMStyle
         dmPercent = dmNumberTypePercent
         dmDate = dmNumberTypeYearOnly
         dmFullDate = dmNumberTypeDate
+        dmStyleNumberTypeCurrency = dmNumberTypeCurrency
+        dmStyleNumberTypePercent = dmNumberTypePercent
+        dmStyleNumberTypeDate = dmNumberTypeDate
+        dmStyleNumberTypeYear = dmNumberTypeYearOnly
     End Enum
 
     Public Enum dmStyleAlignHorizontalType
@@ -34,6 +39,9 @@ Partial Public Class iDMStyle
         dmAlignHorizontalRight = 2
         dmAlignHorizontalCenterAcrossSelection = 3
         dmAlignHorizontalJustify = 4
+        dmStyleAlignHorizontalLeft = dmAlignHorizontalLeft
+        dmStyleAlignHorizontalCenter = dmAlignHorizontalCenter
+        dmStyleAlignHorizontalRight = dmAlignHorizontalRight
     End Enum
 
     ''' <summary>
@@ -43,6 +51,9 @@ Partial Public Class iDMStyle
         dmAlignVerticalBottom = 0
         dmAlignVerticalTop = 1
         dmAlignVerticalCenter = 2
+        dmStyleAlignVerticalBottom = dmAlignVerticalBottom
+        dmStyleAlignVerticalTop = dmAlignVerticalTop
+        dmStyleAlignVerticalMiddle = dmAlignVerticalCenter
     End Enum
 
     ''' <summary>
@@ -213,6 +224,51 @@ Partial Public Class iDMStyle
         End Get
         Set(value As Integer)
             SetStyleComponent(dmStyleComponentType.dmStyleComponentDecimalPlaces, value)
+        End Set
+    End Property
+
+    Public Property Underline As dmStyleUnderlineType
+        Get
+            Return CType(GetStyleComponent(dmStyleComponentType.dmStyleComponentUnderline), dmStyleUnderlineType)
+        End Get
+        Set(value As dmStyleUnderlineType)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentUnderline, value)
+        End Set
+    End Property
+
+    Public Property Bold As Boolean
+        Get
+            Return HasBold AndAlso CBool(GetStyleComponent(dmStyleComponentType.dmStyleComponentBold))
+        End Get
+        Set(value As Boolean)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentBold, value)
+        End Set
+    End Property
+
+    Public Property Italic As Boolean
+        Get
+            Return HasItalic AndAlso CBool(GetStyleComponent(dmStyleComponentType.dmStyleComponentItalic))
+        End Get
+        Set(value As Boolean)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentItalic, value)
+        End Set
+    End Property
+
+    Public Property AlignHorizontal As dmStyleAlignHorizontalType
+        Get
+            Return CType(GetStyleComponent(dmStyleComponentType.dmStyleComponentAlignHorizontal), dmStyleAlignHorizontalType)
+        End Get
+        Set(value As dmStyleAlignHorizontalType)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentAlignHorizontal, value)
+        End Set
+    End Property
+
+    Public Property AlignVertical As dmStyleAlignVerticalType
+        Get
+            Return CType(GetStyleComponent(dmStyleComponentType.dmStyleComponentAlignVertical), dmStyleAlignVerticalType)
+        End Get
+        Set(value As dmStyleAlignVerticalType)
+            SetStyleComponent(dmStyleComponentType.dmStyleComponentAlignVertical, value)
         End Set
     End Property
 

@@ -129,7 +129,7 @@ ErrHandler:
     ''' <summary>
     ''' The cell at a row and column (both from 1), made on first use; Nothing outside the table.
     ''' </summary>
-    Public ReadOnly Property Cell(vRowIndex As Integer, vColIndex As Integer) As iDMTableCell
+    Public Property Cell(vRowIndex As Integer, vColIndex As Integer) As iDMTableCell
         Get
             If gTableCellMatrix Is Nothing OrElse vRowIndex < 1 OrElse vColIndex < 1 OrElse vRowIndex > UBound(gTableCellMatrix, 1) OrElse vColIndex > UBound(gTableCellMatrix, 2) Then Return Nothing
             Dim lCell = TryCast(gTableCellMatrix(vRowIndex, vColIndex), iDMTableCell)
@@ -140,7 +140,31 @@ ErrHandler:
             End If
             Return lCell
         End Get
+        Set(value As iDMTableCell)
+            If gTableCellMatrix Is Nothing OrElse vRowIndex < 1 OrElse vColIndex < 1 OrElse vRowIndex > UBound(gTableCellMatrix, 1) OrElse vColIndex > UBound(gTableCellMatrix, 2) Then Return
+            If value IsNot Nothing Then value.Place(Me, vRowIndex, vColIndex)
+            gTableCellMatrix(vRowIndex, vColIndex) = value
+        End Set
     End Property
+
+    ''' <summary>
+    ''' The first column (from 1) of a row that holds no cell and that no cell above or to the left
+    ''' spans over; 0 when the row is full or outside the table.
+    ''' </summary>
+    Public Function ColIndexOfFirstBlankCellInRow(vRowIndex As Integer) As Integer
+        If gTableCellMatrix Is Nothing OrElse vRowIndex < 1 OrElse vRowIndex > UBound(gTableCellMatrix, 1) Then Return 0
+        For lCol = 1 To UBound(gTableCellMatrix, 2)
+            Dim lTaken = False
+            For lRow = 1 To vRowIndex
+                For lLeft = 1 To lCol
+                    Dim lCell = TryCast(gTableCellMatrix(lRow, lLeft), iDMTableCell)
+                    If lCell IsNot Nothing AndAlso lRow + Math.Max(lCell.RowSpan, 1) > vRowIndex AndAlso lLeft + Math.Max(lCell.ColSpan, 1) > lCol Then lTaken = True
+                Next
+            Next
+            If Not lTaken Then Return lCol
+        Next
+        Return 0
+    End Function
 
     ''' <summary>Takes every cell out of the table; its size stays.</summary>
     Public Sub Clear()

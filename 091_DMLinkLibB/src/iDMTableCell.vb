@@ -198,6 +198,29 @@ Partial Public Class iDMTableCell
         End Get
     End Property
 
+    ''' <summary>Puts the cell at a row and column of a table (both from 1); the table still has to hold it (Cell).</summary>
+    Public Sub Init(vTable As iDMTable, vRowIndex As Integer, vColIndex As Integer)
+        Place(vTable, vRowIndex, vColIndex)
+    End Sub
+
+    Public Property ColSpan As Integer
+        Get
+            Return gColSpan
+        End Get
+        Set(value As Integer)
+            gColSpan = value
+        End Set
+    End Property
+
+    Public Property RowSpan As Integer
+        Get
+            Return gRowSpan
+        End Get
+        Set(value As Integer)
+            gRowSpan = value
+        End Set
+    End Property
+
     Friend Sub Place(vTable As iDMTable, vRowIndex As Integer, vColIndex As Integer)
         gParentTable = vTable
         gRowIndex = vRowIndex

@@ -21,6 +21,10 @@ Public Class iLinkLibPublic
         dmExportFail = None
         dmReplaceCell = Replace
         dmExportContextAndLink = CreateContextLink
+        dmTransferOptionNo = None
+        dmTransferOptionReplace = Replace
+        dmTransferOptionAdd = Append
+        dmTransferOptionPaste = CreateContextLink
     End Enum
 
     Private gParseLib As iParseLib
@@ -162,12 +166,10 @@ Public Class iLinkLibPublic
     End Property
 
     ''' <summary>The library's parser of numbers and dates.</summary>
-    Public ReadOnly Property iParseLib() As iParseLib
-        Get
-            If gParseLib Is Nothing Then gParseLib = New iParseLib
-            Return gParseLib
-        End Get
-    End Property
+    Public Function iParseLib() As iParseLib
+        If gParseLib Is Nothing Then gParseLib = New iParseLib
+        Return gParseLib
+    End Function
 
     Public Function NewDMStyle() As iDMStyle
         Return New iDMStyle

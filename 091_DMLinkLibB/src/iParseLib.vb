@@ -260,4 +260,16 @@ Partial Public Class iParseLib
         End If
         Return True
     End Function
+
+    ''' <summary>
+    ''' As IsValidNumber, also handing back the number without its sign, currency and percent
+    ''' (rFixedNumberText) and the text as it stands, trimmed (rDecoratedText).
+    ''' </summary>
+    Public Function IsValidNumber(vText As String, ByRef rFixedNumberText As String, ByRef rDecoratedText As String, Optional rStyle As iDMStyle = Nothing) As Boolean
+        rDecoratedText = Trim(vText)
+        rFixedNumberText = rDecoratedText.Trim("("c, ")"c, "-"c, " "c)
+        If rFixedNumberText <> "" AndAlso InStr(CurrencySymbols(), Left(rFixedNumberText, 1)) > 0 Then rFixedNumberText = Mid(rFixedNumberText, 2)
+        If rFixedNumberText.EndsWith(PercentSymbols) Then rFixedNumberText = Left(rFixedNumberText, Len(rFixedNumberText) - 1)
+        Return IsValidNumber(vText, False, Nothing, rStyle)
+    End Function
 End Class

@@ -243,6 +243,8 @@ Partial Public Class iSource
         ''' </summary>
         ''' <remarks></remarks>
         Flowing
+        WordSelection = Block
+        FreeSelection = Flowing
     End Enum
 
     ''' <summary>

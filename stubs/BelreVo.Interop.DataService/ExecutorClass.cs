@@ -304,6 +304,15 @@ namespace BelreVo.Interop.DataService
     {
         bool IsOnline();
         bool LogOn();
+        void InitializeOnMainThread();
+        void SetParentWindow(int hwnd);
+    }
+
+    [ComImport]
+    [Guid("3265CED8-C96E-4761-A60D-CECB3FB2BB48")]
+    [CoClass(typeof(AuthDialogClass))]
+    public interface AuthDialog : IAuthDialog
+    {
     }
 
     [Guid("5B8D2F41-9E6A-4C37-B0D5-3A1F7E4C8B29")]
@@ -331,6 +340,13 @@ namespace BelreVo.Interop.DataService
         /// The stand-in's sign-in needs no window of the main thread.
         /// </summary>
         public void InitializeOnMainThread()
+        {
+        }
+
+        /// <summary>
+        /// The stand-in shows no dialog, so it has no parent window to keep.
+        /// </summary>
+        public void SetParentWindow(int hwnd)
         {
         }
     }

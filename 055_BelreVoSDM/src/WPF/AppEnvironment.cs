@@ -18,8 +18,6 @@ using BelreVo.SDM.WPF.Utilities;
 using BelreVo.SDM.WPF.ViewModels.Specialized;
 using SDMUtilities.Models;
 using SDMUtilities.Utilities;
-using AppConstants = BelreVo.SDM.WPF.Model.General.AppConstants;
-using AppUtilities = DMUtilities.AppUtilities;
 using Path = System.Windows.Shapes.Path;
 
 namespace BelreVo.SDM.WPF
@@ -417,13 +415,13 @@ namespace BelreVo.SDM.WPF
                 return;
             }
 
-            Logger.LogDebug(message, category: 3);
+            Logger.LogDebug(message);
         }
 
         /// <summary>
         ///     Notify the user of a message in info bar
         /// </summary>
-        public void ShowMessage(string text, SdmInfoBarType messageType)
+        public void ShowMessage(string text, SdmInfoBarType messageType = SdmInfoBarType.Info)
         {
             // Background priority defers the message until pending layout and input work has run.
             BeginInvokeOnMainDispatcher(() =>

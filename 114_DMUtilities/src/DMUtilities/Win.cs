@@ -8,6 +8,12 @@ namespace DMUtilities
     /// </summary>
     public static class Win
     {
+        [DllImport("kernel32.dll", CharSet = CharSet.Unicode)]
+        public static extern IntPtr GetModuleHandle(string lpModuleName);
+
+        [DllImport("user32.dll", EntryPoint = "GetFocus")]
+        public static extern IntPtr GetFocusHandle();
+
         public delegate bool EnumWindowCallback(IntPtr hWnd, ref IntPtr lParam);
 
         public enum InputType

@@ -39,7 +39,7 @@ namespace DMUtilities
         /// Returns default(T) on any failure, including null or malformed XML, so callers must
         /// check for null.
         /// </summary>
-        public static T LoadFromXml<T>(string xmlString)
+        public static T LoadFromXml<T>(this string xmlString)
         {
             try
             {

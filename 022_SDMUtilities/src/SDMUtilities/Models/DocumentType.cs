@@ -9,6 +9,7 @@ namespace SDMUtilities.Models
         Unknown,
         Unspecified,
         Html,
-        Pdf
+        Pdf,
+        PDF = Pdf
     }
 }

@@ -540,7 +540,7 @@ namespace SDMUtilities.Utilities
 			return value;
 		}
 
-		public static bool LaunchSyvarelLink(string link)
+		public static bool LaunchSyvarelLink(this string link)
 		{
 			try
 			{
@@ -562,7 +562,7 @@ namespace SDMUtilities.Utilities
 			return true;
 		}
 
-		public static bool IsSyvarelLink(string link) => link.StartsWith(@"syvarel:", StringComparison.OrdinalIgnoreCase);
+		public static bool IsSyvarelLink(this string link) => link.StartsWith(@"syvarel:", StringComparison.OrdinalIgnoreCase);
 
 		/// <summary>
 		/// When a FDSTP2 url is converted to a URL it normally appears in this format:

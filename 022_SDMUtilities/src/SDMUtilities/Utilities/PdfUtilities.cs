@@ -23,7 +23,7 @@ namespace SDMUtilities.Utilities
         /// Returns true when first has the larger Y, or the same Y and a smaller X. For example
         /// (5,10) is before (3,2), and (1,4) is before (2,4).
         /// </summary>
-        public static bool IsBefore(PointF first, PointF second)
+        public static bool IsBefore(this PointF first, PointF second)
         {
             if (first.Y > second.Y)
                 return true;

@@ -1,5 +1,4 @@
 using System.Windows;
-using SDMUtilities.Interop;
 using SDMUtilities.Models;
 
 namespace BelreVo.SDM.Lib.Models
@@ -32,5 +31,24 @@ namespace BelreVo.SDM.Lib.Models
         /// <summary> OLECMDERR_E_UNKNOWNGROUP</summary>
         public const int OlecmderrEUnknowngroup = unchecked((int)0x80040104);
 
+    }
+
+    /// <summary>The HRESULTs the browser host answers with, under the names its OLE callbacks use.</summary>
+    public static class Constants
+    {
+        public static readonly uint SOK = unchecked((uint)Hresults.SOk);
+
+        public static readonly uint EINOTIMPL = unchecked((uint)Hresults.ENotimpl);
+    }
+
+    /// <summary>The OLE command results and ids the browser host's command target uses.</summary>
+    public static class OLEConstants
+    {
+        public static readonly uint OLECMDERR_E_NOTSUPPORTED = unchecked((uint)Hresults.OlecmderrENotsupported);
+
+        public static readonly uint OLECMDERR_E_UNKNOWNGROUP = unchecked((uint)Hresults.OlecmderrEUnknowngroup);
+
+        /// <summary>OLECMDID_SHOWSCRIPTERROR: the page reports a script error.</summary>
+        public static readonly uint OLECMDID_SHOWSCRIPTERROR = 40;
     }
 }

@@ -1,5 +1,4 @@
 using System.Runtime.InteropServices;
-using DMLinkLibB_NET;
 using EvtaTra;
 using EvtaTra.Utilities;
 using BelreVo.Interop.DataService;

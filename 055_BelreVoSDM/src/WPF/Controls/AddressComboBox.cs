@@ -6,6 +6,7 @@ using System.Windows.Input;
 using BelreVo.SDM.WPF.Controls.General;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.Utilities;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 
 namespace BelreVo.SDM.WPF.Controls

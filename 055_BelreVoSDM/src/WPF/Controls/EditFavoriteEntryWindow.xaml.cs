@@ -4,7 +4,6 @@ using System.Windows.Controls;
 using EvtaTra.Utilities;
 using BelreVo.SDM.WPF.ViewModels.Favorites;
 using SDMUtilities.Utilities;
-using SDMUtilities.Utilities.Environment;
 
 namespace BelreVo.SDM.WPF.Controls
 {
@@ -21,7 +20,7 @@ namespace BelreVo.SDM.WPF.Controls
             TxtTitle.Text = _entry.Title;
             // The URL is shown masked where needed. Saving must not write that display text back
             // unless editing is allowed.
-            TxtUrl.Text = _entry.Url.MaskAlvatecDocumentUrlIfNecessary();
+            TxtUrl.Text = DocumentHelper.MaskFdsDocumentUrlIfNecessary(_entry.Url);
             // URL editing is locked for online documents unless the debug setting that shows
             // document URLs is on.
             _isUrlEditingDisabled = !DebugSettings.ShouldDisplayBelreVoDocumentUrl && entry.IsOnlineDocument;

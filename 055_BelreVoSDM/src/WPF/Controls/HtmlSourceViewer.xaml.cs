@@ -2,7 +2,6 @@ using System.CodeDom.Compiler;
 using System.Windows;
 using System.Windows.Documents;
 using System.Windows.Forms;
-using SDMUtilities.Utilities.Environment;
 
 namespace BelreVo.SDM.WPF.Controls
 {

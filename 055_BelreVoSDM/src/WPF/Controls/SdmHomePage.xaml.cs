@@ -2,12 +2,8 @@ using System.CodeDom.Compiler;
 using System.Windows;
 using System.Windows.Controls;
 using EvtaTra.Utilities;
-using BelreVo.SDM.WPF.ViewModels.Couch;
 using BelreVo.SDM.WPF.ViewModels.Document;
 using BelreVo.SDM.WPF.ViewModels.Favorites;
-using BelreVo.SDM.WPF.ViewModels.History;
-using BelreVo.SDM.WPF.ViewModels.OneXml;
-using SDMUtilities.Utilities.Environment;
 
 namespace BelreVo.SDM.WPF.Controls
 {

@@ -9,6 +9,7 @@ using System.Windows.Markup;
 using EvtaTra.Utilities;
 using BelreVo.Platform.Presentation;
 using BelreVo.SDM.WPF.ViewModels.Specialized;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 
 namespace BelreVo.SDM.WPF.Controls

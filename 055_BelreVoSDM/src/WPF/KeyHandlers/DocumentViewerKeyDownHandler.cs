@@ -1,15 +1,12 @@
 using System;
 using System.Windows.Input;
-using BelreVo.SDM.Lib.Contract;
 using BelreVo.SDM.Lib.Utilities;
-using BelreVo.SDM.WPF.Model.Line;
 using BelreVo.SDM.WPF.ViewModels.Document;
 using SDMUtilities.Models;
 using Keys = System.Windows.Forms.Keys;
 using KeyEventArgs = System.Windows.Forms.KeyEventArgs;
 using System.Windows.Forms;
 using EvtaTra.Utilities;
-using SDMUtilities.Utilities.Environment;
 using DMUtilities;
 
 namespace BelreVo.SDM.WPF.KeyHandlers

@@ -1,10 +1,7 @@
 using EvtaTra.Utilities;
-using BelreVo.SDM.Lib.Contract;
 using BelreVo.SDM.Lib.Utilities;
 using BelreVo.SDM.WPF.ViewModels.Document;
 using BelreVo.SDM.WPF.ViewModels.Favorites;
-using BelreVo.SDM.WPF.ViewModels.History;
-using SDMUtilities.Utilities.Environment;
 using System;
 using Keys = System.Windows.Forms.Keys;
 

@@ -6,16 +6,13 @@ using System.Globalization;
 
 using BelreVo.SDM.WPF.ViewModels.Document;
 using BelreVo.SDM.WPF.ViewModels.Specialized;
-using BelreVo.SDM.WPF.Configuration;
 using BelreVo.SDM.WPF.Model.General;
-using BelreVo.SDM.WPF.Models;
 using DMVBLibB;
 using DMLinkLibB;
 using EvtaTra.Utilities;
 using Newtonsoft.Json;
 using SDMUtilities.Models;
 using SDMUtilities.Utilities;
-using SDMUtilities.Utilities.Settings;
 using SDMUtilities;
 
 namespace BelreVo.SDM.WPF.Manager {

@@ -1,9 +1,7 @@
 using EvtaTra.Utilities;
 using BelreVo.Interop.BrowserMp.Ax;
 using BelreVo.Platform.Browser;
-using BelreVo.Platform.WPF.Controls;
 using BelreVo.SDM.Lib.Models;
-using BelreVo.SDM.Utilities.Models;
 using BelreVo.SDM.WPF.ViewModels.Document;
 using Newtonsoft.Json;
 using SDMUtilities.Models;
@@ -166,7 +164,7 @@ namespace BelreVo.SDM.WPF.Controls.Document
 
         private void SwitchToTableMode()
         {
-            Document.EnterTableMode(isTableMode: true);
+            Document.EnterTableMode(shouldTryWithFirstTable: true);
         }
 
         private void DispatchToDotNet(Array arguments)

@@ -30,7 +30,7 @@ namespace BelreVo.SDM.WPF.Controls.Document {
         public BelreVo.SDM.WPF.ViewModels.Document.DocumentViewModel Document { get; protected set; }
         public delegate void DocumentChangedHandler(BelreVo.SDM.Lib.Models.LinkDocumentType type, System.Uri url, string title);
         public event DocumentChangedHandler DocumentChanged;
-        protected virtual void OnDocumentChanged(BelreVo.SDM.Lib.Models.LinkDocumentType type, System.Uri url, string title) {
+        protected virtual void OnDocumentChanged(BelreVo.SDM.Lib.Models.LinkDocumentType type, System.Uri url, string title = null) {
             DocumentChanged?.Invoke(type, url, title);
         }
         public event System.EventHandler DocumentLoadingFinished;

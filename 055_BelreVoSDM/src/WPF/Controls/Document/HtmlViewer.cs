@@ -12,7 +12,6 @@ using System.Drawing;
 using Rect = System.Windows.Int32Rect;
 using System.Runtime.InteropServices.ComTypes;
 using SDMUtilities.Utilities;
-using BrataRex.Helper;
 using BelreVo.SDM.WPF.Events;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.Lib.Models;
@@ -207,6 +206,22 @@ namespace BelreVo.SDM.WPF.Controls.Document
         #endregion
         
         #region Low-level Browser Event Handling
+
+        /// <summary>Hooks the browser's own navigation events (absent when the browser offers none).</summary>
+        private void InitializeLowLevelBrowserEvents()
+        {
+            if (_wbv1 != null)
+            {
+                _wbv1.BeforeNavigate += Wbv1OnBeforeNavigate;
+                _wbv1.NewWindow += Wbv1OnNewWindow;
+                _wbv1.NavigateComplete += Wbv1OnNavigateComplete;
+            }
+
+            if (_dwb2 != null)
+            {
+                _dwb2.NavigateError += Dwb2OnNavigateError;
+            }
+        }
 
         private void Wbv1OnBeforeNavigate(string url, int flags, string targetFrameName, ref object postData,
             string headers, ref bool cancel)

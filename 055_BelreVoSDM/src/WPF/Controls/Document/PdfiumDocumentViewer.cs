@@ -1,26 +1,15 @@
 using EvtaTra.Utilities;
 using BelreVo.Interop.AlvatecAcroWrapper;
-using BelreVo.Interop.ALVATECSettingsDLL;
+using BelreVo.Interop.FDSSettingsDLL;
 using BelreVo.SDM.Lib.Models;
 using BelreVo.SDM.Pdf.SdmPdfium;
-using BelreVo.SDM.Utilities.Interfaces;
-using BelreVo.SDM.WPF.Controls.Interface;
-using BelreVo.SDM.WPF.Controls.Task;
-using BelreVo.SDM.WPF.Controls.Toolbar;
-using BelreVo.SDM.WPF.Interface;
 using BelreVo.SDM.WPF.Manager;
-using BelreVo.SDM.WPF.Model.Document;
-using BelreVo.SDM.WPF.Model.Files;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.Model.Interface;
 using BelreVo.SDM.WPF.ViewModels;
 using BelreVo.SDM.WPF.ViewModels.Document;
-using BelreVo.SDM.WPF.ViewModels.Interfaces;
-using BelreVo.SDM.WPF.ViewModels.SpecTableBuilder;
-using BelreVo.SDM.WPF.ViewModels.TemplateManager;
 using PdfiumViewer;
 using SDMUtilities.Utilities;
-using ssdmPresentationFramework;
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -32,8 +21,6 @@ using System.Windows.Threading;
 using DMUtilities;
 using DMVBLibB;
 using BelreVo.SDM.Lib.Utilities;
-using BelreVo.SDM.WPF.ViewModels.TemplateManager.Bindings;
-using BelreVo.SDM.WPF.ViewModels.UITable.Column.Model;
 
 namespace BelreVo.SDM.WPF.Controls.Document
 {
@@ -551,7 +538,7 @@ namespace BelreVo.SDM.WPF.Controls.Document
 
             // Control characters are replaced before parsing because they are not allowed in XML
             // and would make deserialization fail.
-            input = iString.ReplaceControlCharacters(input);
+            input = iString.ReplaceControlCharacters(input, "");
             // Every "DIdx" is rewritten to the serializer's root type name FDSINDEXWORDDIdx so the
             // deserializer accepts the element; the replace is plain text, so any "DIdx" inside a
             // value is rewritten too.

@@ -17,7 +17,6 @@ using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.Model.Interface;
 using BelreVo.SDM.Lib.Models;
 using BelreVo.SDM.Pdf.SdmPdfium;
-using BelreVo.SDM.WPF.Helper;
 
 namespace BelreVo.SDM.WPF.Controls.Document
 {

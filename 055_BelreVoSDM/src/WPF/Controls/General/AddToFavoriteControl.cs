@@ -6,6 +6,7 @@ using EvtaTra.Utilities;
 using DMUtilities;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.ViewModels.Favorites;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 
 namespace BelreVo.SDM.WPF.Controls.General;

@@ -12,11 +12,11 @@ namespace BelreVo.SDM.WPF.Controls.General
     public class DropDownMenuButton : IconToggleButton
     {
         public static readonly DependencyProperty MenuProperty =
-            DependencyProperty.Register("Menu", typeof(ContextMenu), typeof(DropDownMenuButton), new PropertyMetadata(default(ContextMenu)));
+            DependencyProperty.Register("Menu", typeof(System.Windows.Controls.ContextMenu), typeof(DropDownMenuButton), new PropertyMetadata(default(System.Windows.Controls.ContextMenu)));
 
-        public ContextMenu Menu
+        public System.Windows.Controls.ContextMenu Menu
         {
-            get { return (ContextMenu)GetValue(MenuProperty); }
+            get { return (System.Windows.Controls.ContextMenu)GetValue(MenuProperty); }
             set { SetValue(MenuProperty, value); }
         }
 

@@ -7,8 +7,10 @@ using BelreVo.SDM.WPF.ViewModels.Specialized;
 
 namespace BelreVo.SDM.WPF.Controls.General
 {
-    public class SdmTabItemPanel : ChromeTabPanel
+    public class SdmTabItemPanel : ChromeTabPanel, BrataRex.IWindowDragMovingControl
     {
+        public bool IsDragMovingEnabled { get; set; } = true;
+
         private WindowDragMovingHelper _draggingHelper;
 
         public SdmTabItemPanel()

@@ -1,4 +1,3 @@
-using BelreVo.SDM.WPF.Controls.Result;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
@@ -7,7 +6,6 @@ using BelreVo.SDM.WPF.ViewModels.Document;
 using SDMUtilities.Utilities;
 using System.Windows.Input;
 using SDMUtilities.Models;
-using SDMUtilities.Utilities.Logging;
 
 namespace BelreVo.SDM.WPF.Controls.Search
 {

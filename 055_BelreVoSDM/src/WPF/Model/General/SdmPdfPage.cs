@@ -11,9 +11,9 @@ using DMUtilities;
 using BelreVo.SDM.Lib.Models;
 using BelreVo.SDM.Lib.Utilities;
 using BelreVo.SDM.WPF.Model.Interface;
-using BelreVo.SDM.WPF.Model.Text;
 using PdfiumViewer;
 using SDMUtilities.Utilities;
+using PerformanceLogger = SDMUtilities.Utilities.PerformanceLogger;
 using Point = System.Drawing.Point;
 using Rect = BelreVo.SDM.Lib.Models.Rect;
 #pragma warning disable 652

@@ -3,7 +3,6 @@ using System.Drawing;
 using BelreVo.SDM.Lib.Models;
 using BelreVo.SDM.WPF.Controls.Document;
 using BelreVo.SDM.WPF.Manager;
-using BelreVo.SDM.WPF.UI;
 using EvtaTra.Utilities;
 using SDMUtilities.Utilities;
 

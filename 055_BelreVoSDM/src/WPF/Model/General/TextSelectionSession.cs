@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using System.Drawing;
 using BelreVo.SDM.Lib.Models;
 using BelreVo.SDM.WPF.Controls.Document;
-using BelreVo.SDM.WPF.Model.General.SelectionParserAlgorithm;
 using SDMUtilities.Utilities;
 
 namespace BelreVo.SDM.WPF.Model.General

@@ -9,8 +9,8 @@ using BelreVo.Interop.FDSSettingsDLL;
 using BelreVo.SDM.WPF.Model.ViewModels.ContextMenu;
 using BelreVo.SDM.WPF.ViewModels.ContextMenu;
 using BelreVo.SDM.WPF.ViewModels.Favorites;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
-using WProvider.Utility;
 using ContextMenuSeparator = BelreVo.SDM.WPF.ViewModels.ContextMenu.ContextMenuSeperator;
 
 #endregion

@@ -1,7 +1,6 @@
 using BelreVo.SDM.Lib.Models;
 using BelreVo.SDM.WPF.Controls.Document;
 using BelreVo.SDM.WPF.Manager;
-using BelreVo.SDM.WPF.Manager.Keyboard;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.ViewModels.ContextMenu;
 using BelreVo.SDM.WPF.ViewModels.Specialized;

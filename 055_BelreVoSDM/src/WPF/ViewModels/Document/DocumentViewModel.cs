@@ -9,7 +9,6 @@ using System.Windows.Media.Imaging;
 using EvtaTra.Utilities;
 using DMUtilities;
 using BelreVo.SDM.BeldeRix;
-using BelreVo.SDM.Lib.ExportableTable;
 using BelreVo.SDM.Lib.Models;
 using BelreVo.SDM.Lib.Utilities;
 using BelreVo.SDM.WPF.KeyHandlers;
@@ -23,6 +22,8 @@ using BelreVo.Utilities.Atlas;
 using SDMUtilities;
 using SDMUtilities.Models;
 using SDMUtilities.Utilities;
+using Logger = EvtaTra.Utilities.Logger;
+using RelayCommand = DMUtilities.RelayCommand;
 using KeyEventArgs = System.Windows.Forms.KeyEventArgs;
 
 namespace BelreVo.SDM.WPF.ViewModels.Document
@@ -844,7 +845,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Document
         /// <summary>
         /// Go into the Table selection mode, where the user can browse table by table. Ctrl-2
         /// </summary>
-        public bool EnterTableMode(bool shouldTryWithFirstTable, bool shouldShowSidePanelIfClosed = false)
+        public bool EnterTableMode(bool shouldTryWithFirstTable = true, bool shouldShowSidePanelIfClosed = false)
         {
             UsageLogger.Log(SdmUsageEvent.EnterTableMode);
 
@@ -1026,7 +1027,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Document
         /// Window activation is blocked for the duration of the send and always restored in
         /// finally. Failures are logged and reported as false, never thrown.
         /// </summary>
-        protected bool SendSource(bool allTheWay)
+        protected bool SendSource(bool allTheWay = false)
         {
             bool result = false;
             try

@@ -21,7 +21,6 @@ using BelreVo.SDM.WPF.Utilities;
 using SDMUtilities.Models;
 using SDMUtilities.Properties;
 using SDMUtilities.Utilities;
-using SourceDocuments.SDM.BroadlookWrapper;
 using KeyEventArgs = System.Windows.Forms.KeyEventArgs;
 
 #endregion
@@ -129,7 +128,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Document
         }
 
         public HtmlDocumentViewModel(SdmWindowViewModel sdmWindowViewModel, string url)
-            : this(sdmWindowViewModel, new MutableDocumentDefinition(DocumentType.Html, uri: url))
+            : this(sdmWindowViewModel, new MutableDocumentDefinition(DocumentType.Html, url: url))
         { }
 
         #endregion

@@ -4,6 +4,7 @@ using BelreVo.SDM.WPF.Manager;
 using BelreVo.SDM.WPF.ViewModels.Specialized;
 using BelreVo.SDM.WPF.ViewModels.Document;
 using BelreVo.SDM.WPF.Model.Interface;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 using Logger = EvtaTra.Utilities.Logger;
 

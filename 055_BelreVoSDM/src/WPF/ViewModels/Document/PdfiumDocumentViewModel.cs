@@ -25,6 +25,7 @@ using BelreVo.SDM.WPF.ViewModels.Specialized;
 using SDMUtilities.Models;
 using SDMUtilities.Properties;
 using SDMUtilities.Utilities;
+using PerformanceLogger = SDMUtilities.Utilities.PerformanceLogger;
 using Clipboard = System.Windows.Forms.Clipboard;
 using KeyEventArgs = System.Windows.Forms.KeyEventArgs;
 using Rect = BelreVo.SDM.Lib.Models.Rect;
@@ -267,7 +268,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Document
 
         private void ScrollAndZoom(LinkNavigateEventArgs args)
         {
-            EnterFreeSelectMode(false, shouldClearTableSearchResults: true);
+            EnterFreeSelectMode(false);
 
             // The link stores a point, so a 1x1 rectangle is built around it to scroll to.
             var rect = new PageRect(args.PdfScrollX, args.PdfScrollY, args.PdfScrollX + 1, args.PdfScrollY + 1,
@@ -278,7 +279,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Document
 
         private void NavigateToSource(SourceWrapper source)
         {
-            EnterFreeSelectMode(false, shouldClearTableSearchResults: true);
+            EnterFreeSelectMode(false);
 
             switch (source.PDFSelectionMode)
             {

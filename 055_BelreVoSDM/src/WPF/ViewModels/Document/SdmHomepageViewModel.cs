@@ -6,6 +6,7 @@ using DMUtilities;
 using BelreVo.SDM.WPF.Controls;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.ViewModels.Specialized;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 
 namespace BelreVo.SDM.WPF.ViewModels.Document

@@ -6,7 +6,7 @@ using System.Linq;
 using System.Xml.Linq;
 using EvtaTra.Utilities;
 using BelreVo.SDM.WPF.Model.General;
-using SDMApplicationLayer;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 
 namespace BelreVo.SDM.WPF.ViewModels.Favorites

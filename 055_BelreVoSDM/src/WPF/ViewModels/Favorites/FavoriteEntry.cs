@@ -6,8 +6,6 @@ using DMUtilities;
 using BelreVo.SDM.WPF.Controls;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.ViewModels.Specialized;
-using BelreVo.SDM.WPF.Views;
-using SDMApplicationLayer;
 using SDMUtilities;
 using SDMUtilities.Models;
 using SDMUtilities.Utilities;

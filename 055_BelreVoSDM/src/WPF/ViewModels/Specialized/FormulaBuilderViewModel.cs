@@ -9,6 +9,7 @@ using BelreVo.SDM.BeldeRix;
 using BelreVo.SDM.WPF.KeyHandlers;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.Model.Interface;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 using Logger = EvtaTra.Utilities.Logger;
 using KeyEventArgs = System.Windows.Forms.KeyEventArgs;

@@ -15,7 +15,6 @@ using BelreVo.SDM.WPF.Manager;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.Model.Interface;
 using BelreVo.SDM.WPF.Model.ViewModels;
-using BelreVo.SDM.WPF.Success.Controls;
 using BelreVo.SDM.WPF.Utilities;
 using BelreVo.SDM.WPF.ViewModels.ContextMenu;
 using BelreVo.SDM.WPF.ViewModels.Document;
@@ -23,7 +22,6 @@ using BelreVo.SDM.WPF.ViewModels.Favorites;
 using SDMUtilities.Models;
 using SDMUtilities.Properties;
 using SDMUtilities.Utilities;
-using SDMUtilities.Utilities.Converters;
 using Keys = System.Windows.Forms.Keys;
 
 namespace BelreVo.SDM.WPF.ViewModels.Specialized
@@ -519,7 +517,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Specialized
         /// <param name="shouldReuseDocument">Determine whether an existing view model should be used.</param>
         /// <param name="shouldReuseTab">Determines whether the new view model should replace the existing one in the UI.</param>
         public DocumentViewModel NavigateToDocumentDefinition(IDocumentDefinition documentDefinition,
-            bool shouldReuseDocument, bool shouldReuseTab)
+            bool shouldReuseDocument = false, bool shouldReuseTab = false)
         {
             try
             {
@@ -610,7 +608,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Specialized
         /// <param name="url">The address to navigate to</param>
         /// <param name="shouldReuseDocument">A bool indicating whether or not to reuse a given view model (if back, forward, etc.)</param>
         /// <param name="shouldReuseTab">A bool indicating whether or not to reuse a tab (for back, forward, etc...)</param>
-        public DocumentViewModel NavigateToUrl(string url, bool shouldReuseDocument, bool shouldReuseTab)
+        public DocumentViewModel NavigateToUrl(string url, bool shouldReuseDocument = false, bool shouldReuseTab = true)
         {
             // Debug address-bar commands are checked first; a handled one never reaches normal
             // navigation.

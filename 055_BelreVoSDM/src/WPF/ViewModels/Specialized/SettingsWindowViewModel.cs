@@ -2,7 +2,6 @@ using System;
 using System.Windows.Input;
 using EvtaTra.Utilities;
 using DMUtilities;
-using BelreVo.SDM.WPF.Model.Extensions;
 using BelreVo.SDM.WPF.Model.General;
 
 namespace BelreVo.SDM.WPF.ViewModels.Specialized

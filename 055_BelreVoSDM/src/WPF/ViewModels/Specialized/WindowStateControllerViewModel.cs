@@ -3,7 +3,6 @@ using System.Windows;
 using System.Windows.Input;
 using EvtaTra.Utilities;
 using DMUtilities;
-using BelreVo.SDM.WPF.Model.Extensions;
 using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.Model.Interface;
 using Logger = EvtaTra.Utilities.Logger;

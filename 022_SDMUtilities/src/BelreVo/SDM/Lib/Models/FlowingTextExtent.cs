@@ -8,7 +8,7 @@ namespace BelreVo.SDM.Lib.Models
     /// </summary>
     public class FlowingTextExtent : TextExtent
     {
-        public FlowingTextExtent(string text, Point start, Point end, int page, int pageRotation)
+        public FlowingTextExtent(string text, Point start, Point end, int page, int pageRotation = 0)
             : base(text, new PageRect(start.X, start.Y, end.X, end.Y, page), pageRotation)
         {
             Start = start;

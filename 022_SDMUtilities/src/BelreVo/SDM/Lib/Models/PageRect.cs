@@ -1,3 +1,5 @@
+using System;
+
 namespace BelreVo.SDM.Lib.Models
 {
     /// <summary>
@@ -22,6 +24,36 @@ namespace BelreVo.SDM.Lib.Models
 
         public PageRect(Rect rect, int page) : this(rect.Left, rect.Top, rect.Right, rect.Bottom, page)
         {
+        }
+
+        /// <summary>The rectangle without its page (Y grows upward: Top is above Bottom).</summary>
+        public Rect BoundingBox => new Rect(Left, Top, Right, Bottom);
+
+        public bool Empty => BoundingBox.Empty;
+
+        public int Area => BoundingBox.Width * BoundingBox.Height;
+
+        /// <summary>The rectangle as the table finder reads it; the page is handed on beside it.</summary>
+        public string Xml => BoundingBox.Xml;
+
+        /// <summary>True when this rectangle lies within <paramref name="other"/> on the same page.</summary>
+        public bool IsInside(PageRect other) =>
+            Page == other.Page && Left >= other.Left && Right <= other.Right && Top <= other.Top && Bottom >= other.Bottom;
+
+        /// <summary>True when the two rectangles share more than an edge on the same page.</summary>
+        public bool IsOverlapped(PageRect other) => Page == other.Page && BoundingBox.IntersectsWith(other.BoundingBox);
+
+        /// <summary>The area the two rectangles share; 0 when they do not overlap.</summary>
+        public int OverlappedArea(PageRect other)
+        {
+            if (!IsOverlapped(other))
+            {
+                return 0;
+            }
+
+            var width = Math.Min(Right, other.Right) - Math.Max(Left, other.Left);
+            var height = Math.Min(Top, other.Top) - Math.Max(Bottom, other.Bottom);
+            return width * height;
         }
     }
 }

@@ -39,6 +39,10 @@ namespace BelreVo.SDM.Lib.Models
 			BottomRight = new Point(right, bottom);
 		}
 
+		/// <summary>The rectangle two corners span, whichever way round they are given (Top the higher).</summary>
+		public Rect(System.Drawing.Point first, System.Drawing.Point second)
+		    : this(Math.Min(first.X, second.X), Math.Max(first.Y, second.Y), Math.Max(first.X, second.X), Math.Min(first.Y, second.Y)) {}
+
 		/// <summary>
 		/// A null edge converts to 0; non-integer text such as "12.5" throws FormatException.
 		/// </summary>

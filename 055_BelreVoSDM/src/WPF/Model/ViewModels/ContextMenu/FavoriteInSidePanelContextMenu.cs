@@ -1,6 +1,7 @@
 using EvtaTra.Utilities;
 using BelreVo.SDM.WPF.ViewModels.ContextMenu;
 using BelreVo.SDM.WPF.ViewModels.Favorites;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 using ContextMenuSeparator = BelreVo.SDM.WPF.ViewModels.ContextMenu.ContextMenuSeperator;
 

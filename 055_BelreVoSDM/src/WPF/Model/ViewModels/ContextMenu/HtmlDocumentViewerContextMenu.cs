@@ -6,6 +6,7 @@ using BelreVo.SDM.WPF.Model.General;
 using BelreVo.SDM.WPF.ViewModels.ContextMenu;
 using BelreVo.SDM.WPF.ViewModels.Document;
 using BelreVo.SDM.WPF.ViewModels.Specialized;
+using SDMUtilities.Models;
 using SDMUtilities.Utilities;
 
 #endregion
