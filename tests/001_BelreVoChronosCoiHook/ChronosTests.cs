@@ -13,21 +13,6 @@ namespace BelreVo.Chronos.CoiHook.Tests
 {
     public class ChronosTests
     {
-        private static void Sta(Action body)
-        {
-            Exception failure = null;
-            var thread = new Thread(() =>
-            {
-                try { body(); }
-                catch (Exception e) { failure = e; }
-            });
-            thread.SetApartmentState(ApartmentState.STA);
-            thread.Start();
-            thread.Join();
-            if (failure != null)
-                throw new Exception("The STA body failed", failure);
-        }
-
         /// <summary>
         /// Outlook, as OfficeHost runs it on its single-threaded apartment for the signed-in user,
         /// creates Chronos' COI handler, which takes its commands: the appointment monitor, the folder
@@ -44,7 +29,7 @@ namespace BelreVo.Chronos.CoiHook.Tests
                 settings.SetValue("DisableOfficeCache", 1);
             try
             {
-                Sta(() => global::OfficeHost.Program.Run(new[] { "outlook" },
+                Sta.Run(() => global::OfficeHost.Program.Run(new[] { "outlook" },
                     new StringReader("Chronos.ConnectAppointmentMonitor\nChronos.BackgroundProcessStart\nChronos.StartSync\nChronos.StopSync\nChronos.BackgroundProcessStop\n"), output));
             }
             finally
@@ -66,7 +51,7 @@ namespace BelreVo.Chronos.CoiHook.Tests
         [Fact]
         public void FolderSyncCompletionIsHeardOnlyWhileNotified()
         {
-            Sta(() =>
+            Sta.Run(() =>
             {
                 var outlook = new Outlook.Application();
                 var application = new ChronosOutlookApplication(outlook);

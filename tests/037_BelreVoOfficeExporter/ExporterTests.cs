@@ -31,25 +31,10 @@ namespace BelreVo.OfficeExporter.Tests
             }
         }
 
-        private static void Sta(Action body)
-        {
-            Exception failure = null;
-            var thread = new Thread(() =>
-            {
-                try { body(); }
-                catch (Exception e) { failure = e; }
-            });
-            thread.SetApartmentState(ApartmentState.STA);
-            thread.Start();
-            thread.Join();
-            if (failure != null)
-                throw new Exception("The STA body failed", failure);
-        }
-
         [Fact]
         public void AnImageGoesIntoANewMailOfOutlookAsAPictureInItsWordEditor()
         {
-            Sta(() => Exporter("BelreVo.OutlookExporter").ExportImage(Png(), "Link", "Chart of the day"));
+            Sta.Run(() => Exporter("BelreVo.OutlookExporter").ExportImage(Png(), "Link", "Chart of the day"));
         }
 
         [Fact]
@@ -59,27 +44,27 @@ namespace BelreVo.OfficeExporter.Tests
             File.WriteAllText(file, "report");
             try
             {
-                Sta(() => Exporter("BelreVo.OutlookExporter").EmbedFile(file, "SaveAs", "Report"));
+                Sta.Run(() => Exporter("BelreVo.OutlookExporter").EmbedFile(file, "SaveAs", "Report"));
             }
             finally
             {
                 File.Delete(file);
             }
 
-            var refused = Assert.Throws<Exception>(() => Sta(() => Exporter("BelreVo.OutlookExporter").EmbedFile(file, "Link", "Report")));
+            var refused = Assert.Throws<Exception>(() => Sta.Run(() => Exporter("BelreVo.OutlookExporter").EmbedFile(file, "Link", "Report")));
             Assert.Equal("Failed to add attachment to mailItem.", Assert.IsType<ApplicationExporterException>(refused.InnerException).Message);
         }
 
         [Fact]
         public void OutlookTakesTextOnlyAsHtmlInLinkModeAndAStreamOnlyWithContent()
         {
-            Sta(() => Exporter("BelreVo.OutlookExporter").ExportText("<p>Notes</p>", "Link", "html", "Notes"));
+            Sta.Run(() => Exporter("BelreVo.OutlookExporter").ExportText("<p>Notes</p>", "Link", "html", "Notes"));
 
-            var text = Assert.Throws<Exception>(() => Sta(() => Exporter("BelreVo.OutlookExporter").ExportText("Notes", "Embed", "PlainText", "Notes")));
+            var text = Assert.Throws<Exception>(() => Sta.Run(() => Exporter("BelreVo.OutlookExporter").ExportText("Notes", "Embed", "PlainText", "Notes")));
             Assert.IsType<NotImplementedException>(text.InnerException);
-            var stream = Assert.Throws<Exception>(() => Sta(() => Exporter("BelreVo.OutlookExporter").EmbedFileFromStream("", "txt", "Link", "Notes")));
+            var stream = Assert.Throws<Exception>(() => Sta.Run(() => Exporter("BelreVo.OutlookExporter").EmbedFileFromStream("", "txt", "Link", "Notes")));
             Assert.Equal("File content is empty or null.", stream.InnerException.Message);
-            var mode = Assert.Throws<Exception>(() => Sta(() => Exporter("BelreVo.OutlookExporter").ExportImage(Png(), "Print", "")));
+            var mode = Assert.Throws<Exception>(() => Sta.Run(() => Exporter("BelreVo.OutlookExporter").ExportImage(Png(), "Print", "")));
             Assert.IsType<ArgumentException>(mode.InnerException);
         }
 
@@ -98,7 +83,7 @@ namespace BelreVo.OfficeExporter.Tests
             addin.OnConnection(excel, ext_ConnectMode.ext_cm_Startup, addin, ref custom);
             try
             {
-                var failure = Assert.Throws<Exception>(() => Sta(() => Exporter("BelreVo.ExcelExporter").ExportImage(Png(), "SaveAs", Path.Combine(Path.GetTempPath(), "chart.xlsx"))));
+                var failure = Assert.Throws<Exception>(() => Sta.Run(() => Exporter("BelreVo.ExcelExporter").ExportImage(Png(), "SaveAs", Path.Combine(Path.GetTempPath(), "chart.xlsx"))));
 
                 Assert.StartsWith("Failed to paste image into ActiveWorksheet", Assert.IsType<ApplicationExporterException>(failure.InnerException).Message);
                 Assert.True(excel.DisplayAlerts);

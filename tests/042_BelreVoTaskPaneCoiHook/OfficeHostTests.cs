@@ -25,10 +25,7 @@ namespace BelreVo.TaskPane.CoiHook.Tests
                 // Office calls its add-ins on its main thread, an STA thread.
                 var output = new StringWriter();
                 int code = -1;
-                var office = new System.Threading.Thread(() => code = global::OfficeHost.Program.Run(new[] { application }, new StringReader(input), output));
-                office.SetApartmentState(System.Threading.ApartmentState.STA);
-                office.Start();
-                office.Join();
+                Sta.Run(() => code = global::OfficeHost.Program.Run(new[] { application }, new StringReader(input), output));
                 Assert.Equal(0, code);
                 return output.ToString();
             }

@@ -124,10 +124,7 @@ namespace BelreVo.OiRemote.Tests
                 var session = new Session(page) { Feature = feature };
                 var output = new StringWriter();
                 int code = -1;
-                var office = new System.Threading.Thread(() => code = global::OfficeHost.Program.Run(new[] { application }, session, output));
-                office.SetApartmentState(System.Threading.ApartmentState.STA);
-                office.Start();
-                office.Join();
+                Sta.Run(() => code = global::OfficeHost.Program.Run(new[] { application }, session, output));
                 Assert.Equal(0, code);
                 if (session.Failure != null)
                     throw new Exception(output.ToString(), session.Failure);
