@@ -23,6 +23,16 @@ Partial Public Class cLinkObject
         End Get
     End Property
 
+    ''' <summary>The linked Word table the item stands on; Nothing for another kind of item.</summary>
+    Friend Property WordTable As cWordTable
+        Get
+            Return gWordTable
+        End Get
+        Set(value As cWordTable)
+            gWordTable = value
+        End Set
+    End Property
+
     ''' <summary>The text range of the item (a table's or a text's); Nothing for a shape.</summary>
     Public Function MyRange() As WD.Range
         Return gTextRange

@@ -1,6 +1,7 @@
 Option Explicit On
 
 Imports DMVBLibB
+Imports EvtaTra.Utilities
 Imports Microsoft.Office.Interop.Word
 Imports Word = Microsoft.Office.Interop.Word
 
@@ -25,11 +26,14 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Function GetLinkedItems(vSelection As Word.Selection) As Object
-        Throw New NotImplementedException("GetLinkedItems: the Word linking engine is not in the first commit")
+        Return LinkedItemsInSel(vSelection)
     End Function
 
     Public Overridable Function LinkedItemsInSel(Optional vSel As Word.Selection = Nothing, Optional vLoad As Boolean = False, Optional vLoadEmptyIfNone As Boolean = False, Optional ByRef rLoadedEmpty As Boolean = False, Optional vOnlyTextTables As Boolean = False, Optional vEvenIfNoLinks As Boolean = False, Optional vHTTPOnly As Boolean = False, Optional vWarn As Boolean = False, Optional vPrompt As Boolean = False, Optional vForceUnlinkIfUnchecked As Boolean = False, Optional ByRef rCancel As Boolean = False) As iCollection
-        Throw New NotImplementedException("LinkedItemsInSel: the Word linking engine is not in the first commit")
+        If vSel Is Nothing Then vSel = mDOM.HostApp.Selection
+        Dim lItems As iCollection = mWordLink.LinkedItems(vSel.Document, vSel.Tables)
+        If lItems.Count = 0 AndAlso vLoadEmptyIfNone Then rLoadedEmpty = True
+        Return lItems
     End Function
 
     Public Overridable Function QuickSendPPT(vFromPPT As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vAskedReScaling As Boolean = False, Optional vRestoreFullScale As Boolean = False, Optional vOKToReplaceSel As Boolean = False) As Integer
@@ -53,7 +57,25 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Function BuildWordTable(vFromXL As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False, Optional vForPPT As Boolean = False, Optional ByRef rSrcLMVar As Object = Nothing, Optional ByRef rTableWidthPixels As Integer = 0, Optional ByRef rTableHeightPixels As Integer = 0) As Integer
-        Throw New NotImplementedException("BuildWordTable: the Word linking engine is not in the first commit")
+        ' The Excel range that is selected, linked into the Word table the selection is in (an
+        ' unlinked one, or a linked one when it may be replaced), else into a new table there.
+        Dim lXL As Object = mXLA.GetXL(False)
+        If lXL Is Nothing Then Return 0
+        Dim lRange As Object = lXL.Selection
+        If Not TypeOf lRange Is Microsoft.Office.Interop.Excel.Range Then Return 0
+        Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument
+        Dim lSel As Word.Selection = mDOM.HostApp.Selection
+        Dim lTable As Word.Table = SafeWordCalls.TryGetFirstSelectedTable(lSel)
+        If lTable IsNot Nothing AndAlso Not vOKToReplaceSel AndAlso mWordLink.LoadLink(lDoc, lTable) IsNot Nothing Then lTable = Nothing
+        If lTable Is Nothing Then lTable = lDoc.Tables.Add(lSel.Range, lRange.Rows.Count, lRange.Columns.Count)
+        Dim lXLTable As New cXLTable With {.WordTable = New cWordTable}
+        lXLTable.Load(lRange)
+        lXLTable.WordTable.Init(lTable, mWordLink.LoadSkipRule(lDoc, lTable))
+        lXLTable.WordTable.Paste(lXLTable)
+        Dim lSrcLM As iSrcLM = mWordLink.NewSrcLM(lRange, vNameToUse, mWordLink.gcDestTypeWordTable)
+        mWordLink.SaveLink(lDoc, lTable, lSrcLM)
+        rSrcLMVar = lSrcLM
+        Return 1
     End Function
 
     Public Overridable Function BuildTabbedTable(vFromXL As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False, Optional vForPPT As Boolean = False) As Integer
@@ -73,11 +95,16 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub ChangeTableProps(vTable As Word.Table, vStetRowsAtTop As Integer, vStetRowsAtBottom As Integer, vStetBlankRows As Boolean, vStetBlankCols As Boolean, Optional vOtherProps As Object = Nothing)
-        Throw New NotImplementedException("ChangeTableProps: the Word linking engine is not in the first commit")
+        Dim lRule As New cSkipRule With {.StetRowsAtTop = vStetRowsAtTop, .StetRowsAtBottom = vStetRowsAtBottom, .StetBlankRows = vStetBlankRows, .StetBlankCols = vStetBlankCols}
+        mWordLink.SaveSkipRule(mDOM.HostApp.ActiveDocument, vTable, lRule)
     End Sub
 
     Public Overridable Sub FetchTableProps(vTable As Word.Table, ByRef rStetRowsAtTop As Integer, ByRef rStetRowsAtBottom As Integer, ByRef rStetBlankRows As Boolean, ByRef rStetBlankCols As Boolean, Optional ByRef rOtherProps As Object = Nothing)
-        Throw New NotImplementedException("FetchTableProps: the Word linking engine is not in the first commit")
+        Dim lRule As cSkipRule = mWordLink.LoadSkipRule(mDOM.HostApp.ActiveDocument, vTable)
+        rStetRowsAtTop = lRule.StetRowsAtTop
+        rStetRowsAtBottom = lRule.StetRowsAtBottom
+        rStetBlankRows = lRule.StetBlankRows
+        rStetBlankCols = lRule.StetBlankCols
     End Sub
 
     Public Overridable Sub TableProps()
@@ -85,31 +112,60 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub ViewSource()
-        Throw New NotImplementedException("ViewSource: the Word linking engine is not in the first commit")
+        For Each lItem As cLinkObject In LinkedItemsInSel()
+            ViewSourceForLinkObject(lItem)
+            Exit For
+        Next
     End Sub
 
     Public Overridable Sub ViewSourceForLinkObject(vLinkObject As cLinkObject)
-        Throw New NotImplementedException("ViewSourceForLinkObject: the Word linking engine is not in the first commit")
+        ' The source's workbook is opened in Excel (when it is not open there), its range selected
+        ' and Excel shown.
+        Dim lRange As Object = mWordLink.SourceRange(vLinkObject.SrcLM)
+        lRange.Worksheet.Activate()
+        lRange.Select()
+        lRange.Application.Visible = True
     End Sub
 
     Public Overridable Sub UpdateShape()
-        Throw New NotImplementedException("UpdateShape: the Word linking engine is not in the first commit")
+        UpdateLinks(LinkedItemsInSel())
     End Sub
 
     Public Overridable Function UpdateAllSilent()
-        Throw New NotImplementedException("UpdateAllSilent: the Word linking engine is not in the first commit")
+        Return UpdateLinks(LinkedItemsInDoc())
     End Function
 
     Public Overridable Sub UpdateAll()
-        Throw New NotImplementedException("UpdateAll: the Word linking engine is not in the first commit")
+        UpdateLinks(LinkedItemsInDoc())
     End Sub
+
+    ''' <summary>
+    ''' Brings each linked item up to date from its source; a failure is logged and the others go
+    ''' on. Returns how many were updated.
+    ''' </summary>
+    Private Function UpdateLinks(ByVal vItems As iCollection) As Integer
+        Dim lOKs As Integer
+        Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument
+        For Each lItem As cLinkObject In vItems
+            Try
+                mWordLink.UpdateLink(lDoc, lItem)
+                lOKs += 1
+            Catch ex As Exception
+                Logger.LogError("Updating the linked item " & lItem.GetUID() & " failed", ex)
+            End Try
+        Next
+        Return lOKs
+    End Function
 
     Public Overridable Sub ShowWizard()
         Throw New NotImplementedException("ShowWizard: the Word linking engine is not in the first commit")
     End Sub
 
     Public Overridable Sub Unlink()
-        Throw New NotImplementedException("Unlink: the Word linking engine is not in the first commit")
+        Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument
+        For Each lItem As cLinkObject In LinkedItemsInSel()
+            mWordLink.RemoveLink(lDoc, lItem.WordTable.Table)
+        Next
     End Sub
 
     Public Overridable Sub ShapeFlip()
@@ -133,7 +189,7 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub CleanUpDocProps(vDoc As Word.Document)
-        Throw New NotImplementedException("CleanUpDocProps: the Word linking engine is not in the first commit")
+        mWordLink.CleanUpRecords(vDoc)
     End Sub
 
     Public Overridable Sub CutEvent()
@@ -157,7 +213,9 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Function LinkedItemsInDoc(Optional vDoc As Word.Document = Nothing, Optional vForPaste As Boolean = False, Optional vLoad As Boolean = False, Optional vOnlyTextTables As Boolean = False, Optional vPrompt As Boolean = False, Optional ByRef rCancel As Boolean = False) As iCollection
-        Throw New NotImplementedException("LinkedItemsInDoc: the Word linking engine is not in the first commit")
+        If vDoc Is Nothing Then vDoc = SafeWordCalls.TryGetActiveDocument()
+        If vDoc Is Nothing Then Return New iCollection
+        Return mWordLink.LinkedItems(vDoc, vDoc.Tables)
     End Function
 
     Public Overridable Function ViewSourceCaption() As String
@@ -525,7 +583,7 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function BuildWordTableCalledFromXL(Optional vArgs As Object = Nothing) As Integer
-        Throw New NotImplementedException("BuildWordTableCalledFromXL: the Word linking engine is not in the first commit")
+        Return BuildWordTable(True, vNameToUse:=If(vArgs Is Nothing, "", CStr(vArgs)))
     End Function
 
     Public Overridable Function BuildTabbedTableCalledFromXL(Optional vArgs As Object = Nothing) As Integer
@@ -537,7 +595,7 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Sub BuildWordTableCalledFromWord()
-        Throw New NotImplementedException("BuildWordTableCalledFromWord: the Word linking engine is not in the first commit")
+        BuildWordTable(False)
     End Sub
 
     Public Overridable Sub BuildTabbedTableCalledFromWord()

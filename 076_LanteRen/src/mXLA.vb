@@ -66,11 +66,23 @@ Friend Module mXLA
     ''' Excel is started when none runs.
     ''' </summary>
     Public Function CallXLHandler(ByVal vStartXL As Boolean) As Object
-        Dim lError As Boolean
-        Dim lXL As Object = GetOpenXL(lError)
-        If lXL Is Nothing AndAlso vStartXL Then lXL = CreateObject("Excel.Application")
+        Dim lXL As Object = GetXL(vStartXL)
         If lXL Is Nothing Then Return Nothing
         Return mDOM.DMCoiCom().GetDMCoiHandler(lXL)
+    End Function
+
+    ''' <summary>
+    ''' The Excel that runs; with vStartXL, Excel is started when none runs, and kept as the one
+    ''' that runs. Nothing when none runs and none may be started.
+    ''' </summary>
+    Public Function GetXL(ByVal vStartXL As Boolean) As Object
+        Dim lError As Boolean
+        Dim lXL As Object = GetOpenXL(lError)
+        If lXL Is Nothing AndAlso vStartXL Then
+            gOpenXL = CreateObject("Excel.Application")
+            lXL = gOpenXL
+        End If
+        Return lXL
     End Function
 
     Public Sub ClearRedoStack()

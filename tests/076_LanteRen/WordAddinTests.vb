@@ -46,8 +46,8 @@ Public Class WordAddinTests
     ''' </summary>
     <Fact>
     Public Sub TheDirectorHandsOutTheWordAddinAsItsDMHandler()
-        Assert.IsType(Of iGlobal)(DMCoiCom.Globals.CoiLib.GetDMCoiHandler(_word, True))
-        Assert.IsType(Of iGlobal)(DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(_word, "RalroMexWord.GetDMCoiHandler"))
+        Assert.IsType(Of iGlobal)(Global.DMCoiCom.Globals.CoiLib.GetDMCoiHandler(_word, True))
+        Assert.IsType(Of iGlobal)(Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(_word, "RalroMexWord.GetDMCoiHandler"))
     End Sub
 
     <Fact>
@@ -85,7 +85,7 @@ Public Class WordAddinTests
 
     <Fact>
     Public Sub TheLastColoursAreKeptAsTheDirectorsSettingsAndShownOnTheColourMenu()
-        Dim settingsMgr As New DMCoiCom.SettingsMgr With {.gSettingsMgr = CreateObject("BelreVo.CoiDirector")}
+        Dim settingsMgr As New Global.DMCoiCom.SettingsMgr With {.gSettingsMgr = CreateObject("BelreVo.CoiDirector")}
         Dim product As New DMVBLibB.iVBLibProduct()
         product.InitializeLastColorSettings(settingsMgr, "RalroMex.WDLastBorderColor", "RalroMex.WDLastFillColor", "RalroMex.WDLastTextColor", "RalroMex.WDColorMenuBorder", "RalroMex.WDColorMenuFill", "RalroMex.WDColorMenuText")
 

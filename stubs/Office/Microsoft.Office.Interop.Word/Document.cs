@@ -33,6 +33,9 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The object that holds an embedded document; the stand-in's documents stand alone, so this fails.</summary>
         object Container { get; }
+
+        /// <summary>The document's variables: names with text values kept in the document.</summary>
+        Variables Variables { get; }
     }
 
     [ComImport, Guid("813B2BA3-E267-4E96-8AD7-D075E54C170B")]
@@ -87,6 +90,8 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public Tables Tables { get; }
+
+        public Variables Variables { get; } = new VariablesClass();
 
         public object Container => throw new COMException("This document is not embedded in another.");
 

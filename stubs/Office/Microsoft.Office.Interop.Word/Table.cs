@@ -11,6 +11,9 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The cell at a 1-based row and column.</summary>
         Cell Cell(int Row, int Column);
+
+        /// <summary>The table's identifying label (kept with the table).</summary>
+        string ID { get; set; }
     }
 
     public class TableClass : Table
@@ -31,6 +34,8 @@ namespace Microsoft.Office.Interop.Word
 
         public Rows Rows => new RowsClass(_cells.GetLength(0));
         public Columns Columns => new ColumnsClass(_cells.GetLength(1));
+
+        public string ID { get; set; } = "";
 
         public Cell Cell(int Row, int Column)
         {

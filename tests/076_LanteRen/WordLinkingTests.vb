@@ -1,0 +1,145 @@
+Imports System.IO
+Imports BelreVo.Interop.BelreVoUserInfo
+Imports BelreVo.Interop.CoiAddin
+Imports Extensibility
+Imports LanteRen
+Imports Microsoft.Win32
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports Word = Microsoft.Office.Interop.Word
+
+''' <summary>
+''' The Word linking engine: Word tables linked to a range of the stand-in workbook in the Excel
+''' that Word reaches, through iGlobal's base members (iGlobal itself runs them through WPF's
+''' dispatcher frame, which Mono lacks).
+''' </summary>
+<Collection("Word")>
+Public Class WordLinkingTests
+    Implements IDisposable
+
+    Private ReadOnly _addin As New OfficeAddinClass()
+    Private ReadOnly _word As New Word.Application()
+    Private ReadOnly _document As Word.Document
+    Private ReadOnly _global As New iGlobalBase()
+    Private ReadOnly _workbook As Excel.Workbook
+    Private _custom As Array = New Object() {}
+
+    Public Sub New()
+        StandInSignIn.SignIn("jdoe", "123456")
+        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+        _document = _word.Documents.Add()
+        _document.Content.Text = "Net sales by region:"
+        _addin.OnConnection(_word, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
+        Dim xl As Excel.Application = mXLA.GetXL(True)
+        _workbook = xl.Workbooks.Add()
+        Dim sheet As Excel.Worksheet = _workbook.Worksheets(1)
+        sheet.Range("A1").Value = "Region"
+        sheet.Range("B1").Value = "Sales"
+        sheet.Range("A2").Value = "North"
+        sheet.Range("B2").Value = 120
+        sheet.Range("A3").Value = "South"
+        sheet.Range("B3").Value = 80
+        sheet.Range("A1:B3").Select()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dim xl As Excel.Application = mXLA.GetXL(False)
+        Do While xl.Workbooks.Count > 0
+            xl.Workbooks(1).Close(False)
+        Loop
+        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
+        StandInSignIn.SignOut()
+    End Sub
+
+    Private Function CellText(table As Word.Table, row As Integer, column As Integer) As String
+        Return table.Cell(row, column).Range.Text.TrimEnd(ChrW(13), ChrW(7))
+    End Function
+
+    <Fact>
+    Public Sub TheSelectedExcelRangeBecomesALinkedWordTable()
+        _word.Selection.SetRange(20, 20)
+
+        Assert.Equal(1, _global.BuildWordTableCalledFromXL("Sales"))
+
+        Dim table As Word.Table = _document.Tables(1)
+        Assert.Equal(3, table.Rows.Count)
+        Assert.Equal("North", CellText(table, 2, 1))
+        Assert.Equal("80", CellText(table, 3, 2))
+        Dim items = _global.LinkedItemsInDoc()
+        Assert.Equal(1, items.Count)
+        Dim item As cLinkObject = items.Item(1)
+        Assert.Equal("Sales", item.SrcLM.Friendly)
+        Assert.Equal("Sheet1", item.SrcLM.DMSheetSlide)
+        Assert.Equal("$A$1:$B$3", item.SrcLM.AddrActual)
+    End Sub
+
+    <Fact>
+    Public Sub AnUpdateBringsTheSourcesValuesAndAnUnlinkedTableStaysAsItIs()
+        _word.Selection.SetRange(20, 20)
+        _global.BuildWordTableCalledFromXL("Sales")
+        _workbook.Worksheets(1).Range("B2").Value = 150
+
+        Assert.Equal(1, _global.UpdateAllSilent())
+        Assert.Equal("150", CellText(_document.Tables(1), 2, 2))
+
+        _global.Unlink()
+        _workbook.Worksheets(1).Range("B2").Value = 99
+        Assert.Equal(0, _global.UpdateAllSilent())
+        Assert.Equal("150", CellText(_document.Tables(1), 2, 2))
+    End Sub
+
+    ''' <summary>
+    ''' A Word table laid out beforehand, with its own heading and total rows and a sub-heading
+    ''' where the source's row is blank: its skip rule keeps them.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTablesSkipRuleKeepsItsHeadingTotalAndTheRowsWhereTheSourceIsBlank()
+        _workbook.Worksheets(1).Range("A2").Value = Nothing
+        _workbook.Worksheets(1).Range("B2").Value = Nothing
+        Dim table As Word.Table = _document.Tables.Add(_document.Range(20, 20), 5, 2)
+        table.Cell(1, 1).Range.Text = "By region"
+        table.Cell(3, 1).Range.Text = "Sub-heading"
+        table.Cell(5, 1).Range.Text = "Total"
+        _global.ChangeTableProps(table, 1, 1, True, False)
+        _word.Selection.SetRange(20, 20)
+
+        _global.BuildWordTable(False)
+
+        Assert.Equal({"By region", "Region", "Sub-heading", "South", "Total"}, Enumerable.Range(1, 5).Select(Function(row) CellText(table, row, 1)).ToArray())
+        Dim top, bottom As Integer
+        Dim blankRows, blankColumns As Boolean
+        _global.FetchTableProps(table, top, bottom, blankRows, blankColumns)
+        Assert.Equal((1, 1, True, False), (top, bottom, blankRows, blankColumns))
+    End Sub
+
+    <Fact>
+    Public Sub ViewingTheSourceOpensItsWorkbookAgainAndSelectsTheRange()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "LanteRenSource" & Guid.NewGuid().ToString("N") & ".xlsx")
+        _workbook.SaveAs(file)
+        _word.Selection.SetRange(20, 20)
+        _global.BuildWordTableCalledFromXL()
+        _workbook.Close(False)
+        Try
+            _global.ViewSource()
+
+            Dim xl As Excel.Application = mXLA.GetXL(False)
+            Assert.Equal(Path.GetFileName(file), xl.ActiveWorkbook.Name)
+            Assert.Equal("$A$1:$B$3", xl.Selection.Address.ToString())
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RecordsOfTablesThatAreGoneAreCleanedUp()
+        _word.Selection.SetRange(20, 20)
+        _global.BuildWordTableCalledFromXL("Sales")
+        _document.Variables.Add("DMID0123", "<Main />")
+
+        _global.CleanUpDocProps(_document)
+
+        Assert.Equal(1, _document.Variables.Count)
+        Assert.Equal(1, _global.LinkedItemsInDoc().Count)
+    End Sub
+
+End Class
