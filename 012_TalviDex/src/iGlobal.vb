@@ -28,6 +28,66 @@ Public Class iGlobal
 
     End Sub
 
+    Sub QuickDivide()
+
+        Try
+
+            mMacros.QuickDivide()
+
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError(ex)
+        End Try
+
+    End Sub
+
+    Sub QuickMultiply()
+
+        Try
+
+            mMacros.QuickMultiply()
+
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError(ex)
+        End Try
+
+    End Sub
+
+    Sub FootnoteSuperscript()
+
+        Try
+
+            mMacros.FootnoteSuperscript()
+
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError(ex)
+        End Try
+
+    End Sub
+
+    Sub QuickVersionUp()
+
+        Try
+
+            mMacros.QuickVersionUp()
+
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError(ex)
+        End Try
+
+    End Sub
+
+    Sub ResetUsedRange()
+
+        Try
+
+            mMacros.ResetUsedRange()
+
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError(ex)
+        End Try
+
+    End Sub
+
     Public Sub UpdateSpreadsheetAndModelingToolExamples()
         Try
             ExamplesWorkbook.GetExamples()
@@ -42,6 +102,29 @@ Public Class iGlobal
             ExamplesWorkbook.GetHotKeyPrint()
         Catch ex As System.Exception
             EvtaTra.Utilities.Logger.LogWarning("Could not display print workbook: ", ex, 3)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs the macro that a FastTrackMacro number names (147: merge and rotate), as the
+    ''' dispatcher, hot keys and the caller task pane run them; another number runs nothing.
+    ''' </summary>
+    Public Sub RunMacro(vIndex As Object)
+        Try
+            Select Case CInt(vIndex)
+                Case FastTrackMacro.ApplyRowStyleToggle1
+                    mMacros.ApplyRowStyleToggle1()
+                Case FastTrackMacro.ApplyColumnStyleToggle1
+                    mMacros.ApplyColumnStyleToggle1()
+                Case FastTrackMacro.ToggleBlackFontsSetting
+                    oDMXLLib.BlackFontsSettings(False).ToggleAutoColor()
+                Case 147
+                    mMacros.MergeAndRotate()
+                Case Else
+                    EvtaTra.Utilities.Logger.LogError("No FastTrack macro " & CStr(vIndex))
+            End Select
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError(ex)
         End Try
     End Sub
 

@@ -24,7 +24,7 @@ Partial Friend Module mSmartDepsPrecs
     ''' Traces dependents with Excel's own arrows. Alerts and screen updating are switched off for
     ''' the trace and restored on both the normal and the error path.
     ''' </summary>
-    Private Sub InitSmartDependents()
+    Friend Sub InitSmartDependents()
         On Error GoTo ErrHandler
         If Not IsNativeExcelFormulaAuditingEnabled() Then
             Return
