@@ -50,7 +50,7 @@ Partial Public Class fUserSettings
     ''' <summary>
     ''' Settings are kept by the add-in's settings manager under the company's prefix.
     ''' </summary>
-    Private Shared Function ReadSetting(vName As String, vDefault As Object) As Object
+    Friend Shared Function ReadSetting(vName As String, vDefault As Object) As Object
         Dim vValue As Object = Nothing
         Try
             mDOM.SettingsMgr.GetSetting(dmCompany & "." & vName, vValue)
@@ -60,7 +60,7 @@ Partial Public Class fUserSettings
         Return If(vValue Is Nothing OrElse CStr(vValue) = "", vDefault, vValue)
     End Function
 
-    Private Shared Sub WriteSetting(vName As String, vValue As Object)
+    Friend Shared Sub WriteSetting(vName As String, vValue As Object)
         mDOM.SettingsMgr.SetSetting(dmCompany & "." & vName, vValue)
     End Sub
 

@@ -5,6 +5,7 @@ Imports Xunit
 ''' TalnoNia on the stand-in Excel, loaded as the dispatcher loads a product (iPublic.NewPublic
 ''' with the two libraries, then NewGlobal).
 ''' </summary>
+<Collection("The product's Excel")>
 Public Class TalnoNiaTests
     Private ReadOnly _excel As New Excel.Application()
     Private ReadOnly _sheet As Excel.Worksheet
