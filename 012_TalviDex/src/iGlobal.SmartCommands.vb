@@ -75,8 +75,10 @@ Partial Public Class iGlobal
 
     Public Sub SmartPrecedents()
         Try
-            Dim form As New VbaForms.fSmartPrecedents()
-            form.Show(3)
+            ' The active cell's formula is traced; a cell without one has no precedents to show.
+            Dim originCell As Excel.Range = mDOM.HostApp.ActiveCell
+            If originCell Is Nothing OrElse Not CBool(originCell.HasFormula) Then Return
+            mSmartCommands.ShowSmartPrecedents(originCell)
         Catch ex As Exception
             EvtaTra.Utilities.Logger.LogError(ex)
         End Try

@@ -196,6 +196,42 @@ Module mSmartCommands
 
 #End Region
 
+#Region " Smart Precedents "
+
+    ''' <summary>
+    ''' The ranges that the reference pieces of the origin cell's formula name, each with its piece:
+    ''' on the cell's sheet, or on the sheet of its workbook that the reference names. A name, or a
+    ''' reference into another workbook that can't be found, gives none.
+    ''' </summary>
+    Friend Function PrecedentRanges(ByVal vOriginCell As Excel.Range, ByVal vPieces As GaldaTro.iFormula.FmlaPiece()) As List(Of KeyValuePair(Of GaldaTro.iFormula.FmlaPiece, Excel.Range))
+        Dim result As New List(Of KeyValuePair(Of GaldaTro.iFormula.FmlaPiece, Excel.Range))
+        For Each piece In If(vPieces, {})
+            If Not piece.IsRange Then Continue For
+            Dim reference As String = piece.ThePiece.Trim()
+            Dim bang As Integer = reference.LastIndexOf("!"c)
+            Try
+                Dim sheet As Excel.Worksheet = vOriginCell.Worksheet
+                If bang >= 0 Then sheet = CType(sheet.Parent, Excel.Workbook).Worksheets(reference.Substring(0, bang).Trim("'"c).Replace("''", "'"))
+                result.Add(New KeyValuePair(Of GaldaTro.iFormula.FmlaPiece, Excel.Range)(piece, sheet.Range(reference.Substring(bang + 1))))
+            Catch ex As Exception
+                EvtaTra.Utilities.Logger.LogWarning($"No range for the reference {reference}: {ex.Message}")
+            End Try
+        Next
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' The smart precedents form for the origin cell. Kept apart so that the command runs without
+    ''' loading the form's window types when there is nothing to show.
+    ''' </summary>
+    Friend Sub ShowSmartPrecedents(ByVal vOriginCell As Excel.Range)
+        Dim form As New VbaForms.fSmartPrecedents()
+        form.Init(vOriginCell)
+        form.Show(3)
+    End Sub
+
+#End Region
+
 #Region " Bookmarks "
 
     ''' <summary>

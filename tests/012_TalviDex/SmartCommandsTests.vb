@@ -144,6 +144,20 @@ Public Class SmartCommandsTests
         Assert.All(menu.Descendants("Action"), Sub(a) Assert.Equal("RalroMexExcel.ApplyMyColorToggle5", a.Attribute("ActionID").Value))
     End Sub
 
+    <Fact>
+    Public Sub SmartPrecedentsTraceTheReferencesOfTheFormulaOnTheirSheets()
+        Dim other = CType(_excel.ActiveWorkbook.Worksheets.Add(), Excel.Worksheet)
+        other.Name = "Other Sheet"
+        Dim pieces() As GaldaTro.iFormula.FmlaPiece = Nothing
+        GaldaTro.iFormula.ParseCellFormula("=A1+'Other Sheet'!B2*SUM(C1:C3)+Rate", pieces, False, False)
+
+        Dim precedents = TalviDex.mSmartCommands.PrecedentRanges(_sheet.Range("A5"), pieces)
+
+        Assert.Equal({"A1", "'Other Sheet'!B2", "C1:C3"}, precedents.Select(Function(p) p.Key.ThePiece).ToArray())
+        Assert.Equal({_sheet.Name, "Other Sheet", _sheet.Name}, precedents.Select(Function(p) CStr(p.Value.Worksheet.Name)).ToArray())
+        Assert.Equal("$C$1:$C$3", CStr(precedents(2).Value.Address))
+    End Sub
+
     Private Shared Function NumberStyle(vName As String, vFormat As String) As TalviDex.cStyle
         Return New TalviDex.cStyle With {.FriendlyName = vName, .NumberFormat = vFormat, .bTransFontSetting = True, .bTransFontSize = True,
             .bTransFontStyle = True, .bTransUnderline = True, .bTransFontColor = True, .bTransStrikeThrough = True, .bTransCellColor = True,
