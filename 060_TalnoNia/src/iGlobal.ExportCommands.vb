@@ -115,6 +115,23 @@ Partial Public Class iGlobal
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Opens the chart gallery of the active template (its "PresLink Chart Gallery.xlsx") for
+    ''' editing; a template without one is logged.
+    ''' </summary>
+    Public Sub EditChartGallery()
+        Try
+            Dim vGallery As String = System.IO.Path.Combine(mDOM.oDMVBLib.iFileLocations(False).PresLinkLocalTemplatesPath, mPL.ActiveTemplateName(), "PresLink Chart Gallery.xlsx")
+            If Not System.IO.File.Exists(vGallery) Then
+                Logger.LogError("The chart gallery " & vGallery & " is missing.")
+                Exit Sub
+            End If
+            HostApp.Workbooks.Open(vGallery)
+        Catch ex As Exception
+            Logger.LogError("EditChartGallery failed.", ex)
+        End Try
+    End Sub
+
     Public Sub ExportByName()
         Try
             Call New fExportByName(New IntPtr(HostApp.Hwnd)).ShowDialog()
