@@ -618,20 +618,46 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("QuickSendPPTFromPPT: the Word linking engine is not in the first commit")
     End Function
 
+    ''' <summary>
+    ''' Colours the selection's fill, borders or text with vColor, which becomes the last colour
+    ''' used of its kind; -1 takes the last colour used again (none while no colour was used).
+    ''' </summary>
     Public Overridable Sub ApplyFillColor(Optional vColor As Integer = -1)
-        Throw New NotImplementedException("ApplyFillColor: the Word linking engine is not in the first commit")
+        If vColor = -1 Then vColor = mPL.LastFillColor() Else mPL.SetLastFillColor(vColor)
+        If vColor <> DMVBLibB.mConst.dmColorUnchanged Then mDOM.HostApp.Selection.Shading.BackgroundPatternColor = vColor
     End Sub
 
     Public Overridable Sub ApplyBorderColor(Optional vColor As Integer = -1)
-        Throw New NotImplementedException("ApplyBorderColor: the Word linking engine is not in the first commit")
+        If vColor = -1 Then vColor = mPL.LastBorderColor() Else mPL.SetLastBorderColor(vColor)
+        If vColor <> DMVBLibB.mConst.dmColorUnchanged Then mDOM.HostApp.Selection.Borders.OutsideColor = vColor
     End Sub
 
     Public Overridable Sub ApplyTextColor(Optional vColor As Integer = -1)
-        Throw New NotImplementedException("ApplyTextColor: the Word linking engine is not in the first commit")
+        If vColor = -1 Then vColor = mPL.LastTextColor() Else mPL.SetLastTextColor(vColor)
+        If vColor <> DMVBLibB.mConst.dmColorUnchanged Then mDOM.HostApp.Selection.Font.Color = vColor
     End Sub
 
+    ''' <summary>
+    ''' Fills a colour menu with a button per standard colour (caption its name, tag its colour,
+    ''' parameter the menu it is for), cleared first where asked.
+    ''' </summary>
     Public Overridable Sub PopulateDMColorMenu(Optional vWhichMenu As Integer = 0, Optional vPopup As Microsoft.Office.Core.CommandBarPopup = Nothing, Optional vClearExisting As Boolean = False)
-        Throw New NotImplementedException("PopulateDMColorMenu: the Word linking engine is not in the first commit")
+        If vPopup Is Nothing Then Exit Sub
+        Dim lPopup As Object = vPopup
+        If vClearExisting Then
+            For i As Integer = lPopup.Controls.Count To 1 Step -1
+                lPopup.Controls(i).Delete()
+            Next
+        End If
+        Const msoControlButton As Integer = 1
+        Dim lColors = iXML.ReadStdColorsFromXML(IO.Path.Combine(New iFileLocations().PresLinkLocalRootPath, mConst.dmFileStandardColorsXML))
+        If lColors Is Nothing Then Exit Sub
+        For Each lColor In lColors
+            Dim lButton As Object = lPopup.Controls.Add(msoControlButton)
+            lButton.Caption = lColor(0)
+            lButton.Tag = lColor(1)
+            lButton.Parameter = CStr(vWhichMenu)
+        Next
     End Sub
 
 End Class

@@ -142,4 +142,18 @@ Public Class WordLinkingTests
         Assert.Equal(1, _global.LinkedItemsInDoc().Count)
     End Sub
 
+    <Fact>
+    Public Sub AColourAppliedToTheSelectionIsTheOneTheNextApplyTakesAgain()
+        _global.ApplyFillColor(255)
+        _global.ApplyBorderColor(65280)
+        _word.Selection.Shading.BackgroundPatternColor = Word.WdColor.wdColorAutomatic
+
+        _global.ApplyFillColor()
+        _global.ApplyTextColor(-1)
+
+        Assert.Equal(255, CInt(_word.Selection.Shading.BackgroundPatternColor))
+        Assert.Equal(65280, CInt(_word.Selection.Borders.OutsideColor))
+        Assert.Equal(Word.WdColor.wdColorAutomatic, _word.Selection.Font.Color)
+    End Sub
+
 End Class

@@ -55,4 +55,10 @@ namespace Microsoft.Office.Interop.Word
         xlLTR = -5003,
         xlRTL = -5004
     }
+
+    /// <summary>A colour as red, green and blue (0xBBGGRR); automatic, the default.</summary>
+    public enum WdColor
+    {
+        wdColorAutomatic = -16777216
+    }
 }

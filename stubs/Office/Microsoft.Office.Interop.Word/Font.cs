@@ -8,12 +8,14 @@ namespace Microsoft.Office.Interop.Word
     {
         string Name { get; set; }
         float Size { get; set; }
+        WdColor Color { get; set; }
     }
 
     public class FontClass : Font
     {
         public string Name { get; set; } = "Calibri";
         public float Size { get; set; } = 11;
+        public WdColor Color { get; set; } = WdColor.wdColorAutomatic;
     }
 
     [ComImport, Guid("DE8C05D8-1C8D-43ED-B846-02F163359386")]

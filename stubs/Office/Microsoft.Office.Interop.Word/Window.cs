@@ -63,6 +63,11 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The tables in the selection.</summary>
         Tables Tables { get; }
+
+        /// <summary>The selection's font, shading and borders (the stand-in keeps them with the selection).</summary>
+        Font Font { get; }
+        Shading Shading { get; }
+        Borders Borders { get; }
     }
 
     public class WindowClass : Window, Pane
@@ -136,6 +141,9 @@ namespace Microsoft.Office.Interop.Word
         public InlineShapes InlineShapes => new InlineShapesClass(_document, Start, End);
         public ShapeRange ShapeRange => throw new COMException("Nothing floating is selected.");
         public Tables Tables => Range.Tables;
+        public Font Font { get; } = new FontClass();
+        public Shading Shading { get; } = new ShadingClass();
+        public Borders Borders { get; } = new BordersClass();
 
         public void SetRange(int Start, int End)
         {
