@@ -33,6 +33,19 @@ Partial Public Class cLinkObject
         End Set
     End Property
 
+    ''' <summary>The linked text the item stands on; Nothing for another kind of item.</summary>
+    Friend Property TextRange As WD.Range
+        Get
+            Return gTextRange
+        End Get
+        Set(value As WD.Range)
+            gTextRange = value
+        End Set
+    End Property
+
+    ''' <summary>The ID under which the document keeps the item's link.</summary>
+    Friend LinkID As String = ""
+
     ''' <summary>The text range of the item (a table's or a text's); Nothing for a shape.</summary>
     Public Function MyRange() As WD.Range
         Return gTextRange

@@ -31,7 +31,7 @@ Partial Public Class iGlobalBase
 
     Public Overridable Function LinkedItemsInSel(Optional vSel As Word.Selection = Nothing, Optional vLoad As Boolean = False, Optional vLoadEmptyIfNone As Boolean = False, Optional ByRef rLoadedEmpty As Boolean = False, Optional vOnlyTextTables As Boolean = False, Optional vEvenIfNoLinks As Boolean = False, Optional vHTTPOnly As Boolean = False, Optional vWarn As Boolean = False, Optional vPrompt As Boolean = False, Optional vForceUnlinkIfUnchecked As Boolean = False, Optional ByRef rCancel As Boolean = False) As iCollection
         If vSel Is Nothing Then vSel = mDOM.HostApp.Selection
-        Dim lItems As iCollection = mWordLink.LinkedItems(vSel.Document, vSel.Tables)
+        Dim lItems As iCollection = mWordLink.LinkedItems(vSel.Document, vSel.Tables, vSel.Range)
         If lItems.Count = 0 AndAlso vLoadEmptyIfNone Then rLoadedEmpty = True
         Return lItems
     End Function
@@ -53,7 +53,7 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub ImportCellFromXLAsText()
-        Throw New NotImplementedException("ImportCellFromXLAsText: the Word linking engine is not in the first commit")
+        LinkText("", mWordLink.gcDestTypeText)
     End Sub
 
     Public Overridable Function BuildWordTable(vFromXL As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False, Optional vForPPT As Boolean = False, Optional ByRef rSrcLMVar As Object = Nothing, Optional ByRef rTableWidthPixels As Integer = 0, Optional ByRef rTableHeightPixels As Integer = 0) As Integer
@@ -79,7 +79,22 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function BuildTabbedTable(vFromXL As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False, Optional vForPPT As Boolean = False) As Integer
-        Throw New NotImplementedException("BuildTabbedTable: the Word linking engine is not in the first commit")
+        Return LinkText(vNameToUse, mConst.dmDestTypeTabbedTable)
+    End Function
+
+    ''' <summary>
+    ''' The Excel range that is selected (a cell's text, or a tabbed table of the range) put at the
+    ''' Word selection in its place, and linked.
+    ''' </summary>
+    Private Function LinkText(ByVal vNameToUse As String, ByVal vDestType As String) As Integer
+        Dim lXL As Object = mXLA.GetXL(False)
+        If lXL Is Nothing Then Return 0
+        Dim lRange As Object = lXL.Selection
+        If Not TypeOf lRange Is Microsoft.Office.Interop.Excel.Range Then Return 0
+        If vDestType <> mConst.dmDestTypeTabbedTable Then lRange = lRange.Cells(1, 1)
+        Dim lItem As New cLinkObject With {.SrcLM = mWordLink.NewSrcLM(lRange, vNameToUse, vDestType), .TextRange = mDOM.HostApp.Selection.Range, .DestType = DMVBLibB.mConst.dmDestText}
+        mWordLink.PutText(mDOM.HostApp.ActiveDocument, lItem, mWordLink.SourceText(lRange, vDestType))
+        Return 1
     End Function
 
     Public Overridable Sub CheckLinkedText()
@@ -164,7 +179,7 @@ Partial Public Class iGlobalBase
     Public Overridable Sub Unlink()
         Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument
         For Each lItem As cLinkObject In LinkedItemsInSel()
-            mWordLink.RemoveLink(lDoc, lItem.WordTable.Table)
+            mWordLink.RemoveLink(lDoc, lItem)
         Next
     End Sub
 
@@ -184,8 +199,9 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("EditSettings: the Word linking engine is not in the first commit")
     End Sub
 
+    ''' <summary>The online help's overview of linking in Word.</summary>
     Public Overridable Sub ShowHelp()
-        Throw New NotImplementedException("ShowHelp: the Word linking engine is not in the first commit")
+        OnlineAssistantConnector.LaunchOnlineHelp(mConst.dmWordOnlineHelpModule, mConst.dmWordOnlineHelpTopicOverview)
     End Sub
 
     Public Overridable Sub CleanUpDocProps(vDoc As Word.Document)
@@ -587,7 +603,7 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function BuildTabbedTableCalledFromXL(Optional vArgs As Object = Nothing) As Integer
-        Throw New NotImplementedException("BuildTabbedTableCalledFromXL: the Word linking engine is not in the first commit")
+        Return BuildTabbedTable(True, vNameToUse:=If(vArgs Is Nothing, "", CStr(vArgs)))
     End Function
 
     Public Overridable Function BuildWordTableCalledFromPPT(Optional vArgs As Object = Nothing)
@@ -599,7 +615,7 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub BuildTabbedTableCalledFromWord()
-        Throw New NotImplementedException("BuildTabbedTableCalledFromWord: the Word linking engine is not in the first commit")
+        BuildTabbedTable(False)
     End Sub
 
     Public Overridable Sub QuickSendPPTFromWord()

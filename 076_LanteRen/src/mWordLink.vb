@@ -5,13 +5,15 @@ Imports EvtaTra.Utilities
 Imports Word = Microsoft.Office.Interop.Word
 
 ''' <summary>
-''' Word tables linked to Excel ranges. A linked table carries its link's ID (dmTagWordUID and a
-''' GUID) as its own ID; the document keeps, under that ID, the link's source (file, sheet,
-''' address, last update) and, under dmTagWordSkipRule and the ID, the table's skip rule.
+''' Word tables and texts linked to Excel ranges. A linked table carries its link's ID
+''' (dmTagWordUID and a GUID) as its own ID; the document keeps, under that ID, the link's source
+''' (file, sheet, address, last update) and, under dmTagWordSkipRule and the ID, the table's skip
+''' rule. A linked text's record (its own ID) also says where the text stands.
 ''' </summary>
 Friend Module mWordLink
 
     Public Const gcDestTypeWordTable As String = "Word Table"
+    Public Const gcDestTypeText As String = "Text"
 
     Private Const gcXMLMain As String = "Main"
     Private Const gcSkipRuleDelim As String = "|"
@@ -51,29 +53,19 @@ Friend Module mWordLink
         Next
     End Sub
 
-    ''' <summary>The linked item on a Word table; Nothing when the table is not linked.</summary>
-    Public Function LoadLink(ByVal vDoc As Word.Document, ByVal vTable As Word.Table) As cLinkObject
-        Dim lID As String = TableUID(vTable)
-        If lID = "" Then Return Nothing
-        Dim lXML As String = GetVar(vDoc, lID)
-        If lXML = "" Then Return Nothing
-        Dim lMain As XElement = XElement.Parse(lXML)
-        Dim lSrcLM As New iSrcLM With {
-            .FileName = lMain.Element("FileName")?.Value,
-            .Path = lMain.Element("Path")?.Value,
-            .DMSheetSlide = lMain.Element("SheetSlideName")?.Value,
-            .AddrActual = lMain.Element("Address")?.Value,
-            .Friendly = lMain.Element("LMFriendly")?.Value,
-            .LastUpdate = lMain.Element("LastUpdate")?.Value,
-            .DestType = lMain.Element("DestType")?.Value}
-        Dim lWordTable As New cWordTable
-        lWordTable.Init(vTable, LoadSkipRule(vDoc, vTable))
-        Return New cLinkObject With {.SrcLM = lSrcLM, .WordTable = lWordTable, .DestType = DMVBLibB.mConst.dmDestEmbWord}
+    Private Function ReadSrcLM(ByVal vMain As XElement) As iSrcLM
+        Return New iSrcLM With {
+            .FileName = vMain.Element("FileName")?.Value,
+            .Path = vMain.Element("Path")?.Value,
+            .DMSheetSlide = vMain.Element("SheetSlideName")?.Value,
+            .AddrActual = vMain.Element("Address")?.Value,
+            .Friendly = vMain.Element("LMFriendly")?.Value,
+            .LastUpdate = vMain.Element("LastUpdate")?.Value,
+            .DestType = vMain.Element("DestType")?.Value}
     End Function
 
-    ''' <summary>Keeps the link of a Word table in its document.</summary>
-    Public Sub SaveLink(ByVal vDoc As Word.Document, ByVal vTable As Word.Table, ByVal vSrcLM As iSrcLM)
-        Dim lMain As New XElement(gcXMLMain,
+    Private Function WriteSrcLM(ByVal vSrcLM As iSrcLM) As XElement
+        Return New XElement(gcXMLMain,
             New XElement("FileName", vSrcLM.FileName),
             New XElement("Path", vSrcLM.Path),
             New XElement("SheetSlideName", vSrcLM.DMSheetSlide),
@@ -81,13 +73,56 @@ Friend Module mWordLink
             New XElement("LMFriendly", vSrcLM.Friendly),
             New XElement("LastUpdate", vSrcLM.LastUpdate),
             New XElement("DestType", vSrcLM.DestType))
-        SetVar(vDoc, TableUID(vTable, True), lMain.ToString(SaveOptions.DisableFormatting))
+    End Function
+
+    ''' <summary>The linked item on a Word table; Nothing when the table is not linked.</summary>
+    Public Function LoadLink(ByVal vDoc As Word.Document, ByVal vTable As Word.Table) As cLinkObject
+        Dim lID As String = TableUID(vTable)
+        If lID = "" Then Return Nothing
+        Dim lXML As String = GetVar(vDoc, lID)
+        If lXML = "" Then Return Nothing
+        Dim lWordTable As New cWordTable
+        lWordTable.Init(vTable, LoadSkipRule(vDoc, vTable))
+        Return New cLinkObject With {.SrcLM = ReadSrcLM(XElement.Parse(lXML)), .WordTable = lWordTable, .LinkID = lID, .DestType = DMVBLibB.mConst.dmDestEmbWord}
+    End Function
+
+    ''' <summary>Keeps the link of a Word table in its document.</summary>
+    Public Sub SaveLink(ByVal vDoc As Word.Document, ByVal vTable As Word.Table, ByVal vSrcLM As iSrcLM)
+        SetVar(vDoc, TableUID(vTable, True), WriteSrcLM(vSrcLM).ToString(SaveOptions.DisableFormatting))
     End Sub
 
-    ''' <summary>Drops a table's link (the table and its text stay); its skip rule stays with it.</summary>
-    Public Sub RemoveLink(ByVal vDoc As Word.Document, ByVal vTable As Word.Table)
-        Dim lID As String = TableUID(vTable)
-        If lID <> "" Then DeleteVar(vDoc, lID)
+    ''' <summary>
+    ''' Keeps the link of a text (a cell's text, a tabbed table) in its document, with where the
+    ''' text stands; a new link is given an ID.
+    ''' </summary>
+    Public Sub SaveTextLink(ByVal vDoc As Word.Document, ByVal vItem As cLinkObject)
+        If vItem.LinkID = "" Then vItem.LinkID = mConst.dmTagWordUID & Guid.NewGuid().ToString("N")
+        Dim lMain As XElement = WriteSrcLM(vItem.SrcLM)
+        lMain.Add(New XElement("Start", vItem.MyRange().Start), New XElement("End", vItem.MyRange().End))
+        SetVar(vDoc, vItem.LinkID, lMain.ToString(SaveOptions.DisableFormatting))
+    End Sub
+
+    ''' <summary>
+    ''' The linked texts of the document; given a stretch of it, those that touch it. Nothing is
+    ''' read of a record that is not a text's.
+    ''' </summary>
+    Public Function TextLinks(ByVal vDoc As Word.Document, Optional ByVal vRange As Word.Range = Nothing) As List(Of cLinkObject)
+        Dim lItems As New List(Of cLinkObject)
+        For Each lVar As Word.Variable In vDoc.Variables
+            If Not lVar.Name.StartsWith(mConst.dmTagWordUID, StringComparison.Ordinal) Then Continue For
+            Dim lMain As XElement = XElement.Parse(lVar.Value)
+            If lMain.Element("Start") Is Nothing Then Continue For
+            Dim lStart As Integer = CInt(lMain.Element("Start").Value)
+            Dim lEnd As Integer = CInt(lMain.Element("End").Value)
+            If vRange IsNot Nothing AndAlso (lEnd < vRange.Start OrElse lStart > vRange.End) Then Continue For
+            lItems.Add(New cLinkObject With {.SrcLM = ReadSrcLM(lMain), .LinkID = lVar.Name, .TextRange = vDoc.Range(lStart, lEnd), .DestType = DMVBLibB.mConst.dmDestText})
+        Next
+        Return lItems
+    End Function
+
+    ''' <summary>Drops an item's link (the table or the text stays); a table's skip rule stays with it.</summary>
+    Public Sub RemoveLink(ByVal vDoc As Word.Document, ByVal vItem As cLinkObject)
+        DeleteVar(vDoc, vItem.LinkID)
     End Sub
 
     ''' <summary>The table's skip rule: none (nothing kept) when the table has none.</summary>
@@ -110,8 +145,8 @@ Friend Module mWordLink
     End Sub
 
     ''' <summary>
-    ''' Drops the records whose table is gone from the document: links and skip rules. Returns how
-    ''' many were dropped.
+    ''' Drops the records whose table or text is gone from the document: links and skip rules.
+    ''' Returns how many were dropped.
     ''' </summary>
     Public Function CleanUpRecords(ByVal vDoc As Word.Document) As Integer
         Dim lIDs As New List(Of String)
@@ -122,7 +157,9 @@ Friend Module mWordLink
         For Each lVar As Word.Variable In vDoc.Variables
             Dim lID As String = lVar.Name
             If lID.StartsWith(mConst.dmTagWordSkipRule, StringComparison.Ordinal) Then lID = lID.Substring(mConst.dmTagWordSkipRule.Length)
-            If lID.StartsWith(mConst.dmTagWordUID, StringComparison.Ordinal) AndAlso Not lIDs.Contains(lID) Then lGone.Add(lVar)
+            If Not lID.StartsWith(mConst.dmTagWordUID, StringComparison.Ordinal) OrElse lIDs.Contains(lID) Then Continue For
+            Dim lEnd As XElement = If(lID = lVar.Name, XElement.Parse(lVar.Value).Element("End"), Nothing)
+            If lEnd Is Nothing OrElse CInt(lEnd.Value) > vDoc.Content.End Then lGone.Add(lVar)
         Next
         For Each lVar As Word.Variable In lGone
             lVar.Delete()
@@ -134,12 +171,18 @@ Friend Module mWordLink
 
 #Region " Linked items "
 
-    ''' <summary>The linked items on the given Word tables, in their order.</summary>
-    Public Function LinkedItems(ByVal vDoc As Word.Document, ByVal vTables As Word.Tables) As iCollection
+    ''' <summary>
+    ''' The linked items on the given Word tables, in their order, then the linked texts that touch
+    ''' the given stretch (all of them without one).
+    ''' </summary>
+    Public Function LinkedItems(ByVal vDoc As Word.Document, ByVal vTables As Word.Tables, Optional ByVal vRange As Word.Range = Nothing) As iCollection
         Dim lItems As New iCollection
         For Each lTable As Word.Table In vTables
             Dim lItem As cLinkObject = LoadLink(vDoc, lTable)
             If lItem IsNot Nothing Then lItems.Add(lItem)
+        Next
+        For Each lItem As cLinkObject In TextLinks(vDoc, vRange)
+            lItems.Add(lItem)
         Next
         Return lItems
     End Function
@@ -180,10 +223,54 @@ Friend Module mWordLink
     End Function
 
     ''' <summary>
-    ''' Brings the link's source up to date in its Word table: the source's cells read again and put
-    ''' into the table's rows and cells as its skip rule chooses; the link keeps the time.
+    ''' The source's text as a linked text takes it: a tabbed table's rows as paragraphs, its cells
+    ''' parted by tabs; a cell's text as Excel shows it.
+    ''' </summary>
+    Public Function SourceText(ByVal vRange As Object, ByVal vDestType As String) As String
+        If vDestType <> mConst.dmDestTypeTabbedTable Then Return CStr(vRange.Cells(1, 1).Text)
+        Dim lXLTable As New cXLTable
+        lXLTable.Load(vRange)
+        Dim lRows As New List(Of String)
+        For lRow As Integer = 1 To lXLTable.DMRows.Count
+            Dim lCells As New List(Of String)
+            For lCol As Integer = 1 To lXLTable.DMRows.Item(lRow).DMCells.Count
+                lCells.Add(lXLTable.DMRows.Item(lRow).DMCells.Item(lCol).FormattedText)
+            Next
+            lRows.Add(Join(lCells.ToArray(), vbTab))
+        Next
+        Return Join(lRows.ToArray(), vbCr)
+    End Function
+
+    ''' <summary>
+    ''' Puts a linked text's new text in the place of its old one and keeps its link; the linked
+    ''' texts after it move with the text.
+    ''' </summary>
+    Public Sub PutText(ByVal vDoc As Word.Document, ByVal vItem As cLinkObject, ByVal vText As String)
+        Dim lRange As Word.Range = vItem.MyRange()
+        Dim lOldEnd As Integer = lRange.End
+        lRange.Text = vText
+        Dim lShift As Integer = lRange.End - lOldEnd
+        For Each lOther As cLinkObject In TextLinks(vDoc)
+            If lOther.LinkID = vItem.LinkID OrElse lOther.MyRange().Start < lOldEnd Then Continue For
+            lOther.TextRange = vDoc.Range(lOther.MyRange().Start + lShift, lOther.MyRange().End + lShift)
+            SaveTextLink(vDoc, lOther)
+        Next
+        SaveTextLink(vDoc, vItem)
+    End Sub
+
+    ''' <summary>
+    ''' Brings the link's source up to date in its Word table (the source's cells read again and put
+    ''' into the table's rows and cells as its skip rule chooses) or its text; the link keeps the
+    ''' time.
     ''' </summary>
     Public Sub UpdateLink(ByVal vDoc As Word.Document, ByVal vItem As cLinkObject)
+        If vItem.WordTable Is Nothing Then
+            ' Where the text stands now: an update of a text before it may have moved it.
+            vItem.TextRange = TextLinks(vDoc).Find(Function(l) l.LinkID = vItem.LinkID).MyRange()
+            vItem.SrcLM.LastUpdate = CStr(Now)
+            PutText(vDoc, vItem, SourceText(SourceRange(vItem.SrcLM), vItem.SrcLM.DestType))
+            Exit Sub
+        End If
         Dim lXLTable As New cXLTable
         lXLTable.Load(SourceRange(vItem.SrcLM))
         lXLTable.WordTable = vItem.WordTable

@@ -113,6 +113,24 @@ Public Class WordLinkingTests
     End Sub
 
     <Fact>
+    Public Sub LinkedTextsTakeTheSourcesNewTextAndTheTextsAfterThemMoveWithIt()
+        _word.Selection.SetRange(20, 20)
+        _global.BuildTabbedTableCalledFromXL("Sales")
+        _workbook.Worksheets(1).Range("B3").Select()
+        _word.Selection.SetRange(51, 51)
+        _global.ImportCellFromXLAsText()
+        _workbook.Worksheets(1).Range("A2").Value = "Northeast"
+        _workbook.Worksheets(1).Range("B3").Value = 95
+
+        Assert.Equal(2, _global.UpdateAllSilent())
+
+        Assert.Equal("Net sales by region:Region" & vbTab & "Sales" & vbCr & "Northeast" & vbTab & "120" & vbCr & "South" & vbTab & "95" & "95" & vbCr, _document.Content.Text)
+        _word.Selection.SetRange(56, 56)
+        _global.Unlink()
+        Assert.Equal(1, _global.LinkedItemsInDoc().Count)
+    End Sub
+
+    <Fact>
     Public Sub ViewingTheSourceOpensItsWorkbookAgainAndSelectsTheRange()
         Dim file As String = Path.Combine(Path.GetTempPath(), "LanteRenSource" & Guid.NewGuid().ToString("N") & ".xlsx")
         _workbook.SaveAs(file)
