@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Xml.Linq
 Imports BelroRen.mdlGeneral
 Imports DMInterfaces
 Imports Microsoft.Office.Interop
@@ -71,6 +72,38 @@ Partial Public Class iLinkedItemXL : Implements IExcelCellInfo
     Get
       Return CellAddress.TrimEnd("0123456789".ToCharArray())
     End Get
+  End Property
+
+  ''' <summary>The cell's text as the linked item's full text (its formula).</summary>
+  Public ReadOnly Property Text As String
+    Get
+      Return CStr(XLRange.Formula)
+    End Get
+  End Property
+
+  ''' <summary>
+  ''' The cell's stored link XML. Set empty, the cell's link goes; set to the item's XML as the
+  ''' link library writes it (its text and comments), its comments replace the stored ones and the
+  ''' stored parts stay.
+  ''' </summary>
+  Public Property LinkInfo As String
+    Get
+      Dim lData = mStore.LinkDataForCell(XLRange, False)
+      Return If(lData Is Nothing, "", lData.LinkXMLEncrypted)
+    End Get
+    Set(value As String)
+      If String.IsNullOrEmpty(value) Then
+        mStore.RemoveLinkDataForCell(XLRange)
+        Return
+      End If
+      Dim lNew = XElement.Parse(value)
+      Dim lStored = If(LinkInfo = "", lNew, XElement.Parse(LinkInfo))
+      If lStored IsNot lNew Then
+        lStored.Element("Itm").Elements("Comments").Remove()
+        lStored.Element("Itm").Add(lNew.Element("Itm").Elements("Comments"))
+      End If
+      mStore.SetLinkXMLForCell(XLRange, lStored.ToString(SaveOptions.DisableFormatting))
+    End Set
   End Property
 
   Public ReadOnly Property CellRow As String Implements IExcelCellInfo.CellRow

@@ -231,6 +231,17 @@ Partial Public Class iXlinkedItems : Implements IXLinkItemsEventHandlersEnhanced
   End Function
 
   ''' <summary>
+  ''' Shows the wizard over Excel's window with the pieces of the linked items given, the part of
+  ''' the workbook they come from (vMode) chosen in its "Show links in" list.
+  ''' </summary>
+  Friend Sub Show(vLinkObjects As LinkItemPieceCollection, vMode As dmLinkedItemWizardModeType)
+    Dim lShowLinksIn As String() = {gcShowLinksSel, gcShowLinksSht, gcShowLinksWkb}
+    gLinkedItemWizardForm.SetUpShowLinksFromDropdown(Left(lShowLinksIn(Math.Max(CInt(vMode), 1) - 1), gcShowLinksTestLength), gcShowLinksTestLength, lShowLinksIn)
+    ShowLinkObjects(vLinkObjects)
+    gLinkedItemWizardForm.InitLinkedItemsForm(Me, mDOM.HostApp.Hwnd)
+  End Sub
+
+  ''' <summary>
   ''' Lists the pieces of the linked items given (one row a piece, numbered from 1).
   ''' </summary>
   Public Sub ShowLinkObjects(vLinkObjects As LinkItemPieceCollection)

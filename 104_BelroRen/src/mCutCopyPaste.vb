@@ -151,4 +151,141 @@ Module mCutCopyPaste
 
 #End Region 'Misc Procs
 
+#Region "DM Cut, Copy And Paste"
+    Private gCopySource As Excel.Range  'the range cut or copied, until it is pasted (a cut once)
+    Private gIsCut As Boolean
+
+    ''' <summary>
+    ''' Takes the selection, with its cells' links, for a paste (vCut: moved by the paste).
+    ''' </summary>
+    Public Sub DMCutCopy(vCut As Boolean)
+        On Error GoTo ErrHandler
+        gCopySource = HostApp.Selection
+        gIsCut = vCut
+        gCopyRowCount = gCopySource.Rows.Count
+        gCopyColCount = gCopySource.Columns.Count
+        gLinkMap = New cLinkMap
+        gLinkMap.Load(gCopySource)
+        gHaveLinkMap = True
+        Exit Sub
+ErrHandler:
+        HandleUIError()
+    End Sub
+
+    ''' <summary>
+    ''' Pastes what was cut or copied at the active cell, its cells' links with it; a cut range is
+    ''' moved (its cells and links leave it) and can be pasted once.
+    ''' </summary>
+    Public Sub DMPaste()
+        On Error GoTo ErrHandler
+        If gCopySource Is Nothing Then Exit Sub
+        PasteAt(HostApp.ActiveCell)
+        Exit Sub
+ErrHandler:
+        HandleUIError()
+    End Sub
+
+    Private Sub PasteAt(vDestination As Excel.Range)
+        If gIsCut Then
+            gCopySource.Cut(Destination:=vDestination)
+        Else
+            gCopySource.Copy(Destination:=vDestination)
+        End If
+        If gHaveLinkMap Then gLinkMap.Apply(vDestination, gIsCut)
+        If gIsCut Then
+            gCopySource = Nothing
+            gHaveLinkMap = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Inserts cells the size of what was cut or copied at the active cell (the cells below move
+    ''' down) and pastes it there.
+    ''' </summary>
+    Public Sub DMInsertCopiedCells()
+        On Error GoTo ErrHandler
+        If gCopySource Is Nothing Then Exit Sub
+        Dim lDestination As Excel.Range = HostApp.ActiveCell.Resize(gCopyRowCount, gCopyColCount)
+        lDestination.Insert(Shift:=Excel.XlInsertShiftDirection.xlShiftDown)
+        PasteAt(HostApp.ActiveCell)
+        Exit Sub
+ErrHandler:
+        HandleUIError()
+    End Sub
+
+    ''' <summary>Copies the selection as a picture, as it shows on screen.</summary>
+    Public Sub DMCopyPicture()
+        On Error GoTo ErrHandler
+        HostApp.Selection.CopyPicture(Excel.XlPictureAppearance.xlScreen, Excel.XlCopyPictureFormat.xlPicture)
+        Exit Sub
+ErrHandler:
+        HandleUIError()
+    End Sub
+
+    ''' <summary>
+    ''' Excel's fill of the selection (vDirection "Up", "Down", "Left" or "Right"; a single cell is
+    ''' filled from its neighbour), the links of the filled-from row or column going with it.
+    ''' </summary>
+    Public Sub DMFill(vDirection As String)
+        On Error GoTo ErrHandler
+        Dim lRng As Excel.Range = HostApp.Selection
+        If lRng.Cells.Count = 1 Then HandleSingleCellFillRange(lRng, vDirection)
+        Dim lEdge As Excel.Range
+        Dim lCount As Integer, lRowStep As Integer, lColStep As Integer
+        Select Case vDirection
+            Case "Up"
+                lRng.FillUp()
+                lEdge = lRng.Offset(lRng.Rows.Count - 1, 0).Resize(1) : lCount = lRng.Rows.Count : lRowStep = -1
+            Case "Down"
+                lRng.FillDown()
+                lEdge = lRng.Resize(1) : lCount = lRng.Rows.Count : lRowStep = 1
+            Case "Left"
+                lRng.FillLeft()
+                lEdge = lRng.Offset(0, lRng.Columns.Count - 1).Resize(ColumnSize:=1) : lCount = lRng.Columns.Count : lColStep = -1
+            Case Else
+                lRng.FillRight()
+                lEdge = lRng.Resize(ColumnSize:=1) : lCount = lRng.Columns.Count : lColStep = 1
+        End Select
+        Dim lMap As New cLinkMap
+        lMap.Load(lEdge)
+        For i = 1 To lCount - 1
+            lMap.Apply(lEdge.Offset(i * lRowStep, i * lColStep), False)
+        Next
+        Exit Sub
+ErrHandler:
+        HandleUIError()
+    End Sub
+
+    ''' <summary>
+    ''' Excel's Move or Copy dialog for the active sheet; a sheet that lands in another workbook
+    ''' takes its cells' links with it (a moved one leaves none behind).
+    ''' </summary>
+    Public Sub DMMoveSheet()
+        On Error GoTo ErrHandler
+        Dim lSheet As Excel.Worksheet = HostApp.ActiveSheet
+        Dim lWkb As Excel.Workbook = lSheet.Parent
+        Dim lSheetName As String = lSheet.Name
+        Dim lCells = mStore.LinkedCells(lWkb, lSheet.Cells)
+        Dim lData As New List(Of String)
+        For Each lCell In lCells
+            Dim lItem = mStore.LinkDataForCell(lCell, False)
+            lData.Add(lItem.DocDefnIndexData & lItem.LinkXMLEncrypted)
+        Next
+        If Not HostApp.Dialogs(Excel.XlBuiltInDialog.xlDialogWorkbookMove).Show() Then Exit Sub
+        Dim lNewSheet As Excel.Worksheet = HostApp.ActiveSheet
+        If lNewSheet.Parent Is lWkb Then Exit Sub
+        Dim lStayed = False
+        For Each wks As Excel.Worksheet In lWkb.Worksheets
+            If wks.Name = lSheetName Then lStayed = True
+        Next
+        For i = 0 To lCells.Count - 1
+            mStore.SetLinkDataForCell(lNewSheet.Range(lCells(i).Address(False, False)), lData(i))
+        Next
+        If Not lStayed Then mStore.CleanUpLinkingMetaData(lWkb)
+        Exit Sub
+ErrHandler:
+        HandleUIError()
+    End Sub
+#End Region 'DM Cut, Copy And Paste
+
 End Module

@@ -52,4 +52,47 @@ errHandlerPoint:
         rErrorMessage = "There is no active cell available. Please select a cell before exporting."
     End Function
 
+    ''' <summary>
+    ''' The linked items of the workbook's linked cells (in vWithin only, when given).
+    ''' </summary>
+    Public Function LinkedItems(vWkb As Workbook, Optional vWithin As Range = Nothing) As Collection
+        Dim lItems As New Collection
+        For Each lCell In mStore.LinkedCells(vWkb, vWithin)
+            Dim lItem = mStore.LinkedItemForCell(lCell)
+            If lItem IsNot Nothing Then lItems.Add(lItem)
+        Next
+        Return lItems
+    End Function
+
+    ''' <summary>
+    ''' The linked item wizard for the links of the selection, the active sheet or the workbook.
+    ''' </summary>
+    Public Sub ShowLinkedItems(vMode As dmLinkedItemWizardModeType)
+        Dim lWithin As Range = Nothing
+        Select Case vMode
+            Case dmLinkedItemWizardModeType.Selection : lWithin = mDOM.HostApp.Selection
+            Case dmLinkedItemWizardModeType.Sheet : lWithin = mDOM.HostApp.ActiveSheet.Cells
+        End Select
+        gLinkedItemObj = New iXlinkedItems
+        gLinkedItemObj.Show(LinkItemPieceCollection.CreateFromLinkItems(LinkedItems(mDOM.HostApp.ActiveWorkbook, lWithin), Nothing), vMode)
+    End Sub
+
+    ''' <summary>Takes the links off the selected cells; their values stay.</summary>
+    Public Sub UnlinkSelectedCells()
+        For Each lItem As DMLinkLibB.iLinkedItem In LinkedItems(mDOM.HostApp.ActiveWorkbook, mDOM.HostApp.Selection)
+            lItem.Unlink()
+        Next
+    End Sub
+
+    ''' <summary>The product's options form, over Excel's window.</summary>
+    Public Sub XLinkOptions()
+        Dim lForm As New fXLinkingOptions(New IntPtr(mDOM.HostApp.Hwnd))
+        lForm.ShowDialog()
+    End Sub
+
+    ''' <summary>The online help's overview of linking.</summary>
+    Public Sub ShowHelp()
+        DMVBLibB.OnlineAssistantConnector.LaunchOnlineHelp(dmXLinkOnlineHelpModule, dmXLinkOnlineHelpTopicOverview)
+    End Sub
+
 End Module

@@ -141,6 +141,7 @@ namespace Microsoft.Office.Interop.Excel
 
     public enum XlBuiltInDialog
     {
+        xlDialogWorkbookMove = 282,
         xlDialogSaveAs = 5
     }
 

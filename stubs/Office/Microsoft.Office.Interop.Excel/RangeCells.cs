@@ -71,6 +71,13 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Moves the cells to the destination's top-left cell.</summary>
         object Cut([Optional] object Destination);
 
+        /// <summary>Fills the range from its top row (FillDown), bottom row (FillUp), left column (FillRight)
+        /// or right column (FillLeft), each cell as Copy takes it.</summary>
+        object FillDown();
+        object FillUp();
+        object FillLeft();
+        object FillRight();
+
         /// <summary>The stand-in draws no pictures: this refuses.</summary>
         object CopyPicture(XlPictureAppearance Appearance = XlPictureAppearance.xlScreen, XlCopyPictureFormat Format = XlCopyPictureFormat.xlPicture);
 
@@ -313,6 +320,18 @@ namespace Microsoft.Office.Interop.Excel
             destination.Sheet.ThrowIfProtected();
             foreach (var (rows, columns, cell) in moved)
                 destination.Sheet.Put(destination.Row1 + rows, destination.Column1 + columns, cell);
+            return true;
+        }
+
+        public object FillDown() => Fill(new RangeClass(Sheet, Row1, Column1, Row1, Column2), RowCount, 1, 0);
+        public object FillUp() => Fill(new RangeClass(Sheet, Row2, Column1, Row2, Column2), RowCount, -1, 0);
+        public object FillRight() => Fill(new RangeClass(Sheet, Row1, Column1, Row2, Column1), ColumnCount, 0, 1);
+        public object FillLeft() => Fill(new RangeClass(Sheet, Row1, Column2, Row2, Column2), ColumnCount, 0, -1);
+
+        private object Fill(RangeClass edge, int count, int rowStep, int columnStep)
+        {
+            for (int i = 1; i < count; i++)
+                edge.Copy(new RangeClass(Sheet, edge.Row1 + i * rowStep, edge.Column1 + i * columnStep, edge.Row2 + i * rowStep, edge.Column2 + i * columnStep));
             return true;
         }
 
