@@ -8,8 +8,10 @@ Imports Word = Microsoft.Office.Interop.Word
 ''' <summary>
 ''' The members that iGlobal overrides (each run on an STA thread, a failure logged). The captions
 ''' come from mMenus; the customization hooks (NoDM, OnDM, Suppress, Hide) answer "no customization"
-''' here, for a derived product to override. The Word linking engine behind the other members is not
-''' in the first commit: they raise NotImplementedException, which iGlobal logs.
+''' here, for a derived product to override. Word tables and texts linked to Excel ranges are
+''' mWordLink's; the colours apply to the selection. The members whose logic is not in the first
+''' commit (pictures and embedded objects, PowerPoint, the windows left out of the build, menus,
+''' highlighting, scaling, cut and paste, macros) raise NotImplementedException, which iGlobal logs.
 ''' </summary>
 Partial Public Class iGlobalBase
 
