@@ -3,7 +3,8 @@ Imports DMVBLibB.iEnum
 Imports DMUtilities.DMUtilities
 Imports DMXLLibB.DMXLLibB
 ''' <summary>
-''' Empty class: it declares no members and carries no state.
+''' The tool pack's global object, which the dispatcher (108) calls; it carries no state (its
+''' commands are in iGlobal.Commands.vb).
 ''' </summary>
 Public Class iGlobal
 

@@ -15,6 +15,13 @@ Public Class iPublic
     Inherits EvtaTra.ProductBase
 
     ''' <summary>
+    ''' The version and build the product was made with: the suite's, as the VB library states them
+    ''' (the dispatcher hands them to the VB library when it loads the product).
+    ''' </summary>
+    Public ReadOnly Property dmProductVersion As String = DMVBLibB.iVBLibConst.dmProductVersion
+    Public ReadOnly Property dmProductBuild As String = DMVBLibB.iVBLibConst.dmProductBuild
+
+    ''' <summary>
     ''' Connects the product to Excel and the two libraries. rOK is True when it may go on.
     ''' </summary>
     Public Sub NewPublic(ByRef rOK As Boolean, ByVal vApp As Microsoft.Office.Interop.Excel.Application, ByVal vVBLibPublic As DMVBLibB.iVBLibPublic, ByVal vXLLibPublic As GaldaTro.iXLLibPublic)

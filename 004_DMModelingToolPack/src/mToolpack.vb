@@ -10,6 +10,15 @@ Public Module mToolpack
     End Sub
 
     ''' <summary>
+    ''' Shows the CAGR window, which inserts a CAGR or converts one; its closing records the undo.
+    ''' </summary>
+    Public Sub ShowInsertOrConvertCAGRWindow()
+        Dim window As New fInsertCAGR()
+        AddHandler window.Closed, AddressOf OnInsertOrConvertCAGRWindowClosed
+        window.ShowDialog()
+    End Sub
+
+    ''' <summary>
     ''' Builds a lookup table at vOutput (its top-left cell) over vCaseCount cases, stacked one row
     ''' each from vFirstCase (a case's row of periods): a row linking to each case, then the bottom
     ''' row choosing, period by period, the case the trigger cell (vTrigger) names by its number.

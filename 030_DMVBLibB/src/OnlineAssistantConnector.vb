@@ -30,4 +30,16 @@ Public NotInheritable Class OnlineAssistantConnector
 
     End Sub
 
+    ''' <summary>
+    ''' Opens help for a help file's topic: a ToolPack help file opens the Modeling Tools module,
+    ''' any other the Spreadsheet Tools module, with the context id as the topic.
+    ''' </summary>
+    Public Shared Sub DoSpawnHelp(vHelpFile As String,
+                                  vContextId As Integer)
+
+        Dim lModule As String = If(vHelpFile.Contains("ToolPack"), kModelingToolsOAModule, kSpreadSheetToolsOAModule)
+        LaunchOnlineHelp(lModule, vContextId.ToString(Globalization.CultureInfo.InvariantCulture))
+
+    End Sub
+
 End Class

@@ -10,6 +10,8 @@ Public Class ProductInfo
     Public DllDeploymentFolder As String
     Public ClientProductID As String
     Public RepresentsProduct As Boolean
+    ''' <summary>The product's full display name, set after construction.</summary>
+    Public FullName As String
 
     Public Sub New(ByVal vCodeName As String, ByVal vName As String, ByVal vDllName As String, ByVal vDllDeploymentFolder As String, ByVal vClientProductID As String, ByVal vRepresentsProduct As Boolean)
 

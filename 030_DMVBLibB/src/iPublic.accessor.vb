@@ -247,6 +247,13 @@ Partial Public Class iVBLibPublic
     End Function
 
     ''' <summary>
+    ''' Forgets the product registered under its code name (nothing happens when none is).
+    ''' </summary>
+    Public Sub RemoveProduct(productCodeName As String)
+        If mDOM.VBLibProducts IsNot Nothing AndAlso mDOM.VBLibProducts.Contains(productCodeName) Then mDOM.VBLibProducts.Remove(productCodeName)
+    End Sub
+
+    ''' <summary>
     ''' Marks the hot key deleted; with shouldSaveToXml the change is saved to the user's mappings.
     ''' </summary>
     Public Function RemoveHotKey(hotkeyName As String, shouldSaveToXml As Boolean) As Boolean _

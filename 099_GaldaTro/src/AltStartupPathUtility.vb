@@ -28,4 +28,54 @@ Public Class AltStartupPathUtility
         End Try
     End Function
 
+    ''' <summary>
+    ''' The folder of the program's Book and Sheet templates, under Excel's start-up folder.
+    ''' </summary>
+    Public Shared Function TemplateFolder() As String
+        Return IO.Path.Combine(mDOM.HostApp.StartupPath, "BelreVoXLTX")
+    End Function
+
+    ''' <summary>
+    ''' Points each installed Excel version's alternate start-up folder at TemplateFolder, so new
+    ''' workbooks and sheets take its templates; the path set before is kept to be restored.
+    ''' </summary>
+    Public Shared Sub SetAltStartupPaths()
+        Try
+            Dim lFolder As String = TemplateFolder()
+            For Each lVersion In ExcelVersionsInstalled()
+                Using lKey = OptionsKey(lVersion)
+                    Dim lCurrent As String = CStr(lKey.GetValue(AltStartup, ""))
+                    If String.Equals(lCurrent, lFolder, StringComparison.OrdinalIgnoreCase) Then Continue For
+                    lKey.SetValue(dmRegOldAltStartupPath, lCurrent)
+                    lKey.SetValue(AltStartup, lFolder)
+                End Using
+            Next
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Gives each installed Excel version back the alternate start-up folder that
+    ''' SetAltStartupPaths replaced (none, when there was none).
+    ''' </summary>
+    Public Shared Sub ResetAltStartupPaths()
+        Try
+            For Each lVersion In ExcelVersionsInstalled()
+                Using lKey = OptionsKey(lVersion)
+                    Dim lOld As Object = lKey.GetValue(dmRegOldAltStartupPath)
+                    If lOld Is Nothing Then Continue For
+                    If CStr(lOld) = "" Then lKey.DeleteValue(AltStartup, False) Else lKey.SetValue(AltStartup, lOld)
+                    lKey.DeleteValue(dmRegOldAltStartupPath, False)
+                End Using
+            Next
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+    Private Shared Function OptionsKey(vVersion As Integer) As Microsoft.Win32.RegistryKey
+        Return Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\" & vVersion & ".0\Excel\Options")
+    End Function
+
 End Class

@@ -668,6 +668,16 @@ Partial Public Class iWorkbook
         Return vWkb.ReadOnly
     End Function
 
+    ''' <summary>
+    ''' Copies a template file of the active template folder into AltStartupPathUtility's
+    ''' TemplateFolder, replacing the copy there.
+    ''' </summary>
+    Public Sub SyncTemplate(ByVal vTemplateDirectory As String, ByVal vFileName As String)
+        Dim lTarget As String = AltStartupPathUtility.TemplateFolder()
+        IO.Directory.CreateDirectory(lTarget)
+        IO.File.Copy(IO.Path.Combine(vTemplateDirectory, vFileName), IO.Path.Combine(lTarget, vFileName), True)
+    End Sub
+
 #Region "Try Get From Color Index"
 
     <DebuggerStepThrough()>

@@ -73,7 +73,7 @@ namespace EvtaTra.Utilities
 
                 var frame = new DispatcherFrame();
 
-                _mainDispatcher.BeginInvoke(new Action(() =>
+                _mainDispatcher.BeginInvoke(DispatcherPriority.Normal, new Action(() =>
                 {
                     using (_stateHandler.PushState())
                     {
@@ -104,7 +104,7 @@ namespace EvtaTra.Utilities
 
                 T retVal = default(T);
 
-                _mainDispatcher.BeginInvoke(new Action(() =>
+                _mainDispatcher.BeginInvoke(DispatcherPriority.Normal, new Action(() =>
                 {
                     using (_stateHandler.PushState())
                     {
