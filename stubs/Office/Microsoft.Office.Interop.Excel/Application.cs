@@ -32,6 +32,10 @@ namespace Microsoft.Office.Interop.Excel
         bool DisplayFormulaBar { get; set; }
         XlWindowState WindowState { get; set; }
 
+        /// <summary>The size of Excel's window in points.</summary>
+        double Width { get; set; }
+        double Height { get; set; }
+
         /// <summary>The user's name, the account's.</summary>
         string UserName { get; set; }
         bool ScreenUpdating { get; set; }
@@ -191,6 +195,8 @@ namespace Microsoft.Office.Interop.Excel
         public bool DisplayAlerts { get; set; } = true;
         public bool DisplayFormulaBar { get; set; } = true;
         public XlWindowState WindowState { get; set; } = XlWindowState.xlNormal;
+        public double Width { get; set; }
+        public double Height { get; set; }
         public string UserName { get; set; } = Environment.UserName;
         public bool ScreenUpdating { get; set; } = true;
         public bool Interactive { get; set; } = true;

@@ -57,6 +57,9 @@ namespace Microsoft.Office.Interop.Excel
         object Group([Optional] object Start, [Optional] object End, [Optional] object By, [Optional] object Periods);
         object Ungroup();
 
+        /// <summary>Fits the entire rows to the standard height, or the entire columns to their longest text.</summary>
+        object AutoFit();
+
         Validation Validation { get; }
 
         /// <summary>Deletes the cells; the cells below (xlShiftUp) or to the right (xlShiftToLeft) move in.</summary>
@@ -263,6 +266,26 @@ namespace Microsoft.Office.Interop.Excel
                     else
                         levels[line] = level - 1;
                 }
+            }
+            return true;
+        }
+
+        public object AutoFit()
+        {
+            if (WholeRows)
+            {
+                foreach (int row in RowNumbers)
+                    Sheet.RowHeights.Remove(row);
+                return true;
+            }
+            if (!WholeColumns)
+                throw A1.Error("AutoFit method of Range class failed: select entire rows or columns.");
+            foreach (int column in ColumnNumbers)
+            {
+                var cells = Sheet.UsedCells().Where(c => c.Column == column).Select(c => new RangeClass(Sheet, c.Row, column, c.Row, column)).ToList();
+                double width = cells.Select(c => Convert.ToString(c.Text).Length).DefaultIfEmpty(0).Max();
+                foreach (var cell in cells)
+                    cell.SetFormat("ColumnWidth", width);
             }
             return true;
         }

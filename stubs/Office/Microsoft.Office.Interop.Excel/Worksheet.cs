@@ -49,6 +49,9 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The notes on the sheet's cells.</summary>
         Comments Comments { get; }
 
+        /// <summary>The sheet's outline, whose levels ShowLevels shows.</summary>
+        Outline Outline { get; }
+
         bool ProtectContents { get; }
 
         /// <summary>Protects the cells; Unprotect takes the same password back.</summary>
@@ -237,6 +240,7 @@ namespace Microsoft.Office.Interop.Excel
         public Range Rows => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns, RangeUnit.Rows);
         public Range Columns => new RangeClass(this, 1, 1, A1.MaxRows, A1.MaxColumns, RangeUnit.Columns);
         public Names Names => new NamesClass(Book, this);
+        public Outline Outline => new OutlineClass(this);
         public Shapes Shapes => new ShapesClass(this);
 
         public void Paste([Optional] object Destination, [Optional] object Link)
