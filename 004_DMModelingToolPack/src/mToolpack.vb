@@ -19,6 +19,15 @@ Public Module mToolpack
     End Sub
 
     ''' <summary>
+    ''' Writes into vEnterHere the compound annual growth rate from the value of vStart to that of
+    ''' vEnd over vPeriods periods, as a percentage.
+    ''' </summary>
+    Public Sub InsertCAGR(ByVal vEnterHere As Excel.Range, ByVal vStart As Excel.Range, ByVal vEnd As Excel.Range, ByVal vPeriods As Integer)
+        vEnterHere.Formula = "=(" & vEnd.Address(False, False, Excel.XlReferenceStyle.xlA1, vEnd.Worksheet IsNot vEnterHere.Worksheet) & "/" & vStart.Address(False, False, Excel.XlReferenceStyle.xlA1, vStart.Worksheet IsNot vEnterHere.Worksheet) & ")^(1/" & vPeriods & ")-1"
+        vEnterHere.NumberFormat = "0.0%"
+    End Sub
+
+    ''' <summary>
     ''' Builds a lookup table at vOutput (its top-left cell) over vCaseCount cases, stacked one row
     ''' each from vFirstCase (a case's row of periods): a row linking to each case, then the bottom
     ''' row choosing, period by period, the case the trigger cell (vTrigger) names by its number.
