@@ -52,8 +52,8 @@ Public Class LinkItemInfo
     Dim linkdata = mStore.LinkDataForCell(cell, False)
     If linkdata IsNot Nothing Then
 
-      'Decrypt the XML data
-      Dim strXml As String = mDOM.oDMVBLib.iEncrypt2(False).DMDecodeString(linkdata.LinkXMLEncrypted, EvtaTra.DMConstants.DMEncryptionKey)
+      'Decrypt the XML data (the link XML this product stores, mStore.StoreLinkedItem, is plain)
+      Dim strXml As String = If(linkdata.LinkXMLEncrypted.StartsWith("<"), linkdata.LinkXMLEncrypted, mDOM.oDMVBLib.iEncrypt2(False).DMDecodeString(linkdata.LinkXMLEncrypted, EvtaTra.DMConstants.DMEncryptionKey))
 
       'Look for info on Link Items that are specific to a certain type of Cell
       _hasContextComments = strXml.Contains(linkItemSignatures.CommentSignature)

@@ -57,6 +57,7 @@ Public Class XLinkCommandsTests
         Assert.Equal("Sheet1!B2", piece.FullAddress)
         Assert.Equal("120", piece.PieceValue)
         Assert.Equal("Annual report.pdf", piece.SourceFileName)
+        Assert.True(New diUndoRedo().GetRangeLinkItemInfo(_sheet.Range("B2")).HasLinks)
     End Sub
 
     <Fact>
