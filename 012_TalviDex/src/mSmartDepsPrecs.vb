@@ -242,6 +242,7 @@ ErrHandler:
     ''' activated first); with vFocusExcel, Excel's window takes the focus from vWindow.
     ''' </summary>
     Friend Sub SelectAndFocusOnRangeBehindSAWindow(ByVal vRange As Excel.Range, ByVal vWindow As System.Windows.Window, ByVal vFocusExcel As Boolean)
+        If _prevCell Is Nothing Then _prevCell = HostApp.ActiveCell
         CType(vRange.Worksheet.Parent, Excel.Workbook).Activate()
         vRange.Worksheet.Activate()
         vRange.Select()

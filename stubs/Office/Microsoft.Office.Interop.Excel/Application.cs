@@ -70,6 +70,10 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The active workbook's window; this stand-in opens none.</summary>
         Window ActiveWindow { get; }
 
+        /// <summary>The area a window may take in Excel's window, in points; the stand-in's is the screen's working area.</summary>
+        double UsableWidth { get; }
+        double UsableHeight { get; }
+
         /// <summary>The built-in dialogs; the stand-in's are cancelled at once.</summary>
         Dialogs Dialogs { get; }
 
@@ -257,6 +261,8 @@ namespace Microsoft.Office.Interop.Excel
             return union;
         }
         public Window ActiveWindow => null;
+        public double UsableWidth => System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width * 0.75;
+        public double UsableHeight => System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height * 0.75;
         public Dialogs Dialogs { get; } = new DialogsClass();
 
         public void SendKeys(object Keys, [Optional] object Wait)

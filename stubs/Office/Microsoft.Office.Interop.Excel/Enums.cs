@@ -142,7 +142,8 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlBuiltInDialog
     {
         xlDialogWorkbookMove = 282,
-        xlDialogSaveAs = 5
+        xlDialogSaveAs = 5,
+        xlDialogRun = 17
     }
 
     public enum XlFileFormat
@@ -251,6 +252,7 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlDeleteShiftDirection { xlShiftUp = -4162, xlShiftToLeft = -4159 }
     public enum XlInsertFormatOrigin { xlFormatFromLeftOrAbove = 0, xlFormatFromRightOrBelow = 1 }
     public enum XlYesNoGuess { xlGuess = 0, xlYes = 1, xlNo = 2 }
+    public enum XlListObjectSourceType { xlSrcExternal = 0, xlSrcRange = 1, xlSrcXml = 2, xlSrcQuery = 3, xlSrcModel = 4 }
     public enum XlSortMethod { xlPinYin = 1, xlStroke = 2 }
     public enum XlSortOrientation { xlSortColumns = 1, xlSortRows = 2 }
     public enum XlSaveAsAccessMode { xlNoChange = 1, xlShared = 2, xlExclusive = 3 }

@@ -10,5 +10,8 @@ namespace Microsoft.Office.Interop.Excel
         Range Range { get; }
         dynamic TableStyle { get; }
         ListColumns ListColumns { get; }
+
+        /// <summary>Turns the table back into plain cells.</summary>
+        void Unlist();
     }
 }

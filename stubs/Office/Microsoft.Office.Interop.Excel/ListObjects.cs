@@ -9,11 +9,19 @@ namespace Microsoft.Office.Interop.Excel
     public interface ListObjects : IEnumerable
     {
         int Count { get; }
+
+        /// <summary>Makes a table of the cells; the stand-in makes no tables and refuses.</summary>
+        ListObject Add(XlListObjectSourceType SourceType = XlListObjectSourceType.xlSrcRange, object Source = null, object LinkSource = null, XlYesNoGuess XlListObjectHasHeaders = XlYesNoGuess.xlGuess, object Destination = null);
     }
 
     public class ListObjectsClass : ListObjects
     {
         public int Count => 0;
+
+        public ListObject Add(XlListObjectSourceType SourceType = XlListObjectSourceType.xlSrcRange, object Source = null, object LinkSource = null, XlYesNoGuess XlListObjectHasHeaders = XlYesNoGuess.xlGuess, object Destination = null)
+        {
+            throw A1.Error("Add method of ListObjects class failed: the stand-in makes no tables.");
+        }
         public IEnumerator GetEnumerator() => new ListObject[0].GetEnumerator();
     }
 }

@@ -57,6 +57,9 @@ namespace Microsoft.Office.Interop.Excel
         object Group([Optional] object Start, [Optional] object End, [Optional] object By, [Optional] object Periods);
         object Ungroup();
 
+        /// <summary>The outline level of the range's first entire row (or column): 1 when it is not grouped.</summary>
+        dynamic OutlineLevel { get; set; }
+
         /// <summary>Fits the entire rows to the standard height, or the entire columns to their longest text.</summary>
         object AutoFit();
 
@@ -288,6 +291,29 @@ namespace Microsoft.Office.Interop.Excel
                     cell.SetFormat("ColumnWidth", width);
             }
             return true;
+        }
+
+        public dynamic OutlineLevel
+        {
+            get
+            {
+                var (levels, lines) = OutlineLines("OutlineLevel");
+                return (levels.TryGetValue(lines[0], out int level) ? level : 0) + 1;
+            }
+            set
+            {
+                int level = Convert.ToInt32(value, CultureInfo.InvariantCulture);
+                if (level < 1 || level > 8)
+                    throw A1.Error("Unable to set the OutlineLevel property of the Range class.");
+                var (levels, lines) = OutlineLines("OutlineLevel");
+                foreach (int line in lines)
+                {
+                    if (level == 1)
+                        levels.Remove(line);
+                    else
+                        levels[line] = level - 1;
+                }
+            }
         }
 
         private (Dictionary<int, int>, List<int>) OutlineLines(string method)
