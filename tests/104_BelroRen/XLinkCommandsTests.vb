@@ -141,6 +141,21 @@ Public Class XLinkCommandsTests
     End Sub
 
     <Fact>
+    Public Sub InsertingCopiedCellsMovesTheCellsBelowDownAndPastesWithTheLinks()
+        SendSource("B2", "120")
+        _sheet.Range("B5").Formula = "below"
+        _sheet.Range("B2").Select()
+        _global.DMCopy()
+        _sheet.Range("B5").Select()
+
+        _global.DMInsertCopiedCells()
+
+        Assert.Equal(120.0, CDbl(_sheet.Range("B5").Value))
+        Assert.Equal("below", _sheet.Range("B6").Formula)
+        Assert.Equal({"Sheet1!B2", "Sheet1!B5"}, LinkedPieces().Select(Function(p) p.FullAddress).OrderBy(Function(a) a))
+    End Sub
+
+    <Fact>
     Public Sub FillDownAndRightFromASingleCellTakeTheNeighboursValueAndLink()
         SendSource("B2", "120")
         _sheet.Range("B3").Select()
