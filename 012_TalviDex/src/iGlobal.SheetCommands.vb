@@ -1,6 +1,6 @@
 ''' <summary>
-''' The sheet, window, table and row/column commands (mSheetCommands) and the style toggles' popup
-''' menus, as the dispatcher calls them. Each catches and logs its exceptions.
+''' The sheet, window, table and row/column commands (mSheetCommands), as the dispatcher calls
+''' them. Each catches and logs its exceptions.
 ''' </summary>
 Partial Public Class iGlobal
 
@@ -144,50 +144,5 @@ Partial Public Class iGlobal
     Public Sub RunMacro()
         RunLogged(Sub() mDOM.HostApp.Dialogs(Microsoft.Office.Interop.Excel.XlBuiltInDialog.xlDialogRun).Show())
     End Sub
-
-    ''' <summary>
-    ''' The product holds no number format clean-up: the request is logged and nothing changes.
-    ''' </summary>
-    Public Sub CleanUpNumberFormats()
-        EvtaTra.Utilities.Logger.LogError("No FastTrack command cleans up number formats")
-    End Sub
-
-    ''' <summary>
-    ''' The product holds no custom macros: the number is logged and nothing runs.
-    ''' </summary>
-    Public Sub RunCustomMacro(vIndex As Object)
-        EvtaTra.Utilities.Logger.LogError("No custom macro " & CStr(vIndex))
-    End Sub
-
-    ''' <summary>
-    ''' The popup menu of the user's style or colour toggle named vToggleName (a field of the user
-    ''' settings, e.g. "GeneralStyleToggle"): one button for each of its styles (colours), labelled
-    ''' with its name (colour), its place in the toggle as tag, running vActionID. Empty when the
-    ''' toggle is not set or the menu can't be made.
-    ''' </summary>
-    Public Function TogglePopupMenu(vToggleName As String, vActionID As String) As String
-        Try
-            Dim toggle As Object = GetType(cUserSettings).GetField(vToggleName).GetValue(mDOM.UserSettings)
-            Dim labels As New List(Of String)
-            If TypeOf toggle Is cStyleToggle Then
-                labels = CType(toggle, cStyleToggle).Styles.GetStyleNames()
-            ElseIf TypeOf toggle Is StyleToggleBase Then
-                labels = CType(toggle, StyleToggleBase).Styles.GetStyleNames()
-            ElseIf TypeOf toggle Is cLongToggle Then
-                For Each setting As Object In CType(toggle, cLongToggle).Settings
-                    labels.Add(CStr(setting))
-                Next
-            End If
-            Dim menu As New System.Text.StringBuilder
-            For i As Integer = 0 To labels.Count - 1
-                menu.Append("<button label=""" & System.Security.SecurityElement.Escape(labels(i)) & """ tag=""" & (i + 1) & """>" &
-                            "<Actions><Action ActionID=""" & vActionID & """ /></Actions></button>")
-            Next
-            Return menu.ToString()
-        Catch ex As Exception
-            EvtaTra.Utilities.Logger.LogError(ex)
-            Return ""
-        End Try
-    End Function
 
 End Class

@@ -205,10 +205,11 @@ Module mSheetCommands
     ''' </summary>
     Public Sub ApplyRightIndentToggle()
         Dim selection As Excel.Range = DMSelection(True)
-        If selection Is Nothing OrElse UserSettings.RightIndentToggle Is Nothing Then Return
+        Dim toggle As cLongToggle = LoadedUserSettings().RightIndentToggle
+        If selection Is Nothing OrElse toggle Is Nothing Then Return
         Dim first As Excel.Range = selection.Cells(1, 1)
         Dim current As Integer = If(CInt(first.HorizontalAlignment) = Excel.XlHAlign.xlHAlignRight, CInt(first.IndentLevel), 0)
-        Dim indent As Integer? = NextLongToggleSetting(UserSettings.RightIndentToggle, current)
+        Dim indent As Integer? = NextLongToggleSetting(toggle, current)
         If Not indent.HasValue Then Return
         selection.HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
         selection.IndentLevel = indent.Value
@@ -294,7 +295,8 @@ Module mSheetCommands
     ''' Applies the next table style of the user's table style toggle (1 to 5) to the selected table.
     ''' </summary>
     Public Sub ApplyMyTableStyleToggle(vNumber As Integer)
-        Dim toggle As cTableStyleToggle = {UserSettings.MyTableStyleToggle1, UserSettings.MyTableStyleToggle2, UserSettings.MyTableStyleToggle3, UserSettings.MyTableStyleToggle4, UserSettings.MyTableStyleToggle5}(vNumber - 1)
+        Dim settings As cUserSettings = LoadedUserSettings()
+        Dim toggle As cTableStyleToggle = {settings.MyTableStyleToggle1, settings.MyTableStyleToggle2, settings.MyTableStyleToggle3, settings.MyTableStyleToggle4, settings.MyTableStyleToggle5}(vNumber - 1)
         Dim table As Excel.Range = SelectedTable()
         If toggle Is Nothing OrElse table Is Nothing Then Return
         toggle.Apply(New StyleInformation(table, 0, cRowColumnStyleToggle.Orientation.Row, toggle.Styles))
@@ -323,7 +325,7 @@ Module mSheetCommands
     Public Sub PasteRowColInfo()
         Dim selection As Excel.Range = DMSelection(True)
         If selection Is Nothing OrElse _copiedRows Is Nothing Then Return
-        Dim settings As cUserSettings = UserSettings
+        Dim settings As cUserSettings = LoadedUserSettings()
         If settings.bPasteRowInfo Then
             For i As Integer = 0 To _copiedRows.Count - 1
                 Dim cell As Excel.Range = selection.Cells(1, 1).Offset(i, 0)

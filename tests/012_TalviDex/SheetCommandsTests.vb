@@ -166,18 +166,4 @@ Public Class SheetCommandsTests
         Assert.Equal("=A1*2", CStr(_sheet.Range("D5").Formula))
         Assert.Equal("=$A$2+A1", CStr(_sheet.Range("D6").Formula))
     End Sub
-
-    <Fact>
-    Public Sub TogglePopupMenuListsTheToggleStylesAsButtons()
-        Dim toggle As New TalviDex.cStyleToggle()
-        toggle.Styles.Add(New TalviDex.cStyle With {.FriendlyName = "Comma"})
-        toggle.Styles.Add(New TalviDex.cStyle With {.FriendlyName = "A&B"})
-        TalviDex.mDOM.UserSettings.GeneralStyleToggle = toggle
-
-        Dim menu As String = _global.TogglePopupMenu("GeneralStyleToggle", "RalroMexExcel.ApplyGeneralStyleToggle")
-        Dim buttons = System.Xml.Linq.XElement.Parse("<menu>" & menu & "</menu>").Elements("button").ToList()
-        Assert.Equal({"Comma", "A&B"}, buttons.Select(Function(b) b.Attribute("label").Value).ToArray())
-        Assert.Equal("2", buttons(1).Attribute("tag").Value)
-        Assert.Equal("RalroMexExcel.ApplyGeneralStyleToggle", buttons(0).Element("Actions").Element("Action").Attribute("ActionID").Value)
-    End Sub
 End Class
