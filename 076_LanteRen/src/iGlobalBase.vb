@@ -42,8 +42,19 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("QuickSendPPT: the Word linking engine is not in the first commit")
     End Function
 
+    ''' <summary>
+    ''' The Excel selection imported as the destination type asked for (a cell's text, an embedded
+    ''' sheet, chart or graph); unchanged, as a picture of the range or chart.
+    ''' </summary>
     Public Overridable Function QuickGrab(vFromXL As Boolean, Optional vNameToUse As String = "", Optional vAutoKillBMs As Boolean = False, Optional vAskedReScaling As Boolean = False, Optional vRestoreFullScale As Boolean = False, Optional vOKToReplaceSel As Boolean = False, Optional vForceShapeType As Integer = 0) As Integer
-        Throw New NotImplementedException("QuickGrab: the Word linking engine is not in the first commit")
+        Select Case vForceShapeType
+            Case DMVBLibB.mConst.dmDestText : Return LinkText(vNameToUse, mWordLink.gcDestTypeText)
+            Case DMVBLibB.mConst.dmDestEmbXLS : Return ImportXLRangeAsXLS(vFromXL, vNameToUse)
+            Case DMVBLibB.mConst.dmDestEmbXLC : Return ImportXLRangeAsXLC(vFromXL, vNameToUse, vOKToReplaceSel)
+            Case DMVBLibB.mConst.dmDestMSGraph : Return ImportXLRangeAsMSGraph(vFromXL, vNameToUse)
+        End Select
+        If TypeOf mXLA.GetXL(False)?.Selection Is Microsoft.Office.Interop.Excel.Range Then ImportTableFromXLAsPicture() Else ImportChartFromXLAsPicture()
+        Return 1
     End Function
 
     Public Overridable Sub ImportTableFromXLAsPicture()
@@ -237,7 +248,7 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function ViewSourceCaption() As String
-        Throw New NotImplementedException("ViewSourceCaption: the Word linking engine is not in the first commit")
+        Return mMenus.gcViewSourceCaption
     End Function
 
     Public Overridable Function UpdateCaption() As String
@@ -544,20 +555,24 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("UpdateEmbWordTable: the Word linking engine is not in the first commit")
     End Function
 
+    ''' <summary>
+    ''' Whether linked items are to be highlighted, the user's setting (off while not set), and
+    ''' whether the events that highlight them are on.
+    ''' </summary>
     Public Overridable Sub ToggleHighlightLinks()
-        Throw New NotImplementedException("ToggleHighlightLinks: the Word linking engine is not in the first commit")
+        SetHighlightLinks(Not HighlightLinks())
     End Sub
 
     Public Overridable Function HighlightLinks() As Boolean
-        Throw New NotImplementedException("HighlightLinks: the Word linking engine is not in the first commit")
+        Return CBool(mPL.ReadSetting(mConst.dmRegHighlightLinks, False))
     End Function
 
     Public Overridable Function HighlightLinksEventsOn() As Boolean
-        Throw New NotImplementedException("HighlightLinksEventsOn: the Word linking engine is not in the first commit")
+        Return CBool(mPL.ReadSetting(mConst.dmRegHighlightLinksEventsOn, False))
     End Function
 
     Public Overridable Sub SetHighlightLinks(vVal As Boolean)
-        Throw New NotImplementedException("SetHighlightLinks: the Word linking engine is not in the first commit")
+        mPL.WriteSetting(mConst.dmRegHighlightLinks, vVal)
     End Sub
 
     Public Overridable Sub HighlightFileLinks(Optional vDoc As Document = Nothing, Optional vLinkedItems As Object = Nothing)
@@ -568,24 +583,32 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("ScaleShape: the Word linking engine is not in the first commit")
     End Sub
 
+    ''' <summary>The prefix of the hot keys' labels on keyboard buttons.</summary>
     Public Overridable Function dmHotKeyPrefix() As String
-        Throw New NotImplementedException("dmHotKeyPrefix: the Word linking engine is not in the first commit")
+        Return mConst.dmHotKeyPrefix
     End Function
 
+    ''' <summary>The keys the user set for scaling a picture up and down ("" while none is set).</summary>
     Public Overridable Function ScalePictureUpKey() As String
-        Throw New NotImplementedException("ScalePictureUpKey: the Word linking engine is not in the first commit")
+        Return CStr(mPL.ReadSetting(mConst.dmRegScalePictureUpKey, ""))
     End Function
 
     Public Overridable Function ScalePictureDownKey() As String
-        Throw New NotImplementedException("ScalePictureDownKey: the Word linking engine is not in the first commit")
+        Return CStr(mPL.ReadSetting(mConst.dmRegScalePictureDownKey, ""))
     End Function
 
     Public Overridable Function WarnHaltTrackChanges() As Boolean
         Return False
     End Function
 
+    ''' <summary>
+    ''' Excel's sends: the arguments {selection direction, graph alert, timeout skip, destination
+    ''' type, skip prompt}, or the name to use (export by name, as a picture).
+    ''' </summary>
     Public Overridable Function QuickGrabFromXL(Optional vArgs As Object = Nothing) As Integer
-        Throw New NotImplementedException("QuickGrabFromXL: the Word linking engine is not in the first commit")
+        Dim lArgs As Object() = TryCast(vArgs, Object())
+        If lArgs IsNot Nothing Then Return QuickGrab(True, vForceShapeType:=CInt(lArgs(3)))
+        Return QuickGrab(True, If(TryCast(vArgs, String), ""))
     End Function
 
     Public Overridable Function ImportXLRangeAsXLS(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "") As Integer
@@ -605,7 +628,7 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function BuildTabbedTableCalledFromXL(Optional vArgs As Object = Nothing) As Integer
-        Return BuildTabbedTable(True, vNameToUse:=If(vArgs Is Nothing, "", CStr(vArgs)))
+        Return BuildTabbedTable(True, vNameToUse:=If(TryCast(vArgs, String), ""))
     End Function
 
     Public Overridable Function BuildWordTableCalledFromPPT(Optional vArgs As Object = Nothing)

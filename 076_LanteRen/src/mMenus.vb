@@ -28,6 +28,7 @@ Friend Module mMenus
     Friend Const gcImportCellAsTextCaption = "Ce&ll as Text"
     Friend Const gcImportByNameCaption = "Import By &Name..."
     Friend Const gcUpdateCaption = "&Update"
+    Friend Const gcViewSourceCaption = "&View Source"
 
     Friend Const gcToFitPageColumnWidthCaption = "To &Fit Page/Column Width"
 

@@ -22,6 +22,24 @@ Friend Module mPL
         ResolveVersion = vVal
     End Sub
 
+    ''' <summary>
+    ''' The user's settings, kept by the director's settings manager under the company's prefix;
+    ''' one not set (or no manager yet) gives vDefault.
+    ''' </summary>
+    Public Function ReadSetting(ByVal vName As String, ByVal vDefault As Object) As Object
+        Dim lValue As Object = Nothing
+        Try
+            CType(mDOM.SettingsMgr, Global.DMCoiCom.SettingsMgr).GetSetting(mConst.dmCompany & "." & vName, lValue)
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogWarning("Setting " & vName & " not read: " & ex.Message)
+        End Try
+        Return If(lValue Is Nothing OrElse CStr(lValue) = "", vDefault, lValue)
+    End Function
+
+    Public Sub WriteSetting(ByVal vName As String, ByVal vValue As Object)
+        CType(mDOM.SettingsMgr, Global.DMCoiCom.SettingsMgr).SetSetting(mConst.dmCompany & "." & vName, vValue)
+    End Sub
+
     'the name of the active template
     Public Function ActiveTemplateName() As String
 
