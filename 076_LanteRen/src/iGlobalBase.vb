@@ -15,16 +15,18 @@ Imports Word = Microsoft.Office.Interop.Word
 ''' </summary>
 Partial Public Class iGlobalBase
 
+    ''' <summary>
+    ''' The menus are the ribbon's, which keeps their state and takes them away (as PowerPoint's
+    ''' add-in's DMMenuState); building them takes the last colours used from the settings.
+    ''' </summary>
     Public Overridable Sub CreateDMMenus()
-        Throw New NotImplementedException("CreateDMMenus: the Word linking engine is not in the first commit")
+        mMenus.CreateDMMenus()
     End Sub
 
     Public Overridable Sub DeleteDMMenus()
-        Throw New NotImplementedException("DeleteDMMenus: the Word linking engine is not in the first commit")
     End Sub
 
     Public Overridable Sub DMMenuState()
-        Throw New NotImplementedException("DMMenuState: the Word linking engine is not in the first commit")
     End Sub
 
     Public Overridable Function GetLinkedItems(vSelection As Word.Selection) As Object
@@ -200,8 +202,17 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("ShapeFlip: the Word linking engine is not in the first commit")
     End Sub
 
+    ''' <summary>
+    ''' Each picture selected takes the width of the page's text column, its height in proportion;
+    ''' a narrower one grows only when the user's setting says so (ScaleUpToFit).
+    ''' </summary>
     Public Overridable Sub ScaleShapeToFit()
-        Throw New NotImplementedException("ScaleShapeToFit: the Word linking engine is not in the first commit")
+        Dim lWidth As Single = mDOM.HostApp.ActiveDocument.PageSetup.TextColumns.Width
+        For Each lShape As Word.InlineShape In mDOM.HostApp.Selection.InlineShapes
+            If lShape.Width < lWidth AndAlso Not CBool(mPL.ReadSetting(mConst.dmRegScaleUpToFit, False)) Then Continue For
+            lShape.Height = lShape.Height * lWidth / lShape.Width
+            lShape.Width = lWidth
+        Next
     End Sub
 
     Public Overridable Sub ManageVersion()

@@ -41,6 +41,10 @@ Friend Module mMenus
 
     Private gColors As Collection
 
+    Friend Sub CreateDMMenus()
+        SetLastColorSettings()
+    End Sub
+
     Private Sub SetLastColorSettings()
       ' The first three keys are the ones written by the SetLast*Color setters in mPL; change them
       ' together. SettingsMgr must hold a DMCoiCom.SettingsMgr or Nothing, or the cast throws.

@@ -19,6 +19,7 @@ Friend Module mStart
         If mDOM.oDMVBLib Is Nothing Then mDOM.oDMVBLib = New diDMVBLib
         If mDOM.oDMLinkLib Is Nothing Then mDOM.oDMLinkLib = New diDMLinkLib
         If mDOM.WordHolder Is Nothing Then mDOM.WordHolder = New cWord
+        mMenus.CreateDMMenus()
         rOK = True
     End Sub
 

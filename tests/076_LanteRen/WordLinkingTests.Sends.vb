@@ -2,7 +2,8 @@ Imports Xunit
 
 ''' <summary>
 ''' Excel's sends to Word (TalnoNia hands its selection on with the destination type or the
-''' table's layout) and the highlight toggle.
+''' table's layout), the highlight toggle, the last colours the menus take from the settings and
+''' pictures scaled to the text's width.
 ''' </summary>
 Partial Public Class WordLinkingTests
 
@@ -29,5 +30,45 @@ Partial Public Class WordLinkingTests
         _global.ToggleHighlightLinks()
         Assert.False(_global.HighlightLinks())
     End Sub
+
+    <Fact>
+    Public Sub TheMenusTakeTheLastColourUsedFromTheSettings()
+        mPL.WriteSetting("WDLastFillColor", 12345)
+
+        _global.CreateDMMenus()
+        _global.ApplyFillColor()
+
+        Assert.Equal(12345, CInt(_word.Selection.Shading.BackgroundPatternColor))
+    End Sub
+
+    <Fact>
+    Public Sub PicturesScaledToFitTakeTheTextsWidthAndGrowOnlyWhenTheSettingSays()
+        Dim wide As String = Picture(720, 360), narrow As String = Picture(96, 48)
+        Try
+            Dim big = _document.Content.InlineShapes.AddPicture(wide)
+            Dim small = _document.Content.InlineShapes.AddPicture(narrow)
+            Dim smallWidth As Single = small.Width
+            _word.Selection.SetRange(0, 1)
+
+            _global.ScaleShapeToFit()
+            Assert.Equal((468.0F, 234.0F), (big.Width, big.Height))
+            Assert.Equal(smallWidth, small.Width)
+
+            mPL.WriteSetting(mConst.dmRegScaleUpToFit, True)
+            _global.ScaleShapeToFit()
+            Assert.Equal((468.0F, 234.0F), (small.Width, small.Height))
+        Finally
+            IO.File.Delete(wide)
+            IO.File.Delete(narrow)
+        End Try
+    End Sub
+
+    Private Shared Function Picture(width As Integer, height As Integer) As String
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "LanteRenPicture" & Guid.NewGuid().ToString("N") & ".png")
+        Using bitmap As New System.Drawing.Bitmap(width, height)
+            bitmap.Save(file, System.Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Return file
+    End Function
 
 End Class

@@ -36,6 +36,8 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The document's variables: names with text values kept in the document.</summary>
         Variables Variables { get; }
+
+        PageSetup PageSetup { get; }
     }
 
     [ComImport, Guid("813B2BA3-E267-4E96-8AD7-D075E54C170B")]
@@ -92,6 +94,8 @@ namespace Microsoft.Office.Interop.Word
         public Tables Tables { get; }
 
         public Variables Variables { get; } = new VariablesClass();
+
+        public PageSetup PageSetup { get; } = new PageSetupClass();
 
         public object Container => throw new COMException("This document is not embedded in another.");
 

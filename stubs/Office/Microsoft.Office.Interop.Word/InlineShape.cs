@@ -13,6 +13,10 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The picture's border; the stand-in's pictures have none.</summary>
         LineFormat Line { get; }
+
+        /// <summary>The picture's size in points: at first, the file's image at its resolution.</summary>
+        float Width { get; set; }
+        float Height { get; set; }
     }
 
     /// <summary>A picture in a document's text.</summary>
@@ -25,7 +29,15 @@ namespace Microsoft.Office.Interop.Word
             _document = document;
             Position = position;
             AlternativeText = System.IO.Path.GetFileName(fileName);
+            using (var image = System.Drawing.Image.FromFile(fileName))
+            {
+                Width = image.Width * 72f / image.HorizontalResolution;
+                Height = image.Height * 72f / image.VerticalResolution;
+            }
         }
+
+        public float Width { get; set; }
+        public float Height { get; set; }
 
         internal int Position { get; }
 
