@@ -9,9 +9,10 @@ Imports Word = Microsoft.Office.Interop.Word
 ''' The members that iGlobal overrides (each run on an STA thread, a failure logged). The captions
 ''' come from mMenus; the customization hooks (NoDM, OnDM, Suppress, Hide) answer "no customization"
 ''' here, for a derived product to override. Word tables and texts linked to Excel ranges are
-''' mWordLink's; the colours apply to the selection. The members whose logic is not in the first
-''' commit (pictures and embedded objects, PowerPoint, the windows left out of the build, menus,
-''' highlighting, scaling, cut and paste, macros) raise NotImplementedException, which iGlobal logs.
+''' mWordLink's; the colours apply to the selection; settings are the director's (mPL.ReadSetting).
+''' The members whose logic is not in the first commit (pictures and embedded objects, PowerPoint,
+''' the windows left out of the build, drawing highlights, scaling by a step, cut and paste,
+''' macros, auto-formats, the text check) raise NotImplementedException, which iGlobal logs.
 ''' </summary>
 Partial Public Class iGlobalBase
 
@@ -60,11 +61,11 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Sub ImportTableFromXLAsPicture()
-        Throw New NotImplementedException("ImportTableFromXLAsPicture: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("ImportTableFromXLAsPicture: the Office stand-in draws no pictures and has no clipboard")
     End Sub
 
     Public Overridable Sub ImportChartFromXLAsPicture()
-        Throw New NotImplementedException("ImportChartFromXLAsPicture: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("ImportChartFromXLAsPicture: the Office stand-in draws no pictures and has no clipboard")
     End Sub
 
     Public Overridable Sub ImportCellFromXLAsText()
@@ -113,7 +114,7 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Sub CheckLinkedText()
-        Throw New NotImplementedException("CheckLinkedText: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("CheckLinkedText: what the text check compares and reports is in no file")
     End Sub
 
     Public Overridable Sub ImportByName()
@@ -233,23 +234,23 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub CutEvent()
-        Throw New NotImplementedException("CutEvent: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("CutEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
     End Sub
 
     Public Overridable Sub CopyEvent()
-        Throw New NotImplementedException("CopyEvent: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("CopyEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
     End Sub
 
     Public Overridable Sub BeforePasteEvent()
-        Throw New NotImplementedException("BeforePasteEvent: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("BeforePasteEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
     End Sub
 
     Public Overridable Function PasteWillChangeTables() As Boolean
-        Throw New NotImplementedException("PasteWillChangeTables: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("PasteWillChangeTables: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
     End Function
 
     Public Overridable Sub AfterPasteEvent()
-        Throw New NotImplementedException("AfterPasteEvent: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("AfterPasteEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
     End Sub
 
     Public Overridable Function LinkedItemsInDoc(Optional vDoc As Word.Document = Nothing, Optional vForPaste As Boolean = False, Optional vLoad As Boolean = False, Optional vOnlyTextTables As Boolean = False, Optional vPrompt As Boolean = False, Optional ByRef rCancel As Boolean = False) As iCollection
@@ -435,19 +436,19 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Sub RunMacros(vMacros As String)
-        Throw New NotImplementedException("RunMacros: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("RunMacros: how the macros are listed in vMacros is in no file")
     End Sub
 
     Public Overridable Function AutoFormatTable() As Boolean
-        Throw New NotImplementedException("AutoFormatTable: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("AutoFormatTable: the table formats (the NormalTable* settings) have no defaults in any file")
     End Function
 
     Public Overridable Function AutoFormatLargeTable() As Boolean
-        Throw New NotImplementedException("AutoFormatLargeTable: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("AutoFormatLargeTable: the table formats (the LargeTable* settings) have no defaults in any file")
     End Function
 
     Public Overridable Sub AutoFitTableStep2()
-        Throw New NotImplementedException("AutoFitTableStep2: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("AutoFitTableStep2: the table formats it follows have no defaults in any file")
     End Sub
 
     Public Overridable Function BreakOutImportMenus() As Boolean
@@ -587,11 +588,11 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub HighlightFileLinks(Optional vDoc As Document = Nothing, Optional vLinkedItems As Object = Nothing)
-        Throw New NotImplementedException("HighlightFileLinks: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("HighlightFileLinks: how Word shows a linked item highlighted, and the LinkHighlightColor setting's default, are in no file")
     End Sub
 
     Public Overridable Sub ScaleShape(Optional vRange As Range = Nothing, Optional vUp As Boolean = True)
-        Throw New NotImplementedException("ScaleShape: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("ScaleShape: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
     End Sub
 
     ''' <summary>The prefix of the hot keys' labels on keyboard buttons.</summary>
@@ -659,11 +660,11 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub ScaleShapeUp()
-        Throw New NotImplementedException("ScaleShapeUp: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("ScaleShapeUp: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
     End Sub
 
     Public Overridable Sub ScaleShapeDown()
-        Throw New NotImplementedException("ScaleShapeDown: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("ScaleShapeDown: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
     End Sub
 
     Public Overridable Function QuickSendPPTFromPPT(Optional vArgs As Object = Nothing) As Integer
