@@ -28,6 +28,27 @@ Public Module mToolpack
     End Sub
 
     ''' <summary>
+    ''' Adds a growth driver to a line item's projected cells (vProjected, one row, a cell a period):
+    ''' a row of growth rates inserted under it, each starting at the growth of the last period before
+    ''' the projection (0 when it has none), and each projected cell the period before it grown by the
+    ''' rate under it. Returns the rates.
+    ''' </summary>
+    Public Function AddGrowthDriver(ByVal vProjected As Excel.Range, ByVal vDecimals As Integer) As Excel.Range
+        vProjected.Offset(1, 0).EntireRow.Insert()
+        Dim rates As Excel.Range = vProjected.Offset(1, 0)
+        Dim last As Excel.Range = vProjected.Cells(1, 1).Offset(0, -1)
+        Dim growth As Double = 0
+        If last.Column > 1 AndAlso IsNumeric(last.Value) AndAlso IsNumeric(last.Offset(0, -1).Value) AndAlso Val(last.Offset(0, -1).Value) <> 0 Then growth = CDbl(last.Value) / CDbl(last.Offset(0, -1).Value) - 1
+        rates.Value = growth
+        rates.NumberFormat = If(vDecimals > 0, "0." & New String("0"c, vDecimals), "0") & "%"
+        For column As Integer = 1 To vProjected.Columns.Count
+            Dim cell As Excel.Range = vProjected.Cells(1, column)
+            cell.Formula = "=" & cell.Offset(0, -1).Address(False, False) & "*(1+" & CType(rates.Cells(1, column), Excel.Range).Address(False, False) & ")"
+        Next
+        Return rates
+    End Function
+
+    ''' <summary>
     ''' Builds a lookup table at vOutput (its top-left cell) over vCaseCount cases, stacked one row
     ''' each from vFirstCase (a case's row of periods): a row linking to each case, then the bottom
     ''' row choosing, period by period, the case the trigger cell (vTrigger) names by its number.

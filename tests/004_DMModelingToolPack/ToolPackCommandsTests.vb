@@ -23,4 +23,19 @@ Public Class ToolPackCommandsTests
         Assert.Equal("=(F2/B2)^(1/4)-1", CStr(_sheet.Range("H2").Formula))
         Assert.Equal("0.0%", CStr(_sheet.Range("H2").NumberFormat))
     End Sub
+
+    <Fact>
+    Public Sub AGrowthDriverInsertsTheRatesUnderTheLineItemAndGrowsEachPeriodByItsRate()
+        _sheet.Range("B2").Value = 100
+        _sheet.Range("C2").Value = 110
+        _sheet.Range("A3").Value = "Next line item"
+
+        DMModelingToolPack.mToolpack.AddGrowthDriver(_sheet.Range("D2:F2"), 1)
+
+        Assert.Equal("Next line item", CStr(_sheet.Range("A4").Value))
+        Assert.Equal(0.1, CDbl(_sheet.Range("F3").Value), 9)
+        Assert.Equal("0.0%", CStr(_sheet.Range("D3").NumberFormat))
+        Assert.Equal("=C2*(1+D3)", CStr(_sheet.Range("D2").Formula))
+        Assert.Equal("=E2*(1+F3)", CStr(_sheet.Range("F2").Formula))
+    End Sub
 End Class
