@@ -48,14 +48,6 @@ Partial Public Class iGlobal
         End Try
     End Sub
 
-    Public Sub AutoColorSheet()
-        Try
-            mMacros.AutoColorSheet()
-        Catch ex As Exception
-            EvtaTra.Utilities.Logger.LogError(ex)
-        End Try
-    End Sub
-
     Public Sub ApplySheetStyle()
         Try
             mMacros.ApplySheetStyle()

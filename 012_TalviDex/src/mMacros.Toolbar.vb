@@ -54,17 +54,6 @@ Partial Module mMacros
         vSheets(((vIndex + vStep) Mod vSheets.Count + vSheets.Count) Mod vSheets.Count).Activate()
     End Sub
 
-    ''' <summary>
-    ''' Gives each used cell of the active sheet the font colour AutoColor's rules give it.
-    ''' </summary>
-    Public Sub AutoColorSheet()
-        Dim vSheet As Excel.Worksheet = HostApp.ActiveSheet
-        Dim vColorSettings As New GaldaTro.iColorSettingsCache()
-        For Each vCell As Excel.Range In vSheet.UsedRange.Cells
-            oDMXLLib.iAutoColor(False).AutoColorOnEntry(vCell, vColorSettings)
-        Next
-    End Sub
-
     Public Sub ApplySheetStyle()
         Dim vStyle As cStyle = LoadedUserSettings().SheetStyle
         If vStyle Is Nothing Then Exit Sub
