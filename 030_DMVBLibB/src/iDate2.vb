@@ -17,4 +17,15 @@ Public Class iDate2
     Public Function MakeDMDateTime(vDate As Date) As String
         Return vDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
     End Function
+
+    ''' <summary>
+    ''' Whether the stored date and time vDateTimeB (as MakeDMDateTime writes it) is later than
+    ''' vDateTimeA; False when either can't be read.
+    ''' </summary>
+    Public Function DMDateTimeBMoreRecent(vDateTimeA As String, vDateTimeB As String) As Boolean
+        Dim dateA As Date, dateB As Date
+        If Not Date.TryParse(vDateTimeA, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dateA) Then Return False
+        If Not Date.TryParse(vDateTimeB, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dateB) Then Return False
+        Return dateB > dateA
+    End Function
 End Class

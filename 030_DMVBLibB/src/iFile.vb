@@ -646,4 +646,117 @@ failed:
         End Try
         Return If(String.IsNullOrEmpty(unc), vPath, unc.TrimEnd("\"c) & vPath.Substring(2))
     End Function
+    ''' <summary>
+    ''' The names of the folders directly under vDirPath; Nothing when it is not a folder.
+    ''' </summary>
+    Public Shared Function DirFolders(vDirPath As String) As Collection
+        If Not System.IO.Directory.Exists(vDirPath) Then Return Nothing
+        Dim folders As New Collection
+        For Each folderPath As String In System.IO.Directory.GetDirectories(vDirPath)
+            folders.Add(System.IO.Path.GetFileName(folderPath))
+        Next
+        Return folders
+    End Function
+
+    Public Shared ReadOnly Property MyDocumentsFolderPath As String
+        Get
+            Return Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The path vLevels folders above vPath ("C:\a\b\c", 1 gives "C:\a\b").
+    ''' </summary>
+    Public Shared Function RaisePathLevel(vPath As String, vLevels As Integer) As String
+        Dim result As String = vPath.TrimEnd("\"c, "/"c)
+        For i As Integer = 1 To vLevels
+            result = If(System.IO.Path.GetDirectoryName(result), "")
+        Next
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Copies the files of vFromPath (and its folders) to vToPath, each only when it is newer there or
+    ''' missing (vOnlyNewer False: every file); the progress bar starts at vProgressStart and moves
+    ''' vProgressSteps steps over the copy. False when a file could not be copied.
+    ''' </summary>
+    Public Shared Function CopyFolder3(vFromPath As String, vToPath As String, vOnlyNewer As Boolean, vProgressBar As ProgressBarWindow, vProgressStart As Double, vProgressSteps As Integer) As Boolean
+        Try
+            If vProgressBar IsNot Nothing AndAlso vProgressStart > 0 Then vProgressBar.ProgressLevel = vProgressStart
+            Dim files As String() = Directory.GetFiles(vFromPath, "*", SearchOption.AllDirectories)
+            Dim stepEvery As Integer = Math.Max(1, CInt(Math.Ceiling(files.Length / Math.Max(1, vProgressSteps))))
+            Dim stepsDone As Integer = 0
+            For i As Integer = 0 To files.Length - 1
+                Dim target As String = Path.Combine(vToPath, files(i).Substring(vFromPath.TrimEnd("\"c, "/"c).Length + 1))
+                Directory.CreateDirectory(Path.GetDirectoryName(target))
+                If Not vOnlyNewer OrElse FileAMoreRecent(files(i), target) Then File.Copy(files(i), target, True)
+                If vProgressBar IsNot Nothing AndAlso (i + 1) Mod stepEvery = 0 AndAlso stepsDone < vProgressSteps Then
+                    vProgressBar.Update("")
+                    stepsDone += 1
+                End If
+            Next
+            Return True
+        Catch ex As Exception
+            Logger.LogError(String.Format("There was an error copying the folder {0} to {1}.", vFromPath, vToPath), ex)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' True when the folder vPath (or its file vFileName) can't be reached or read; rNoWriteAccess
+    ''' tells whether it can't be written.
+    ''' </summary>
+    Public Shared Function NoAccessRights(vPath As String, vFileName As String, ByRef rNoWriteAccess As Boolean) As Boolean
+        rNoWriteAccess = True
+        Dim target As String = If(String.IsNullOrEmpty(vFileName), vPath, Path.Combine(vPath, vFileName))
+        Try
+            If String.IsNullOrEmpty(vFileName) Then
+                If Not Directory.Exists(target) Then Return True
+                Directory.GetFileSystemEntries(target)
+                rNoWriteAccess = (New DirectoryInfo(target).Attributes And FileAttributes.ReadOnly) = FileAttributes.ReadOnly
+            Else
+                If Not File.Exists(target) Then Return True
+                Using File.OpenRead(target)
+                End Using
+                rNoWriteAccess = New FileInfo(target).IsReadOnly
+            End If
+            Return False
+        Catch ex As Exception
+            Return True
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The file the user picks in an open-file dialog starting in vDir (vFilter: description and
+    ''' patterns, apart by Chr(0) or "|"); "" when cancelled.
+    ''' </summary>
+    Public Shared Function GetOpenFileFullName(vFileName As String, vDir As String, vFilter As String, Optional vDefaultExt As String = "", Optional vTitle As String = "", Optional vCheckFileExists As Boolean = True) As String
+        Dim files As Object = PromptForOpenFiles(vFileName, vDir, vFilter, vDefaultExt, vTitle, vCheckFileExists, False)
+        Return If(files Is Nothing, "", CStr(files(0)))
+    End Function
+
+    ''' <summary>
+    ''' As GetOpenFileFullName, the user picking several files: their full names (a String array), or
+    ''' Nothing when cancelled.
+    ''' </summary>
+    Public Shared Function GetOpenFilesFullName(vFileName As String, vDir As String, vFilter As String, Optional vDefaultExt As String = "", Optional vTitle As String = "", Optional vCheckFileExists As Boolean = True) As Object
+        Return PromptForOpenFiles(vFileName, vDir, vFilter, vDefaultExt, vTitle, vCheckFileExists, True)
+    End Function
+
+    Private Shared Function PromptForOpenFiles(vFileName As String, vDir As String, vFilter As String, vDefaultExt As String, vTitle As String, vCheckFileExists As Boolean, vMultiSelect As Boolean) As String()
+        Using openDialog As New OpenFileDialog
+            With openDialog
+                .FileName = vFileName
+                .InitialDirectory = vDir
+                .Filter = Replace(vFilter, Chr(0), "|")
+                .DefaultExt = vDefaultExt
+                .Title = vTitle
+                .CheckFileExists = vCheckFileExists
+                .Multiselect = vMultiSelect
+                If .ShowDialog() = DialogResult.OK Then Return .FileNames
+            End With
+        End Using
+        Return Nothing
+    End Function
+
 End Class

@@ -158,6 +158,19 @@ Partial Public Class iFileLocations
     End Property
 
     ''' <summary>
+    ''' Points the firm's shared PresLink folder (the PresLinkServerRoot file location) at vRootPath.
+    ''' </summary>
+    Public Sub SetUpdatesPresLinkRootPath(vRootPath As String)
+        Dim settings As New BelreVo.Interop.FDSSettingsDLL.FDSSettingsClass()
+        Try
+            settings.open("FileLocations", BelreVo.Interop.FDSSettingsDLL.FDSSettingsConstants.FDS_RA, BelreVo.Interop.FDSSettingsDLL.FDSSettingsConstants.FDS_RW)
+            settings.setStringValue("PresLinkServerRoot", vRootPath)
+        Finally
+            settings.close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Where the updates of the metadata come from: the server's root.
     ''' </summary>
     Private Function UpdatesMetadataPath() As String

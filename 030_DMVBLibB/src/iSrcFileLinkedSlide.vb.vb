@@ -9,6 +9,19 @@ Public Class iSrcFileLinkedSlide
     Private Const gcXMLCategory As String = "Category"
     Private Const gcXMLTitle As String = "Title"
 
+    ''' <summary>
+    ''' Whether the slide's source file lies in a template's folder of the local PresLink
+    ''' templates folder (PathActive is that template's folder).
+    ''' </summary>
+    Public ReadOnly Property LocatedInDMTemplateFolder As Boolean
+        Get
+            If String.IsNullOrEmpty(PathActive) Then Return False
+            Return String.Equals(IO.Path.GetDirectoryName(PathActive.TrimEnd("\"c, "/"c)),
+                                 mDOM.oFileLocations.PresLinkLocalTemplatesPath.TrimEnd("\"c, "/"c),
+                                 StringComparison.OrdinalIgnoreCase)
+        End Get
+    End Property
+
     Public Overrides Function LoadFromXML(vNode) As Boolean
         On Error GoTo ProcError
 

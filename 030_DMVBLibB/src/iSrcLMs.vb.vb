@@ -32,4 +32,16 @@ Partial Public Class iSrcLMs
     Public Sub Add(ByVal vSrcLM As iSrcLM)
         gCollection.Add(vSrcLM)
     End Sub
+
+    ''' <summary>
+    ''' Adds the landmarks of the XML: an SrcLMs element holding one Main element per landmark
+    ''' (as iSrcLM.LoadXML reads it), in their order.
+    ''' </summary>
+    Public Sub LoadXML(ByVal vXML As String)
+        For Each main As Xml.Linq.XElement In Xml.Linq.XElement.Parse(vXML).Elements(gcXMLSrcLM)
+            Dim srcLM As New iSrcLM
+            srcLM.LoadXML(main)
+            Add(srcLM)
+        Next
+    End Sub
 End Class

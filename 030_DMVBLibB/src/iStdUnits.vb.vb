@@ -5,4 +5,6 @@
 Public Class iStdUnits
     Private gPixelsXPerInch As Integer
     Private gPixelsYPerInch As Integer
+
+    Public ReadOnly Property PointsPerInch As Single = 72
 End Class

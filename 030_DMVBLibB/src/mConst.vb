@@ -2249,4 +2249,10 @@ Public Module mConst
         Next
         Return vOriginalName
     End Function
+    ''' <summary>
+    ''' The RalroMex folder shared by the add-ins (EvtaTra's RalroMexCommonFolderPath).
+    ''' </summary>
+    Public Function CommonFolderPath() As String
+        Return EvtaTra.DMConstants.RalroMexCommonFolderPath()
+    End Function
 End Module

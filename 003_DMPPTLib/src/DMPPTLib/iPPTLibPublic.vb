@@ -1,6 +1,6 @@
 Namespace DMPPTLib
 ''' <summary>
-''' Has no members, so instances carry no state.
+''' The library's public object: it connects the library to its PowerPoint and keeps its products.
 ''' </summary>
 Public Class iPPTLibPublic
 
@@ -20,5 +20,20 @@ Public Class iPPTLibPublic
         mDom.PPTLibLoaded = True
         Return True
     End Function
+
+    Private Shared gInstance As iPPTLibPublic
+
+    ''' <summary>The library's one public object, for callers that hold none of their own.</summary>
+    Public Shared Function Instance() As iPPTLibPublic
+        If gInstance Is Nothing Then gInstance = New iPPTLibPublic
+        Return gInstance
+    End Function
+
+    ''' <summary>
+    ''' Takes a product (an add-in using the library) off the library's products, when it unloads.
+    ''' </summary>
+    Public Sub RemoveProduct(vCodeName As String)
+        If mDom.PPTLibProducts IsNot Nothing AndAlso mDom.PPTLibProducts.Contains(vCodeName) Then mDom.PPTLibProducts.Remove(vCodeName)
+    End Sub
 End Class
 End Namespace

@@ -112,6 +112,14 @@ trap:
         End With
     End Sub
 
+    ''' <summary>
+    ''' The shape with the id on the slide with the slide id, inside groups too; Nothing when the
+    ''' slide holds none (the shape selector's search).
+    ''' </summary>
+    Public Function GetShapeByID(ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation, ByVal vSlideID As Integer, ByVal vShapeID As Integer) As Microsoft.Office.Interop.PowerPoint.Shape
+        Return New BelreVo.Utilities.Office.PowerPoint.PowerPointShapeSelector().GetShapeByID(vPres, vShapeID, vSlideID)
+    End Function
+
     Public Function IsPlaceholder(ByVal vShape As Microsoft.Office.Interop.PowerPoint.Shape) As Boolean
         Dim lType As Integer
         On Error GoTo trap

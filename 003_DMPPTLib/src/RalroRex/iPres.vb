@@ -282,5 +282,97 @@ trap:
         Next
         Return result
     End Function
+    ''' <summary>
+    ''' While set, the add-in's presentation event handlers return at once (set around the
+    ''' add-in's own opening and closing of presentations).
+    ''' </summary>
+    Public Shared Property SuspendEvents As Boolean
+
+    ''' <summary>
+    ''' The slide shown in the presentation's first window; Nothing without a presentation or window.
+    ''' </summary>
+    Public Shared Function ActiveSlide(ByVal vPres As Microsoft.Office.Interop.PowerPoint.Presentation) As Microsoft.Office.Interop.PowerPoint.Slide
+        If vPres Is Nothing OrElse vPres.Windows.Count = 0 Then Return Nothing
+        Return TryCast(vPres.Windows(1).View.Slide, Microsoft.Office.Interop.PowerPoint.Slide)
+    End Function
+
+    ''' <summary>
+    ''' The open presentation with the given full name (or, for a bare name, that name), ignoring
+    ''' case; Nothing when none is open.
+    ''' </summary>
+    Public Shared Function OpenedPresByFullName(ByVal vFullName As String) As Microsoft.Office.Interop.PowerPoint.Presentation
+        For Each lPres As Microsoft.Office.Interop.PowerPoint.Presentation In mDom.HostApp.Presentations
+            If String.Equals(lPres.FullName, vFullName, StringComparison.OrdinalIgnoreCase) OrElse
+               String.Equals(lPres.Name, vFullName, StringComparison.OrdinalIgnoreCase) Then Return lPres
+        Next
+        Return Nothing
+    End Function
+
+    Public Shared Function OpenedPres(ByVal vPresPath As String) As Microsoft.Office.Interop.PowerPoint.Presentation
+        Return OpenedPresByFullName(vPresPath)
+    End Function
+
+    ''' <summary>
+    ''' The presentation vFileName in vPath, as GetPres2 finds or opens it; rReadOnly tells whether
+    ''' it is read-only, rWrongPath whether the open one of that name lies in another folder.
+    ''' </summary>
+    Public Function GetPres(ByVal vFileName As String, ByVal vPath As String, ByVal vOptions As DMDMSLib.OpenDocumentOptions, ByRef rReadOnly As Object, ByRef rWrongPath As Object) As Microsoft.Office.Interop.PowerPoint.Presentation
+        Dim lOpened As Boolean, lConflict As Boolean, lErrorMessage As String = ""
+        Dim lPres = GetPres2(vFileName, vPath, vOptions, lOpened, lConflict, lErrorMessage)
+        If lPres Is Nothing AndAlso lErrorMessage <> "" Then Logger.LogError(lErrorMessage)
+        rWrongPath = lConflict
+        rReadOnly = lPres IsNot Nothing AndAlso lPres.ReadOnly = Microsoft.Office.Core.MsoTriState.msoTrue
+        Return lPres
+    End Function
+
+    ''' <summary>
+    ''' The presentation vFileName in vPath (or the full name vFileName): the open one of that full
+    ''' name; else an open one of that name in another folder (rConflict); else the file, opened
+    ''' read-only and with a window as vOptions say (rOpened). Nothing, with rErrorMessage, when it
+    ''' can't be found or opened.
+    ''' </summary>
+    Public Function GetPres2(ByVal vFileName As String, ByVal vPath As String, ByVal vOptions As DMDMSLib.OpenDocumentOptions, ByRef rOpened As Boolean, ByRef rConflict As Boolean, ByRef rErrorMessage As String) As Microsoft.Office.Interop.PowerPoint.Presentation
+        rOpened = False
+        rConflict = False
+        rErrorMessage = ""
+        Try
+            Dim lFullName As String = If(String.IsNullOrEmpty(vPath), vFileName, System.IO.Path.Combine(vPath, vFileName))
+            Dim lPres = OpenedPresByFullName(lFullName)
+            If lPres IsNot Nothing Then Return lPres
+            lPres = OpenedPresByFullName(System.IO.Path.GetFileName(lFullName))
+            If lPres IsNot Nothing Then
+                rConflict = True
+                Return lPres
+            End If
+            If Not System.IO.File.Exists(lFullName) Then
+                rErrorMessage = "The presentation " & lFullName & " was not found."
+                Return Nothing
+            End If
+            Dim lReadOnly As Boolean = vOptions IsNot Nothing AndAlso vOptions.IsReadOnly
+            Dim lVisible As Boolean = vOptions Is Nothing OrElse Not vOptions.IsVisible.HasValue OrElse vOptions.IsVisible.Value
+            lPres = mDom.HostApp.Presentations.Open(lFullName,
+                                                    If(lReadOnly, Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoTriState.msoFalse),
+                                                    Microsoft.Office.Core.MsoTriState.msoFalse,
+                                                    If(lVisible, Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoTriState.msoFalse))
+            rOpened = True
+            Return lPres
+        Catch ex As Exception
+            rErrorMessage = ex.Message
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Copying an Excel picture "as printed" needs an installed printer.
+    ''' </summary>
+    Public Function CanCopyXLPrinter() As Boolean
+        Try
+            Return System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count > 0
+        Catch ex As Exception
+            Logger.LogError(ex)
+            Return False
+        End Try
+    End Function
+
 End Class
 End Namespace

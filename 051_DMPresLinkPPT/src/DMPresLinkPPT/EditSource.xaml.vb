@@ -21,6 +21,7 @@ Partial Public Class EditSource
 
         ' This call is required by the designer.
         InitializeComponent()
+        Name = "EditSource_form"
 
         ' The commands must exist before the view model, which takes them in its constructor.
         ' DataContext is set after the view model is built so the browse button bindings find it.
@@ -36,11 +37,11 @@ Partial Public Class EditSource
     End Sub
 
     Private Sub BrowseSharePointOnline()
-        UpdateSource(BrowseOption.Cloud)
+        UpdateSource(BrowseOption.SharePointOnline)
     End Sub
 
     Private Sub BrowseLocalDrive()
-        UpdateSource(BrowseOption.Local)
+        UpdateSource(BrowseOption.LocalDrive)
     End Sub
 
 #End Region
@@ -280,10 +281,10 @@ Partial Public Class EditSource
     ''' <param name="docId"></param>
     ''' <returns>The resulting item may be Nullable if no item is selected.</returns>
     Private Function PromptForNewSourceFileFullPath(browseDialogType As DMLinkLib.BrowseFiles.BrowseOption, directoryPath As String, browseFilters As (filters As String, extension As String), Optional ByRef docId As String = Nothing) As String
-        If browseDialogType = DMLinkLib.BrowseFiles.BrowseOption.Local Then
+        If browseDialogType = DMLinkLib.BrowseFiles.BrowseOption.LocalDrive Then
             ' The previous directory is reused only when the last browse was also local. Otherwise
             ' the dialog starts at C:\.
-            If _viewModel.PreviousBrowseOption = DMLinkLib.BrowseFiles.BrowseOption.Local Then
+            If _viewModel.PreviousBrowseOption = DMLinkLib.BrowseFiles.BrowseOption.LocalDrive Then
                 'PMO 5468 -- NoAccessRights(), not HasWriteInRights()
                 'makes more sense to me (so assume had previous bug in HasWriteInRights code, which has been corrected)
                 Dim v_no_write_access_flag As Boolean
@@ -295,7 +296,7 @@ Partial Public Class EditSource
             End If
         Else
             'in order to make this new files are supported requires support from the DM web dialog, which is not built-in WPF.
-            Dim foundFiles As IEnumerable(Of String) = iFile.GetOpenFilesFullNameForCloud(HWnd, If(_viewModel.PreviousBrowseOption = DMLinkLib.BrowseFiles.BrowseOption.Cloud, directoryPath, ""), ".xls,.xlt,.xlsm,.xlsb,.xlsx,.xlst", False)
+            Dim foundFiles As IEnumerable(Of String) = iFile.GetOpenFilesFullNameForCloud(HWnd, If(_viewModel.PreviousBrowseOption = DMLinkLib.BrowseFiles.BrowseOption.SharePointOnline, directoryPath, ""), ".xls,.xlt,.xlsm,.xlsb,.xlsx,.xlst", False)
             ' FirstOrDefault returns Nothing when no file is picked. For cloud files the returned
             ' value and docId are the same string.
             docId = foundFiles.FirstOrDefault()

@@ -45,13 +45,28 @@ Public Class ExcelStatus
         End Get
     End Property
 
+    ''' <summary>
+    ''' Asks for the Excel that runs: its application when one is found (dmLocateOK), else
+    ''' dmLocateXLClosed, with the message of the error the question gave, if any.
+    ''' </summary>
+    Public Sub New()
+        Try
+            _excelAppReference = GetObject(, "Excel.Application")
+        Catch ex As Exception
+            _excelAppReference = Nothing
+            _instancingErrorMessage = ex.Message
+        End Try
+        _locateResult = If(_excelAppReference Is Nothing, DMVBLibB.iVBLibConst2.dmLocateXLClosed, DMVBLibB.iVBLibConst2.dmLocateOK)
+        _instancingLocateResult = _locateResult
+    End Sub
+
 #Region "Dispose Leading to release EntryProfileExcelApp if it was referenced"
     Protected Overrides Sub OnDispose()
         Try
             If _excelAppReference IsNot Nothing Then
                 ' Released once and then set to Nothing, so a second dispose does not release it
                 ' again.
-                Marshal.ReleaseComObject(_excelAppReference)
+                If Marshal.IsComObject(_excelAppReference) Then Marshal.ReleaseComObject(_excelAppReference)
                 _excelAppReference = Nothing
             End If
         Catch ex As Exception

@@ -31,6 +31,10 @@ Partial Public Class PictureInfo
         Return False
     End Function
 
+    Public Overrides Sub Copy()
+        CopyImageToClipboardWithTransparency()
+    End Sub
+
 
     Private Sub CopyImageToClipboardWithTransparency()
         Using memoryStream As IO.MemoryStream = New IO.MemoryStream()

@@ -1,7 +1,7 @@
 Imports DMInterfaces.Pitchbook.Models.PrimitivesApi
 Imports BelreVo.Utilities.Office
 Imports BelreVo.Utilities.Office.PowerPoint
-Imports iGlobal
+Imports DMPresLinkPPT.iGlobal
 Imports PPT = Microsoft.Office.Interop.PowerPoint
 Imports OiRemote = BelreVo.Utilities.Office.OiRemote
 

@@ -10,19 +10,19 @@ Public Class SilentModeProgressMeter
     ''' </summary>
     Public Event OnCancelled As EventHandler(Of System.EventArgs) Implements BelreVo.Utilities.OfficeProgressMeter.ICancelableProgressMeter.OnCancelled
 
-    Public Function Start(ByVal title As String, ByVal status As String, ByVal indeterminate As Boolean, ByVal hWnd As Integer, ByVal cancelable As Boolean) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Utilities.OfficeProgressMeter.IProgressMeter.Start
+    Public Function Start(ByVal title As String, ByVal status As String, ByVal indeterminate As Boolean, ByVal hWnd As Integer, Optional ByVal cancelable As Boolean = False) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Interop.OfficeProgressMeter.IProgressMeter.Start
         Return BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT.PROGRESSMETER_RESULT_S_OK
     End Function
 
-    Public Function Update(ByVal status As String, ByVal value As Byte) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Utilities.OfficeProgressMeter.IProgressMeter.Update
+    Public Function Update(ByVal status As String, ByVal value As Byte) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Interop.OfficeProgressMeter.IProgressMeter.Update
         Return BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT.PROGRESSMETER_RESULT_S_OK
     End Function
 
-    Public Function UpdateStatus(ByVal status As String) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Utilities.OfficeProgressMeter.IProgressMeter.UpdateStatus
+    Public Function UpdateStatus(ByVal status As String) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Interop.OfficeProgressMeter.IProgressMeter.UpdateStatus
         Return BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT.PROGRESSMETER_RESULT_S_OK
     End Function
 
-    Public Function UpdateProgress(ByVal value As Byte) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Utilities.OfficeProgressMeter.IProgressMeter.UpdateProgress
+    Public Function UpdateProgress(ByVal value As Byte) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Interop.OfficeProgressMeter.IProgressMeter.UpdateProgress
         Return BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT.PROGRESSMETER_RESULT_S_OK
     End Function
 
@@ -33,14 +33,14 @@ Public Class SilentModeProgressMeter
         Return False
     End Function
 
-    Public Function Warn(ByVal warning As String) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Utilities.OfficeProgressMeter.IProgressMeter.Warn
+    Public Function Warn(ByVal warning As String) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Interop.OfficeProgressMeter.IProgressMeter.Warn
         Return BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT.PROGRESSMETER_RESULT_S_OK
     End Function
 
     ''' <summary>
     ''' Returns S_OK whatever the value of force.
     ''' </summary>
-    Public Function Complete(ByVal force As Boolean) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Utilities.OfficeProgressMeter.IProgressMeter.Complete
+    Public Function Complete(Optional ByVal force As Boolean = False) As BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT Implements BelreVo.Interop.OfficeProgressMeter.IProgressMeter.Complete
         Return BelreVo.Interop.OfficeProgressMeter.PROGRESSMETER_RESULT.PROGRESSMETER_RESULT_S_OK
     End Function
 End Class

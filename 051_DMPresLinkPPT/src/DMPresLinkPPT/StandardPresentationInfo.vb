@@ -45,5 +45,18 @@ Partial Public Class StandardPresentationInfo
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' Writes the data beside the presentation as JSON, under its name (Standard Slides.potx gives
+    ''' Standard Slides.json), where StandardContentHelper reads it back while it is the newer. A
+    ''' failure is logged.
+    ''' </summary>
+    Private Sub GenerateJsonFile()
+        Try
+            System.IO.File.WriteAllText(System.IO.Path.Combine(Path, System.IO.Path.GetFileNameWithoutExtension(Name) & mConst.dmJsonFileExtension), JsonConvert.SerializeObject(Me))
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError(ex)
+        End Try
+    End Sub
+
 End Class
 End Namespace

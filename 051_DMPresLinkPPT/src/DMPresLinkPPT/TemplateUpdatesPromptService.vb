@@ -1,5 +1,6 @@
 Imports DMPresLinkPPT.TemplateManagers.TemplatePromptSetting
 Imports DMUtilities
+Imports QuavoTec
 
 Namespace DMPresLinkPPT
 Public Class TemplateUpdatesPromptService

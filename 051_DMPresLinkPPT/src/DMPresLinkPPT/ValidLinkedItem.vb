@@ -3,7 +3,7 @@ Namespace DMPresLinkPPT
 ''' Until they are set, the properties return Nothing and False.
 ''' </summary>
 Public Class ValidLinkedItem
-    Public ReadOnly Property LinkItem() As DMLinkLib.cLinkItem
+    Public ReadOnly Property LinkItem() As cLinkItem
         Get
             Return _LinkItem
         End Get
@@ -14,7 +14,7 @@ Public Class ValidLinkedItem
         End Get
     End Property
 
-    Private _LinkItem As DMLinkLib.cLinkItem
+    Private _LinkItem As cLinkItem
     Private _IsValid As Boolean
 End Class
 End Namespace

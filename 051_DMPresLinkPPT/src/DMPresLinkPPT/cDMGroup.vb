@@ -10,5 +10,9 @@ Namespace DMPresLinkPPT
             Class_Initialize_Renamed()
 
         End Sub
+
+        Private Sub Class_Initialize_Renamed()
+            ShapeNames = New DMVBLibB.iCollection
+        End Sub
     End Class
 End Namespace

@@ -1,8 +1,5 @@
 Imports Microsoft.Office.Interop
 
-Imports DMVBLibB = DMVBLibB_NET.mVBLibB
-Imports DMPPTLib = DMPPTLib_NET.mPPTLib
-Imports DMDMSLib = DMDMSLib_NET.mDMSLib
 Imports DMXLLibB = DMXLLibB_NET.mXLLibB
 Namespace DMPresLinkPPT
 Partial Public Class cTableOfContents

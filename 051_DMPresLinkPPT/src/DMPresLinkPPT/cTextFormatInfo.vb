@@ -1,7 +1,4 @@
-Imports DMPPTLib = DMPPTLib_NET.mPPTLib
 Imports DMXLLibB = DMXLLibB_NET.mXLLibB
-Imports DMVBLibB = DMVBLibB_NET.mVBLibB
-Imports DMDMSLib = DMDMSLib_NET.mDMSLib
 
 
 Namespace DMPresLinkPPT

@@ -1,7 +1,4 @@
 Imports DMXLLibB = DMXLLibB_NET.mXLLibB
-Imports DMVBLibB = DMVBLibB_NET.mVBLibB
-Imports DMPPTLib = DMPPTLib_NET.mPPTLib
-Imports DMDMSLib = DMDMSLib_NET.mDMSLib
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 Imports System.Diagnostics
 Imports EvtaTra
@@ -15,6 +12,11 @@ Partial Friend Class cTextLink
 
     Public Sub New()
         Class_Initialize_Renamed()
+    End Sub
+
+    Private Sub Class_Initialize_Renamed()
+        SrcLM = New DMVBLibB.iSrcLM
+        ShapeTextLinkItems = New DMVBLibB.iCollection
     End Sub
 
     ''' <summary>

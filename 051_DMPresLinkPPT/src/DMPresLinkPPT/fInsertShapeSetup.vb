@@ -22,6 +22,13 @@ Partial Friend Class fInsertShapeSetup
     ''' </summary>
     Private _viewModel As fInsertShapeSetupViewModel
 
+    Public Function Init(parameters As Object()) As Boolean Implements IInitializable.Init
+        _viewModel = New fInsertShapeSetupViewModel(New DMUtilities.RelayCommand(Sub() AddSharePointOnlineFolder()), New DMUtilities.RelayCommand(Sub() AddLocalFolder()),
+                                                    New DMUtilities.RelayCommand(Sub() AddSharePointOnlineFiles()), New DMUtilities.RelayCommand(Sub() AddLocalFiles()),
+                                                    Nothing, VBAForms.InsertShapes.InsertShapesDownloadManager.Instance)
+        Return True
+    End Function
+
     ''' <summary>
     ''' Invalid comes first so an unassigned FolderType, value 0, reads as Invalid.
     ''' </summary>
@@ -110,7 +117,7 @@ Partial Friend Class fInsertShapeSetup
         ' Failures are logged and not rethrown, so a failed add leaves the dialog open and usable;
         ' the three handlers below follow the same pattern.
         Try
-            _viewModel.AddFiles(BrowseOption.SharePointServer, QAtreeControl.SelectedNode, Me.Handle)
+            _viewModel.AddFiles(BrowseOption.SharePointOnline, QAtreeControl.SelectedNode, Me.Handle)
         Catch e As Exception
             Logger.LogError(Err.Description, e)
         End Try
@@ -118,7 +125,7 @@ Partial Friend Class fInsertShapeSetup
 
     Private Sub AddLocalFiles()
         Try
-            _viewModel.AddFiles(BrowseOption.LocalMachine, QAtreeControl.SelectedNode, Me.Handle)
+            _viewModel.AddFiles(BrowseOption.LocalDrive, QAtreeControl.SelectedNode, Me.Handle)
         Catch e As Exception
             Logger.LogError(Err.Description, e)
         End Try
@@ -126,7 +133,7 @@ Partial Friend Class fInsertShapeSetup
 
     Private Sub AddSharePointOnlineFolder()
         Try
-            _viewModel.AddFolder(BrowseOption.SharePointServer, QAtreeControl.SelectedNode, Me.Handle)
+            _viewModel.AddFolder(BrowseOption.SharePointOnline, QAtreeControl.SelectedNode, Me.Handle)
         Catch e As Exception
             Logger.LogError(Err.Description, e)
         End Try
@@ -134,7 +141,7 @@ Partial Friend Class fInsertShapeSetup
 
     Private Sub AddLocalFolder()
         Try
-            _viewModel.AddFolder(BrowseOption.LocalMachine, QAtreeControl.SelectedNode, Me.Handle)
+            _viewModel.AddFolder(BrowseOption.LocalDrive, QAtreeControl.SelectedNode, Me.Handle)
         Catch e As Exception
             Logger.LogError(Err.Description, e)
         End Try

@@ -9,6 +9,7 @@ Imports BelreVo.Office.Productivity.Core.Clients.Downloads
 Imports BelreVo.Utilities.DMCommon
 Imports BelreVo.Utilities.Office
 Imports EvtaTra.Utilities.ExtensionMethods
+Imports Logger = EvtaTra.Utilities.Logger
 Namespace DMPresLinkPPT
 Partial Public Class fInsertShapeSetupViewModel
     Implements IDisposable
@@ -79,15 +80,15 @@ Partial Public Class fInsertShapeSetupViewModel
 
         SplitButtonViewModelSelectLocation = New BrowseFilesViewModel(New Dictionary(Of BrowseOption, BrataRex.MenuItemDataModel) From
                 {
-                    {BrowseOption.Cloud, New BrowseCloudMenuItemDataModel(addSharePointOnlineFolderCommand, "Select Location", "Browse SharePoint Online", BrowseOption.Cloud, "pack://application:,,,/BrataRex;component/Resources/Images/cloud.png")},
-                    {BrowseOption.Local, New BrowseDeviceMenuItemDataModel(addLocalFolderCommand, "Select Location", "Browse This Device", BrowseOption.Local, "pack://application:,,,/BrataRex;component/Resources/Images/device.png")}
+                    {BrowseOption.SharePointOnline, New BrowseCloudMenuItemDataModel(addSharePointOnlineFolderCommand, "Select Location", "Browse SharePoint Online", BrowseOption.SharePointOnline, "pack://application:,,,/BrataRex;component/Resources/Images/cloud.png")},
+                    {BrowseOption.LocalDrive, New BrowseDeviceMenuItemDataModel(addLocalFolderCommand, "Select Location", "Browse This Device", BrowseOption.LocalDrive, "pack://application:,,,/BrataRex;component/Resources/Images/device.png")}
                 },
                 True)
 
         SplitButtonViewModelAddFiles = New BrowseFilesViewModel(New Dictionary(Of BrowseOption, BrataRex.MenuItemDataModel) From
                 {
-                    {BrowseOption.Cloud, New BrowseCloudMenuItemDataModel(addSharePointOnlineFilesCommand, "Add File(s)", "Browse SharePoint Online", BrowseOption.Cloud, "pack://application:,,,/BrataRex;component/Resources/Images/cloud.png")},
-                    {BrowseOption.Local, New BrowseDeviceMenuItemDataModel(addLocalFilesCommand, "Add File(s)", "Browse This Device", BrowseOption.Local, "pack://application:,,,/BrataRex;component/Resources/Images/device.png")}
+                    {BrowseOption.SharePointOnline, New BrowseCloudMenuItemDataModel(addSharePointOnlineFilesCommand, "Add File(s)", "Browse SharePoint Online", BrowseOption.SharePointOnline, "pack://application:,,,/BrataRex;component/Resources/Images/cloud.png")},
+                    {BrowseOption.LocalDrive, New BrowseDeviceMenuItemDataModel(addLocalFilesCommand, "Add File(s)", "Browse This Device", BrowseOption.LocalDrive, "pack://application:,,,/BrataRex;component/Resources/Images/device.png")}
                 },
                 True)
     End Sub
@@ -111,12 +112,12 @@ Partial Public Class fInsertShapeSetupViewModel
 
             Dim cloudFiles As New List(Of PickedDriveItem)
             Select Case browseOption
-                Case BrowseOption.Cloud
+                Case BrowseOption.SharePointOnline
                     ' True allows several files in one pick; only PowerPoint presentation and
                     ' template extensions are offered.
                     cloudFiles.AddRange(oDMVBLib.iFile.GetOpenFilesForCloud(handle, "", ".ppt,.pot,.pptx,.pptm,.potx,.potm", True))
                     sFileList = cloudFiles.Select(Function(x) x.FullPathUrl).ToArray
-                Case BrowseOption.Local
+                Case BrowseOption.LocalDrive
                     sFileList = TryCast(oDMVBLib.iFile.GetOpenFilesFullName("", oDMVBLib.iFile.MyDocumentsFolderPath, oDMVBLib.iConst.dmFilterPPT, "txt", "BelreVo -- Choose File", True), String())
                 Case Else
                     Throw New InvalidOperationException($"Unexpected browse option: {browseOption}")
@@ -150,12 +151,12 @@ Partial Public Class fInsertShapeSetupViewModel
                         strNot = strNot & newLocalFilePath & vbCrLf
                     Else
                         Select Case browseOption
-                            Case BrowseOption.Cloud
+                            Case BrowseOption.SharePointOnline
                                 ' The key always exists, because for cloud picks sFileList holds
                                 ' the same FullPathUrl values used as map keys. Each pair is
                                 ' (download URL, local target path).
                                 selectedNodes.Add((urlToPicketDriveItemMap(sourceFilePath), newLocalFilePath))
-                            Case BrowseOption.Local
+                            Case BrowseOption.LocalDrive
                                 FileSystem.FileCopy(sourceFilePath, newLocalFilePath)
                         End Select
                         ' For cloud files the node appears before the background download has
@@ -168,7 +169,7 @@ Partial Public Class fInsertShapeSetupViewModel
             Next
             selectedNode.Expand()
 
-            If browseOption = BrowseOption.Cloud AndAlso cloudFiles.Any() Then
+            If browseOption = BrowseOption.SharePointOnline AndAlso cloudFiles.Any() Then
                 DownloadSharePointFiles(selectedNodes)
             End If
 
@@ -193,10 +194,10 @@ Partial Public Class fInsertShapeSetupViewModel
             Dim file As PickedDriveItem = Nothing
 
             Select Case browseOption
-                Case BrowseOption.Cloud
+                Case BrowseOption.SharePointOnline
                     file = PromptForCloudFolderDriveItem(handler, startDir)
                     result = If(file Is Nothing, String.Empty, file.FullPathUrl)
-                Case BrowseOption.Local
+                Case BrowseOption.LocalDrive
                     result = PromptForLocalFolderFullName(startDir)
             End Select
 
@@ -222,9 +223,9 @@ Partial Public Class fInsertShapeSetupViewModel
 
                 ' Local paths are converted with UseUNCs, and cloud URLs are stored unchanged. The
                 ' node Name keeps the full path, and only the shown text is shortened.
-                AddNodeWithToolTip(topLevelParent, If(browseOption = BrowseOption.Local, UseUNCs(result), result))
+                AddNodeWithToolTip(topLevelParent, If(browseOption = BrowseOption.LocalDrive, UseUNCs(result), result))
                 Select Case browseOption
-                    Case BrowseOption.Cloud
+                    Case BrowseOption.SharePointOnline
                         ' topLevelParent.Name identifies the category that the linked SharePoint
                         ' folder belongs to.
                         Dim sharePointFolder As New SharePointLinkedFolderInformation(file.FullPathUrl, file.DriveId, file.Id, topLevelParent.Name, "")
@@ -233,7 +234,7 @@ Partial Public Class fInsertShapeSetupViewModel
                         ' the task instead of reaching the Catch below. The XML file is written
                         ' first, before the sync starts.
                         Task.Run(Function() RunTrySyncFolderAsync(sharePointFolder))
-                    Case BrowseOption.Local
+                    Case BrowseOption.LocalDrive
                         GenerateXmlImageFileForLocalPath(result, topLevelParent)
                 End Select
             End If
@@ -282,11 +283,11 @@ Partial Public Class fInsertShapeSetupViewModel
             rootPath = oDMVBLib.iFileLocations.PresLinkServerRootPath
         End If
         Select Case browseOption
-            Case BrowseOption.Cloud
+            Case BrowseOption.SharePointOnline
                 ' A cloud picker gets the root only when it is a URL. A local picker never gets a
                 ' URL and falls back to DefaultRootDir instead.
                 Return If(DMUtilities.Win.PathIsURL(rootPath), rootPath, String.Empty)
-            Case BrowseOption.Local
+            Case BrowseOption.LocalDrive
                 Return If(DMUtilities.Win.PathIsURL(rootPath), oDMVBLib.iFile.DefaultRootDir, rootPath)
             Case Else
                 Return String.Empty
@@ -306,7 +307,7 @@ Partial Public Class fInsertShapeSetupViewModel
                 topLevelParent = topLevelParent.Parent
             End While
         Catch ex As Exception
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description)
         End Try
         Return topLevelParent
     End Function
@@ -324,7 +325,7 @@ Partial Public Class fInsertShapeSetupViewModel
                 newNode.ToolTipText = newNode.Name
             End If
         Catch ex As Exception
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description)
         End Try
     End Sub
 
@@ -342,15 +343,15 @@ Partial Public Class fInsertShapeSetupViewModel
             doc.Save(xmlImagePath)
 
         Catch ex As Exception
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description)
         End Try
     End Sub
 
     Public Overridable Sub GenerateXmlImageFileForSharePointPath(ByVal folderInfo As SharePointLinkedFolderInformation)
         Try
-            ToXmlFile(folderInfo, folderInfo.GetImageFilePathXmlPath())
+            folderInfo.ToXmlFile(folderInfo.GetImageFilePathXmlPath())
         Catch ex As Exception
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description)
         End Try
     End Sub
 
@@ -362,12 +363,24 @@ Partial Public Class fInsertShapeSetupViewModel
             Return Path.Combine(Path.Combine(FolderCategories(),
                                              mPPTDLL.UnfriendlyFolderName(ActiveCategory(selectedNode))), "ImageFilePath.xml")
         Catch ex As Exception
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description)
         End Try
     End Function
 
     Public Function FileNodeOrPathSelected(ByVal categoryNode As Windows.Forms.TreeNode) As Boolean
         Return FileNodeSelected(categoryNode) OrElse IsPathSelected(categoryNode)
+    End Function
+
+    ''' <summary>
+    ''' File nodes keep the file's full path in Name: True for a node whose Name is a file.
+    ''' </summary>
+    Public Function FileNodeSelected(ByVal categoryNode As Windows.Forms.TreeNode) As Boolean
+        Return categoryNode IsNot Nothing AndAlso File.Exists(categoryNode.Name)
+    End Function
+
+    ''' <summary>Whether the category's folder already holds a file of that name.</summary>
+    Private Shared Function PPTFileExists(ByVal vCategoryPath As String, ByVal vFileName As String) As Boolean
+        Return File.Exists(Path.Combine(vCategoryPath, vFileName))
     End Function
 
     Public Function IsPathSelected(ByVal categoryNode As Windows.Forms.TreeNode) As Boolean
@@ -377,7 +390,7 @@ Partial Public Class fInsertShapeSetupViewModel
             ' whose Name exists as a directory. Any exception gives False.
             If categoryNode IsNot Nothing AndAlso _directoryService.Exists(categoryNode.Name) Then Return True
         Catch ex As Exception
-            Logger.LogError(Err.Description, Nothing)
+            Logger.LogError(Err.Description)
         End Try
         Return sTemp
     End Function
@@ -408,7 +421,7 @@ Partial Public Class fInsertShapeSetupViewModel
 
     Private Shared Sub ShowProgress(progressData As (Double, String))
         ' Item1 is the percentage done and Item2 the file name.
-        Logger.LogInfo($"{progressData.Item1}%: '{progressData.Item2}' downloaded.", Nothing)
+        Logger.LogInfo($"{progressData.Item1}%: '{progressData.Item2}' downloaded.")
     End Sub
 
 End Class

@@ -21,6 +21,7 @@ Imports BelreVo.Utilities.OfficeProgressMeter
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
 Imports DMPresLinkPPT.VBAForms.InsertShapes
+Imports Logger = EvtaTra.Utilities.Logger
 
 Namespace DMPresLinkPPT
 Partial Public Class fInsertShapes

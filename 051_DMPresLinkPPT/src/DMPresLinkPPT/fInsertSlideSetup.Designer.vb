@@ -338,7 +338,7 @@ Partial Class fInsertSlideSetup
     Friend WithEvents QAtableLayoutPanel3 As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents QAtableLayoutPanelSplitButton As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents QAsplitButton As BrataRex.SplitButton.SplitButtonControl
-    Friend WithEvents QAelementHostSplitButtonWrapper As Forms.Integration.ElementHost
+    Friend WithEvents QAelementHostSplitButtonWrapper As System.Windows.Forms.Integration.ElementHost
 
 #End Region
 End Class

@@ -7,6 +7,7 @@ Imports DMVBLibB
 Imports System.Runtime.InteropServices
 Imports System.Web
 Imports System.Windows.Forms.Integration
+Imports Point = System.Drawing.Point
 
 #Disable Warning BC42105, BC42106, BC42353, BC42504, BC42505
 
@@ -17,9 +18,18 @@ Partial Friend Class fInsertSlideSetup
 
 	Private _viewModel As fInsertSlideSetupViewModel
 
+	''' <summary>
+	''' parameters(0), when given, is the list of virtual folders the tree shows.
+	''' </summary>
+	Public Function Init(parameters As Object()) As Boolean Implements BrataRex.IInitializable.Init
+		Dim folders As List(Of cVirtualFolder) = If(parameters IsNot Nothing AndAlso parameters.Length > 0, TryCast(parameters(0), List(Of cVirtualFolder)), Nothing)
+		_viewModel = New fInsertSlideSetupViewModel(New DMUtilities.RelayCommand(Sub() AddSharePointOnlineFile()), New DMUtilities.RelayCommand(Sub() AddLocalFiles()), folders)
+		Return True
+	End Function
+
 	Private Sub AddSharePointOnlineFile()
 		Try
-			AddFiles(BrowseOption.Cloud)
+			AddFiles(BrowseOption.SharePointOnline)
 		Catch ex As Exception
 			Logger.LogError(Err.Description, ex)
 		End Try
@@ -27,7 +37,7 @@ Partial Friend Class fInsertSlideSetup
 
 	Private Sub AddLocalFiles()
 		Try
-			AddFiles(BrowseOption.DesktopApp)
+			AddFiles(BrowseOption.LocalDrive)
 		Catch ex As Exception
 			Logger.LogError(Err.Description, ex)
 		End Try
@@ -46,9 +56,9 @@ Partial Friend Class fInsertSlideSetup
 			If selectedNode.Parent IsNot Nothing Then selectedNode = selectedNode.Parent
 
 			Select Case browseOption
-				Case BrowseOption.Cloud
+				Case BrowseOption.SharePointOnline
 					selectedFilesList.AddRange(DMVBLibB.iFile.GetOpenFilesFullNameForCloud(Handle, "", ".ppt,.pot,.pptx,.pptm,.potx,.potm", True))
-				Case BrowseOption.DesktopApp
+				Case BrowseOption.LocalDrive
 					' Special categories do not accept local files; the user is told and nothing
 					' is added.
 					If IsSpecialCategory(UnfriendlyFolderName(selectedNode.Text)) Then

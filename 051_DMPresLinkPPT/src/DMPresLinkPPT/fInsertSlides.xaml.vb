@@ -73,7 +73,7 @@ Partial Public Class fInsertSlides
     End Sub
 
     Private Sub BrowseLocalDrive()
-        BrowseFilesAndLoadSlides(DMLinkLib.BrowseFiles.BrowseOption.Local)
+        BrowseFilesAndLoadSlides(DMLinkLib.BrowseFiles.BrowseOption.LocalDrive)
     End Sub
 
     Private Sub PopulateImageBoxesCollection()

@@ -26,6 +26,14 @@ Partial Friend Class fLinkedItems
     Private bufferedItemSelection As BufferedEventFirer
     Private ReadOnly linkedToolTip As New ToolTip()
 
+    ''' <summary>
+    ''' parameters(0), when given, is the collection of linked items the wizard lists.
+    ''' </summary>
+    Public Function Init(parameters As Object()) As Boolean Implements IInitializable.Init
+        If parameters IsNot Nothing AndAlso parameters.Length > 0 Then LinkItems = TryCast(parameters(0), DMVBLibB.iCollection)
+        Return True
+    End Function
+
     ' LIW action id name used for usage logging
     Private Const LiwActionIdName As String = "LIW"
 

@@ -18,5 +18,9 @@ Partial Public Class fPPTFormat
         Me.Hide()
     End Sub
 
+    Private Sub btnClose_Click(sender As Object, e As EventArgs) Handles btnClose.Click
+        Me.Hide()
+    End Sub
+
 End Class
 End Namespace

@@ -12,6 +12,7 @@ Imports BelreVo.Office.Productivity.Core.Interfaces.SharePointOnline
 Imports BelreVo.Office.Productivity.Core.Services
 Imports BelreVo.Office.Productivity.Core.ViewModels
 Imports BelreVo.Utilities.Atlas
+Imports Logger = EvtaTra.Utilities.Logger
 
 Namespace DMPresLinkPPT
 Partial Public Class fPPTSettings
@@ -101,12 +102,12 @@ Partial Public Class fPPTSettings
           errorMessage = $"Unable to load the template files because the following path ({vPath}) is not valid."
         End If
         DMVBLibB.iScreen.DMMsgBox("", errorMessage,
-                                  MsgBoxStyle.OkOnly, EvtaTra.mConst.dmPlainCaption, Nothing, 0UI)
+                                  MsgBoxStyle.OkOnly, mConst.dmPlainCaption, Nothing, 0UI)
         Return False
       End If
       Return True
     Catch ex As Exception
-      Logger.LogError("Unable to determine if Template path is valid.", Nothing)
+      Logger.LogError("Unable to determine if Template path is valid.")
       Return False
     End Try
   End Function

@@ -19,6 +19,8 @@ Imports DMUtilities
 Imports DMVBLibB
 Imports DMVBLibB.iScreen
 Imports BelreVo.Office.Productivity.Core.Properties
+Imports ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange
+Imports RelayCommand = DMUtilities.RelayCommand
 
 Namespace DMPresLinkPPT
 <ComVisible(True)>
@@ -165,7 +167,7 @@ Partial Public Class iGlobal
         ' A Nothing link item means there is no usable selection, and no formats are picked up.
         myLinkItem = InitSelLinkItem(False, False, False, True)
         If Not myLinkItem Is Nothing Then
-            mDOM.oDMPPTLib.iPPTShape.PickupFormats(myLinkItem.Shape)
+            mDOM.oDMPPTLib.iPPTShape.TryPickUp(myLinkItem.Shape)
         End If
 
 ' Reached on both success and early exit, so ReleaseOpenXL always runs once.
@@ -380,7 +382,7 @@ Proc_Err:
         Return Nothing
     End Function
 
-    Public Shared Sub GetShapesAndShiftTopLeftPositions() Implements IDMPreslinkPptPitchbookiGlobal.GetShapesAndShiftTopLeftPositions
+    Public Sub GetShapesAndShiftTopLeftPositions() Implements IDMPreslinkPptPitchbookiGlobal.GetShapesAndShiftTopLeftPositions
         Try
             Dim firstSelectedShape As Shape = Nothing
             Dim sourceShapes As List(Of Shape) = Nothing
@@ -409,7 +411,7 @@ Proc_Err:
         End Try
     End Sub
 
-    Public Shared Sub GetShapesAndShiftCenterPositions() Implements IDMPreslinkPptPitchbookiGlobal.GetShapesAndShiftCenterPositions
+    Public Sub GetShapesAndShiftCenterPositions() Implements IDMPreslinkPptPitchbookiGlobal.GetShapesAndShiftCenterPositions
         Try
             Dim firstSelectedShape As Shape = Nothing
             Dim sourceShapes As List(Of Shape) = Nothing
@@ -445,8 +447,8 @@ Proc_Err:
                         placeholderSelectedHandler?.Invoke(New PowerPointShapeInfo(selectedShape))
                     End If
                 End Sub,
-                optionalInitialSelectionModel:=New PowerPointSelectionModel(mDOM.HostApp, Nothing, False, False, PowerPointOriginalSelectionBehavior.IgnoreRelationToOriginalSelection),
-                shapeTypeForUserInstructions:="Placeholder"
+                selectionModel:=New PowerPointSelectionModel(mDOM.HostApp, Nothing, False, False, PowerPointOriginalSelectionBehavior.IgnoreRelationToOriginalSelection),
+                descriptionOfShape:="Placeholder"
             )
         Catch ex As Exception
             Utilities.Logger.LogError(ex)
@@ -483,13 +485,13 @@ Proc_Err:
         Return True
     End Function
 
-    Public Shared Sub GetTombstonesAndShiftCenterPositions() Implements IDMPreslinkPptPitchbookiGlobal.GetTombstonesAndShiftCenterPositions
+    Public Sub GetTombstonesAndShiftCenterPositions() Implements IDMPreslinkPptPitchbookiGlobal.GetTombstonesAndShiftCenterPositions
         Try
             Dim sourceShapes As New List(Of Shape)()
             Dim referenceTombstone As Shape = Nothing
 
             PromptUserToSelectShapes(
-                activeSelectedShapes:=Sub(tombstones As List(Of Shape))
+                finishedSelectionCallback:=Sub(tombstones As List(Of Shape))
                                           ' An empty or missing selection ends the whole flow, and
                                           ' no further prompts are shown.
                                           If tombstones Is Nothing OrElse tombstones.Count = 0 Then
@@ -499,7 +501,7 @@ Proc_Err:
                                           sourceShapes = tombstones
 
                                           PromptUserToSelectSingleShape(
-                                              activeSelectedShape:=Sub(tombstone As Shape)
+                                              finishedSelectionCallback:=Sub(tombstone As Shape)
                                                                        If tombstone IsNot Nothing Then
                                                                            referenceTombstone = tombstone
 
@@ -515,7 +517,7 @@ Proc_Err:
                                                                                   New PowerPointSelectionModel(mDOM.HostApp, Nothing, False, False, PowerPointOriginalSelectionBehavior.RequireSelectionWithinOriginalSelection))
 
                                                                            PromptUserToConfigureTombstoneShift(
-                                                                               configurationAcquired:=Sub(configuration As ShapeTools.TombstoneShifter.Operation.Configuration)
+                                                                               finishedSelectionCallback:=Sub(configuration As ShapeTools.TombstoneShifter.Operation.Configuration)
                                                                                                           ' The shift runs only when the dialog returns a
                                                                                                           ' configuration with a selected tombstone; a
                                                                                                           ' cancelled dialog returns nothing usable.
@@ -524,18 +526,18 @@ Proc_Err:
                                                                                                           End If
                                                                                                       End Sub,
                                                                                selectionModel:=selectionModel,
-                                                                               isGroupUngrouping:=isGroupUngrouping
+                                                                               isGridGrouped:=isGroupUngrouping
                                                                            )
                                                                        End If
                                                                    End Sub,
-                                              optionalInitialSelectionModel:=New PowerPointSelectionModel(mDOM.HostApp, Nothing, False, True, PowerPointOriginalSelectionBehavior.InvalidateSelectionWithinOriginalSelection),
-                                              shapeTypeForUserInstructions:="Tombstone",
-                                              userInstructions:="Select the shape you would like to add to the grid."
+                                              selectionModel:=New PowerPointSelectionModel(mDOM.HostApp, Nothing, False, True, PowerPointOriginalSelectionBehavior.InvalidateSelectionWithinOriginalSelection),
+                                              descriptionOfShape:="Tombstone",
+                                              selectionPrompt:="Select the shape you would like to add to the grid."
                                           )
                                       End Sub,
-                optionalInitialSelectionModel:=New PowerPointGroupedOrUngroupedMultiShapeSelectionModel(mDOM.HostApp),
-                shapeTypeForUserInstructions:="Tombstones",
-                userInstructions:="Please choose a grouped grid or click and drag to select a group of shapes."
+                selectionModel:=New PowerPointGroupedOrUngroupedMultiShapeSelectionModel(mDOM.HostApp),
+                descriptionOfShapes:="Tombstones",
+                selectionPrompt:="Please choose a grouped grid or click and drag to select a group of shapes."
             )
 
         Catch ex As Exception
@@ -543,7 +545,7 @@ Proc_Err:
         End Try
     End Sub
 
-    Public Shared Sub AlignShapesToTable() Implements IDMPreslinkPptPitchbookiGlobal.AlignShapesToTable
+    Public Sub AlignShapesToTable() Implements IDMPreslinkPptPitchbookiGlobal.AlignShapesToTable
         Try
             Dim selectedShapes As Microsoft.Office.Interop.PowerPoint.Shape() = SafePPTCalls.TryGetSelectedShapeRange()?.Shapes()
 
@@ -580,7 +582,7 @@ Proc_Err:
         End Try
     End Sub
 
-    Public Shared Sub AlignShapesToChart() Implements IDMPreslinkPptPitchbookiGlobal.AlignShapesToChart
+    Public Sub AlignShapesToChart() Implements IDMPreslinkPptPitchbookiGlobal.AlignShapesToChart
         Try
             Dim selectedShapes As Microsoft.Office.Interop.PowerPoint.Shape() = SafePPTCalls.TryGetSelectedShapeRange()?.Shapes()
 
@@ -608,15 +610,15 @@ Proc_Err:
                         End Try
                     End If
                 End Sub,
-                optionalInitialSelectionModel:=New PowerPointSelectionModel(mDOM.HostApp, Nothing, False, True, PowerPointOriginalSelectionBehavior.InvalidateSelectionWithinOriginalSelection),
-                shapeTypeForUserInstructions:="2D Column or Bar Chart"
+                selectionModel:=New PowerPointSelectionModel(mDOM.HostApp, Nothing, False, True, PowerPointOriginalSelectionBehavior.InvalidateSelectionWithinOriginalSelection),
+                descriptionOfShape:="2D Column or Bar Chart"
             )
         Catch ex As Exception
             Utilities.Logger.LogError(ex)
         End Try
     End Sub
 
-    Public Shared Sub AutoFormatShapesToGrid() Implements IDMPreslinkPptPitchbookiGlobal.AutoFormatShapesToGrid
+    Public Sub AutoFormatShapesToGrid() Implements IDMPreslinkPptPitchbookiGlobal.AutoFormatShapesToGrid
         Try
             ' A positive Begin result is a locate failure code, shown to the user through
             ' LocateResultMsg.
@@ -661,23 +663,23 @@ Proc_Err:
         End Try
     End Sub
 
-    Public Shared Sub StackShapesUp() Implements IDMPreslinkPptPitchbookiGlobal.StackShapesUp
+    Public Sub StackShapesUp() Implements IDMPreslinkPptPitchbookiGlobal.StackShapesUp
         ShapeTools.StackShapes.StackShapesViewLauncher.Launch(ShapeTools.StackShapes.StackDirection.Up)
     End Sub
 
-    Public Shared Sub StackShapesDown() Implements IDMPreslinkPptPitchbookiGlobal.StackShapesDown
+    Public Sub StackShapesDown() Implements IDMPreslinkPptPitchbookiGlobal.StackShapesDown
         ShapeTools.StackShapes.StackShapesViewLauncher.Launch(ShapeTools.StackShapes.StackDirection.Down)
     End Sub
 
-    Public Shared Sub StackShapesRight() Implements IDMPreslinkPptPitchbookiGlobal.StackShapesRight
+    Public Sub StackShapesRight() Implements IDMPreslinkPptPitchbookiGlobal.StackShapesRight
         ShapeTools.StackShapes.StackShapesViewLauncher.Launch(ShapeTools.StackShapes.StackDirection.Right)
     End Sub
 
-    Public Shared Sub StackShapesLeft() Implements IDMPreslinkPptPitchbookiGlobal.StackShapesLeft
+    Public Sub StackShapesLeft() Implements IDMPreslinkPptPitchbookiGlobal.StackShapesLeft
         ShapeTools.StackShapes.StackShapesViewLauncher.Launch(ShapeTools.StackShapes.StackDirection.Left)
     End Sub
 
-    Public Shared Sub LaunchPitchly() Implements IDMPreslinkPptPitchbookiGlobal.LaunchPitchly
+    Public Sub LaunchPitchly() Implements IDMPreslinkPptPitchbookiGlobal.LaunchPitchly
         Try
             'this treats PitchlySidebar as synononmous with exporting to PowerPoint Online, the intended feature.
             'It is possible that we discover in future that we need to add an additional check of whether Pitchly
@@ -720,13 +722,12 @@ Proc_Err:
         DMMsgBox("", " " + "You must select no more than 80 Elements per Export.  Please go back and reduce your selection." + vbLf + "               ", , dmPlainCaption)
     End Sub
 
-    Public Shared Sub InsertLogos() Implements IDMPreslinkPptPitchbookiGlobal.InsertLogos
+    Public Sub InsertLogos() Implements IDMPreslinkPptPitchbookiGlobal.InsertLogos
         Try
             ' ShowDialog is modal, so the view model is disposed only after the dialog closes.
             Using viewModel = New InsertLogosViewModel()
-                With New Logos.InsertLogos(viewModel)
-                    .ShowDialog()
-                End With
+                ' Its window (Logos/InsertLogos.xaml) is left out of the build: the logo search it binds is in no file.
+                Throw New NotImplementedException("InsertLogos: the Insert Logos window is left out of the build")
             End Using
         Catch ex As Exception
             Utilities.Logger.LogError(ex)
@@ -752,7 +753,7 @@ Proc_Err:
     ''' Async Sub cannot be awaited by the ribbon, so errors after the Await are caught by this Try
     ''' and shown here.
     ''' </summary>
-    Public Shared Async Sub UpdateAllLogos() Implements IDMPreslinkPptPitchbookiGlobal.UpdateAllLogos
+    Public Async Sub UpdateAllLogos() Implements IDMPreslinkPptPitchbookiGlobal.UpdateAllLogos
         Try
             Dim logoUpdater = New LogoUpdater()
             If Not Await logoUpdater.UpdateLogosInSlides(mDOM.HostApp.ActivePresentation.Slides()) Then
@@ -765,7 +766,7 @@ Proc_Err:
         End Try
     End Sub
 
-    Public Shared Async Sub UpdateLogos() Implements IDMPreslinkPptPitchbookiGlobal.UpdateLogos
+    Public Async Sub UpdateLogos() Implements IDMPreslinkPptPitchbookiGlobal.UpdateLogos
         Try
             Dim sel As Selection = mDOM.HostApp.ActiveWindow.Selection
 
@@ -931,7 +932,7 @@ Proc_Err:
     ''' </summary>
     Public Function UpdateLinkItemsForOIRemote(shapes() As Models.PrimitivesApi.ShapeRef, options As Models.PrimitivesApi.RefreshShapeLinksOptions) As Models.PrimitivesApi.RefreshShapeLinksResult Implements IDMPreslinkPptPitchbookiGlobal.UpdateLinkItemsForOIRemote
         Try
-            Dim deckLinkRefresher As New SmartComponent.DeckLinkRefresher(Me)
+            Dim deckLinkRefresher As New UpdateLinksForOIRemote(Me)
             Return deckLinkRefresher.UpdateLinkItemsForOIRemote(shapes, options)
         Catch ex As Exception
             Utilities.Logger.LogError("Failed to refresh links for OI remote", ex)

@@ -121,10 +121,10 @@ Namespace DMPresLinkPPT
 
 		''' <summary>
 		''' This member is not an override and is not wrapped, so it runs on the calling thread. It
-		''' always passes False and True as the two flags to DMPPTLib.iPPTShape.ShapeType.
+		''' always passes False and True as the two flags to DMVBLibB.iApp.ShapeType.
 		''' </summary>
 		Public Function ShapeType(ByVal vShape As Object) As Integer
-			Return DMPPTLib.iPPTShape.ShapeType(vShape, False, True)
+			Return DMVBLibB.iApp.ShapeType(vShape, False, True)
 		End Function
 
 		Public Overrides Function TotalNames() As Integer

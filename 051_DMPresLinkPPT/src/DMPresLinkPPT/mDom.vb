@@ -12,9 +12,9 @@ Partial Module mDOM
 	Public PPTHolder As cPPT
 
     ' for direct access to DMLibVB services
-    Public oDMVBLib As DMVBLibB.diDMVBLib
-    Public oDMPPTLib As DMPPTLib_NET.diDMPPTLib
-    Public oDMLinkLib As DMLinkLib_NET.diDMLinkLib
+    Public oDMVBLib As diDMVBLib
+    Public oDMPPTLib As diDMPPTLib
+    Public oDMLinkLib As diDMLinkLib
     Public oGlobal As iGlobal
 
     Public Template As cTemplate
@@ -63,7 +63,7 @@ Partial Module mDOM
         ' The common folder path gets trailing backslashes before the case-insensitive comparison.
         ' A server root equal to that default counts as not customized.
         Return Not String.Equals(
-            DMVBLibB.iString.FormatPath(DMVBLibB.mConst.CommonFolderPath(), pbolAddTrailingBackslashes:=True),
+            DMVBLibB.iString.FormatPath(DMVBLibB.mConst.CommonFolderPath()),
             oDMVBLib.iFileLocations.PresLinkServerRootPath,
             StringComparison.OrdinalIgnoreCase)
     End Function

@@ -28,6 +28,14 @@ Module mMenus
 	#Region "Methods"
 
 	#End Region 'Methods
+
+    ''' <summary>
+    ''' The add-in's menus: the colour menus start from the last colours the user picked.
+    ''' </summary>
+    Friend Sub CreateDMMenus()
+        SetLastColorSettings()
+    End Sub
+
 	Private Sub SetLastColorSettings()
 
         oDMVBLib.iProduct.InitializeLastColorSettings(SettingsMgr,

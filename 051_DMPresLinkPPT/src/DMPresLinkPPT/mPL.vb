@@ -15,17 +15,17 @@ Module mPL
 	Private Function DMDestActionIdText(dest As Integer) As String
 
         Select Case dest
-            Case DMLinkLib_NET.dmReportDestType.dmReportDestPicture
+            Case DMLinkLib.dmReportDestType.dmReportDestPicture
                 Return "Picture"
-            Case DMLinkLib_NET.dmReportDestType.dmReportDestTable
+            Case DMLinkLib.dmReportDestType.dmReportDestTable
                 Return "PPTTable"
-            Case DMLinkLib_NET.dmReportDestType.dmReportDestText
+            Case DMLinkLib.dmReportDestType.dmReportDestText
                 Return "Text"
-            Case DMLinkLib_NET.dmReportDestType.dmReportDestXL
+            Case DMLinkLib.dmReportDestType.dmReportDestXL
                 Return "XLS"
-            Case DMLinkLib_NET.dmReportDestType.dmReportDestXLC
+            Case DMLinkLib.dmReportDestType.dmReportDestXLC
                 Return "XLC"
-            Case DMLinkLib_NET.dmReportDestType.dmReportDestMSGraph
+            Case DMLinkLib.dmReportDestType.dmReportDestMSGraph
                 Return "MSGraph"
             Case Else
                 Return ""
@@ -167,9 +167,152 @@ Module mPL
         oDMVBLib.iProduct.DMProductSetRegKeyValue("InsSlidesSharePointLastBrowseDir", vVal, False, "Registry\PresLink", CInt(DMUtilities.Win.HKEY_CURRENT_USER))
     End Sub
 
+    ''' <summary>
+    ''' Whether the user asked not to be warned again when a cell is exported as text to a table.
+    ''' </summary>
+    Public Function SuppressWarningOnExportCellAsTextToTable() As Boolean
+        Return BoolSetting(mConst.dmRegSuppressWarningOnExportCellAsTextToTable, False)
+    End Function
+
+    Public Sub SetSuppressWarningOnExportCellAsTextToTable(vVal As Boolean)
+        SetSetting(mConst.dmRegSuppressWarningOnExportCellAsTextToTable, CStr(vVal))
+    End Sub
+
+    ''' <summary>
+    ''' When the server's templates were last checked for updates (as iDate2.MakeDMDateTime
+    ''' writes it); empty when never.
+    ''' </summary>
+    Public Function LastUpdate() As String
+        Return StrSetting(mConst.dmRegLastUpdate)
+    End Function
+
+    Public Sub SetResolveVersion(vVal As Boolean)
+        SetSetting(mConst.dmRegResolveVersion, CStr(vVal))
+    End Sub
+
     Public Sub SetHoverPreviews(vVal As Boolean)
         ' CStr stores the flag as "True" or "False".
         oDMVBLib.iProduct.DMProductSetRegKeyValue("EnableHoverPreviews", CStr(vVal), False, oDMVBLib.iConst.dmProductCodeNamesPresLinkPPT, CInt(DMUtilities.Win.HKEY_CURRENT_USER))
+    End Sub
+
+
+    ' The settings below live beside the others under the PresLink PowerPoint product key, under
+    ' mConst's names; a value never written reads as the stated default ("1"/"0" or "True"/"False").
+    Private Function BoolSetting(vName As String, vDefault As Boolean) As Boolean
+        Dim value As String = StrSetting(vName)
+        Dim result As Boolean
+        If IsNumeric(value) Then Return CInt(value) <> 0
+        Return If(Boolean.TryParse(value, result), result, vDefault)
+    End Function
+
+    Private Function StrSetting(vName As String) As String
+        Return oDMVBLib.iProduct.DMProductGetRegKeyValueStr(vName, False, oDMVBLib.iConst.dmProductCodeNamesPresLinkPPT, CInt(DMUtilities.Win.HKEY_CURRENT_USER))
+    End Function
+
+    Private Sub SetSetting(vName As String, vVal As String)
+        oDMVBLib.iProduct.DMProductSetRegKeyValue(vName, vVal, False, oDMVBLib.iConst.dmProductCodeNamesPresLinkPPT, CInt(DMUtilities.Win.HKEY_CURRENT_USER))
+    End Sub
+
+    Public Function BlackFonts() As Boolean
+        Return BoolSetting(mConst.dmRegBlackFonts, False)
+    End Function
+
+    Public Sub SetBlackFonts(vVal As Boolean)
+        SetSetting(mConst.dmRegBlackFonts, CStr(vVal))
+    End Sub
+
+    Public Function CheckForTemplateUpdates() As Boolean
+        Return BoolSetting(mConst.dmRegCheckForTemplateUpdates, True)
+    End Function
+
+    Public Function CopyWithXLPrinter() As Boolean
+        Return BoolSetting(mConst.dmRegCopyWithXLPrinter, False)
+    End Function
+
+    Public Sub SetCopyWithXLPrinter(vVal As Boolean)
+        SetSetting(mConst.dmRegCopyWithXLPrinter, CStr(vVal))
+    End Sub
+
+    Public Function CopyWithXLChartPrinter() As Boolean
+        Return BoolSetting(mConst.dmRegCopyWithXLChartPrinter, False)
+    End Function
+
+    Public Sub SetCopyWithXLChartPrinter(vVal As Boolean)
+        SetSetting(mConst.dmRegCopyWithXLChartPrinter, CStr(vVal))
+    End Sub
+
+    Public Function CopyWithXLGroupPrinter() As Boolean
+        Return BoolSetting(mConst.dmRegCopyWithXLGroupPrinter, False)
+    End Function
+
+    Public Sub SetCopyWithXLGroupPrinter(vVal As Boolean)
+        SetSetting(mConst.dmRegCopyWithXLGroupPrinter, CStr(vVal))
+    End Sub
+
+    Public Function ProhibitSayOKXLScreen() As Boolean
+        Return BoolSetting(mConst.dmRegProhibitSayOKXLScreen, False)
+    End Function
+
+    Public Function PreserveNumberFormatting() As Boolean
+        Return BoolSetting(mConst.dmRegPreserveNumberFormatting, True)
+    End Function
+
+    ''' <summary>
+    ''' The text of the entry chosen in the settings form's list; empty when never chosen.
+    ''' </summary>
+    Public Function PictureBackColorBehavior() As String
+        Return StrSetting(mConst.dmRegPictureBackColorBehavior)
+    End Function
+
+    Public Function PictureBorderColorBehavior() As String
+        Return StrSetting(mConst.dmRegPictureBorderColorBehavior)
+    End Function
+
+    Public Function XLNonTransparentChartFontColor() As Integer
+        Dim value = StrSetting(mConst.dmRegXLNonTransparentChartFontColor)
+        Return If(IsNumeric(value), CInt(value), 0)
+    End Function
+
+    Public Function EmbeddedDocCloseMethod() As mConst.EmbeddedDocCloseMethod
+        Dim value = StrSetting(mConst.dmRegEmbeddedDocCloseMethod)
+        Return If(IsNumeric(value), CType(CInt(value), mConst.EmbeddedDocCloseMethod), mConst.EmbeddedDocCloseMethod.ChooseByBitness)
+    End Function
+
+    ''' <summary>
+    ''' The application a source of the given file type opens in; 0 for none.
+    ''' </summary>
+    Public Function AppType(vFileType As Integer) As Integer
+        Select Case vFileType
+            Case DMVBLibB.mConst.dmSrcFileTypeXLRanges, DMVBLibB.mConst.dmSrcFileTypeXLCharts, DMVBLibB.mConst.dmSrcFileTypeXLGroups
+                Return DMVBLibB.mConst.dmSrcAppTypeXL
+            Case DMVBLibB.mConst.dmSrcFileTypePPTOpen
+                Return DMVBLibB.mConst.dmSrcAppTypePPTOpen
+            Case DMVBLibB.mConst.dmSrcFileTypePPTStd
+                Return DMVBLibB.mConst.dmSrcAppTypePPTStd
+            Case DMVBLibB.mConst.dmSrcFileTypeHTML
+                Return DMVBLibB.mConst.dmSrcAppTypeIE
+            Case Else
+                Return 0
+        End Select
+    End Function
+
+    Public Function DMSrcTypeStr(vFileType As Integer) As String
+        ' The source types' names are in the program's numbered string table, which is not in this
+        ' checkout (as DMLoadString).
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' What a locate result tells the user.
+    ''' </summary>
+    Public Function LocateResultMsg(vResult As Integer, Optional vSrcAppType As Integer = 0, Optional vShowName As Boolean = False, Optional vFileName As String = "", Optional vAddr As String = "", Optional vEmbedded As Boolean = False, Optional vFriendly As String = "", Optional vIndex As Integer = -1, Optional vIsChart As Boolean = False, Optional vIsGroup As Boolean = False, Optional vIsText As Boolean = False, Optional vExtra As String = "", Optional vIsSlide As Boolean = False) As String
+        ' The messages are in the program's numbered string table, which is not in this checkout
+        ' (as DMLoadString).
+        Return ""
+    End Function
+
+    Public Sub MsgTestResult(vResult As Integer, vSrcAppType As Integer)
+        DMVBLibB.iScreen.DMMsgBox("", LocateResultMsg(vResult, vSrcAppType) & ".", MsgBoxStyle.OkOnly, mConst.dmPlainCaption())
     End Sub
 
 #End Region 'Properties

@@ -15,6 +15,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports System.Xml
+Imports DMVBLibB.iScreen
 
 Namespace DMPresLinkPPT
 ''' <summary>
@@ -84,6 +85,22 @@ Partial Module mPPTDLL
     ''' <summary>
     ''' Delete the new file template created by the add-in
     ''' </summary>
+    ''' <summary>
+    ''' The check an action makes before it starts: dmLocateNoPres when no presentation is open,
+    ''' dmLocateNoSlide when vNeedSlide and the window shows no slide; 0 (dmLocateOK) when it may go on.
+    ''' </summary>
+    Public Function Begin(Optional vNeedSlide As Boolean = False) As Integer
+        If HostApp Is Nothing OrElse HostApp.Presentations.Count = 0 Then Return oDMVBLib.iConst2.dmLocateNoPres
+        If vNeedSlide Then
+            Try
+                If HostApp.ActiveWindow.View.Slide Is Nothing Then Return DMVBLibB.mConst.dmLocateNoSlide
+            Catch ex As Exception
+                Return DMVBLibB.mConst.dmLocateNoSlide
+            End Try
+        End If
+        Return oDMVBLib.iConst2.dmLocateOK
+    End Function
+
     Public Sub DeleteBelreVoNewFileTemplate()
         Try
             Dim templatePath As String = oDMPPTLib.iPres.MicrosoftTemplatesPath
@@ -176,6 +193,54 @@ Partial Module mPPTDLL
         ' PPTRalroMex - STOP
 
     End Sub
+
+    ''' <summary>
+    ''' Makes sure the active template's settings are read: with vCheckForUpdates, the server's
+    ''' templates are checked for updates first (vIsCalledOnStartup as the add-in starts); the
+    ''' template is read again when none is loaded or another one is active.
+    ''' </summary>
+    Public Sub EnsureTemplateLoaded(vIsCalledOnStartup As Boolean, vCheckForUpdates As Boolean)
+        If vCheckForUpdates Then RunCheckForTemplateUpdates(TemplateManager.UpdateTemplatesActionId.LoadActiveTemplate, vIsCalledOnStartup)
+        Dim activeName As String = mPL.ActiveTemplateName()
+        If Template Is Nothing OrElse Not Template.Loaded OrElse Template.Name <> activeName Then
+            Template = New cTemplate With {.Name = activeName}
+            Template.LoadSettingsXML()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Whether the days between checks (DaysBWChecks, none when unset) have passed since the
+    ''' server's templates were last checked (LastUpdate); True when they never were.
+    ''' </summary>
+    Public Function IsTimeForUpdate() As Boolean
+        Dim lastCheck As String = mPL.LastUpdate()
+        If String.IsNullOrEmpty(lastCheck) Then Return True
+        Dim days As Integer = 0
+        Try
+            days = mPL.DaysBWChecks()
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+        Return Not oDMVBLib.iDate2.DMDateTimeBMoreRecent(oDMVBLib.iDate2.MakeDMDateTime(Now.AddDays(-days)), lastCheck)
+    End Function
+
+    ''' <summary>
+    ''' Adds a link item for each text link of the shape (its "DMTextLinks" tag, the landmarks'
+    ''' XML) to rLinkItems; with vSelectedOnly, only those whose text is selected. True when the
+    ''' shape holds text links.
+    ''' </summary>
+    Public Function AppendTextLinkItemsOfShape(vShape As Shape, rLinkItems As iCollection, vSelectedOnly As Boolean) As Boolean
+        Dim links As String = vShape.Tags("DMTextLinks")
+        If String.IsNullOrEmpty(links) Then Return False
+        Dim srcLMs As New iSrcLMs
+        srcLMs.LoadXML(links)
+        For Each srcLM As iSrcLM In srcLMs
+            Dim linkItem As New cLinkItem
+            linkItem.InitTextLink(vShape, srcLM)
+            If Not vSelectedOnly OrElse linkItem.IsSelected() Then rLinkItems.Add(linkItem)
+        Next
+        Return True
+    End Function
 
     Public Sub ApplyStandardTemplateBulletByName(vBulletShapeName As String)
         On Error GoTo ApplyStandardTemplateBulletByNameExit
@@ -544,6 +609,21 @@ ApplyBullet2Exit:
         End Get
     End Property
 
+    ''' <summary>
+    ''' Closes the standard content presentations (standard shapes, slides and colours) that are
+    ''' open without a window, as the add-in opens them.
+    ''' </summary>
+    Public Sub CloseHiddenStandardContentPresentations()
+        For i As Integer = HostApp.Presentations.Count To 1 Step -1
+            Try
+                Dim pres As Presentation = HostApp.Presentations.Item(i)
+                If pres.Windows.Count = 0 AndAlso DoesNameBeginWithStandardContentName(pres.FullName) Then pres.Close()
+            Catch ex As Exception
+                Logger.LogError(ex)
+            End Try
+        Next
+    End Sub
+
     Private Function DoesNameBeginWithStandardContentName(vFullPresentationName As String) As Boolean
         Dim vPresentationName As String = Path.GetFileName(vFullPresentationName)
 
@@ -583,5 +663,68 @@ ApplyBullet2Exit:
         Dim MultiPage As Boolean
     End Structure
 
+    ''' <summary>
+    ''' Empties the clipboard after a copy and paste, so copied shapes are not left on it.
+    ''' </summary>
+    Public Sub ClearoutClipboard()
+        Try
+            Clipboard.Clear()
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The folder of the active template that holds the Insert Shapes categories.
+    ''' </summary>
+    Public Function FolderCategories() As String
+        Return Path.Combine(mDOM.Template.FolderPath, mConst.dmFolderCategories)
+    End Function
+
+    ''' <summary>
+    ''' The category folders' names, as the Insert Shapes form lists them.
+    ''' </summary>
+    Public Function InsShapeCategories() As Collection
+        Return If(DMVBLibB.iFile.DirFolders(FolderCategories()), New Collection)
+    End Function
+
+    ''' <summary>
+    ''' The shown name of the category (top-level node) the node lies in; empty for no node.
+    ''' </summary>
+    Public Function ActiveCategory(vNode As TreeNode) As String
+        If vNode Is Nothing Then Return ""
+        While vNode.Parent IsNot Nothing
+            vNode = vNode.Parent
+        End While
+        Return vNode.Text
+    End Function
+
+    ''' <summary>
+    ''' The standard categories are shown with the standard suffix; other names are shown as they are.
+    ''' </summary>
+    Public Function FriendlyFolderName(vFolderName As String) As String
+        If String.Equals(vFolderName, mConst.dmStandardShapes, StringComparison.OrdinalIgnoreCase) OrElse
+           String.Equals(vFolderName, mConst.dmStandardSlides, StringComparison.OrdinalIgnoreCase) Then Return vFolderName & mConst.dmStdSuffix
+        Return vFolderName
+    End Function
+
+    Public Function UnfriendlyFolderName(vFriendlyName As String) As String
+        If vFriendlyName IsNot Nothing AndAlso vFriendlyName.EndsWith(mConst.dmStdSuffix, StringComparison.OrdinalIgnoreCase) Then Return vFriendlyName.Substring(0, vFriendlyName.Length - mConst.dmStdSuffix.Length)
+        Return vFriendlyName
+    End Function
+
+    ''' <summary>
+    ''' The categories the program fills itself, which take no files from the user.
+    ''' </summary>
+    Public Function IsSpecialCategory(vFolderName As String) As Boolean
+        Return {mConst.dmStandardShapes, mConst.dmStandardSlides, mConst.dmAll, mConst.dmOpenFiles}.Contains(vFolderName, StringComparer.OrdinalIgnoreCase)
+    End Function
+
+    ''' <summary>
+    ''' A category linked to an image folder holds the folder's ImageFilePath.xml.
+    ''' </summary>
+    Public Function IsCategoryImageFolderType(vCategory As String) As Boolean
+        Return File.Exists(Path.Combine(FolderCategories(), UnfriendlyFolderName(vCategory), "ImageFilePath.xml"))
+    End Function
 End Module
 End Namespace

@@ -45,5 +45,30 @@ Friend Module mPPTLib
             Logger.LogError("Failed to update PresLink root template update path.", ex)
         End Try
     End Sub
+    Private Const PointsPerInch As Double = 72
+    Private Const CentimetersPerInch As Double = 2.54
+
+    ''' <summary>
+    ''' Inches in points; rounded to vDecimals places when vDecimals is above 0.
+    ''' </summary>
+    Public Function DMInchesToPoints2(vInches As Double, Optional vDecimals As Integer = 0) As Single
+        Return RoundIfAsked(vInches * PointsPerInch, vDecimals)
+    End Function
+
+    Public Function DMPointsToInches(vPoints As Double, Optional vDecimals As Integer = 0) As Single
+        Return RoundIfAsked(vPoints / PointsPerInch, vDecimals)
+    End Function
+
+    Public Function DMCentimetersToPoints(vCentimeters As Double) As Single
+        Return CSng(vCentimeters / CentimetersPerInch * PointsPerInch)
+    End Function
+
+    Public Function DMPointsToCentimeters(vPoints As Double) As Single
+        Return CSng(vPoints / PointsPerInch * CentimetersPerInch)
+    End Function
+
+    Private Function RoundIfAsked(vValue As Double, vDecimals As Integer) As Single
+        Return CSng(If(vDecimals > 0, Math.Round(vValue, vDecimals), vValue))
+    End Function
 End Module
 End Namespace

@@ -7,6 +7,7 @@ Imports DMPresLinkPPT.iLogger.Keys
 Imports DMPresLinkPPT.taskpanes
 Imports DMPresLinkPPT.TemplateManagers
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
+Imports Logger = EvtaTra.Utilities.Logger
 
 Namespace DMPresLinkPPT
 Friend Module mTools
@@ -114,7 +115,7 @@ ErrHandler:
         Exit Sub
 
 ErrHandler:
-        Logger.LogError(Err.Description, Nothing)
+        Logger.LogError(Err.Description)
 
     End Sub
 End Module

@@ -1,4 +1,4 @@
-Namespace DraviTo
+Namespace DMPresLinkPPT
     ''' <summary>
     ''' Base for items in a graphics library. Subclasses supply the graphic object, copying, the
     ''' rename rule and the full path.

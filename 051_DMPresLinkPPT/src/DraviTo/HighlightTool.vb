@@ -1,7 +1,7 @@
 Imports EvtaTra.Utilities
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
 ''' <summary>
 ''' Draws a table shape's four outer borders in the link highlight colour, then restores them later
 ''' from values saved in the shape's tags.

@@ -9,7 +9,7 @@ Imports DMUtilities
 Imports DMVBLibB.Models
 Imports Path = System.IO.Path
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
 Partial Public MustInherit Class InsertionFormBase
 	Inherits CompatibleWindow
 	
@@ -28,6 +28,22 @@ Partial Public MustInherit Class InsertionFormBase
         End Try
     End Sub
 	
+    ''' <summary>
+    ''' As the form closes, its timer stops and the images queued in ImagesToDispose are released.
+    ''' </summary>
+    Private Sub InsertionFormBase_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        Try
+            gClearEmptyImageBoxesTimer?.Stop()
+            gClearEmptyImageBoxesTimer?.Dispose()
+            For Each image As Drawing.Image In ImagesToDispose
+                image?.Dispose()
+            Next
+            ImagesToDispose.Clear()
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
 	Public Enum InsertFromType
 		Slides
 		Shapes
@@ -140,6 +156,13 @@ Partial Public MustInherit Class InsertionFormBase
 
 	Private Shared Function ShouldGenerateThumbnails(vCategory As String, vSourcePresentationPath As String, vImageFullPath As String) As Boolean
 		Return Not mPPTDLL.IsCategoryImageFolderType(mPPTDLL.UnfriendlyFolderName(vCategory)) AndAlso IsPresentationNewerThanImage(vSourcePresentationPath, vImageFullPath)
+	End Function
+
+	''' <summary>
+	''' Whether the presentation was written after its image was made (or there is no image yet).
+	''' </summary>
+	Private Shared Function IsPresentationNewerThanImage(vPresentationPath As String, vImagePath As String) As Boolean
+		Return DMVBLibB.iFile.FileAMoreRecent(vPresentationPath, vImagePath)
 	End Function
 
 	Private Shared Function IsGif(vPath As String) As Boolean

@@ -10,7 +10,7 @@ Imports Microsoft.Office.Interop.PowerPoint
 Imports Microsoft.Office.Core
 
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
     ''' <summary>
     ''' Refreshes the data links of the supplied shapes on the active slide and reports, per shape,
     ''' which ones were not found or failed to refresh.

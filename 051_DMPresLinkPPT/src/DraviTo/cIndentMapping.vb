@@ -2,7 +2,7 @@ Imports Microsoft.Office.Interop
 Imports System.Collections.Generic
 Imports System.Runtime.InteropServices.Marshal
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
 
 ''' <summary>
 ''' Maps a paragraph indent level to its first-line and left indent. Each level has one entry, and

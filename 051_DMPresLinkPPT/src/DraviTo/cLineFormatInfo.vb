@@ -1,4 +1,4 @@
-Namespace DraviTo
+Namespace DMPresLinkPPT
 
 	Public Class cLineFormatInfo
 

@@ -5,8 +5,9 @@ Imports BelreVo.Utilities.Office.PowerPoint.Interfaces
 Imports BelreVo.Utilities.Atlas
 Imports Microsoft.Office.Interop
 Imports System
+Imports Logger = EvtaTra.Utilities.Logger
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
 
 	Partial Public Class cLinkItem
 		Implements DMVBLibB.iLinkItem
@@ -41,6 +42,21 @@ Namespace DraviTo
 		Private Function IsTextLink() As Boolean Implements IPowerPointLinkedItem.IsTextLink
 			Return gTextLink IsNot Nothing
 		End Function
+
+		''' <summary>
+		''' The source landmark of the text link when there is one, else of the shape link.
+		''' </summary>
+		Public ReadOnly Property SrcLM As DMVBLibB.iSrcLM
+			Get
+				Return If(IsTextLink(), gTextLink.SrcLM, gShapeLink.SrcLM)
+			End Get
+		End Property
+
+		Public ReadOnly Property Shape As PowerPoint.Shape
+			Get
+				Return GetShape()
+			End Get
+		End Property
         ''' <summary>
         ''' gIsTableTextLink counts only while a text link is set.
         ''' </summary>
@@ -121,6 +137,30 @@ ErrHandler:
 
 		Public Sub ClearTextRange()
 			gTextLink.ClearTextRange()
+		End Sub
+
+		''' <summary>
+		''' A text link asks its text range; a shape link is selected when its shape is among the
+		''' selected shapes.
+		''' </summary>
+		Public Function IsSelected() As Boolean Implements IPowerPointLinkedItem.IsSelected
+			If IsTextLink() Then Return gTextLink.IsSelected()
+			Try
+				For Each selectedShape As PowerPoint.Shape In HostApp.ActiveWindow.Selection.ShapeRange
+					If selectedShape.Id = gShapeLink.Shape.Id Then Return True
+				Next
+			Catch ex As Exception
+				Logger.LogError(ex.Message)
+			End Try
+			Return False
+		End Function
+
+		Public Sub SelectIt() Implements ILinkedItem.SelectIt
+			If IsTextLink() Then
+				gTextLink.SelectIt()
+			Else
+				gShapeLink.Shape.Select()
+			End If
 		End Sub
 
         ''' <summary>

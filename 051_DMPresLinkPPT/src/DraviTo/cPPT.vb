@@ -11,7 +11,7 @@ Imports System.Runtime.InteropServices
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Windows.Forms
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
     Partial Friend Class cPPT
 
         Dim WithEvents gAutoPresVersPPT As PowerPoint.Application

@@ -6,7 +6,7 @@ Imports EvtaTra.Utilities
 Imports System.Runtime.InteropServices.Marshal
 
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
 	Partial Public Class cShapeInfo
 		Inherits GraphicsInfo
 
@@ -41,6 +41,10 @@ Namespace DraviTo
         ''' <summary>
         ''' Renaming is allowed only for admins. A failure while reading the setting denies it.
         ''' </summary>
+        Public Overrides Sub Copy()
+            GetShape().Copy()
+        End Sub
+
         Public Overrides Function CanRename() As Boolean
             Try
                 Return oDMVBLib.iProduct.Admin

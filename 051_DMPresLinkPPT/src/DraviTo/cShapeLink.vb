@@ -15,7 +15,7 @@ Imports System.Runtime.InteropServices.Marshal
 Imports EvtaTra.Utilities
 
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
     <ProgId("cShapeLink_NET.cShapeLink")>
     Partial Public Class cShapeLink
         Private Const kMODULE_NAME As String = "cShapeLink."
@@ -30,6 +30,17 @@ Namespace DraviTo
         Public Sub New()
             Class_Initialize_Renamed()
         End Sub
+
+        Private Sub Class_Initialize_Renamed()
+            SrcLM = New iSrcLM
+        End Sub
+
+        ''' <summary>The slide the linked shape lies on.</summary>
+        Public ReadOnly Property Slide As PowerPoint.Slide
+            Get
+                Return CType(Shape.Parent, PowerPoint.Slide)
+            End Get
+        End Property
 
         ''' <summary>
         ''' Two links are the same when the shape IDs match and both slides have the same index. Any
@@ -125,7 +136,7 @@ Namespace DraviTo
     ''' </summary>
     Private Sub CloseWordOLE()
         Try
-            If DetermineWordDocCloseMethod() = EmbeddedDocCloseMethod.DocClose Then
+            If DetermineWordDocCloseMethod() = mConst.EmbeddedDocCloseMethod.DocClose Then
                 CloseWordViaDocClose()
             Else
                 CloseWordViaCommandBars()
@@ -140,18 +151,18 @@ Namespace DraviTo
     ''' Any stored choice other than ChooseByBitness is used as is. If reading the setting throws,
     ''' ChooseByBitness is returned unresolved, and the caller then takes the command-bar route.
     ''' </summary>
-    Private Function DetermineWordDocCloseMethod() As EmbeddedDocCloseMethod
-        Dim closeMethod As EmbeddedDocCloseMethod = EmbeddedDocCloseMethod.ChooseByBitness
+    Private Function DetermineWordDocCloseMethod() As mConst.EmbeddedDocCloseMethod
+        Dim closeMethod As mConst.EmbeddedDocCloseMethod = mConst.EmbeddedDocCloseMethod.ChooseByBitness
         Try
             closeMethod = mPL.EmbeddedDocCloseMethod()
 
 			Logger.LogDebug($"Preparing to close embedded Word doc.  Is64Bit={Is64Bit()}, CloseMethodRegValue={closeMethod}")
 
-            If closeMethod = EmbeddedDocCloseMethod.ChooseByBitness Then
+            If closeMethod = mConst.EmbeddedDocCloseMethod.ChooseByBitness Then
                 If Is64Bit() Then
-                    closeMethod = EmbeddedDocCloseMethod.DocClose
+                    closeMethod = mConst.EmbeddedDocCloseMethod.DocClose
                 Else
-                    closeMethod = EmbeddedDocCloseMethod.CommandBarClose
+                    closeMethod = mConst.EmbeddedDocCloseMethod.CommandBarClose
                 End If
             End If
 

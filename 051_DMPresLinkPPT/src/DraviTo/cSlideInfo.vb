@@ -5,7 +5,7 @@ Imports Microsoft.Office.Interop
 Imports EvtaTra.Utilities
 Imports System.Windows
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
 	'Value class representing slide info to recreate
 	Public Class cSlideInfo
         ''' <summary>

@@ -14,7 +14,7 @@ Imports System.Runtime.InteropServices
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Windows.Forms
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
     ''' <summary>
     ''' Option Compare Text makes = and &lt;&gt; string comparisons in this file case-insensitive.
     ''' The class is hidden from COM.

@@ -1,6 +1,6 @@
 Imports Microsoft.Office.Interop
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
 
 	''' <summary>
 	''' Pairs a slide with its ID, index and source XML. Nothing checks that these agree.

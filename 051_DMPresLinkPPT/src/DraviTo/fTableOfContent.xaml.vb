@@ -1,4 +1,4 @@
-Namespace DraviTo
+Namespace DMPresLinkPPT
 Public Class fTableOfContent
 
     Public EnforceNumbersOnSectionTabs As Boolean

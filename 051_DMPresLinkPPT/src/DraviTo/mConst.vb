@@ -3,9 +3,9 @@ Option Strict On
 
 Imports EvtaTra.Utilities
 
-Namespace DraviTo
+Namespace DMPresLinkPPT
 ''' <summary>
-''' Module members are shared and usable without qualification anywhere DraviTo is in scope. A new
+''' Module members are shared and usable without qualification anywhere DMPresLinkPPT is in scope. A new
 ''' name here can make an unqualified reference elsewhere ambiguous.
 ''' </summary>
 Module mConst
@@ -711,6 +711,19 @@ Module mConst
     ''' which resolves against the current directory, and Nothing makes Path.Combine raise
     ''' ArgumentNullException.
     ''' </summary>
+    ''' <summary>
+    ''' The template's standard slides presentation: its full name in the given template folder,
+    ''' or with vFullName False or no folder only the file name.
+    ''' </summary>
+    Public Function dmFileStandardSlidesPOT(Optional vActiveTemplatePath As String = "", Optional vFullName As Boolean = True) As String
+        Return If(vFullName, IO.Path.Combine(vActiveTemplatePath, dmStandardSlides & ".potx"), dmStandardSlides & ".potx")
+    End Function
+    Public Function dmFileStandardShapesPOT(Optional vActiveTemplatePath As String = "", Optional vFullName As Boolean = True) As String
+        Return If(vFullName, IO.Path.Combine(vActiveTemplatePath, dmStandardShapes & ".potx"), dmStandardShapes & ".potx")
+    End Function
+    Public Function dmFileStandardColorsPOT(Optional vActiveTemplatePath As String = "", Optional vFullName As Boolean = True) As String
+        Return If(vFullName, IO.Path.Combine(vActiveTemplatePath, "Standard Colors.potx"), "Standard Colors.potx")
+    End Function
     Public ReadOnly Property dmFileStandardSlidesJSON(vActiveTemplatePath As String) As String
         Get
             Return IO.Path.Combine(vActiveTemplatePath, dmStandardSlidesJson)
@@ -776,6 +789,13 @@ Module mConst
     Public Const dmXmlImageFileName As String = "ImageFilePath.xml"
     Public Const dmXmlImageTagName As String = "FilePath"
 
+
+    ''' <summary>
+    ''' Caption of the add-in's message boxes.
+    ''' </summary>
+    Public Function dmPlainCaption() As String
+        Return dmProductFullName
+    End Function
 
 End Module
 End Namespace

@@ -31,6 +31,12 @@ namespace Microsoft.Office.Interop.Excel
         dynamic MajorGridlines { get; }
         dynamic MinorGridlines { get; }
 
+        /// <summary>Position and size in points, within the chart area.</summary>
+        dynamic Left { get; }
+        dynamic Top { get; }
+        dynamic Width { get; }
+        dynamic Height { get; }
+
         /// <summary>Selects the axis.</summary>
         dynamic Select();
     }

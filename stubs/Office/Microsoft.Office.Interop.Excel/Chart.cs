@@ -34,6 +34,9 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The chart's area (its Border).</summary>
         dynamic ChartArea { get; }
 
+        /// <summary>The area the series are drawn in (its Inside Left, Top, Width and Height).</summary>
+        dynamic PlotArea { get; }
+
         void Activate();
 
         /// <summary>The drawing objects on the chart.</summary>

@@ -10,6 +10,10 @@ namespace Microsoft.Office.Interop.Excel
         int Index { get; }
         Chart Chart { get; }
         ShapeRange ShapeRange { get; }
+
+        /// <summary>Size in points on the sheet.</summary>
+        double Width { get; set; }
+        double Height { get; set; }
         object Delete();
         void Activate();
     }

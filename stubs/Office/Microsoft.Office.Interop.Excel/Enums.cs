@@ -226,7 +226,7 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlSizeRepresents { xlSizeIsArea = 1 }
     public enum XlRowCol { xlColumns = 2 }
     public enum XlDisplayBlanksAs { xlInterpolated = 3 }
-    public enum XlLegendPosition { xlLegendPositionRight = -4152 }
+    public enum XlLegendPosition { xlLegendPositionRight = -4152, xlLegendPositionBottom = -4107, xlLegendPositionLeft = -4131 }
     public enum XlMarkerStyle { xlMarkerStyleNone = -4142 }
     public enum XlChartElementPosition { xlChartElementPositionAutomatic = -4105 }
 

@@ -36,6 +36,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>The application's build; the stand-in's is 0.</summary>
         string Build { get; }
+
+        /// <summary>Brings the application's window to the front; the stand-in shows none.</summary>
+        void Activate();
     }
 
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
@@ -101,9 +104,16 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>The shapes that Cut put on the clipboard, for Paste.</summary>
         internal ShapeClass[] Clipboard { get; set; }
 
+        /// <summary>The slides that Copy or Cut put on the clipboard, for Slides.Paste.</summary>
+        internal SlideClass[] SlideClipboard { get; set; }
+
         public object Run(string MacroName, params object[] safeArrayOfParams)
         {
             throw new COMException("Cannot run the macro '" + MacroName + "'. The macro may not be available.");
+        }
+
+        public void Activate()
+        {
         }
 
         public void Quit()

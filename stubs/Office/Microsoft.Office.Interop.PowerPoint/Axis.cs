@@ -15,5 +15,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         bool ReversePlotOrder { get; set; }
         XlScaleType ScaleType { get; set; }
         XlAxisType Type { get; }
+
+        /// <summary>Position and size in points, within the chart area.</summary>
+        double Left { get; }
+        double Top { get; }
+        double Width { get; }
+        double Height { get; }
     }
 }

@@ -24,5 +24,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         XlRowCol PlotBy { get; }
         object Rotation { get; set; }
         bool ShowDataLabelsOverMaximum { get; set; }
+
+        /// <summary>One series (by 1-based index or name), or all of them.</summary>
+        object SeriesCollection(object Index = null);
     }
 }

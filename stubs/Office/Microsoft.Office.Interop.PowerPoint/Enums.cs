@@ -294,6 +294,15 @@ namespace Microsoft.Office.Interop.PowerPoint
         ppPlaceholderMixed = -2
     }
 
+    public enum PpPrintRangeType
+    {
+        ppPrintAll = 1,
+        ppPrintSelection = 2,
+        ppPrintCurrent = 3,
+        ppPrintSlideRange = 4,
+        ppPrintNamedSlideShow = 5
+    }
+
     public enum PpSlideSizeType
     {
         ppSlideSizeOnScreen,
@@ -374,5 +383,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         ppShapeFormatBMP = 3,
         ppShapeFormatWMF = 4,
         ppShapeFormatEMF = 5
+    }
+
+    public enum PpPasteDataType
+    {
+        ppPasteDefault = 0,
+        ppPastePNG = 6,
+        ppPasteShape = 11
     }
 }

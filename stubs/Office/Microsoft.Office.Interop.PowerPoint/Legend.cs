@@ -9,5 +9,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         bool IncludeInLayout { get; set; }
         object LegendEntries(object Index = null);
         XlLegendPosition Position { get; set; }
+
+        /// <summary>Position and size in points, within the chart area.</summary>
+        double Left { get; set; }
+        double Top { get; set; }
+        double Width { get; }
+        double Height { get; }
     }
 }

@@ -1,4 +1,4 @@
-// Stands in for Office (PowerPoint): what a placeholder shape holds a place for. The stand-in's slides have no placeholders, so nothing implements it; a shape that is no placeholder refuses it.
+// Stands in for Office (PowerPoint): what a placeholder shape holds a place for. The stand-in's slides get a title placeholder from Shapes.AddTitle; a shape that is no placeholder refuses it.
 using System.Runtime.InteropServices;
 using Microsoft.Office.Core;
 
@@ -10,5 +10,14 @@ namespace Microsoft.Office.Interop.PowerPoint
         MsoShapeType ContainedType { get; }
         string Name { get; set; }
         PpPlaceholderType Type { get; }
+    }
+
+    public class PlaceholderFormatClass : PlaceholderFormat
+    {
+        internal PlaceholderFormatClass(PpPlaceholderType type) => Type = type;
+
+        public MsoShapeType ContainedType => MsoShapeType.msoAutoShape;
+        public string Name { get; set; }
+        public PpPlaceholderType Type { get; }
     }
 }

@@ -17,6 +17,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Closes the presentation; nothing is saved.</summary>
         void Close();
         PageSetup PageSetup { get; }
+        PrintOptions PrintOptions { get; }
 
         /// <summary>The presentation's built-in properties (a DocumentProperties).</summary>
         dynamic BuiltInDocumentProperties { get; }
@@ -64,6 +65,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Writes the presentation to a file of the stand-in's own XML form, and takes that name.</summary>
         void SaveAs(string FileName, PpSaveAsFileType FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation, Microsoft.Office.Core.MsoTriState EmbedTrueTypeFonts = Microsoft.Office.Core.MsoTriState.msoTriStateMixed);
+
+        /// <summary>Writes the presentation to its file (one never saved: to its name, in the current folder).</summary>
+        void Save();
 
         /// <summary>As SaveAs, keeping the presentation's name.</summary>
         void SaveCopyAs(string FileName, PpSaveAsFileType FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation, Microsoft.Office.Core.MsoTriState EmbedTrueTypeFonts = Microsoft.Office.Core.MsoTriState.msoTriStateMixed);
@@ -134,6 +138,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Application Application => App;
         public Slides Slides => _slides;
         public PageSetup PageSetup { get; } = new PageSetupClass();
+        public PrintOptions PrintOptions { get; } = new PrintOptionsClass();
         public dynamic BuiltInDocumentProperties { get; } = new Microsoft.Office.Core.DocumentPropertiesClass();
         public dynamic Parent => App;
         public Tags Tags { get; } = new TagsClass();
@@ -152,6 +157,12 @@ namespace Microsoft.Office.Interop.PowerPoint
             PresentationFile.Save(this, FileName);
             FullName = FileName;
             Name = System.IO.Path.GetFileName(FileName);
+            Saved = MsoTriState.msoTrue;
+        }
+
+        public void Save()
+        {
+            PresentationFile.Save(this, FullName);
             Saved = MsoTriState.msoTrue;
         }
 

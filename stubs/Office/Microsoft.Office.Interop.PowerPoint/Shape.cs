@@ -20,6 +20,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Copies the shape's formatting, to be applied to other shapes.</summary>
         void PickUp();
 
+        /// <summary>Gives the shape the formatting that PickUp copied last.</summary>
+        void Apply();
+
         /// <summary>The shape's ID, unique on its slide.</summary>
         int Id { get; }
 
@@ -83,6 +86,15 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Selects the shape, in place of the selection or, with msoFalse, beside it.</summary>
         void Select(MsoTriState Replace = MsoTriState.msoTrue);
 
+        /// <summary>Moves the shape in its slide's stacking order.</summary>
+        void ZOrder(MsoZOrderCmd ZOrderCmd);
+
+        /// <summary>Scales the height (of its present size) from the given anchor.</summary>
+        void ScaleHeight(float Factor, MsoTriState RelativeToOriginalSize, MsoScaleFrom fScale = MsoScaleFrom.msoScaleFromTopLeft);
+
+        /// <summary>Scales the width (of its present size) from the given anchor.</summary>
+        void ScaleWidth(float Factor, MsoTriState RelativeToOriginalSize, MsoScaleFrom fScale = MsoScaleFrom.msoScaleFromTopLeft);
+
         void Delete();
     }
 
@@ -101,6 +113,8 @@ namespace Microsoft.Office.Interop.PowerPoint
             Type = type;
             AutoShapeType = autoShapeType;
             _table = table;
+            if (table != null)
+                table.Shape = this;
             bool isTextBox = type == MsoShapeType.msoTextBox;
             bool isAutoShape = type == MsoShapeType.msoAutoShape;
             var fill = new FillFormatClass(0, theme) { Visible = isAutoShape ? MsoTriState.msoTrue : MsoTriState.msoFalse };
@@ -132,10 +146,62 @@ namespace Microsoft.Office.Interop.PowerPoint
         public string Name { get; set; }
         public MsoShapeType Type { get; }
         public MsoAutoShapeType AutoShapeType { get; set; }
-        public float Left { get; set; }
-        public float Top { get; set; }
-        public float Width { get; set; }
-        public float Height { get; set; }
+        private float _left, _top, _width, _height;
+
+        /// <summary>A group's shapes move with it.</summary>
+        public float Left
+        {
+            get => _left;
+            set
+            {
+                Members?.ForEach(m => m.Left += value - _left);
+                _left = value;
+            }
+        }
+
+        public float Top
+        {
+            get => _top;
+            set
+            {
+                Members?.ForEach(m => m.Top += value - _top);
+                _top = value;
+            }
+        }
+
+        /// <summary>A group's shapes are scaled with it, from its left edge.</summary>
+        public float Width
+        {
+            get => _width;
+            set
+            {
+                if (_width > 0)
+                    Members?.ForEach(m => { m.Left = _left + (m.Left - _left) * value / _width; m.Width *= value / _width; });
+                _width = value;
+            }
+        }
+
+        /// <summary>A group's shapes are scaled with it, from its top edge.</summary>
+        public float Height
+        {
+            get => _height;
+            set
+            {
+                if (_height > 0)
+                    Members?.ForEach(m => { m.Top = _top + (m.Top - _top) * value / _height; m.Height *= value / _height; });
+                _height = value;
+            }
+        }
+
+        /// <summary>The shapes of a group, in their drawing order; null for a shape that is no group.</summary>
+        internal System.Collections.Generic.List<ShapeClass> Members { get; set; }
+
+        /// <summary>The group the shape lies in, while it does.</summary>
+        internal ShapeClass Group { get; set; }
+
+        /// <summary>The shapes the shape lies on (null for a table cell's).</summary>
+        internal ShapesClass Shapes => _shapes;
+
         public float Rotation { get; set; }
         public MsoTriState HorizontalFlip { get; } = MsoTriState.msoFalse;
         public MsoTriState VerticalFlip { get; } = MsoTriState.msoFalse;
@@ -162,19 +228,30 @@ namespace Microsoft.Office.Interop.PowerPoint
         public ConnectorFormat ConnectorFormat => throw new COMException("This shape is not a connector.");
         public CalloutFormat Callout => throw new COMException("This shape is not a callout.");
         public PictureFormat PictureFormat => throw new COMException("This shape is not a picture.");
-        public PlaceholderFormat PlaceholderFormat => throw new COMException("This shape is not a placeholder.");
+        public PlaceholderFormat PlaceholderFormat => Placeholder ?? throw new COMException("This shape is not a placeholder.");
+        internal PlaceholderFormatClass Placeholder { get; set; }
 
-        /// <summary>The stand-in's shapes are never grouped: none is a child.</summary>
-        public MsoTriState Child => MsoTriState.msoFalse;
+        public MsoTriState Child => Group != null ? MsoTriState.msoTrue : MsoTriState.msoFalse;
 
-        public Shape ParentGroup => throw new COMException("This member can only be accessed for a child shape.");
+        public Shape ParentGroup => Group ?? throw new COMException("This member can only be accessed for a child shape.");
 
         /// <summary>The shape whose formatting was picked up last.</summary>
         internal static ShapeClass PickedUp { get; private set; }
 
         public void PickUp() => PickedUp = this;
+
+        public void Apply()
+        {
+            var source = PickedUp ?? throw new COMException("No formatting has been picked up.");
+            Fill.Visible = source.Fill.Visible;
+            Fill.ForeColor.RGB = source.Fill.ForeColor.RGB;
+            Line.Visible = source.Line.Visible;
+            Line.ForeColor.RGB = source.Line.ForeColor.RGB;
+            Line.Weight = source.Line.Weight;
+            Line.DashStyle = source.Line.DashStyle;
+        }
         public TextEffectFormat TextEffect => throw new COMException("This shape is not WordArt.");
-        public GroupShapes GroupItems => throw new COMException("This member can only be accessed for a group.");
+        public GroupShapes GroupItems => Members != null ? new GroupShapesClass(this) : throw new COMException("This member can only be accessed for a group.");
         public dynamic Parent => _shapes?.Owner;
         public Application Application => Slide?.Slides.Presentation.App;
         public dynamic ThreeD { get; } = new FormatBag();
@@ -183,7 +260,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal TableClass TableObject => _table;
         internal TextFrameClass TextFrameObject => _textFrame;
 
-        public ShapeRange Ungroup() => throw new COMException("This member can only be accessed for a group.");
+        public ShapeRange Ungroup() => Members != null ? _shapes.Ungroup(this) : throw new COMException("This member can only be accessed for a group.");
 
         public void Cut()
         {
@@ -203,6 +280,38 @@ namespace Microsoft.Office.Interop.PowerPoint
         }
 
         internal SlideClass Slide => _shapes?.Slide;
+
+        public void ZOrder(MsoZOrderCmd ZOrderCmd)
+        {
+            if (_shapes == null) return;
+            var list = _shapes.List;
+            int index = list.IndexOf(this);
+            int target;
+            switch (ZOrderCmd)
+            {
+                case MsoZOrderCmd.msoBringToFront: target = list.Count - 1; break;
+                case MsoZOrderCmd.msoSendToBack: target = 0; break;
+                case MsoZOrderCmd.msoBringForward: target = Math.Min(index + 1, list.Count - 1); break;
+                case MsoZOrderCmd.msoSendBackward: target = Math.Max(index - 1, 0); break;
+                default: return;
+            }
+            list.RemoveAt(index);
+            list.Insert(target, this);
+        }
+
+        public void ScaleHeight(float Factor, MsoTriState RelativeToOriginalSize, MsoScaleFrom fScale = MsoScaleFrom.msoScaleFromTopLeft)
+        {
+            float grown = Height * Factor - Height;
+            Top -= fScale == MsoScaleFrom.msoScaleFromMiddle ? grown / 2 : fScale == MsoScaleFrom.msoScaleFromBottomRight ? grown : 0;
+            Height += grown;
+        }
+
+        public void ScaleWidth(float Factor, MsoTriState RelativeToOriginalSize, MsoScaleFrom fScale = MsoScaleFrom.msoScaleFromTopLeft)
+        {
+            float grown = Width * Factor - Width;
+            Left -= fScale == MsoScaleFrom.msoScaleFromMiddle ? grown / 2 : fScale == MsoScaleFrom.msoScaleFromBottomRight ? grown : 0;
+            Width += grown;
+        }
 
         public void Select(MsoTriState Replace = MsoTriState.msoTrue)
         {

@@ -32,6 +32,24 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Selects the shapes, in place of the selection (msoTrue) or beside it.</summary>
         void Select(MsoTriState Replace = MsoTriState.msoTrue);
+
+        /// <summary>Lines the shapes up on one edge or centre line of their bounds (msoTrue: of the slide).</summary>
+        void Align(MsoAlignCmd AlignCmd, MsoTriState RelativeTo = MsoTriState.msoFalse);
+
+        /// <summary>Spaces the shapes evenly across their bounds (msoTrue: across the slide).</summary>
+        void Distribute(MsoDistributeCmd DistributeCmd, MsoTriState RelativeTo);
+
+        /// <summary>Puts the shapes on the application's clipboard, for Paste.</summary>
+        void Copy();
+
+        /// <summary>Makes one group shape of the shapes (two or more, of one slide).</summary>
+        Shape Group();
+
+        /// <summary>Splits each group of the range; the shapes that were in them.</summary>
+        ShapeRange Ungroup();
+
+        /// <summary>The shapes of the range's one group.</summary>
+        GroupShapes GroupItems { get; }
     }
 
     public class ShapeRangeClass : ShapeRange
@@ -57,10 +75,28 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public MsoShapeType Type => Count == 1 ? _shapes[0].Type : MsoShapeType.msoShapeTypeMixed;
 
-        /// <summary>The stand-in's shapes are never grouped: no range is a child.</summary>
-        public MsoTriState Child => MsoTriState.msoFalse;
+        public MsoTriState Child => Count > 0 && System.Array.TrueForAll(_shapes, s => s.Group != null) ? MsoTriState.msoTrue : MsoTriState.msoFalse;
 
-        public Shape ParentGroup => throw new COMException("This member can only be accessed for a child shape.");
+        public Shape ParentGroup => Child == MsoTriState.msoTrue ? _shapes[0].Group : throw new COMException("This member can only be accessed for a child shape.");
+
+        public void Copy()
+        {
+            var app = (Count > 0 ? _shapes[0].Slide : null)?.Slides.Presentation.App ?? throw new COMException("Only shapes on a slide can be copied.");
+            app.Clipboard = (ShapeClass[])_shapes.Clone();
+        }
+
+        public Shape Group() => Count > 0 && _shapes[0].Shapes != null ? _shapes[0].Shapes.Group(_shapes) : throw new COMException("Only two or more shapes of one slide can be grouped.");
+
+        public ShapeRange Ungroup()
+        {
+            var shapes = new System.Collections.Generic.List<ShapeClass>();
+            foreach (var shape in _shapes)
+                foreach (ShapeClass member in shape.Ungroup())
+                    shapes.Add(member);
+            return new ShapeRangeClass(shapes.ToArray());
+        }
+
+        public GroupShapes GroupItems => Count == 1 ? _shapes[0].GroupItems : throw new COMException("This member can only be accessed for a single shape.");
 
         [IndexerName("_Default")]
         public Shape this[object Index] => Index is int position && position >= 1 && position <= Count
@@ -74,6 +110,50 @@ namespace Microsoft.Office.Interop.PowerPoint
         {
             for (int i = 0; i < _shapes.Length; i++)
                 _shapes[i].Select(i == 0 ? Replace : MsoTriState.msoFalse);
+        }
+
+        /// <summary>The bounds the shapes align or distribute in: the slide's or their own.</summary>
+        private (float Left, float Top, float Right, float Bottom) Bounds(MsoTriState relativeTo)
+        {
+            var slide = _shapes.Length > 0 ? _shapes[0].Slide : null;
+            if (relativeTo == MsoTriState.msoTrue && slide != null)
+                return (0, 0, slide.Slides.Presentation.PageSetup.SlideWidth, slide.Slides.Presentation.PageSetup.SlideHeight);
+            return (System.Linq.Enumerable.Min(_shapes, s => s.Left), System.Linq.Enumerable.Min(_shapes, s => s.Top),
+                System.Linq.Enumerable.Max(_shapes, s => s.Left + s.Width), System.Linq.Enumerable.Max(_shapes, s => s.Top + s.Height));
+        }
+
+        public void Align(MsoAlignCmd AlignCmd, MsoTriState RelativeTo = MsoTriState.msoFalse)
+        {
+            if (_shapes.Length == 0) return;
+            var b = Bounds(RelativeTo);
+            foreach (var s in _shapes)
+            {
+                switch (AlignCmd)
+                {
+                    case MsoAlignCmd.msoAlignLefts: s.Left = b.Left; break;
+                    case MsoAlignCmd.msoAlignCenters: s.Left = (b.Left + b.Right - s.Width) / 2; break;
+                    case MsoAlignCmd.msoAlignRights: s.Left = b.Right - s.Width; break;
+                    case MsoAlignCmd.msoAlignTops: s.Top = b.Top; break;
+                    case MsoAlignCmd.msoAlignMiddles: s.Top = (b.Top + b.Bottom - s.Height) / 2; break;
+                    case MsoAlignCmd.msoAlignBottoms: s.Top = b.Bottom - s.Height; break;
+                }
+            }
+        }
+
+        public void Distribute(MsoDistributeCmd DistributeCmd, MsoTriState RelativeTo)
+        {
+            if (_shapes.Length < 2 && RelativeTo != MsoTriState.msoTrue) return;
+            var b = Bounds(RelativeTo);
+            bool horizontal = DistributeCmd == MsoDistributeCmd.msoDistributeHorizontally;
+            var ordered = System.Linq.Enumerable.ToArray(System.Linq.Enumerable.OrderBy(_shapes, s => horizontal ? s.Left : s.Top));
+            float used = System.Linq.Enumerable.Sum(ordered, s => horizontal ? s.Width : s.Height);
+            float gap = ((horizontal ? b.Right - b.Left : b.Bottom - b.Top) - used) / (RelativeTo == MsoTriState.msoTrue ? ordered.Length + 1 : ordered.Length - 1);
+            float next = (horizontal ? b.Left : b.Top) + (RelativeTo == MsoTriState.msoTrue ? gap : 0);
+            foreach (var s in ordered)
+            {
+                if (horizontal) { s.Left = next; next += s.Width + gap; }
+                else { s.Top = next; next += s.Height + gap; }
+            }
         }
 
         public IEnumerator GetEnumerator()

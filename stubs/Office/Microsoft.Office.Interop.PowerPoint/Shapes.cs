@@ -25,6 +25,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         Shapes Placeholders { get; }
 
         Shape AddTextbox(MsoTextOrientation Orientation, float Left, float Top, float Width, float Height);
+        Shape AddTitle();
         Shape AddShape(MsoAutoShapeType Type, float Left, float Top, float Width, float Height);
         Shape AddTable(int NumRows, int NumColumns, float Left = -1, float Top = -1, float Width = -1, float Height = -1);
 
@@ -33,6 +34,10 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Adds copies of the shapes on the application's clipboard.</summary>
         ShapeRange Paste();
+
+        /// <summary>As Paste; a picture format (PNG) pastes one picture of the shapes' bounds.</summary>
+        ShapeRange PasteSpecial(PpPasteDataType DataType = PpPasteDataType.ppPasteDefault, MsoTriState DisplayAsIcon = MsoTriState.msoFalse,
+            string IconFileName = "", int IconIndex = 0, string IconLabel = "", MsoTriState Link = MsoTriState.msoFalse);
 
         /// <summary>A line, or a connector, from the begin point to the end point; its box spans both.</summary>
         Shape AddLine(float BeginX, float BeginY, float EndX, float EndY);
@@ -98,6 +103,14 @@ namespace Microsoft.Office.Interop.PowerPoint
             return shape;
         }
 
+        /// <summary>The slide's title placeholder, across the top of a 960 by 540 slide.</summary>
+        public Shape AddTitle()
+        {
+            var shape = (ShapeClass)Add(MsoShapeType.msoPlaceholder, MsoAutoShapeType.msoShapeRectangle, "Title", 48, 30, 864, 90, null);
+            shape.Placeholder = new PlaceholderFormatClass(PpPlaceholderType.ppPlaceholderTitle) { Name = shape.Name };
+            return shape;
+        }
+
         public Shape AddShape(MsoAutoShapeType Type, float Left, float Top, float Width, float Height)
         {
             return Add(MsoShapeType.msoAutoShape, Type, Type.ToString().Replace("msoShape", ""), Left, Top, Width, Height, null);
@@ -127,6 +140,56 @@ namespace Microsoft.Office.Interop.PowerPoint
             if (clipboard == null || clipboard.Length == 0)
                 throw new COMException("The clipboard is empty.");
             return new ShapeRangeClass(clipboard.Select(AddCopy).ToArray());
+        }
+
+        public ShapeRange PasteSpecial(PpPasteDataType DataType = PpPasteDataType.ppPasteDefault, MsoTriState DisplayAsIcon = MsoTriState.msoFalse,
+            string IconFileName = "", int IconIndex = 0, string IconLabel = "", MsoTriState Link = MsoTriState.msoFalse)
+        {
+            if (DataType != PpPasteDataType.ppPastePNG)
+                return Paste();
+            var clipboard = (Slide ?? throw new COMException("Shapes are pasted on a slide.")).Slides.Presentation.App.Clipboard;
+            if (clipboard == null || clipboard.Length == 0)
+                throw new COMException("The clipboard is empty.");
+            float left = clipboard.Min(s => s.Left), top = clipboard.Min(s => s.Top);
+            var picture = Add(MsoShapeType.msoPicture, MsoAutoShapeType.msoShapeNotPrimitive, "Picture", left, top,
+                              clipboard.Max(s => s.Left + s.Width) - left, clipboard.Max(s => s.Top + s.Height) - top, null);
+            return new ShapeRangeClass(new[] { (ShapeClass)picture });
+        }
+
+        /// <summary>One group of the shapes, drawn where the topmost of them was; the group is selected.</summary>
+        internal ShapeClass Group(ShapeClass[] members)
+        {
+            if (members.Length < 2 || members.Any(m => !List.Contains(m)))
+                throw new COMException("Only two or more shapes of one slide can be grouped.");
+            float left = members.Min(s => s.Left), top = members.Min(s => s.Top);
+            int position = members.Max(m => List.IndexOf(m));
+            var group = (ShapeClass)Add(MsoShapeType.msoGroup, MsoAutoShapeType.msoShapeNotPrimitive, "Group", left, top,
+                                        members.Max(s => s.Left + s.Width) - left, members.Max(s => s.Top + s.Height) - top, null);
+            List.Remove(group);
+            List.Insert(position + 1, group);
+            group.Members = members.OrderBy(m => List.IndexOf(m)).ToList();
+            foreach (var member in group.Members)
+            {
+                List.Remove(member);
+                Slide?.Slides.Presentation.Window.SelectionObject.Forget(member);
+                member.Group = group;
+            }
+            if (Slide != null)
+                group.Select();
+            return group;
+        }
+
+        /// <summary>The group's shapes back on the slide, in its place; the group is gone.</summary>
+        internal ShapeRange Ungroup(ShapeClass group)
+        {
+            int position = List.IndexOf(group);
+            if (position < 0)
+                throw new COMException("Only a group on a slide can be ungrouped.");
+            List.RemoveAt(position);
+            Slide?.Slides.Presentation.Window.SelectionObject.Forget(group);
+            List.InsertRange(position, group.Members);
+            group.Members.ForEach(m => m.Group = null);
+            return new ShapeRangeClass(group.Members.ToArray());
         }
 
         public Shape AddLine(float BeginX, float BeginY, float EndX, float EndY)

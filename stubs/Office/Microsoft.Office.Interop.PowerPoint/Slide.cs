@@ -45,6 +45,17 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Copies the slide right after it; the copy, as a range of one slide.</summary>
         SlideRange Duplicate();
+
+        Application Application { get; }
+
+        /// <summary>Puts the slide on the application's clipboard, for Slides.Paste.</summary>
+        void Copy();
+
+        /// <summary>As Copy, and removes the slide.</summary>
+        void Cut();
+
+        /// <summary>Moves the slide to the 1-based position toPos.</summary>
+        void MoveTo(int toPos);
     }
 
     [ComImport, Guid("B2063E8F-1514-45DE-9B10-4260FAC5038F")]
@@ -119,6 +130,27 @@ namespace Microsoft.Office.Interop.PowerPoint
         public SlideRange Duplicate()
         {
             return new SlideRangeClass(new[] { Slides.Duplicate(this) });
+        }
+
+        public Application Application => Slides.Presentation.App;
+
+        public void Copy()
+        {
+            Slides.Presentation.App.SlideClipboard = new[] { this };
+        }
+
+        public void Cut()
+        {
+            Copy();
+            Delete();
+        }
+
+        public void MoveTo(int toPos)
+        {
+            if (toPos < 1 || toPos > Slides.Count)
+                throw new COMException("Slide.MoveTo: position " + toPos + " is out of range.");
+            Slides.List.Remove(this);
+            Slides.List.Insert(toPos - 1, this);
         }
 
         public void Delete()

@@ -1,4 +1,5 @@
 // Stands in for Office (PowerPoint): a presentation's slides, and the class behind it.
+using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Runtime.CompilerServices;
@@ -25,6 +26,16 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>The slides named or numbered by Index (one or an array), or all of them.</summary>
         SlideRange Range([Optional] object Index);
+
+        /// <summary>As the indexer, for callers that name the member.</summary>
+        Slide Item(object Index);
+
+        /// <summary>Copies of the slides on the clipboard at Index (-1: after the last slide).</summary>
+        SlideRange Paste(int Index = -1);
+
+        /// <summary>Copies of the slides SlideStart to SlideEnd (-1: the last) of the presentation file, after the
+        /// slide at Index (0: before the first); how many were inserted.</summary>
+        int InsertFromFile(string FileName, int Index, int SlideStart = 1, int SlideEnd = -1);
     }
 
     public class SlidesClass : Slides
@@ -69,11 +80,42 @@ namespace Microsoft.Office.Interop.PowerPoint
             return slide;
         }
 
-        /// <summary>A copy of the slide (its layout, name, shapes and tags) right after it.</summary>
-        internal SlideClass Duplicate(SlideClass source)
+        public Slide Item(object Index) => this[Index];
+
+        public SlideRange Paste(int Index = -1)
         {
-            var copy = (SlideClass)Add(source.SlideIndex + 1, source.Layout);
-            copy.CustomLayout = source.CustomLayout;
+            var clipboard = _presentation.App.SlideClipboard;
+            if (clipboard == null || clipboard.Length == 0)
+                throw new COMException("The clipboard holds no slides.");
+            int at = Index < 0 ? Count + 1 : Index;
+            var pasted = new List<SlideClass>();
+            foreach (var slide in clipboard)
+                pasted.Add(CopyAt(slide, at++));
+            return new SlideRangeClass(pasted.ToArray());
+        }
+
+        public int InsertFromFile(string FileName, int Index, int SlideStart = 1, int SlideEnd = -1)
+        {
+            if (!System.IO.File.Exists(FileName))
+                throw new COMException("The presentation file " + FileName + " can't be found.");
+            var source = PresentationFile.Load(_presentation.App, FileName);
+            int last = SlideEnd < 0 ? source.Slides.Count : SlideEnd;
+            int at = Index + 1;
+            for (int i = SlideStart; i <= last; i++)
+                CopyAt((SlideClass)source.Slides[i], at++);
+            return Math.Max(0, last - SlideStart + 1);
+        }
+
+        /// <summary>A copy of the slide right after it.</summary>
+        internal SlideClass Duplicate(SlideClass source) => CopyAt(source, source.SlideIndex + 1);
+
+        /// <summary>A copy of a slide of this or another presentation (its layout, name, shapes and tags) at the
+        /// 1-based position Index; a slide of another presentation takes this one's layout of its kind.</summary>
+        internal SlideClass CopyAt(SlideClass source, int Index)
+        {
+            var copy = (SlideClass)Add(Index, source.Layout);
+            if (source.Slides == this)
+                copy.CustomLayout = source.CustomLayout;
             foreach (ShapeClass shape in ((ShapesClass)source.Shapes).List)
                 ((ShapesClass)copy.Shapes).AddCopy(shape);
             for (int i = 1; i <= source.Tags.Count; i++)

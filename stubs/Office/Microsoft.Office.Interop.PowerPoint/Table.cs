@@ -28,6 +28,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>Gives the table the style of that id; the cells' own formats stay when SaveFormatting is true.</summary>
         void ApplyStyle(string StyleID = "", bool SaveFormatting = false);
+
+        /// <summary>The shape that holds the table.</summary>
+        dynamic Parent { get; }
     }
 
     public class TableClass : Table
@@ -52,6 +55,11 @@ namespace Microsoft.Office.Interop.PowerPoint
             ColumnWidths = Enumerable.Repeat(width / columns, columns).ToArray();
             Background = new TableBackgroundClass(theme);
         }
+
+        /// <summary>The shape that holds the table (set when the shape is made).</summary>
+        internal ShapeClass Shape { get; set; }
+
+        public dynamic Parent => Shape;
 
         internal int RowCount => _cells.GetLength(0);
         internal int ColumnCount => _cells.GetLength(1);

@@ -16,6 +16,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         [IndexerName("_Default")]
         string this[string Name] { get; }
 
+        /// <summary>As the indexer, for callers that name the member.</summary>
+        string Item(string Name);
+
         void Add(string Name, string Value);
         void Delete(string Name);
 
@@ -40,6 +43,8 @@ namespace Microsoft.Office.Interop.PowerPoint
                 return i < 0 ? "" : _tags[i].Value;
             }
         }
+
+        public string Item(string Name) => this[Name];
 
         public void Add(string Name, string Value)
         {

@@ -845,4 +845,31 @@ namespace Microsoft.Office.Core
         msoDistributeHorizontally = 0,
         msoDistributeVertically = 1
     }
+
+    public enum MsoAlignCmd
+    {
+        msoAlignLefts = 0,
+        msoAlignCenters = 1,
+        msoAlignRights = 2,
+        msoAlignTops = 3,
+        msoAlignMiddles = 4,
+        msoAlignBottoms = 5
+    }
+
+    public enum MsoZOrderCmd
+    {
+        msoBringToFront = 0,
+        msoSendToBack = 1,
+        msoBringForward = 2,
+        msoSendBackward = 3,
+        msoBringInFrontOfText = 4,
+        msoSendBehindText = 5
+    }
+
+    public enum MsoScaleFrom
+    {
+        msoScaleFromTopLeft = 0,
+        msoScaleFromMiddle = 1,
+        msoScaleFromBottomRight = 2
+    }
 }

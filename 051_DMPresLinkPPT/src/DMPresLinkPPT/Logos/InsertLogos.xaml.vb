@@ -19,6 +19,7 @@ Namespace DMPresLinkPPT.Logos
             DataContext = viewModel
             ' This call is required by the designer.
             InitializeComponent()
+            Name = "QAwndInsertLogos"
             ' Add any initialization after the InitializeComponent() call.   
 
             AddButtonModels()
@@ -63,7 +64,7 @@ Namespace DMPresLinkPPT.Logos
         Private Sub SetFocusToEventHandler(control As InsertLogosViewModel.FocusableDialogControl)
             Try
                 Select Case control
-                    Case InsertLogosViewModel.FocusableDialogControl.SearchControl
+                    Case InsertLogosViewModel.FocusableDialogControl.TypeaheadSearchBar
                         QAtypeaheadsearchLogos.Focus()
                     Case InsertLogosViewModel.FocusableDialogControl.InsertButton
                         ' The name must match the "QAbtnInsert" model added in AddButtonModels,

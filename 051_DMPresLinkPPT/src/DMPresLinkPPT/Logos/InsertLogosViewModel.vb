@@ -167,6 +167,16 @@ Namespace DMPresLinkPPT.Logos
         End Function
 
         ''' <summary>
+        ''' Drops the staged logo and its image, so nothing can be inserted, and shows the status.
+        ''' </summary>
+        Private Sub ClearStagedLogo(status As StagingStatus)
+            StagedLogoResult = Nothing
+            StagedLogoImage = Nothing
+            InsertDisabled = True
+            ActiveStagingStatus = status
+        End Sub
+
+        ''' <summary>
         ''' used to open the link in the browser
         ''' </summary>
         ''' <param name="url"></param>
@@ -174,7 +184,7 @@ Namespace DMPresLinkPPT.Logos
             Try
                 ' Process.Start with a URL opens it in the default handler. Using disposes the
                 ' returned process handle and is harmless if the call returns Nothing.
-                Using process = Process.Start(url)
+                Using process = System.Diagnostics.Process.Start(url)
                     Logger.LogInfo($"Verifying Logo : Opening {url}")
                 End Using
             Catch ex As Exception

@@ -4,6 +4,7 @@ Imports BelreVo.Office.Productivity.Core.Clients.Logos
 Imports EvtaTra.Utilities
 Imports BelreVo.Utilities.Office
 Imports BelreVo.Utilities.Atlas
+Imports Logger = EvtaTra.Utilities.Logger
 
 Namespace DMPresLinkPPT.Logos
 ''' <summary>

@@ -5,6 +5,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Navigation
 Imports DMUtilities
+Imports Logger = EvtaTra.Utilities.Logger
 
 Namespace DMPresLinkPPT.PitchFlair
     <ExcludeFromCodeCoverage>
@@ -46,7 +47,7 @@ Namespace DMPresLinkPPT.PitchFlair
                 e.Handled = True
             Catch ex As Exception
                 ' A failure is only logged. The click then simply does nothing.
-                Logger.LogError($"Error navigating to {NameOf(ReSlideDisclaimerControl)} hyperlink: {ex.Message}", Nothing)
+                Logger.LogError($"Error navigating to {NameOf(ReSlideDisclaimerControl)} hyperlink: {ex.Message}")
             End Try
         End Sub
     End Class

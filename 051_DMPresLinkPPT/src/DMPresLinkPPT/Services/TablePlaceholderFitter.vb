@@ -6,6 +6,7 @@ Imports Microsoft.Office.Interop
 Imports DMUtilities
 Imports DMUtilities.Models
 Imports DMPresLinkPPT.Interfaces
+Imports DMPresLinkPPT.Extensions
 Imports EvtaTra.Utilities
 Namespace DMPresLinkPPT.Services
     Partial Public Class TablePlaceholderFitter
@@ -29,6 +30,29 @@ Namespace DMPresLinkPPT.Services
                 Return True
             End Get
         End Property
+
+        ''' <summary>
+        ''' Splits the source shapes, in reading order, into batches of as many shapes as the table
+        ''' has free cells; the first batch fills the given table, each later one a copy of it on a
+        ''' new slide right after the previous one, as the simple fitter does with slides.
+        ''' </summary>
+        Public Function Fit(sourcePresentation As PowerPoint.Presentation, targetPresentation As PowerPoint.Presentation, targetSlide As PowerPoint.Slide, targetPlaceholder As PowerPoint.Shape, rootShapesWereGrouped As Boolean) As IEnumerable(Of (Integer, Integer)) Implements IPlaceholderFitter.Fit
+            Dim filledTargets As New List(Of (Integer, Integer))
+            Dim fillingTemplate As PowerPointTableFillingTemplate = New PowerPointTableFillingTemplateBuilder().Build(targetPlaceholder.Table)
+            Dim tablePlaceholders = New SourceShapeRangeBuilder().GetAllSourceShapes(sourcePresentation).SortAllSourceShapes(AddressOf ShapeTools.ShapeToolsUtilities.GetLeftToRightReadingOrderOfShapes).Build(fillingTemplate.AvailablePlaceholders)
+
+            For i As Integer = 0 To tablePlaceholders.Count - 1
+                If i > 0 Then
+                    targetSlide = BelreVo.Utilities.Office.PowerPoint.Extensions.AddBlankSlideWithPlaceholder(targetPresentation, targetSlide.SlideIndex + 1, targetPlaceholder, AddressOf ShapeTools.ShapeToolsUtilities.DuplicateShapeOnSlide)
+                    targetPlaceholder = targetSlide.Shapes(targetSlide.Shapes.Count)
+                    fillingTemplate = New PowerPointTableFillingTemplateBuilder().Build(targetPlaceholder.Table)
+                End If
+                filledTargets.Add((targetSlide.SlideIndex, targetSlide.FindShapeIndex(targetPlaceholder.Id)))
+                InsertShapesIntoTable(sourcePresentation, targetSlide, targetPlaceholder, fillingTemplate, tablePlaceholders(i), rootShapesWereGrouped)
+            Next
+
+            Return filledTargets
+        End Function
 
         ''' <summary>
         ''' Copies each cell placeholder's shapes from the source slide, pastes them on the target

@@ -5,6 +5,8 @@ Imports EvtaTra.Utilities
 Imports DMVBLibB
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
+Imports ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange
+Imports DMVBLibB.iScreen
 
 Namespace DMPresLinkPPT.ShapeTools
 ''' <summary>

@@ -6,6 +6,7 @@ Imports BelreVo.Utilities.Atlas
 Imports DMCoiCom
 Imports BelreVo.Utilities.Office.SmartComponent
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
+Imports Logger = EvtaTra.Utilities.Logger
 
 Namespace DMPresLinkPPT.SmartComponent
     ''' <summary>
@@ -32,6 +33,15 @@ Namespace DMPresLinkPPT.SmartComponent
               </Actions>
             </button>"
 
+
+        ''' <summary>
+        ''' The builder the ribbon's menus use: the default groups, the host's selection and the
+        ''' session's settings.
+        ''' </summary>
+        Public Sub New()
+            Me.New(New MenuData(), New ShapesProcessor(New SmartComponentData(New BelreVo.Utilities.Office.OiRemote.PowerPoint.ShapeTagger(mDOM.HostApp))),
+                   New SelectedShapes(), New AtlasProductValidityWrapper(), mDOM.SettingsMgr)
+        End Sub
 
         Public Sub New(data As IMenuData, process As IShapesProcessor, getSelected As ISelectedShapes, iAtlasValidity As IAtlasProductValidity, settingsMgr As ISettingsMgr)
             _data = data

@@ -1,4 +1,5 @@
 Imports BelreVo.Utilities.Office.SmartComponent
+Imports BelreVo.Utilities.Office.PowerPoint
 Imports DMPresLinkPPT.SmartComponent.Interfaces
 
 Namespace DMPresLinkPPT.SmartComponent
@@ -44,6 +45,15 @@ Namespace DMPresLinkPPT.SmartComponent
                 }
             }
         }
+
+        ''' <summary>
+        ''' Returns the default groups that hold one of the shape's smart component tags, or
+        ''' Nothing when the shape carries none.
+        ''' </summary>
+        Public Function GetSmartComponentGroup(shape As Microsoft.Office.Interop.PowerPoint.Shape) As IDictionary(Of String, List(Of MenuInfo)) Implements IMenuData.GetSmartComponentGroup
+            Dim groups = _defaultComponentInfo.Where(Function(g) g.Value.Any(Function(m) shape.HasTag(m.TagName))).ToDictionary(Function(g) g.Key, Function(g) g.Value)
+            Return If(groups.Count > 0, groups, Nothing)
+        End Function
 
     End Class
 

@@ -17,6 +17,14 @@ Namespace DMPresLinkPPT.SmartComponent
         Private _process As IShapesProcessor
         Private _getSelected As ISelectedShapes
 
+        ''' <summary>
+        ''' Tags and reads the shapes of the given PowerPoint through one tagger.
+        ''' </summary>
+        Public Sub New(iGlobal As IDMPreslinkPptPitchbookiGlobal, hostApp As PowerPoint.Application)
+            Me.New(iGlobal, New BelreVo.Utilities.Office.OiRemote.PowerPoint.ShapeTagger(hostApp), New GGetActiveSlide(),
+                   New ShapesProcessor(New SmartComponentData(New BelreVo.Utilities.Office.OiRemote.PowerPoint.ShapeTagger(hostApp))), New SelectedShapes())
+        End Sub
+
         Public Sub New(iGlobal As IDMPreslinkPptPitchbookiGlobal, tagger As IShapeTagger,
             getSlide As IGetActiveSlide, process As IShapesProcessor, getSelected As ISelectedShapes)
             _globalPresLinkPpt = iGlobal

@@ -59,7 +59,7 @@ Namespace DMPresLinkPPT.SmartComponent
         ''' Collects the shapes the tagger returns for every input shape. The ShapeRef is built with
         ''' an empty name and the slide's SlideID.
         ''' </summary>
-        Public Function AddTagsToSmartComponentShapesReturningNewShapes(tagger As BelreVo.Utilities.Office.OiRemote.Interfaces.IShapeTagger, shapes As PowerPoint.Shape(), componentName As String) As IEnumerable(Of PowerPoint.Shape)
+        Public Function AddTagsToSmartComponentShapesReturningNewShapes(tagger As BelreVo.Utilities.Office.OiRemote.Interfaces.IShapeTagger, shapes As PowerPoint.Shape(), componentName As String) As IEnumerable(Of PowerPoint.Shape) Implements IShapesProcessor.AddTagsToSmartComponentShapesReturningNewShapes
             Dim result As IEnumerable(Of PowerPoint.Shape) = New PowerPoint.Shape() {}
             For Each shape As PowerPoint.Shape In shapes
                 Dim slideGuid As String = CType(shape.Parent, PowerPoint.Slide).SlideID.ToString()

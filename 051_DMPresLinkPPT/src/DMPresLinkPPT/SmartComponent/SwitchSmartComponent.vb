@@ -6,6 +6,7 @@ Imports DMInterfaces
 Imports DMPresLinkPPT.SmartComponent.Interfaces
 Imports EvtaTra.Utilities
 Imports BelreVo.Utilities.Office.Interfaces
+Imports BelreVo.Utilities.Office.SmartComponent
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 
 Namespace DMPresLinkPPT.SmartComponent
@@ -17,6 +18,15 @@ Namespace DMPresLinkPPT.SmartComponent
         Private _shapesProcess As IShapesProcessor
         Private _iGlobal As iGlobal
         Private _updateLink As IUpdateLinksForOIRemote
+
+        ''' <summary>
+        ''' The switcher iGlobal uses: the host's shape tagger and shapes, and iGlobal's link refresh.
+        ''' </summary>
+        Public Sub New(iGlobalInstance As iGlobal)
+            Me.New(New BelreVo.Utilities.Office.OiRemote.PowerPoint.ShapeTagger(mDOM.HostApp),
+                   New ShapesProcessor(New SmartComponentData(New BelreVo.Utilities.Office.OiRemote.PowerPoint.ShapeTagger(mDOM.HostApp))),
+                   iGlobalInstance, New UpdateLinksForOIRemote(iGlobalInstance))
+        End Sub
 
         Public Sub New(shapeTagger As IShapeTagger, shapesProcess As IShapesProcessor, iGlobalInstance As iGlobal, updateLink As IUpdateLinksForOIRemote)
             _shapeTagger = shapeTagger

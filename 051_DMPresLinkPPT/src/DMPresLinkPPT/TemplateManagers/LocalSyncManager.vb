@@ -36,16 +36,16 @@ Partial Public Class LocalSyncManager
     Public Overrides Sub UpdateTemplates(copyImages As Boolean, isCalledOnStartup As Boolean, Optional ByRef rWasCancelled As Boolean = False)
         ' The sync is queued on the WPF dispatcher at Background priority, so this returns before
         ' any copying starts, and the server check runs only when the queued item executes.
-        System.Windows.Application.Current.Dispatcher.BeginInvoke(Sub()
+        System.Windows.Application.Current.Dispatcher.BeginInvoke(New Action(Sub()
                                                                       If CheckServerForTemplateUpdates Then
-                                                                          Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, caption:=mConst.dmPlainCaption, total:=10)
+                                                                          Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, captionName:=mConst.dmPlainCaption, incrementalInterval:=10)
                                                                               ' The server is the source and the client is the
                                                                               ' target, so with mirroring on, local template
                                                                               ' folders that are absent on the server are deleted.
                                                                               SyncTemplates(TemplateManager.Instance.ServerTemplatePath, TemplateManager.Instance.ClientTemplatePath, progressBar, copyImages)
                                                                           End Using
                                                                       End If
-                                                                  End Sub,
+                                                                  End Sub),
                                   Windows.Threading.DispatcherPriority.Background)
     End Sub
 
@@ -53,7 +53,7 @@ Partial Public Class LocalSyncManager
     ''' Copies any changed files from the client template folder to their corresponding location in the server template folder.  This will not include the "Backup" folder.
     ''' </summary>
     Public Overrides Sub PublishTemplates()
-        Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, caption:=mConst.dmPlainCaption, total:=10)
+        Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, captionName:=mConst.dmPlainCaption, incrementalInterval:=10)
             ' The direction is reversed from UpdateTemplates. Images are always included, and with
             ' mirroring on, server template folders that are absent locally are deleted, except
             ' Backup.
@@ -71,7 +71,7 @@ Partial Public Class LocalSyncManager
 
         If DMVBLibB.iFile.PathIsValid(serverTemplateBackupPath) AndAlso
            DMVBLibB.iFile.PathIsValid(serverTemplateFolderPath) Then
-            Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, caption:=mConst.dmPlainCaption, total:=10)
+            Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, captionName:=mConst.dmPlainCaption, incrementalInterval:=10)
                 mDOM.oDMVBLib.iFile.CopyFolder3(serverTemplateFolderPath, serverTemplateBackupPath, True, progressBar, 0, 2)
             End Using
         End If
@@ -81,7 +81,7 @@ Partial Public Class LocalSyncManager
     ''' Copies any changed files from the server metadata folder to the client metadata folder.
     ''' </summary>
     Public Overrides Sub UpdateMetadata()
-        Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, caption:=mConst.dmPlainCaption, total:=10)
+        Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, captionName:=mConst.dmPlainCaption, incrementalInterval:=10)
             mDOM.oDMVBLib.iFile.CopyFolder3(TemplateManager.Instance.ServerTemplateMetadataPath, TemplateManager.Instance.ClientTemplateMetadataPath, True, progressBar, 0, 1)
         End Using
     End Sub
@@ -90,7 +90,7 @@ Partial Public Class LocalSyncManager
     ''' Copies any changed files from the client metadata folder to the server metadata folder.
     ''' </summary>
     Public Overrides Sub PublishMetadata(serverMetadataFolderPath As String)
-        Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, caption:=mConst.dmPlainCaption, total:=10)
+        Using progressBar As New ProgressBarWindow(mDOM.HostApp.HWND, captionName:=mConst.dmPlainCaption, incrementalInterval:=10)
             ' The target is the caller's path, not ServerTemplateMetadataPath, so a publish can go
             ' to a different folder than the one UpdateMetadata reads from.
             mDOM.oDMVBLib.iFile.CopyFolder3(TemplateManager.Instance.ClientTemplateMetadataPath, serverMetadataFolderPath, True, progressBar, 0, 2)

@@ -33,14 +33,14 @@ Namespace DMPresLinkPPT.TemplateManagers
             Dim tmpSrcLmUriType As DMVBLibB.Models.SrcLmUriType = _
                 DMVBLibB.Models.SrcLmUriInfo.Create(serverTemplatePath).UriType
 
-            ' Unknown path types go to SharePoint, and local or UNC paths to the local manager.
+            ' SharePoint Online paths go to SharePoint, and local or UNC paths to the local manager.
             ' Any other type throws NotSupportedException.
             Select Case tmpSrcLmUriType
-                Case DMVBLibB.Models.SrcLmUriType.Unknown
+                Case DMVBLibB.Models.SrcLmUriType.SharePointOnlineUrl
                     Return _sharePointSyncManager.Value
 
-                Case DMVBLibB.Models.SrcLmUriType.Local,
-                     DMVBLibB.Models.SrcLmUriType.Unc
+                Case DMVBLibB.Models.SrcLmUriType.OtherFile,
+                     DMVBLibB.Models.SrcLmUriType.UncFile
 
                     Return _localSyncManager.Value
 

@@ -13,10 +13,10 @@ Public Class TemplateDirDeltaService
 
     Private ReadOnly _client As ISharePointOnlineClient
     Private ReadOnly _deltaMetadataRepository As IDeltaMetadataRepository
-    Private ReadOnly _templatesFileLocations As Interfaces.ITemplatesFileLocations
+    Private ReadOnly _templatesFileLocations As DMVBLibB.Interfaces.ITemplatesFileLocations
     Private ReadOnly _templateSettings As ITemplateSettings
 
-    Public Sub New(client As ISharePointOnlineClient, deltaMetadataRepository As IDeltaMetadataRepository, templatesFileLocations As Interfaces.ITemplatesFileLocations, templateSettings As ITemplateSettings)
+    Public Sub New(client As ISharePointOnlineClient, deltaMetadataRepository As IDeltaMetadataRepository, templatesFileLocations As DMVBLibB.Interfaces.ITemplatesFileLocations, templateSettings As ITemplateSettings)
         _client = client
         _deltaMetadataRepository = deltaMetadataRepository
         _templatesFileLocations = templatesFileLocations

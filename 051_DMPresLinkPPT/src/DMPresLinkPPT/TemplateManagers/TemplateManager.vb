@@ -18,6 +18,7 @@ Namespace DMPresLinkPPT.TemplateManagers
 			LoadActiveTemplate
 			RestoreDefaults
 			InsertGallery
+			StartAfterViewLoaded
 		End Enum
 
 		Friend Const StandardProgressBarIncrement As Double = 100.0
@@ -138,7 +139,7 @@ Namespace DMPresLinkPPT.TemplateManagers
 			Catch nse As NotSupportedException
 				' NotSupportedException means this server path type cannot be published to, so it
 				' is logged as info rather than as an error.
-				Logger.LogInfo($"{NameOf(PublishTemplates)} is not supported for the current server template path '${ServerTemplatePath}'.", Nothing)
+				Logger.LogInfo($"{NameOf(PublishTemplates)} is not supported for the current server template path '${ServerTemplatePath}'.")
 			Catch ex As Exception
 				Logger.LogError("There was an error publishing the Templates folder", ex)
 			End Try

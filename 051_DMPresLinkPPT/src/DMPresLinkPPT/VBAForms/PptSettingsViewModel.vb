@@ -28,7 +28,7 @@ Namespace DMPresLinkPPT.VBAForms
 
         Public ReadOnly Property SplitButtonViewModel As SplitButtonViewModel
             Get
-                Return _browseFilesViewModel.SplitButtonViewModel
+                Return _browseFilesViewModel
             End Get
         End Property
 
@@ -52,7 +52,7 @@ Namespace DMPresLinkPPT.VBAForms
             ' Both menu items carry the same "Change" label. They are told apart by their
             ' BrowseOption, which must match the dictionary key each is stored under.
             _browseFilesViewModel = New BrowseFilesViewModel(New Dictionary(Of BrowseOption, MenuItemDataModel) From {
-                {BrowseOption.Online, New BrowseCloudMenuItemDataModel(New DMUtilities.RelayCommand(AddressOf BrowseSharePointOnline, Nothing), "Change", "Browse SharePoint Online", BrowseOption.Online, "pack://application:,,,/BrataRex;component/Resources/Images/cloud.png")},
+                {BrowseOption.SharePointOnline, New BrowseCloudMenuItemDataModel(New DMUtilities.RelayCommand(AddressOf BrowseSharePointOnline, Nothing), "Change", "Browse SharePoint Online", BrowseOption.SharePointOnline, "pack://application:,,,/BrataRex;component/Resources/Images/cloud.png")},
                 {BrowseOption.LocalDrive, New BrowseDeviceMenuItemDataModel(New DMUtilities.RelayCommand(AddressOf BrowseLocalDrive, Nothing), "Change", "Browse This Device", BrowseOption.LocalDrive, "pack://application:,,,/BrataRex;component/Resources/Images/device.png")}
             }, True)
         End Sub
@@ -77,7 +77,7 @@ Namespace DMPresLinkPPT.VBAForms
         End Function
 
         Public Sub BrowseSharePointOnline()
-            BrowseFolder(BrowseOption.Online)
+            BrowseFolder(BrowseOption.SharePointOnline)
         End Sub
 
         Public Sub BrowseLocalDrive()
@@ -86,6 +86,15 @@ Namespace DMPresLinkPPT.VBAForms
 
         Public Sub StoreSettings()
             SharePointOnlineViewModel.StoreSettings()
+        End Sub
+
+        ''' <summary>
+        ''' Asks for the folder the templates' updates come from (on this device or in SharePoint
+        ''' Online), starting at the present one; a folder chosen becomes RootPathUpdates.
+        ''' </summary>
+        Private Sub BrowseFolder(vOption As BrowseOption)
+            Dim chosen As String = If(vOption = BrowseOption.SharePointOnline, _getSharePointUrlAction(RootPathUpdates), _getLocalPathAction(RootPathUpdates))
+            If Not String.IsNullOrEmpty(chosen) Then RootPathUpdates = chosen
         End Sub
 
         Private Function GetLocalPath(startPath As String) As String

@@ -1,7 +1,7 @@
 Imports System.Runtime.CompilerServices
 Imports Microsoft.Office.Interop.PowerPoint
 
-Namespace DraviTo.Extensions
+Namespace DMPresLinkPPT.Extensions
     ''' <summary>
     '''   Contains ext methods that make it easier to work with PP slides/shapes
     ''' </summary>

@@ -3,7 +3,7 @@ Imports System.Runtime.InteropServices
 Imports System.Threading
 Imports Microsoft.Office.Interop.PowerPoint
 
-Namespace DraviTo.Extensions
+Namespace DMPresLinkPPT.Extensions
     ''' <summary>
     '''   Contains ext methods that make it easier to work with PP slides
     ''' </summary>

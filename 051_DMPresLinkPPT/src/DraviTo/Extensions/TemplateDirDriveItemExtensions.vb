@@ -3,7 +3,7 @@ Imports System.Web
 Imports DMVBLibB
 Imports BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Models
 
-Namespace DraviTo.Extensions
+Namespace DMPresLinkPPT.Extensions
     Public Module TemplateDirDriveItemExtensions
 
         ''' <summary>

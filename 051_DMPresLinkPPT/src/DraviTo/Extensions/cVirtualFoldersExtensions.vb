@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Runtime.CompilerServices
 
-Namespace DraviTo.Extensions
+Namespace DMPresLinkPPT.Extensions
 
     Public Module cVirtualFoldersExtensions
         <Extension()>

@@ -6,7 +6,7 @@ Imports EvtaTra.UIControls.VBCompatibleControls
 Imports System.Windows.Input
 Imports EvtaTra.Utilities
 
-Namespace DraviTo.PitchFlair
+Namespace DMPresLinkPPT.PitchFlair
     Partial Public Class MainWindow
         Inherits CustomChromeWindow
 
@@ -42,12 +42,12 @@ Namespace DraviTo.PitchFlair
             InitTrackedWindow(New TrackedPosition(mDOM.oDMVBLib.iProduct, FormName))
 		End Sub
 		
-		<Diagnostics.CodeAnalysis.ExcludeFromCodeCoverage>
+		<System.Diagnostics.CodeAnalysis.ExcludeFromCodeCoverage>
         Private Sub ClosePopup()
 			welcomePopup.IsOpen = False
 		End Sub
 		
-        <Diagnostics.CodeAnalysis.ExcludeFromCodeCoverage>
+        <System.Diagnostics.CodeAnalysis.ExcludeFromCodeCoverage>
         Private Sub Hyperlink_RequestNavigate(sender As System.Object, e As System.Windows.Navigation.RequestNavigateEventArgs)
             Try
                 ' Opens the URL with the system's default handler. Using releases the returned

@@ -1,14 +1,15 @@
 Imports System.Windows.Forms
-Imports DraviTo.Extensions
-Imports DraviTo.ShapeTools
+Imports DMPresLinkPPT.Extensions
+Imports DMPresLinkPPT.ShapeTools
 Imports EvtaTra.Utilities
 Imports DMVBLibB
 Imports BelreVo.Office.Productivity.Core.Interfaces
 Imports DMPPTLib
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
+Imports DMVBLibB.iScreen
 
-Namespace DraviTo.Services
+Namespace DMPresLinkPPT.Services
     Public Class PitchbookSlidesHelper : Implements IPitchbookSlidesHelper
 
         ''' <summary>

@@ -1,6 +1,6 @@
-Imports DraviTo.ShapeTools
+Imports DMPresLinkPPT.ShapeTools
 
-Namespace DraviTo.ShapeTools
+Namespace DMPresLinkPPT.ShapeTools
 
 ''' <summary>
 ''' Instantiate this class if you need a picker to allow selecting multiple types of shapes

@@ -3,7 +3,7 @@ Imports System.Runtime.CompilerServices
 Imports EvtaTra.Utilities
 
 
-Namespace DraviTo.ShapeTools
+Namespace DMPresLinkPPT.ShapeTools
 
 
 ''' <summary>

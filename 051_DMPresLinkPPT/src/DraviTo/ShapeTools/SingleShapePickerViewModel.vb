@@ -1,7 +1,7 @@
-Imports DraviTo.ShapeTools
+Imports DMPresLinkPPT.ShapeTools
 
 
-Namespace DraviTo.ShapeTools
+Namespace DMPresLinkPPT.ShapeTools
 
 ''' <summary>
 ''' Instantiate this class if you need a picker to allow selecting a single type of shape

@@ -2,6 +2,7 @@ Imports DMPresLinkPPT.PitchFlair.Inputs
 Imports Microsoft.Office.Interop.PowerPoint
 Imports Microsoft.Office.Core
 Imports BelreVo.Office.Productivity.Core.Clients.PitchFlair.Models
+Imports ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange
 
 Namespace DMPresLinkPPT.PitchFlair.Presentation
     ''' <summary>

@@ -4,6 +4,7 @@ Imports DMInterfaces.Pitchbook.Models
 Imports DMInterfaces.Pitchbook.Models.PrimitivesApi
 Imports DMPresLinkPPT.Pitchbook.Interfaces
 Imports EvtaTra.Utilities
+Imports InsertPitchbookPowerPointSlidesOptions = DMInterfaces.Pitchbook.Models.InsertPitchbookPowerPointSlidesOptions
 
 Namespace DMPresLinkPPT.Pitchbook.Services
 ''' <summary>

@@ -56,10 +56,10 @@ Namespace DMPresLinkPPT.ShapeTools.AlignShapesToTable
                 Dim currentRow = configuration.StartRow
                 Dim currentColumn = configuration.StartColumn
 
-                ' Any OrderBy value other than LeftToRightTopToBottom keeps the order the shapes
+                ' Any OrderBy value other than LeftToRightReadingOrder keeps the order the shapes
                 ' were passed in.
                 Dim shapesToAlign As PowerPoint.Shape() =
-                    If(configuration.OrderShapesBy = ShapeToolsUtilities.OrderBy.LeftToRightTopToBottom, _
+                    If(configuration.OrderShapesBy = ShapeToolsUtilities.OrderBy.LeftToRightReadingOrder, _
                            ShapeToolsUtilities.GetLeftToRightReadingOrderOfShapes(shapes), shapes)
 
                 ' The loop has no bounds check. Walking past the last row or column makes Cell
@@ -86,7 +86,7 @@ Namespace DMPresLinkPPT.ShapeTools.AlignShapesToTable
                                                                                         configuration.AlignShapesInto)
                     End If
 
-                    If (configuration.AlignShapesInto = AlignInto.Rows) Then
+                    If (configuration.AlignShapesInto = AlignInto.Row) Then
                         currentRow = currentRow + numMergedCells
 
                     Else

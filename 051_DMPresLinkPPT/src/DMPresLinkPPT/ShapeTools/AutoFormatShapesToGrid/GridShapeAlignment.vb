@@ -5,6 +5,7 @@ Imports EvtaTra.Utilities
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
 Imports mDOM = DMPresLinkPPT_NET.MSOBridge.PowerPointObjectModelBridge
+Imports ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange
 
 Namespace DMPresLinkPPT.ShapeTools.AutoFormatShapesToGrid
 Friend Module GridShapeAlignment
@@ -25,7 +26,7 @@ Friend Module GridShapeAlignment
             GridShapeResizer.ResizeShapesToFitInGrid(model, shapesToAlign)
 
             ' Using disposes the ninja lines even if alignment throws.
-            Using shapeAligner = ShapeAligner.GetShapeAligner(model, shapesToAlign, currentSlide)
+            Using shapeAligner = GridShapeAlignment.ShapeAligner.GetShapeAligner(model, shapesToAlign, currentSlide)
                 shapeAligner.AlignShapesIntoVectors()
             End Using
 
@@ -282,7 +283,7 @@ Friend Module GridShapeAlignment
 
             Dim shapeAligner As ShapeAligner
             Select Case model.AlignShapesInto
-                Case ShapeToolsUtilities.AlignShapesInto.Rows
+                Case Model.AlignInto.Rows
                     shapeAligner = New RowAligner(model, shapesToAlign, currentSlide)
                 ' Any value other than Rows produces a ColumnAligner.
                 Case Else

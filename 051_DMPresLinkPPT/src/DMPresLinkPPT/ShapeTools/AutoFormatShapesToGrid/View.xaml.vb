@@ -154,5 +154,10 @@ Public Class View
 
     End Sub
 
+    ''' <summary>Closes the dialog; the callback is not called, so no shape moves.</summary>
+    Private Sub QAbtnCancel_Click()
+        Me.Close()
+    End Sub
+
 End Class
 End Namespace

@@ -31,11 +31,11 @@ Namespace DMPresLinkPPT.ShapeTools.StackShapes
 
         Private Sub AddControlModels()
             Dim okButtonModel = New ButtonDataModel _
-                              ("QAbtnOk", "OK", New RelayCommand(AddressOf QAbtnOK_Click), "", True)
+                              ("QAbtnOk", "OK", New DMUtilities.RelayCommand(AddressOf QAbtnOK_Click), "", True)
             RightControlModelsSource.Add(okButtonModel)
 
             Dim cancelButtonModel = New ButtonDataModel _
-                              ("QAbtnCancel", "Cancel", New RelayCommand(AddressOf QAbtnCancel_Click), "", False, True)
+                              ("QAbtnCancel", "Cancel", New DMUtilities.RelayCommand(AddressOf QAbtnCancel_Click), "", False, True)
             RightControlModelsSource.Add(cancelButtonModel)
         End Sub
 

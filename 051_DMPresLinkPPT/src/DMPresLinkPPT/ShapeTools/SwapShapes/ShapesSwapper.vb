@@ -3,6 +3,7 @@ Imports EvtaTra.Utilities
 Imports DMVBLibB
 Imports Microsoft.Office.Interop.PowerPoint
 Imports Microsoft.Office.Core
+Imports ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange
 
 Namespace DMPresLinkPPT.ShapeTools.SwapShapes
 Public Module ShapesSwapper

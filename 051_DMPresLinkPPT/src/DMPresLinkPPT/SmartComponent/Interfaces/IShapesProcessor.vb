@@ -27,5 +27,7 @@ Public Interface IShapesProcessor
 
     Function HasTag(shapes As IEnumerable(Of Shape), tag As String) As Boolean
 
+    Function AddTagsToSmartComponentShapesReturningNewShapes(tagger As BelreVo.Utilities.Office.OiRemote.Interfaces.IShapeTagger, shapes As Shape(), componentName As String) As IEnumerable(Of Shape)
+
 End Interface
 End Namespace

@@ -7,6 +7,6 @@ Public Interface IInsertShapesFileDeleter
     ''' Selecting files and deleting them are separate calls that pass the same list type.
     ''' </summary>
     Function GetFilesToDelete(folderInformation As SharePointLinkedFolderInformation, templateDirDelta As TemplateDirDelta, imgList As ImageListXml) As IEnumerable(Of String)
-    Sub DeleteFiles(filesToDelete As IEnumerable(Of String), progress As IProgress(Of (Double, String)))
+    Sub DeleteFiles(filesToDelete As IEnumerable(Of String), progress As IProgress(Of (percentComplete As Double, imageFileName As String)))
 End Interface
 End Namespace

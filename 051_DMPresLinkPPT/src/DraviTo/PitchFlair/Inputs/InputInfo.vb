@@ -1,6 +1,6 @@
 Imports Newtonsoft.Json
 
-Namespace DraviTo.PitchFlair.Inputs
+Namespace DMPresLinkPPT.PitchFlair.Inputs
 	''' <summary>
 	''' Payload for one shape, matched back to the slide by ID; written into the slide by
 	''' Presentation.Utils.ReplaceContent.

@@ -1,4 +1,4 @@
-Namespace DraviTo.PitchFlair.Inputs
+Namespace DMPresLinkPPT.PitchFlair.Inputs
 	Public Class ShapeChoice
 		''' <summary>
 		''' Set only by the constructor. MustBeSelected can change afterwards.

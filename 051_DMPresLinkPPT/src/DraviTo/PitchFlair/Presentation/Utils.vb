@@ -2,8 +2,9 @@ Imports System.Collections.Generic
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
 Imports EvtaTra.Utilities
+Imports ShapeRange = Microsoft.Office.Interop.PowerPoint.ShapeRange
 
-Namespace DraviTo.PitchFlair.Presentation
+Namespace DMPresLinkPPT.PitchFlair.Presentation
 Public Module Utils
     ''' <summary>
     ''' Returns the shape's unique Id, if it is not a group shape.
@@ -35,7 +36,7 @@ Public Module Utils
         End Try
     End Function
 
-    Public Function TryGetShapeRangeForFullSlide(app As Application, ByRef failureReason As String) _
+    Public Function TryGetShapeRangeForFullSlide(app As Microsoft.Office.Interop.PowerPoint.Application, ByRef failureReason As String) _
     As ShapeRange
         Try
             Dim selection As Selection = app.ActiveWindow?.Selection
@@ -61,7 +62,7 @@ Public Module Utils
             Return nothing
         End Try
     End Function
-    Public Function TryGetShapeSelection(app As Application, ByRef shapeRange As ShapeRange, _
+    Public Function TryGetShapeSelection(app As Microsoft.Office.Interop.PowerPoint.Application, ByRef shapeRange As ShapeRange, _
                                          ByRef failureReason As String) As Boolean
         shapeRange = Nothing
         If app.ActiveWindow?.Selection?.Type <> PpSelectionType.ppSelectionShapes Then
@@ -178,7 +179,7 @@ Public Module Utils
     ''' duplicating the input slide, because if we select the new slide (say, for the OOXML content paste) while
     ''' the input slide is still selected, we get weird selection behavior (multiple slides selected, etc.)
     ''' </summary>
-    Public Function DuplicateSlide(app As Application) As Slide
+    Public Function DuplicateSlide(app As Microsoft.Office.Interop.PowerPoint.Application) As Slide
         Dim presentation = app.ActivePresentation
         Dim slideRange As SlideRange = app.ActiveWindow.Selection.SlideRange
         ' Duplicate returns a SlideRange; only the first selected slide is duplicated.

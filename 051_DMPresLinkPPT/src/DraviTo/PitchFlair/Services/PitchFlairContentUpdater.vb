@@ -1,7 +1,7 @@
-Imports DraviTo.PitchFlair.Interfaces
-Imports DraviTo.Interfaces
+Imports DMPresLinkPPT.PitchFlair.Interfaces
+Imports DMPresLinkPPT.Interfaces
 
-Namespace DraviTo.PitchFlair.Services
+Namespace DMPresLinkPPT.PitchFlair.Services
     Public Class PitchFlairContentUpdater
         Implements IPitchFlairContentUpdater
 

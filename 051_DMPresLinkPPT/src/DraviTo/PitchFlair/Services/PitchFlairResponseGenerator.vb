@@ -1,11 +1,11 @@
-Imports DraviTo.PitchFlair.Inputs
+Imports DMPresLinkPPT.PitchFlair.Inputs
 Imports BelreVo.Office.Productivity.Core.Clients.PitchFlair
 Imports BelreVo.Office.Productivity.Core.Clients.PitchFlair.Models
 Imports Newtonsoft.Json
-Imports DraviTo.PitchFlair.Interfaces
+Imports DMPresLinkPPT.PitchFlair.Interfaces
 Imports EvtaTra.Utilities
 
-Namespace DraviTo.PitchFlair.Services
+Namespace DMPresLinkPPT.PitchFlair.Services
     Public Class PitchFlairResponseGenerator
         Implements IPitchFlairResponseGenerator
 

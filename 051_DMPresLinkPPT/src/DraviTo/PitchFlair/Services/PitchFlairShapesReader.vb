@@ -1,13 +1,13 @@
-Imports DraviTo.PitchFlair.Inputs
+Imports DMPresLinkPPT.PitchFlair.Inputs
 Imports BelreVo.Office.Productivity.Core.Clients.PitchFlair.Models
 Imports Microsoft.Office.Interop.PowerPoint
 
-Imports DraviTo.PitchFlair.Presentation
-Imports DraviTo.PitchFlair.Interfaces
+Imports DMPresLinkPPT.PitchFlair.Presentation
+Imports DMPresLinkPPT.PitchFlair.Interfaces
 Imports EvtaTra.Utilities
 Imports DMVBLibB
 
-Namespace DraviTo.PitchFlair.Services
+Namespace DMPresLinkPPT.PitchFlair.Services
     Public Class PitchFlairShapesReader
         Implements IPitchFlairShapesReader
 

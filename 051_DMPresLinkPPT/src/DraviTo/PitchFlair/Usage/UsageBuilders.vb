@@ -1,8 +1,8 @@
-Imports DraviTo.PitchFlair
+Imports DMPresLinkPPT.PitchFlair
 Imports System.Globalization
 Imports EvtaTra.Utilities
 
-Namespace DraviTo.PitchFlair.Usage
+Namespace DMPresLinkPPT.PitchFlair.Usage
     Public Module UsageBuilders
 
         Public Function UpdatePitchbookUsageBuilder(ByVal model As ViewModel) As Func(Of Dictionary(Of String, String))

@@ -1,9 +1,9 @@
 Imports DMInterfaces.Pitchbook
-Imports DraviTo.Pitchbook.Interfaces
-Imports DraviTo.ShapeTools
+Imports DMPresLinkPPT.Pitchbook.Interfaces
+Imports DMPresLinkPPT.ShapeTools
 Imports Microsoft.Office.Interop
 
-Namespace DraviTo.Pitchbook.Services
+Namespace DMPresLinkPPT.Pitchbook.Services
 	Friend Class InsertPitchbookPowerPointSlidesOptionsConverter
 		Implements IInsertPitchbookPowerPointSlidesOptionsConverter
 

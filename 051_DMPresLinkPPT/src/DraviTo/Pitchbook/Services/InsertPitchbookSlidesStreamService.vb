@@ -4,12 +4,13 @@ Imports DMInterfaces
 Imports DMInterfaces.Pitchbook.Interfaces
 Imports DMInterfaces.Pitchbook.Models
 Imports DMInterfaces.Pitchbook.Models.PrimitivesApi
-Imports DraviTo.Interfaces
-Imports DraviTo.Pitchbook.Interfaces
+Imports DMPresLinkPPT.Interfaces
+Imports DMPresLinkPPT.Pitchbook.Interfaces
 Imports EvtaTra.Utilities
 Imports DMUtilities
+Imports InsertPitchbookPowerPointSlidesOptions = DMInterfaces.Pitchbook.Models.InsertPitchbookPowerPointSlidesOptions
 
-Namespace DraviTo.Pitchbook.Services
+Namespace DMPresLinkPPT.Pitchbook.Services
     Friend Class InsertPitchbookSlidesStreamService
         Implements IInsertPitchbookSlidesStreamService
 

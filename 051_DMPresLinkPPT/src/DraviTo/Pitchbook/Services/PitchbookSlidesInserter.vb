@@ -4,8 +4,8 @@ Imports DMInterfaces
 Imports DMInterfaces.Pitchbook.Models
 Imports DMInterfaces.Pitchbook.Models.PrimitivesApi
 Imports DMPPTLib
-Imports DraviTo.Interfaces
-Imports DraviTo.Extensions
+Imports DMPresLinkPPT.Interfaces
+Imports DMPresLinkPPT.Extensions
 Imports EvtaTra.Utilities
 Imports DMVBLibB
 Imports BelreVo.Office.Productivity.Core.Interfaces
@@ -13,8 +13,11 @@ Imports BelreVo.Utilities.Office.PowerPoint.Exceptions
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
 Imports System.Linq
+Imports InsertPitchbookPowerPointSlidesOptions = DMInterfaces.Pitchbook.Models.InsertPitchbookPowerPointSlidesOptions
+Imports Logger = EvtaTra.Utilities.Logger
+Imports DMVBLibB.iScreen
 
-Namespace DraviTo.Pitchbook.Services
+Namespace DMPresLinkPPT.Pitchbook.Services
     Public Class PitchbookSlidesInserter : Implements IPitchbookSlidesInserter
 
         Private ReadOnly _pitchbookSlidesHelper As IPitchbookSlidesHelper
@@ -289,7 +292,7 @@ Namespace DraviTo.Pitchbook.Services
             Dim slide As Slide = SafePPTCalls.TryGetSlideByID(activePresentation.Slides, options.Placeholder.SlideId)
 
             If slide Is Nothing Then
-                Logger.LogError("Error selecting placeholder", Nothing)
+                Logger.LogError("Error selecting placeholder")
                 Return
             End If
 
@@ -298,7 +301,7 @@ Namespace DraviTo.Pitchbook.Services
             Dim placeholderShape = DMPPTLib.iPres.FindShapeInSlide(options.Placeholder.Name, slide)
 
             If placeholderShape Is Nothing Then
-                Logger.LogError("Placeholder shape not found.", Nothing)
+                Logger.LogError("Placeholder shape not found.")
                 Return
             End If
 
@@ -316,7 +319,7 @@ Namespace DraviTo.Pitchbook.Services
                 End If
 
                 If fitter Is Nothing Then
-                    Logger.LogError("Pitchly export to placeholder. Invalid configuration. Can not find any handlers for selected placeholder.", Nothing)
+                    Logger.LogError("Pitchly export to placeholder. Invalid configuration. Can not find any handlers for selected placeholder.")
                     Throw New InvalidOperationException("Pitchly export to placeholder. Invalid configuration. Can not find any handlers for selected placeholder.")
                 End If
 

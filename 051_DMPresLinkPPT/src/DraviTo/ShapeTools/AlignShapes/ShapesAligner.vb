@@ -1,11 +1,11 @@
 Imports Microsoft.Office.Interop.PowerPoint
 Imports System.Collections.Generic
 
-Namespace DraviTo.ShapeTools.AlignShapes
+Namespace DMPresLinkPPT.ShapeTools.AlignShapes
 Public Class ShapesAligner
-    Implements DraviTo.ShapeTools.AlignShapes.IShapesAligner
+    Implements DMPresLinkPPT.ShapeTools.AlignShapes.IShapesAligner
 
-    Public Sub AlignBy(ByVal shape As Shape, ByVal shapesToAlign As IEnumerable(Of Shape), ByVal alignment As ShapesAlignment) Implements DraviTo.ShapeTools.AlignShapes.IShapesAligner.AlignBy
+    Public Sub AlignBy(ByVal shape As Shape, ByVal shapesToAlign As IEnumerable(Of Shape), ByVal alignment As ShapesAlignment) Implements DMPresLinkPPT.ShapeTools.AlignShapes.IShapesAligner.AlignBy
         Try
             AlignShapes(shape, shapesToAlign, alignment)
         Catch ex As Exception

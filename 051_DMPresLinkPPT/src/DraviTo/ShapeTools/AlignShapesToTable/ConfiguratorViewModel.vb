@@ -3,7 +3,7 @@ Imports Microsoft.Office.Interop
 Imports System.ComponentModel
 Imports System.Runtime.CompilerServices
 
-Namespace DraviTo.ShapeTools.AlignShapesToTable
+Namespace DMPresLinkPPT.ShapeTools.AlignShapesToTable
 Public Class ConfiguratorViewModel
     Implements INotifyPropertyChanged
 

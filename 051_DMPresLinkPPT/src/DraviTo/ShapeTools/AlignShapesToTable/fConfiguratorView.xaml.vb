@@ -1,7 +1,7 @@
 Imports System.Windows.Threading
 Imports BrataRex
 Imports BrataRex.DynamicControlBar
-Imports DraviTo.ShapeTools
+Imports DMPresLinkPPT.ShapeTools
 Imports EvtaTra.Models
 Imports EvtaTra.UIControls.VBCompatibleControls
 Imports EvtaTra.Utilities
@@ -9,7 +9,7 @@ Imports DMUtilities
 Imports DMVBLibB
 Imports Microsoft.Office.Interop
 
-Namespace DraviTo.ShapeTools.AlignShapesToTable
+Namespace DMPresLinkPPT.ShapeTools.AlignShapesToTable
 ''' <summary>
 ''' Interaction logic for fConfiguratorView.xaml
 ''' </summary>

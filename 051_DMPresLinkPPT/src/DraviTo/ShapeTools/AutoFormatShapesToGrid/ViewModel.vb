@@ -2,11 +2,11 @@ Imports System.ComponentModel
 Imports System.Globalization
 Imports System.Runtime.CompilerServices
 Imports Microsoft.Office.Interop
-Imports DraviTo.Logos
+Imports DMPresLinkPPT.Logos
 Imports DMPPTLib
 Imports EvtaTra.Utilities
 
-Namespace DraviTo.ShapeTools.AutoFormatShapesToGrid
+Namespace DMPresLinkPPT.ShapeTools.AutoFormatShapesToGrid
 Public Class ViewModel
     Implements INotifyPropertyChanged
 

@@ -5,7 +5,7 @@ Imports EvtaTra.Utilities
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 Imports Core = Microsoft.Office.Core
 
-Namespace DraviTo.ShapeTools.ShiftShapes
+Namespace DMPresLinkPPT.ShapeTools.ShiftShapes
     Public Module Operation
 
         Public Sub SafeShiftShapesByTopLeft(firstShape As PowerPoint.Shape, secondShape As PowerPoint.Shape)

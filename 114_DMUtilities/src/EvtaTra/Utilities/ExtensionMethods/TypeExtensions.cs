@@ -767,7 +767,7 @@ public static class TypeExtensions
 	/// <param name="text">Text to modify</param>
 	/// <param name="maxCharacters">The amount of character until the '...' is added</param>
 	/// <returns></returns>
-	public static string ShortenTextFormatting(string text, int maxCharacters)
+	public static string ShortenTextFormatting(this string text, int maxCharacters)
 	{
 		try
 		{

@@ -1,0 +1,84 @@
+Imports System.IO
+Imports BelreVo.Interop.BelreVoUserInfo
+Imports BelreVo.Interop.CoiAddin
+Imports DMPresLinkPPT
+Imports Extensibility
+Imports Microsoft.Office.Core
+Imports Microsoft.Win32
+Imports Xunit
+Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
+
+''' <summary>
+''' DMPresLinkPPT, the PowerPoint add-in, connected to the stand-in PowerPoint as Office (OfficeHost)
+''' connects it: the director creates its COI component (DMPresLinkPPT_NET.iPublic, registered in
+''' HookKeys.reg) and routes the RalroMexPowerPoint actions to iGlobal.
+''' </summary>
+<Collection("PowerPoint")>
+Public Class PowerPointAddinTests
+    Implements IDisposable
+
+    Private ReadOnly _addin As New OfficeAddinClass()
+    Private ReadOnly _ppt As New PowerPoint.Application()
+    Private ReadOnly _presentation As PowerPoint.Presentation
+    Private _custom As Array = New Object() {}
+
+    Public Sub New()
+        StandInSignIn.SignIn("jdoe", "123456")
+        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+            settings.SetValue("DisableOfficeCache", 1)
+        End Using
+        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+        _presentation = _ppt.Presentations.Add()
+        _addin.OnConnection(_ppt, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
+        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+            settings.DeleteValue("DisableOfficeCache", False)
+        End Using
+        StandInSignIn.SignOut()
+    End Sub
+
+    Private Function Submit(actionID As String) As Object
+        Return Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(_ppt, actionID)
+    End Function
+
+    <Fact>
+    Public Sub TheDirectorHandsOutThePowerPointAddinAsItsDMHandler()
+        Assert.IsType(Of iGlobal)(Submit("RalroMexPowerPoint.GetDMCoiHandler"))
+    End Sub
+
+    <Fact>
+    Public Sub SwappingTwoSelectedShapesExchangesTheirPositionsAndSizes()
+        Dim slide = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+        Dim first = slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 10, 20, 100, 50)
+        Dim second = slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 300, 200, 40, 30)
+        slide.Shapes.Range(New Object() {first.Name, second.Name}).Select()
+
+        Submit("RalroMexPowerPoint.GetShapesAndSwapPositionAndSize")
+
+        Assert.Equal({300.0F, 200.0F, 40.0F, 30.0F}, {first.Left, first.Top, first.Width, first.Height})
+        Assert.Equal({10.0F, 20.0F, 100.0F, 50.0F}, {second.Left, second.Top, second.Width, second.Height})
+    End Sub
+
+    <Fact>
+    Public Sub TheTableOfContentsListsTheTitlesOfTheSlidesAfterIt()
+        Dim toc = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutText)
+        toc.Tags.Add("NewTOC", "1")
+        toc.Shapes.AddTitle().TextFrame.TextRange.Text = "Contents"
+        Dim body = toc.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, 48, 130, 864, 360)
+        body.TextFrame.TextRange.Text = "Section"
+        body.TextFrame.TextRange.Font.Size = 14
+        Dim overview = _presentation.Slides.Add(2, PowerPoint.PpSlideLayout.ppLayoutTitleOnly)
+        overview.Shapes.AddTitle().TextFrame.TextRange.Text = "Overview"
+        _presentation.Slides.Add(3, PowerPoint.PpSlideLayout.ppLayoutBlank)
+        Dim financials = _presentation.Slides.Add(4, PowerPoint.PpSlideLayout.ppLayoutTitleOnly)
+        financials.Shapes.AddTitle().TextFrame.TextRange.Text = "Financials"
+
+        Submit("RalroMexPowerPoint.GenerateTableOfContents")
+
+        Assert.Equal("Overview" & vbTab & "2" & vbCr & "Financials" & vbTab & "4", body.TextFrame.TextRange.Text)
+        Assert.Equal(14.0F, body.TextFrame.TextRange.Paragraphs(2, 1).Font.Size)
+    End Sub
+End Class
