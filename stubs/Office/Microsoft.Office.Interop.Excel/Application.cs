@@ -64,6 +64,9 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The macro Excel runs after the user enters data in a cell; the stand-in runs none.</summary>
         string OnEntry { get; set; }
 
+        /// <summary>Names Excel's Undo command (Text) and the macro it runs (Procedure) after a macro's change.</summary>
+        void OnUndo(string Text, string Procedure);
+
         /// <summary>The chart being edited; this stand-in activates none.</summary>
         Chart ActiveChart { get; }
 
@@ -241,6 +244,16 @@ namespace Microsoft.Office.Interop.Excel
         public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBarsClass();
         public bool CalculateBeforeSave { get; set; } = true;
         public string OnEntry { get; set; } = "";
+
+        /// <summary>The caption of Excel's Undo command and the macro it runs, as OnUndo set them last.</summary>
+        public string UndoText { get; private set; } = "";
+        public string UndoProcedure { get; private set; } = "";
+
+        public void OnUndo(string Text, string Procedure)
+        {
+            UndoText = Text;
+            UndoProcedure = Procedure;
+        }
 
         private Range Union(Range Arg1, Range Arg2)
         {
