@@ -81,4 +81,18 @@ Public Class PowerPointAddinTests
         Assert.Equal("Overview" & vbTab & "2" & vbCr & "Financials" & vbTab & "4", body.TextFrame.TextRange.Text)
         Assert.Equal(14.0F, body.TextFrame.TextRange.Paragraphs(2, 1).Font.Size)
     End Sub
+    <Fact>
+    Public Sub ALinkedShapeListsItsSourceWorkbook()
+        Dim slide = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+        Dim linked = slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 10, 20, 100, 50)
+        Dim source As New DMVBLibB.iSrcLM With {.FileName = "Sales.xlsx", .Path = "C:\Models", .DMSheetSlide = "Summary", .AddrActual = "A1:C4", .LastUpdate = "20261214120000"}
+        linked.Tags.Add("DMSoftTag", source.GetXML())
+        Dim handler As iGlobal = Submit("RalroMexPowerPoint.GetDMCoiHandler")
+
+        Dim items = DirectCast(handler.GetLinkedItems(linked), IList(Of BelreVo.Utilities.Office.PowerPoint.Interfaces.IPowerPointLinkedItem))
+
+        Dim item = Assert.Single(items)
+        Assert.Equal("Sales.xlsx", item.SourceFile)
+        Assert.Same(linked, item.GetShape())
+    End Sub
 End Class
