@@ -190,10 +190,14 @@ Partial Module mPPTDLL
                     shape = PastePicture(vSlide, vLeft, vTop)
                 Case Else
                     Dim tempFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
-                    rResult = handler.CopyOpenRangeEmbXLS(vSrcLM.FileName, vSrcLM.AddrActual, vSrcLM.Path, vSrcLM.FileUID, 0, False, tempFile)
-                    If rResult <> VBC.dmLocateOK Then Return Nothing
-                    ' Late bound: the object is embedded from the saved sheet.
-                    shape = CObj(vSlide.Shapes).AddOLEObject(vLeft, vTop, -1, -1, "", tempFile)
+                    Try
+                        rResult = handler.CopyOpenRangeEmbXLS(vSrcLM.FileName, vSrcLM.AddrActual, vSrcLM.Path, vSrcLM.FileUID, 0, False, tempFile)
+                        If rResult <> VBC.dmLocateOK Then Return Nothing
+                        ' Late bound: the object is embedded from the saved sheet, which is then no longer needed.
+                        shape = CObj(vSlide.Shapes).AddOLEObject(vLeft, vTop, -1, -1, "", tempFile)
+                    Finally
+                        If IO.File.Exists(tempFile) Then IO.File.Delete(tempFile)
+                    End Try
             End Select
         Catch ex As Exception
             Logger.LogError("Placing the linked item failed.", ex)
