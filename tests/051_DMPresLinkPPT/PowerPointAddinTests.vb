@@ -95,4 +95,21 @@ Public Class PowerPointAddinTests
         Assert.Equal("Sales.xlsx", item.SourceFile)
         Assert.Same(linked, item.GetShape())
     End Sub
+    ''' <summary>
+    ''' The stack tool's window is WPF (followed through the code): its view model, as the launcher makes it.
+    ''' </summary>
+    <Fact>
+    Public Sub StackingDownPilesTheShapesOnTheLowestOneAtTheSpacingAndCentresThem()
+        Dim slide = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+        Dim top = slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 100, 50, 200, 40)
+        Dim lower = slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 400, 300, 100, 60)
+        Dim viewModel As New ShapeTools.StackShapes.StackShapesViewModel(New ShapeTools.StackShapes.ShapesStacker(New ShapeTools.StackShapes.ShapesSorter()), New ShapeTools.AlignShapes.ShapesAligner(), {top, lower}, ShapeTools.StackShapes.StackDirection.Down, New Globalization.RegionInfo("US"))
+        viewModel.Spacing = 1
+
+        viewModel.Apply()
+
+        Assert.Equal(300.0F, lower.Top)
+        Assert.Equal(300.0F - 72.0F - 40.0F, top.Top)
+        Assert.Equal(lower.Left + lower.Width / 2, top.Left + top.Width / 2)
+    End Sub
 End Class
