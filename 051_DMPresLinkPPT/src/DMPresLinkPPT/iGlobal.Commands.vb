@@ -81,35 +81,11 @@ Partial Public Class iGlobal
     End Function
 
     ''' <summary>
-    ''' The Excel selection's values as a tabbed table: a text box with a line per row and a tab
-    ''' between cells, linked like cell text.
+    ''' The Excel selection's values as a tabbed table: linked text, a line per row and a tab between
+    ''' cells.
     ''' </summary>
     Public Overridable Function BuildEmbTabbedTableFromXL(Optional ByVal vVar As Object = Nothing) As Integer
-        Dim result As Integer = mPPTDLL.Begin(True)
-        If result > 0 Then Return result
-        Try
-            Dim handler As Object = mDOM.CallXL()
-            If handler Is Nothing Then Return VBC.dmLocateXLClosed
-            Dim srcLM As iSrcLM = handler.QuickGrabSrcLMVar("", Nothing)
-            If srcLM Is Nothing Then Return VBC.dmLocateNoRangeSel
-            Dim values As Object = handler.CopyOpenRangeMSGraph(srcLM.FileName, srcLM.AddrActual, srcLM.Path, srcLM.FileUID)
-            If values Is Nothing Then Return VBC.dmLocateLandmarkNA
-            Dim cells(,) As Object = mPPTDLL.ValuesAsTable(values)
-            Dim lines As New List(Of String)
-            For r As Integer = 0 To cells.GetLength(0) - 1
-                lines.Add(String.Join(vbTab, Enumerable.Range(0, cells.GetLength(1)).Select(Function(c) If(cells(r, c) Is Nothing, "", CStr(cells(r, c))))))
-            Next
-            Dim slide As Slide = DMPPTLib.iPres.ActiveSlide(HostApp.ActivePresentation)
-            Dim shape As Shape = slide.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, 0, 0, 400, 20 * cells.GetLength(0))
-            shape.TextFrame.TextRange.Text = String.Join(vbCr, lines)
-            srcLM.DestType = CStr(VBC.dmDestText)
-            srcLM.LastUpdate = Now.ToString()
-            shape.Tags.Add(mConst.dmTagPPTSource, srcLM.GetXML())
-            Return VBC.dmLocateOK
-        Catch ex As Exception
-            Logger.LogError("BuildEmbTabbedTableFromXL failed.", ex)
-            Return VBC.dmLocateUnknownError
-        End Try
+        Return QuickGrab(True, "", False, False, VBC.dmDestText)
     End Function
 
     ''' <summary>

@@ -177,13 +177,13 @@ Partial Module mPPTDLL
                     shape = vSlide.Shapes.AddTable(cells.GetLength(0), cells.GetLength(1), vLeft, vTop)
                     FillTable(shape.Table, cells)
                 Case VBC.dmDestText
-                    Dim text As Object = handler.GetCellText(vSrcLM.FileName, vSrcLM.AddrActual, vSrcLM.Path, vSrcLM.FileUID)
+                    Dim text As String = SourceText(handler, vSrcLM)
                     If text Is Nothing Then
                         rResult = VBC.dmLocateLandmarkNA
                         Return Nothing
                     End If
                     shape = vSlide.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, vLeft, vTop, 200, 20)
-                    shape.TextFrame.TextRange.Text = CStr(text)
+                    shape.TextFrame.TextRange.Text = text
                 Case VBC.dmDestDMShape
                     rResult = CopySourcePicture(handler, vSrcLM)
                     If rResult <> VBC.dmLocateOK Then Return Nothing
@@ -210,6 +210,23 @@ Partial Module mPPTDLL
         shape.Tags.Add(mConst.dmTagPPTSource, vSrcLM.GetXML())
         rResult = VBC.dmLocateOK
         Return shape
+    End Function
+
+    ''' <summary>
+    ''' The text of vSrcLM's source: a cell's text as Excel shows it; a range's values as a tabbed
+    ''' table (a line per row, a tab between cells). Nothing when the source can't be read.
+    ''' </summary>
+    Friend Function SourceText(ByVal vHandler As Object, ByVal vSrcLM As iSrcLM) As String
+        Dim text As Object = vHandler.GetCellText(vSrcLM.FileName, vSrcLM.AddrActual, vSrcLM.Path, vSrcLM.FileUID)
+        If text Is Nothing Then Return Nothing
+        Dim values As Object = vHandler.CopyOpenRangeMSGraph(vSrcLM.FileName, vSrcLM.AddrActual, vSrcLM.Path, vSrcLM.FileUID)
+        If Not TypeOf values Is Array Then Return CStr(text)
+        Dim cells(,) As Object = ValuesAsTable(values)
+        Dim lines As New List(Of String)
+        For r As Integer = 0 To cells.GetLength(0) - 1
+            lines.Add(String.Join(vbTab, Enumerable.Range(0, cells.GetLength(1)).Select(Function(c) If(cells(r, c) Is Nothing, "", CStr(cells(r, c))))))
+        Next
+        Return String.Join(vbCr, lines)
     End Function
 
     ''' <summary>

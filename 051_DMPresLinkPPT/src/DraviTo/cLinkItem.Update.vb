@@ -8,10 +8,12 @@ Namespace DMPresLinkPPT
     Partial Public Class cLinkItem
 
         ''' <summary>
-        ''' The kind of linked item the shape is (a dmDest... value, as LinkedItemCategory counts
-        ''' them): picture, embedded sheet or chart, MS Graph, text, Word table, PowerPoint table.
+        ''' The kind of linked item (a dmDest... value, as LinkedItemCategory counts them): picture,
+        ''' embedded sheet or chart, MS Graph, text, Word table, PowerPoint table. The kind the link
+        ''' was made as (its landmark's DestType) where it is recorded, else the shape's.
         ''' </summary>
         Public Function ShapeType() As Integer
+            If IsNumeric(SrcLM.DestType) AndAlso CInt(SrcLM.DestType) > 0 Then Return CInt(SrcLM.DestType)
             Return iApp.ShapeType(Shape)
         End Function
 
@@ -30,8 +32,8 @@ Namespace DMPresLinkPPT
         End Function
 
         ''' <summary>
-        ''' Updates the item from its source, located already (SrcLM): a text link's text, a
-        ''' table's values, or the picture or embedded object placed again where it was, as
+        ''' Updates the item from its source, located already (SrcLM): a text link's or linked text's
+        ''' text, a table's values, or the picture or embedded object placed again where it was, as
         ''' vShapeType. SrcLM.LocateResult says how it went. The further options the callers
         ''' pass are not used here.
         ''' </summary>
@@ -42,14 +44,19 @@ Namespace DMPresLinkPPT
                 Return
             End If
             Try
-                If IsTextLink() Then
-                    Dim text As Object = handler.GetCellText(SrcLM.FileName, SrcLM.AddrActual, SrcLM.Path, SrcLM.FileUID)
+                If IsTextLink() OrElse vShapeType = VBC.dmDestText Then
+                    Dim text As String = mPPTDLL.SourceText(handler, SrcLM)
                     If text Is Nothing Then
                         SrcLM.LocateResult = VBC.dmLocateLandmarkNA
                         Return
                     End If
-                    Dim textRange As PowerPoint.TextRange = If(gTextLink.TextRange, gTextLink.GetShapeTextRange())
-                    textRange.Text = CStr(text)
+                    If IsTextLink() Then
+                        Dim textRange As PowerPoint.TextRange = If(gTextLink.TextRange, gTextLink.GetShapeTextRange())
+                        textRange.Text = text
+                    Else
+                        Shape.TextFrame.TextRange.Text = text
+                        SaveLandmark()
+                    End If
                 ElseIf vShapeType = VBC.dmDestPowerPointTable Then
                     Dim values As Object = handler.CopyOpenRangeMSGraph(SrcLM.FileName, SrcLM.AddrActual, SrcLM.Path, SrcLM.FileUID)
                     If values Is Nothing Then
