@@ -43,6 +43,12 @@ namespace Microsoft.Office.Interop.Excel
         bool DisplayFullScreen { get; set; }
         XlCalculation Calculation { get; set; }
         XlCalculationInterruptKey CalculationInterruptKey { get; set; }
+
+        /// <summary>Whether cells are marked to be cut or copied (none: 0).</summary>
+        XlCutCopyMode CutCopyMode { get; set; }
+
+        /// <summary>The user's start-up folder (XLSTART), under the application data folder.</summary>
+        string StartupPath { get; }
         Microsoft.Office.Core.MsoAutomationSecurity AutomationSecurity { get; set; }
         int Hwnd { get; }
 
@@ -209,7 +215,9 @@ namespace Microsoft.Office.Interop.Excel
         public bool Interactive { get; set; } = true;
         public bool DisplayFullScreen { get; set; }
         public XlCalculation Calculation { get; set; } = XlCalculation.xlCalculationAutomatic;
+        public string StartupPath => System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft", "Excel", "XLSTART");
         public XlCalculationInterruptKey CalculationInterruptKey { get; set; } = XlCalculationInterruptKey.xlAnyKey;
+        public XlCutCopyMode CutCopyMode { get; set; }
         public Microsoft.Office.Core.MsoAutomationSecurity AutomationSecurity { get; set; } = Microsoft.Office.Core.MsoAutomationSecurity.msoAutomationSecurityLow;
         public int Hwnd => 0;
         public Chart ActiveChart => null;

@@ -48,6 +48,12 @@ namespace Microsoft.Office.Interop.Excel
         xlInsideHorizontal = 12
     }
 
+    public enum XlCutCopyMode
+    {
+        xlCopy = 1,
+        xlCut = 2
+    }
+
     public enum XlWindowState
     {
         xlMaximized = -4137,
