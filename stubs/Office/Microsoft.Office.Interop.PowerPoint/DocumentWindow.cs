@@ -29,6 +29,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         float Height { get; set; }
         PpWindowState WindowState { get; set; }
 
+        /// <summary>msoTrue while the window shows the slides in black and white (grayscale) instead of colour.</summary>
+        MsoTriState BlackAndWhite { get; set; }
+
         /// <summary>The window's handle; the stand-in's windows have none (0).</summary>
         int HWND { get; }
 
@@ -55,6 +58,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public PpViewType ViewType { get; set; } = PpViewType.ppViewNormal;
         public dynamic Parent => _presentation.App;
         public View View => new ViewClass(this);
+        public MsoTriState BlackAndWhite { get; set; } = MsoTriState.msoFalse;
         public MsoTriState Active => _presentation.App.Active == _presentation ? MsoTriState.msoTrue : MsoTriState.msoFalse;
 
         public void Activate()

@@ -56,6 +56,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>msoTrue when the presentation was marked final.</summary>
         MsoTriState Final { get; set; }
         MsoTriState Saved { get; set; }
+
+        /// <summary>Gives the presentation the design of a template file (one this stand-in saved): its (first) design takes the template's design name.</summary>
+        void ApplyTemplate(string FileName);
     }
 
     [ComImport, Guid("5C8E1A37-2D49-4B06-A8F3-9E1B7C0D42A6")]
@@ -169,6 +172,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         public void SaveCopyAs(string FileName, PpSaveAsFileType FileFormat = PpSaveAsFileType.ppSaveAsOpenXMLPresentation, Microsoft.Office.Core.MsoTriState EmbedTrueTypeFonts = Microsoft.Office.Core.MsoTriState.msoTriStateMixed)
         {
             PresentationFile.Save(this, FileName);
+        }
+
+        public void ApplyTemplate(string FileName)
+        {
+            if (!System.IO.File.Exists(FileName)) throw new COMException("The template file " + FileName + " was not found.");
+            DesignList.List[0].Name = DesignList.List[0].SlideMaster.Name = PresentationFile.Load(App, FileName).DesignList.List[0].Name;
         }
 
         public void Close()

@@ -1,5 +1,5 @@
 // Stands in for Office (PowerPoint): the stand-in's own file form of a presentation, an XML document of its
-// slides, shapes (box, text, tags) and tags, written by SaveAs and SaveCopyAs and read by Presentations.Open.
+// design's name, slides, shapes (box, text, tags) and tags, written by SaveAs and SaveCopyAs and read by Presentations.Open.
 // It is no .pptx: only this stand-in reads it.
 using System.Globalization;
 using System.Linq;
@@ -13,6 +13,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public static void Save(PresentationClass presentation, string path)
         {
             var root = new XElement("Presentation",
+                new XAttribute("Design", presentation.DesignList.List[0].Name),
                 presentation.Slides.Cast<SlideClass>().Select(slide => new XElement("Slide",
                     new XAttribute("Layout", (int)slide.Layout),
                     TagsOf(slide.Tags),
@@ -32,6 +33,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         {
             var root = XElement.Load(path);
             var presentation = new PresentationClass(app, System.IO.Path.GetFileName(path)) { FullName = System.IO.Path.GetFullPath(path) };
+            presentation.DesignList.List[0].Name = presentation.SlideMaster.Name = (string)root.Attribute("Design") ?? "Design 1";
             foreach (var slideXml in root.Elements("Slide"))
             {
                 var slide = (SlideClass)presentation.Slides.Add(presentation.Slides.Count + 1, (PpSlideLayout)(int)slideXml.Attribute("Layout"));
