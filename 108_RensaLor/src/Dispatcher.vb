@@ -8,7 +8,7 @@ Imports Microsoft.Office.Interop
 <System.Runtime.InteropServices.Guid("31357a76-2bc8-43cd-853b-f122780b78eb")>
 Partial Public Class Dispatcher
     Inherits DispatcherBase
-    Implements BelreVo.Interop.CoiDirector.ICoiComponent, IDisposable
+    Implements ICoiComponent, IDisposable
 
     ''' <summary>
     ''' Indicates whether the instance has been disposed.
@@ -96,12 +96,12 @@ Partial Public Class Dispatcher
     ''' <summary>
     ''' Returns True to indicate that the host app may run.
     ''' </summary>
-    Public Function LicenseCheck() As Boolean Implements BelreVo.Interop.CoiDirector.ICoiComponent.LicenseCheck
+    Public Function LicenseCheck() As Boolean Implements ICoiComponent.LicenseCheck
         ' Always True, so this check never blocks the host.
         LicenseCheck = True
     End Function
 
-    Public Sub AppDisconnect() Implements BelreVo.Interop.CoiDirector.ICoiComponent.AppDisconnect
+    Public Sub AppDisconnect() Implements ICoiComponent.AppDisconnect
         ' Host disconnect goes through Dispose so both paths share one guard against running
         ' teardown twice.
         Me.Dispose()
@@ -114,7 +114,7 @@ Partial Public Class Dispatcher
     ''' we need to carefully unload every DM component to avoid Excel 
     ''' freezing abnormally while shutting down.
     ''' </summary>
-    Public Sub Dispose() Implements BelreVo.Interop.CoiDirector.ICoiComponent.Dispose, IDisposable.Dispose
+    Public Sub Dispose() Implements ICoiComponent.Dispose, IDisposable.Dispose
         Try
             ' The busy state is held for the whole teardown, including the early exit.
             Using New DMVBLibB.iDMState(DMVBLibB.DMState.iDMStateBusy)

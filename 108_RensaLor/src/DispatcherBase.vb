@@ -34,11 +34,11 @@ Partial Public Class DispatcherBase
     End Sub
 
     Public Overridable Sub ApplyRowStyleToggle1()
-        RunFastTrackMacro(TalviDex.FastTrackMacro.ApplyRowStyleToggle)
+        RunFastTrackMacro(TalviDex.FastTrackMacro.ApplyRowStyleToggle1)
     End Sub
 
     Public Overridable Sub ApplyColumnStyleToggle1()
-        RunFastTrackMacro(TalviDex.FastTrackMacro.ApplyColumnStyleToggle)
+        RunFastTrackMacro(TalviDex.FastTrackMacro.ApplyColumnStyleToggle1)
     End Sub
 
     Public Overridable Sub MergeAndRotate()

@@ -17,10 +17,10 @@ Friend Class diDMApplication : Inherits DisposableBase
         sw.Start()
         Try
             Dim vProductCodeName As String = vProductInfo.CodeName
-            Logger.LogInfo("Instantiating " & vProductInfo.CodeName, Nothing)
+            Logger.LogInfo("Instantiating " & vProductInfo.CodeName)
             gPublic = GetPublicFromName(vProductInfo.DllName)
             If gPublic Is Nothing Then
-                Logger.LogError("Failed to get public from DLL: " & vProductInfo.DllName, Nothing)
+                Logger.LogError("Failed to get public from DLL: " & vProductInfo.DllName)
                 Return False
             End If
             Dim msg As String = "for the product " & vProductInfo.FullName & ".  The application will not be loaded."
@@ -32,7 +32,7 @@ Friend Class diDMApplication : Inherits DisposableBase
                 ' rSilent is ByRef and may have been changed by Create, so this reads the value
                 ' Create left.
                 If Not rSilent Then
-                    Logger.LogError("Unable to load VBLib " & msg, Nothing)
+                    Logger.LogError("Unable to load VBLib " & msg)
                 End If
                 Return False
             End If
@@ -40,7 +40,7 @@ Friend Class diDMApplication : Inherits DisposableBase
             ' both libraries.
             gDMXLLib = New diDMXLLib
             If Not gDMXLLib.Create(vProductInfo.CodeName, vProductInfo.Name) Then
-                Logger.LogError("Unable to load DMXLLibB " & msg, Nothing)
+                Logger.LogError("Unable to load DMXLLibB " & msg)
                 Return False
             End If
 
@@ -58,7 +58,7 @@ Friend Class diDMApplication : Inherits DisposableBase
             DirectCast(gPublic, ProductBase).OnInstantiate()
 
             ' F2 rounds to two decimals; 1.234 seconds is logged as "1.23 sec".
-            Logger.LogInfo($"Product {vProductCodeName} instantiated: {sw.Elapsed.TotalSeconds:F2} sec", Nothing)
+            Logger.LogInfo($"Product {vProductCodeName} instantiated: {sw.Elapsed.TotalSeconds:F2} sec")
 
             Return True
         Catch ex As Exception
@@ -80,10 +80,17 @@ Friend Class diDMApplication : Inherits DisposableBase
             Case "BelroRen"
                 Return New BelroRen.iPublic
             Case Else
-                Logger.LogError("Unrecognized dllName parameter: " & dllName, Nothing)
+                Logger.LogError("Unrecognized dllName parameter: " & dllName)
                 Return Nothing
         End Select
     End Function
+    '--------------------------------------------------------------------------------------------
+    Protected Overrides Sub OnDispose()
+        ' The product goes first, then its libraries, the reverse of InstantiateProduct's order.
+        If TypeOf gPublic Is IDisposable Then DirectCast(gPublic, IDisposable).Dispose()
+        If gDMXLLib IsNot Nothing Then gDMXLLib.Dispose()
+        If gDMVBLib IsNot Nothing Then gDMVBLib.Dispose()
+    End Sub
     '--------------------------------------------------------------------------------------------
     Public Overridable ReadOnly Property iPublic() As Object
         Get
@@ -103,6 +110,10 @@ Friend Class DemandLoadedProduct : Inherits diDMApplication
     Private _isInstantiated As Boolean
     Private _shouldUseSilentMode As Boolean
     Private _productInfo As ProductInfo
+    Public Sub New(vProductInfo As ProductInfo, vSilent As Boolean)
+        _productInfo = vProductInfo
+        _shouldUseSilentMode = vSilent
+    End Sub
     Public Overrides ReadOnly Property iGlobal() As Object
         Get
             EnsureInstantiated()

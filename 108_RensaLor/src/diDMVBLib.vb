@@ -15,5 +15,21 @@ Friend Class diDMVBLib : Inherits DisposableBase
         gPublic.RemoveProduct(gProductCodeName)
         DirectCast(gPublic, DisposableBase).Dispose()
     End Sub
+    '--------------------------------------------------------------------------------------------
+    ''' <summary>
+    ''' Gives the product its own VB library object; the library's state is shared by all products.
+    ''' </summary>
+    Public Function Create(vProductInfo As ProductInfo, vVersion As Object, vBuild As Object, ByRef rSilent As Boolean) As Boolean
+        gProductCodeName = vProductInfo.CodeName
+        gPublic = New iVBLibPublic
+        Logger.LogInfo($"VBLib created for {vProductInfo.CodeName} {vVersion}.{vBuild}")
+        Return True
+    End Function
+    '--------------------------------------------------------------------------------------------
+    Public ReadOnly Property iPublic() As iVBLibPublic
+        Get
+            Return gPublic
+        End Get
+    End Property
 End Class
 '--------------------------------------------------------------------------------------------

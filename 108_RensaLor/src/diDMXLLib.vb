@@ -19,5 +19,28 @@ Partial Friend Class diDMXLLib : Inherits DisposableBase
         Catch
         End Try
     End Sub
+    '--------------------------------------------------------------------------------------------
+    ''' <summary>
+    ''' The Excel library is one for all products (mDOM.Create initialises it for the host Excel):
+    ''' each product gets its constants and product object from it.
+    ''' </summary>
+    Public Function Create(vProductCodeName As String, vProductName As String) As Boolean
+        If mDOM.oDMXLLib Is Nothing Then Return False
+        gProductCodeName = vProductCodeName
+        gConst = mDOM.oDMXLLib.iConst
+        gProduct = New iXLLibProduct
+        Return True
+    End Function
+    '--------------------------------------------------------------------------------------------
+    Public ReadOnly Property iPublic() As iXLLibPublic
+        Get
+            Return mDOM.oDMXLLib
+        End Get
+    End Property
+    '--------------------------------------------------------------------------------------------
+    Private Sub CleanupProduct()
+        gProduct = Nothing
+        gConst = Nothing
+    End Sub
 End Class
 '--------------------------------------------------------------------------------------------

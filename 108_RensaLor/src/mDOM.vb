@@ -72,6 +72,14 @@ Module mDOM
         End If
     End Sub
 
+    ''' <summary>
+    ''' The active template's files are updated from the template server by PowerPoint's template
+    ''' manager (PresLink for PowerPoint); Excel only uses the files it leaves, so nothing is fetched here.
+    ''' </summary>
+    Private Sub RunCheckForTemplateUpdates()
+        EvtaTra.Utilities.Logger.LogInfo("Template updates are checked by PresLink for PowerPoint.")
+    End Sub
+
     Public Sub RunNotificationSystem()
 
         Try
@@ -86,6 +94,7 @@ Module mDOM
     End Sub
 
     Public oDMVBLib As iVBLibPublic
+    Public oDMXLLib As GaldaTro.iXLLibPublic
     Public SettingsMgr As DMCoiCom.SettingsMgr
     Public CoiDirector As BelreVo.Interop.CoiDirector.ICoiDirectorInternal
 
@@ -108,6 +117,53 @@ Module mDOM
             _HostApp = vValue
         End Set
     End Property
+
+#End Region
+
+#Region " Load and Terminate "
+
+    ''' <summary>
+    ''' Loads the VB library and the Excel library (GaldaTro) for the host Excel and registers the
+    ''' products by code name; each is instantiated on its first dispatch (DemandLoadedProduct).
+    ''' The new book and sheet templates are put in place and changed default settings notified.
+    ''' </summary>
+    Public Function Create(ByVal vHostApp As Microsoft.Office.Interop.Excel.Application) As Boolean
+        Try
+            HostApp = vHostApp
+            FirstOperationInitTime.AppName = vHostApp.Name
+            FirstOperationInitTime.AppVersion = vHostApp.Version
+            FirstOperationInitTime.StartNew()
+            oDMVBLib = New iVBLibPublic
+            oDMXLLib = New GaldaTro.iXLLibPublic
+            oDMXLLib.Init(vHostApp)
+            AddProduct(New ProductInfo(dmProductCodeNamesFastTrack, dmProductNamesFastTrack, dmDLLNamesFastTrack, dmDLLDistFoldersFastTrack, dmClientProdIDsFastTrack, True) With {.FullName = dmProductFullNamesFastTrack})
+            AddProduct(New ProductInfo(dmProductCodeNamesToolPack, dmProductNamesToolPack, dmDLLNamesToolPack, dmDLLDistFoldersToolPack, dmClientProdIDsToolPack, True) With {.FullName = dmProductFullNamesToolPack})
+            AddProduct(New ProductInfo(dmProductCodeNamesXLink, dmProductCodeNamesXLink, dmDLLNamesXLink, dmDLLDistFoldersXLink, dmClientProdIDsXLink, True) With {.FullName = dmProductFullNamesXLink})
+            AddProduct(New ProductInfo(dmProductCodeNamesPresLink, dmProductNamesPresLink, dmDLLNamesPresLink, dmDLLDistFoldersPresLink, dmClientProdIDsPresLink, True) With {.FullName = dmProductFullNamesPresLink})
+            EnsureAppropriateTemplateFilesExistIfNeeded()
+            RunNotificationSystem()
+            mLib.gLoaded = True
+            Return True
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError("RensaLor failed to load.", ex)
+            Return False
+        End Try
+    End Function
+
+    Private Sub AddProduct(vProductInfo As ProductInfo)
+        Products(vProductInfo.CodeName) = New DemandLoadedProduct(vProductInfo, True)
+        _haveLoggedErrorForProductDispatcher(vProductInfo.CodeName) = False
+    End Sub
+
+    ''' <summary>
+    ''' Disposes every product (each removes itself from its libraries) and forgets them.
+    ''' </summary>
+    Public Sub Terminate()
+        For Each product In Products.Values
+            product.Dispose()
+        Next
+        Products.Clear()
+    End Sub
 
 #End Region
 

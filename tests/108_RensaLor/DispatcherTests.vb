@@ -1,0 +1,149 @@
+Imports System.IO
+Imports BelreVo.Interop.BelreVoUserInfo
+Imports BelreVo.Interop.CoiAddin
+Imports BelreVo.Interop.CoiDirector
+Imports Extensibility
+Imports Microsoft.Win32
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+
+''' <summary>
+''' RensaLor's dispatcher in the stand-in Excel, connected as Office (OfficeHost) connects the
+''' add-in: the director creates its COI component (RensaLor.Dispatcher, registered in HookKeys.reg),
+''' which loads the products, and routes the RalroMexExcel actions to it. Every step runs on Excel's
+''' thread.
+''' </summary>
+Public Class DispatcherTests
+    Implements IClassFixture(Of ExcelThread), IDisposable
+
+    Private ReadOnly _thread As ExcelThread
+    Private ReadOnly _addin As New OfficeAddinClass()
+    Private _excel As Excel.Application
+    Private _sheet As Excel.Worksheet
+    Private _custom As Array = New Object() {}
+
+    Public Sub New(thread As ExcelThread)
+        _thread = thread
+        _thread.Run(Sub()
+                        StandInSignIn.SignIn("jdoe", "123456")
+                        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                            settings.SetValue("DisableOfficeCache", 1)
+                        End Using
+                        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+                        _excel = New Excel.Application()
+                        _excel.Workbooks.Add()
+                        _sheet = CType(_excel.ActiveSheet, Excel.Worksheet)
+                        _addin.OnConnection(_excel, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
+                    End Sub)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _thread.Run(Sub()
+                        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
+                        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                            settings.DeleteValue("DisableOfficeCache", False)
+                        End Using
+                        StandInSignIn.SignOut()
+                    End Sub)
+    End Sub
+
+    ''' <summary>An action posted to the director as a ribbon click posts it (with its button's tag).</summary>
+    Private Function Post(vActionID As String, Optional vTag As String = Nothing) As Object
+        Dim lEvent As ICoiEvent = CType(CreateObject("CoiEvent.CoiEventImpl"), ICoiEvent)
+        If vTag IsNot Nothing Then lEvent.SetProperty("BUTTON_TAG", vTag)
+        Return DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(_excel, vActionID, lEvent)
+    End Function
+
+    <Fact>
+    Public Sub TheDirectorInExcelStartsTheDispatcherAsItsDMHandler()
+        _thread.Run(Sub()
+                        Dim handler = DMCoiCom.Globals.CoiLib.GetDMCoiHandler(_excel, True)
+                        Assert.IsType(Of Dispatcher)(handler)
+                        Assert.Same(handler, Post("RalroMexExcel.GetDMCoiHandler"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AToolPackCommandSumsThePartsAndItsTagRunsTheToolPackMacroOfThatNumber()
+        _thread.Run(Sub()
+                        _sheet.Range("B2:C2").Value = 10
+                        _sheet.Range("B3:C3").Value = 30
+                        _sheet.Range("B2:C3").Select()
+
+                        Post("RalroMexExcel.SummarizeSumParts")
+                        Assert.Equal("=SUM(B2:B3)", CStr(_sheet.Range("B5").Formula))
+                        Assert.Equal("=SUM(C2:C3)", CStr(_sheet.Range("C5").Formula))
+
+                        Post("RalroMexExcel.RunToolPackMacro", "8")
+                        Assert.Equal("=B2/SUM(B$2:B$3)", CStr(_sheet.Range("B5").Formula))
+                        Assert.Equal("=C3/SUM(C$2:C$3)", CStr(_sheet.Range("C6").Formula))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AFastTrackCommandTogglesTheSignOfTheSelection()
+        _thread.Run(Sub()
+                        _sheet.Range("A1").Value = 5
+                        _sheet.Range("A1").Select()
+
+                        Post("RalroMexExcel.ToggleSign")
+
+                        Assert.Equal(-5.0, CDbl(_sheet.Range("A1").Value))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub APresLinkCheckAnswersThroughTheEventsReturnValue()
+        _thread.Run(Sub()
+                        _sheet.Range("A1:C1").Select()
+                        Assert.Equal(New DMVBLibB.iVBLibConst2().dmLocateSingleRowSel, Post("RalroMexExcel.TestImportTableAsPptTable"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheColourMenuIsPublishedAndItsToggleFlipsTheBlackFontsSetting()
+        _thread.Run(Sub()
+                        Dim director = CType(CreateObject("BelreVo.CoiDirector"), ICoiDirectorInternal)
+                        Post("RalroMexExcel.UpdateColorSettingsExcelDynamicMenu")
+                        Assert.Contains("RalroMexExcel.ToggleBlackFontsSetting", CStr(director.GetSetting("RalroMex.UpdateColorSettingsExcelDynamicMenu")))
+                        Dim before = CBool(director.GetSetting("RalroMex.PPTBlackFont"))
+
+                        Post("RalroMexExcel.ToggleBlackFontsSetting")
+
+                        Assert.NotEqual(before, CBool(director.GetSetting("RalroMex.PPTBlackFont")))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheToolPackToolbarToggleHidesAndShowsItsRibbonGroup()
+        _thread.Run(Sub()
+                        Dim director = CType(CreateObject("BelreVo.CoiDirector"), ICoiDirectorInternal)
+                        Post("RalroMexExcel.ToggleToolPackToolbar")
+                        Assert.False(CBool(director.GetSetting("RalroMex.ToolPack.Visible")))
+
+                        Post("RalroMexExcel.ToggleToolPackToolbar")
+                        Assert.True(CBool(director.GetSetting("RalroMex.ToolPack.Visible")))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AnXLinkFillCopiesTheFirstRowDown()
+        _thread.Run(Sub()
+                        _sheet.Range("A1").Value = 7
+                        _sheet.Range("A1:A3").Select()
+
+                        Post("RalroMexExcel.DMFillDown")
+
+                        Assert.Equal(7.0, CDbl(_sheet.Range("A3").Value))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ACommandCalledWithoutTheArgumentItTakesAnswersNothingAndLeavesTheDispatcherRunning()
+        _thread.Run(Sub()
+                        Assert.Null(Post("RalroMexExcel.RunToolPackMacro"))
+                        Assert.IsType(Of Dispatcher)(Post("RalroMexExcel.GetDMCoiHandler"))
+                    End Sub)
+    End Sub
+
+End Class
