@@ -128,7 +128,9 @@ Partial Public Class DispatcherBase
     End Sub
 
     Public Overridable Sub ShowPresLinkHelp()
-        LogCommandWithoutLogic("ShowPresLinkHelp")
+        Dim st As New iDMState
+        PresLinkDispatcher.ShowPresLinkHelp()
+        st.Dispose()
     End Sub
 
     Public Overridable Sub SheetPrintAreaToPPT()
@@ -214,8 +216,13 @@ Partial Public Class DispatcherBase
     End Sub
 
     ' --- overridden in Dispatcher.vb ---
+    ''' <summary>
+    ''' The admin menus show while the user works at the administrator's access level.
+    ''' </summary>
     Public Overridable Sub UpdateIsAdmin()
-        LogCommandWithoutLogic("UpdateIsAdmin")
+        Dim st As New iDMState
+        SettingsMgr.SetSetting(dmSettingIsAdmin, oDMVBLib.iProduct().Admin)
+        st.Dispose()
     End Sub
 
     Public Overridable Function RunDMMacro(vIndex As Object, vVar As Object) As Object
@@ -241,7 +248,7 @@ Partial Public Class DispatcherBase
     End Sub
 
     Public Overridable Sub SetDMUndo()
-        LogCommandWithoutLogic("SetDMUndo")
+        oDMXLLib.iUndoRedo(False).SetDMUndo()
     End Sub
 
     Public Overridable Sub SetGenericUndo()
@@ -277,8 +284,18 @@ Partial Public Class DispatcherBase
         st.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' FastTrack's toolbar is its group on the ribbon, shown or hidden as the tool pack's is
+    ''' (ToggleToolPackToolbar).
+    ''' </summary>
     Public Overridable Sub ToggleToolbar()
-        LogCommandWithoutLogic("ToggleToolbar")
+        Dim st As New iDMState
+        Dim lGroupId As String = dmSettingPrefix & dmProductNamesFastTrack
+        Dim lVisible As Object = Nothing
+        SettingsMgr.GetSetting(lGroupId & ".Visible", lVisible)
+        SettingsMgr.SetSetting(lGroupId & ".Visible", lVisible IsNot Nothing AndAlso Not CBool(lVisible))
+        HandlePopupUpdating(lGroupId, dmProductCodeNamesFastTrack)
+        st.Dispose()
     End Sub
 
     Public Overridable Sub ShowFastTrackExamplesWorkbook()
@@ -306,7 +323,9 @@ Partial Public Class DispatcherBase
     End Sub
 
     Public Overridable Sub RunAudit()
-        LogCommandWithoutLogic("RunAudit")
+        Dim st As New iDMState
+        FastTrackDispatcher.RunAudit()
+        st.Dispose()
     End Sub
 
     Public Overridable Sub LaunchBelreVo()
