@@ -49,6 +49,31 @@ Public Module mToolpack
     End Function
 
     ''' <summary>
+    ''' Adds a ratio driver to a line item's projected cells (vProjected, one row, a cell a period) over
+    ''' its base (vBase, the base line item's projected cells): a row of ratios of the line item to its
+    ''' base, inserted under the line item (or at vLocation), each starting at the ratio of the last
+    ''' period before the projection (0 when its base is 0), and each projected cell its base times the
+    ''' ratio (times vMultiple, when not 0). The caption heads the ratios' row. Returns the ratios.
+    ''' </summary>
+    Public Function AddRatioDriver(ByVal vProjected As Excel.Range, ByVal vBase As Excel.Range, ByVal vLocation As Excel.Range, ByVal vMultiple As Double, ByVal vDecimals As Integer, ByVal vCaption As String) As Excel.Range
+        Dim multiple As Double = If(vMultiple = 0, 1, vMultiple)
+        Dim last As Excel.Range = vProjected.Cells(1, 1).Offset(0, -1)
+        Dim lastBase As Excel.Range = vBase.Cells(1, 1).Offset(0, -1)
+        Dim ratio As Double = 0
+        If last.Column > 1 AndAlso IsNumeric(last.Value) AndAlso IsNumeric(lastBase.Value) AndAlso Math.Abs(Val(lastBase.Value)) > 0.000000001 Then ratio = CDbl(last.Value) / CDbl(lastBase.Value) / multiple
+        If vLocation Is Nothing Then vProjected.Offset(1, 0).EntireRow.Insert()
+        Dim ratios As Excel.Range = If(vLocation Is Nothing, vProjected.Offset(1, 0), CType(vLocation.Cells(1, 1), Excel.Range).Resize(1, vProjected.Columns.Count))
+        ratios.Value = ratio
+        ratios.NumberFormat = If(vDecimals > 0, "0." & New String("0"c, vDecimals), "0") & "%"
+        If vCaption <> "" Then ratios.EntireRow.Cells(1, 1).Value = vCaption
+        For column As Integer = 1 To vProjected.Columns.Count
+            Dim cell As Excel.Range = vProjected.Cells(1, column)
+            cell.Formula = "=" & CType(vBase.Cells(1, column), Excel.Range).Address(False, False) & "*" & CType(ratios.Cells(1, column), Excel.Range).Address(False, False) & If(vMultiple = 0, "", "*" & vMultiple)
+        Next
+        Return ratios
+    End Function
+
+    ''' <summary>
     ''' Builds a lookup table at vOutput (its top-left cell) over vCaseCount cases, stacked one row
     ''' each from vFirstCase (a case's row of periods): a row linking to each case, then the bottom
     ''' row choosing, period by period, the case the trigger cell (vTrigger) names by its number.
