@@ -27,4 +27,12 @@ Public Class ToolPackWindowsTests
         Assert.Equal("=D2*D4", CStr(_sheet.Range("D3").Formula))
         Assert.Equal("=E2*E4", CStr(_sheet.Range("E3").Formula))
     End Sub
+
+    <Fact>
+    Public Sub TheReplicateWindowsViewShipsInTheAddIn()
+        Dim assembly = GetType(DMModelingToolPack.mToolpack).Assembly
+        Using reader As New System.Resources.ResourceReader(assembly.GetManifestResourceStream("DMModelingToolPack_NET.g.resources"))
+            Assert.Contains("replicate.baml", reader.Cast(Of System.Collections.DictionaryEntry)().Select(Function(entry) CStr(entry.Key)))
+        End Using
+    End Sub
 End Class
