@@ -67,38 +67,6 @@ Partial Public Class fProductBuildup
 #Region " Win32 "
 #End Region
 
-	Friend WithEvents QAwndProductBuildup As fProductBuildup
-	Friend WithEvents LayoutRoot As Grid
-	Friend WithEvents fmProjected As EvtaTra.UIControls.VBCompatibleControls.CompatibleGroupBox
-	Friend WithEvents QArefProjRange As CellRefPicker
-	Friend WithEvents stpHorizontal_Copy As StackPanel
-	Friend WithEvents QAtxt1 As EvtaTra.UIControls.VBCompatibleControls.CompatibleTextBox
-	Friend WithEvents lblMultiply As EvtaTra.UIControls.VBCompatibleControls.CompatibleLabel
-	Friend WithEvents QAtxt2 As EvtaTra.UIControls.VBCompatibleControls.CompatibleTextBox
-	Friend WithEvents stpHorizontal_Copy1 As StackPanel
-	Friend WithEvents lbl1DefaultValue As EvtaTra.UIControls.VBCompatibleControls.CompatibleLabel
-	Friend WithEvents QAtxt1DefaultValue As EvtaTra.UIControls.VBCompatibleControls.CompatibleTextBox
-	Friend WithEvents fm1NumberFormat As EvtaTra.UIControls.VBCompatibleControls.CompatibleGroupBox
-	Friend WithEvents stpVertical_Copy As StackPanel
-	Friend WithEvents stpHorizontal_Copy2 As StackPanel
-	Friend WithEvents QArbtn1Dollar As EvtaTra.UIControls.VBCompatibleControls.CompatibleRadioButton
-	Friend WithEvents QArbtn1Percent As EvtaTra.UIControls.VBCompatibleControls.CompatibleRadioButton
-	Friend WithEvents QArbtn1General As EvtaTra.UIControls.VBCompatibleControls.CompatibleRadioButton
-	Friend WithEvents stpHorizontal_Copy3 As StackPanel
-	Friend WithEvents lbl1DecimalPlaces As EvtaTra.UIControls.VBCompatibleControls.CompatibleLabel
-	Friend WithEvents QAcmb1DecimalPlaces As EvtaTra.UIControls.VBCompatibleControls.CompatibleComboBox
-	Friend WithEvents fm2NumberFormat As EvtaTra.UIControls.VBCompatibleControls.CompatibleGroupBox
-	Friend WithEvents stpVertical_Copy1 As StackPanel
-	Friend WithEvents stpHorizontal_Copy4 As StackPanel
-	Friend WithEvents QArbtn2Dollar As EvtaTra.UIControls.VBCompatibleControls.CompatibleRadioButton
-	Friend WithEvents QArbtn2Percent As EvtaTra.UIControls.VBCompatibleControls.CompatibleRadioButton
-	Friend WithEvents QArbtn2General As EvtaTra.UIControls.VBCompatibleControls.CompatibleRadioButton
-	Friend WithEvents stpHorizontal_Copy5 As StackPanel
-	Friend WithEvents lbl2DecimalPlaces As EvtaTra.UIControls.VBCompatibleControls.CompatibleLabel
-	Friend WithEvents QAcmb2DecimalPlaces As EvtaTra.UIControls.VBCompatibleControls.CompatibleComboBox
-	Friend WithEvents stpHorizontal As StackPanel
-	Friend WithEvents QAbtnOK As EvtaTra.UIControls.VBCompatibleControls.CompatibleButton
-	Friend WithEvents QAbtnCancel As EvtaTra.UIControls.VBCompatibleControls.CompatibleButton
 #End Region
 #Region " Form Methods/Events "
 

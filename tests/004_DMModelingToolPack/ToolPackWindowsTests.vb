@@ -2,7 +2,7 @@ Imports Microsoft.Office.Interop
 Imports Xunit
 
 ''' <summary>
-''' The work the tool pack's ratio driver, replicate and product build-up windows run on OK, on the stand-in Excel.
+''' The work the tool pack's ratio driver window runs on OK, and the views of its replicate and product build-up windows, on the stand-in Excel.
 ''' </summary>
 Public Class ToolPackWindowsTests
     Private ReadOnly _excel As New Excel.Application()
@@ -29,10 +29,12 @@ Public Class ToolPackWindowsTests
     End Sub
 
     <Fact>
-    Public Sub TheReplicateWindowsViewShipsInTheAddIn()
+    Public Sub TheReplicateAndProductBuildupViewsShipInTheAddIn()
         Dim assembly = GetType(DMModelingToolPack.mToolpack).Assembly
         Using reader As New System.Resources.ResourceReader(assembly.GetManifestResourceStream("DMModelingToolPack_NET.g.resources"))
-            Assert.Contains("replicate.baml", reader.Cast(Of System.Collections.DictionaryEntry)().Select(Function(entry) CStr(entry.Key)))
+            Dim views = reader.Cast(Of System.Collections.DictionaryEntry)().Select(Function(entry) CStr(entry.Key)).ToList()
+            Assert.Contains("replicate.baml", views)
+            Assert.Contains("fproductbuildup.baml", views)
         End Using
     End Sub
 End Class
