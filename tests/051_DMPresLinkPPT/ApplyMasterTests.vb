@@ -14,27 +14,43 @@ Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 ''' </summary>
 <Collection("PowerPoint")>
 Public Class ApplyMasterTests
-    Implements IDisposable
 
     Private ReadOnly _addin As New OfficeAddinClass()
     Private ReadOnly _ppt As New PowerPoint.Application()
-    Private ReadOnly _presentation As PowerPoint.Presentation
+    Private _presentation As PowerPoint.Presentation
     Private _custom As Array = New Object() {}
 
-    Public Sub New()
-        StandInSignIn.SignIn("jdoe", "123456")
-        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-        _presentation = _ppt.Presentations.Add()
-        _addin.OnConnection(_ppt, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
-        StandInSignIn.SignOut()
-    End Sub
-
+    ''' <summary>
+    ''' Runs on an MTA thread: the add-in's main-thread executor takes the first STA thread that
+    ''' connects (the runner's own thread is STA when tests don't run in parallel), and
+    ''' LinkingEngineTests needs it on the Office thread it starts.
+    ''' </summary>
     <Fact>
     Public Sub TheWizardStepsForwardAndBackAndGoAppliesTheChosenTemplatesMasterAndViewMode()
+        Dim failure As Exception = Nothing
+        Dim worker As New Threading.Thread(Sub()
+                                               Try
+                                                   StandInSignIn.SignIn("jdoe", "123456")
+                                                   OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+                                                   _presentation = _ppt.Presentations.Add()
+                                                   _addin.OnConnection(_ppt, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
+                                                   Try
+                                                       StepThroughTheWizard()
+                                                   Finally
+                                                       _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
+                                                       StandInSignIn.SignOut()
+                                                   End Try
+                                               Catch ex As Exception
+                                                   failure = ex
+                                               End Try
+                                           End Sub)
+        worker.SetApartmentState(Threading.ApartmentState.MTA)
+        worker.Start()
+        worker.Join()
+        If failure IsNot Nothing Then Throw New Exception("The wizard's run failed", failure)
+    End Sub
+
+    Private Sub StepThroughTheWizard()
         Dim templateName As String = "Board " & Guid.NewGuid().ToString("N")
         Dim folder As String = Path.Combine(TemplateManager.Instance.ClientTemplatePath, templateName)
         Directory.CreateDirectory(folder)
