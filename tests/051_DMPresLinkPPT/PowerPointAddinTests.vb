@@ -95,6 +95,27 @@ Public Class PowerPointAddinTests
         Assert.Equal("Sales.xlsx", item.SourceFile)
         Assert.Same(linked, item.GetShape())
     End Sub
+    <Fact>
+    Public Sub TheLinkedItemsWizardListsTheLinkedShapesAndRemovesTheSelectedLink()
+        Dim slide = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+        slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 0, 0, 10, 10)
+        Dim linked = slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 10, 20, 100, 50)
+        Dim source As New DMVBLibB.iSrcLM With {.FileName = "Sales.xlsx", .Path = "C:\Models", .DMSheetSlide = "Summary", .AddrActual = "A1:C4", .LastUpdate = "20261214120000"}
+        linked.Tags.Add("DMSoftTag", source.GetXML())
+
+        Using wizard As New fLinkedItems()
+            wizard.Show()
+            Assert.Equal(New String() {linked.Name, "A1:C4"}, {wizard.QAlstMain.Items(0).Text, wizard.QAlstMain.Items(0).SubItems(2).Text})
+            Assert.Single(wizard.QAlstMain.Items.Cast(Of Object))
+            Assert.False(wizard.QAbtnUnlink.Enabled)
+
+            wizard.QAbtnSelectAll.PerformClick()
+            wizard.QAbtnUnlink.PerformClick()
+
+            Assert.Equal("", linked.Tags("DMSoftTag"))
+            Assert.Empty(wizard.QAlstMain.Items.Cast(Of Object))
+        End Using
+    End Sub
     ''' <summary>
     ''' The stack tool's window is WPF (followed through the code): its view model, as the launcher makes it.
     ''' </summary>

@@ -233,5 +233,179 @@ Partial Friend Class fLinkedItems
             Return Nothing
         End Try
     End Function
+
+    Private Sub fLinkedItems_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        Try
+            gSrcFiles = New DMVBLibB.iSrcFiles()
+            gStartTimeCaption = lblStartTime.Text
+            lblStartTime.Text = gStartTimeCaption & Now.ToString("MM/dd/yyyy")
+            If LinkItems Is Nothing Then LinkItems = TryCast(GetShapesObject(), DMVBLibB.iCollection)
+            AddHandler QAlstMain.SelectedIndexChanged, AddressOf ItemSelectionChangedEvent
+            UpdateList(False)
+        Catch ex As Exception
+            Call EvtaTra.Utilities.Logger.LogError(ex)
+        End Try
+    End Sub
+
+    Private Sub fLinkedItems_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        ' The minimums are in twips (15 to a pixel).
+        If WindowState = System.Windows.Forms.FormWindowState.Minimized Then Exit Sub
+        If Height < gcMinimumFormHeight \ 15 Then Height = gcMinimumFormHeight \ 15
+        If Width < gcMinimumFormWidth \ 15 Then Width = gcMinimumFormWidth \ 15
+    End Sub
+
+    Private Sub QAbtnHelp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles QAbtnHelp.Click
+        DMVBLibB.OnlineAssistantConnector.LaunchOnlineHelp(mConst.dmPPTOnlineHelpModule, mConst.dmPPTOnlineHelpTopicLIW)
+    End Sub
+
+    Private Sub QAbtnLoad_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles QAbtnLoad.Click
+        LinkItems = TryCast(GetShapesObject(), DMVBLibB.iCollection)
+        UpdateList(False)
+    End Sub
+
+    Private Sub QAbtnUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles QAbtnUpdate.Click
+        Dim items = SelLinkItems(False)
+        If items.Count() = 0 Then
+            DMVBLibB.iScreen.DMMsgBox("", "Please select at least one item from the list.", MsgBoxStyle.OkOnly, mConst.dmPlainCaption())
+            Exit Sub
+        End If
+        Call LogLiwAction("Update", BuildUpdateShapeUsageProperties(items.Count()))
+        UpdateLinkItemsAndList(items, True)
+    End Sub
+
+    Private Sub QAbtnView_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles QAbtnView.Click
+        ViewSourceForLinkedItem(SelLinkItems(False))
+    End Sub
+
+    Private Sub QAbtnUnlink_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles QAbtnUnlink.Click
+        UnlinkItemsAndReleaseExcel(SelLinkItems(False))
+        LinkItems = TryCast(GetShapesObject(), DMVBLibB.iCollection)
+        UpdateList(False)
+    End Sub
+
+    Private Sub QAbtnSelectAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles QAbtnSelectAll.Click
+        HndlEvents = False
+        For Each listItem As System.Windows.Forms.ListViewItem In QAlstMain.Items
+            listItem.Selected = True
+        Next
+        HndlEvents = True
+        UpdateButtonState()
+    End Sub
+
+    Private Sub QAbtnClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles QAbtnClose.Click
+        mPPTDLL.CloseSources(gSrcFiles)
+        Me.Close()
+    End Sub
+
+    ''' <summary>
+    ''' The linked items of the active presentation's shapes, slide by slide.
+    ''' </summary>
+    Private Function UpdateItemsAndGenerateUpdatedList() As DMVBLibB.iCollection
+        Dim items As New DMVBLibB.iCollection()
+        For Each slide As PowerPoint.Slide In mDOM.HostApp.ActivePresentation.Slides
+            For Each shape As PowerPoint.Shape In slide.Shapes
+                If String.IsNullOrEmpty(shape.Tags(mConst.dmTagPPTSource)) AndAlso String.IsNullOrEmpty(shape.Tags("DMTextLinks")) Then Continue For
+                For Each item In DirectCast(mStart.NewGlobal().GetLinkedItems(shape), IEnumerable)
+                    items.Add(item)
+                Next
+            Next
+        Next
+        Return items
+    End Function
+
+    ''' <summary>
+    ''' Lists LinkItems, each row holding its item: the shape, the source file and the address.
+    ''' </summary>
+    Private Sub UpdateList(ByVal vKeepSelection As Boolean)
+        HndlEvents = False
+        If QAlstMain.Columns.Count = 0 Then
+            QAlstMain.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.None
+            IDColumn = QAlstMain.Columns.Add("", 160)
+            QAlstMain.Columns.Add("", 460)
+            QAlstMain.Columns.Add("", 200)
+        End If
+        Dim selected = If(vKeepSelection, SelLinkItems(False).Cast(Of Object).ToList(), New List(Of Object)())
+        QAlstMain.Items.Clear()
+        If LinkItems IsNot Nothing Then
+            For Each item As cLinkItem In LinkItems
+                Dim listItem = QAlstMain.Items.Add(If(item.Shape Is Nothing, "", item.Shape.Name))
+                listItem.SubItems.Add(DMVBLibB.iString.MakeFullName(item.SrcLM.FileName, item.SrcLM.DisplayPath))
+                listItem.SubItems.Add(item.SrcLM.AddrActual)
+                listItem.Tag = item
+                listItem.Selected = selected.Contains(item)
+            Next
+        End If
+        HndlEvents = True
+        UpdateButtonState()
+    End Sub
+
+    Private Function SelLinkItems(ByVal vAll As Boolean) As DMVBLibB.iCollection
+        Dim items As New DMVBLibB.iCollection()
+        For Each listItem As System.Windows.Forms.ListViewItem In QAlstMain.Items
+            If vAll OrElse listItem.Selected Then items.Add(listItem.Tag)
+        Next
+        Return items
+    End Function
+
+    Private Function SelLinkItem() As cLinkItem
+        If QAlstMain.SelectedItems.Count = 0 Then Return Nothing
+        Return TryCast(QAlstMain.SelectedItems(0).Tag, cLinkItem)
+    End Function
+
+    Private Sub UpdateButtonState()
+        Dim state As SelectionStateInfo
+        state.IsAnyItemListed = QAlstMain.Items.Count > 0
+        state.IsAnyItemSelected = QAlstMain.SelectedItems.Count > 0
+        Dim files = SelLinkItems(False).Cast(Of cLinkItem).Select(Function(i) i.SrcLM.FileName).Distinct().ToList()
+        state.IsAnyLinkDocumentSelected = files.Any(Function(f) Not String.IsNullOrEmpty(f))
+        state.IsMultipleDocumentSelected = files.Count > 1
+        QAbtnSelectAll.Enabled = state.IsAnyItemListed
+        QAbtnUpdate.Enabled = state.IsAnyItemSelected
+        QAbtnUnlink.Enabled = state.IsAnyItemSelected
+        QAbtnView.Enabled = state.IsAnyLinkDocumentSelected
+        QAbtnEdit.Enabled = state.IsAnyLinkDocumentSelected AndAlso Not state.IsMultipleDocumentSelected
+    End Sub
+
+    ''' <summary>
+    ''' Opens each item's source where it stands, read only.
+    ''' </summary>
+    Private Sub ViewSourceForLinkedItemImpl(ByVal vLinkItems As DMVBLibB.iCollection)
+        For Each item As cLinkItem In vLinkItems
+            mPPTDLL.LocateSource(False, gSrcFiles, item.SrcLM, True)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Opens each item's source for editing.
+    ''' </summary>
+    Private Sub InitializeAndShowPowerPointSourceForm(ByVal vLinkItems As DMVBLibB.iCollection, ByVal vOwner As IntPtr)
+        For Each item As cLinkItem In vLinkItems
+            mPPTDLL.LocateSource(False, gSrcFiles, item.SrcLM, False)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Removes each shape's link tag, then closes the workbooks the wizard opened.
+    ''' </summary>
+    Private Sub UnlinkItemsAndReleaseExcelImpl(ByVal vLinkItems As DMVBLibB.iCollection)
+        For Each item As cLinkItem In vLinkItems
+            If item.Shape IsNot Nothing AndAlso Not String.IsNullOrEmpty(item.Shape.Tags(mConst.dmTagPPTSource)) Then item.Shape.Tags.Delete(mConst.dmTagPPTSource)
+        Next
+        ResetAltPaths()
+    End Sub
+
+    Private Sub UpdateLinkInfoImpl(ByVal vLinkItems As DMVBLibB.iCollection)
+        For Each item As cLinkItem In vLinkItems
+            If item.Shape IsNot Nothing AndAlso Not String.IsNullOrEmpty(item.Shape.Tags(mConst.dmTagPPTSource)) Then item.Load(True)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Closes the workbooks that locating opened and forgets the paths they were found at.
+    ''' </summary>
+    Private Sub ResetAltPaths()
+        mPPTDLL.CloseSources(gSrcFiles)
+        gSrcFiles = New DMVBLibB.iSrcFiles()
+    End Sub
 End Class
 End Namespace
