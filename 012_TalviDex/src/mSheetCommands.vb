@@ -206,31 +206,12 @@ Module mSheetCommands
     Public Sub ApplyRightIndentToggle()
         Dim selection As Excel.Range = DMSelection(True)
         Dim toggle As cLongToggle = LoadedUserSettings().RightIndentToggle
-        If selection Is Nothing OrElse toggle Is Nothing Then Return
+        If selection Is Nothing OrElse toggle Is Nothing OrElse toggle.Settings.Count() = 0 Then Return
         Dim first As Excel.Range = selection.Cells(1, 1)
         Dim current As Integer = If(CInt(first.HorizontalAlignment) = Excel.XlHAlign.xlHAlignRight, CInt(first.IndentLevel), 0)
-        Dim indent As Integer? = NextLongToggleSetting(toggle, current)
-        If Not indent.HasValue Then Return
         selection.HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
-        selection.IndentLevel = indent.Value
+        selection.IndentLevel = mMacros.NextToggleSetting(toggle, current)
     End Sub
-
-    ''' <summary>
-    ''' The setting after the one whose look-for value is vCurrent (the first when none is, or after
-    ''' the last); Nothing for an empty toggle.
-    ''' </summary>
-    Friend Function NextLongToggleSetting(vToggle As cLongToggle, vCurrent As Integer) As Integer?
-        Dim count As Integer = vToggle.Settings.Count
-        If count = 0 Then Return Nothing
-        Dim index As Integer = 1
-        For i As Integer = 1 To Math.Min(count, vToggle.LookFors.Count)
-            If CInt(vToggle.LookFors.Item(i)) = vCurrent Then
-                index = (i Mod count) + 1
-                Exit For
-            End If
-        Next
-        Return CInt(vToggle.Settings.Item(index))
-    End Function
 
     ''' <summary>
     ''' Cycles the text of the selection's constants from upper case to lower case to proper case
