@@ -4,10 +4,10 @@ Namespace DMPresLinkPPT
 Partial Public Class iGlobal
 
     ''' <summary>
-    ''' Called by the ribbon: "RalroMexPowerPoint.ShowLinkedItems". The Linked Items Wizard on the
-    ''' active presentation, as Excel's RalroMexExcel.ShowLinkedItems opens its own.
+    ''' Called by the task pane's linked item control: "RalroMexPowerPoint.ShowWizard". The Linked
+    ''' Items Wizard on the active presentation, as Excel's RalroMexExcel.ShowLinkedItems opens its own.
     ''' </summary>
-    Public Sub ShowLinkedItems()
+    Public Sub ShowWizard()
         Try
             Dim form As New fLinkedItems
             form.Show()
