@@ -220,8 +220,10 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("ManageVersion: the Word linking engine is not in the first commit")
     End Sub
 
+    ''' <summary>The user settings window on Word's window; its OK writes the settings the add-in reads.</summary>
     Public Overridable Sub EditSettings()
-        Throw New NotImplementedException("EditSettings: the Word linking engine is not in the first commit")
+        Dim f As New fUserSettings(mDOM.WordHWnd())
+        f.Show()
     End Sub
 
     ''' <summary>The online help's overview of linking in Word.</summary>

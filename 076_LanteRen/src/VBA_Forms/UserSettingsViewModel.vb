@@ -31,13 +31,30 @@ Public Class UserSettingsViewModel
     Public ReadOnly Property SharePointOnlineViewModel() As SharePointOnlineSettingsViewModel
 
     ''' <summary>
+    ''' The window's settings (mConst's names) with the values the user gave them.
+    ''' </summary>
+    Public ReadOnly Property Settings As New Dictionary(Of String, Object)
+
+    ''' <summary>
     ''' Submits the changes.
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub SubmitChanges()
-        ' Only the SharePoint Online settings are stored, as that is the only section this model
-        ' holds.
+        ' The window's settings are written through mPL, where the add-in reads them.
+        For Each lSetting In Settings
+            mPL.WriteSetting(lSetting.Key, lSetting.Value)
+        Next
         SharePointOnlineViewModel.StoreSettings()
+    End Sub
+
+    ''' <summary>
+    ''' Drops the user's values of these settings, so each reader's own default applies again.
+    ''' </summary>
+    Public Sub RestoreDefaults(vNames As IEnumerable(Of String))
+        For Each lName In vNames
+            Settings.Remove(lName)
+            mPL.WriteSetting(lName, "")
+        Next
     End Sub
 End Class
 End Namespace
