@@ -10,11 +10,18 @@ Partial Public Class cTableOfContents
         BuildTOC(_tableOfContentSlide)
     End Sub
 
+    ''' <summary>
+    ''' Fills the old-style TOC slide with the options the user picks in the TOC window; of those,
+    ''' only the page numbers have logic in any file.
+    ''' </summary>
     Private Sub OldTOC(vTableOfContentSlide As PowerPoint.Slide)
-        BuildTOC(vTableOfContentSlide)
+        Dim form As New fTableOfContent(New IntPtr(HostApp.HWND))
+        form.ShowDialog()
+        If form.Cancel Then Exit Sub
+        BuildTOC(vTableOfContentSlide, form.PageNumbersInTOC)
     End Sub
 
-    Private Sub BuildTOC(vTableOfContentSlide As PowerPoint.Slide)
+    Private Sub BuildTOC(vTableOfContentSlide As PowerPoint.Slide, Optional vPageNumbers As Boolean = True)
         If vTableOfContentSlide Is Nothing Then Exit Sub
         Dim body = TOCBodyShape(vTableOfContentSlide)
         If body Is Nothing Then Exit Sub
@@ -25,7 +32,7 @@ Partial Public Class cTableOfContents
         For Each slide As PowerPoint.Slide In _presentation.Slides
             If slide.SlideIndex <= vTableOfContentSlide.SlideIndex Then Continue For
             Dim title = oDMPPTLib.iSlide.SlideTitle(slide)
-            If title <> "" Then lines.Add(title & vbTab & slide.SlideNumber)
+            If title <> "" Then lines.Add(If(vPageNumbers, title & vbTab & slide.SlideNumber, title))
         Next
 
         Dim text = body.TextFrame.TextRange

@@ -35,18 +35,18 @@ Public Class fTableOfContent
 
         If Not QArbtnSecNumTemplate.IsChecked Then
             If QAtxtAppendixKeywords.Text.Contains("%") AndAlso QAtxtAppendixKeywords.Text.IndexOf("%") <> QAtxtAppendixKeywords.Text.LastIndexOf("%") Then
-                MsgBox(Resources.fTOC_AppendixKeywords_Error_Text1, MsgBoxStyle.Exclamation, Resources.fTOC_AppendixKeywords_Error_Text2)
+                MsgBox(My.Resources.fTOC_AppendixKeywords_Error_Text1, MsgBoxStyle.Exclamation, My.Resources.fTOC_AppendixKeywords_Error_Text2)
                 QAtxtAppendixKeywords.Focus()
                 Return
             ElseIf Not QAtxtAppendixKeywords.Text.Contains("%") AndAlso QAtxtAppendixKeywords.Text.Contains("A") Then
-                Dim vResult As VBMsgBoxResult = MsgBoxYesNo(Resources.fTOC_AppendixKeywords_Error_Text3)
+                Dim vResult As VBMsgBoxResult = MsgBoxYesNo(My.Resources.fTOC_AppendixKeywords_Error_Text3)
                 If vResult = vbNo Then
                     QAtxtAppendixKeywords.Focus()
                     Return
                 End If
             ElseIf Not QAtxtAppendixKeywords.Text.Contains("%") AndAlso Not QAtxtAppendixKeywords.Text.Contains("A") Then
-                MsgBox(Resources.fTOC_AppendixKeywords_Error_Text4 & " '" & QAtxtAppendixKeywords.Text & "'." & vbNewLine & Resources.fTOC_AppendixKeywords_Error_Text5,
-                           MsgBoxStyle.Exclamation, Resources.fTOC_AppendixKeywords_Error_Text2)
+                MsgBox(My.Resources.fTOC_AppendixKeywords_Error_Text4 & " '" & QAtxtAppendixKeywords.Text & "'." & vbNewLine & My.Resources.fTOC_AppendixKeywords_Error_Text5,
+                           MsgBoxStyle.Exclamation, My.Resources.fTOC_AppendixKeywords_Error_Text2)
                 QAtxtAppendixKeywords.Focus()
                 Return
             End If
