@@ -2,6 +2,19 @@ Imports System.Windows.Forms
 
 Namespace DMPresLinkPPT
 Partial Public Class fPPTFormat
+    Public Sub New()
+        InitializeComponent()
+        AddHandler PPTFormatUserControl.ShouldShowEvent, AddressOf OnShouldShow
+        AddHandler PPTFormatUserControl.ShouldHideEvent, AddressOf OnShouldHide
+    End Sub
+
+    ''' <summary>
+    ''' Loads the control on the selected shapes; it shows the form when there are some.
+    ''' </summary>
+    Public Function Init() As Boolean
+        Return PPTFormatUserControl.Init()
+    End Function
+
     Private ReadOnly Property PPTFormatUserControl() As PPTFormatControl
         Get
             ' Nothing when the hosted child isn't a PPTFormatControl.
