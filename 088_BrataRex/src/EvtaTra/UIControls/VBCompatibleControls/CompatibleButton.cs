@@ -8,6 +8,11 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 	public class CompatibleButton : System.Windows.Controls.Button
 	{
 		/// <summary>
+		/// The control's part in its form, as the window's XAML names it: Caption, Value or Action.
+		/// </summary>
+		public string DMRole { get; set; }
+
+		/// <summary>
 		/// Caption Property emulation.
 		/// </summary>
 		public string Caption

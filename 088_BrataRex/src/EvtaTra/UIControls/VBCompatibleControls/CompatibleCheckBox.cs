@@ -9,6 +9,11 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 	public class CompatibleCheckBox : CheckBox
 	{
 		/// <summary>
+		/// The control's part in its form, as the window's XAML names it: Caption, Value or Action.
+		/// </summary>
+		public string DMRole { get; set; }
+
+		/// <summary>
 		/// The owner type given is CompatibleRadioButton, not this class.
 		/// </summary>
 		public static readonly RoutedEvent ChangedEvent = EventManager.RegisterRoutedEvent(

@@ -11,6 +11,11 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 	/// </summary>
 	public class CompatibleComboBox : ComboBox
 	{
+		/// <summary>
+		/// The control's part in its form, as the window's XAML names it: Caption, Value or Action.
+		/// </summary>
+		public string DMRole { get; set; }
+
 		private ICollection _list;
 
 		/// <summary>

@@ -6,6 +6,11 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 
     public class CompatibleLabel : Label
     {
+        /// <summary>
+        /// The control's part in its form, as the window's XAML names it: Caption, Value or Action.
+        /// </summary>
+        public string DMRole { get; set; }
+
         public CompatibleLabel()
         {
         }

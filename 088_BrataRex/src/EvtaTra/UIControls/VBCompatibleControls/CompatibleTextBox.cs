@@ -7,6 +7,11 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 
     public class CompatibleTextBox : TextBox
     {
+        /// <summary>
+        /// The control's part in its form, as the window's XAML names it: Caption, Value or Action.
+        /// </summary>
+        public string DMRole { get; set; }
+
         public CompatibleTextBox()
         {
         }
