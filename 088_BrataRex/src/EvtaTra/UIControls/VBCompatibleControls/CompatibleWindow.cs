@@ -129,6 +129,14 @@ namespace EvtaTra.UIControls.VBCompatibleControls
             get { return null; }
         }
 
+        /// <summary>
+        /// Whether the window's place is kept between its uses (a window that says so tracks it).
+        /// </summary>
+        protected virtual bool RestoreLocation
+        {
+            get { return false; }
+        }
+
         protected override void OnSourceInitialized(System.EventArgs e)
         {
             try
