@@ -33,9 +33,15 @@ Public Class BrowseFilesViewModel
     End Sub
 
     ''' <summary>
+    ''' The option the main button runs: the one last chosen.
+    ''' </summary>
+    Public Property PreviousBrowseOption As BrowseOption
+
+    ''' <summary>
     ''' Makes the main button run the given option, with its header and icon.
     ''' </summary>
     Public Sub UpdateMainSplitButton(browseOption As BrowseOption)
+        PreviousBrowseOption = browseOption
         Dim item As MenuItemDataModel = _menuItems(browseOption)
         Update(item.MainButtonHeader, browseOption.ToString(), item.Command, item.IconUri)
     End Sub
