@@ -76,6 +76,8 @@ Partial Public Class iSrcLM
         put(gcXMLTableRowIndex, TableRowIndex)
         put(gcXMLTableColIndex, TableColIndex)
         put(gcXMLChartType, ChartType)
+        If ChartAlignFixedStartRate <> 0 Then put(gcXMLChartAlignFixedStartRate, ChartAlignFixedStartRate.ToString(CultureInfo.InvariantCulture))
+        If ChartAlignPositionRates IsNot Nothing Then put(gcXMLChartAlignPositionRates, String.Join(" ", ChartAlignPositionRates.Select(Function(rate) rate.ToString(CultureInfo.InvariantCulture))))
         Return main.ToString(SaveOptions.DisableFormatting)
     End Function
 

@@ -1,6 +1,7 @@
 // Stands in for Office (PowerPoint): a table cell, whose shape holds its text and fill, with its borders; and the
 // class behind it.
 using System;
+using System.Linq;
 using System.Runtime.InteropServices;
 using Microsoft.Office.Core;
 
@@ -31,13 +32,30 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal CellClass(TableClass table, Func<MsoThemeColorIndex, int?> theme)
         {
             _table = table;
-            Shape = ShapeClass.ForCell(theme);
+            var shape = ShapeClass.ForCell(theme);
+            shape.Cell = this;
+            Shape = shape;
             Borders = new BordersClass(theme);
         }
 
         public Shape Shape { get; }
         public Borders Borders { get; }
         public bool Selected => false;
+
+        /// <summary>Where the cell lies on the slide: the box of the merged area it lies in, else its own.</summary>
+        internal (float Left, float Top, float Width, float Height) Bounds
+        {
+            get
+            {
+                var (row, column) = _table.Find(this);
+                var area = _table.Merged.Find(m => m.Row1 <= row && m.Row2 >= row && m.Column1 <= column && m.Column2 >= column);
+                if (area == default)
+                    area = (row, column, row, column);
+                float Sum(float[] sizes, int first, int last) => sizes.Skip(first - 1).Take(last - first + 1).Sum();
+                return ((_table.Shape?.Left ?? 0) + Sum(_table.ColumnWidths, 1, area.Column1 - 1), (_table.Shape?.Top ?? 0) + Sum(_table.RowHeights, 1, area.Row1 - 1),
+                        Sum(_table.ColumnWidths, area.Column1, area.Column2), Sum(_table.RowHeights, area.Row1, area.Row2));
+            }
+        }
 
         public void Merge(Cell MergeTo)
         {

@@ -151,7 +151,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>A group's shapes move with it.</summary>
         public float Left
         {
-            get => _left;
+            get => Cell?.Bounds.Left ?? _left;
             set
             {
                 Members?.ForEach(m => m.Left += value - _left);
@@ -161,7 +161,7 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public float Top
         {
-            get => _top;
+            get => Cell?.Bounds.Top ?? _top;
             set
             {
                 Members?.ForEach(m => m.Top += value - _top);
@@ -172,7 +172,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>A group's shapes are scaled with it, from its left edge.</summary>
         public float Width
         {
-            get => _width;
+            get => Cell?.Bounds.Width ?? _width;
             set
             {
                 if (_width > 0)
@@ -184,7 +184,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>A group's shapes are scaled with it, from its top edge.</summary>
         public float Height
         {
-            get => _height;
+            get => Cell?.Bounds.Height ?? _height;
             set
             {
                 if (_height > 0)
@@ -195,6 +195,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>The shapes of a group, in their drawing order; null for a shape that is no group.</summary>
         internal System.Collections.Generic.List<ShapeClass> Members { get; set; }
+
+        /// <summary>The table cell whose shape this is: it lies where the cell (or the merged area it begins) lies.</summary>
+        internal CellClass Cell { get; set; }
 
         /// <summary>The group the shape lies in, while it does.</summary>
         internal ShapeClass Group { get; set; }

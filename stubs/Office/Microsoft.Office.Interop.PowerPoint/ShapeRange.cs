@@ -36,7 +36,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Lines the shapes up on one edge or centre line of their bounds (msoTrue: of the slide).</summary>
         void Align(MsoAlignCmd AlignCmd, MsoTriState RelativeTo = MsoTriState.msoFalse);
 
-        /// <summary>Spaces the shapes evenly across their bounds (msoTrue: across the slide).</summary>
+        /// <summary>Spaces the shapes evenly across their bounds (msoTrue: across the slide), in the order of their centres.</summary>
         void Distribute(MsoDistributeCmd DistributeCmd, MsoTriState RelativeTo);
 
         /// <summary>Puts the shapes on the application's clipboard, for Paste.</summary>
@@ -45,7 +45,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Makes one group shape of the shapes (two or more, of one slide).</summary>
         Shape Group();
 
-        /// <summary>Splits each group of the range; the shapes that were in them.</summary>
+        /// <summary>Splits each group of the range; the shapes that were in them, and the range's other shapes as they are.</summary>
         ShapeRange Ungroup();
 
         /// <summary>The shapes of the range's one group.</summary>
@@ -91,8 +91,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         {
             var shapes = new System.Collections.Generic.List<ShapeClass>();
             foreach (var shape in _shapes)
-                foreach (ShapeClass member in shape.Ungroup())
-                    shapes.Add(member);
+                if (shape.Type != MsoShapeType.msoGroup)
+                    shapes.Add(shape);
+                else
+                    foreach (ShapeClass member in shape.Ungroup())
+                        shapes.Add(member);
             return new ShapeRangeClass(shapes.ToArray());
         }
 
@@ -145,7 +148,7 @@ namespace Microsoft.Office.Interop.PowerPoint
             if (_shapes.Length < 2 && RelativeTo != MsoTriState.msoTrue) return;
             var b = Bounds(RelativeTo);
             bool horizontal = DistributeCmd == MsoDistributeCmd.msoDistributeHorizontally;
-            var ordered = System.Linq.Enumerable.ToArray(System.Linq.Enumerable.OrderBy(_shapes, s => horizontal ? s.Left : s.Top));
+            var ordered = System.Linq.Enumerable.ToArray(System.Linq.Enumerable.OrderBy(_shapes, s => horizontal ? s.Left + s.Width / 2 : s.Top + s.Height / 2));
             float used = System.Linq.Enumerable.Sum(ordered, s => horizontal ? s.Width : s.Height);
             float gap = ((horizontal ? b.Right - b.Left : b.Bottom - b.Top) - used) / (RelativeTo == MsoTriState.msoTrue ? ordered.Length + 1 : ordered.Length - 1);
             float next = (horizontal ? b.Left : b.Top) + (RelativeTo == MsoTriState.msoTrue ? gap : 0);

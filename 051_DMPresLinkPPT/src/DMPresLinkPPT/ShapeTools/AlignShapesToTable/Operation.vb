@@ -86,7 +86,7 @@ Namespace DMPresLinkPPT.ShapeTools.AlignShapesToTable
                                                                                         configuration.AlignShapesInto)
                     End If
 
-                    If (configuration.AlignShapesInto = AlignInto.Row) Then
+                    If (configuration.AlignShapesInto = AlignInto.Column) Then
                         currentRow = currentRow + numMergedCells
 
                     Else
