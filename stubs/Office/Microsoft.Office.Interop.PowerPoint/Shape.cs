@@ -83,6 +83,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Adds a copy of the shape to its slide, offset as Office does.</summary>
         ShapeRange Duplicate();
 
+        /// <summary>Puts the shape on the application's clipboard, for Paste.</summary>
+        void Copy();
+
+        /// <summary>Writes a picture of the shape's size to the file (a blank one: the stand-in draws no shapes).</summary>
+        void Export(string PathName, PpShapeFormat Filter, int ScaleWidth = 0, int ScaleHeight = 0);
+
         /// <summary>Selects the shape, in place of the selection or, with msoFalse, beside it.</summary>
         void Select(MsoTriState Replace = MsoTriState.msoTrue);
 
@@ -270,6 +276,22 @@ namespace Microsoft.Office.Interop.PowerPoint
             var app = Slide?.Slides.Presentation.App ?? throw new COMException("Only a shape on a slide can be cut.");
             Delete();
             app.Clipboard = new[] { this };
+        }
+
+        public void Copy()
+        {
+            var app = Slide?.Slides.Presentation.App ?? throw new COMException("Only a shape on a slide can be copied.");
+            app.Clipboard = new[] { this };
+        }
+
+        public void Export(string PathName, PpShapeFormat Filter, int ScaleWidth = 0, int ScaleHeight = 0)
+        {
+            using (var picture = new System.Drawing.Bitmap(System.Math.Max(1, ScaleWidth > 0 ? ScaleWidth : (int)Width), System.Math.Max(1, ScaleHeight > 0 ? ScaleHeight : (int)Height)))
+            {
+                using (var graphics = System.Drawing.Graphics.FromImage(picture))
+                    graphics.Clear(System.Drawing.Color.White);
+                picture.Save(PathName, Filter == PpShapeFormat.ppShapeFormatJPG ? System.Drawing.Imaging.ImageFormat.Jpeg : System.Drawing.Imaging.ImageFormat.Png);
+            }
         }
 
         public ShapeRange Duplicate()
