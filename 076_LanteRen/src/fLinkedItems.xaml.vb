@@ -101,7 +101,7 @@ Partial Public Class fLinkedItems
         ' Set module globals
         gStartTimeCaption = GetLocalResourceString(4028)
 
-        gSrcFiles = New DMSrcFiles_NET().Initialize()
+        gSrcFiles = New iSrcFiles()
 
         IDColumn = New ColumnHeader
         IDColumn.Text = GetLocalResourceString(4853)

@@ -38,6 +38,7 @@ Partial Public Class fTableProp
             End If
         End If
 
+        Call SaveTableProps()
         ' Hide leaves the window and its control values in place, unlike Close.
         Hide()
     End Sub

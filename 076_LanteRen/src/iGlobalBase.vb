@@ -138,10 +138,6 @@ Partial Public Class iGlobalBase
         rStetBlankCols = lRule.StetBlankCols
     End Sub
 
-    Public Overridable Sub TableProps()
-        Throw New NotImplementedException("TableProps: the Word linking engine is not in the first commit")
-    End Sub
-
     Public Overridable Sub ViewSource()
         For Each lItem As cLinkObject In LinkedItemsInSel()
             ViewSourceForLinkObject(lItem)
@@ -174,7 +170,7 @@ Partial Public Class iGlobalBase
     ''' Brings each linked item up to date from its source; a failure is logged and the others go
     ''' on. Returns how many were updated.
     ''' </summary>
-    Private Function UpdateLinks(ByVal vItems As iCollection) As Integer
+    Friend Function UpdateLinks(ByVal vItems As iCollection) As Integer
         Dim lOKs As Integer
         Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument
         For Each lItem As cLinkObject In vItems
@@ -187,10 +183,6 @@ Partial Public Class iGlobalBase
         Next
         Return lOKs
     End Function
-
-    Public Overridable Sub ShowWizard()
-        Throw New NotImplementedException("ShowWizard: the Word linking engine is not in the first commit")
-    End Sub
 
     Public Overridable Sub Unlink()
         Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument

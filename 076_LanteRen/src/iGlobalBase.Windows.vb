@@ -1,0 +1,21 @@
+Option Explicit On
+
+''' <summary>
+''' The add-in's windows over its linked items: the Linked Items Wizard (057's task pane sends
+''' RalroMexWord.ShowWizard) and the linked table's properties (RalroMexWord.TableProps).
+''' </summary>
+Partial Public Class iGlobalBase
+
+    Public Overridable Sub ShowWizard()
+        Dim lWizard As New fLinkedItems(mDOM.WordHWnd(), LinkedItemsInDoc())
+        lWizard.Show()
+    End Sub
+
+    ''' <summary>The skip rule of the selected tables; nothing without one.</summary>
+    Public Overridable Sub TableProps()
+        If mDOM.HostApp.Selection.Tables.Count = 0 Then Exit Sub
+        Dim lForm As New fTableProp(mDOM.WordHWnd())
+        lForm.Show()
+    End Sub
+
+End Class

@@ -1,0 +1,90 @@
+Imports System.IO
+Imports BelreVo.Interop.BelreVoUserInfo
+Imports BelreVo.Interop.CoiAddin
+Imports DMVBLibB
+Imports Extensibility
+Imports LanteRen
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports Word = Microsoft.Office.Interop.Word
+
+''' <summary>
+''' What the Linked Items Wizard (fLinkedItems) and the linked table's properties (fTableProp) do
+''' under their WPF windows (which Mono lacks): the wizard's list, the update and unlink of the
+''' rows selected, the skip rule given to the selected tables.
+''' </summary>
+<Collection("Word")>
+Public Class LinkedItemsWizardTests
+    Implements IDisposable
+
+    Private ReadOnly _addin As New OfficeAddinClass()
+    Private ReadOnly _word As New Word.Application()
+    Private ReadOnly _document As Word.Document
+    Private ReadOnly _global As New iGlobalBase()
+    Private ReadOnly _workbook As Excel.Workbook
+    Private _custom As Array = New Object() {}
+
+    Public Sub New()
+        StandInSignIn.SignIn("jdoe", "123456")
+        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+        _document = _word.Documents.Add()
+        _document.Content.Text = "Net sales by region:"
+        _addin.OnConnection(_word, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
+        _workbook = mXLA.GetXL(True).Workbooks.Add()
+        Dim sheet As Excel.Worksheet = _workbook.Worksheets(1)
+        sheet.Range("A1").Value = "Region"
+        sheet.Range("B1").Value = "Sales"
+        sheet.Range("A2").Value = "North"
+        sheet.Range("B2").Value = 120
+        sheet.Range("A1:B2").Select()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dim xl As Excel.Application = mXLA.GetXL(False)
+        Do While xl.Workbooks.Count > 0
+            xl.Workbooks(1).Close(False)
+        Loop
+        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
+        StandInSignIn.SignOut()
+    End Sub
+
+    <Fact>
+    Public Sub TheWizardListsEachLinkedItemUnderItsIDAndUpdatesAndUnlinksOnlyTheSelectedOnes()
+        _word.Selection.SetRange(20, 20)
+        _global.BuildWordTableCalledFromXL("Sales")
+        _workbook.Worksheets(1).Range("B2").Select()
+        _word.Selection.SetRange(0, 0)
+        _global.ImportCellFromXLAsText()
+        Dim table As Word.Table = _document.Tables(1)
+        Dim items = mLinkedItemsWizard.KeyedLinkObjects(_global.LinkedItemsInDoc())
+        Dim tableItem As cLinkObject = items.Item(table.ID)
+        Assert.Equal({table.ID, "Sales"}, mLinkedItemsWizard.ListRow(tableItem))
+        Assert.Equal(2, items.Count())
+        _workbook.Worksheets(1).Range("B2").Value = 150
+        Dim selected As New iCollection
+        selected.Add(tableItem)
+
+        Assert.Equal(1, _global.UpdateLinks(selected))
+        mLinkedItemsWizard.UnlinkItems(selected)
+
+        Assert.Equal("150", table.Cell(2, 2).Range.Text.TrimEnd(ChrW(13), ChrW(7)))
+        Assert.StartsWith("120", _document.Content.Text)
+        Dim left As cLinkObject = Assert.Single(_global.LinkedItemsInDoc().Cast(Of cLinkObject))
+        Assert.NotNull(left.TextRange)
+    End Sub
+
+    <Fact>
+    Public Sub TheTablePropertiesGiveTheSelectedTablesTheRowsKeptAndLeaveTheRestOfTheirRule()
+        Dim table As Word.Table = _document.Tables.Add(_document.Range(20, 20), 4, 2)
+        _global.ChangeTableProps(table, 0, 0, False, True)
+        _word.Selection.SetRange(20, 20)
+
+        mLinkedItemsWizard.SaveTableProps(mLinkedItemsWizard.SelectedTables(), 1, 2, True)
+
+        Dim top, bottom As Integer
+        Dim blankRows, blankColumns As Boolean
+        _global.FetchTableProps(table, top, bottom, blankRows, blankColumns)
+        Assert.Equal((1, 2, True, True), (top, bottom, blankRows, blankColumns))
+    End Sub
+
+End Class
