@@ -20,7 +20,7 @@ Partial Public Class fLinkedItems
     End Sub
 
     Private Sub ItemSelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
-        If HndlEvents Then UpdateChangeSelectionStatus()
+        UpdateChangeSelectionStatus()
     End Sub
 
     Private Sub LoadListView()
