@@ -69,7 +69,7 @@ Partial Public Class fEditSource : Inherits HorizontalResizableOnlyCompatibleWin
             Try
                 ' A failure to create the progress bar is only logged, so the lookup still runs
                 ' without a visible meter.
-                oPB = New ProgressBarWindow(mDOM.WordHWnd(), mConst.dmPlainCaption, 10, False, False, False)
+                oPB = New ProgressBarWindow(mDOM.WordHWnd(), DMVBLibB.mConst.dmPlainCaption, 10, False, False, False)
                 oPB.Update("Accessing File Information...", 25)
             Catch ex As Exception
                 Logger.LogWarning(String.Format("EditSource failed creating Progress Bar with exception: {0}", ex))
@@ -167,7 +167,7 @@ Partial Public Class fEditSource : Inherits HorizontalResizableOnlyCompatibleWin
             If Not mXLA.IsExcelOpen Then
                 ' no reason to proceed
                 iScreen.DMMsgBox("", mPL.LocateResultMsg(mDOM.oDMVBLib.iConst2.dmLocateSrcAppNA, mDOM.oDMVBLib.iConst2.dmSrcAppTypeXL, True, "", "", False, "", False, False, False, "", False, False) & ".",
-                                                    MsgBoxStyle.Exclamation, mConst.dmPlainCaption, Nothing, 0UI)
+                                                    MsgBoxStyle.Exclamation, DMVBLibB.mConst.dmPlainCaption, Nothing, 0UI)
                 filtersInfo = (Nothing, Nothing)
                 Return False
             End If
@@ -203,7 +203,7 @@ Partial Public Class fEditSource : Inherits HorizontalResizableOnlyCompatibleWin
         ' returns.
         Dim oPM As New ProgressMeter
         Try
-            oPM.Start(mConst.dmPlainCaption(), "Refreshing Linked Items", False, CInt(mDOM.WordHWnd()), True)
+            oPM.Start(DMVBLibB.mConst.dmPlainCaption, "Refreshing Linked Items", False, CInt(mDOM.WordHWnd()), True)
 
             UpdateLinkedItems(oPM _
                               , rCancelled _

@@ -121,10 +121,6 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("ImportByName: the Word linking engine is not in the first commit")
     End Sub
 
-    Public Overridable Sub EditSource()
-        Throw New NotImplementedException("EditSource: the Word linking engine is not in the first commit")
-    End Sub
-
     Public Overridable Sub ChangeTableProps(vTable As Word.Table, vStetRowsAtTop As Integer, vStetRowsAtBottom As Integer, vStetBlankRows As Boolean, vStetBlankCols As Boolean, Optional vOtherProps As Object = Nothing)
         Dim lRule As New cSkipRule With {.StetRowsAtTop = vStetRowsAtTop, .StetRowsAtBottom = vStetRowsAtBottom, .StetBlankRows = vStetBlankRows, .StetBlankCols = vStetBlankCols}
         mWordLink.SaveSkipRule(mDOM.HostApp.ActiveDocument, vTable, lRule)

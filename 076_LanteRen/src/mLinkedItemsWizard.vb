@@ -37,6 +37,17 @@ Friend Module mLinkedItemsWizard
         Next
     End Sub
 
+    ''' <summary>
+    ''' Makes the file the items' source (its name, path and ID); the next update reads them from it.
+    ''' </summary>
+    Public Sub SetSourceFile(ByVal vItems As iCollection, ByVal vSrcFile As iSrcFile)
+        For Each lItem As cLinkObject In vItems
+            lItem.SrcLM.FileName = vSrcFile.FileName
+            lItem.SrcLM.Path = vSrcFile.PathActive
+            lItem.SrcLM.FileUID = vSrcFile.FileUID
+        Next
+    End Sub
+
     ''' <summary>Drops the items' links; their tables and texts stay.</summary>
     Public Sub UnlinkItems(ByVal vItems As iCollection)
         For Each lItem As cLinkObject In vItems

@@ -87,4 +87,26 @@ Public Class LinkedItemsWizardTests
         Assert.Equal((1, 2, True, True), (top, bottom, blankRows, blankColumns))
     End Sub
 
+    <Fact>
+    Public Sub AWorkbookMadeTheItemsSourceIsTheOneTheirUpdateReads()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "LanteRen" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Try
+            _workbook.SaveAs(Path.Combine(folder, "Sales.xlsx"))
+            _word.Selection.SetRange(20, 20)
+            _global.BuildWordTableCalledFromXL("Sales")
+            _workbook.Worksheets(1).Range("B2").Value = 300
+            _workbook.SaveAs(Path.Combine(folder, "Sales 2027.xlsx"))
+            Dim items = _global.LinkedItemsInDoc()
+
+            mLinkedItemsWizard.SetSourceFile(items, New iSrcFile With {.FileName = "Sales 2027.xlsx", .PathActive = folder})
+
+            Assert.Equal(1, _global.UpdateLinks(items))
+            Assert.Equal("300", _document.Tables(1).Cell(2, 2).Range.Text.TrimEnd(ChrW(13), ChrW(7)))
+            Assert.Equal("Sales 2027.xlsx", CType(_global.LinkedItemsInDoc().Item(1), cLinkObject).SrcLM.FileName)
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
 End Class
