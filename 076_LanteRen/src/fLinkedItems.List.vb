@@ -98,9 +98,10 @@ Partial Public Class fLinkedItems
         mLinkedItemsWizard.LoadSources(SelectedObjects())
     End Sub
 
-    ''' <summary>The selected item's source opened in Excel, its range selected.</summary>
+    ''' <summary>The selected items' source (one file) in the Edit Source window.</summary>
     Private Sub EditSelectedLinkDocuments()
-        mDOM.oGlobal.ViewSourceForLinkObject(SelectedObjects().Item(1))
+        Dim lForm As New fEditSource(HWnd) With {.LinkObjects = SelectedObjects(), .SourceFiles = gSrcFiles}
+        lForm.Show()
     End Sub
 
     Private Sub UpdateSelectedItems()
