@@ -367,6 +367,139 @@ Partial Public Class EditSource
         progressBar.Update("Updating Linked Items...", (linkedItemsIndex / LinkItems.Count()) * 100)
     End Sub
 
+#Region "Loading and handlers"
+
+    ' The source file the user browsed to (UpdateSource), which OK links the items to; Nothing
+    ' keeps their own.
+    Private _newSourceFile As DMVBLibB.iSrcFile
+
+    ''' <summary>
+    ''' Shows the source of vLinkItems (the items the Linked Items Wizard's Edit chose, of one
+    ''' file): its type, file, path and, for one item, its anchor address.
+    ''' </summary>
+    Public Sub Init(vLinkItems As DMVBLibB.iCollection, vSourceFiles As DMVBLibB.iSrcFiles, Optional vMode As DMVBLibB.mConst.EditSourceWindowMode = DMVBLibB.mConst.EditSourceWindowMode.Import)
+        _events = False
+        LinkItems = vLinkItems
+        SourceFiles = vSourceFiles
+        _mode = vMode
+        Dim srcLM As DMVBLibB.iSrcLM = LinkItems.Item(1).SrcLM
+        _origFileName = srcLM.FileName
+        _origPath = srcLM.Path
+        BuildDMSrcTypeList()
+        UpdateSourceTypeField()
+        QAcmbFile.AddItem(iString.MakeFullName(_origFileName, _origPath))
+        QAcmbFile.ListIndex = 0
+        QAtxtPath.Text = _origPath
+        QAtxtAddr.Text = If(LinkItems.Count() = 1, srcLM.AddrActual, "")
+        QAtxtAddr.IsEnabled = LinkItems.Count() = 1
+        QAbtnView.Content = ViewCaption
+        _events = True
+    End Sub
+
+    ''' <summary>
+    ''' The linked items' source type where they share one, else "unchanged".
+    ''' </summary>
+    Private Function CalcSrcTypeIdx() As Integer
+        Dim types = LinkItems.Cast(Of cLinkItem).Select(Function(item) CInt(item.SrcLM.FileType)).Distinct().ToList()
+        Return If(types.Count = 1, types(0), oDMVBLib.iConst2.dmSrcFileTypeUnchanged)
+    End Function
+
+    ''' <summary>
+    ''' Browses (SharePoint Online or this device) for the items' new source file and shows it;
+    ''' OK links the items to it.
+    ''' </summary>
+    Private Sub UpdateSource(browseOption As BrowseOption)
+        Try
+            Dim browseFilters As (filters As String, extension As String)
+            If Not TryGetBrowseFilters(browseFilters) Then Exit Sub
+            Dim docId As String = Nothing
+            Dim fullName As String = PromptForNewSourceFileFullPath(browseOption, QAtxtPath.Text, browseFilters, docId)
+            _viewModel.UpdateMainSplitButton(browseOption)
+            If String.IsNullOrEmpty(fullName) OrElse IsFileCurrentlyLinked(fullName) Then Exit Sub
+            Dim popUpMessage As String = ""
+            Dim newSourceFile As DMVBLibB.iSrcFile = GetNewSourceFile(docId, IO.Path.GetDirectoryName(fullName), IO.Path.GetFileName(fullName), IO.Path.GetExtension(fullName), popUpMessage)
+            If newSourceFile Is Nothing Then
+                If Not String.IsNullOrEmpty(popUpMessage) Then iScreen.DMMsgBox("", popUpMessage, vbExclamation, dmPlainCaption(), Nothing, 0)
+                Exit Sub
+            End If
+            _newSourceFile = newSourceFile
+            QAcmbFile.AddItem(fullName)
+            QAcmbFile.ListIndex = QAcmbFile.ListCount - 1
+            QAtxtPath.Text = newSourceFile.PathActive
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' View Source opens the source for editing (its workbook writable, the range selected);
+    ''' Return brings the presentation back.
+    ''' </summary>
+    Private Sub QAbtnView_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles QAbtnView.Click
+        Try
+            If CStr(QAbtnView.Content) <> ViewCaption Then
+                ReturnToPresentation()
+                Exit Sub
+            End If
+            Dim srcLM As DMVBLibB.iSrcLM = LinkItems.Item(1).SrcLM
+            Dim result As Integer = mPPTDLL.ShowSourceForEdit(srcLM)
+            If result <> oDMVBLib.iConst2.dmLocateOK Then
+                iScreen.DMMsgBox("", mPL.LocateResultMsg(result, mPL.AppType(srcLM.FileType), True, srcLM.FileName) & ".", vbExclamation, dmPlainCaption(), Nothing, 0)
+                Exit Sub
+            End If
+            QAbtnView.Content = ReturnCaption
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+    Private Sub ReturnToPresentation()
+        HostApp.ActivePresentation.Windows(1).Activate()
+        QAbtnView.Content = ViewCaption
+    End Sub
+
+    ''' <summary>
+    ''' Links the items to the source shown (the file browsed to; for one item, the anchor address
+    ''' typed, which replaces its range name) and updates them from it.
+    ''' </summary>
+    Private Sub QAbtnOK_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles QAbtnOK.Click
+        Try
+            For Each item As cLinkItem In LinkItems
+                If _newSourceFile IsNot Nothing Then
+                    item.SrcLM.FileName = _newSourceFile.FileName
+                    item.SrcLM.Path = _newSourceFile.PathActive
+                    item.SrcLM.FileUID = _newSourceFile.FileUID
+                End If
+                If LinkItems.Count() = 1 AndAlso Not String.IsNullOrEmpty(QAtxtAddr.Text) AndAlso QAtxtAddr.Text <> item.SrcLM.AddrActual Then
+                    item.SrcLM.AddrActual = QAtxtAddr.Text
+                    item.SrcLM.AddrAdjusted = ""
+                    item.SrcLM.NameConcat = ""
+                End If
+            Next
+            mPPTDLL.UpdateLinkItems(LinkItems, DBNull.Value, False, False, False, Nothing, True)
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+        Close()
+    End Sub
+
+    Private Sub QAbtnCancel_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles QAbtnCancel.Click
+        Close()
+    End Sub
+
+    ''' <summary>
+    ''' A source still in view gives way to the presentation when the window closes.
+    ''' </summary>
+    Private Sub EditSource_Closed(sender As Object, e As EventArgs)
+        Try
+            If CStr(QAbtnView.Content) = ReturnCaption Then ReturnToPresentation()
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+    End Sub
+
+#End Region
+
     ''' <summary>
     ''' Returns the XAML root grid LayoutRoot as this window's root container.
     ''' </summary>

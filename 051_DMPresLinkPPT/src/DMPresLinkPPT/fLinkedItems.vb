@@ -376,12 +376,12 @@ Partial Friend Class fLinkedItems
     End Sub
 
     ''' <summary>
-    ''' Opens each item's source for editing.
+    ''' The EditSource window on the items' source, owned by the wizard.
     ''' </summary>
     Private Sub InitializeAndShowPowerPointSourceForm(ByVal vLinkItems As DMVBLibB.iCollection, ByVal vOwner As IntPtr)
-        For Each item As cLinkItem In vLinkItems
-            mPPTDLL.LocateSource(False, gSrcFiles, item.SrcLM, False)
-        Next
+        Dim form As New EditSource(vOwner)
+        form.Init(vLinkItems, gSrcFiles)
+        form.ShowDialog()
     End Sub
 
     ''' <summary>

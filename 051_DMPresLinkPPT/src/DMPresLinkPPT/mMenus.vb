@@ -27,6 +27,14 @@ Module mMenus
 
 	#Region "Methods"
 
+    ''' <summary>
+    ''' The user's HideLinkedSlides setting: linked slides (PowerPoint sources) are not offered.
+    ''' </summary>
+    Public Function HideLinkedSlides() As Boolean
+        Dim value As String = oDMVBLib.iProduct.DMProductGetRegKeyValueStr(gcRegHideLinkedSlides, False, oDMVBLib.iConst.dmProductCodeNamesPresLinkPPT, CInt(DMUtilities.Win.HKEY_CURRENT_USER))
+        Return If(IsNumeric(value), CInt(value) <> 0, String.Equals(value, "True", StringComparison.OrdinalIgnoreCase))
+    End Function
+
 	#End Region 'Methods
 
     ''' <summary>

@@ -84,6 +84,18 @@ Module mXLA
         End Try
     End Function
 
+    ''' <summary>
+    ''' Opens the workbook vFileName of vPath read only in Excel (through Excel's DM handler) for
+    ''' its information: rLocateResult is the locate code, rOpenedReadOnly whether it was had,
+    ''' rDescription its description.
+    ''' </summary>
+    Public Sub LocateSourceFileA(ByVal vFileName As String, ByVal vPath As String, ByVal vFileID As String, ByRef rLocateResult As Integer, ByRef rOpenedReadOnly As Boolean, ByVal vMRUNames As String, ByRef rDescription As String)
+        Dim found As DMVBLibB.iSrcFile = CallXL(True).LocateSourceFileA(vFileName, vPath, vFileID, True, vMRUNames)
+        rLocateResult = found.LocateResultFileLevel
+        rOpenedReadOnly = (rLocateResult = DMVBLibB.mConst.dmLocateOK)
+        rDescription = found.Description
+    End Sub
+
     Public Function ApplyStdChartFormat(ByRef rTo As Microsoft.Office.Interop.PowerPoint.Shape, ByVal vChartName As String) As Boolean
         ' ExcelStatus provides the Excel application reference and is disposed once the helper
         ' returns.

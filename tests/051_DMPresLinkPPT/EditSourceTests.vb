@@ -1,0 +1,103 @@
+Imports System.IO
+Imports System.Threading
+Imports BelreVo.Interop.BelreVoUserInfo
+Imports BelreVo.Interop.CoiAddin
+Imports DMPresLinkPPT
+Imports Extensibility
+Imports Microsoft.Win32
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
+
+''' <summary>
+''' Editing a linked shape's source (the Linked Items Wizard's Edit, the EditSource window; WPF,
+''' followed through the code): its View Source opens the source workbook writable in the Excel the
+''' add-in starts with the linked range selected, and its OK updates the shape from the edited
+''' workbook.
+''' </summary>
+<Collection("PowerPoint")>
+Public Class EditSourceTests
+
+    ''' <summary>
+    ''' Runs body on an STA thread, as Office runs the add-ins.
+    ''' </summary>
+    Private Shared Sub OnOfficeThread(body As Action)
+        Dim failure As Exception = Nothing
+        Dim thread As New Thread(Sub()
+                                     Try
+                                         body()
+                                     Catch ex As Exception
+                                         failure = ex
+                                     End Try
+                                 End Sub)
+        thread.SetApartmentState(ApartmentState.STA)
+        thread.Start()
+        thread.Join()
+        If failure IsNot Nothing Then Throw New Exception("The step on Office's thread failed", failure)
+    End Sub
+
+    <Fact>
+    Public Sub EditingALinkedTablesSourceOpensItWritableWithTheRangeSelectedAndUpdatesTheTableFromTheEdit()
+        OnOfficeThread(
+            Sub()
+                Dim custom As Array = New Object() {}
+                StandInSignIn.SignIn("jdoe", "123456")
+                Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                    settings.SetValue("DisableOfficeCache", 1)
+                End Using
+                OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+                Dim firstAddin As New OfficeAddinClass()
+                firstAddin.OnConnection(New Excel.Application(), ext_ConnectMode.ext_cm_Startup, firstAddin, custom)
+                firstAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+
+                Dim ppt As New PowerPoint.Application()
+                Dim slide = ppt.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+                Dim pptAddin As New OfficeAddinClass()
+                pptAddin.OnConnection(ppt, ext_ConnectMode.ext_cm_Startup, pptAddin, custom)
+                Dim handler As iGlobal = Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(ppt, "RalroMexPowerPoint.GetDMCoiHandler")
+                mDOM.ExcelIsRunning(True, False)
+                Dim excel As Excel.Application = mXLA.GetOpenXL(False)
+                Dim excelAddin As New OfficeAddinClass()
+                excelAddin.OnConnection(excel, ext_ConnectMode.ext_cm_Startup, excelAddin, custom)
+                Dim bookFile As String = Path.Combine(Path.GetTempPath(), "EditSource" & Guid.NewGuid().ToString("N") & ".xlsx")
+                Try
+                    Dim book As Excel.Workbook = excel.Workbooks.Add()
+                    Dim sheet As Excel.Worksheet = book.Worksheets(1)
+                    sheet.Range("A1").Value = "Region" : sheet.Range("B1").Value = "Sales"
+                    sheet.Range("A2").Value = "North" : sheet.Range("B2").Value = 120
+                    book.SaveAs(bookFile)
+                    sheet.Range("A1:B2").Select()
+                    Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.ImportXLRangeAsPPTTable(True))
+                    book.Close(False)
+                    Dim table = slide.Shapes(1)
+                    Dim items As New DMVBLibB.iCollection()
+                    For Each item In DirectCast(handler.GetLinkedItems(table), IEnumerable)
+                        items.Add(item)
+                    Next
+                    Dim source As DMVBLibB.iSrcLM = DirectCast(items.Item(1), cLinkItem).SrcLM
+
+                    Assert.Equal(DMVBLibB.mConst.dmLocateOK, mPPTDLL.ShowSourceForEdit(source))
+
+                    Dim edited As Excel.Workbook = excel.ActiveWorkbook
+                    Assert.Equal(Path.GetFileName(bookFile), edited.Name)
+                    Assert.False(edited.ReadOnly)
+                    Assert.Equal("A1:B2", DirectCast(excel.Selection, Excel.Range).Address(False, False))
+
+                    edited.Worksheets(1).Range("B2").Value = 175
+                    mPPTDLL.UpdateLinkItems(items, DBNull.Value, False, False, True, Nothing, True)
+
+                    Assert.Equal("175", table.Table.Cell(2, 2).Shape.TextFrame.TextRange.Text)
+                    Assert.Contains(edited, excel.Workbooks.Cast(Of Excel.Workbook))
+                Finally
+                    excelAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    pptAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    If File.Exists(bookFile) Then File.Delete(bookFile)
+                    Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                        settings.DeleteValue("DisableOfficeCache", False)
+                    End Using
+                    StandInSignIn.SignOut()
+                End Try
+            End Sub)
+    End Sub
+
+End Class
