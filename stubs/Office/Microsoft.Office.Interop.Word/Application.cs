@@ -40,6 +40,9 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>A length in points as inches (72 points an inch).</summary>
         float PointsToInches(float Points);
+
+        /// <summary>A length in inches as points.</summary>
+        float InchesToPoints(float Inches);
     }
 
     [ComImport, Guid("085C7E77-015C-4278-8E63-1B7B3B06AA98"), CoClass(typeof(ApplicationClass))]
@@ -61,6 +64,7 @@ namespace Microsoft.Office.Interop.Word
 
         public string Name => "Microsoft Word";
         public float PointsToInches(float Points) => Points / 72f;
+        public float InchesToPoints(float Inches) => Inches * 72f;
         public string Version => "16.0";
         public bool Visible { get; set; }
         public Documents Documents => _documents;

@@ -1,4 +1,5 @@
 // Stands in for Office (Word): a table's columns, and the class behind it.
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Word
@@ -7,15 +8,24 @@ namespace Microsoft.Office.Interop.Word
     public interface Columns
     {
         int Count { get; }
+
+        /// <summary>A column by its 1-based position.</summary>
+        [IndexerName("_Default")]
+        Column this[int Index] { get; }
     }
 
     public class ColumnsClass : Columns
     {
-        internal ColumnsClass(int count)
+        private readonly TableClass _table;
+
+        internal ColumnsClass(TableClass table)
         {
-            Count = count;
+            _table = table;
         }
 
-        public int Count { get; }
+        public int Count => _table.Widths.Length;
+
+        [IndexerName("_Default")]
+        public Column this[int Index] => Index >= 1 && Index <= Count ? new ColumnClass(_table, Index) : throw new COMException("The table has no column " + Index + ".");
     }
 }

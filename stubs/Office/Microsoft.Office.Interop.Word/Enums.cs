@@ -61,4 +61,11 @@ namespace Microsoft.Office.Interop.Word
     {
         wdColorAutomatic = -16777216
     }
+
+    /// <summary>A page's orientation.</summary>
+    public enum WdOrientation
+    {
+        wdOrientPortrait = 0,
+        wdOrientLandscape = 1
+    }
 }

@@ -10,6 +10,7 @@ namespace Microsoft.Office.Interop.Word
         float PageWidth { get; set; }
         float LeftMargin { get; set; }
         float RightMargin { get; set; }
+        WdOrientation Orientation { get; set; }
 
         TextColumns TextColumns { get; }
     }
@@ -29,6 +30,7 @@ namespace Microsoft.Office.Interop.Word
         public float PageWidth { get; set; } = 612;
         public float LeftMargin { get; set; } = 72;
         public float RightMargin { get; set; } = 72;
+        public WdOrientation Orientation { get; set; } = WdOrientation.wdOrientPortrait;
 
         public TextColumns TextColumns => this;
 

@@ -20,9 +20,12 @@ namespace Microsoft.Office.Interop.Word
     {
         private readonly CellClass[,] _cells;
 
-        internal TableClass(int position, int rows, int columns)
+        internal TableClass(int position, int rows, int columns, float width)
         {
             Position = position;
+            Widths = new float[columns];
+            for (int column = 0; column < columns; column++)
+                Widths[column] = width / columns;
             _cells = new CellClass[rows, columns];
             for (int row = 0; row < rows; row++)
                 for (int column = 0; column < columns; column++)
@@ -32,8 +35,11 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>Where in the document's text the table was put.</summary>
         internal int Position { get; }
 
+        /// <summary>The columns' widths in points, at first the text column's width shared equally.</summary>
+        internal float[] Widths { get; }
+
         public Rows Rows => new RowsClass(_cells.GetLength(0));
-        public Columns Columns => new ColumnsClass(_cells.GetLength(1));
+        public Columns Columns => new ColumnsClass(this);
 
         public string ID { get; set; } = "";
 
