@@ -133,7 +133,8 @@ namespace Microsoft.Office.Interop.Excel
         public Windows Windows { get; } = new WindowsClass();
         public dynamic Colors([Optional] object Index) => throw A1.Error("The workbook has no colour palette.");
         public Styles Styles { get; } = new StylesClass();
-        public bool ReadOnly => false;
+        /// <summary>Whether Workbooks.Open opened it read only.</summary>
+        public bool ReadOnly { get; internal set; }
         public XlFileFormat FileFormat => XlFileFormat.xlOpenXMLWorkbook;
 
         public void SaveCopyAs([Optional] object Filename)

@@ -97,6 +97,7 @@ namespace Microsoft.Office.Interop.Excel
                 return open;
             }
             var book = WorkbookClass.TryLoad(_app, file) ?? throw A1.Error("The file format or file extension of " + name + " is not valid.");
+            book.ReadOnly = A1.ToBool(ReadOnly, false);
             Books.Add(book);
             book.Activate();
             return book;
