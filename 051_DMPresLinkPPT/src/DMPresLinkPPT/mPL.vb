@@ -268,6 +268,14 @@ Module mPL
         Return StrSetting(mConst.dmRegPictureBorderColorBehavior)
     End Function
 
+    Public Sub SetPictureBackColorBehavior(vVal As String)
+        SetSetting(mConst.dmRegPictureBackColorBehavior, vVal)
+    End Sub
+
+    Public Sub SetPictureBorderColorBehavior(vVal As String)
+        SetSetting(mConst.dmRegPictureBorderColorBehavior, vVal)
+    End Sub
+
     Public Function XLNonTransparentChartFontColor() As Integer
         Dim value = StrSetting(mConst.dmRegXLNonTransparentChartFontColor)
         Return If(IsNumeric(value), CInt(value), 0)
