@@ -8,9 +8,9 @@ Imports Word = Microsoft.Office.Interop.Word
 ''' <summary>
 ''' The members that iGlobal overrides (each run on an STA thread, a failure logged). The captions
 ''' come from mMenus; the customization hooks (NoDM, OnDM, Suppress, Hide) answer "no customization"
-''' here, for a derived product to override. Word tables and texts linked to Excel ranges are
+''' here, for a derived product to override. Word tables, texts and pictures linked to Excel are
 ''' mWordLink's; the colours apply to the selection; settings are the director's (mPL.ReadSetting).
-''' The members whose logic is not in the first commit (pictures and embedded objects, PowerPoint,
+''' The members whose logic is not in the first commit (embedded objects, PowerPoint,
 ''' the windows left out of the build, drawing highlights, scaling by a step, cut and paste,
 ''' macros, auto-formats, the text check) raise NotImplementedException, which iGlobal logs.
 ''' </summary>
@@ -60,12 +60,14 @@ Partial Public Class iGlobalBase
         Return 1
     End Function
 
+    ''' <summary>The range selected in Excel, linked as its picture at the Word selection.</summary>
     Public Overridable Sub ImportTableFromXLAsPicture()
-        Throw New NotImplementedException("ImportTableFromXLAsPicture: the Office stand-in draws no pictures and has no clipboard")
+        mWordLink.LinkSelectionAsPicture(False)
     End Sub
 
+    ''' <summary>The chart active in Excel, linked as its picture at the Word selection.</summary>
     Public Overridable Sub ImportChartFromXLAsPicture()
-        Throw New NotImplementedException("ImportChartFromXLAsPicture: the Office stand-in draws no pictures and has no clipboard")
+        mWordLink.LinkSelectionAsPicture(True)
     End Sub
 
     Public Overridable Sub ImportCellFromXLAsText()

@@ -61,7 +61,8 @@ Friend Module mWordLink
             .AddrActual = vMain.Element("Address")?.Value,
             .Friendly = vMain.Element("LMFriendly")?.Value,
             .LastUpdate = vMain.Element("LastUpdate")?.Value,
-            .DestType = vMain.Element("DestType")?.Value}
+            .DestType = vMain.Element("DestType")?.Value,
+            .FileType = CInt(If(vMain.Element("FileType")?.Value, "0"))}
     End Function
 
     Private Function WriteSrcLM(ByVal vSrcLM As iSrcLM) As XElement
@@ -72,7 +73,8 @@ Friend Module mWordLink
             New XElement("Address", vSrcLM.AddrActual),
             New XElement("LMFriendly", vSrcLM.Friendly),
             New XElement("LastUpdate", vSrcLM.LastUpdate),
-            New XElement("DestType", vSrcLM.DestType))
+            New XElement("DestType", vSrcLM.DestType),
+            New XElement("FileType", vSrcLM.FileType))
     End Function
 
     ''' <summary>The linked item on a Word table; Nothing when the table is not linked.</summary>
@@ -115,7 +117,12 @@ Friend Module mWordLink
             Dim lStart As Integer = CInt(lMain.Element("Start").Value)
             Dim lEnd As Integer = CInt(lMain.Element("End").Value)
             If vRange IsNot Nothing AndAlso (lEnd < vRange.Start OrElse lStart > vRange.End) Then Continue For
-            lItems.Add(New cLinkObject With {.SrcLM = ReadSrcLM(lMain), .LinkID = lVar.Name, .TextRange = vDoc.Range(lStart, lEnd), .DestType = DMVBLibB.mConst.dmDestText})
+            Dim lItem As New cLinkObject With {.SrcLM = ReadSrcLM(lMain), .LinkID = lVar.Name, .TextRange = vDoc.Range(lStart, lEnd), .DestType = DMVBLibB.mConst.dmDestText}
+            If lItem.SrcLM.DestType = gcDestTypePicture Then
+                lItem.InlineRange = lItem.TextRange
+                lItem.DestType = DMVBLibB.mConst.dmDestDMShape
+            End If
+            lItems.Add(lItem)
         Next
         Return lItems
     End Function
@@ -196,6 +203,11 @@ Friend Module mWordLink
     ''' it is open there already.
     ''' </summary>
     Public Function SourceRange(ByVal vSrcLM As iSrcLM) As Object
+        Return SourceSheet(vSrcLM).Range(vSrcLM.AddrActual)
+    End Function
+
+    ''' <summary>The source's sheet, its workbook opened as SourceRange opens it.</summary>
+    Public Function SourceSheet(ByVal vSrcLM As iSrcLM) As Object
         Dim lXL As Object = mXLA.GetXL(True)
         Dim lFullName As String = IO.Path.Combine(vSrcLM.PathToTry(), vSrcLM.FileName)
         Dim lWkb As Object = Nothing
@@ -206,7 +218,7 @@ Friend Module mWordLink
             End If
         Next
         If lWkb Is Nothing Then lWkb = lXL.Workbooks.Open(lFullName)
-        Return lWkb.Worksheets(vSrcLM.DMSheetSlide).Range(vSrcLM.AddrActual)
+        Return lWkb.Worksheets(vSrcLM.DMSheetSlide)
     End Function
 
     ''' <summary>The source of a link to an Excel range: its workbook, sheet and address.</summary>
@@ -264,6 +276,10 @@ Friend Module mWordLink
     ''' time.
     ''' </summary>
     Public Sub UpdateLink(ByVal vDoc As Word.Document, ByVal vItem As cLinkObject)
+        If vItem.SrcLM.DestType = gcDestTypePicture Then
+            UpdatePicture(vDoc, vItem)
+            Exit Sub
+        End If
         If vItem.WordTable Is Nothing Then
             ' Where the text stands now: an update of a text before it may have moved it.
             vItem.TextRange = TextLinks(vDoc).Find(Function(l) l.LinkID = vItem.LinkID).MyRange()

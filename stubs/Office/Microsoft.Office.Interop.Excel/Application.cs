@@ -201,7 +201,7 @@ namespace Microsoft.Office.Interop.Excel
         public Workbook ActiveWorkbook => ActiveBook;
         public dynamic ActiveSheet => ActiveWorksheet;
         public Range ActiveCell => ActiveWorksheet?.ActiveCellRange;
-        public dynamic Selection => ActiveWorksheet?.SelectedRange;
+        public dynamic Selection => (object)ActiveWorksheet?.SelectedChart ?? ActiveWorksheet?.SelectedRange;
         public RangeIndexer Range => new RangeIndexer((cell1, cell2) => ActiveWorksheetOrFail.Resolve(cell1, cell2, null));
         public Range Cells => ActiveWorksheetOrFail.Cells;
         public Names Names => (ActiveBook ?? throw A1.Error("No workbook is open.")).Names;
@@ -220,7 +220,7 @@ namespace Microsoft.Office.Interop.Excel
         public XlCutCopyMode CutCopyMode { get; set; }
         public Microsoft.Office.Core.MsoAutomationSecurity AutomationSecurity { get; set; } = Microsoft.Office.Core.MsoAutomationSecurity.msoAutomationSecurityLow;
         public int Hwnd => 0;
-        public Chart ActiveChart => null;
+        public Chart ActiveChart => ActiveWorksheet?.SelectedChart?.Chart;
 
         public Range Union(Range Arg1, Range Arg2, [Optional] object Arg3, [Optional] object Arg4, [Optional] object Arg5, [Optional] object Arg6, [Optional] object Arg7, [Optional] object Arg8, [Optional] object Arg9, [Optional] object Arg10, [Optional] object Arg11, [Optional] object Arg12, [Optional] object Arg13, [Optional] object Arg14, [Optional] object Arg15, [Optional] object Arg16, [Optional] object Arg17, [Optional] object Arg18, [Optional] object Arg19, [Optional] object Arg20, [Optional] object Arg21, [Optional] object Arg22, [Optional] object Arg23, [Optional] object Arg24, [Optional] object Arg25, [Optional] object Arg26, [Optional] object Arg27, [Optional] object Arg28, [Optional] object Arg29, [Optional] object Arg30)
         {

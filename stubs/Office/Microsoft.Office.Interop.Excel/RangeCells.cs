@@ -84,7 +84,7 @@ namespace Microsoft.Office.Interop.Excel
         object FillLeft();
         object FillRight();
 
-        /// <summary>The stand-in draws no pictures: this refuses.</summary>
+        /// <summary>Puts a picture of the range, of its size, on the clipboard.</summary>
         object CopyPicture(XlPictureAppearance Appearance = XlPictureAppearance.xlScreen, XlCopyPictureFormat Format = XlCopyPictureFormat.xlPicture);
 
         /// <summary>The block of filled cells around the range, bounded by empty rows and columns.</summary>
@@ -386,7 +386,8 @@ namespace Microsoft.Office.Interop.Excel
 
         public object CopyPicture(XlPictureAppearance Appearance = XlPictureAppearance.xlScreen, XlCopyPictureFormat Format = XlCopyPictureFormat.xlPicture)
         {
-            throw A1.Error("CopyPicture method of Range class failed: the stand-in draws no pictures.");
+            Microsoft.Office.Core.PictureClipboard.Copy((double)Width, (double)Height);
+            return true;
         }
 
         public Range CurrentRegion

@@ -1,5 +1,5 @@
 // Stands in for Office (Excel): a drawing object on a sheet, and the class behind it. The stand-in
-// draws none: a shape keeps its kind, the cell it stands on and its size.
+// draws none: a shape keeps its kind, the cell it stands on and its size; a chart object's shape holds its chart.
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Excel
@@ -23,7 +23,7 @@ namespace Microsoft.Office.Interop.Excel
         float Top { get; set; }
         float Left { get; set; }
 
-        /// <summary>The stand-in's shapes are pictures: no autoshape, no chart, no OLE object, no text.</summary>
+        /// <summary>The stand-in's shapes are pictures and charts: no autoshape, no OLE object, no text.</summary>
         Microsoft.Office.Core.MsoAutoShapeType AutoShapeType { get; }
         Microsoft.Office.Core.MsoTriState HasChart { get; }
         Chart Chart { get; }
@@ -41,6 +41,9 @@ namespace Microsoft.Office.Interop.Excel
         Shape ParentGroup { get; }
 
         LineFormat Line { get; }
+
+        /// <summary>Puts a picture of the shape, of its size, on the clipboard.</summary>
+        object CopyPicture(XlPictureAppearance Appearance = XlPictureAppearance.xlScreen, XlCopyPictureFormat Format = XlCopyPictureFormat.xlPicture);
     }
 
     public class ShapeClass : Shape
@@ -58,6 +61,10 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         private readonly RangeClass _at;
+        internal WorksheetClass Sheet => _at.Sheet;
+
+        /// <summary>The chart object whose shape this is, or null.</summary>
+        internal ChartObjectClass ChartHolder;
 
         public int ID { get; }
         public int ZOrderPosition => ID;
@@ -70,8 +77,8 @@ namespace Microsoft.Office.Interop.Excel
         public float Top { get; set; }
         public float Left { get; set; }
         public Microsoft.Office.Core.MsoAutoShapeType AutoShapeType => Microsoft.Office.Core.MsoAutoShapeType.msoShapeNotPrimitive;
-        public Microsoft.Office.Core.MsoTriState HasChart => Microsoft.Office.Core.MsoTriState.msoFalse;
-        public Chart Chart => throw A1.Error("This member can only be accessed for a chart object.");
+        public Microsoft.Office.Core.MsoTriState HasChart => ChartHolder != null ? Microsoft.Office.Core.MsoTriState.msoTrue : Microsoft.Office.Core.MsoTriState.msoFalse;
+        public Chart Chart => ChartHolder?.Chart ?? throw A1.Error("This member can only be accessed for a chart object.");
         public dynamic OLEFormat => throw A1.Error("This member can only be accessed for an OLE object.");
         public dynamic TextFrame2 => throw A1.Error("This shape has no text frame.");
         internal TextFrame NoteFrame;
@@ -84,6 +91,14 @@ namespace Microsoft.Office.Interop.Excel
         {
             if (_at.Sheet.Book.App.ActiveBook != _at.Sheet.Book || _at.Sheet.Book.ActiveSheetObject != _at.Sheet)
                 throw A1.Error("Select method of Shape class failed: the sheet isn't active.");
+            if (ChartHolder != null)
+                _at.Sheet.SelectedChart = ChartHolder;
+        }
+
+        public object CopyPicture(XlPictureAppearance Appearance = XlPictureAppearance.xlScreen, XlCopyPictureFormat Format = XlCopyPictureFormat.xlPicture)
+        {
+            Microsoft.Office.Core.PictureClipboard.Copy(Width, Height);
+            return true;
         }
     }
 }

@@ -44,15 +44,21 @@ namespace Microsoft.Office.Interop.Excel
                     height = height < 0 ? image.Height * 72f / 96 : height;
                 }
             }
+            return Place(Microsoft.Office.Core.MsoShapeType.msoPicture, "Picture", Left, Top, width, height);
+        }
+
+        /// <summary>A new shape of the type ("Name n") at Left and Top, on the cell there.</summary>
+        internal ShapeClass Place(Microsoft.Office.Core.MsoShapeType type, string name, float Left, float Top, float width, float height)
+        {
             int row = 1, column = 1;
             while (row < A1.MaxRows && (double)new RangeClass(_sheet, row + 1, 1, row + 1, 1).Top <= Top)
                 row++;
             while (column < A1.MaxColumns && (double)new RangeClass(_sheet, 1, column + 1, 1, column + 1).Left <= Left)
                 column++;
-            var picture = new ShapeClass(++_sheet.ShapesMade, "Picture " + _sheet.ShapesMade, Microsoft.Office.Core.MsoShapeType.msoPicture,
-                                         new RangeClass(_sheet, row, column, row, column), width, height) { Top = Top, Left = Left };
-            _shapes.Add(picture);
-            return picture;
+            var shape = new ShapeClass(++_sheet.ShapesMade, name + " " + _sheet.ShapesMade, type,
+                                       new RangeClass(_sheet, row, column, row, column), width, height) { Top = Top, Left = Left };
+            _shapes.Add(shape);
+            return shape;
         }
 
         public int Count => _shapes.Count;

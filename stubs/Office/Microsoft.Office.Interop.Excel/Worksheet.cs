@@ -74,7 +74,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>A cell whose formula refers to itself; the stand-in calculates nothing, so none.</summary>
         Range CircularReference { get; }
 
-        /// <summary>The embedded charts (a ChartObjects), or one by its 1-based index; the stand-in makes none.</summary>
+        /// <summary>The embedded charts (a ChartObjects), or one by its 1-based index or name.</summary>
         object ChartObjects([Optional] object Index);
 
         /// <summary>The sheet's tables; the stand-in makes none.</summary>
@@ -203,9 +203,8 @@ namespace Microsoft.Office.Interop.Excel
 
         public object ChartObjects([Optional] object Index)
         {
-            if (A1.Given(Index) != null)
-                throw A1.Error("The sheet has no chart " + Index + ": the stand-in makes no charts.");
-            return new ChartObjectsClass();
+            var charts = new ChartObjectsClass(this);
+            return A1.Given(Index) != null ? charts.Item(Index) : (object)charts;
         }
 
         public object PivotTables([Optional] object Index)
@@ -216,6 +215,9 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         internal RangeClass SelectedRange { get; private set; }
+
+        /// <summary>The chart object selected on the sheet (the selection, its chart the active chart) until a range is.</summary>
+        internal ChartObjectClass SelectedChart;
         internal RangeClass ActiveCellRange { get; private set; }
 
         public string Name
@@ -245,9 +247,8 @@ namespace Microsoft.Office.Interop.Excel
 
         public void Paste([Optional] object Destination, [Optional] object Link)
         {
-            var image = System.Windows.Forms.Clipboard.GetImage();
-            if (image == null)
-                throw A1.Error("Paste method of Worksheet class failed: the clipboard holds no picture.");
+            var image = Microsoft.Office.Core.PictureClipboard.Pasted()
+                ?? throw A1.Error("Paste method of Worksheet class failed: the clipboard holds no picture.");
             var at = A1.Given(Destination) as RangeClass ?? SelectedRange;
             ShapeList.Add(new ShapeClass(++ShapesMade, "Picture " + ShapesMade, Microsoft.Office.Core.MsoShapeType.msoPicture, at, image.Width, image.Height));
         }
@@ -348,6 +349,7 @@ namespace Microsoft.Office.Interop.Excel
             bool changed = selection.Row1 != SelectedRange.Row1 || selection.Column1 != SelectedRange.Column1 ||
                            selection.Row2 != SelectedRange.Row2 || selection.Column2 != SelectedRange.Column2;
             SelectedRange = selection;
+            SelectedChart = null;
             ActiveCellRange = new RangeClass(this, activeCell.Row1, activeCell.Column1, activeCell.Row1, activeCell.Column1);
             if (changed)
                 Book.App.OnSheetSelectionChange(this, selection);

@@ -101,8 +101,20 @@ namespace Microsoft.Office.Interop.PowerPoint
         public DefaultWebOptions DefaultWebOptions { get; } = new DefaultWebOptionsClass();
         public SlideShowWindows SlideShowWindows { get; } = new SlideShowWindowsClass();
 
-        /// <summary>The shapes that Cut put on the clipboard, for Paste.</summary>
-        internal ShapeClass[] Clipboard { get; set; }
+        /// <summary>The shapes that Cut or Copy put on the clipboard, for Paste; they take the place of a picture copied before.</summary>
+        internal ShapeClass[] Clipboard
+        {
+            get => _clipboard;
+            set
+            {
+                _clipboard = value;
+                ClipboardCopiedAt = System.Diagnostics.Stopwatch.GetTimestamp();
+            }
+        }
+        private ShapeClass[] _clipboard;
+
+        /// <summary>When Cut or Copy put the shapes on the clipboard (a Stopwatch time).</summary>
+        internal long ClipboardCopiedAt { get; private set; }
 
         /// <summary>The slides that Copy or Cut put on the clipboard, for Slides.Paste.</summary>
         internal SlideClass[] SlideClipboard { get; set; }

@@ -32,7 +32,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>The shapes named or numbered by Index (one or an array), or all of them.</summary>
         ShapeRange Range([Optional] object Index);
 
-        /// <summary>Adds copies of the shapes on the application's clipboard.</summary>
+        /// <summary>Adds copies of the shapes on the application's clipboard or, when a picture was copied (in
+        /// Excel) after them, that picture, of its size, in the middle of the slide.</summary>
         ShapeRange Paste();
 
         /// <summary>As Paste; a picture format (PNG) pastes one picture of the shapes' bounds.</summary>
@@ -136,7 +137,11 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public ShapeRange Paste()
         {
-            var clipboard = (Slide ?? throw new COMException("Shapes are pasted on a slide.")).Slides.Presentation.App.Clipboard;
+            var setup = (Slide ?? throw new COMException("Shapes are pasted on a slide.")).Slides.Presentation.PageSetup;
+            if (PictureClipboard.Pasted(Slide.Slides.Presentation.App.ClipboardCopiedAt) is System.Drawing.SizeF picture)
+                return new ShapeRangeClass(new[] { (ShapeClass)Add(MsoShapeType.msoPicture, MsoAutoShapeType.msoShapeNotPrimitive, "Picture",
+                    (setup.SlideWidth - picture.Width) / 2, (setup.SlideHeight - picture.Height) / 2, picture.Width, picture.Height, null) });
+            var clipboard = Slide.Slides.Presentation.App.Clipboard;
             if (clipboard == null || clipboard.Length == 0)
                 throw new COMException("The clipboard is empty.");
             return new ShapeRangeClass(clipboard.Select(AddCopy).ToArray());
@@ -145,7 +150,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public ShapeRange PasteSpecial(PpPasteDataType DataType = PpPasteDataType.ppPasteDefault, MsoTriState DisplayAsIcon = MsoTriState.msoFalse,
             string IconFileName = "", int IconIndex = 0, string IconLabel = "", MsoTriState Link = MsoTriState.msoFalse)
         {
-            if (DataType != PpPasteDataType.ppPastePNG)
+            if (DataType != PpPasteDataType.ppPastePNG || PictureClipboard.Pasted(Slide?.Slides.Presentation.App.ClipboardCopiedAt ?? 0) != null)
                 return Paste();
             var clipboard = (Slide ?? throw new COMException("Shapes are pasted on a slide.")).Slides.Presentation.App.Clipboard;
             if (clipboard == null || clipboard.Length == 0)

@@ -17,6 +17,9 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>The picture's size in points: at first, the file's image at its resolution.</summary>
         float Width { get; set; }
         float Height { get; set; }
+
+        /// <summary>Takes the picture out of the text.</summary>
+        void Delete();
     }
 
     /// <summary>A picture in a document's text.</summary>
@@ -36,8 +39,20 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
+        /// <summary>A picture of the size in points (a pasted one), named by its alternative text.</summary>
+        internal InlineShapeClass(DocumentClass document, int position, float width, float height, string alternativeText)
+        {
+            _document = document;
+            Position = position;
+            AlternativeText = alternativeText;
+            Width = width;
+            Height = height;
+        }
+
         public float Width { get; set; }
         public float Height { get; set; }
+
+        public void Delete() => _document.Pictures.Remove(this);
 
         internal int Position { get; }
 

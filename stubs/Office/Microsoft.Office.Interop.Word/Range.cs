@@ -62,6 +62,10 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The paragraphs' format (the stand-in keeps it per range object).</summary>
         ParagraphFormat ParagraphFormat { get; }
+
+        /// <summary>Puts the picture on the clipboard (one Excel copied), of its size, at the start of the range;
+        /// the stand-in pastes nothing else.</summary>
+        void Paste();
     }
 
     /// <summary>
@@ -162,6 +166,14 @@ namespace Microsoft.Office.Interop.Word
         public InformationIndexer Information => new InformationIndexer();
 
         public InlineShapes InlineShapes => new InlineShapesClass(_document, _start, _end);
+
+        public void Paste()
+        {
+            if (_document == null)
+                throw new COMException("A picture can't be pasted here.");
+            var picture = Microsoft.Office.Core.PictureClipboard.Pasted() ?? throw new COMException("The clipboard holds no picture to paste.");
+            _document.Pictures.Add(new InlineShapeClass(_document, _start, picture.Width, picture.Height, "Picture"));
+        }
 
         public ShapeRange ShapeRange => throw new COMException("The range holds no shapes.");
 

@@ -1,0 +1,70 @@
+Imports System.IO
+Imports BelreVo.Interop.BelreVoUserInfo
+Imports BelreVo.Interop.CoiAddin
+Imports Extensibility
+Imports LanteRen
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports Word = Microsoft.Office.Interop.Word
+
+''' <summary>
+''' A chart of the stand-in workbook linked into Word as a picture (QuickGrab's default: Excel copies
+''' the chart's picture, Word pastes it at the selection), listed with its source and pasted again
+''' on update.
+''' </summary>
+<Collection("Word")>
+Public Class WordPictureLinkTests
+    Implements IDisposable
+
+    Private ReadOnly _addin As New OfficeAddinClass()
+    Private ReadOnly _word As New Word.Application()
+    Private ReadOnly _document As Word.Document
+    Private ReadOnly _global As New iGlobalBase()
+    Private ReadOnly _workbook As Excel.Workbook
+    Private _custom As Array = New Object() {}
+
+    Public Sub New()
+        StandInSignIn.SignIn("jdoe", "123456")
+        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+        _document = _word.Documents.Add()
+        _document.Content.Text = "Net sales by region:"
+        _addin.OnConnection(_word, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
+        Dim xl As Excel.Application = mXLA.GetXL(True)
+        _workbook = xl.Workbooks.Add()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dim xl As Excel.Application = mXLA.GetXL(False)
+        Do While xl.Workbooks.Count > 0
+            xl.Workbooks(1).Close(False)
+        Loop
+        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
+        StandInSignIn.SignOut()
+    End Sub
+
+    <Fact>
+    Public Sub AChartLinkedAsAPictureIsListedWithItsSourceAndPastedAgainOnUpdate()
+        Dim sheet As Excel.Worksheet = _workbook.Worksheets(1)
+        Dim chart As Excel.ChartObject = sheet.ChartObjects().Add(100, 50, 300, 200)
+        chart.Select()
+        _word.Selection.SetRange(20, 20)
+
+        Assert.Equal(1, _global.QuickGrab(True))
+
+        Dim picture As Word.InlineShape = _document.Content.InlineShapes(1)
+        Assert.Equal({300.0F, 200.0F}, {picture.Width, picture.Height})
+        Dim item As cLinkObject = _global.LinkedItemsInDoc().Item(1)
+        Assert.Equal(DMVBLibB.mConst.dmDestDMShape, item.ObjectType())
+        Assert.Equal(_workbook.Name, item.SrcLM.FileName)
+        Assert.Equal(chart.Name, item.SrcLM.AddrActual)
+
+        picture.Width = 150 : picture.Height = 100
+        Assert.Equal(1, _global.UpdateAllSilent())
+
+        Assert.Equal(1, _document.Content.InlineShapes.Count)
+        Dim placed As Word.InlineShape = _document.Content.InlineShapes(1)
+        Assert.NotSame(picture, placed)
+        Assert.Equal({150.0F, 100.0F}, {placed.Width, placed.Height})
+    End Sub
+
+End Class
