@@ -535,8 +535,10 @@ Partial Public Class iGlobalBase
         Return mMenus.gcToFitPageColumnWidthCaption
     End Function
 
+    ''' <summary>The selected table's first column, its width or AutoFit (fResizeTableFirstCol).</summary>
     Public Overridable Sub ResizeTableFirstColumn()
-        Throw New NotImplementedException("ResizeTableFirstColumn: the Word linking engine is not in the first commit")
+        Dim lForm As New fResizeTableFirstCol(mDOM.WordHWnd())
+        lForm.Show()
     End Sub
 
     Public Overridable Function FormatTableMac() As Boolean
