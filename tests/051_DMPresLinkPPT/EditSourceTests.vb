@@ -100,4 +100,27 @@ Public Class EditSourceTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub TheTaskPanesShowWizardOpensTheLinkedItemsWizard()
+        OnOfficeThread(
+            Sub()
+                Dim custom As Array = New Object() {}
+                StandInSignIn.SignIn("jdoe", "123456")
+                OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+                Dim ppt As New PowerPoint.Application()
+                ppt.Presentations.Add()
+                Dim pptAddin As New OfficeAddinClass()
+                pptAddin.OnConnection(ppt, ext_ConnectMode.ext_cm_Startup, pptAddin, custom)
+                Try
+                    Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(ppt, "RalroMexPowerPoint.ShowWizard")
+
+                    Dim wizard = Assert.Single(System.Windows.Forms.Application.OpenForms.OfType(Of fLinkedItems)())
+                    wizard.Close()
+                Finally
+                    pptAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    StandInSignIn.SignOut()
+                End Try
+            End Sub)
+    End Sub
+
 End Class
