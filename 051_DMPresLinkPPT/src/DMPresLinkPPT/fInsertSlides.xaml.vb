@@ -3,6 +3,7 @@
 Imports System.Windows.Input
 Imports DMPresLinkPPT
 Imports EvtaTra.Utilities
+Imports UIExtensions
 
 #End Region
 
@@ -69,7 +70,7 @@ Partial Public Class fInsertSlides
     End Sub
 
     Private Sub BrowseSharePointOnline()
-        BrowseFilesAndLoadSlides(DMLinkLib.BrowseFiles.BrowseOption.O365)
+        BrowseFilesAndLoadSlides(DMLinkLib.BrowseFiles.BrowseOption.SharePointOnline)
     End Sub
 
     Private Sub BrowseLocalDrive()
@@ -267,7 +268,7 @@ Partial Public Class fInsertSlides
                         For Each vPresFullName In vFolderFiles
                             Dim vPresFile As String = Nothing
                             DMVBLibB.iString.SplitFileFullName(vPresFullName, "", vPresFile)
-                            QAlstFilesDisplayed.Items.Add(mDOM.oDMVBLib.iString.DecodeString(vPresFile))
+                            QAlstFilesDisplayed.Items.Add(CObj(mDOM.oDMVBLib.iString).DecodeString(vPresFile))
                             Dim opened As Boolean = False
                             Dim pres = GetOpenedPresentation(vPresFullName, opened)
 
@@ -483,7 +484,7 @@ Partial Public Class fInsertSlides
         If mDOM.oDMVBLib.iString.IsHttpPath(vOrigPresPath) Then vTemplFullName = PresFullName
 
 
-        Return mDOM.oDMPPTLib.iPres.GetPresB(vOrigPresFile, vOrigPresPath, vTemplFullName, , opened)
+        Return mDOM.oDMPPTLib.iPres.GetPresB(vOrigPresFile, vOrigPresPath, vTemplFullName, Nothing, opened, False, 0, "", "", 0, "")
 
     End Function
 

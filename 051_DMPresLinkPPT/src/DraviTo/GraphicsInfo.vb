@@ -10,6 +10,13 @@ Namespace DMPresLinkPPT
         Protected gImageFileExtension As String
         Private gTitle As String
 
+        Protected Sub New(vSourceFilePath As String, vTitle As String, vCategory As String, vImageFileExtension As String, Optional vImageFolder As String = "")
+            gSourceFilePath = vSourceFilePath
+            gTitle = vTitle
+            gCategory = vCategory
+            gImageFileExtension = vImageFileExtension
+            gImageFolder = vImageFolder
+        End Sub
 
         Public MustOverride ReadOnly Property GraphicObject As Object
 
@@ -53,7 +60,7 @@ Namespace DMPresLinkPPT
         ''' FilePath returns the stored value as is; this passes it through DecodeString first.
         ''' </summary>
         Public Function GetDecodedSourcePres() As String
-            Return mDOM.oDMVBLib.iString.DecodeString(gSourceFilePath)
+            Return CObj(mDOM.oDMVBLib.iString).DecodeString(gSourceFilePath)
         End Function
 
         ''' <summary>

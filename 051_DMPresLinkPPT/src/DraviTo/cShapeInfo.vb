@@ -13,6 +13,34 @@ Namespace DMPresLinkPPT
 		Const DMPicFormat = 4
 
         Private ReadOnly gSlideID As Integer
+        Private ReadOnly gShape As PowerPoint.Shape
+
+        ''' <summary>
+        ''' A shape of a slide of the shape presentation vSourcePresFullName; its image lies in
+        ''' vImageFolder.
+        ''' </summary>
+        Public Sub New(vSourcePresFullName As String, vCategory As String, vShape As PowerPoint.Shape, vImageFolder As String)
+            MyBase.New(vSourcePresFullName, vShape.Name, vCategory, mConst.dmInsertShapeImgExt, vImageFolder)
+            gShape = vShape
+            gSlideID = vShape.Parent.SlideID
+        End Sub
+
+        Public Function GetShape() As PowerPoint.Shape
+            Return gShape
+        End Function
+
+        ''' <summary>
+        ''' Gives the shape the new name in its presentation and saves the presentation.
+        ''' </summary>
+        Public Sub Rename(vNewTitle As String)
+            GetShape().Name = vNewTitle
+            Title = vNewTitle
+            GetSourceSlide().Parent.Save()
+        End Sub
+
+        Private Function GetShapePath() As String
+            Return ImageFullPath()
+        End Function
         Public Overrides ReadOnly Property FullPath As String
             Get
                 Return GetShapePath()

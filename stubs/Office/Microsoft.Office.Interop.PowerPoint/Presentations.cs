@@ -59,7 +59,9 @@ namespace Microsoft.Office.Interop.PowerPoint
                 throw new COMException("PowerPoint could not open the file " + FileName + ".");
             var presentation = PresentationFile.Load(_app, FileName);
             List.Add(presentation);
-            _app.Active = presentation;
+            // Opened without a window, it leaves the active presentation as it is (as Office does).
+            if (WithWindow != MsoTriState.msoFalse || _app.Active == null)
+                _app.Active = presentation;
             return presentation;
         }
 
