@@ -53,7 +53,8 @@ Public Class ExcelStatus
         Try
             _excelAppReference = GetObject(, "Excel.Application")
         Catch ex As Exception
-            _excelAppReference = Nothing
+            ' Where the running-object table has none (Mono), the Excel the add-in runs (mXLA).
+            _excelAppReference = mXLA.GetOpenXL(False)
             _instancingErrorMessage = ex.Message
         End Try
         _locateResult = If(_excelAppReference Is Nothing, DMVBLibB.iVBLibConst2.dmLocateXLClosed, DMVBLibB.iVBLibConst2.dmLocateOK)

@@ -1,0 +1,104 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports BelreVo.Interop.BelreVoUserInfo
+Imports BelreVo.Interop.CoiAddin
+Imports BelreVo.Utilities.Office
+Imports DMInterfaces.Pitchbook.Models.PrimitivesApi
+Imports DMPresLinkPPT
+Imports Extensibility
+Imports Microsoft.Office.Core
+Imports Microsoft.Win32
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
+
+''' <summary>
+''' A chart of the Excel the add-in starts, linked into the slide as a picture (QuickGrab's default:
+''' Excel copies the chart's picture, the slide pastes it), listed with its source and placed again
+''' from the workbook on update.
+''' </summary>
+<Collection("PowerPoint")>
+Public Class ChartLinkTests
+
+    Private Shared Sub OnOfficeThread(body As Action)
+        Dim failure As Exception = Nothing
+        Dim thread As New Thread(Sub()
+                                     Try
+                                         body()
+                                     Catch ex As Exception
+                                         failure = ex
+                                     End Try
+                                 End Sub)
+        thread.SetApartmentState(ApartmentState.STA)
+        thread.Start()
+        thread.Join()
+        If failure IsNot Nothing Then Throw New Exception("The step on Office's thread failed", failure)
+    End Sub
+
+    <Fact>
+    Public Sub AChartLinkedAsAPictureIsListedWithItsSourceAndPlacedAgainOnUpdate()
+        ' The add-ins' main-thread executor binds to the first Office thread that connects one: bound
+        ' here, it is let go again after, as this test's thread ends and would hold the later tests' calls.
+        Dim executor As FieldInfo = GetType(EvtaTra.Utilities.MainThreadExecutor).GetField("_mainDispatcher", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim boundBefore As Object = executor.GetValue(Nothing)
+        OnOfficeThread(
+            Sub()
+                Dim custom As Array = New Object() {}
+                StandInSignIn.SignIn("jdoe", "123456")
+                Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                    settings.SetValue("DisableOfficeCache", 1)
+                End Using
+                OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+                Dim firstAddin As New OfficeAddinClass()
+                firstAddin.OnConnection(New Excel.Application(), ext_ConnectMode.ext_cm_Startup, firstAddin, custom)
+                firstAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+
+                Dim ppt As New PowerPoint.Application()
+                Dim slide = ppt.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+                Dim pptAddin As New OfficeAddinClass()
+                pptAddin.OnConnection(ppt, ext_ConnectMode.ext_cm_Startup, pptAddin, custom)
+                Dim handler As iGlobal = Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(ppt, "RalroMexPowerPoint.GetDMCoiHandler")
+                mDOM.ExcelIsRunning(True, False)
+                Dim excel As Excel.Application = mXLA.GetOpenXL(False)
+                Dim excelAddin As New OfficeAddinClass()
+                excelAddin.OnConnection(excel, ext_ConnectMode.ext_cm_Startup, excelAddin, custom)
+                Try
+                    Dim book As Excel.Workbook = excel.Workbooks.Add()
+                    Dim sheet As Excel.Worksheet = book.Worksheets(1)
+                    sheet.Range("A1").Value = "Sales" : sheet.Range("A2").Value = 120
+                    Dim chart As Excel.ChartObject = sheet.ChartObjects().Add(100, 50, 300, 200)
+                    chart.Select()
+
+                    Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.QuickGrab(True))
+                    Dim picture = slide.Shapes(1)
+                    Assert.Equal(MsoShapeType.msoPicture, picture.Type)
+                    Assert.Equal(300.0F, picture.Width)
+                    Assert.Equal(200.0F, picture.Height)
+                    Dim item As cLinkItem = handler.GetLinkedItems(picture)(0)
+                    Assert.Equal(book.Name, CType(item, ILinkedItemInfo).SourceFile)
+                    Assert.Equal(sheet.Name & "!" & chart.Name, item.SrcLM.AddrActual)
+
+                    picture.Left = 40 : picture.Top = 60 : picture.Width = 150 : picture.Height = 100
+                    Dim result = handler.UpdateLinkItemsForOIRemote({New ShapeRef(CStr(picture.Id), picture.Name, CStr(slide.SlideID))}, New RefreshShapeLinksOptions With {.Silent = True})
+
+                    Assert.False(result.Error)
+                    Assert.Equal(1, slide.Shapes.Count)
+                    Dim placed = slide.Shapes(1)
+                    Assert.NotEqual(picture.Id, placed.Id)
+                    Assert.Equal(MsoShapeType.msoPicture, placed.Type)
+                    Assert.Equal({40.0F, 60.0F, 150.0F, 100.0F}, {placed.Left, placed.Top, placed.Width, placed.Height})
+                    Assert.Equal(1, handler.TotalNames())
+                Finally
+                    excelAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    pptAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                        settings.DeleteValue("DisableOfficeCache", False)
+                    End Using
+                    StandInSignIn.SignOut()
+                    If boundBefore Is Nothing Then executor.SetValue(Nothing, Nothing)
+                End Try
+            End Sub)
+    End Sub
+
+End Class
