@@ -1,4 +1,6 @@
 Imports System.IO
+Imports System.Threading
+Imports DMInterfaces.Pitchbook.Models.PrimitivesApi
 Imports BelreVo.Interop.BelreVoUserInfo
 Imports BelreVo.Interop.CoiAddin
 Imports DMPresLinkPPT
@@ -6,6 +8,7 @@ Imports Extensibility
 Imports Microsoft.Office.Core
 Imports Microsoft.Win32
 Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 
 ''' <summary>
@@ -65,6 +68,94 @@ Public Class SmartComponentTests
         Dim keyStats = xml.Elements("button").First(Function(button) button.@label = "&Key Stats")
         Assert.Equal("RalroMexPowerPoint.ReplaceSmartComponent", keyStats...<Action>.First().@ActionID)
         Assert.Equal("FDS_KEY_STATS", BelreVo.Utilities.Office.SmartComponent.MenuInfo.FromJson(keyStats.@tag).TagName)
+    End Sub
+
+End Class
+
+''' <summary>
+''' A smart component switched by OiRemote, on an Office thread of its own with the Excel add-in
+''' (no add-in connected on the runner's thread, see LinkingEngineTests).
+''' </summary>
+<Collection("PowerPoint")>
+Public Class SmartComponentSwitchTests
+
+    ''' <summary>
+    ''' Runs body on an STA thread, as Office runs the add-ins (see LinkingEngineTests).
+    ''' </summary>
+    Private Shared Sub OnOfficeThread(body As Action)
+        Dim failure As Exception = Nothing
+        Dim thread As New Thread(Sub()
+                                     Try
+                                         body()
+                                     Catch ex As Exception
+                                         failure = ex
+                                     End Try
+                                 End Sub)
+        thread.SetApartmentState(ApartmentState.STA)
+        thread.Start()
+        thread.Join()
+        If failure IsNot Nothing Then Throw New Exception("The step on Office's thread failed", failure)
+    End Sub
+
+    ''' <summary>
+    ''' OiRemote's switch (iGlobal.SwitchSmartComponent): a component linked from an Excel range
+    ''' and its title linked from a cell (a table of one, as a title linked as text is written in another
+    ''' form than OiRemote's tagger reads) take the chosen variant's links and are updated from them.
+    ''' </summary>
+    <Fact>
+    Public Sub SwitchingAComponentRelinksItAndItsTitleToTheVariantAndUpdatesThemFromExcel()
+        OnOfficeThread(
+            Sub()
+                Dim custom As Array = New Object() {}
+                StandInSignIn.SignIn("jdoe", "123456")
+                Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                    settings.SetValue("DisableOfficeCache", 1)
+                End Using
+                OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+                ' The Excel add-in's libraries load before the PowerPoint add-in's (see LinkingEngineTests).
+                Dim firstAddin As New OfficeAddinClass()
+                firstAddin.OnConnection(New Excel.Application(), ext_ConnectMode.ext_cm_Startup, firstAddin, custom)
+                firstAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                Dim ppt As New PowerPoint.Application()
+                Dim slide = ppt.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+                Dim pptAddin As New OfficeAddinClass()
+                pptAddin.OnConnection(ppt, ext_ConnectMode.ext_cm_Startup, pptAddin, custom)
+                Dim handler As iGlobal = Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(ppt, "RalroMexPowerPoint.GetDMCoiHandler")
+                mDOM.ExcelIsRunning(True, False)
+                Dim excel As Excel.Application = mXLA.GetOpenXL(False)
+                Dim excelAddin As New OfficeAddinClass()
+                excelAddin.OnConnection(excel, ext_ConnectMode.ext_cm_Startup, excelAddin, custom)
+                Try
+                    Dim sheet As Excel.Worksheet = excel.Workbooks.Add().Worksheets(1)
+                    sheet.Range("A1").Value = "Sales by region" : sheet.Range("D1").Value = "Share by segment"
+                    sheet.Range("A2").Value = "North" : sheet.Range("B2").Value = 120
+                    sheet.Range("D2").Value = "Retail" : sheet.Range("E2").Value = 40
+                    sheet.Range("A2:B2").Select()
+                    Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.ImportXLRangeAsPPTTable(True))
+                    sheet.Range("A1").Select()
+                    Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.ImportXLRangeAsPPTTable(True))
+                    Dim component = slide.Shapes(1), title = slide.Shapes(2)
+                    component.Tags.Add("SMARTCOMPTAG", $"<SmartComponent TitleShapeID=""{title.Id}"" />")
+                    component.Tags.Add("FDS_KEY_STATS", "<Main LMFriendly=""Sheet1!D2:E2"" Address=""Sheet1!D2:E2"" AddrAdjusted=""Sheet1!D2:E2"" />")
+                    title.Tags.Add("FDS_KEY_STATS", "<Main LMFriendly=""Sheet1!D1"" Address=""Sheet1!D1"" AddrAdjusted=""Sheet1!D1"" />")
+                    Dim width = component.Width
+
+                    Dim switched = handler.SwitchSmartComponent(New ShapeRef(CStr(component.Id), component.Name, CStr(slide.SlideID)), "FDS_KEY_STATS")
+
+                    Assert.Equal(2, switched.Length)
+                    Assert.Equal({"Retail", "40"}, {component.Table.Cell(1, 1).Shape.TextFrame.TextRange.Text, component.Table.Cell(1, 2).Shape.TextFrame.TextRange.Text})
+                    Assert.Equal(width, component.Width)
+                    Assert.Equal("Share by segment", title.Table.Cell(1, 1).Shape.TextFrame.TextRange.Text)
+                    Assert.Equal({CStr(component.Id), CStr(title.Id)}, switched.Select(Function(shape) shape.Id))
+                Finally
+                    excelAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    pptAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                        settings.DeleteValue("DisableOfficeCache", False)
+                    End Using
+                    StandInSignIn.SignOut()
+                End Try
+            End Sub)
     End Sub
 
 End Class
