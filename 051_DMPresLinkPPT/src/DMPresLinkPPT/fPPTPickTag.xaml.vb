@@ -46,6 +46,7 @@ Partial Public Class fPPTPickTag
         Me.QAcmbDetails.SelectedItem = Nothing
         ' Shows the first detail as default text while no item is selected.
         Me.QAcmbDetails.Text = gCulledDetailList(gLMVar)(0)
+        UpdateName()
 
     End Sub
 
