@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Threading
 Imports BelreVo.Interop.BelreVoUserInfo
 Imports BelreVo.Interop.CoiAddin
@@ -21,28 +20,9 @@ Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 <Collection("PowerPoint")>
 Public Class ChartLinkTests
 
-    Private Shared Sub OnOfficeThread(body As Action)
-        Dim failure As Exception = Nothing
-        Dim thread As New Thread(Sub()
-                                     Try
-                                         body()
-                                     Catch ex As Exception
-                                         failure = ex
-                                     End Try
-                                 End Sub)
-        thread.SetApartmentState(ApartmentState.STA)
-        thread.Start()
-        thread.Join()
-        If failure IsNot Nothing Then Throw New Exception("The step on Office's thread failed", failure)
-    End Sub
-
     <Fact>
     Public Sub AChartLinkedAsAPictureIsListedWithItsSourceAndPlacedAgainOnUpdate()
-        ' The add-ins' main-thread executor binds to the first Office thread that connects one: bound
-        ' here, it is let go again after, as this test's thread ends and would hold the later tests' calls.
-        Dim executor As FieldInfo = GetType(EvtaTra.Utilities.MainThreadExecutor).GetField("_mainDispatcher", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim boundBefore As Object = executor.GetValue(Nothing)
-        OnOfficeThread(
+        OfficeThread.Run(
             Sub()
                 Dim custom As Array = New Object() {}
                 StandInSignIn.SignIn("jdoe", "123456")
@@ -96,7 +76,6 @@ Public Class ChartLinkTests
                         settings.DeleteValue("DisableOfficeCache", False)
                     End Using
                     StandInSignIn.SignOut()
-                    If boundBefore Is Nothing Then executor.SetValue(Nothing, Nothing)
                 End Try
             End Sub)
     End Sub

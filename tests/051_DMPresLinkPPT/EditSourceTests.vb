@@ -18,27 +18,9 @@ Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 <Collection("PowerPoint")>
 Public Class EditSourceTests
 
-    ''' <summary>
-    ''' Runs body on an STA thread, as Office runs the add-ins.
-    ''' </summary>
-    Private Shared Sub OnOfficeThread(body As Action)
-        Dim failure As Exception = Nothing
-        Dim thread As New Thread(Sub()
-                                     Try
-                                         body()
-                                     Catch ex As Exception
-                                         failure = ex
-                                     End Try
-                                 End Sub)
-        thread.SetApartmentState(ApartmentState.STA)
-        thread.Start()
-        thread.Join()
-        If failure IsNot Nothing Then Throw New Exception("The step on Office's thread failed", failure)
-    End Sub
-
     <Fact>
     Public Sub EditingALinkedTablesSourceOpensItWritableWithTheRangeSelectedAndUpdatesTheTableFromTheEdit()
-        OnOfficeThread(
+        OfficeThread.Run(
             Sub()
                 Dim custom As Array = New Object() {}
                 StandInSignIn.SignIn("jdoe", "123456")
@@ -102,7 +84,7 @@ Public Class EditSourceTests
 
     <Fact>
     Public Sub TheTaskPanesShowWizardOpensTheLinkedItemsWizard()
-        OnOfficeThread(
+        OfficeThread.Run(
             Sub()
                 Dim custom As Array = New Object() {}
                 StandInSignIn.SignIn("jdoe", "123456")

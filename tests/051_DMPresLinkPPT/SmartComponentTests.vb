@@ -80,31 +80,13 @@ End Class
 Public Class SmartComponentSwitchTests
 
     ''' <summary>
-    ''' Runs body on an STA thread, as Office runs the add-ins (see LinkingEngineTests).
-    ''' </summary>
-    Private Shared Sub OnOfficeThread(body As Action)
-        Dim failure As Exception = Nothing
-        Dim thread As New Thread(Sub()
-                                     Try
-                                         body()
-                                     Catch ex As Exception
-                                         failure = ex
-                                     End Try
-                                 End Sub)
-        thread.SetApartmentState(ApartmentState.STA)
-        thread.Start()
-        thread.Join()
-        If failure IsNot Nothing Then Throw New Exception("The step on Office's thread failed", failure)
-    End Sub
-
-    ''' <summary>
     ''' OiRemote's switch (iGlobal.SwitchSmartComponent): a component linked from an Excel range
     ''' and its title linked from a cell (a table of one, as a title linked as text is written in another
     ''' form than OiRemote's tagger reads) take the chosen variant's links and are updated from them.
     ''' </summary>
     <Fact>
     Public Sub SwitchingAComponentRelinksItAndItsTitleToTheVariantAndUpdatesThemFromExcel()
-        OnOfficeThread(
+        OfficeThread.Run(
             Sub()
                 Dim custom As Array = New Object() {}
                 StandInSignIn.SignIn("jdoe", "123456")

@@ -1,8 +1,7 @@
 // Stands in for Office: the clipboard that the stand-in applications share, for the picture that Excel's
 // CopyPicture puts there and Excel, PowerPoint and Word paste. The stand-ins draw nothing: the picture is a
 // plain white PNG of the object's size, a pixel a point. Windows Forms' clipboard can't carry it here (Mono's
-// keeps no bitmaps, and reading its X11 selection hung the add-ins' test runs),
-// so it is kept for the whole process, with the time it was copied. The file builds into the Excel, PowerPoint
+// keeps no bitmaps), so it is kept for the whole process, with the time it was copied. The file builds into the Excel, PowerPoint
 // and Word stand-ins.
 using System;
 using System.Diagnostics;
