@@ -22,61 +22,33 @@ Public Class ChartLinkTests
 
     <Fact>
     Public Sub AChartLinkedAsAPictureIsListedWithItsSourceAndPlacedAgainOnUpdate()
-        OfficeThread.Run(
-            Sub()
-                Dim custom As Array = New Object() {}
-                StandInSignIn.SignIn("jdoe", "123456")
-                Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
-                    settings.SetValue("DisableOfficeCache", 1)
-                End Using
-                OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-                Dim firstAddin As New OfficeAddinClass()
-                firstAddin.OnConnection(New Excel.Application(), ext_ConnectMode.ext_cm_Startup, firstAddin, custom)
-                firstAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+        OfficeThread.RunWithExcel(
+            Sub(handler, slide, excel)
+                Dim book As Excel.Workbook = excel.Workbooks.Add()
+                Dim sheet As Excel.Worksheet = book.Worksheets(1)
+                sheet.Range("A1").Value = "Sales" : sheet.Range("A2").Value = 120
+                Dim chart As Excel.ChartObject = sheet.ChartObjects().Add(100, 50, 300, 200)
+                chart.Select()
 
-                Dim ppt As New PowerPoint.Application()
-                Dim slide = ppt.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
-                Dim pptAddin As New OfficeAddinClass()
-                pptAddin.OnConnection(ppt, ext_ConnectMode.ext_cm_Startup, pptAddin, custom)
-                Dim handler As iGlobal = Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(ppt, "RalroMexPowerPoint.GetDMCoiHandler")
-                mDOM.ExcelIsRunning(True, False)
-                Dim excel As Excel.Application = mXLA.GetOpenXL(False)
-                Dim excelAddin As New OfficeAddinClass()
-                excelAddin.OnConnection(excel, ext_ConnectMode.ext_cm_Startup, excelAddin, custom)
-                Try
-                    Dim book As Excel.Workbook = excel.Workbooks.Add()
-                    Dim sheet As Excel.Worksheet = book.Worksheets(1)
-                    sheet.Range("A1").Value = "Sales" : sheet.Range("A2").Value = 120
-                    Dim chart As Excel.ChartObject = sheet.ChartObjects().Add(100, 50, 300, 200)
-                    chart.Select()
+                Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.QuickGrab(True))
+                Dim picture = slide.Shapes(1)
+                Assert.Equal(MsoShapeType.msoPicture, picture.Type)
+                Assert.Equal(300.0F, picture.Width)
+                Assert.Equal(200.0F, picture.Height)
+                Dim item As cLinkItem = handler.GetLinkedItems(picture)(0)
+                Assert.Equal(book.Name, CType(item, ILinkedItemInfo).SourceFile)
+                Assert.Equal(sheet.Name & "!" & chart.Name, item.SrcLM.AddrActual)
 
-                    Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.QuickGrab(True))
-                    Dim picture = slide.Shapes(1)
-                    Assert.Equal(MsoShapeType.msoPicture, picture.Type)
-                    Assert.Equal(300.0F, picture.Width)
-                    Assert.Equal(200.0F, picture.Height)
-                    Dim item As cLinkItem = handler.GetLinkedItems(picture)(0)
-                    Assert.Equal(book.Name, CType(item, ILinkedItemInfo).SourceFile)
-                    Assert.Equal(sheet.Name & "!" & chart.Name, item.SrcLM.AddrActual)
+                picture.Left = 40 : picture.Top = 60 : picture.Width = 150 : picture.Height = 100
+                Dim result = handler.UpdateLinkItemsForOIRemote({New ShapeRef(CStr(picture.Id), picture.Name, CStr(slide.SlideID))}, New RefreshShapeLinksOptions With {.Silent = True})
 
-                    picture.Left = 40 : picture.Top = 60 : picture.Width = 150 : picture.Height = 100
-                    Dim result = handler.UpdateLinkItemsForOIRemote({New ShapeRef(CStr(picture.Id), picture.Name, CStr(slide.SlideID))}, New RefreshShapeLinksOptions With {.Silent = True})
-
-                    Assert.False(result.Error)
-                    Assert.Equal(1, slide.Shapes.Count)
-                    Dim placed = slide.Shapes(1)
-                    Assert.NotEqual(picture.Id, placed.Id)
-                    Assert.Equal(MsoShapeType.msoPicture, placed.Type)
-                    Assert.Equal({40.0F, 60.0F, 150.0F, 100.0F}, {placed.Left, placed.Top, placed.Width, placed.Height})
-                    Assert.Equal(1, handler.TotalNames())
-                Finally
-                    excelAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
-                    pptAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
-                    Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
-                        settings.DeleteValue("DisableOfficeCache", False)
-                    End Using
-                    StandInSignIn.SignOut()
-                End Try
+                Assert.False(result.Error)
+                Assert.Equal(1, slide.Shapes.Count)
+                Dim placed = slide.Shapes(1)
+                Assert.NotEqual(picture.Id, placed.Id)
+                Assert.Equal(MsoShapeType.msoPicture, placed.Type)
+                Assert.Equal({40.0F, 60.0F, 150.0F, 100.0F}, {placed.Left, placed.Top, placed.Width, placed.Height})
+                Assert.Equal(1, handler.TotalNames())
             End Sub)
     End Sub
 

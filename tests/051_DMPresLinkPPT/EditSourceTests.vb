@@ -20,27 +20,8 @@ Public Class EditSourceTests
 
     <Fact>
     Public Sub EditingALinkedTablesSourceOpensItWritableWithTheRangeSelectedAndUpdatesTheTableFromTheEdit()
-        OfficeThread.Run(
-            Sub()
-                Dim custom As Array = New Object() {}
-                StandInSignIn.SignIn("jdoe", "123456")
-                Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
-                    settings.SetValue("DisableOfficeCache", 1)
-                End Using
-                OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-                Dim firstAddin As New OfficeAddinClass()
-                firstAddin.OnConnection(New Excel.Application(), ext_ConnectMode.ext_cm_Startup, firstAddin, custom)
-                firstAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
-
-                Dim ppt As New PowerPoint.Application()
-                Dim slide = ppt.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
-                Dim pptAddin As New OfficeAddinClass()
-                pptAddin.OnConnection(ppt, ext_ConnectMode.ext_cm_Startup, pptAddin, custom)
-                Dim handler As iGlobal = Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(ppt, "RalroMexPowerPoint.GetDMCoiHandler")
-                mDOM.ExcelIsRunning(True, False)
-                Dim excel As Excel.Application = mXLA.GetOpenXL(False)
-                Dim excelAddin As New OfficeAddinClass()
-                excelAddin.OnConnection(excel, ext_ConnectMode.ext_cm_Startup, excelAddin, custom)
+        OfficeThread.RunWithExcel(
+            Sub(handler, slide, excel)
                 Dim bookFile As String = Path.Combine(Path.GetTempPath(), "EditSource" & Guid.NewGuid().ToString("N") & ".xlsx")
                 Try
                     Dim book As Excel.Workbook = excel.Workbooks.Add()
@@ -71,13 +52,7 @@ Public Class EditSourceTests
                     Assert.Equal("175", table.Table.Cell(2, 2).Shape.TextFrame.TextRange.Text)
                     Assert.Contains(edited, excel.Workbooks.Cast(Of Excel.Workbook))
                 Finally
-                    excelAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
-                    pptAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
                     If File.Exists(bookFile) Then File.Delete(bookFile)
-                    Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
-                        settings.DeleteValue("DisableOfficeCache", False)
-                    End Using
-                    StandInSignIn.SignOut()
                 End Try
             End Sub)
     End Sub

@@ -1,5 +1,13 @@
+Imports System.IO
 Imports System.Reflection
 Imports System.Threading
+Imports BelreVo.Interop.BelreVoUserInfo
+Imports BelreVo.Interop.CoiAddin
+Imports DMPresLinkPPT
+Imports Extensibility
+Imports Microsoft.Win32
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 
 ''' <summary>
 ''' Runs a test's body on an STA thread of its own, as Office runs the add-ins. The add-ins'
@@ -26,6 +34,47 @@ Friend Module OfficeThread
         thread.Join()
         executor.SetValue(Nothing, boundBefore)
         If failure IsNot Nothing Then Throw New Exception("The step on Office's thread failed", failure)
+    End Sub
+
+    ''' <summary>
+    ''' Runs body on an Office thread with the PowerPoint add-in connected to a presentation of one blank
+    ''' slide (body gets its iGlobal and the slide) and the Excel add-in connected to the Excel that the
+    ''' PowerPoint add-in starts (mDOM.ExcelIsRunning), signed in; all is let go after.
+    ''' </summary>
+    Friend Sub RunWithExcel(body As Action(Of iGlobal, PowerPoint.Slide, Excel.Application))
+        Run(Sub()
+                Dim custom As Array = New Object() {}
+                StandInSignIn.SignIn("jdoe", "123456")
+                Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                    settings.SetValue("DisableOfficeCache", 1)
+                End Using
+                OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
+                ' Under Mono the Excel add-in's libraries must load before the PowerPoint add-in
+                ' touches the WPF assemblies Mono lacks: the Excel add-in is started once first.
+                Dim firstAddin As New OfficeAddinClass()
+                firstAddin.OnConnection(New Excel.Application(), ext_ConnectMode.ext_cm_Startup, firstAddin, custom)
+                firstAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+
+                Dim ppt As New PowerPoint.Application()
+                Dim slide = ppt.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+                Dim pptAddin As New OfficeAddinClass()
+                pptAddin.OnConnection(ppt, ext_ConnectMode.ext_cm_Startup, pptAddin, custom)
+                Dim handler As iGlobal = Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(ppt, "RalroMexPowerPoint.GetDMCoiHandler")
+                mDOM.ExcelIsRunning(True, False)
+                Dim excel As Excel.Application = mXLA.GetOpenXL(False)
+                Dim excelAddin As New OfficeAddinClass()
+                excelAddin.OnConnection(excel, ext_ConnectMode.ext_cm_Startup, excelAddin, custom)
+                Try
+                    body(handler, slide, excel)
+                Finally
+                    excelAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    pptAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+                    Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+                        settings.DeleteValue("DisableOfficeCache", False)
+                    End Using
+                    StandInSignIn.SignOut()
+                End Try
+            End Sub)
     End Sub
 
 End Module

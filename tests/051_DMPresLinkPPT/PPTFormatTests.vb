@@ -14,25 +14,12 @@ Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 ''' </summary>
 <Collection("PowerPoint")>
 Public Class PPTFormatTests
-    Implements IDisposable
+    Inherits ConnectedPowerPoint
 
-    Private ReadOnly _addin As New OfficeAddinClass()
-    Private ReadOnly _ppt As New PowerPoint.Application()
-    Private ReadOnly _presentation As PowerPoint.Presentation
     Private ReadOnly _slide As PowerPoint.Slide
-    Private _custom As Array = New Object() {}
 
     Public Sub New()
-        StandInSignIn.SignIn("jdoe", "123456")
-        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-        _presentation = _ppt.Presentations.Add()
-        _addin.OnConnection(_ppt, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
         _slide = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
-        StandInSignIn.SignOut()
     End Sub
 
     Private Function SelectTwoShapes() As PowerPoint.Shape()

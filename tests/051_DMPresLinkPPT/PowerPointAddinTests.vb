@@ -15,30 +15,7 @@ Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 ''' </summary>
 <Collection("PowerPoint")>
 Public Class PowerPointAddinTests
-    Implements IDisposable
-
-    Private ReadOnly _addin As New OfficeAddinClass()
-    Private ReadOnly _ppt As New PowerPoint.Application()
-    Private ReadOnly _presentation As PowerPoint.Presentation
-    Private _custom As Array = New Object() {}
-
-    Public Sub New()
-        StandInSignIn.SignIn("jdoe", "123456")
-        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
-            settings.SetValue("DisableOfficeCache", 1)
-        End Using
-        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-        _presentation = _ppt.Presentations.Add()
-        _addin.OnConnection(_ppt, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
-        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
-            settings.DeleteValue("DisableOfficeCache", False)
-        End Using
-        StandInSignIn.SignOut()
-    End Sub
+    Inherits ConnectedPowerPoint
 
     Private Function Submit(actionID As String) As Object
         Return Global.DMCoiCom.Globals.CoiLib.SubmitGeneralEvent(_ppt, actionID)

@@ -15,29 +15,12 @@ Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 ''' </summary>
 <Collection("PowerPoint")>
 Public Class ShapeToolsTests
-    Implements IDisposable
+    Inherits ConnectedPowerPoint
 
-    Private ReadOnly _addin As New OfficeAddinClass()
-    Private ReadOnly _ppt As New PowerPoint.Application()
     Private ReadOnly _slide As PowerPoint.Slide
-    Private _custom As Array = New Object() {}
 
     Public Sub New()
-        StandInSignIn.SignIn("jdoe", "123456")
-        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
-            settings.SetValue("DisableOfficeCache", 1)
-        End Using
-        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-        _slide = _ppt.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
-        _addin.OnConnection(_ppt, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
-        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
-            settings.DeleteValue("DisableOfficeCache", False)
-        End Using
-        StandInSignIn.SignOut()
+        _slide = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
     End Sub
 
     Private Function AddBox(left As Single, top As Single, width As Single, height As Single) As PowerPoint.Shape

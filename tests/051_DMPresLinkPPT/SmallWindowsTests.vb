@@ -13,24 +13,7 @@ Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 ''' </summary>
 <Collection("PowerPoint")>
 Public Class SmallWindowsTests
-    Implements IDisposable
-
-    Private ReadOnly _addin As New OfficeAddinClass()
-    Private ReadOnly _ppt As New PowerPoint.Application()
-    Private ReadOnly _presentation As PowerPoint.Presentation
-    Private _custom As Array = New Object() {}
-
-    Public Sub New()
-        StandInSignIn.SignIn("jdoe", "123456")
-        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-        _presentation = _ppt.Presentations.Add()
-        _addin.OnConnection(_ppt, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
-        StandInSignIn.SignOut()
-    End Sub
+    Inherits ConnectedPowerPoint
 
     <Fact>
     Public Sub ManageNamesFiltersTheShapesByFirstAndLastNameAndOKRenamesTheSelectedOnes()
