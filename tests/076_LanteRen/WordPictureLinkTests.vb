@@ -14,32 +14,21 @@ Imports Word = Microsoft.Office.Interop.Word
 ''' </summary>
 <Collection("Word")>
 Public Class WordPictureLinkTests
-    Implements IDisposable
+    Inherits ConnectedWord
 
-    Private ReadOnly _addin As New OfficeAddinClass()
-    Private ReadOnly _word As New Word.Application()
-    Private ReadOnly _document As Word.Document
-    Private ReadOnly _global As New iGlobalBase()
     Private ReadOnly _workbook As Excel.Workbook
-    Private _custom As Array = New Object() {}
 
     Public Sub New()
-        StandInSignIn.SignIn("jdoe", "123456")
-        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-        _document = _word.Documents.Add()
-        _document.Content.Text = "Net sales by region:"
-        _addin.OnConnection(_word, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
         Dim xl As Excel.Application = mXLA.GetXL(True)
         _workbook = xl.Workbooks.Add()
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         Dim xl As Excel.Application = mXLA.GetXL(False)
         Do While xl.Workbooks.Count > 0
             xl.Workbooks(1).Close(False)
         Loop
-        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
-        StandInSignIn.SignOut()
+        MyBase.Dispose()
     End Sub
 
     <Fact>

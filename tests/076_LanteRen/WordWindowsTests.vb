@@ -13,25 +13,7 @@ Imports Word = Microsoft.Office.Interop.Word
 ''' </summary>
 <Collection("Word")>
 Public Class WordWindowsTests
-    Implements IDisposable
-
-    Private ReadOnly _addin As New OfficeAddinClass()
-    Private ReadOnly _word As New Word.Application()
-    Private ReadOnly _document As Word.Document
-    Private _custom As Array = New Object() {}
-
-    Public Sub New()
-        StandInSignIn.SignIn("jdoe", "123456")
-        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-        _document = _word.Documents.Add()
-        _document.Content.Text = "Net sales by region:"
-        _addin.OnConnection(_word, ext_ConnectMode.ext_cm_Startup, _addin, _custom)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
-        StandInSignIn.SignOut()
-    End Sub
+    Inherits ConnectedWord
 
     <Fact>
     Public Sub ResizeTableFirstColumnStartsAtTheWidthOfTheTablesTypeAndGivesItOrFitsTheText()
