@@ -9,35 +9,22 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Security.Cryptography;
 using System.Text;
-using System.Threading;
 using Newtonsoft.Json.Linq;
 
 namespace ContributionServer
 {
-    public class ContributionServer : IDisposable
+    public class ContributionServer : LocalHttpServer.LocalHttpServer
     {
-        private readonly HttpListener _listener = new HttpListener();
-
-        /// <summary>
-        /// The server's address, ending with a slash.
-        /// </summary>
-        public string Url { get; private set; }
-
         /// <summary>
         /// The folder holding the contributions.
         /// </summary>
         public string Folder { get; private set; }
 
-        private ContributionServer(string folder, int port)
+        private ContributionServer(string folder, int port) : base(port)
         {
             Folder = folder;
-            Url = "http://localhost:" + port + "/";
-            _listener.Prefixes.Add(Url);
-            _listener.Start();
-            new Thread(Serve) { IsBackground = true, Name = "ContributionServer" }.Start();
         }
 
         /// <summary>
@@ -47,8 +34,8 @@ namespace ContributionServer
         public static ContributionServer Start(int port = 0)
         {
             var folder = Path.Combine(Path.GetTempPath(), "contributions-" + Guid.NewGuid().ToString("N"));
-            Copy(DataFolder(), folder);
-            return new ContributionServer(folder, port == 0 ? FreePort() : port);
+            Copy(DataFolder("ContributionServer"), folder);
+            return new ContributionServer(folder, port);
         }
 
         public static void Main(string[] args)
@@ -60,37 +47,13 @@ namespace ContributionServer
             }
         }
 
-        public void Dispose()
+        public override void Dispose()
         {
-            _listener.Close();
+            base.Dispose();
             Directory.Delete(Folder, true);
         }
 
-        private void Serve()
-        {
-            while (_listener.IsListening)
-            {
-                HttpListenerContext context;
-                try
-                {
-                    context = _listener.GetContext();
-                }
-                catch (Exception)
-                {
-                    return;
-                }
-                try
-                {
-                    Answer(context);
-                }
-                catch (Exception e)
-                {
-                    Reply(context.Response, 500, Encoding.UTF8.GetBytes(e.Message));
-                }
-            }
-        }
-
-        private void Answer(HttpListenerContext context)
+        protected override void Answer(HttpListenerContext context)
         {
             var request = context.Request;
             var path = request.Url.AbsolutePath.TrimStart('/');
@@ -185,14 +148,6 @@ namespace ContributionServer
                 return BitConverter.ToString(md5.ComputeHash(stream)).Replace("-", "").ToLowerInvariant();
         }
 
-        private static void Reply(HttpListenerResponse response, int status, byte[] body)
-        {
-            response.StatusCode = status;
-            response.ContentLength64 = body.Length;
-            response.OutputStream.Write(body, 0, body.Length);
-            response.Close();
-        }
-
         private static void Copy(string from, string to)
         {
             Directory.CreateDirectory(to);
@@ -202,30 +157,6 @@ namespace ContributionServer
                 Copy(directory, Path.Combine(to, Path.GetFileName(directory)));
             foreach (var file in Directory.GetFiles(from))
                 File.Copy(file, Path.Combine(to, Path.GetFileName(file)));
-        }
-
-        private static int FreePort()
-        {
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            var port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
-            return port;
-        }
-
-        /// <summary>
-        /// BELREVO_STUB_DATA names the data folder, else the first stubs/data above the running program.
-        /// </summary>
-        private static string DataFolder()
-        {
-            var root = Environment.GetEnvironmentVariable("BELREVO_STUB_DATA");
-            for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); string.IsNullOrEmpty(root) && dir != null; dir = dir.Parent)
-            {
-                var candidate = Path.Combine(dir.FullName, "stubs", "data");
-                if (Directory.Exists(candidate))
-                    root = candidate;
-            }
-            return Path.Combine(root ?? string.Empty, "ContributionServer");
         }
     }
 }

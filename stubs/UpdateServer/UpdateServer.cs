@@ -9,30 +9,18 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Text;
-using System.Threading;
 using Newtonsoft.Json.Linq;
 
 namespace UpdateServer
 {
-    public class UpdateServer : IDisposable
+    public class UpdateServer : LocalHttpServer.LocalHttpServer
     {
-        private readonly HttpListener _listener = new HttpListener();
         private readonly string _folder;
 
-        /// <summary>
-        /// The server's address, ending with a slash.
-        /// </summary>
-        public string Url { get; private set; }
-
-        private UpdateServer(string folder, int port)
+        private UpdateServer(string folder, int port) : base(port)
         {
             _folder = folder;
-            Url = "http://localhost:" + port + "/";
-            _listener.Prefixes.Add(Url);
-            _listener.Start();
-            new Thread(Serve) { IsBackground = true, Name = "UpdateServer" }.Start();
         }
 
         /// <summary>
@@ -40,7 +28,7 @@ namespace UpdateServer
         /// </summary>
         public static UpdateServer Start(int port = 0, string folder = null)
         {
-            return new UpdateServer(folder ?? DataFolder(), port == 0 ? FreePort() : port);
+            return new UpdateServer(folder ?? DataFolder("UpdateServer"), port);
         }
 
         public static void Main(string[] args)
@@ -52,36 +40,7 @@ namespace UpdateServer
             }
         }
 
-        public void Dispose()
-        {
-            _listener.Close();
-        }
-
-        private void Serve()
-        {
-            while (_listener.IsListening)
-            {
-                HttpListenerContext context;
-                try
-                {
-                    context = _listener.GetContext();
-                }
-                catch (Exception)
-                {
-                    return;
-                }
-                try
-                {
-                    Answer(context);
-                }
-                catch (Exception e)
-                {
-                    Reply(context.Response, 500, Encoding.UTF8.GetBytes(e.Message));
-                }
-            }
-        }
-
-        private void Answer(HttpListenerContext context)
+        protected override void Answer(HttpListenerContext context)
         {
             var path = Uri.UnescapeDataString(context.Request.Url.AbsolutePath.TrimStart('/'));
             if (string.Equals(path, "RetirementCheck.aspx", StringComparison.OrdinalIgnoreCase))
@@ -117,38 +76,6 @@ namespace UpdateServer
         {
             Version current, bound;
             return Version.TryParse(version, out current) && Version.TryParse(limit, out bound) && current < bound;
-        }
-
-        private static void Reply(HttpListenerResponse response, int status, byte[] body)
-        {
-            response.StatusCode = status;
-            response.ContentLength64 = body.Length;
-            response.OutputStream.Write(body, 0, body.Length);
-            response.Close();
-        }
-
-        private static int FreePort()
-        {
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            var port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
-            return port;
-        }
-
-        /// <summary>
-        /// BELREVO_STUB_DATA names the data folder, else the first stubs/data above the running program.
-        /// </summary>
-        private static string DataFolder()
-        {
-            var root = Environment.GetEnvironmentVariable("BELREVO_STUB_DATA");
-            for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); string.IsNullOrEmpty(root) && dir != null; dir = dir.Parent)
-            {
-                var candidate = Path.Combine(dir.FullName, "stubs", "data");
-                if (Directory.Exists(candidate))
-                    root = candidate;
-            }
-            return Path.Combine(root ?? string.Empty, "UpdateServer");
         }
     }
 }
