@@ -31,8 +31,7 @@ Module mMenus
     ''' The user's HideLinkedSlides setting: linked slides (PowerPoint sources) are not offered.
     ''' </summary>
     Public Function HideLinkedSlides() As Boolean
-        Dim value As String = oDMVBLib.iProduct.DMProductGetRegKeyValueStr(gcRegHideLinkedSlides, False, oDMVBLib.iConst.dmProductCodeNamesPresLinkPPT, CInt(DMUtilities.Win.HKEY_CURRENT_USER))
-        Return If(IsNumeric(value), CInt(value) <> 0, String.Equals(value, "True", StringComparison.OrdinalIgnoreCase))
+        Return mPL.BoolSetting(gcRegHideLinkedSlides, False)
     End Function
 
 	#End Region 'Methods

@@ -198,7 +198,7 @@ Module mPL
 
     ' The settings below live beside the others under the PresLink PowerPoint product key, under
     ' mConst's names; a value never written reads as the stated default ("1"/"0" or "True"/"False").
-    Private Function BoolSetting(vName As String, vDefault As Boolean) As Boolean
+    Friend Function BoolSetting(vName As String, vDefault As Boolean) As Boolean
         Dim value As String = StrSetting(vName)
         Dim result As Boolean
         If IsNumeric(value) Then Return CInt(value) <> 0
