@@ -236,7 +236,7 @@ namespace BelreVo.Interop.BelreVoApp
         /// <summary>
         /// BELREVO_STUB_DATA names the data folder, else the first stubs/data above the running program.
         /// </summary>
-        internal static string DataDirectory
+        public static string DataDirectory
         {
             get
             {

@@ -1,14 +1,28 @@
 // Stand-in for the maker's sign-in and user information service (BelreVoUserInfo), which this
-// program cannot reach. Nobody is signed in: a test's own call to StandInSignIn.SignIn sets a user.
+// program cannot reach. The user is the one the workstation has signed in, as the workstation
+// stand-in keeps it (stubs/data/BelreVoApp/signedin.json: UserName and Serial; no file, nobody);
+// a test's own call to StandInSignIn.SignIn or SignOut changes it for the process.
+using System.IO;
 using System.Runtime.InteropServices;
+using BelreVo.Interop.BelreVoApp;
+using Newtonsoft.Json.Linq;
 
 namespace BelreVo.Interop.BelreVoUserInfo
 {
     /// <summary>
-    /// The signed-in user of the stand-in. Only a test's own call signs in.
+    /// The signed-in user of the stand-in: the workstation's, until a test's own call changes it.
     /// </summary>
     public static class StandInSignIn
     {
+        static StandInSignIn()
+        {
+            var file = Path.Combine(StandInWorkstation.DataDirectory, "signedin.json");
+            if (!File.Exists(file))
+                return;
+            var user = JObject.Parse(File.ReadAllText(file));
+            SignIn((string)user["UserName"], (string)user["Serial"]);
+        }
+
         public static string UserName { get; private set; }
         public static string Serial { get; private set; }
         public static bool IsSignedIn => UserName != null;

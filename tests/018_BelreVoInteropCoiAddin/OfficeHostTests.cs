@@ -72,14 +72,12 @@ namespace BelreVo.Interop.CoiAddin.Tests
         }
     }
 
-    public class SignedOutTests
+    /// <summary>
+    /// OfficeHost started as the README starts it, in a process of its own, reading the given lines.
+    /// </summary>
+    public class StartTests
     {
-        /// <summary>
-        /// As the README starts it: without a signed-in user the user's rights are unknown, so the
-        /// menus are empty and every command is refused.
-        /// </summary>
-        [Fact]
-        public void WithNobodySignedInTheRibbonIsEmptyAndCommandsAreRefused()
+        private static string StartOfficeHost(string input, string dataFolder = null)
         {
             var start = new ProcessStartInfo("mono", "OfficeHost.exe excel")
             {
@@ -88,15 +86,49 @@ namespace BelreVo.Interop.CoiAddin.Tests
                 RedirectStandardInput = true,
                 RedirectStandardOutput = true
             };
+            if (dataFolder != null)
+                start.EnvironmentVariables["BELREVO_STUB_DATA"] = dataFolder;
             using (var officeHost = Process.Start(start))
             {
-                officeHost.StandardInput.WriteLine("PreInit.InitializeWinForms");
+                officeHost.StandardInput.Write(input);
                 officeHost.StandardInput.Close();
                 var output = officeHost.StandardOutput.ReadToEnd();
                 officeHost.WaitForExit();
+                return output;
+            }
+        }
+
+        /// <summary>
+        /// The user the workstation has signed in sees the ribbon pruned for that user's rights, and a
+        /// command of it runs.
+        /// </summary>
+        [Fact]
+        public void TheWorkstationsUserSeesTheRibbonAndRunsACommand()
+        {
+            var output = StartOfficeHost("Sidebar.ToggleVisibility\n");
+
+            Assert.Contains("button Sidebar.ToggleVisibility \"Sidebar\" (command)", output);
+            Assert.Contains("Sidebar.ToggleVisibility: clicked", output);
+        }
+
+        /// <summary>
+        /// A workstation that has nobody signed in (its data holds no user): the user's rights are
+        /// unknown, so the menus are empty and every command is refused.
+        /// </summary>
+        [Fact]
+        public void WithNobodySignedInTheRibbonIsEmptyAndCommandsAreRefused()
+        {
+            var workstation = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()));
+            try
+            {
+                var output = StartOfficeHost("PreInit.InitializeWinForms\n", workstation.FullName);
 
                 Assert.Contains("Ribbon: none", output);
                 Assert.Contains("PreInit.InitializeWinForms: refused", output);
+            }
+            finally
+            {
+                workstation.Delete(true);
             }
         }
     }

@@ -57,6 +57,8 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting.Tests
         [Fact]
         public void OfflineTheRefreshIsRefusedInTheLogTree()
         {
+            StandInSignIn.SignOut();
+
             IteratorHandlerViewModel.Run("Refresh Selection");
 
             Assert.Empty(_director.Submitted);

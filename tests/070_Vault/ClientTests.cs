@@ -111,6 +111,7 @@ namespace Vault.Tests
         [Fact]
         public void SignedOutRequestsFailAndTagLookupThrows()
         {
+            StandInSignIn.SignOut();
             var response = _client.SendRequest(new GetRequest("Report", false));
             Assert.False(response.Success);
             Assert.Equal(401, response.ErrorCode);
