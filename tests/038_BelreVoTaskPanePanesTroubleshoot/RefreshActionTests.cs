@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using BelreVo.Interop.BelreVoUserInfo;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
@@ -11,7 +12,8 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting.Tests
 {
     /// <summary>
     /// The troubleshooting pane's refresh actions go to the director's queue as COI actions while
-    /// the user is connected; otherwise the pane's log tree says why nothing ran.
+    /// the user is connected; otherwise the pane's log tree says why nothing ran. The pane's
+    /// iterator runs the refresh picked in its list as often as its box says, timing each run.
     /// </summary>
     public class RefreshActionTests : IDisposable
     {
@@ -62,5 +64,25 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting.Tests
             Assert.Empty(_director.Submitted);
             Assert.Contains("ERROR: Action requires BelreVo connection", TreeLogViewModel.ToString());
         }
+    
+        [Fact]
+        public void TheIteratorRunsThePickedRefreshAsOftenAsAskedAndTimesEachRun() => Sta.Run(() =>
+        {
+            Globals.InitializeOfficeApplication(new Microsoft.Office.Interop.Excel.ApplicationClass());
+            StandInSignIn.SignIn("jdoe", "123456");
+            var iterator = new IteratorViewModel();
+
+            iterator.RunSelected();
+            Assert.Empty(_director.Submitted);
+
+            iterator.SelectedIteratorType = iterator.AllIteratorTypes.Single(item => item.Label == "Refresh Workbook");
+            iterator.Iterations = "2";
+            iterator.RunSelected();
+
+            Assert.Equal(new[] { "HarmonizedRefresh.Workbook", "HarmonizedRefresh.Workbook" }, _director.Submitted);
+            var log = TreeLogViewModel.ToString();
+            Assert.Contains("Iteration #2", log);
+            Assert.Contains("Average", log);
+        });
     }
 }
