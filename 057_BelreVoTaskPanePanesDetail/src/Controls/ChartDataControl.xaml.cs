@@ -98,6 +98,18 @@ namespace BelreVo.TaskPane.Panes.Detail.Controls
             }
         }
 
+        /// <summary>
+        /// The columns are named by the chart's column ids, such as "CUSTOM Y(0)", which read as no
+        /// binding path; each column reads its cell by its id instead.
+        /// </summary>
+        private void DataGrid_AutoGeneratingColumn(object sender, DataGridAutoGeneratingColumnEventArgs e)
+        {
+            if (e.Column is DataGridBoundColumn column)
+            {
+                column.Binding = new System.Windows.Data.Binding("[" + e.PropertyName + "]");
+            }
+        }
+
         private void DataGrid_PreviewKeyDown(object sender, KeyEventArgs e)
         {
             // Without a view model or undo handler, all keys go through to the grid unchanged.
