@@ -1,8 +1,11 @@
 #region Using Directives
 
+using System;
 using System.Windows;
 using System.Windows.Controls;
+using System.Windows.Input;
 
+using BelreVo.TaskPane.FuelService;
 using BelreVo.TaskPane.Lib;
 
 #endregion
@@ -21,9 +24,23 @@ namespace BelreVo.TaskPane.Panes.Debug.Controls
         /// </summary>
         public FuelServiceLogControl()
         {
-            // The layout is an empty grid, and the control does nothing beyond loading its XAML.
             InitializeComponent();
+
+            // Requests are reported on the thread that made them; the list is read again on the
+            // control's own.
+            ServiceHistoryLogger.ServiceRequestReported += (sender, e) => Dispatcher.BeginInvoke(new Action(HistoryList.Items.Refresh));
         }
         #endregion
+
+        /// <summary>
+        /// Shows the request that was double clicked and the service's answer in a log viewer.
+        /// </summary>
+        private void HistoryList_MouseDoubleClick(object sender, MouseButtonEventArgs e)
+        {
+            if (HistoryList.SelectedItem is ServiceHistoryRecord record)
+            {
+                new FuelServiceLogViewer(record.Request + Environment.NewLine + Environment.NewLine + record.Result.Result).Show();
+            }
+        }
     }
 }
