@@ -141,6 +141,8 @@ Public Class HotkeyData
                 Dim hotkeysDictionary = New Dictionary(Of String, HotkeyModel)
                 Dim mapping = Mappings
                 Dim vActions = Actions
+                ' The key definitions of the region, read on first use.
+                Dim vKeys As iKeyCollection = (New iHotKeys).GetKeys()
 
                 For Each vMap In mapping
                     Dim vActionItem As ActionModel = Nothing
@@ -149,7 +151,7 @@ Public Class HotkeyData
                     If (vActionItem IsNot Nothing) Then
                         ' DefaultKey keeps the original mapping key, which SaveChangedMappings
                         ' later writes under.
-                        Dim vHotkeyItem = New HotkeyModel(vActionItem) With {.DefaultKey = vMap.Key, .HotKey = vMap.Key, .IsAdmin = gKeyCollection.IsAdminKey(vMap.Key)}
+                        Dim vHotkeyItem = New HotkeyModel(vActionItem) With {.DefaultKey = vMap.Key, .HotKey = vMap.Key, .IsAdmin = vKeys.IsAdminKey(vMap.Key)}
                         hotkeysDictionary.Add(vMap.Key, vHotkeyItem)
                     End If
                 Next

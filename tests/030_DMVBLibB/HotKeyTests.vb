@@ -46,8 +46,8 @@ Public Class HotKeyTests
     End Sub
 
     <Fact>
-    Public Sub WithoutKeyDefinitionsTheHotKeysCannotBeRead()
+    Public Sub TheKeyDefinitionsAreReadWhenTheHotKeysFirstNeedThem()
         mDOM.gKeyCollection = Nothing
-        Assert.Throws(Of ApplicationException)(Function() New HotkeyCollection())
+        Assert.True(New HotkeyCollection().Item("Ctrl+Shift+P").IsAdmin)
     End Sub
 End Class
