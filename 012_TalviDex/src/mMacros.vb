@@ -40,7 +40,7 @@ Module mMacros
             End If
             ' An Integer defaulting to Nothing is 0, so an explicit 0 also falls back to the
             ' setting. If the setting is also 0, the sub exits before dividing.
-            If denominator = Nothing Then denominator = mDOM.UserSettings.QuickDivideDefaultValue
+            If denominator = Nothing Then denominator = LoadedUserSettings().QuickDivideDefaultValue
             If denominator = Nothing Then
                 Exit Sub
             End If
@@ -58,7 +58,7 @@ Module mMacros
                 Exit Sub
             End If
             ' As in QuickDivide, 0 means "use the setting", and a zero setting exits.
-            If multiplier = Nothing Then multiplier = mDOM.UserSettings.QuickMultiplyDefaultValue
+            If multiplier = Nothing Then multiplier = LoadedUserSettings().QuickMultiplyDefaultValue
             If multiplier = Nothing Then
                 Exit Sub
             End If

@@ -76,12 +76,12 @@ Module mReadWrite
     Private Const dmStylesNode As String = "Styles"
 
     'Default Modeling Tools Settings
-    Private Const DefaultQuickMultiplyValue As Integer = 10
+    Friend Const DefaultQuickMultiplyValue As Integer = 10
     ''' <summary>
     ''' These defaults apply only when the matching element is absent, not when it is present but
     ''' empty or invalid.
     ''' </summary>
-    Private Const DefaultQuickDivideValue As Integer = 10
+    Friend Const DefaultQuickDivideValue As Integer = 10
     Private Const DefaultHistoricalValue As Integer = 3
     Private Const DefaultProjectedValue As Integer = 5
     Private Const DefaultSumBarValue As Boolean = True

@@ -279,6 +279,20 @@ Partial Module mReadWriteModern
     End Sub
 
     ''' <summary>
+    ''' The values quick multiply and quick divide use when no value is given: the store's number,
+    ''' else mReadWrite's default (10) when the store has none.
+    ''' </summary>
+    Private Sub RetrieveQuickMultiplyDivideSettings(vUserSettings As cUserSettings)
+        Try
+            vUserSettings.QuickMultiplyDefaultValue = CInt(If(GetSettingFromDatabase(dmQuickMultiplyDefaultValueNode), CStr(DefaultQuickMultiplyValue)))
+            vUserSettings.QuickDivideDefaultValue = CInt(If(GetSettingFromDatabase(dmQuickDivideDefaultValueNode), CStr(DefaultQuickDivideValue)))
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
+
+    End Sub
+
+    ''' <summary>
     ''' Defaults are restored before loading, so the returned settings reflect the reset store
     ''' rather than the previous user values.
     ''' </summary>
@@ -299,6 +313,7 @@ Partial Module mReadWriteModern
         RetrieveSmartFormulaRowSpacingSettings(vUserSettings)
         RetrieveSmartFormulaColumnSpacingSettings(vUserSettings)
         RetrievePasteRowColumnInfoSettings(vUserSettings)
+        RetrieveQuickMultiplyDivideSettings(vUserSettings)
         vUserSettings.IndentToggle = LoadLongToggleFromDatabase("IndentToggle")
         vUserSettings.RightIndentToggle = LoadLongToggleFromDatabase("RightIndentToggle")
         vUserSettings.RowHeightToggle = LoadLongToggleFromDatabase("RowHeightToggle")
