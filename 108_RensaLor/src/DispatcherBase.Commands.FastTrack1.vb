@@ -303,7 +303,7 @@ Partial Public Class DispatcherBase
 
     Public Overridable Sub ApplyIndentToggle()
         Dim st As New iDMState
-        FastTrackDispatcher.ToggleSign()
+        FastTrackDispatcher.ApplyLongToggle("IndentToggle")
         st.Dispose()
     End Sub
 

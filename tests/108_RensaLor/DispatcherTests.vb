@@ -11,7 +11,8 @@ Imports Excel = Microsoft.Office.Interop.Excel
 ''' RensaLor's dispatcher in the stand-in Excel, connected as Office (OfficeHost) connects the
 ''' add-in: the director creates its COI component (RensaLor.Dispatcher, registered in HookKeys.reg),
 ''' which loads the products, and routes the RalroMexExcel actions to it. Every step runs on Excel's
-''' thread.
+''' thread. The settings are the defaults installed beside the program (named in the user's
+''' OnlineComponents.ini): the settings server does not run.
 ''' </summary>
 Public Class DispatcherTests
     Implements IClassFixture(Of ExcelThread), IDisposable
@@ -21,11 +22,15 @@ Public Class DispatcherTests
     Private _excel As Excel.Application
     Private _sheet As Excel.Worksheet
     Private _custom As Array = New Object() {}
+    Private ReadOnly _dataFolder As String = Path.Combine(Path.GetTempPath(), "RensaLor.Tests." & Guid.NewGuid().ToString("N"))
 
     Public Sub New(thread As ExcelThread)
         _thread = thread
         _thread.Run(Sub()
                         StandInSignIn.SignIn("jdoe", "123456")
+                        Directory.CreateDirectory(_dataFolder)
+                        File.WriteAllLines(Path.Combine(_dataFolder, "OnlineComponents.ini"), {"[83A4CDF8-30C2-44E7-82A9-2F0E078CD468]", "PATH=RalroMexDefaultSettings.json"})
+                        Registry.SetValue("HKEY_CURRENT_USER\Software\BelreVo\FileLocations", "BelreVoDir", _dataFolder)
                         Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
                             settings.SetValue("DisableOfficeCache", 1)
                         End Using
@@ -44,6 +49,10 @@ Public Class DispatcherTests
                             settings.DeleteValue("DisableOfficeCache", False)
                         End Using
                         StandInSignIn.SignOut()
+                        Using locations = Registry.CurrentUser.CreateSubKey("Software\BelreVo\FileLocations")
+                            locations.DeleteValue("BelreVoDir", False)
+                        End Using
+                        Directory.Delete(_dataFolder, True)
                     End Sub)
     End Sub
 
@@ -89,6 +98,41 @@ Public Class DispatcherTests
                         Post("RalroMexExcel.ToggleSign")
 
                         Assert.Equal(-5.0, CDbl(_sheet.Range("A1").Value))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub QuickDivideAndMultiplyUseTheSettingsValueWhenTheSettingsAreNotLoadedYet()
+        _thread.Run(Sub()
+                        TalviDex.mDOM.UserSettings = Nothing
+                        _sheet.Range("A1").Value = 50
+                        _sheet.Range("A1").Select()
+
+                        Post("RalroMexExcel.QuickDivide")
+                        Assert.Equal(5.0, CDbl(_sheet.Range("A1").Value))
+
+                        Post("RalroMexExcel.QuickMultiply")
+                        Assert.Equal(50.0, CDbl(_sheet.Range("A1").Value))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheIndentToggleStepsTheSelectionToItsNextIndent()
+        _thread.Run(Sub()
+                        TalviDex.mDOM.UserSettings = New TalviDex.cUserSettings With {.IndentToggle = New TalviDex.cLongToggle()}
+                        For Each lIndent In {0, 2, 4}
+                            TalviDex.mDOM.UserSettings.IndentToggle.Settings.Add(lIndent)
+                            TalviDex.mDOM.UserSettings.IndentToggle.LookFors.Add(lIndent)
+                        Next
+                        _sheet.Range("A1:A2").Value = 5
+                        _sheet.Range("A1:A2").Select()
+
+                        Post("RalroMexExcel.ApplyIndentToggle")
+                        Assert.Equal(2, CInt(_sheet.Range("A2").IndentLevel))
+                        Assert.Equal(5.0, CDbl(_sheet.Range("A1").Value))
+
+                        Post("RalroMexExcel.ApplyIndentToggle")
+                        Assert.Equal(4, CInt(_sheet.Range("A1").IndentLevel))
                     End Sub)
     End Sub
 
