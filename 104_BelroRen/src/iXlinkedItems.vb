@@ -319,6 +319,7 @@ Partial Public Class iXlinkedItems : Implements IXLinkItemsEventHandlersEnhanced
   End Sub
 
   Public Sub HelpClick(winHwnd As Integer) Implements IXLinkItemsEventHandlers.HelpClick
+    DMVBLibB.OnlineAssistantConnector.LaunchOnlineHelp(dmXLinkOnlineHelpModule, dmXLinkOnlineHelpTopicLIW)
   End Sub
 
   Public Sub SelectAll() Implements IXLinkItemsEventHandlers.SelectAll
