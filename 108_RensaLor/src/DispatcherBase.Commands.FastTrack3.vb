@@ -211,8 +211,14 @@ Partial Public Class DispatcherBase
         LogCommandWithoutLogic("ResizeChartToCurrentSpace")
     End Sub
 
+    ''' <summary>
+    ''' The active chart takes the export size of the settings (ExportWidth, ExportHeight and
+    ''' ExportUnits, the names Word's add-in gives its export sizing too), as for PowerPoint.
+    ''' </summary>
     Public Overridable Sub ResizeChartToWordPL()
-        LogCommandWithoutLogic("ResizeChartToWordPL")
+        Dim st As New iDMState
+        PresLinkDispatcher.ResizeChartToPPTPL()
+        st.Dispose()
     End Sub
 
     ' --- overridden in Dispatcher.vb ---
@@ -328,8 +334,18 @@ Partial Public Class DispatcherBase
         st.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' Brings up the workstation through its API, as LEO's ACTIVATE_FENDEMEX does; a workstation
+    ''' that does not run is logged.
+    ''' </summary>
     Public Overridable Sub LaunchBelreVo()
-        LogCommandWithoutLogic("LaunchBelreVo")
+        Try
+            Dim lWorkstation As BelreVo.Interop.BelreVo_API.IBelreVo4 = Nothing
+            BelreVo.Utilities.Atlas.FendemexApi.RenewFendemexReference(lWorkstation, dmCompany)
+            lWorkstation.ActivateFENDEMEX()
+        Catch ex As Exception
+            EvtaTra.Utilities.Logger.LogError("LaunchBelreVo: " & ex.Message)
+        End Try
     End Sub
 
     Public Overridable Sub InsertActiveGraph()

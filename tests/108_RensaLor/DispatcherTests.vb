@@ -137,6 +137,25 @@ Public Class DispatcherTests
     End Sub
 
     <Fact>
+    Public Sub LaunchingTheWorkstationReachesItThroughItsApiAndLogsOneThatDoesNotRun()
+        Dim program = Path.Combine(_dataFolder, "fendemex32")
+        File.Copy("/bin/sleep", program)
+        _thread.Run(Sub()
+                        Dim log = Path.Combine(_dataFolder, "Logs", "Atlas.log")
+                        Post("RalroMexExcel.LaunchBelreVo")
+                        Assert.Contains("LaunchBelreVo: The workstation is not running", File.ReadAllText(log))
+
+                        Using workstation = Process.Start(New ProcessStartInfo(program, "600") With {.UseShellExecute = False})
+                            File.Delete(log)
+                            Post("RalroMexExcel.LaunchBelreVo")
+                            workstation.Kill()
+                            workstation.WaitForExit()
+                        End Using
+                        Assert.DoesNotContain("The workstation is not running", If(File.Exists(log), File.ReadAllText(log), ""))
+                    End Sub)
+    End Sub
+
+    <Fact>
     Public Sub APresLinkCheckAnswersThroughTheEventsReturnValue()
         _thread.Run(Sub()
                         _sheet.Range("A1:C1").Select()
