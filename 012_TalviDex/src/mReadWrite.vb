@@ -163,6 +163,15 @@ Module mReadWrite
     End Function
 
     ''' <summary>
+    ''' The settings a preferences file holds (as SaveUserSettings writes one); Nothing when it can't
+    ''' be read as one.
+    ''' </summary>
+    Public Function LoadUserSettings(ByVal vFileFullName As String) As cUserSettings
+        If oDMVBLib.iXML(0).GetTopXMLNode(vFileFullName) Is Nothing Then Return Nothing
+        Return LoadUserSettingsFromXML()
+    End Function
+
+    ''' <summary>
     ''' Reads from the document already held by iXML(0); this function opens no file. Any exception
     ''' is logged as a warning and Nothing is returned, so callers get either a fully read object or
     ''' Nothing, never a partly filled one. Exceptions include a missing required node and a value
@@ -683,6 +692,8 @@ Module mReadWrite
             Dim vStyle As cStyle = vStyles.Item(vStyleNode.Value)
             If vStyle IsNot Nothing Then vStyleToggle.Styles.Add(vStyle)
         Next
+        ' Reading its Name made the toggle element the cursor: back up to UserSettings.
+        oDMVBLib.iXML(0).WNode("", vUp:=True)
         Return vStyleToggle
     End Function
 
@@ -700,6 +711,7 @@ Module mReadWrite
         For Each vLookForNode As Xml.Linq.XElement In vNode.Descendants("LookFor")
             vLongToggle.LookFors.Add(CInt(vLookForNode.Value))
         Next
+        oDMVBLib.iXML(0).WNode("", vUp:=True)
         Return vLongToggle
     End Function
 

@@ -37,8 +37,8 @@ Partial Public Class iKeyCollection
             Dim vKeyExcel As Boolean
             Dim vKeyAdmin As Boolean
 
-            ' Only Name is read from node vID. The other four attributes pass Nothing as the
-            ' node, so they do not depend on vID.
+            ' Name is read from node vID, which becomes the cursor; the other four attributes
+            ' pass Nothing as the node, so they are read from it too.
             vKeyName = ParseXmlEntryToString("Name", vID)
             vKeyMod = ParseXmlEntryToLong("Mod")
             vKeyValue = ParseXmlEntryToLong("VKey")

@@ -477,11 +477,11 @@ Public Class iXML
 
 
     ''' <summary>
-    ''' The value of the attribute on the node (the cursor when Nothing); "" when there is no node
-    ''' or no such attribute.
+    ''' The value of the attribute on the node, which becomes the cursor (on the cursor when
+    ''' Nothing); "" when there is no node or no such attribute.
     ''' </summary>
     Public Function GAttr(vAttrName As String, Optional vNode As XElement = Nothing) As String
-        If vNode Is Nothing Then vNode = _currentElement
+        If vNode Is Nothing Then vNode = _currentElement Else _currentElement = vNode
         If vNode Is Nothing Then Return ""
         Dim attribute As XAttribute = vNode.Attribute(vAttrName)
         Return If(attribute Is Nothing, "", attribute.Value)
