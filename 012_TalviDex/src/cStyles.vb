@@ -86,6 +86,13 @@ Partial Public Class cStyles
 
     End Sub
 
+    ''' <summary>
+    ''' Removes the style at the 1-based position.
+    ''' </summary>
+    Public Sub Remove(ByVal Index As Integer)
+        gStyles.Remove(Index)
+    End Sub
+
     Public Function Item(ByRef Index As Integer) As cStyle
         Dim lCount As Integer
 

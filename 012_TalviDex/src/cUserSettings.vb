@@ -172,12 +172,16 @@ Partial Friend Class cUserSettings
     End Sub
 
     ''' <summary>
-    ''' Starts with empty style collections, which the settings' readers fill.
+    ''' Starts with empty style collections, which the settings' readers fill, and the modelling
+    ''' tools' settings as the Excel library reads them (GaldaTro's ModelingTools).
     ''' </summary>
     Private Sub Class_Initialize_Renamed()
         Styles = New cStyles
         TableStyles = New StyleBaseCollection
         RowColumnStyles = New StyleBaseCollection
+        Dim lModelingTools = mDOM.oDMXLLib?.ModelingToolsSettings
+        lModelingTools?.LoadUserSettings()
+        ModelingToolsUserSettings = lModelingTools?.ModelingToolsUserSettings
     End Sub
 
     ''' <summary>
@@ -212,5 +216,56 @@ Partial Friend Class cUserSettings
         Else
             Return False
         End If
+    End Function
+
+    ''' <summary>
+    ''' A copy for the user settings window to edit: its own lists of styles, of table and
+    ''' row/column styles (StyleBase.Copy: their part styles are the copy's) and its own toggles,
+    ''' which hold the copy's entries of the same names. The styles themselves and the other values
+    ''' are shared until one is replaced.
+    ''' </summary>
+    Public Function Copy() As cUserSettings
+        Dim lCopy As cUserSettings = CType(MemberwiseClone(), cUserSettings)
+        lCopy.Styles = New cStyles
+        For Each lStyle As cStyle In Styles
+            lCopy.Styles.Add(lStyle)
+        Next
+        lCopy.TableStyles = CopyStyles(TableStyles, lCopy)
+        lCopy.RowColumnStyles = CopyStyles(RowColumnStyles, lCopy)
+        For Each lField In GetType(cUserSettings).GetFields()
+            Dim lToggle As Object = lField.GetValue(Me)
+            If TypeOf lToggle Is cStyleToggle Then
+                Dim lStyles As New cStyles
+                For Each lStyle As cStyle In lToggle.Styles
+                    If lCopy.Styles.Item(lStyle.FriendlyName) IsNot Nothing Then lStyles.Add(lCopy.Styles.Item(lStyle.FriendlyName))
+                Next
+                lField.SetValue(lCopy, New cStyleToggle(lToggle.Name, lToggle.AccessLevel, lStyles))
+            ElseIf TypeOf lToggle Is StyleToggleBase Then
+                Dim lFrom As StyleBaseCollection = If(TypeOf lToggle Is cTableStyleToggle, lCopy.TableStyles, lCopy.RowColumnStyles)
+                Dim lStyles As New StyleBaseCollection
+                For Each lStyle As StyleBase In lToggle.Styles
+                    If lFrom.Item(lStyle.Name) IsNot Nothing Then lStyles.Add(lFrom.Item(lStyle.Name))
+                Next
+                lField.SetValue(lCopy, If(TypeOf lToggle Is cTableStyleToggle, New cTableStyleToggle(lStyles, lToggle), CObj(New cRowColumnStyleToggle(lStyles, lToggle))))
+            ElseIf TypeOf lToggle Is cLongToggle Then
+                Dim lValues As New cLongToggle With {.Name = lToggle.Name, .AccessLevel = lToggle.AccessLevel}
+                For Each lValue In lToggle.Settings
+                    lValues.Settings.Add(lValue)
+                Next
+                For Each lValue In lToggle.LookFors
+                    lValues.LookFors.Add(lValue)
+                Next
+                lField.SetValue(lCopy, lValues)
+            End If
+        Next
+        Return lCopy
+    End Function
+
+    Private Shared Function CopyStyles(ByVal vStyles As StyleBaseCollection, ByVal vCopy As cUserSettings) As StyleBaseCollection
+        Dim lStyles As New StyleBaseCollection
+        For Each lStyle As StyleBase In vStyles
+            lStyles.Add(lStyle.Copy(vCopy))
+        Next
+        Return lStyles
     End Function
 End Class

@@ -320,6 +320,9 @@ Partial Module mReadWriteModern
         vUserSettings.VAlignStyleToggle = LoadStyleToggleFromDatabase("VAlignStyleToggle")
         vUserSettings.BorderStyleToggle = LoadStyleToggleFromDatabase("BorderStyleToggle")
         vUserSettings.CellColorStyleToggle = LoadStyleToggleFromDatabase("CellColorStyleToggle")
+        For i As Integer = 1 To 15
+            GetType(cUserSettings).GetField("MyStyleToggle" & i).SetValue(vUserSettings, LoadStyleToggleFromDatabase("MyStyleToggle" & i))
+        Next
         vUserSettings.MyTableStyleToggle1 = LoadTableStyleToggleFromDatabase("MyTableStyleToggle1")
         vUserSettings.MyTableStyleToggle2 = LoadTableStyleToggleFromDatabase("MyTableStyleToggle2")
         vUserSettings.MyTableStyleToggle3 = LoadTableStyleToggleFromDatabase("MyTableStyleToggle3")

@@ -1,0 +1,135 @@
+Imports Microsoft.Office.Interop
+Imports TalviDex
+Imports Xunit
+
+''' <summary>
+''' The work under the user settings window (fUserSettings, WPF: followed through the code): the
+''' copy of the settings it edits, its fields by the settings' names, the toggles' lists as its
+''' buttons change them, and the preferences file its Export writes and Import reads.
+''' </summary>
+Public Class UserSettingsFormTests
+    Private ReadOnly _excel As New Excel.Application()
+    Private ReadOnly _sheet As Excel.Worksheet
+    Private ReadOnly _settings As cUserSettings
+    Private ReadOnly _global As New iGlobal()
+
+    Public Sub New()
+        _excel.Workbooks.Add()
+        _sheet = CType(_excel.ActiveSheet, Excel.Worksheet)
+        Dim ok As Boolean
+        Call New iPublic().NewPublic(ok, _excel, New DMVBLibB.iVBLibPublic(), New GaldaTro.iXLLibPublic())
+        _settings = New cUserSettings()
+        mDOM.UserSettings = _settings
+        For Each style In {("Whole", "0"), ("Percent", "0.0%"), ("Thousands", "#,##0")}
+            _settings.Styles.Add(New cStyle With {.FriendlyName = style.Item1, .NumberFormat = style.Item2, .bTransFontSetting = True, .bTransFontSize = True,
+                .bTransFontStyle = True, .bTransUnderline = True, .bTransFontColor = True, .bTransStrikeThrough = True, .bTransCellColor = True,
+                .bTransHorizontalAlignment = True, .bTransVerticalAlignment = True, .bTransOrientation = True, .bTransIndents = True,
+                .bTransShrinkToFit = True, .bTransWrapText = True, .bTransBorders = True})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TheWindowEditsACopyThatLeavesTheProgramsSettingsAlone()
+        _settings.MyStyleToggle1 = New cStyleToggle("Numbers", DMVBLibB.iEnum.ConstAccessLevel.UserLevel)
+        _settings.MyStyleToggle1.Styles.Add(_settings.Styles.Item("Whole"))
+        _settings.MyStyleToggle1.Styles.Add(_settings.Styles.Item("Percent"))
+        _settings.TableStyles.Add(New cTableStyle With {.Name = "Banded", .TopRowStyle = _settings.Styles.Item("Thousands")})
+        _settings.MyTableStyleToggle1 = New cTableStyleToggle("Tables")
+        _settings.MyTableStyleToggle1.Styles.Add(_settings.TableStyles.Item("Banded"))
+
+        Dim copy = _settings.Copy()
+        mUserSettingsForm.RemoveToggleEntry(copy.MyStyleToggle1, 1)
+        copy.Styles.Collection.Remove("Whole")
+        copy.TableStyles.Styles.Remove("Banded")
+
+        Assert.Equal({"Percent"}, mUserSettingsForm.ToggleEntryNames(copy.MyStyleToggle1))
+        Assert.Equal({"Whole", "Percent"}, mUserSettingsForm.ToggleEntryNames(_settings.MyStyleToggle1))
+        Assert.Equal(3, _settings.Styles.Count)
+        Assert.NotNull(_settings.TableStyles.Item("Banded"))
+        Assert.Same(_settings.Styles.Item("Thousands"), CType(copy.MyTableStyleToggle1.Styles.Item(1), cTableStyle).TopRowStyle)
+        Assert.NotSame(_settings.TableStyles.Item("Banded"), copy.MyTableStyleToggle1.Styles.Item(1))
+    End Sub
+
+    <Fact>
+    Public Sub AColorCycleEditedInItsListRunsInItsNewOrder()
+        Dim colors As New cLongToggle With {.Name = "Inputs"}
+        For Each color In {255, 65535}
+            mUserSettingsForm.AddToggleEntry(colors, color)
+        Next
+        mUserSettingsForm.AddToggleEntry(colors, 65280)
+        Assert.Equal(2, mUserSettingsForm.MoveToggleEntry(colors, 3, True))
+        Assert.Equal(1, mUserSettingsForm.MoveToggleEntry(colors, 1, True))
+        mUserSettingsForm.RemoveToggleEntry(colors, 1)
+        _settings.MyColorToggle3 = colors
+        _sheet.Range("A1").Select()
+
+        Assert.Equal({"65280", "65535"}, mUserSettingsForm.ToggleEntryNames(colors))
+        _global.ApplyLongToggle("MyColorToggle3")
+        Assert.Equal(65280, CInt(_sheet.Range("A1").Interior.Color))
+        _global.ApplyLongToggle("MyColorToggle3")
+        Assert.Equal(65535, CInt(_sheet.Range("A1").Interior.Color))
+        _global.ApplyLongToggle("MyColorToggle3")
+        Assert.Equal(65280, CInt(_sheet.Range("A1").Interior.Color))
+    End Sub
+
+    <Fact>
+    Public Sub AStyleCycleTakesAStyleOnceAndKeepsItByNameWhenMoved()
+        Dim cycle As New cStyleToggle("Margins", DMVBLibB.iEnum.ConstAccessLevel.UserLevel)
+        Assert.True(mUserSettingsForm.AddToggleEntry(cycle, _settings.Styles.Item("Whole")))
+        Assert.True(mUserSettingsForm.AddToggleEntry(cycle, _settings.Styles.Item("Percent")))
+        Assert.False(mUserSettingsForm.AddToggleEntry(cycle, _settings.Styles.Item("Percent")))
+        Assert.Equal(2, mUserSettingsForm.MoveToggleEntry(cycle, 1, False))
+        _settings.MyStyleToggle4 = cycle
+        _sheet.Range("A1").Select()
+
+        Assert.Equal({"Percent", "Whole"}, mUserSettingsForm.ToggleEntryNames(cycle))
+        Assert.Same(_settings.Styles.Item("Whole"), cycle.Styles.Item("Whole"))
+        _global.ApplyStyleToggle("MyStyleToggle4")
+        Assert.Equal("0.0%", CStr(_sheet.Range("A1").NumberFormat))
+    End Sub
+
+    <Fact>
+    Public Sub AFieldTakesWhatItsControlShowsAndTheTogglesAreFoundByKind()
+        Assert.True(mUserSettingsForm.SetSettingValue(_settings, "UndoCellMax", "500"))
+        Assert.False(mUserSettingsForm.SetSettingValue(_settings, "UndoCellMax", "many"))
+        Assert.True(mUserSettingsForm.SetSettingValue(_settings, "SmartFillNumbersStyle", "Percent"))
+        Assert.True(mUserSettingsForm.SetSettingValue(_settings, "bSmartCopyDownStopAtSum", True))
+        _settings.MyColorToggle2 = New cLongToggle With {.Name = "Fills"}
+        _settings.IndentToggle = New cLongToggle With {.Name = "Indents"}
+
+        Assert.Equal(500, mUserSettingsForm.SettingValue(_settings, "UndoCellMax"))
+        Assert.Same(_settings.Styles.Item("Percent"), _settings.SmartFillNumbersStyle)
+        Assert.True(_settings.bSmartCopyDownStopAtSum)
+        Assert.Equal({_settings.MyColorToggle2}, mUserSettingsForm.SettingToggles(_settings, GetType(cLongToggle), "MyColor"))
+        Assert.Equal({_settings.IndentToggle}, mUserSettingsForm.SettingToggles(_settings, GetType(cLongToggle), "MyColor", True))
+    End Sub
+
+    <Fact>
+    Public Sub ExportedPreferencesComeBackOnImport()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "UserPreferences" & Guid.NewGuid().ToString("N") & ".xml")
+        ' Every toggle, as the settings store gives them.
+        For Each field In GetType(cUserSettings).GetFields().Where(Function(f) f.FieldType.Name.EndsWith("Toggle"))
+            Dim toggle As Object = Activator.CreateInstance(field.FieldType)
+            toggle.Name = field.Name
+            field.SetValue(_settings, toggle)
+        Next
+        _settings.ErrorMsg = """n/a"""
+        _settings.ZoomInterval = 15
+        _settings.UndoCellMax = 750
+        _settings.SmartFillNumbersStyle = _settings.Styles.Item("Thousands")
+        _settings.MyStyleToggle2 = New cStyleToggle("Margins", DMVBLibB.iEnum.ConstAccessLevel.UserLevel)
+        _settings.MyStyleToggle2.Styles.Add(_settings.Styles.Item("Percent"))
+        Try
+            Assert.True(mReadWrite.SaveUserSettings(_settings, file))
+            Dim imported = mReadWrite.LoadUserSettings(file)
+
+            Assert.Equal("""n/a""", imported.ErrorMsg)
+            Assert.Equal(15, imported.ZoomInterval)
+            Assert.Equal(750, imported.UndoCellMax)
+            Assert.Equal("Thousands", imported.SmartFillNumbersStyle.FriendlyName)
+            Assert.Equal({"Percent"}, mUserSettingsForm.ToggleEntryNames(imported.MyStyleToggle2))
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
+End Class
