@@ -27,8 +27,8 @@ Partial Public Class fUserSettings
     End Sub
 
     ''' <summary>
-    ''' Hooks the view's named elements to the fields; the view (vbaforms/fusersettings.xaml) is not
-    ''' in the first commit, so no element comes with a connection id.
+    ''' Hooks the view's elements to the fields by connection id; the view (vbaforms/fusersettings.xaml,
+    ''' written without x:Class) carries none, so InitializeFields joins the fields by name instead.
     ''' </summary>
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>
     Public Sub Connect(connectionId As Integer, target As Object) Implements Global.System.Windows.Markup.IComponentConnector.Connect

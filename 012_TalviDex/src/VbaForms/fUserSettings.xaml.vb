@@ -58,9 +58,9 @@ Namespace VbaForms
         Private bHasClickedImport As Boolean
 
         ''' <summary>
-        ''' The WithEvents fields below are set when the XAML is connected through
-        ''' IComponentConnector and stay Nothing until then. Assigning a new object to one of them
-        ''' moves any Handles-bound handlers to that object.
+        ''' The WithEvents fields below are set when the view is loaded (InitializeFields joins each
+        ''' to the view's control of its name) and stay Nothing until then. Assigning a new object to
+        ''' one of them moves any Handles-bound handlers to that object.
         ''' </summary>
         Friend WithEvents QAwndUserSettings As fUserSettings
         Friend WithEvents LayoutRoot As System.Windows.Controls.Grid
