@@ -301,12 +301,13 @@ Module mSheetCommands
     ''' <summary>
     ''' Gives the rows and columns from the selection's first cell on what CopyRowColInfo kept: the
     ''' rows and (or) columns, and their size, hidden state and outline level, as the user's paste
-    ''' settings choose.
+    ''' settings choose (in the paste form first, when its "show" setting is on; Cancel ends it).
     ''' </summary>
     Public Sub PasteRowColInfo()
         Dim selection As Excel.Range = DMSelection(True)
         If selection Is Nothing OrElse _copiedRows Is Nothing Then Return
         Dim settings As cUserSettings = LoadedUserSettings()
+        If settings.bPasteRowColInfoShow AndAlso Not PasteRowColInfoFormConfirmed() Then Return
         If settings.bPasteRowInfo Then
             For i As Integer = 0 To _copiedRows.Count - 1
                 Dim cell As Excel.Range = selection.Cells(1, 1).Offset(i, 0)
@@ -320,6 +321,16 @@ Module mSheetCommands
             Next
         End If
     End Sub
+
+    ''' <summary>
+    ''' Shows the paste form, which sets the paste settings chosen; False when it is cancelled. Kept
+    ''' apart so that the command runs without loading the form's window types.
+    ''' </summary>
+    Friend Function PasteRowColInfoFormConfirmed() As Boolean
+        Dim form As New VbaForms.fPasteRowColInfo()
+        form.ShowDialog()
+        Return CBool(form.DialogResult)
+    End Function
 
     Private Sub PasteLineInfo(vInfo As LineInfo, vSettings As cUserSettings, vSetSize As Action(Of Object), vLine As Excel.Range)
         If vSettings.bPasteRowColGroupedState AndAlso vInfo.Level IsNot Nothing Then vLine.OutlineLevel = vInfo.Level
