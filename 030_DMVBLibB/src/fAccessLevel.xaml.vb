@@ -37,8 +37,12 @@ Partial Public Class fAccessLevel
     End Sub
 
 
+    ''' <summary>
+    ''' Shows the access level the caller gave.
+    ''' </summary>
     Private Sub UserForm_Activate() Handles Me.Activated
-
+        QArbtnAdminLevel.Value = AccessLevel >= ConstAccessLevel.AdminLevel
+        QArbtnUserLevel.Value = Not QArbtnAdminLevel.Value
     End Sub
 
 
@@ -53,10 +57,21 @@ Partial Public Class fAccessLevel
 
 
     ''' <summary>
-    ''' Setting DialogResult closes the window, and ShowDialog returns True to the caller.
+    ''' The level chosen becomes AccessLevel; rising to the administrator's takes AdminPassword (the
+    ''' default administrator password when none is set), else the window stays open. Setting
+    ''' DialogResult closes the window, and ShowDialog returns True to the caller.
     ''' </summary>
     Private Sub QAbtnOK_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles QAbtnOK.Click
 
+        If Not QArbtnAdminLevel.Value Then
+            AccessLevel = ConstAccessLevel.UserLevel
+        ElseIf AccessLevel < ConstAccessLevel.AdminLevel Then
+            If QAtxtPassword.Password <> If(String.IsNullOrEmpty(AdminPassword), mConst.dmDefaultAdminPassword, AdminPassword) Then
+                iScreen.DMMsgBox("", "The password is not correct.", MsgBoxStyle.Exclamation, MsgBoxCaption, Nothing, 0UI)
+                Return
+            End If
+            AccessLevel = ConstAccessLevel.AdminLevel
+        End If
         Me.DialogResult = True
 
     End Sub
