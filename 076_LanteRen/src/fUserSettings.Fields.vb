@@ -106,6 +106,7 @@ Partial Public Class fUserSettings
         QAchkboxXLPrinterChanged()
         QAchkboxXLPrinterChartsChanged()
         QAchkboxCustomFormatting_Click()
+        QAchkboxAdmin.Value = DMVBLibB.SettingTools.AccessLevel >= DMVBLibB.mdlDMEnum.xAccessLevel.Admin
     End Sub
 
     ''' <summary>
@@ -166,6 +167,9 @@ Partial Public Class fUserSettings
         Next
         _viewModel.SubmitChanges()
         mDOM.oDMLinkLib.iConst.SetPictureFontColor(CStr(ColorValue(QAchkboxColor_A1, QAlblFontColor)))
+        If QAchkboxAdmin.Value <> (DMVBLibB.SettingTools.AccessLevel >= DMVBLibB.mdlDMEnum.xAccessLevel.Admin) Then
+            DMVBLibB.SettingTools.AccessLevel = If(QAchkboxAdmin.Value, DMVBLibB.mdlDMEnum.xAccessLevel.Admin, DMVBLibB.mdlDMEnum.xAccessLevel.User)
+        End If
         Cancelled = False
         Close()
     End Sub
@@ -213,6 +217,35 @@ Partial Public Class fUserSettings
 
     Private Sub QAchkboxBorderColor_Changed() Handles QAchkboxBorderColor.Changed
         QAlblBorderColor.Visible = QAchkboxBorderColor.Value
+    End Sub
+
+    ''' <summary>
+    ''' The Admin box is the user's access level (030's SettingTools, written on OK): ticking it,
+    ''' unless the user is an administrator already, takes the administrator's password (030's
+    ''' access level window); without it the box is cleared again.
+    ''' </summary>
+    Private Sub QAchkboxAdmin_Changed() Handles QAchkboxAdmin.Changed
+        If Not QAchkboxAdmin.Value OrElse DMVBLibB.SettingTools.AccessLevel >= DMVBLibB.mdlDMEnum.xAccessLevel.Admin Then Return
+        Dim lForm As New DMVBLibB.fAccessLevel(HWnd) With {.AccessLevel = DMVBLibB.SettingTools.AccessLevel, .MsgBoxCaption = DMVBLibB.mConst.dmPlainCaption,
+            .AdminPassword = mDOM.oDMVBLib.iProduct.DMProductGetRegKeyValueStr(DMVBLibB.mConst.dmRegAdminPassword)}
+        lForm.ShowDialog()
+        QAchkboxAdmin.Value = lForm.DialogResult.GetValueOrDefault() AndAlso lForm.AccessLevel >= DMVBLibB.iEnum.ConstAccessLevel.AdminLevel
+    End Sub
+
+    ''' <summary>
+    ''' A percent sign moved out of a table's cells leaves no percent format to keep: moving it and
+    ''' keeping percent formats exclude each other.
+    ''' </summary>
+    Private Sub QAchkboxMovePercent_B5_Changed() Handles QAchkboxMovePercent_B5.Changed
+        If QAchkboxMovePercent_B5.Value Then QAchkboxNumFormatPercent.Value = False
+    End Sub
+
+    Private Sub QAchkboxNumFormatPercent_Changed() Handles QAchkboxNumFormatPercent.Changed
+        If QAchkboxNumFormatPercent.Value Then QAchkboxMovePercent_B5.Value = False
+    End Sub
+
+    Private Sub QAbtnExhibitSettings_Click() Handles QAbtnExhibitSettings.Click
+        Call New fExhibitSettings(HWnd).ShowDialog()
     End Sub
 
     ''' <summary>The custom formatting macro is usable only while custom formatting is ticked.</summary>
