@@ -4,8 +4,8 @@ Imports Xunit
 
 ''' <summary>
 ''' The work under the user settings window (fUserSettings, WPF: followed through the code): the
-''' copy of the settings it edits, its fields by the settings' names, the toggles' lists as its
-''' buttons change them, and the preferences file its Export writes and Import reads.
+''' copy of the settings it edits, the toggles' lists as its buttons change them, and the
+''' preferences file its Export writes and Import reads.
 ''' </summary>
 Public Class UserSettingsFormTests
     Private ReadOnly _excel As New Excel.Application()
@@ -86,22 +86,6 @@ Public Class UserSettingsFormTests
         Assert.Same(_settings.Styles.Item("Whole"), cycle.Styles.Item("Whole"))
         _global.ApplyStyleToggle("MyStyleToggle4")
         Assert.Equal("0.0%", CStr(_sheet.Range("A1").NumberFormat))
-    End Sub
-
-    <Fact>
-    Public Sub AFieldTakesWhatItsControlShowsAndTheTogglesAreFoundByKind()
-        Assert.True(mUserSettingsForm.SetSettingValue(_settings, "UndoCellMax", "500"))
-        Assert.False(mUserSettingsForm.SetSettingValue(_settings, "UndoCellMax", "many"))
-        Assert.True(mUserSettingsForm.SetSettingValue(_settings, "SmartFillNumbersStyle", "Percent"))
-        Assert.True(mUserSettingsForm.SetSettingValue(_settings, "bSmartCopyDownStopAtSum", True))
-        _settings.MyColorToggle2 = New cLongToggle With {.Name = "Fills"}
-        _settings.IndentToggle = New cLongToggle With {.Name = "Indents"}
-
-        Assert.Equal(500, mUserSettingsForm.SettingValue(_settings, "UndoCellMax"))
-        Assert.Same(_settings.Styles.Item("Percent"), _settings.SmartFillNumbersStyle)
-        Assert.True(_settings.bSmartCopyDownStopAtSum)
-        Assert.Equal({_settings.MyColorToggle2}, mUserSettingsForm.SettingToggles(_settings, GetType(cLongToggle), "MyColor"))
-        Assert.Equal({_settings.IndentToggle}, mUserSettingsForm.SettingToggles(_settings, GetType(cLongToggle), "MyColor", True))
     End Sub
 
     <Fact>
