@@ -1,10 +1,13 @@
 // Stand-in for the chart engine's Unicode control (WelleDorUnicode; a renderer, not rebuilt): the
 // same control as BelreVo.Interop.WelleDor, created in the process. It keeps the chart's objects,
-// their children and attributes, and draws nothing. Only the members that 064 calls.
+// their children and attributes, answers them as the chart's XML (GetXMLString, read back by
+// SetXMLString), and draws nothing. Only the members that 064 calls.
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Runtime.InteropServices;
+using System.Xml.Linq;
 
 namespace BelreVo.Interop.WelleDorUnicode
 {
@@ -260,12 +263,29 @@ namespace BelreVo.Interop.WelleDorUnicode
             return 1;
         }
 
+        /// <summary>
+        /// An empty attribute name sets a batch: Value holds "Name=Value" texts. RemoveValues alone
+        /// removes the attributes named.
+        /// </summary>
         public sbyte SetAttribute(string Object, SetFlags Flags, string Attribute, object Value)
         {
             var target = Find(Object);
-            if (target == null || string.IsNullOrEmpty(Attribute))
+            if (target == null)
                 return 0;
-            target.Attributes[Attribute] = Value;
+            var pairs = string.IsNullOrEmpty(Attribute)
+                ? (Value as IEnumerable<string> ?? Enumerable.Empty<string>()).Select(a => a.Split(new[] { '=' }, 2)).Where(a => a.Length == 2 && a[0].Trim().Length > 0)
+                    .Select(a => new KeyValuePair<string, object>(a[0].Trim(), a[1].Trim())).ToList()
+                : new List<KeyValuePair<string, object>> { new KeyValuePair<string, object>(Attribute, Value) };
+            if (pairs.Count == 0)
+                return 0;
+            var remove = (Flags & SetFlags.RemoveValues) != 0 && (Flags & SetFlags.AppendValues) == 0;
+            foreach (var pair in pairs)
+            {
+                if (remove)
+                    target.Attributes.Remove(pair.Key);
+                else
+                    target.Attributes[pair.Key] = pair.Value;
+            }
             return 1;
         }
 
@@ -313,12 +333,84 @@ namespace BelreVo.Interop.WelleDorUnicode
         }
 
         /// <summary>
-        /// The engine's actions draw the chart or read files of its own format; the stand-in draws
-        /// and reads nothing, and answers nothing.
+        /// "GetXMLString" answers the chart as the program reads it (FDSChart: the chart's
+        /// attributes, its series, plots and data with their attributes, children and values);
+        /// "SetXMLString" replaces the chart with the one given. The engine's other actions draw the
+        /// chart or read files of its own format: the stand-in draws and reads nothing, and answers
+        /// nothing.
         /// </summary>
         public object ObjectAction(string Object, ActionFlags Flags, string Action, object Args)
         {
+            if (string.Equals(Action, "GetXMLString", StringComparison.OrdinalIgnoreCase))
+                return GetXml().ToString(SaveOptions.DisableFormatting);
+            if (string.Equals(Action, "SetXMLString", StringComparison.OrdinalIgnoreCase) && Args is string xml && xml.Length > 0)
+                SetXml(XElement.Parse(xml));
             return null;
+        }
+
+        private static readonly XNamespace ChartNamespace = "http://xml.charts.example/chart";
+
+        private static readonly Dictionary<ObjectType, string> ElementNames = new Dictionary<ObjectType, string>
+        {
+            [ObjectType.FC_SERIES] = "FDSSeries", [ObjectType.FC_PLOT] = "FDSPlot", [ObjectType.FC_DATA] = "FDSData", [ObjectType.FC_ARRAY] = "FDSData",
+        };
+
+        /// <summary>
+        /// Series, plots and data, in the order the form has them; the kinds it has no element for
+        /// (annotations, pages, legends) are left out.
+        /// </summary>
+        private XElement GetXml()
+        {
+            var chart = new XElement(ChartNamespace + "FDSChart", Attrs(_root));
+            foreach (var element in new[] { "FDSSeries", "FDSPlot", "FDSData" })
+                foreach (var named in _objects.Where(o => ElementNames.TryGetValue(o.Value.Type, out var name) && name == element))
+                {
+                    var xml = new XElement(ChartNamespace + element, new XAttribute("ID", named.Key), Attrs(named.Value),
+                        new XElement(ChartNamespace + "FDSChildren", named.Value.Children.SelectMany(c => Values(c.Value)).Select(c => new XElement(ChartNamespace + "ChildId", c))));
+                    if (element == "FDSData")
+                        xml.Add(new XElement(ChartNamespace + "Data", Values(named.Value.Data).Select(v => new XElement(ChartNamespace + "DI", v))));
+                    chart.Add(xml);
+                }
+            return chart;
+        }
+
+        private void SetXml(XElement chart)
+        {
+            ClearAll();
+            ReadAttrs(chart, _root);
+            foreach (var element in chart.Elements())
+            {
+                var type = ElementNames.FirstOrDefault(n => n.Value == element.Name.LocalName).Key;
+                var id = (string)element.Attribute("ID");
+                if (type == 0 || string.IsNullOrEmpty(id))
+                    continue;
+                var added = _objects[id] = new ChartObject { Type = type, Data = element.Descendants(ChartNamespace + "DI").Select(v => v.Value).ToArray() };
+                ReadAttrs(element, added);
+                added.Children.AddRange(element.Elements(ChartNamespace + "FDSChildren").Elements(ChartNamespace + "ChildId").Select(c => new KeyValuePair<string, object>(null, c.Value)));
+            }
+        }
+
+        private static XElement Attrs(ChartObject chartObject)
+        {
+            return new XElement(ChartNamespace + "FDSAttributes",
+                chartObject.Attributes.Select(a => new XElement(ChartNamespace + "Attr", a.Key + "=" + string.Join(",", Values(a.Value)))));
+        }
+
+        private static void ReadAttrs(XElement element, ChartObject chartObject)
+        {
+            foreach (var attr in element.Elements(ChartNamespace + "FDSAttributes").Elements(ChartNamespace + "Attr").Select(a => a.Value.Split(new[] { '=' }, 2)).Where(a => a.Length == 2))
+                chartObject.Attributes[attr[0]] = attr[1];
+        }
+
+        /// <summary>
+        /// A value as texts: a list gives one text an item.
+        /// </summary>
+        private static IEnumerable<string> Values(object value)
+        {
+            if (value == null)
+                return Enumerable.Empty<string>();
+            var list = value is string ? null : value as System.Collections.IEnumerable;
+            return (list?.Cast<object>() ?? new[] { value }).Select(v => Convert.ToString(v, CultureInfo.InvariantCulture));
         }
 
         /// <summary>
