@@ -42,7 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchJobApplication
         /// </remarks>
         public static bool IsAdapter(BatchJobInfo jobInfo, FilePathInfo chartDocumentPath)
         {
-            Contract.Requires<System.ArgumentNullException>(jobInfo != null);
+            Contract.Requires(jobInfo != null);
 
             // A job that came from a real chartlist file can never be an adapter.
             if (jobInfo.ChartlistGuiFilePath != FilePathInfo.Empty) return false;

@@ -30,7 +30,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         /// </summary>
         public void ConnectToView(string label)
         {
-            Contract.Requires<InvalidOperationException>(!IsConnectedToView);
+            Contract.Requires(!IsConnectedToView);
             Contract.Ensures(IsConnectedToView);
 
             ConnectToViewCore(label);
@@ -174,7 +174,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         /// <param name="attribute">The attribute value to set.</param>
         protected void SetObjectAttribute<T>(Attribute<T> attribute)
         {
-            Contract.Requires<ArgumentNullException>(attribute != null);
+            Contract.Requires(attribute != null);
 
             switch (attribute.Type)
             {
@@ -241,7 +241,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         /// <param name="childrenNames">The names of the child objects to unset.</param>
         public void UnsetChildren(IEnumerable<string> childrenNames)
         {
-            Contract.Requires<ArgumentNullException>(childrenNames != null);
+            Contract.Requires(childrenNames != null);
             Contract.Requires(this.IsConnectedToView);
 
             this.FdsChartWrapper.UnsetChildren(this.Name, childrenNames, ChildFlags.CHILD_USER);
@@ -253,7 +253,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         /// <param name="childrenNames">The names of the child objects to set.</param>
         public void SetChildren(IEnumerable<string> childrenNames)
         {
-            Contract.Requires<ArgumentNullException>(childrenNames != null);
+            Contract.Requires(childrenNames != null);
             Contract.Requires(this.IsConnectedToView);
 
             this.FdsChartWrapper.SetChildren(this.Name, childrenNames, ChildFlags.CHILD_USER);
@@ -303,7 +303,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         {
             get
             {
-                Contract.Requires<InvalidOperationException>(IsConnectedToView);
+                Contract.Requires(IsConnectedToView);
 
                 return GetObjectAttribute<IEnumerable<string>>(FdsChartConstants.Children);
             }
@@ -319,7 +319,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
         {
             get
             {
-                Contract.Requires<InvalidOperationException>(IsConnectedToView);
+                Contract.Requires(IsConnectedToView);
 
                 return GetObjectAttribute<IEnumerable<string>>(FdsChartConstants.Parents);
             }
@@ -498,7 +498,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
             // through.
             set
             {
-                Contract.Requires<ArgumentNullException>(value != null);
+                Contract.Requires(value != null);
 
                 var attribute = new Attribute<string>(
                     AttributeType.User,

@@ -23,11 +23,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
         protected ChartParameter(ApplicationParameterDescriptor descriptor, ChartProxy chart)
             : base(descriptor, chart)
         {
-            Contract.Requires<ArgumentNullException>(descriptor != null);
-            Contract.Requires<ArgumentNullException>(chart != null);
+            Contract.Requires(descriptor != null);
+            Contract.Requires(chart != null);
             // Only Chart-scoped descriptors are accepted, so the registry key is always a chart
             // plus a descriptor.
-            Contract.Requires<ArgumentOutOfRangeException>(descriptor.Scope == ParameterScope.Chart);
+            Contract.Requires(descriptor.Scope == ParameterScope.Chart);
             _chart = chart;
         }
 

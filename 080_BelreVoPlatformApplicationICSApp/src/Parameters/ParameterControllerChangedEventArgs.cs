@@ -31,10 +31,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
 
         public ParameterControllerChangedEventArgs(ApplicationParameter parameter, IParameterController oldController, IParameterController newController)
         {
-            Contract.Requires<ArgumentNullException>(parameter != null);
+            Contract.Requires(parameter != null);
             // A change from no controller to no controller is not a change, so at least one side
             // must be set.
-            Contract.Requires<ArgumentException>(oldController != null || newController != null);
+            Contract.Requires(oldController != null || newController != null);
 
             _parameter = parameter;
             _oldController = oldController;

@@ -25,8 +25,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
 
         public ParameterIdentifier(ApplicationParameterDescriptor descriptor, ModelProxy model)
         {
-            Contract.Requires<ArgumentNullException>(descriptor != null);
-            Contract.Requires<ArgumentNullException>(model != null);
+            Contract.Requires(descriptor != null);
+            Contract.Requires(model != null);
 
             _descriptor = descriptor;
             _model = model;

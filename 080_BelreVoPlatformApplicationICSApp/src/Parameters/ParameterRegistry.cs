@@ -45,14 +45,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
         /// </summary>
         public void Register(ApplicationParameter parameter)
         {
-            Contract.Requires<ArgumentNullException>(parameter != null);
+            Contract.Requires(parameter != null);
             var paramInfo = GetInfo(parameter.Identifier);
             paramInfo.Add(parameter);
         }
 
         public IParameterController GetController(ApplicationParameter parameter)
         {
-            Contract.Requires<ArgumentNullException>(parameter != null);
+            Contract.Requires(parameter != null);
             // A lookup creates an empty entry if none exists, so this returns null for an unknown
             // identifier rather than throwing.
             var controller = GetInfo(parameter.Identifier).Controller;
@@ -61,8 +61,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
 
         public void SetController(ParameterIdentifier parameter, IParameterController controller)
         {
-            Contract.Requires<ArgumentNullException>(parameter != null);
-            Contract.Requires<ArgumentNullException>(controller != null);
+            Contract.Requires(parameter != null);
+            Contract.Requires(controller != null);
             Purge();
 
             var paramInfo = GetInfo(parameter);
@@ -84,7 +84,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
 
         public void ClearController(ParameterIdentifier parameter)
         {
-            Contract.Requires<ArgumentNullException>(parameter != null);
+            Contract.Requires(parameter != null);
             Purge();
 
             var paramInfo = GetInfo(parameter);

@@ -31,8 +31,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         public ApplicationService([UIServices] IServiceProvider services,
                                   ShellViewModel shellViewModel)
         {
-            Contract.Requires<ArgumentNullException>(services != null, "services != null");
-            Contract.Requires<ArgumentNullException>(shellViewModel != null, "shellViewModel != null");
+            Contract.Requires(services != null, "services != null");
+            Contract.Requires(shellViewModel != null, "shellViewModel != null");
 
             Services = services;
             this.ShellViewModel = shellViewModel;

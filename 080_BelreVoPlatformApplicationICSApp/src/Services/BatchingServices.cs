@@ -81,7 +81,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         /// </summary>
         private void SendBatchJobMessage(BatchJobMessage msg)
         {
-            Contract.Requires<ArgumentNullException>(msg != null);
+            Contract.Requires(msg != null);
             // Once the token is cancelled no further init, progress or completion messages reach
             // the sender, though the returned task is still completed through CompleteTask.
             if (_token.IsCancellationRequested)
@@ -224,7 +224,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
 
         private bool IsPrintQueueConnectedViaInternetPrintingProtocol(PrintQueue printQueue)
         {
-            Contract.Requires<ArgumentNullException>(printQueue != null);
+            Contract.Requires(printQueue != null);
 
             try
             {
@@ -247,7 +247,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         /// </summary>
         private Task<PrintQueue> PreparePrintQueueForBatchJobAsync(PrintQueue sourcePrintQueue)
         {
-            Contract.Requires<ArgumentNullException>(sourcePrintQueue != null);
+            Contract.Requires(sourcePrintQueue != null);
 
             string printServerName,
                 printQueueName;
@@ -396,8 +396,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         /// </summary>
         private void CompleteTask(TaskCompletionSource<object> task, AsyncCompletedEventArgs e)
         {
-            Contract.Requires<ArgumentNullException>(task != null);
-            Contract.Requires<ArgumentNullException>(e != null);
+            Contract.Requires(task != null);
+            Contract.Requires(e != null);
 
             // Setting this releases any thread blocked in Cancel(), whatever the outcome.
             _isFullyCancelled.Set();
@@ -425,7 +425,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         /// <param name="batchAction">Action to performing with the service provider. Should never touch the chart document itself. Should not throw.</param>
         public Task ExecuteActionAsync(Action<IServiceProvider> batchAction)
         {
-            Contract.Requires<ArgumentNullException>(null != batchAction);
+            Contract.Requires(null != batchAction);
 
             Task retVal = Coordinator.ScheduleOnUI(() => batchAction(Services), TaskCreationOptions.None);
             

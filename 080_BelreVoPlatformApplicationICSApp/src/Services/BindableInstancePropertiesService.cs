@@ -108,11 +108,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         /// </summary>
         private void SetProperty(ReentrantBoolean field, bool value, [CallerMemberName] string propertyName = "")
         {
-            Contract.Requires<System.ArgumentNullException>(null != field);
-            Contract.Requires<System.ArgumentNullException>(null != propertyName);
+            Contract.Requires(null != field);
+            Contract.Requires(null != propertyName);
             // An empty name would mean CallerMemberName was not filled in, and the notification
             // would name no property.
-            Contract.Requires<System.ArgumentException>(propertyName != string.Empty, "Property name may not be empty; are caller info attributes supported?");
+            Contract.Requires(propertyName != string.Empty, "Property name may not be empty; are caller info attributes supported?");
 
             bool oldVal = field.Value;
             field.Value = value;

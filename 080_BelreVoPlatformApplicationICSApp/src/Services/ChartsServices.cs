@@ -506,7 +506,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
         /// <exception cref="ArgumentException">If <paramref name="chartDoc"/> contains an empty path.</exception>
         public Task<bool> OpenDocumentAsync(ChartDocument chartDoc, OpenDocumentOptions options, bool fromSyvarel = false) {
             // Both null and an empty path are rejected by this single check.
-            Contract.Requires<ArgumentNullException>(chartDoc != null && !chartDoc.HasEmptyPath(), "chartDoc != null && !chartDoc.HasEmptyPath()");
+            Contract.Requires(chartDoc != null && !chartDoc.HasEmptyPath(), "chartDoc != null && !chartDoc.HasEmptyPath()");
             // Only the GUI path of the given document is used, so no working path takes part and
             // the working-copy fallback in the implementation never applies to this overload.
             ChartDocumentFilePath chartDocumentFilePath = ChartDocumentFilePath.SinglePath(chartDoc.DocumentInfo.GuiFilePathInfo);

@@ -27,8 +27,8 @@ namespace BelreVo.Platform.Application.ICS.Application.SessionManager
         internal StaticResourceSession( StaticResourceManager backingObject
                                       , IFaultListener faultListener)
         {
-            Contract.Requires<ArgumentNullException>(backingObject != null);
-            Contract.Requires<ArgumentNullException>(faultListener != null );
+            Contract.Requires(backingObject != null);
+            Contract.Requires(faultListener != null );
 
             _panicButton = new CancellationTokenSource();
 

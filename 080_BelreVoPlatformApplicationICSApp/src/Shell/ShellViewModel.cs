@@ -97,10 +97,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Shell
                         , EngineProxy engine
                         , ChartlistEngineProxy chartlistEngine)
         {
-            Contract.Requires<InvalidOperationException>(!IsLoaded);
-            Contract.Requires<ArgumentNullException>(services != null);
-            Contract.Requires<ArgumentNullException>(engine != null);
-            Contract.Requires<ArgumentNullException>(chartlistEngine != null);
+            Contract.Requires(!IsLoaded);
+            Contract.Requires(services != null);
+            Contract.Requires(engine != null);
+            Contract.Requires(chartlistEngine != null);
 
             _services = services;
             _engine = engine;
@@ -126,13 +126,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Shell
 
         public void ShowChartApplication()
         {
-            Contract.Requires<InvalidOperationException>(IsLoaded);
+            Contract.Requires(IsLoaded);
             Mode = ApplicationMode.Chart;
         }
 
         public void ShowChartListEditorApplication()
         {
-            Contract.Requires<InvalidOperationException>(IsLoaded);
+            Contract.Requires(IsLoaded);
 
             // The editor is created on first use and then reused, so its state survives switching
             // back and forth.
@@ -147,7 +147,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Shell
             Justification = "Contract guarantees _services != null")]
         public void MonitorBatchJob(int jobId)
         {
-            Contract.Requires<InvalidOperationException>(IsLoaded);
+            Contract.Requires(IsLoaded);
 
             ICommand returnToChartCommand;
             switch (Mode)

@@ -42,7 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         internal bool TryLoad(string json)
         {
-            Contract.Requires<ArgumentNullException>(json != null);
+            Contract.Requires(json != null);
 
             try
             {
@@ -120,7 +120,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void RemoveAndDeleteTabWorkingChart(IEnumerable<IChartTab> tabs)
         {
-            Contract.Requires<ArgumentNullException>(tabs != null);
+            Contract.Requires(tabs != null);
 
             // find working charts, add to doc info list to delete, and clean up tab
             var filesToDelete = new List<ChartDocument>();
@@ -150,8 +150,8 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public string SerializeTabState(ChartDocumentsManager docMan, IChartsServices chartServices)
         {
-            Contract.Requires<ArgumentNullException>(docMan != null);
-            Contract.Requires<ArgumentNullException>(chartServices != null);
+            Contract.Requires(docMan != null);
+            Contract.Requires(chartServices != null);
 
             var tabs = new ChartTabCollection {
                 IsVisible = _tabs.IsVisible
@@ -271,7 +271,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void Activate(IChartTab tab)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             Contract.Ensures(Tabs.Active == tab);
             _tabs.Active = tab;
         }
@@ -281,7 +281,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void Hide(IChartTab tab)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             Contract.Ensures(tab.IsHidden);
             ((ChartTab) tab).IsHidden = true;
         }
@@ -291,7 +291,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void Unhide(IChartTab tab)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             Contract.Ensures(!tab.IsHidden);
             ((ChartTab)tab).IsHidden = false;
         }
@@ -301,9 +301,9 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void Delete(IChartTab tab)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             // Deleting the last tab is not allowed; at least one always remains.
-            Contract.Requires<ArgumentException>(Tabs.Count > 1);
+            Contract.Requires(Tabs.Count > 1);
             Contract.Ensures(!Tabs.Contains(tab));
             _tabs.Remove((ChartTab)tab);
         }
@@ -313,7 +313,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void Move(IChartTab tab, int newIndex)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             // The index is measured in the current list, so 0..Count-1; with 3 tabs, 2 moves a tab
             // to the end.
             Contract.Requires(newIndex >= 0 && newIndex < Tabs.Count);
@@ -326,8 +326,8 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void Rename(IChartTab tab, string label)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
-            Contract.Requires<ArgumentNullException>(label != null);
+            Contract.Requires(tab != null);
+            Contract.Requires(label != null);
             Contract.Ensures(tab.Label == label);
             ((ChartTab)tab).Label = label;
         }
@@ -337,7 +337,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void Lock(IChartTab tab)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             Contract.Ensures(tab.IsLocked);
             ((ChartTab)tab).IsLocked = true;
         }
@@ -347,7 +347,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void Unlock(IChartTab tab)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             Contract.Ensures(!tab.IsLocked);
             ((ChartTab)tab).IsLocked = false;
             
@@ -362,7 +362,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public void SetChart(IChartTab tab, FilePathInfo chart)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             Contract.Ensures(tab.Chart == chart);
             
             ((ChartTab)tab).Chart = chart;
@@ -377,7 +377,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
 
         public void SetWorkingChart(IChartTab tab, FilePathInfo workingChart)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             Contract.Ensures(tab.WorkingChart == workingChart);
 
             ((ChartTab)tab).WorkingChart = workingChart;
@@ -406,7 +406,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
         /// </summary>
         public IChartTab CloneTab(IChartTab tab)
         {
-            Contract.Requires<ArgumentNullException>(tab != null);
+            Contract.Requires(tab != null);
             // Shallow copy: the path values are shared, only the tab object is new.
             var results = new ChartTab(tab.Label)
             {
@@ -436,7 +436,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
             get { return _confirmedFilesExist.AsReadOnly(); }
             set
             {
-                Contract.Requires<ArgumentNullException>(value != null);
+                Contract.Requires(value != null);
                 // The value is copied, so later changes to the caller's list do not reach this
                 // service.
                 _confirmedFilesExist = value.ToList();

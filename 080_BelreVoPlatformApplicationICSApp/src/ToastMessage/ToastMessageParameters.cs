@@ -55,11 +55,11 @@ namespace BelreVo.Platform.Application.ICS.Application.ToastMessage
         {
             // Each argument is required non-null, so consumers can call Equals on the strings and
             // invoke the action without null checks.
-            Contract.Requires<ArgumentNullException>(messageBeforeLink != null, "messageBeforeLink != null");
-            Contract.Requires<ArgumentNullException>(linkText != null, "linkText != null");
-            Contract.Requires<ArgumentNullException>(messageAfterLink != null, "messageAfterLink != null");
-            Contract.Requires<ArgumentNullException>(linkAction != null, "linkAction != null");
-            Contract.Requires<ArgumentNullException>(detailMessage != null, "detailMessage != null");
+            Contract.Requires(messageBeforeLink != null, "messageBeforeLink != null");
+            Contract.Requires(linkText != null, "linkText != null");
+            Contract.Requires(messageAfterLink != null, "messageAfterLink != null");
+            Contract.Requires(linkAction != null, "linkAction != null");
+            Contract.Requires(detailMessage != null, "detailMessage != null");
 
             _messageBeforeLink = messageBeforeLink;
             _linkText = linkText;

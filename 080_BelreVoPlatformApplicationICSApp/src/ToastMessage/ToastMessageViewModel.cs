@@ -84,8 +84,8 @@ namespace BelreVo.Platform.Application.ICS.Application.ToastMessage
 
         public ToastMessageViewModel(ToastMessageParameters toastMessageParameters, IToastHost toastHost)
         {
-            Contract.Requires<ArgumentNullException>(toastMessageParameters != null, "toastMessageParameters != null");
-            Contract.Requires<ArgumentNullException>(toastHost != null, "toastHost != null");
+            Contract.Requires(toastMessageParameters != null, "toastMessageParameters != null");
+            Contract.Requires(toastHost != null, "toastHost != null");
 
             // A new toast starts visible; the hide notification comes only from a later set.
             _visible = true;

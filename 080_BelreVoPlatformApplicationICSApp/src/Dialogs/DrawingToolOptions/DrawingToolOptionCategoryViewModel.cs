@@ -24,8 +24,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
         {
             // Null is rejected for both arguments, but an empty name and an empty option list are
             // allowed.
-            Contract.Requires<ArgumentNullException>(name != null, "name");
-            Contract.Requires<ArgumentNullException>(options != null, "options");
+            Contract.Requires(name != null, "name");
+            Contract.Requires(options != null, "options");
             Name = name;
             // The options are copied into an array once, so a lazy sequence runs only one time and
             // later changes to the source don't alter the category.
