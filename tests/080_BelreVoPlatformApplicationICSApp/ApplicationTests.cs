@@ -80,3 +80,36 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
         }
     }
 }
+
+namespace BelreVo.Platform.Application.ICS.Application.Tests
+{
+    using BelreVo.Platform.Application.ICS.Application.ToastMessage;
+    using BelreVo.Platform.Application.ICS.Core;
+
+    /// <summary>
+    /// The messages the shell and the chart show (ToastMessageView): each once, its link runs its
+    /// action, its X dismisses it.
+    /// </summary>
+    public class ToastTests
+    {
+        [Fact]
+        public void AMessageIsShownOnceItsLinkRunsItsActionAndDismissingItRemovesIt()
+        {
+            var toasts = new ToastMessageManagerViewModel(new ServiceProvider());
+            var restored = 0;
+            var unsaved = ToastMessageParameters.CreateToastMessageWithActionParams("Tabs with unsaved charts were detected. ", "click here", " to restore them.", () => restored++, "Unsaved tabs");
+
+            toasts.AddToast(unsaved);
+            toasts.AddToast(unsaved);
+            toasts.AddToast(ToastMessageParameters.CreateToastMessageParams("The chart was refreshed.", "Refresh"));
+            var toast = toasts.ToastMessages.First();
+            Assert.Equal(2, toasts.ToastMessages.Count);
+
+            toast.LinkAction.Execute(null);
+            Assert.Equal(1, restored);
+
+            toast.Visible = false;
+            Assert.Equal(new[] { "The chart was refreshed." }, toasts.ToastMessages.Select(t => t.MessageBeforeLink));
+        }
+    }
+}
