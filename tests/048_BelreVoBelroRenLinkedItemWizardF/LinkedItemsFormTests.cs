@@ -99,6 +99,30 @@ namespace BelreVo.BelroRen.LinkedItemWizardForm.Tests
             }
         }
 
+        [Fact]
+        public void TheListAndEveryControlStandApartInsideTheFormAlsoWhenItIsWidened()
+        {
+            using (var form = new XLinkedItems())
+            {
+                form.Show();
+                var list = form.Controls.Find("QAlistViewLinkedItems", true).OfType<ListView>().Single();
+                int narrow = list.Width;
+                foreach (var widen in new[] { false, true })
+                {
+                    if (widen)
+                        form.Controls.Find("QAbtnMaxMinWidth", true).OfType<Button>().Single().PerformClick();
+                    var controls = form.Controls.Cast<Control>().ToList();
+                    Assert.Equal(14, controls.Count);
+                    foreach (var control in controls)
+                    {
+                        Assert.True(form.ClientRectangle.Contains(control.Bounds), control.Name + " " + control.Bounds);
+                        Assert.DoesNotContain(controls, other => other != control && other.Bounds.IntersectsWith(control.Bounds));
+                    }
+                }
+                Assert.True(list.Visible && list.Height > 100 && list.Width > narrow);
+            }
+        }
+
         private class Host : IXLinkItemsEventHandlers
         {
             public void ViewSource(bool updateFormulaBar) { }
