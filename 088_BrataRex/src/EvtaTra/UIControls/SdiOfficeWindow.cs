@@ -20,6 +20,10 @@ namespace EvtaTra.UIControls
 		protected enum SupportedModal
 		{
 			/// <summary>
+			/// A modeless window, kept in front of Office's SDI windows while it is shown, with its accelerator key filter.
+			/// </summary>
+			Modeless = 0,
+			/// <summary>
 			/// A modal that Microsoft has prescribed as the proper way to perform a real modal dialog on .NET Framework that also works both properly on SDI.
 			/// </summary>
 			MicrosoftModal = 1,
@@ -59,6 +63,10 @@ namespace EvtaTra.UIControls
 				IsVisibleChanged += ModalDialog_IsVisibleChanged;
 				switch (modalType)
 				{
+					case SupportedModal.Modeless:
+						Show();
+						AttachAcceleratorKeyFilter();
+						break;
 					case SupportedModal.MicrosoftModal:
 						// ShowDialog and the pushed dispatcher frame block here until the window
 						// is hidden, so the switch returns only after teardown has run; the
@@ -178,6 +186,9 @@ namespace EvtaTra.UIControls
 				{
 					switch (_shownWithModalBehavior)
 					{
+						case SupportedModal.Modeless:
+							RemoveAcceleratorKeyFilter();
+							break;
 						case SupportedModal.MicrosoftModal:
 							TeardownMicrosoftModalBehavior();
 							break;
