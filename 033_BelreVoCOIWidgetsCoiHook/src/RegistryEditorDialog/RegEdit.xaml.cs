@@ -19,6 +19,7 @@ namespace BelreVo.COIWidgets.CoiHook.RegistryEditorDialog
             // The view model must exist before Loaded fires, since the handler raises the view
             // model's shared DialogEvents.
             _registryEditorVm = new RegistryEditorViewModel();
+            DataContext = _registryEditorVm;
             Loaded += (sender, args) =>
             {
                 try

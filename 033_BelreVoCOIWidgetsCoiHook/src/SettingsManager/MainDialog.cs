@@ -25,6 +25,7 @@ namespace BelreVo.COIWidgets.CoiHook.SettingsManager
         public MainDialog()
         {
             InitializeComponent();
+            DataContext = new SettingsManagerViewModel();
 
             Loaded += (sender, args) => SettingsManagerViewModel.DialogEvents.OnLoaded(args);
         }
