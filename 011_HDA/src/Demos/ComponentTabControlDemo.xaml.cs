@@ -89,9 +89,16 @@ namespace HDA.Demos
 
         private void MoveTabBinding_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            
-            // The move is done here in CanExecute rather than in Executed, so it runs whenever the
-            // command's state is queried with this argument.
+            e.CanExecute = true;
+            e.Handled = true;
+        }
+
+        /// <summary>
+        /// The tab control executes MoveTab with the TabMovedEventArgs of a tab dragged to its new
+        /// place.
+        /// </summary>
+        private void MoveTabBinding_Executed(object sender, ExecutedRoutedEventArgs e)
+        {
             var args = e.Parameter as TabMovedEventArgs;
 
             if (args != null)
@@ -114,11 +121,6 @@ namespace HDA.Demos
                     MyTabs2.Insert(toIndex, tab);
                 }
             }
-        }
-
-        private void MoveTabBinding_Executed(object sender, ExecutedRoutedEventArgs e)
-        {
-           
         }
     }
 }
