@@ -75,6 +75,15 @@ Public Class iXLLibPublic
         mDOM.oSafeXLCalls = SafeXLCalls()
         mDOM.XLLibLoaded = True
     End Sub
+
+    ''' <summary>
+    ''' The start of a caller that wants only the library's undo and redo, outside the products (the
+    ''' DM factory's undo controller, which then asks iUndoRedo): connects it to vHostApp as Init
+    ''' does, unless an add-in has connected it already. The factory passes Nothing as vUnused.
+    ''' </summary>
+    Public Sub NewPublicNonDM(ByVal vHostApp As Excel.Application, ByVal vUnused As Object)
+        If Not mDOM.XLLibLoaded Then Init(vHostApp)
+    End Sub
 #End Region
 
 #Region "Library objects: made on first use, or anew when vNew"

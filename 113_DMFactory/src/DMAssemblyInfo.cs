@@ -7,7 +7,7 @@ namespace DMFactory
 
     public class RensaLorAssemblyInfo : AssemblyInfoBase
     {
-        public RensaLorAssemblyInfo() : base("RensaLor_NET", "51c673af5c8110da") { }
+        public RensaLorAssemblyInfo() : base("RensaLor", "51c673af5c8110da") { }
     }
 
     public class DMVBLibBAssemblyInfo : AssemblyInfoBase

@@ -92,7 +92,7 @@ namespace DMFactory
 
     public class XLLibPublicTypeInfo : TypeInfoBase
     {
-        public XLLibPublicTypeInfo() : base("DMXLLibB.iXLLibPublic", "DMXLLibB.iXLLibPublic", new DMXLLibBAssemblyInfo()) { }
+        public XLLibPublicTypeInfo() : base("DMXLLibB.iXLLibPublic", "GaldaTro.iXLLibPublic", new DMXLLibBAssemblyInfo()) { }
     }
 
     public class DMCoiLibTypeInfo : TypeInfoBase

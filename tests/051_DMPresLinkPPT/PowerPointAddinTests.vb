@@ -27,6 +27,13 @@ Public Class PowerPointAddinTests
     End Sub
 
     <Fact>
+    Public Sub TheTaskPanesPitchlyExportGetsItsViewModelFromThePowerPointAddin()
+        BelreVo.TaskPane.Lib.Globals.InitializeOfficeApplication(_ppt)
+
+        Assert.NotNull(New BelreVo.TaskPane.RalroMex.DMCOMOffice().CreatePitchlyControlViewModel())
+    End Sub
+
+    <Fact>
     Public Sub SwappingTwoSelectedShapesExchangesTheirPositionsAndSizes()
         Dim slide = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
         Dim first = slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 10, 20, 100, 50)

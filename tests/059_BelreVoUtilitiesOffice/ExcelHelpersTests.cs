@@ -33,6 +33,24 @@ namespace BelreVo.Utilities.Office.Tests
         }
 
         [Fact]
+        public void UndoConnector_AChangeMadeUnderItIsUndoneByTheExcelLibrarysUndo()
+        {
+            Sta.Run(() =>
+            {
+                var excel = NewExcel();
+                excel.GetRange("A1").Value = 3;
+
+                using (new UndoConnector(excel, "Paste", excel.GetRange("A1")))
+                {
+                    excel.GetRange("A1").Value = 4;
+                }
+                DMFactory.Factory.GetUndoRedoController(excel.GetApp()).DMUndo();
+
+                Assert.Equal(3.0, (double)excel.GetRange("A1").Value);
+            });
+        }
+
+        [Fact]
         public void StateSaverAndSwitches_PutTheApplicationBackAsTheyFoundIt()
         {
             Sta.Run(() =>

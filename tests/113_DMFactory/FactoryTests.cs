@@ -43,7 +43,7 @@ namespace DMFactory.Tests
         [Fact]
         public void Factory_GivesNothingWhenTheDmEnginesAreNotInstalled()
         {
-            // The DM engines (DMVBLibB_NET, DMXLLibB_NET, BelroRen_NET ...) are not in the first commit.
+            // The DM engines (DMVBLibB_NET, DMXLLibB_NET, BelroRen_NET ...) are not beside the factory here.
             Assert.Null(Factory.GetHotKeyController());
             Assert.Null(Factory.GetUndoRedoController(null));
             Assert.Null(Factory.GetBelroRenLinkInfoType());

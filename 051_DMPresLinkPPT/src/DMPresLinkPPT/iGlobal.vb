@@ -82,6 +82,15 @@ Partial Public Class iGlobal
         _shapeUtils = shapeUtils
     End Sub
 
+    ''' <summary>
+    ''' The add-in's one iGlobal (mStart.NewGlobal), for callers that hold PowerPoint's DM handler
+    ''' (this iGlobal: DMCoiCom's GetDMCoiHandler answers it) and ask it for the global as they ask
+    ''' a product's iPublic (the task pane's DMCOMOffice, OiRemote's CoiHandlerHelper).
+    ''' </summary>
+    Public Function NewGlobal() As iGlobal
+        Return mStart.NewGlobal()
+    End Function
+
 #End Region
 
     ' ---------------------------------------------------------

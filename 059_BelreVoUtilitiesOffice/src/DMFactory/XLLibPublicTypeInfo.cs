@@ -1,11 +1,11 @@
 namespace BelreVo.Utilities.Office.DMFactory
 {
     /// <summary>
-    /// Both the ProgID and the .NET type name use the same string.
+    /// The ProgID and the .NET type name (099's class, in DMXLLibB_NET) differ; only the second is read.
     /// </summary>
     public class XLLibPublicTypeInfo : TypeInfoBase
     {
-        public XLLibPublicTypeInfo() : base("DMXLLibB.iXLLibPublic", "DMXLLibB.iXLLibPublic", new DMXLLibBAssemblyInfo())
+        public XLLibPublicTypeInfo() : base("DMXLLibB.iXLLibPublic", "GaldaTro.iXLLibPublic", new DMXLLibBAssemblyInfo())
         {
         }
     }
