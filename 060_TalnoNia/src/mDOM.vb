@@ -66,7 +66,7 @@ Friend Module mDOM
         Try
             Dim haveDisabled As Boolean = BelreVo.Utilities.Atlas.RegistryHelper.GetRegistryBoolSetting("OfficeIntegration", "HaveUncheckedStaleValues", False)
 
-            Dim xlApp = DMUtilities.Globals.ExcelApplication
+            Dim xlApp = New BelreVo.Utilities.Office.Excel.ExcelApplication(HostApp)
 
             If Not haveDisabled AndAlso xlApp.HasStaleValuesFeature Then
                 xlApp.OfficeApp.FormatStaleValues = False

@@ -42,4 +42,27 @@ Public Class TalnoNiaTests
         _sheet.Range("A1:B2").Select()
         Assert.Equal(_const.dmLocateNoGroupSel, _global.TestImportGroupAsPicture())
     End Sub
+
+    ''' <summary>An Excel that has the option FormatStaleValues (newer versions only).</summary>
+    Public Class StaleValuesExcel
+        Inherits Excel.ApplicationClass
+        Public Property FormatStaleValues As Boolean = True
+    End Class
+
+    <Fact>
+    Public Sub LoadingTheProductSwitchesExcelsStaleValuesOffOnlyOnce()
+        Using settings = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\BelreVo\OfficeIntegration")
+            settings.DeleteValue("HaveUncheckedStaleValues", False)
+        End Using
+        Dim excel As New StaleValuesExcel()
+        Dim ok As Boolean
+        Dim product As New TalnoNia.iPublic()
+        product.NewPublic(ok, excel, New DMVBLibB.iVBLibPublic(), New GaldaTro.iXLLibPublic())
+
+        product.OnInstantiate()
+        Assert.False(excel.FormatStaleValues)
+        excel.FormatStaleValues = True
+        product.OnInstantiate()
+        Assert.True(excel.FormatStaleValues)
+    End Sub
 End Class
