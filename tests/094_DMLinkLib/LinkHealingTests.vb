@@ -115,4 +115,24 @@ Public Class VersionPromptTests
         Resolve(New iSrcLM With {.FileName = "Model_v2.xlsx"}, New iSrcFile, Nothing)
         Assert.Equal(0, _asked)
     End Sub
+
+    ''' <summary>The prompt's view is WPF (it does not run here): its compiled XAML names what it binds.</summary>
+    <Fact>
+    Public Sub ThePromptsButtonsListAndChoicesAreBoundToItsModelWhoseUpdateClosesItToUseTheSelectedFile()
+        Dim view As String
+        Using reader As New Resources.ResourceReader(GetType(PromptLatestVersionViewModel).Assembly.GetManifestResourceStream("DMLinkLib_NET.g.resources"))
+            Dim baml = reader.Cast(Of DictionaryEntry)().Single(Function(entry) CStr(entry.Key) = "linkhealing/promptlatestversionview.baml")
+            view = New StreamReader(CType(baml.Value, Stream), Text.Encoding.UTF8).ReadToEnd()
+        End Using
+        For Each member In {"UpdateCommand", "RetainCommand", "CancelCommand", "FilesMatchingBasename", "SelectedFileName", "IsRepeatUserAnswerChecked", "IsDontPromptAgainChecked"}
+            Assert.NotNull(GetType(PromptLatestVersionViewModel).GetProperty(member))
+            Assert.Contains(member, view)
+        Next
+
+        Dim closed As Boolean
+        Dim model As New PromptLatestVersionViewModel("C:\Models", "Model_v1.xlsx", New LatestVersionFile("Model_v3.xlsx", {"Model_v2.xlsx", "Model_v3.xlsx"}), True, Sub() closed = True)
+        model.SelectedFileName = "Model_v2.xlsx"
+        model.UpdateCommand.Execute(Nothing)
+        Assert.True(closed AndAlso model.DoUpdate)
+    End Sub
 End Class
