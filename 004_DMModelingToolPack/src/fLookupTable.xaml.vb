@@ -51,13 +51,61 @@ Public Partial Class fLookupTable
     Public bCaseTextColorTouched As Boolean
 
 
+    ''' <summary>
+    ''' The window starts with no case, the table placed below the line item and a trigger inserted.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        Cases = New System.Collections.ObjectModel.ObservableCollection(Of LookupTableCase)
+        QAlstCases.ItemsSource = Cases
+        QArbtnPlaceBelowLineItem.Value = True
+        QArbtnInsertTrigger.Value = True
+    End Sub
+
+    ''' <summary>
+    ''' The line item the driver windows hand over (LineItemRange) replaces Excel's selection that
+    ''' the window put in its picker.
+    ''' </summary>
+    Private Sub OnLoaded() Handles Me.Loaded
+        If LineItemRange IsNot Nothing Then QArefLineItem.Text = "'" & LineItemRange.Worksheet.Name & "'!" & LineItemRange.Address
+    End Sub
+
+    Private Sub QAbtnAddCase_Click() Handles QAbtnAddCase.Click
+        Cases.Add(New LookupTableCase("Case " & (Cases.Count + 1), Cases.Count))
+    End Sub
+
+    Private Sub QAbtnGuess_Click() Handles QAbtnGuess.Click
+        GuessLookupTableCases(Cases)
+    End Sub
+
+    ''' <summary>
+    ''' OK takes the line item (the anchor), the cases' cells and the trigger cell; an inserted
+    ''' trigger starts at case 1 with its label to its left. Placed below the line item, the table
+    ''' gets rows of its own there (a row a case and the bottom row).
+    ''' </summary>
     Private Sub QAbtnOK_Click() Handles QAbtnOK.Click
+        AnchorRange = RefEditRange(QArefLineItem, LineItemRange, vMultiPage:=QAmpgLookupTable, vPage:=0)
+        If AnchorRange Is Nothing Then Exit Sub
+        CaseRanges = GuessLookupTableCases(Cases)
+        If CaseRanges Is Nothing Then
+            QAmpgLookupTable.SelectedIndex = 1
+            Exit Sub
+        End If
+        TriggerPosition = RefEditRange(QArefTrigger, vSingleCell:=True, vMultiPage:=QAmpgLookupTable, vPage:=0)
+        If TriggerPosition Is Nothing Then Exit Sub
+        If QArbtnInsertTrigger.Value Then
+            TriggerPosition.Value = 1
+            If TriggerPosition.Column > 1 Then TriggerPosition.Offset(0, -1).Value = QAtxtTrigger.Text
+        End If
+        If QArbtnPlaceBelowLineItem.Value Then
+            AnchorRange.Offset(1, 0).Resize(CaseRanges.Count + 1).EntireRow.Insert()
+            QArefPosition.Text = "'" & AnchorRange.Worksheet.Name & "'!" & AnchorRange.Cells(1, 1).Offset(1, 0).Address
+        End If
         Dim OutputRange As Microsoft.Office.Interop.Excel.Range = QAwndLookupTable.QArefPosition.DMRangeValue
 
         ' The table is built only when the button sits inside a DMModalWindow; otherwise OK just
         ' activates the output sheet.
         If QAbtnOK.TryGetContainer(Of DMModalWindow)() IsNot Nothing Then
-            ' Reads index 1 of CaseRanges, so CaseRanges must be set before OK is clicked.
             AddLookupTable(OutputRange, CaseRanges.Count, CaseRanges.Collection(1), TriggerPosition, AnchorRange)
             ' Setting DialogResult on a modal window also closes it.
             QAbtnOK.GetContainer(Of System.Windows.Window).DialogResult = True

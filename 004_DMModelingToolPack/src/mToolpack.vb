@@ -74,6 +74,27 @@ Public Module mToolpack
     End Function
 
     ''' <summary>
+    ''' The cells of a lookup table's cases (the cases' list of its window), stacked a row each as
+    ''' AddLookupTable reads them: a case that names no cell is linked to the row under the case
+    ''' before it (the window's Guess). Nothing when there is no case, or a case names no range.
+    ''' </summary>
+    Public Function GuessLookupTableCases(ByVal vCases As IList(Of LookupTableCase)) As DMVBLibB.iCollection
+        If vCases.Count = 0 Then Return Nothing
+        Dim ranges As New DMVBLibB.iCollection
+        Dim previous As Excel.Range = Nothing
+        For Each lCase As LookupTableCase In vCases
+            If Trim(lCase.CellRef) = "" AndAlso previous IsNot Nothing Then
+                lCase.CellRef = "'" & previous.Worksheet.Name & "'!" & previous.Offset(1, 0).Address
+                lCase.LinkToCell = True
+            End If
+            previous = New BelreVo.Utilities.Office.Excel.ExcelApplication(HostApp).SafeGetRange(Trim(lCase.CellRef))
+            If previous Is Nothing Then Return Nothing
+            ranges.Add(previous)
+        Next
+        Return ranges
+    End Function
+
+    ''' <summary>
     ''' Builds a lookup table at vOutput (its top-left cell) over vCaseCount cases, stacked one row
     ''' each from vFirstCase (a case's row of periods): a row linking to each case, then the bottom
     ''' row choosing, period by period, the case the trigger cell (vTrigger) names by its number.

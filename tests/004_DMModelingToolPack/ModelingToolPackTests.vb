@@ -34,6 +34,22 @@ Public Class ModelingToolPackTests
     End Sub
 
     <Fact>
+    Public Sub TheLookupTablesGuessLinksEachCaseWithoutACellToTheRowUnderThePreviousCase()
+        Dim cases As New ObservableCollection(Of DMModelingToolPack.LookupTableCase) From {
+            New DMModelingToolPack.LookupTableCase("Base", 0, True, "B2:D2"),
+            New DMModelingToolPack.LookupTableCase("Upside", 1),
+            New DMModelingToolPack.LookupTableCase("Downside", 2)}
+
+        Dim ranges = DMModelingToolPack.mToolpack.GuessLookupTableCases(cases)
+
+        Assert.Equal(3, ranges.Count())
+        Assert.Equal("$B$3:$D$3", CType(ranges.Item(2), Excel.Range).Address)
+        Assert.Equal("'Sheet1'!$B$4:$D$4", cases(2).CellRef)
+        Assert.True(cases(2).LinkToCell)
+        Assert.Null(DMModelingToolPack.mToolpack.GuessLookupTableCases({New DMModelingToolPack.LookupTableCase("Base")}))
+    End Sub
+
+    <Fact>
     Public Sub RemovingACaseRenumbersTheCasesAfterIt()
         Dim cases As New ObservableCollection(Of DMModelingToolPack.LookupTableCase)
         For i = 0 To 3
