@@ -127,4 +127,24 @@ Public ReadOnly Property dmColorUnchanged() As Integer
     End Property
 #End Region
 
+    ''' <summary>
+    ''' What a locate result (a dmLocate code) tells the user, as the Excel, PowerPoint and Word
+    ''' add-ins show it (their mPL.LocateResultMsg); with vShowName the message that the source
+    ''' could not be located names its file (vFileName). The callers add the full stop.
+    ''' </summary>
+    Public Shared Function LocateResultMsg(vResult As Integer, Optional vShowName As Boolean = False, Optional vFileName As String = "") As String
+        Select Case vResult
+            Case mConst.dmLocateOK : Return "The source was found"
+            Case mConst.dmLocateXLMultiWnds : Return "More than one Excel is running. Close the others and try again"
+            Case mConst.dmLocateXLHiddenWnds : Return "A hidden Excel is running. Close it and try again"
+            Case mConst.dmLocateNoRangeSel : Return "No range is selected"
+            Case mConst.dmLocateNoGroupSel : Return "No group selected"
+            Case mConst.dmLocateRequestTimeout : Return "Your request timed out. Please try again"
+            Case mConst.dmLocateDataServiceRequestFailed : Return "Data Service request failed. Please try again"
+            Case Else
+                If vShowName AndAlso vFileName <> "" Then Return "The source " & vFileName & " could not be located (" & vResult & ")"
+                Return "The source could not be located (" & vResult & ")"
+        End Select
+    End Function
+
 End Class

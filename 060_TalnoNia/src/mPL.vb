@@ -40,15 +40,7 @@ Friend Module mPL
     ''' show it.
     ''' </summary>
     Public Function LocateResultMsg(vResult As Integer, vSrcAppType As Integer, vShowName As Boolean, vFileName As String, vAddr As String, vEmbedded As Boolean, vFriendly As String, vIndex As Integer, vIsChart As Boolean, vIsGroup As Boolean, vExtra As String) As String
-        Select Case vResult
-            Case DMVBLibB.mConst.dmLocateOK : Return "The source was found"
-            Case DMVBLibB.mConst.dmLocateXLMultiWnds : Return "More than one Excel is running. Close the others and try again"
-            Case DMVBLibB.mConst.dmLocateXLHiddenWnds : Return "A hidden Excel is running. Close it and try again"
-            Case DMVBLibB.mConst.dmLocateNoRangeSel : Return "No range is selected"
-            Case Else
-                If vShowName AndAlso vFileName <> "" Then Return "The source " & vFileName & " could not be located (" & vResult & ")"
-                Return "The source could not be located (" & vResult & ")"
-        End Select
+        Return DMVBLibB.iVBLibConst2.LocateResultMsg(vResult, vShowName, vFileName)
     End Function
 
 #End Region

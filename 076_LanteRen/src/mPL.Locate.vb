@@ -15,9 +15,9 @@ Partial Friend Module mPL
         End Select
     End Function
 
-    ''' <summary>What a locate result tells the user: numbered strings (none in any file).</summary>
+    ''' <summary>What a locate result tells the user (the library's messages, as the Excel add-in shows them).</summary>
     Public Function LocateResultMsg(ByVal vResult As Integer, ByVal vSrcAppType As Integer, ByVal vShowName As Boolean, ByVal vFileName As String, ByVal vAddr As String, ByVal vEmbedded As Boolean, ByVal vFriendly As String, ByVal vIndex As Integer, ByVal vIsChart As Boolean, ByVal vIsGroup As Boolean, ByVal vExtra As String, ByVal vIsText As Boolean, ByVal vIsSlide As Boolean) As String
-        Return ""
+        Return DMVBLibB.iVBLibConst2.LocateResultMsg(vResult, vShowName, vFileName)
     End Function
 
 End Module

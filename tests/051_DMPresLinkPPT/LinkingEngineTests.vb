@@ -48,4 +48,23 @@ Public Class LinkingEngineTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub AnUpdateWhoseWorkbookIsGoneSaysItsSourceCouldNotBeLocated()
+        OfficeThread.RunWithExcel(
+            Sub(handler, slide, excel)
+                Dim book = excel.Workbooks.Add()
+                Dim sheet As Excel.Worksheet = book.Worksheets(1)
+                sheet.Range("A1").Value = "North"
+                sheet.Range("A1").Select()
+                Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.ImportCellFromXLAsTextFromPPA(True))
+                Dim text = slide.Shapes(1)
+                book.Close(False)
+
+                Dim result = handler.UpdateLinkItemsForOIRemote({New ShapeRef(CStr(text.Id), text.Name, CStr(slide.SlideID))}, New RefreshShapeLinksOptions With {.Silent = True})
+
+                Dim failed = Assert.Single(result.FailedRefreshes)
+                Assert.Equal("The source could not be located (" & failed.ErrorCode & ")", failed.ErrorMessage)
+            End Sub)
+    End Sub
+
 End Class

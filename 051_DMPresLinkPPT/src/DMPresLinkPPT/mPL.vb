@@ -304,19 +304,26 @@ Module mPL
         End Select
     End Function
 
+    ''' <summary>
+    ''' The name a source type is listed by in the Edit Source window (its constant's name; PPTOpen:
+    ''' slides of presentations, open or closed).
+    ''' </summary>
     Public Function DMSrcTypeStr(vFileType As Integer) As String
-        ' The source types' names are in the program's numbered string table, which is not in this
-        ' checkout (as DMLoadString).
-        Return ""
+        Select Case vFileType
+            Case DMVBLibB.mConst.dmSrcFileTypeUnchanged : Return "Unchanged"
+            Case DMVBLibB.mConst.dmSrcFileTypeXLRanges : Return "Excel ranges"
+            Case DMVBLibB.mConst.dmSrcFileTypeXLCharts : Return "Excel charts"
+            Case DMVBLibB.mConst.dmSrcFileTypeXLGroups : Return "Excel groups"
+            Case DMVBLibB.mConst.dmSrcFileTypePPTOpen : Return "PowerPoint slides"
+            Case Else : Return ""
+        End Select
     End Function
 
     ''' <summary>
-    ''' What a locate result tells the user.
+    ''' What a locate result tells the user (the library's messages, as the Excel add-in shows them).
     ''' </summary>
     Public Function LocateResultMsg(vResult As Integer, Optional vSrcAppType As Integer = 0, Optional vShowName As Boolean = False, Optional vFileName As String = "", Optional vAddr As String = "", Optional vEmbedded As Boolean = False, Optional vFriendly As String = "", Optional vIndex As Integer = -1, Optional vIsChart As Boolean = False, Optional vIsGroup As Boolean = False, Optional vIsText As Boolean = False, Optional vExtra As String = "", Optional vIsSlide As Boolean = False) As String
-        ' The messages are in the program's numbered string table, which is not in this checkout
-        ' (as DMLoadString).
-        Return ""
+        Return DMVBLibB.iVBLibConst2.LocateResultMsg(vResult, vShowName, vFileName)
     End Function
 
     Public Sub MsgTestResult(vResult As Integer, vSrcAppType As Integer)
