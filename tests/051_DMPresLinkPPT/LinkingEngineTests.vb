@@ -48,4 +48,31 @@ Public Class LinkingEngineTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Excel saves the range as a workbook of its own, which the slide embeds as an Excel sheet;
+    ''' an update embeds it again in the old one's place, at its size.
+    ''' </summary>
+    <Fact>
+    Public Sub AnExcelRangeEmbeddedAsASheetIsEmbeddedAgainInItsPlaceOnUpdate()
+        OfficeThread.RunWithExcel(
+            Sub(handler, slide, excel)
+                Dim sheet As Excel.Worksheet = excel.Workbooks.Add().Worksheets(1)
+                sheet.Range("A1").Value = "Sales" : sheet.Range("A2").Value = 120
+                sheet.Range("A1:A2").Select()
+
+                Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.ImportXLRangeAsXLS(True))
+                Dim embedded = slide.Shapes(1)
+                Assert.Equal(Microsoft.Office.Core.MsoShapeType.msoEmbeddedOLEObject, embedded.Type)
+                Assert.Equal("Excel.Sheet.12", embedded.OLEFormat.ProgID)
+                embedded.Width = 100
+
+                Dim result = handler.UpdateLinkItemsForOIRemote({New ShapeRef(CStr(embedded.Id), embedded.Name, CStr(slide.SlideID))}, New RefreshShapeLinksOptions With {.Silent = True})
+
+                Assert.False(result.Error)
+                Assert.Equal(1, slide.Shapes.Count)
+                Assert.NotEqual(embedded.Id, slide.Shapes(1).Id)
+                Assert.Equal((100.0F, "Excel.Sheet.12"), (slide.Shapes(1).Width, slide.Shapes(1).OLEFormat.ProgID))
+            End Sub)
+    End Sub
+
 End Class

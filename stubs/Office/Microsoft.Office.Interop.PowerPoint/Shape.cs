@@ -264,7 +264,10 @@ namespace Microsoft.Office.Interop.PowerPoint
         public dynamic Parent => _shapes?.Owner;
         public Application Application => Slide?.Slides.Presentation.App;
         public dynamic ThreeD { get; } = new FormatBag();
-        public OLEFormat OLEFormat => throw new COMException("This member can only be accessed for an OLE object.");
+        public OLEFormat OLEFormat => OLEObject ?? throw new COMException("This member can only be accessed for an OLE object.");
+
+        /// <summary>What an embedded object keeps (Shapes.AddOLEObject).</summary>
+        internal OLEFormatClass OLEObject { get; set; }
 
         internal TableClass TableObject => _table;
         internal TextFrameClass TextFrameObject => _textFrame;

@@ -46,6 +46,10 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         /// <summary>A picture of the image file; the stand-in keeps its size (the image's, where -1), not its pixels.</summary>
         Shape AddPicture(string FileName, MsoTriState LinkToFile, MsoTriState SaveWithDocument, float Left, float Top, float Width = -1, float Height = -1);
+
+        /// <summary>An object embedded from the file, of the class named (else the file type's); the stand-in
+        /// draws none, so where no size is given it takes a default one.</summary>
+        Shape AddOLEObject(float Left = 0, float Top = 0, float Width = -1, float Height = -1, string ClassName = "", string FileName = "");
     }
 
     public class ShapesClass : Shapes
@@ -224,6 +228,14 @@ namespace Microsoft.Office.Interop.PowerPoint
                 }
             }
             return Add(MsoShapeType.msoPicture, MsoAutoShapeType.msoShapeNotPrimitive, "Picture", Left, Top, width, height, null);
+        }
+
+        public Shape AddOLEObject(float Left = 0, float Top = 0, float Width = -1, float Height = -1, string ClassName = "", string FileName = "")
+        {
+            var format = new OLEFormatClass(ClassName, FileName);
+            var shape = (ShapeClass)Add(MsoShapeType.msoEmbeddedOLEObject, MsoAutoShapeType.msoShapeNotPrimitive, "Object", Left, Top, Width < 0 ? 288 : Width, Height < 0 ? 144 : Height, null);
+            shape.OLEObject = format;
+            return shape;
         }
 
         /// <summary>A copy of a shape: its box, text, table text and tags.</summary>

@@ -22,7 +22,7 @@ namespace Microsoft.Office.Interop.Word
         void Delete();
     }
 
-    /// <summary>A picture in a document's text.</summary>
+    /// <summary>A picture, or an embedded object, in a document's text.</summary>
     public class InlineShapeClass : InlineShape
     {
         private readonly DocumentClass _document;
@@ -56,9 +56,12 @@ namespace Microsoft.Office.Interop.Word
 
         internal int Position { get; }
 
-        public WdInlineShapeType Type => WdInlineShapeType.wdInlineShapePicture;
+        public WdInlineShapeType Type => OLEObject != null ? WdInlineShapeType.wdInlineShapeEmbeddedOLEObject : WdInlineShapeType.wdInlineShapePicture;
         public string AlternativeText { get; set; }
-        public OLEFormat OLEFormat => throw new COMException("This shape is a picture, no OLE object.");
+        public OLEFormat OLEFormat => OLEObject ?? throw new COMException("This shape is a picture, no OLE object.");
+
+        /// <summary>What an embedded object keeps (InlineShapes.AddOLEObject).</summary>
+        internal OLEFormatClass OLEObject { get; set; }
         public Range Range
         {
             get

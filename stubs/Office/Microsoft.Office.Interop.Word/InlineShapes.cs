@@ -13,5 +13,10 @@ namespace Microsoft.Office.Interop.Word
         InlineShape this[int Index] { get; }
 
         InlineShape AddPicture(string FileName, [Optional] object LinkToFile, [Optional] object SaveWithDocument, [Optional] object Range);
+
+        /// <summary>An object embedded from the file, of the class named (else the file type's), at the start of the
+        /// range; the stand-in draws none, so it takes a default size.</summary>
+        InlineShape AddOLEObject([Optional] object ClassType, [Optional] object FileName, [Optional] object LinkToFile, [Optional] object DisplayAsIcon,
+            [Optional] object IconFileName, [Optional] object IconIndex, [Optional] object IconLabel, [Optional] object Range);
     }
 }

@@ -188,5 +188,16 @@ namespace Microsoft.Office.Interop.Word
             _document.Pictures.Add(picture);
             return picture;
         }
+
+        public InlineShape AddOLEObject([Optional] object ClassType, [Optional] object FileName, [Optional] object LinkToFile, [Optional] object DisplayAsIcon,
+            [Optional] object IconFileName, [Optional] object IconIndex, [Optional] object IconLabel, [Optional] object Range)
+        {
+            if (_document == null)
+                throw new COMException("An object can't be put here.");
+            var format = new OLEFormatClass(ClassType as string, System.Convert.ToString(FileName));
+            var shape = new InlineShapeClass(_document, Range is Range at ? at.Start : _start, 288, 144, "Object") { OLEObject = format };
+            _document.Pictures.Add(shape);
+            return shape;
+        }
     }
 }
