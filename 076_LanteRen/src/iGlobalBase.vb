@@ -617,16 +617,20 @@ Partial Public Class iGlobalBase
         Return QuickGrab(True, If(TryCast(vArgs, String), ""))
     End Function
 
+    ''' <summary>
+    ''' The range selected in Excel embedded at the Word selection (the workbook Excel's add-in
+    ''' saves of it) and linked, as an Excel sheet, an Excel chart or an MS Graph.
+    ''' </summary>
     Public Overridable Function ImportXLRangeAsXLS(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "") As Integer
-        Throw New NotImplementedException("ImportXLRangeAsXLS: the Word linking engine is not in the first commit")
+        Return mWordLink.LinkSelectionEmbedded(vNameToUse, DMVBLibB.mConst.dmDestEmbXLS)
     End Function
 
     Public Overridable Function ImportXLRangeAsXLC(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False) As Integer
-        Throw New NotImplementedException("ImportXLRangeAsXLC: the Word linking engine is not in the first commit")
+        Return mWordLink.LinkSelectionEmbedded(vNameToUse, DMVBLibB.mConst.dmDestEmbXLC)
     End Function
 
     Public Overridable Function ImportXLRangeAsMSGraph(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "") As Integer
-        Throw New NotImplementedException("ImportXLRangeAsMSGraph: the Word linking engine is not in the first commit")
+        Return mWordLink.LinkSelectionEmbedded(vNameToUse, DMVBLibB.mConst.dmDestMSGraph)
     End Function
 
     Public Overridable Function BuildWordTableCalledFromXL(Optional vArgs As Object = Nothing) As Integer

@@ -118,9 +118,9 @@ Friend Module mWordLink
             Dim lEnd As Integer = CInt(lMain.Element("End").Value)
             If vRange IsNot Nothing AndAlso (lEnd < vRange.Start OrElse lStart > vRange.End) Then Continue For
             Dim lItem As New cLinkObject With {.SrcLM = ReadSrcLM(lMain), .LinkID = lVar.Name, .TextRange = vDoc.Range(lStart, lEnd), .DestType = DMVBLibB.mConst.dmDestText}
-            If lItem.SrcLM.DestType = gcDestTypePicture Then
+            If lItem.SrcLM.DestType = gcDestTypePicture OrElse IsEmbedded(lItem.SrcLM) Then
                 lItem.InlineRange = lItem.TextRange
-                lItem.DestType = DMVBLibB.mConst.dmDestDMShape
+                lItem.DestType = If(IsEmbedded(lItem.SrcLM), CInt(lItem.SrcLM.DestType), DMVBLibB.mConst.dmDestDMShape)
             End If
             lItems.Add(lItem)
         Next
@@ -272,12 +272,16 @@ Friend Module mWordLink
 
     ''' <summary>
     ''' Brings the link's source up to date in its Word table (the source's cells read again and put
-    ''' into the table's rows and cells as its skip rule chooses) or its text; the link keeps the
-    ''' time.
+    ''' into the table's rows and cells as its skip rule chooses), its text, its picture or its
+    ''' embedded object; the link keeps the time.
     ''' </summary>
     Public Sub UpdateLink(ByVal vDoc As Word.Document, ByVal vItem As cLinkObject)
         If vItem.SrcLM.DestType = gcDestTypePicture Then
             UpdatePicture(vDoc, vItem)
+            Exit Sub
+        End If
+        If IsEmbedded(vItem.SrcLM) Then
+            UpdateEmbedded(vDoc, vItem)
             Exit Sub
         End If
         If vItem.WordTable Is Nothing Then
