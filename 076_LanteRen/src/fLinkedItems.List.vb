@@ -114,12 +114,13 @@ Partial Public Class fLinkedItems
         LoadListView()
     End Sub
 
-    ''' <summary>
-    ''' Fitting the tables follows the add-in's table formats (AutoFitTableStep2, which logs that
-    ''' their defaults are in no file).
-    ''' </summary>
+    ''' <summary>Each selected item's table, selected in Word, fitted by AutoFitTableStep2.</summary>
     Private Sub AutoFitSelectedObjects()
-        mDOM.oGlobal.AutoFitTableStep2()
+        For Each lObject As cLinkObject In SelectedObjects()
+            If lObject.WordTable Is Nothing Then Continue For
+            lObject.WordTable.Table.Range.Select()
+            mDOM.oGlobal.AutoFitTableStep2()
+        Next
     End Sub
 
     Private Function GetSettingThisDoc(ByVal vSection As String, ByVal vKey As String, ByVal vDefault As String) As String

@@ -260,219 +260,234 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function NoDMOpenEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMOpenEvent, False))
     End Function
 
     Public Overridable Function NoDMSaveEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMSaveEvent, False))
     End Function
 
     Public Overridable Function NoDMSaveAsEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMSaveAsEvent, False))
     End Function
 
     Public Overridable Function NoDMPrintEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMPrintEvent, False))
     End Function
 
     Public Overridable Function NoDMCutEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMCutEvent, False))
     End Function
 
     Public Overridable Function NoDMCopyEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMCopyEvent, False))
     End Function
 
     Public Overridable Function NoDMPasteEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMPasteEvent, False))
     End Function
 
     Public Overridable Function OnDMOpen1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMOpen1, ""))
     End Function
 
     Public Overridable Function OnDMOpen2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMOpen2, ""))
     End Function
 
     Public Overridable Function OnDMOpen3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMOpen3, ""))
     End Function
 
     Public Overridable Function OnDMOpen4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMOpen4, ""))
     End Function
 
     Public Overridable Function OnDMSave1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSave1, ""))
     End Function
 
     Public Overridable Function OnDMSave2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSave2, ""))
     End Function
 
     Public Overridable Function OnDMSave3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSave3, ""))
     End Function
 
     Public Overridable Function OnDMSave4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSave4, ""))
     End Function
 
     Public Overridable Function OnDMSaveAs1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSaveAs1, ""))
     End Function
 
     Public Overridable Function OnDMSaveAs2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSaveAs2, ""))
     End Function
 
     Public Overridable Function OnDMSaveAs3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSaveAs3, ""))
     End Function
 
     Public Overridable Function OnDMSaveAs4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSaveAs4, ""))
     End Function
 
     Public Overridable Function OnDMPrint1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPrint1, ""))
     End Function
 
     Public Overridable Function OnDMPrint2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPrint2, ""))
     End Function
 
     Public Overridable Function OnDMPrint3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPrint3, ""))
     End Function
 
     Public Overridable Function OnDMPrint4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPrint4, ""))
     End Function
 
     Public Overridable Function OnDMCut1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCut1, ""))
     End Function
 
     Public Overridable Function OnDMCut2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCut2, ""))
     End Function
 
     Public Overridable Function OnDMCut3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCut3, ""))
     End Function
 
     Public Overridable Function OnDMCut4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCut4, ""))
     End Function
 
     Public Overridable Function OnDMCopy1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCopy1, ""))
     End Function
 
     Public Overridable Function OnDMCopy2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCopy2, ""))
     End Function
 
     Public Overridable Function OnDMCopy3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCopy3, ""))
     End Function
 
     Public Overridable Function OnDMCopy4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCopy4, ""))
     End Function
 
     Public Overridable Function OnDMPaste1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPaste1, ""))
     End Function
 
     Public Overridable Function OnDMPaste2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPaste2, ""))
     End Function
 
     Public Overridable Function OnDMPaste3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPaste3, ""))
     End Function
 
     Public Overridable Function OnDMPaste4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPaste4, ""))
     End Function
 
     Public Overridable Function SuppressOpen() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressOpen, False))
     End Function
 
     Public Overridable Function SuppressSave() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressSave, False))
     End Function
 
     Public Overridable Function SuppressSaveAs() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressSaveAs, False))
     End Function
 
     Public Overridable Function SuppressPrint() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressPrint, False))
     End Function
 
     Public Overridable Function SuppressCut() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressCut, False))
     End Function
 
     Public Overridable Function SuppressCopy() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressCopy, False))
     End Function
 
     Public Overridable Function SuppressPaste() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressPaste, False))
     End Function
 
     Public Overridable Sub RunMacros(vMacros As String)
         Throw New NotImplementedException("RunMacros: how the macros are listed in vMacros is in no file")
     End Sub
 
+    ''' <summary>
+    ''' The selected tables formatted by the user's table settings (mWordDLL.FormatTable) as their
+    ''' type gives, or as large tables (AutoFormatLargeTable); False when no table is selected.
+    ''' </summary>
     Public Overridable Function AutoFormatTable() As Boolean
-        Throw New NotImplementedException("AutoFormatTable: the table formats (the NormalTable* settings) have no defaults in any file")
+        Return FormatSelectedTables(False)
     End Function
 
     Public Overridable Function AutoFormatLargeTable() As Boolean
-        Throw New NotImplementedException("AutoFormatLargeTable: the table formats (the LargeTable* settings) have no defaults in any file")
+        Return FormatSelectedTables(True)
     End Function
 
+    Private Function FormatSelectedTables(ByVal vLarge As Boolean) As Boolean
+        Dim lTables As Word.Tables = mDOM.HostApp.Selection.Tables
+        For Each lTable As Word.Table In lTables
+            mWordDLL.FormatTable(lTable, vLarge)
+        Next
+        Return lTables.Count > 0
+    End Function
+
+    ''' <summary>The selected tables' columns fitted to their text, the first one to its type's width where one is set.</summary>
     Public Overridable Sub AutoFitTableStep2()
-        Throw New NotImplementedException("AutoFitTableStep2: the table formats it follows have no defaults in any file")
+        For Each lTable As Word.Table In mDOM.HostApp.Selection.Tables
+            mWordDLL.AutoFitTable(lTable)
+        Next
     End Sub
 
     Public Overridable Function BreakOutImportMenus() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegBreakOutImportMenus, False))
     End Function
 
     Public Overridable Function HideQuickXLImport() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideQuickXLImport, False))
     End Function
 
     Public Overridable Function HidePPTImport() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHidePPTImport, False))
     End Function
 
     Public Overridable Function HideWordTables() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideWordTables, False))
     End Function
 
     Public Overridable Function HideTabbedTables() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideTabbedTables, False))
     End Function
 
     Public Overridable Function HideImportTableAsPicture() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideImportTableAsPicture, False))
     End Function
 
     Public Overridable Function HideImportChartAsPicture() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideImportChartAsPicture, False))
     End Function
 
     Public Overridable Function HideImportCellAsText() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideImportCellAsText, False))
     End Function
 
     Public Overridable Function HideImportTableAsEmbXLS() As Boolean
@@ -488,15 +503,15 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function HideAutoFormatTable() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideAutoFormatTable, False))
     End Function
 
     Public Overridable Function HideRotateShape() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideRotateShape, False))
     End Function
 
     Public Overridable Function HideScaleShape() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideScaleShape, False))
     End Function
 
     Public Overridable Function QuickXLImportCaption() As String
@@ -542,7 +557,7 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Function FormatTableMac() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegFormatTableMac, False))
     End Function
 
     Public Overridable Function EmbWordTableSrcXMLFromDOT(vDocArray As Object) As String

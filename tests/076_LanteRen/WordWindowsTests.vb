@@ -8,8 +8,9 @@ Imports Word = Microsoft.Office.Interop.Word
 
 ''' <summary>
 ''' What the add-in's smaller WPF windows (which Mono lacks) run under them: Resize Table First
-''' Column's width for the selected table's type (its start) and its OK, with the add-in connected
-''' to the stand-in Word as Office connects it.
+''' Column's width for the selected table's type (its start) and its OK; the formats the selected
+''' tables take from the table settings (AutoFormat, AutoFit); with the add-in connected to the
+''' stand-in Word as Office connects it.
 ''' </summary>
 <Collection("Word")>
 Public Class WordWindowsTests
@@ -34,6 +35,51 @@ Public Class WordWindowsTests
         Finally
             mPL.WriteSetting(mConst.dmRegWordTableLandThresh, "")
             mPL.WriteSetting(mConst.dmRegWordTableLandLargeWidth, "")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' AutoFormat Table: the selected table takes the normal tables' settings (the font's own
+    ''' defaults where unset), AutoFormat Large Table the large tables'; a format not set stays.
+    ''' </summary>
+    <Fact>
+    Public Sub TheSelectedTableTakesTheFormatsOfItsTypeFromTheSettings()
+        Dim table As Word.Table = _document.Tables.Add(_document.Range(20, 20), 2, 2)
+        Try
+            mPL.WriteSetting(mConst.dmRegNormalTableFont, "Arial")
+            mPL.WriteSetting(mConst.dmRegNormalTableHeaderFontSize, "12")
+            mPL.WriteSetting(mConst.dmRegNormalTablePadding, "2")
+            mPL.WriteSetting(mConst.dmRegNormalTableBodyRowHeight, "14")
+            mPL.WriteSetting(mConst.dmRegLargeTableFontSize, "8")
+            Assert.False(_global.AutoFormatTable())
+            _word.Selection.SetRange(20, 20)
+
+            Assert.True(_global.AutoFormatTable())
+            Assert.Equal(("Arial", 12.0F, 10.0F), (table.Cell(2, 1).Range.Font.Name, table.Cell(1, 1).Range.Font.Size, table.Cell(2, 1).Range.Font.Size))
+            Assert.Equal((2.0F, 0.0F, 0.0F, 14.0F), (table.LeftPadding, table.TopPadding, table.Rows(1).Height, table.Rows(2).Height))
+            _global.AutoFormatLargeTable()
+            Assert.Equal(("Fenrotix FG", 8.0F), (table.Cell(2, 1).Range.Font.Name, table.Cell(2, 1).Range.Font.Size))
+        Finally
+            For Each setting In {mConst.dmRegNormalTableFont, mConst.dmRegNormalTableHeaderFontSize, mConst.dmRegNormalTablePadding, mConst.dmRegNormalTableBodyRowHeight, mConst.dmRegLargeTableFontSize}
+                mPL.WriteSetting(setting, "")
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AutoFitFitsTheSelectedTablesColumnsToTheirTextAndTheFirstToItsTypesWidth()
+        Dim table As Word.Table = _document.Tables.Add(_document.Range(20, 20), 2, 2)
+        table.Cell(1, 2).Range.Text = "Sales"
+        _word.Selection.SetRange(20, 20)
+        Try
+            mPL.WriteSetting(mConst.dmRegWordTableStdRegWidth, "1.5")
+
+            _global.AutoFitTableStep2()
+
+            Assert.Equal(108.0F, table.Columns(1).Width)
+            Assert.InRange(table.Columns(2).Width, 20.0F, 100.0F)
+        Finally
+            mPL.WriteSetting(mConst.dmRegWordTableStdRegWidth, "")
         End Try
     End Sub
 End Class

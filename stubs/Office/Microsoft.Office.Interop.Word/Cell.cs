@@ -17,6 +17,7 @@ namespace Microsoft.Office.Interop.Word
     public class CellClass : Cell
     {
         private readonly StringBuilder _text = new StringBuilder();
+        private readonly TextFormat _format = new TextFormat();
 
         internal CellClass(int row, int column)
         {
@@ -24,7 +25,7 @@ namespace Microsoft.Office.Interop.Word
             ColumnIndex = column;
         }
 
-        public Range Range => new RangeClass(_text, "\r\a", 0, _text.Length + 2);
+        public Range Range => new RangeClass(_text, "\r\a", 0, _text.Length + 2, null, _format);
         public int RowIndex { get; }
         public int ColumnIndex { get; }
     }

@@ -62,6 +62,28 @@ namespace Microsoft.Office.Interop.Word
         wdColorAutomatic = -16777216
     }
 
+    /// <summary>A table's outside borders.</summary>
+    public enum WdBorderType
+    {
+        wdBorderTop = -1,
+        wdBorderLeft = -2,
+        wdBorderBottom = -3,
+        wdBorderRight = -4
+    }
+
+    public enum WdLineStyle
+    {
+        wdLineStyleNone = 0,
+        wdLineStyleSingle = 1
+    }
+
+    /// <summary>A border's width, in eighths of a point.</summary>
+    public enum WdLineWidth
+    {
+        wdLineWidth050pt = 4,
+        wdLineWidth225pt = 18
+    }
+
     /// <summary>A page's orientation.</summary>
     public enum WdOrientation
     {

@@ -53,14 +53,14 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>Makes the range the document's selection.</summary>
         void Select();
 
-        /// <summary>The font of the range's text (the stand-in keeps it per range object).</summary>
+        /// <summary>The font of the range's text (the stand-in keeps it per range object, a cell's with its cell).</summary>
         Font Font { get; }
 
         int Bold { get; set; }
         int Italic { get; set; }
         WdUnderline Underline { get; set; }
 
-        /// <summary>The paragraphs' format (the stand-in keeps it per range object).</summary>
+        /// <summary>The paragraphs' format (kept as the font is).</summary>
         ParagraphFormat ParagraphFormat { get; }
 
         /// <summary>Puts the picture on the clipboard (one Excel copied), of its size, at the start of the range;
@@ -77,11 +77,13 @@ namespace Microsoft.Office.Interop.Word
         private readonly StringBuilder _content;
         private readonly string _endMark;
         private readonly DocumentClass _document;
+        private readonly TextFormat _format;
         private int _start, _end;
 
-        internal RangeClass(StringBuilder content, string endMark, int start, int end, DocumentClass document = null)
+        internal RangeClass(StringBuilder content, string endMark, int start, int end, DocumentClass document = null, TextFormat format = null)
         {
             _document = document;
+            _format = format ?? new TextFormat();
             if (start < 0 || end < start || end > content.Length + endMark.Length)
                 throw new COMException("The range " + start + " to " + end + " is outside the text.");
             _content = content;
@@ -132,11 +134,11 @@ namespace Microsoft.Office.Interop.Word
             _document.Window.SelectionObject.SetRange(_start, Math.Min(_end, _document.Text.Length));
         }
 
-        public Font Font { get; } = new FontClass();
-        public int Bold { get; set; }
-        public int Italic { get; set; }
-        public WdUnderline Underline { get; set; }
-        public ParagraphFormat ParagraphFormat { get; } = new ParagraphFormatClass();
+        public Font Font => _format.Font;
+        public int Bold { get => _format.Bold; set => _format.Bold = value; }
+        public int Italic { get => _format.Italic; set => _format.Italic = value; }
+        public WdUnderline Underline { get => _format.Underline; set => _format.Underline = value; }
+        public ParagraphFormat ParagraphFormat => _format.ParagraphFormat;
 
         public string Text
         {
@@ -191,6 +193,15 @@ namespace Microsoft.Office.Interop.Word
             _content.Insert(Math.Min(_start, _content.Length), Text ?? "");
             _end += (Text ?? "").Length;
         }
+    }
+
+    /// <summary>The font and paragraph format of a range's text.</summary>
+    internal class TextFormat
+    {
+        internal readonly FontClass Font = new FontClass();
+        internal int Bold, Italic;
+        internal WdUnderline Underline;
+        internal readonly ParagraphFormatClass ParagraphFormat = new ParagraphFormatClass();
     }
 
     /// <summary>Range.Information[type], a property that takes an argument.</summary>

@@ -1,4 +1,4 @@
-// Stands in for Office (Word): a table's row.
+// Stands in for Office (Word): a table's row, and the class behind it.
 using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Word
@@ -7,5 +7,27 @@ namespace Microsoft.Office.Interop.Word
     public interface Row
     {
         int Index { get; }
+
+        /// <summary>The row's height in points.</summary>
+        float Height { get; set; }
+    }
+
+    public class RowClass : Row
+    {
+        private readonly float[] _heights;
+
+        internal RowClass(float[] heights, int index)
+        {
+            _heights = heights;
+            Index = index;
+        }
+
+        public int Index { get; }
+
+        public float Height
+        {
+            get => _heights[Index - 1];
+            set => _heights[Index - 1] = value;
+        }
     }
 }

@@ -14,15 +14,30 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The table's identifying label (kept with the table).</summary>
         string ID { get; set; }
+
+        /// <summary>Where the table stands in its document's text (the stand-in's tables take none of its characters).</summary>
+        Range Range { get; }
+
+        /// <summary>The table's outside borders.</summary>
+        Borders Borders { get; }
+
+        /// <summary>The space in points between the cells' text and their edges.</summary>
+        float LeftPadding { get; set; }
+        float RightPadding { get; set; }
+        float TopPadding { get; set; }
+        float BottomPadding { get; set; }
     }
 
     public class TableClass : Table
     {
         private readonly CellClass[,] _cells;
+        private readonly DocumentClass _document;
 
-        internal TableClass(int position, int rows, int columns, float width)
+        internal TableClass(DocumentClass document, int position, int rows, int columns, float width)
         {
+            _document = document;
             Position = position;
+            Heights = new float[rows];
             Widths = new float[columns];
             for (int column = 0; column < columns; column++)
                 Widths[column] = width / columns;
@@ -38,10 +53,30 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>The columns' widths in points, at first the text column's width shared equally.</summary>
         internal float[] Widths { get; }
 
-        public Rows Rows => new RowsClass(_cells.GetLength(0));
+        /// <summary>The rows' heights in points; 0 while a row is as tall as its text.</summary>
+        internal float[] Heights { get; }
+
+        public Rows Rows => new RowsClass(Heights);
         public Columns Columns => new ColumnsClass(this);
 
         public string ID { get; set; } = "";
+
+        public Range Range
+        {
+            get
+            {
+                object at = Position;
+                return _document.Range(ref at, ref at);
+            }
+        }
+
+        public Borders Borders { get; } = new BordersClass();
+
+        /// <summary>Word's defaults: a little space left and right of the text, none above or below.</summary>
+        public float LeftPadding { get; set; } = 5.4f;
+        public float RightPadding { get; set; } = 5.4f;
+        public float TopPadding { get; set; }
+        public float BottomPadding { get; set; }
 
         public Cell Cell(int Row, int Column)
         {

@@ -45,7 +45,7 @@ namespace Microsoft.Office.Interop.Word
         {
             if (NumRows < 1 || NumColumns < 1)
                 throw new COMException("A table has at least one row and one column.");
-            var table = new TableClass(Range.Start, NumRows, NumColumns, Range.Document.PageSetup.TextColumns.Width);
+            var table = new TableClass((DocumentClass)Range.Document, Range.Start, NumRows, NumColumns, Range.Document.PageSetup.TextColumns.Width);
             int at = _tables.FindIndex(t => t.Position > table.Position);
             _tables.Insert(at < 0 ? _tables.Count : at, table);
             return table;
