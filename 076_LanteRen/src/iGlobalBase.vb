@@ -561,19 +561,27 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function EmbWordTableSrcXMLFromDOT(vDocArray As Object) As String
-        Throw New NotImplementedException("EmbWordTableSrcXMLFromDOT: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("EmbWordTableSrcXMLFromDOT: what vDocArray holds is in no file, and nothing calls it")
     End Function
 
+    ''' <summary>
+    ''' The link record (XML) of the first linked table of vDoc, such as a document embedded in a
+    ''' slide; "" when none is linked.
+    ''' </summary>
     Public Overridable Function EmbWordTableSrcXML(vDoc As Word.Document) As String
-        Throw New NotImplementedException("EmbWordTableSrcXML: the Word linking engine is not in the first commit")
+        For Each lTable As Word.Table In vDoc.Tables
+            Dim lXML As String = mWordLink.LinkXML(vDoc, lTable)
+            If lXML <> "" Then Return lXML
+        Next
+        Return ""
     End Function
 
     Public Overridable Function RebuildEmbWordTable(vVar As Object) As Object
-        Throw New NotImplementedException("RebuildEmbWordTable: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("RebuildEmbWordTable: what vVar holds and what the table is rebuilt from are in no file, and nothing calls it")
     End Function
 
     Public Overridable Function UpdateEmbWordTable(vVar As Object) As Object
-        Throw New NotImplementedException("UpdateEmbWordTable: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("UpdateEmbWordTable: what vVar holds is in no file, and nothing calls it")
     End Function
 
     ''' <summary>
@@ -600,8 +608,17 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("HighlightFileLinks: how Word shows a linked item highlighted, and the LinkHighlightColor setting's default, are in no file")
     End Sub
 
+    ''' <summary>
+    ''' Each picture in vRange (the selection when none is given) grows (vUp) or shrinks by the
+    ''' user's ScaleInterval, a percentage of its size, its height in proportion; none is scaled
+    ''' while no interval is set.
+    ''' </summary>
     Public Overridable Sub ScaleShape(Optional vRange As Range = Nothing, Optional vUp As Boolean = True)
-        Throw New NotImplementedException("ScaleShape: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
+        Dim lFactor As Single = 1 + CSng(mPL.ReadSetting(mConst.dmRegScaleInterval, 0)) / If(vUp, 100, -100)
+        For Each lShape As Word.InlineShape In If(vRange Is Nothing, mDOM.HostApp.Selection.InlineShapes, vRange.InlineShapes)
+            lShape.Height = lShape.Height * lFactor
+            lShape.Width = lShape.Width * lFactor
+        Next
     End Sub
 
     ''' <summary>The prefix of the hot keys' labels on keyboard buttons.</summary>
@@ -672,12 +689,13 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("QuickSendPPTFromWord: the Word linking engine is not in the first commit")
     End Sub
 
+    ''' <summary>The selected pictures scaled up or down by a step (ScaleShape), as the scaling hot keys do.</summary>
     Public Overridable Sub ScaleShapeUp()
-        Throw New NotImplementedException("ScaleShapeUp: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
+        ScaleShape(vUp:=True)
     End Sub
 
     Public Overridable Sub ScaleShapeDown()
-        Throw New NotImplementedException("ScaleShapeDown: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
+        ScaleShape(vUp:=False)
     End Sub
 
     Public Overridable Function QuickSendPPTFromPPT(Optional vArgs As Object = Nothing) As Integer

@@ -77,12 +77,17 @@ Friend Module mWordLink
             New XElement("FileType", vSrcLM.FileType))
     End Function
 
+    ''' <summary>The link record (XML) of a Word table; "" when the table is not linked.</summary>
+    Public Function LinkXML(ByVal vDoc As Word.Document, ByVal vTable As Word.Table) As String
+        Dim lID As String = TableUID(vTable)
+        Return If(lID = "", "", GetVar(vDoc, lID))
+    End Function
+
     ''' <summary>The linked item on a Word table; Nothing when the table is not linked.</summary>
     Public Function LoadLink(ByVal vDoc As Word.Document, ByVal vTable As Word.Table) As cLinkObject
-        Dim lID As String = TableUID(vTable)
-        If lID = "" Then Return Nothing
-        Dim lXML As String = GetVar(vDoc, lID)
+        Dim lXML As String = LinkXML(vDoc, vTable)
         If lXML = "" Then Return Nothing
+        Dim lID As String = TableUID(vTable)
         Dim lWordTable As New cWordTable
         lWordTable.Init(vTable, LoadSkipRule(vDoc, vTable))
         Return New cLinkObject With {.SrcLM = ReadSrcLM(XElement.Parse(lXML)), .WordTable = lWordTable, .LinkID = lID, .DestType = DMVBLibB.mConst.dmDestEmbWord}

@@ -2,8 +2,8 @@ Imports Xunit
 
 ''' <summary>
 ''' Excel's sends to Word (TalnoNia hands its selection on with the destination type or the
-''' table's layout), the highlight toggle, the last colours the menus take from the settings and
-''' pictures scaled to the text's width.
+''' table's layout), the highlight toggle, the last colours the menus take from the settings,
+''' pictures scaled to the text's width and by a step, and the customization hooks' settings.
 ''' </summary>
 Partial Public Class WordLinkingTests
 
@@ -60,6 +60,41 @@ Partial Public Class WordLinkingTests
         Finally
             IO.File.Delete(wide)
             IO.File.Delete(narrow)
+        End Try
+    End Sub
+
+    ''' <summary>The scaling hot keys' step: the ScaleInterval setting, a percentage of the picture's size.</summary>
+    <Fact>
+    Public Sub SelectedPicturesAreScaledUpAndDownByTheScaleInterval()
+        Dim file As String = Picture(96, 48)
+        Try
+            Dim shape = _document.Content.InlineShapes.AddPicture(file)
+            _word.Selection.SetRange(0, 1)
+            _global.ScaleShapeUp()
+            Assert.Equal(72.0F, shape.Width)
+
+            mPL.WriteSetting(mConst.dmRegScaleInterval, "25")
+            _global.ScaleShapeUp()
+            Assert.Equal((90.0F, 45.0F), (shape.Width, shape.Height))
+            _global.ScaleShapeDown()
+            Assert.Equal(67.5F, shape.Width)
+        Finally
+            mPL.WriteSetting(mConst.dmRegScaleInterval, "")
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheCustomizationHooksAnswerTheUsersSettingsOfTheirNames()
+        Assert.Equal((False, ""), (_global.SuppressPaste(), _global.OnDMSave1()))
+        Try
+            mPL.WriteSetting(mConst.dmRegSuppressPaste, True)
+            mPL.WriteSetting(mConst.dmRegOnDMSave1, "SaveMacro")
+
+            Assert.Equal((True, "SaveMacro"), (_global.SuppressPaste(), _global.OnDMSave1()))
+        Finally
+            mPL.WriteSetting(mConst.dmRegSuppressPaste, "")
+            mPL.WriteSetting(mConst.dmRegOnDMSave1, "")
         End Try
     End Sub
 

@@ -62,6 +62,18 @@ Public Class WordLinkingTests
         Assert.Equal("$A$1:$B$3", item.SrcLM.AddrActual)
     End Sub
 
+    ''' <summary>The record a document embedded in a slide gives of its linked table.</summary>
+    <Fact>
+    Public Sub TheLinkedTablesRecordIsTheDocumentsEmbeddedTableSource()
+        Assert.Equal("", _global.EmbWordTableSrcXML(_document))
+        _word.Selection.SetRange(20, 20)
+        _global.BuildWordTableCalledFromXL("Sales")
+
+        Dim record As XElement = XElement.Parse(_global.EmbWordTableSrcXML(_document))
+
+        Assert.Equal(("Sales", "$A$1:$B$3"), (record.Element("LMFriendly").Value, record.Element("Address").Value))
+    End Sub
+
     <Fact>
     Public Sub AnUpdateBringsTheSourcesValuesAndAnUnlinkedTableStaysAsItIs()
         _word.Selection.SetRange(20, 20)
