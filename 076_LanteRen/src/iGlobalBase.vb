@@ -586,10 +586,11 @@ Partial Public Class iGlobalBase
 
     ''' <summary>
     ''' Whether linked items are to be highlighted, the user's setting (off while not set), and
-    ''' whether the events that highlight them are on.
+    ''' whether the events that highlight them are on; the toggle draws or takes off the highlights.
     ''' </summary>
     Public Overridable Sub ToggleHighlightLinks()
         SetHighlightLinks(Not HighlightLinks())
+        HighlightFileLinks()
     End Sub
 
     Public Overridable Function HighlightLinks() As Boolean
@@ -604,8 +605,16 @@ Partial Public Class iGlobalBase
         mPL.WriteSetting(mConst.dmRegHighlightLinks, vVal)
     End Sub
 
+    ''' <summary>
+    ''' The linked items of vDoc (the active document when none is given), or vLinkedItems, shown
+    ''' highlighted while link highlighting is on and as they were while it is off.
+    ''' </summary>
     Public Overridable Sub HighlightFileLinks(Optional vDoc As Document = Nothing, Optional vLinkedItems As Object = Nothing)
-        Throw New NotImplementedException("HighlightFileLinks: how Word shows a linked item highlighted, and the LinkHighlightColor setting's default, are in no file")
+        If vDoc Is Nothing Then vDoc = SafeWordCalls.TryGetActiveDocument()
+        If vDoc Is Nothing Then Exit Sub
+        For Each lItem As cLinkObject In If(vLinkedItems, LinkedItemsInDoc(vDoc))
+            lItem.Highlight(vDoc, HighlightLinks())
+        Next
     End Sub
 
     ''' <summary>

@@ -1,9 +1,11 @@
 Imports Xunit
+Imports Word = Microsoft.Office.Interop.Word
 
 ''' <summary>
 ''' Excel's sends to Word (TalnoNia hands its selection on with the destination type or the
-''' table's layout), the highlight toggle, the last colours the menus take from the settings,
-''' pictures scaled to the text's width and by a step, and the customization hooks' settings.
+''' table's layout), the highlight toggle and the highlights it draws, the last colours the menus
+''' take from the settings, pictures scaled to the text's width and by a step, and the
+''' customization hooks' settings.
 ''' </summary>
 Partial Public Class WordLinkingTests
 
@@ -21,14 +23,34 @@ Partial Public Class WordLinkingTests
         Assert.Equal(2, _global.LinkedItemsInDoc().Count)
     End Sub
 
+    ''' <summary>
+    ''' The toggle draws a linked table's outer borders in the highlight colour (the left one alone
+    ''' with HighlightLeftOnly) and gives them back what they were.
+    ''' </summary>
     <Fact>
-    Public Sub HighlightingLinksIsOffUntilToggledOn()
+    Public Sub HighlightingLinksIsOffUntilToggledOnAndDrawsTheLinkedTablesBorders()
+        _word.Selection.SetRange(20, 20)
+        _global.BuildWordTableCalledFromXL("Sales")
+        Dim borders As Word.Borders = _document.Tables(1).Borders
+        borders(Word.WdBorderType.wdBorderTop).Visible = False
         Assert.False(_global.HighlightLinks())
+        Try
+            mPL.WriteSetting(mConst.dmRegLinkHighlightColor, 255)
+            _global.ToggleHighlightLinks()
+            Assert.True(_global.HighlightLinks())
+            Assert.Equal((CType(255, Word.WdColor), True, Word.WdLineWidth.wdLineWidth225pt), (borders(Word.WdBorderType.wdBorderTop).Color, borders(Word.WdBorderType.wdBorderTop).Visible, borders(Word.WdBorderType.wdBorderRight).LineWidth))
 
-        _global.ToggleHighlightLinks()
-        Assert.True(_global.HighlightLinks())
-        _global.ToggleHighlightLinks()
-        Assert.False(_global.HighlightLinks())
+            _global.ToggleHighlightLinks()
+            Assert.False(_global.HighlightLinks())
+            Assert.Equal((Word.WdColor.wdColorAutomatic, False, Word.WdLineWidth.wdLineWidth050pt), (borders(Word.WdBorderType.wdBorderTop).Color, borders(Word.WdBorderType.wdBorderTop).Visible, borders(Word.WdBorderType.wdBorderRight).LineWidth))
+            mPL.WriteSetting(mConst.dmRegHighlightLeftEdgeOnly, True)
+            _global.ToggleHighlightLinks()
+            Assert.Equal((Word.WdColor.wdColorAutomatic, CType(255, Word.WdColor)), (borders(Word.WdBorderType.wdBorderTop).Color, borders(Word.WdBorderType.wdBorderLeft).Color))
+        Finally
+            _global.SetHighlightLinks(False)
+            mPL.WriteSetting(mConst.dmRegLinkHighlightColor, "")
+            mPL.WriteSetting(mConst.dmRegHighlightLeftEdgeOnly, "")
+        End Try
     End Sub
 
     <Fact>
