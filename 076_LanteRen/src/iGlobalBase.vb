@@ -225,24 +225,32 @@ Partial Public Class iGlobalBase
         mWordLink.CleanUpRecords(vDoc)
     End Sub
 
+    ''' <summary>
+    ''' Word's cut, copy and paste (mWordLink.CutCopy, BeforePaste, AfterPaste): the linked items
+    ''' cut or copied are linked again where they are pasted.
+    ''' </summary>
     Public Overridable Sub CutEvent()
-        Throw New NotImplementedException("CutEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        mWordLink.CutCopy(True)
     End Sub
 
     Public Overridable Sub CopyEvent()
-        Throw New NotImplementedException("CopyEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        mWordLink.CutCopy(False)
     End Sub
 
     Public Overridable Sub BeforePasteEvent()
-        Throw New NotImplementedException("BeforePasteEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        mWordLink.BeforePaste()
     End Sub
 
+    ''' <summary>Whether the paste goes into a linked table, whose text its next update writes over.</summary>
     Public Overridable Function PasteWillChangeTables() As Boolean
-        Throw New NotImplementedException("PasteWillChangeTables: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        For Each lTable As Word.Table In mDOM.HostApp.Selection.Tables
+            If mWordLink.LoadLink(mDOM.HostApp.ActiveDocument, lTable) IsNot Nothing Then Return True
+        Next
+        Return False
     End Function
 
     Public Overridable Sub AfterPasteEvent()
-        Throw New NotImplementedException("AfterPasteEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        mWordLink.AfterPaste()
     End Sub
 
     Public Overridable Function LinkedItemsInDoc(Optional vDoc As Word.Document = Nothing, Optional vForPaste As Boolean = False, Optional vLoad As Boolean = False, Optional vOnlyTextTables As Boolean = False, Optional vPrompt As Boolean = False, Optional ByRef rCancel As Boolean = False) As iCollection

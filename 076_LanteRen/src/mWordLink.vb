@@ -266,13 +266,17 @@ Friend Module mWordLink
         Dim lRange As Word.Range = vItem.MyRange()
         Dim lOldEnd As Integer = lRange.End
         lRange.Text = vText
-        Dim lShift As Integer = lRange.End - lOldEnd
+        ShiftTexts(vDoc, lOldEnd, lRange.End - lOldEnd, vItem.LinkID)
+        SaveTextLink(vDoc, vItem)
+    End Sub
+
+    ''' <summary>The linked texts from vFrom on (vExceptID's apart) moved by vShift characters.</summary>
+    Private Sub ShiftTexts(ByVal vDoc As Word.Document, ByVal vFrom As Integer, ByVal vShift As Integer, Optional ByVal vExceptID As String = "")
         For Each lOther As cLinkObject In TextLinks(vDoc)
-            If lOther.LinkID = vItem.LinkID OrElse lOther.MyRange().Start < lOldEnd Then Continue For
-            lOther.TextRange = vDoc.Range(lOther.MyRange().Start + lShift, lOther.MyRange().End + lShift)
+            If lOther.LinkID = vExceptID OrElse lOther.MyRange().Start < vFrom Then Continue For
+            lOther.TextRange = vDoc.Range(lOther.MyRange().Start + vShift, lOther.MyRange().End + vShift)
             SaveTextLink(vDoc, lOther)
         Next
-        SaveTextLink(vDoc, vItem)
     End Sub
 
     ''' <summary>
