@@ -7,12 +7,12 @@ Imports Word = Microsoft.Office.Interop.Word
 
 ''' <summary>
 ''' The members that iGlobal overrides (each run on an STA thread, a failure logged). The captions
-''' come from mMenus; the customization hooks (NoDM, OnDM, Suppress, Hide) answer "no customization"
-''' here, for a derived product to override. Word tables, texts and pictures linked to Excel are
-''' mWordLink's; the colours apply to the selection; settings are the director's (mPL.ReadSetting).
-''' The members whose logic is not in the first commit (embedded objects, PowerPoint,
-''' the windows left out of the build, drawing highlights, scaling by a step, cut and paste,
-''' macros, auto-formats, the text check) raise NotImplementedException, which iGlobal logs.
+''' come from mMenus; the customization hooks (NoDM, OnDM, Suppress, Hide) answer the user's
+''' settings of their names, "no customization" while unset. Word tables, texts, pictures and
+''' embedded objects linked to Excel are mWordLink's, their formats mWordDLL's; the colours apply to
+''' the selection; settings are the director's (mPL.ReadSetting). The members whose logic is in no
+''' file (the embedded tables' arguments, PowerPoint, the windows left out of the build, macros,
+''' the text check) raise NotImplementedException, which iGlobal logs.
 ''' </summary>
 Partial Public Class iGlobalBase
 
@@ -206,8 +206,16 @@ Partial Public Class iGlobalBase
         Next
     End Sub
 
+    ''' <summary>
+    ''' The active document's version in the Manage Version window (030's fManageVersions, whose
+    ''' Path gives the document's file name); OK keeps the version it shows.
+    ''' </summary>
     Public Overridable Sub ManageVersion()
-        Throw New NotImplementedException("ManageVersion: the Word linking engine is not in the first commit")
+        Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument
+        Dim lVersion As XElement = mWordLink.DocVersion(lDoc)
+        Dim lForm As New fManageVersions(lVersion IsNot Nothing, lDoc.FullName, CBool(If(lVersion?.@AllPages, False)), If(lVersion?.Value, ""), CBool(If(lVersion?.@Visible, False)))
+        lForm.ShowDialog()
+        If Not lForm.Cancelled Then mWordLink.SetDocVersion(lDoc, lForm.VersionText, lForm.IsVisibilityChecked, lForm.AllPages)
     End Sub
 
     ''' <summary>The user settings window on Word's window; its OK writes the settings the add-in reads.</summary>

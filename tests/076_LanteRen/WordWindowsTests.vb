@@ -66,6 +66,21 @@ Public Class WordWindowsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Manage Version (WPF fManageVersions, followed through the code) starts at the version the
+    ''' document keeps and keeps the one its OK gives; it is no link record to clean up.
+    ''' </summary>
+    <Fact>
+    Public Sub TheDocumentKeepsTheVersionTheManageVersionWindowGives()
+        Assert.Null(mWordLink.DocVersion(_document))
+
+        mWordLink.SetDocVersion(_document, "Draft 2", True, False)
+        _global.CleanUpDocProps(_document)
+
+        Dim version As XElement = mWordLink.DocVersion(_document)
+        Assert.Equal(("Draft 2", "true", "false"), (version.Value, version.@Visible, version.@AllPages))
+    End Sub
+
     <Fact>
     Public Sub AutoFitFitsTheSelectedTablesColumnsToTheirTextAndTheFirstToItsTypesWidth()
         Dim table As Word.Table = _document.Tables.Add(_document.Range(20, 20), 2, 2)
