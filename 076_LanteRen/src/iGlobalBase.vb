@@ -208,12 +208,13 @@ Partial Public Class iGlobalBase
 
     ''' <summary>
     ''' The active document's version in the Manage Version window (030's fManageVersions, whose
-    ''' Path gives the document's file name); OK keeps the version it shows.
+    ''' Path gives the document's file name); its OK keeps the version it shows, Cancel or closing
+    ''' it keeps nothing.
     ''' </summary>
     Public Overridable Sub ManageVersion()
         Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument
         Dim lVersion As XElement = mWordLink.DocVersion(lDoc)
-        Dim lForm As New fManageVersions(lVersion IsNot Nothing, lDoc.FullName, CBool(If(lVersion?.@AllPages, False)), If(lVersion?.Value, ""), CBool(If(lVersion?.@Visible, False)))
+        Dim lForm As New fManageVersions(lVersion IsNot Nothing, lDoc.FullName, CBool(If(lVersion?.@AllPages, False)), If(lVersion?.Value, ""), CBool(If(lVersion?.@Visible, False))) With {.Cancelled = True}
         lForm.ShowDialog()
         If Not lForm.Cancelled Then mWordLink.SetDocVersion(lDoc, lForm.VersionText, lForm.IsVisibilityChecked, lForm.AllPages)
     End Sub
