@@ -7,12 +7,12 @@ Imports Word = Microsoft.Office.Interop.Word
 
 ''' <summary>
 ''' The members that iGlobal overrides (each run on an STA thread, a failure logged). The captions
-''' come from mMenus; the customization hooks (NoDM, OnDM, Suppress, Hide) answer "no customization"
-''' here, for a derived product to override. Word tables, texts and pictures linked to Excel are
-''' mWordLink's; the colours apply to the selection; settings are the director's (mPL.ReadSetting).
-''' The members whose logic is not in the first commit (embedded objects, PowerPoint,
-''' the windows left out of the build, drawing highlights, scaling by a step, cut and paste,
-''' macros, auto-formats, the text check) raise NotImplementedException, which iGlobal logs.
+''' come from mMenus; the customization hooks (NoDM, OnDM, Suppress, Hide) answer the user's
+''' settings of their names, "no customization" while unset. Word tables, texts, pictures and
+''' embedded objects linked to Excel are mWordLink's, their formats mWordDLL's; the colours apply to
+''' the selection; settings are the director's (mPL.ReadSetting). The members whose logic is in no
+''' file (the embedded tables' arguments, PowerPoint, the windows left out of the build, macros,
+''' the text check) raise NotImplementedException, which iGlobal logs.
 ''' </summary>
 Partial Public Class iGlobalBase
 
@@ -206,8 +206,17 @@ Partial Public Class iGlobalBase
         Next
     End Sub
 
+    ''' <summary>
+    ''' The active document's version in the Manage Version window (030's fManageVersions, whose
+    ''' Path gives the document's file name); its OK keeps the version it shows, Cancel or closing
+    ''' it keeps nothing.
+    ''' </summary>
     Public Overridable Sub ManageVersion()
-        Throw New NotImplementedException("ManageVersion: the Word linking engine is not in the first commit")
+        Dim lDoc As Word.Document = mDOM.HostApp.ActiveDocument
+        Dim lVersion As XElement = mWordLink.DocVersion(lDoc)
+        Dim lForm As New fManageVersions(lVersion IsNot Nothing, lDoc.FullName, CBool(If(lVersion?.@AllPages, False)), If(lVersion?.Value, ""), CBool(If(lVersion?.@Visible, False))) With {.Cancelled = True}
+        lForm.ShowDialog()
+        If Not lForm.Cancelled Then mWordLink.SetDocVersion(lDoc, lForm.VersionText, lForm.IsVisibilityChecked, lForm.AllPages)
     End Sub
 
     ''' <summary>The user settings window on Word's window; its OK writes the settings the add-in reads.</summary>
@@ -225,24 +234,32 @@ Partial Public Class iGlobalBase
         mWordLink.CleanUpRecords(vDoc)
     End Sub
 
+    ''' <summary>
+    ''' Word's cut, copy and paste (mWordLink.CutCopy, BeforePaste, AfterPaste): the linked items
+    ''' cut or copied are linked again where they are pasted.
+    ''' </summary>
     Public Overridable Sub CutEvent()
-        Throw New NotImplementedException("CutEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        mWordLink.CutCopy(True)
     End Sub
 
     Public Overridable Sub CopyEvent()
-        Throw New NotImplementedException("CopyEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        mWordLink.CutCopy(False)
     End Sub
 
     Public Overridable Sub BeforePasteEvent()
-        Throw New NotImplementedException("BeforePasteEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        mWordLink.BeforePaste()
     End Sub
 
+    ''' <summary>Whether the paste goes into a linked table, whose text its next update writes over.</summary>
     Public Overridable Function PasteWillChangeTables() As Boolean
-        Throw New NotImplementedException("PasteWillChangeTables: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        For Each lTable As Word.Table In mDOM.HostApp.Selection.Tables
+            If mWordLink.LoadLink(mDOM.HostApp.ActiveDocument, lTable) IsNot Nothing Then Return True
+        Next
+        Return False
     End Function
 
     Public Overridable Sub AfterPasteEvent()
-        Throw New NotImplementedException("AfterPasteEvent: what a cut, copied or pasted linked item becomes is in no file (and the stand-in has no clipboard)")
+        mWordLink.AfterPaste()
     End Sub
 
     Public Overridable Function LinkedItemsInDoc(Optional vDoc As Word.Document = Nothing, Optional vForPaste As Boolean = False, Optional vLoad As Boolean = False, Optional vOnlyTextTables As Boolean = False, Optional vPrompt As Boolean = False, Optional ByRef rCancel As Boolean = False) As iCollection
@@ -260,219 +277,234 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function NoDMOpenEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMOpenEvent, False))
     End Function
 
     Public Overridable Function NoDMSaveEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMSaveEvent, False))
     End Function
 
     Public Overridable Function NoDMSaveAsEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMSaveAsEvent, False))
     End Function
 
     Public Overridable Function NoDMPrintEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMPrintEvent, False))
     End Function
 
     Public Overridable Function NoDMCutEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMCutEvent, False))
     End Function
 
     Public Overridable Function NoDMCopyEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMCopyEvent, False))
     End Function
 
     Public Overridable Function NoDMPasteEvent() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegNoDMPasteEvent, False))
     End Function
 
     Public Overridable Function OnDMOpen1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMOpen1, ""))
     End Function
 
     Public Overridable Function OnDMOpen2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMOpen2, ""))
     End Function
 
     Public Overridable Function OnDMOpen3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMOpen3, ""))
     End Function
 
     Public Overridable Function OnDMOpen4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMOpen4, ""))
     End Function
 
     Public Overridable Function OnDMSave1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSave1, ""))
     End Function
 
     Public Overridable Function OnDMSave2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSave2, ""))
     End Function
 
     Public Overridable Function OnDMSave3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSave3, ""))
     End Function
 
     Public Overridable Function OnDMSave4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSave4, ""))
     End Function
 
     Public Overridable Function OnDMSaveAs1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSaveAs1, ""))
     End Function
 
     Public Overridable Function OnDMSaveAs2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSaveAs2, ""))
     End Function
 
     Public Overridable Function OnDMSaveAs3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSaveAs3, ""))
     End Function
 
     Public Overridable Function OnDMSaveAs4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMSaveAs4, ""))
     End Function
 
     Public Overridable Function OnDMPrint1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPrint1, ""))
     End Function
 
     Public Overridable Function OnDMPrint2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPrint2, ""))
     End Function
 
     Public Overridable Function OnDMPrint3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPrint3, ""))
     End Function
 
     Public Overridable Function OnDMPrint4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPrint4, ""))
     End Function
 
     Public Overridable Function OnDMCut1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCut1, ""))
     End Function
 
     Public Overridable Function OnDMCut2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCut2, ""))
     End Function
 
     Public Overridable Function OnDMCut3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCut3, ""))
     End Function
 
     Public Overridable Function OnDMCut4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCut4, ""))
     End Function
 
     Public Overridable Function OnDMCopy1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCopy1, ""))
     End Function
 
     Public Overridable Function OnDMCopy2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCopy2, ""))
     End Function
 
     Public Overridable Function OnDMCopy3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCopy3, ""))
     End Function
 
     Public Overridable Function OnDMCopy4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMCopy4, ""))
     End Function
 
     Public Overridable Function OnDMPaste1() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPaste1, ""))
     End Function
 
     Public Overridable Function OnDMPaste2() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPaste2, ""))
     End Function
 
     Public Overridable Function OnDMPaste3() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPaste3, ""))
     End Function
 
     Public Overridable Function OnDMPaste4() As String
-        Return ""
+        Return CStr(mPL.ReadSetting(mConst.dmRegOnDMPaste4, ""))
     End Function
 
     Public Overridable Function SuppressOpen() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressOpen, False))
     End Function
 
     Public Overridable Function SuppressSave() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressSave, False))
     End Function
 
     Public Overridable Function SuppressSaveAs() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressSaveAs, False))
     End Function
 
     Public Overridable Function SuppressPrint() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressPrint, False))
     End Function
 
     Public Overridable Function SuppressCut() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressCut, False))
     End Function
 
     Public Overridable Function SuppressCopy() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressCopy, False))
     End Function
 
     Public Overridable Function SuppressPaste() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegSuppressPaste, False))
     End Function
 
     Public Overridable Sub RunMacros(vMacros As String)
         Throw New NotImplementedException("RunMacros: how the macros are listed in vMacros is in no file")
     End Sub
 
+    ''' <summary>
+    ''' The selected tables formatted by the user's table settings (mWordDLL.FormatTable) as their
+    ''' type gives, or as large tables (AutoFormatLargeTable); False when no table is selected.
+    ''' </summary>
     Public Overridable Function AutoFormatTable() As Boolean
-        Throw New NotImplementedException("AutoFormatTable: the table formats (the NormalTable* settings) have no defaults in any file")
+        Return FormatSelectedTables(False)
     End Function
 
     Public Overridable Function AutoFormatLargeTable() As Boolean
-        Throw New NotImplementedException("AutoFormatLargeTable: the table formats (the LargeTable* settings) have no defaults in any file")
+        Return FormatSelectedTables(True)
     End Function
 
+    Private Function FormatSelectedTables(ByVal vLarge As Boolean) As Boolean
+        Dim lTables As Word.Tables = mDOM.HostApp.Selection.Tables
+        For Each lTable As Word.Table In lTables
+            mWordDLL.FormatTable(lTable, vLarge)
+        Next
+        Return lTables.Count > 0
+    End Function
+
+    ''' <summary>The selected tables' columns fitted to their text, the first one to its type's width where one is set.</summary>
     Public Overridable Sub AutoFitTableStep2()
-        Throw New NotImplementedException("AutoFitTableStep2: the table formats it follows have no defaults in any file")
+        For Each lTable As Word.Table In mDOM.HostApp.Selection.Tables
+            mWordDLL.AutoFitTable(lTable)
+        Next
     End Sub
 
     Public Overridable Function BreakOutImportMenus() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegBreakOutImportMenus, False))
     End Function
 
     Public Overridable Function HideQuickXLImport() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideQuickXLImport, False))
     End Function
 
     Public Overridable Function HidePPTImport() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHidePPTImport, False))
     End Function
 
     Public Overridable Function HideWordTables() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideWordTables, False))
     End Function
 
     Public Overridable Function HideTabbedTables() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideTabbedTables, False))
     End Function
 
     Public Overridable Function HideImportTableAsPicture() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideImportTableAsPicture, False))
     End Function
 
     Public Overridable Function HideImportChartAsPicture() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideImportChartAsPicture, False))
     End Function
 
     Public Overridable Function HideImportCellAsText() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideImportCellAsText, False))
     End Function
 
     Public Overridable Function HideImportTableAsEmbXLS() As Boolean
@@ -488,15 +520,15 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function HideAutoFormatTable() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideAutoFormatTable, False))
     End Function
 
     Public Overridable Function HideRotateShape() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideRotateShape, False))
     End Function
 
     Public Overridable Function HideScaleShape() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegHideScaleShape, False))
     End Function
 
     Public Overridable Function QuickXLImportCaption() As String
@@ -542,31 +574,40 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Function FormatTableMac() As Boolean
-        Return False
+        Return CBool(mPL.ReadSetting(mConst.dmRegFormatTableMac, False))
     End Function
 
     Public Overridable Function EmbWordTableSrcXMLFromDOT(vDocArray As Object) As String
-        Throw New NotImplementedException("EmbWordTableSrcXMLFromDOT: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("EmbWordTableSrcXMLFromDOT: what vDocArray holds is in no file, and nothing calls it")
     End Function
 
+    ''' <summary>
+    ''' The link record (XML) of the first linked table of vDoc, such as a document embedded in a
+    ''' slide; "" when none is linked.
+    ''' </summary>
     Public Overridable Function EmbWordTableSrcXML(vDoc As Word.Document) As String
-        Throw New NotImplementedException("EmbWordTableSrcXML: the Word linking engine is not in the first commit")
+        For Each lTable As Word.Table In vDoc.Tables
+            Dim lXML As String = mWordLink.LinkXML(vDoc, lTable)
+            If lXML <> "" Then Return lXML
+        Next
+        Return ""
     End Function
 
     Public Overridable Function RebuildEmbWordTable(vVar As Object) As Object
-        Throw New NotImplementedException("RebuildEmbWordTable: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("RebuildEmbWordTable: what vVar holds and what the table is rebuilt from are in no file, and nothing calls it")
     End Function
 
     Public Overridable Function UpdateEmbWordTable(vVar As Object) As Object
-        Throw New NotImplementedException("UpdateEmbWordTable: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("UpdateEmbWordTable: what vVar holds is in no file, and nothing calls it")
     End Function
 
     ''' <summary>
     ''' Whether linked items are to be highlighted, the user's setting (off while not set), and
-    ''' whether the events that highlight them are on.
+    ''' whether the events that highlight them are on; the toggle draws or takes off the highlights.
     ''' </summary>
     Public Overridable Sub ToggleHighlightLinks()
         SetHighlightLinks(Not HighlightLinks())
+        HighlightFileLinks()
     End Sub
 
     Public Overridable Function HighlightLinks() As Boolean
@@ -581,12 +622,29 @@ Partial Public Class iGlobalBase
         mPL.WriteSetting(mConst.dmRegHighlightLinks, vVal)
     End Sub
 
+    ''' <summary>
+    ''' The linked items of vDoc (the active document when none is given), or vLinkedItems, shown
+    ''' highlighted while link highlighting is on and as they were while it is off.
+    ''' </summary>
     Public Overridable Sub HighlightFileLinks(Optional vDoc As Document = Nothing, Optional vLinkedItems As Object = Nothing)
-        Throw New NotImplementedException("HighlightFileLinks: how Word shows a linked item highlighted, and the LinkHighlightColor setting's default, are in no file")
+        If vDoc Is Nothing Then vDoc = SafeWordCalls.TryGetActiveDocument()
+        If vDoc Is Nothing Then Exit Sub
+        For Each lItem As cLinkObject In If(vLinkedItems, LinkedItemsInDoc(vDoc))
+            lItem.Highlight(vDoc, HighlightLinks())
+        Next
     End Sub
 
+    ''' <summary>
+    ''' Each picture in vRange (the selection when none is given) grows (vUp) or shrinks by the
+    ''' user's ScaleInterval, a percentage of its size, its height in proportion; none is scaled
+    ''' while no interval is set.
+    ''' </summary>
     Public Overridable Sub ScaleShape(Optional vRange As Range = Nothing, Optional vUp As Boolean = True)
-        Throw New NotImplementedException("ScaleShape: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
+        Dim lFactor As Single = 1 + CSng(mPL.ReadSetting(mConst.dmRegScaleInterval, 0)) / If(vUp, 100, -100)
+        For Each lShape As Word.InlineShape In If(vRange Is Nothing, mDOM.HostApp.Selection.InlineShapes, vRange.InlineShapes)
+            lShape.Height = lShape.Height * lFactor
+            lShape.Width = lShape.Width * lFactor
+        Next
     End Sub
 
     ''' <summary>The prefix of the hot keys' labels on keyboard buttons.</summary>
@@ -617,16 +675,20 @@ Partial Public Class iGlobalBase
         Return QuickGrab(True, If(TryCast(vArgs, String), ""))
     End Function
 
+    ''' <summary>
+    ''' The range selected in Excel embedded at the Word selection (the workbook Excel's add-in
+    ''' saves of it) and linked, as an Excel sheet, an Excel chart or an MS Graph.
+    ''' </summary>
     Public Overridable Function ImportXLRangeAsXLS(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "") As Integer
-        Throw New NotImplementedException("ImportXLRangeAsXLS: the Word linking engine is not in the first commit")
+        Return mWordLink.LinkSelectionEmbedded(vNameToUse, DMVBLibB.mConst.dmDestEmbXLS)
     End Function
 
     Public Overridable Function ImportXLRangeAsXLC(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "", Optional vOKToReplaceSel As Boolean = False) As Integer
-        Throw New NotImplementedException("ImportXLRangeAsXLC: the Word linking engine is not in the first commit")
+        Return mWordLink.LinkSelectionEmbedded(vNameToUse, DMVBLibB.mConst.dmDestEmbXLC)
     End Function
 
     Public Overridable Function ImportXLRangeAsMSGraph(Optional vFromXL As Boolean = False, Optional vNameToUse As String = "") As Integer
-        Throw New NotImplementedException("ImportXLRangeAsMSGraph: the Word linking engine is not in the first commit")
+        Return mWordLink.LinkSelectionEmbedded(vNameToUse, DMVBLibB.mConst.dmDestMSGraph)
     End Function
 
     Public Overridable Function BuildWordTableCalledFromXL(Optional vArgs As Object = Nothing) As Integer
@@ -653,12 +715,13 @@ Partial Public Class iGlobalBase
         Throw New NotImplementedException("QuickSendPPTFromWord: the Word linking engine is not in the first commit")
     End Sub
 
+    ''' <summary>The selected pictures scaled up or down by a step (ScaleShape), as the scaling hot keys do.</summary>
     Public Overridable Sub ScaleShapeUp()
-        Throw New NotImplementedException("ScaleShapeUp: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
+        ScaleShape(vUp:=True)
     End Sub
 
     Public Overridable Sub ScaleShapeDown()
-        Throw New NotImplementedException("ScaleShapeDown: the step a picture is scaled by (the ScaleInterval setting) has no default in any file")
+        ScaleShape(vUp:=False)
     End Sub
 
     Public Overridable Function QuickSendPPTFromPPT(Optional vArgs As Object = Nothing) As Integer

@@ -77,12 +77,17 @@ Friend Module mWordLink
             New XElement("FileType", vSrcLM.FileType))
     End Function
 
+    ''' <summary>The link record (XML) of a Word table; "" when the table is not linked.</summary>
+    Public Function LinkXML(ByVal vDoc As Word.Document, ByVal vTable As Word.Table) As String
+        Dim lID As String = TableUID(vTable)
+        Return If(lID = "", "", GetVar(vDoc, lID))
+    End Function
+
     ''' <summary>The linked item on a Word table; Nothing when the table is not linked.</summary>
     Public Function LoadLink(ByVal vDoc As Word.Document, ByVal vTable As Word.Table) As cLinkObject
-        Dim lID As String = TableUID(vTable)
-        If lID = "" Then Return Nothing
-        Dim lXML As String = GetVar(vDoc, lID)
+        Dim lXML As String = LinkXML(vDoc, vTable)
         If lXML = "" Then Return Nothing
+        Dim lID As String = TableUID(vTable)
         Dim lWordTable As New cWordTable
         lWordTable.Init(vTable, LoadSkipRule(vDoc, vTable))
         Return New cLinkObject With {.SrcLM = ReadSrcLM(XElement.Parse(lXML)), .WordTable = lWordTable, .LinkID = lID, .DestType = DMVBLibB.mConst.dmDestEmbWord}
@@ -118,9 +123,9 @@ Friend Module mWordLink
             Dim lEnd As Integer = CInt(lMain.Element("End").Value)
             If vRange IsNot Nothing AndAlso (lEnd < vRange.Start OrElse lStart > vRange.End) Then Continue For
             Dim lItem As New cLinkObject With {.SrcLM = ReadSrcLM(lMain), .LinkID = lVar.Name, .TextRange = vDoc.Range(lStart, lEnd), .DestType = DMVBLibB.mConst.dmDestText}
-            If lItem.SrcLM.DestType = gcDestTypePicture Then
+            If lItem.SrcLM.DestType = gcDestTypePicture OrElse IsEmbedded(lItem.SrcLM) Then
                 lItem.InlineRange = lItem.TextRange
-                lItem.DestType = DMVBLibB.mConst.dmDestDMShape
+                lItem.DestType = If(IsEmbedded(lItem.SrcLM), CInt(lItem.SrcLM.DestType), DMVBLibB.mConst.dmDestDMShape)
             End If
             lItems.Add(lItem)
         Next
@@ -261,23 +266,31 @@ Friend Module mWordLink
         Dim lRange As Word.Range = vItem.MyRange()
         Dim lOldEnd As Integer = lRange.End
         lRange.Text = vText
-        Dim lShift As Integer = lRange.End - lOldEnd
+        ShiftTexts(vDoc, lOldEnd, lRange.End - lOldEnd, vItem.LinkID)
+        SaveTextLink(vDoc, vItem)
+    End Sub
+
+    ''' <summary>The linked texts from vFrom on (vExceptID's apart) moved by vShift characters.</summary>
+    Private Sub ShiftTexts(ByVal vDoc As Word.Document, ByVal vFrom As Integer, ByVal vShift As Integer, Optional ByVal vExceptID As String = "")
         For Each lOther As cLinkObject In TextLinks(vDoc)
-            If lOther.LinkID = vItem.LinkID OrElse lOther.MyRange().Start < lOldEnd Then Continue For
-            lOther.TextRange = vDoc.Range(lOther.MyRange().Start + lShift, lOther.MyRange().End + lShift)
+            If lOther.LinkID = vExceptID OrElse lOther.MyRange().Start < vFrom Then Continue For
+            lOther.TextRange = vDoc.Range(lOther.MyRange().Start + vShift, lOther.MyRange().End + vShift)
             SaveTextLink(vDoc, lOther)
         Next
-        SaveTextLink(vDoc, vItem)
     End Sub
 
     ''' <summary>
     ''' Brings the link's source up to date in its Word table (the source's cells read again and put
-    ''' into the table's rows and cells as its skip rule chooses) or its text; the link keeps the
-    ''' time.
+    ''' into the table's rows and cells as its skip rule chooses), its text, its picture or its
+    ''' embedded object; the link keeps the time.
     ''' </summary>
     Public Sub UpdateLink(ByVal vDoc As Word.Document, ByVal vItem As cLinkObject)
         If vItem.SrcLM.DestType = gcDestTypePicture Then
             UpdatePicture(vDoc, vItem)
+            Exit Sub
+        End If
+        If IsEmbedded(vItem.SrcLM) Then
+            UpdateEmbedded(vDoc, vItem)
             Exit Sub
         End If
         If vItem.WordTable Is Nothing Then
