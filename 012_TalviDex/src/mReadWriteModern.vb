@@ -279,17 +279,62 @@ Partial Module mReadWriteModern
     End Sub
 
     ''' <summary>
-    ''' The values quick multiply and quick divide use when no value is given: the store's number,
-    ''' else mReadWrite's default (10) when the store has none.
+    ''' The settings kept one a node, by the cUserSettings field each holds: the general ones (under
+    ''' Spreadsheet Tools), AutoColor's (under the AutoColor product's names) and the undo settings.
+    ''' The default is the one mReadWrite takes when a preferences file lacks the node, else the
+    ''' AutoColor product's; with none (Nothing) the field keeps its own value.
     ''' </summary>
-    Private Sub RetrieveQuickMultiplyDivideSettings(vUserSettings As cUserSettings)
-        Try
-            vUserSettings.QuickMultiplyDefaultValue = CInt(If(GetSettingFromDatabase(dmQuickMultiplyDefaultValueNode), CStr(DefaultQuickMultiplyValue)))
-            vUserSettings.QuickDivideDefaultValue = CInt(If(GetSettingFromDatabase(dmQuickDivideDefaultValueNode), CStr(DefaultQuickDivideValue)))
-        Catch ex As Exception
-            Logger.LogError(ex)
-        End Try
+    Private ReadOnly GeneralSettings As (Node As String, Field As String, DefaultValue As Object)() = {
+        (dmPaintBrushStyleNode, "DMPaintbrushStyle", Nothing), (dmSheetStyleNode, "SheetStyle", Nothing), (dmErrorMsgNode, "ErrorMsg", Nothing),
+        (dmQuickMultiplyDefaultValueNode, "QuickMultiplyDefaultValue", DefaultQuickMultiplyValue),
+        (dmQuickDivideDefaultValueNode, "QuickDivideDefaultValue", DefaultQuickDivideValue), (dmZoomIntervalNode, "ZoomInterval", Nothing),
+        (dmClearConditionalFormatsNode, "bClearConditionalFormats", True), (dmSameNumFormatOnIncDecDecimalNode, "bSameNumFormatOnIncDecDecimal", True),
+        (dmUseIfErrorNode, "bUseIfError", Nothing), (dmDisableF1, "bDisableF1", False), (dmBloatedXLBWarning, "bBloatedXLBWarning", True)}
 
+    Private ReadOnly AutoColorSettings As (Node As String, Field As String, DefaultValue As Object)() = {
+        (GaldaTro.mConst.dmRegAutoColorOn, "bAutoColorOn", GaldaTro.mConst.dmDefaultAutoColorOn),
+        (GaldaTro.mConst.dmRegAutoColorHyperlinks, "bAutoColorHyperlinks", GaldaTro.mConst.dmDefaultAutoColorHyperlinks),
+        (GaldaTro.mConst.dmRegAutoColorText, "bAutoColorText", GaldaTro.mConst.dmDefaultAutoColorText),
+        (GaldaTro.mConst.dmRegAutoColorDates, "bAutoColorDate", GaldaTro.mConst.dmDefaultAutoColorDates),
+        (GaldaTro.mConst.dmRegAutoColorBelreVoFormula, "bAutoColorBelreVoFormula", GaldaTro.mConst.dmDefaultAuditableBelreVoFormulaColor() <> 0),
+        (GaldaTro.mConst.dmRegInputColor, "InputColor", GaldaTro.mConst.dmDefaultInputColor),
+        (GaldaTro.mConst.dmRegPartialInputColor, "PartialInputColor", GaldaTro.mConst.dmDefaultPartialInputColor),
+        (GaldaTro.mConst.dmRegFormulaColor, "FormulaColor", GaldaTro.mConst.dmDefaultFormulaColor),
+        (GaldaTro.mConst.dmRegHyperlinkColor, "HyperLinkColor", GaldaTro.mConst.dmDefaultHyperLinkColor),
+        (GaldaTro.mConst.dmRegWksLinkColor, "WksLinkColor", GaldaTro.mConst.dmDefaultWksLinkColor),
+        (GaldaTro.mConst.dmRegWkbLinkColor, "WkbLinkColor", GaldaTro.mConst.dmDefaultWkbLinkColor),
+        (GaldaTro.mConst.dmRegDummyNumberColor, "DummyNumberColor", GaldaTro.mConst.dmDefaultDummyNumberColor),
+        (GaldaTro.mConst.dmRegContextLinkColor, "ContextLinkColor", GaldaTro.mConst.dmDefaultContextLinkColor),
+        (GaldaTro.mConst.dmRegAuditableBelreVoFormulaColor, "AuditableBelreVoFormulaColor", GaldaTro.mConst.dmDefaultAuditableBelreVoFormulaColor()),
+        (GaldaTro.mConst.dmRegOtherBelreVoFormulaColor, "OtherBelreVoFormulaColor", GaldaTro.mConst.dmDefaultOtherBelreVoFormulaColor())}
+
+    Private ReadOnly UndoRedoSettings As (Node As String, Field As String, DefaultValue As Object)() = {
+        (dmUndoCellMaxNode, "UndoCellMax", GaldaTro.mConst.dmDefaultUndoCellMax), (dmUndoFontNameNode, "bUndoFontName", GaldaTro.mConst.dmDefaultUndoFontName),
+        (dmUndoFontSizeNode, "bUndoFontSize", GaldaTro.mConst.dmDefaultUndoFontSize), (dmUndoFontColorNode, "bUndoFontColor", GaldaTro.mConst.dmDefaultUndoFontColor),
+        (dmUndoFontStyleNode, "bUndoFontStyle", GaldaTro.mConst.dmDefaultUndoFontStyle), (dmUndoUnderlineNode, "bUndoUnderline", GaldaTro.mConst.dmDefaultUndoUnderline),
+        (dmUndoStrikethroughNode, "bUndoStrikethrough", GaldaTro.mConst.dmDefaultUndoStrikethrough), (dmUndoScriptsNode, "bUndoScripts", GaldaTro.mConst.dmDefaultUndoScripts),
+        (dmUndoHorizAlignNode, "bUndoHorizAlign", GaldaTro.mConst.dmDefaultUndoHorizAlign), (dmUndoVertAlignNode, "bUndoVertAlign", GaldaTro.mConst.dmDefaultUndoVertAlign),
+        (dmUndoOrientationNode, "bUndoOrientation", GaldaTro.mConst.dmDefaultUndoOrientation), (dmUndoIndentsNode, "bUndoIndents", GaldaTro.mConst.dmDefaultUndoIndents),
+        (dmUndoShrinkToFitNode, "bUndoShrinkToFit", GaldaTro.mConst.dmDefaultUndoShrinkToFit), (dmUndoWrapTextNode, "bUndoWrapText", GaldaTro.mConst.dmDefaultUndoWrapText),
+        (dmUndoNumberFormatNode, "bUndoNumberFormat", GaldaTro.mConst.dmDefaultUndoNumberFormat), (dmUndoBordersNode, "bUndoBorders", GaldaTro.mConst.dmDefaultUndoBorders),
+        (dmUndoCellColorNode, "bUndoCellColor", GaldaTro.mConst.dmDefaultUndoCellColor), (dmUndoFormulaNode, "bUndoFormula", GaldaTro.mConst.dmDefaultUndoFormula)}
+
+    ''' <summary>
+    ''' Each field from its node as vGetSetting reads it, else its default; a style by its name
+    ''' among the styles already read.
+    ''' </summary>
+    Private Sub RetrieveValueSettings(vUserSettings As cUserSettings, vSettings As (Node As String, Field As String, DefaultValue As Object)(), vGetSetting As Func(Of String, String))
+        For Each lSetting In vSettings
+            Try
+                Dim lField = GetType(cUserSettings).GetField(lSetting.Field)
+                Dim lValue As Object = If(vGetSetting(lSetting.Node), lSetting.DefaultValue)
+                If lValue Is Nothing Then Continue For
+                lField.SetValue(vUserSettings, If(lField.FieldType Is GetType(cStyle), vUserSettings.Styles.Item(CStr(lValue)),
+                                                  Convert.ChangeType(lValue, lField.FieldType, Globalization.CultureInfo.InvariantCulture)))
+            Catch ex As Exception
+                Logger.LogError(ex)
+            End Try
+        Next
     End Sub
 
     ''' <summary>
@@ -313,7 +358,9 @@ Partial Module mReadWriteModern
         RetrieveSmartFormulaRowSpacingSettings(vUserSettings)
         RetrieveSmartFormulaColumnSpacingSettings(vUserSettings)
         RetrievePasteRowColumnInfoSettings(vUserSettings)
-        RetrieveQuickMultiplyDivideSettings(vUserSettings)
+        RetrieveValueSettings(vUserSettings, GeneralSettings, AddressOf GetSettingFromDatabase)
+        RetrieveValueSettings(vUserSettings, AutoColorSettings, AddressOf GetAutoColorSettingFromDatabase)
+        RetrieveValueSettings(vUserSettings, UndoRedoSettings, AddressOf GetUndoRedoSettingFromDatabase)
         vUserSettings.IndentToggle = LoadLongToggleFromDatabase("IndentToggle")
         vUserSettings.RightIndentToggle = LoadLongToggleFromDatabase("RightIndentToggle")
         vUserSettings.RowHeightToggle = LoadLongToggleFromDatabase("RowHeightToggle")
