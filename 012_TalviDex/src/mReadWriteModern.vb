@@ -279,7 +279,7 @@ Partial Module mReadWriteModern
     End Sub
 
     ''' <summary>
-    ''' The settings kept one a node, by the cUserSettings field each holds: the general ones (under
+    ''' The settings kept one to a node, by the cUserSettings field each holds: the general ones (under
     ''' Spreadsheet Tools), AutoColor's (under the AutoColor product's names) and the undo settings.
     ''' The default is the one mReadWrite takes when a preferences file lacks the node, else the
     ''' AutoColor product's; with none (Nothing) the field keeps its own value.
