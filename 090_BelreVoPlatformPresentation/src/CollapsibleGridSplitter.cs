@@ -155,6 +155,12 @@ namespace BelreVo.Platform.Presentation
             remove { RemoveHandler(CollapsedEvent, value); }
         }
 
+        static CollapsibleGridSplitter()
+        {
+            // Its default style (Themes/Generic.xaml) holds PART_ToggleButton.
+            DefaultStyleKeyProperty.OverrideMetadata(typeof(CollapsibleGridSplitter), new FrameworkPropertyMetadata(typeof(CollapsibleGridSplitter)));
+        }
+
         /// <summary>
         /// Initializes a new instance of a <see cref="CollapsibleGridSplitter"/>.
         /// </summary>

@@ -83,6 +83,8 @@ namespace BelreVo.Platform.Presentation
         /// <summary>Static CLR Constructor for an Attached Behavior </summary>
         static ComponentTabControl()
         {
+            // Its default style (Themes/Generic.xaml) holds the template parts and buttons named here.
+            DefaultStyleKeyProperty.OverrideMetadata(typeof(ComponentTabControl), new FrameworkPropertyMetadata(typeof(ComponentTabControl)));
             CommandManager.RegisterClassCommandBinding(typeof(ComponentTabControl), new CommandBinding(AddTabCommand, new ExecutedRoutedEventHandler(CommandExecuted), new CanExecuteRoutedEventHandler(CanExecute)));
             CommandManager.RegisterClassCommandBinding(typeof(ComponentTabControl), new CommandBinding(RemoveTabCommand, new ExecutedRoutedEventHandler(CommandExecuted), new CanExecuteRoutedEventHandler(CanExecute)));
             // The default commands are the initial values of AddTab, RemoveTab and MoveTab.

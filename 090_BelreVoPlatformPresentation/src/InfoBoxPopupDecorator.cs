@@ -557,7 +557,9 @@ namespace BelreVo.Platform.Presentation
 
 
         /// <summary>
-        /// Walks logical parents up to the nearest Popup. Returns null when there is none.
+        /// Walks logical parents up to the nearest Popup. Returns null when there is none. The root
+        /// of a control's template has no logical parent: the walk goes on from the control it
+        /// templates, so the info box tool tip's PART_InfoBoxDecorator finds the tool tip's popup.
         /// </summary>
         private static Popup FindPopup(DependencyObject initial)
         {
@@ -565,7 +567,7 @@ namespace BelreVo.Platform.Presentation
 
             while (current != null && !(current is Popup))
             {
-                current = LogicalTreeHelper.GetParent(current);
+                current = LogicalTreeHelper.GetParent(current) ?? (current as FrameworkElement)?.TemplatedParent;
             }
 
             return current as Popup;

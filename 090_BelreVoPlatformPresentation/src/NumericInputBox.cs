@@ -281,6 +281,12 @@ namespace BelreVo.Platform.Presentation
 
     #region Ctor
 
+    static NumericInputBox()
+    {
+      // Its default style (Themes/Generic.xaml) holds PART_TextBox.
+      DefaultStyleKeyProperty.OverrideMetadata(typeof(NumericInputBox), new FrameworkPropertyMetadata(typeof(NumericInputBox)));
+    }
+
     public NumericInputBox()
     {
       // RawProposedValue makes the rule see the text before it is converted to the source type, so
