@@ -48,5 +48,11 @@ namespace BelreVo.COIWidgets.CoiHook.SettingsManager
         {
             InitializeComponent();
         }
+
+        public GlobalNaViewModel ViewModel
+        {
+            get { return (GlobalNaViewModel)GetValue(ViewModelProperty); }
+            set { SetValue(ViewModelProperty, value); }
+        }
     }
 }
