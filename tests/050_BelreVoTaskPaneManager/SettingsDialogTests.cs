@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using BelreVo.TaskPane.Lib;
 using BelreVo.TaskPane.Manager.ViewModel;
@@ -69,6 +70,34 @@ namespace BelreVo.TaskPane.Manager.Tests
             Assert.Equal(DataNAType.Custom, SidebarSettings.DataNA.Value);
             Assert.Equal("n.a.", SidebarSettings.DataNACustomString.Value);
             Assert.Equal((DateFormatType)1, SidebarSettings.DateFormat.Value);
+        });
+
+        [Fact]
+        public void OutlooksOkWritesTheChoicesToTheSettingsAndTheMeetingsTabShowsForMeetingsUsers() => Sta.Run(() =>
+        {
+            Globals.InitializeOfficeApplication(new Microsoft.Office.Interop.Outlook.ApplicationClass());
+            OutlookSidebarSettings.OnStartup.Value = OnStartupType.Last;
+            var dialog = new OutlookSidebarSettingsDialogViewModel();
+            var changed = new List<string>();
+            dialog.PropertyChanged += (sender, e) => changed.Add(e.PropertyName);
+
+            Assert.Equal(new[] { "Last visited", "Blank page", "Custom home page" }, dialog.OnStartup.ComboBoxItems.Select(item => item.Display));
+            Assert.False(dialog.CustomHomePageSelected);
+            dialog.OnStartup.SelectedComboBoxIndex = (int)OnStartupType.Custom;
+            Assert.True(dialog.CustomHomePageSelected);
+            dialog.CustomSyvarelLink = "syvarel://Outlook/Sidebar/ShowReport?report=Main";
+            dialog.ParsingMode.SelectedComboBoxIndex = (int)ParsingModeType.Auto;
+            dialog.NotificationIcon.SelectedComboBoxIndex = (int)OnOff.Off;
+            dialog.Configure(new Dictionary<string, object> { { "ConfigurationLoaded", true }, { "IsMeetingsUser", true } });
+
+            dialog.OKCommand.Execute(null);
+
+            Assert.Equal(OnStartupType.Custom, OutlookSidebarSettings.OnStartup.Value);
+            Assert.Equal("syvarel://Outlook/Sidebar/ShowReport?report=Main", OutlookSidebarSettings.CustomSyvarelLink.Value);
+            Assert.Equal(ParsingModeType.Auto, OutlookSidebarSettings.ParsingMode.Value);
+            Assert.False(OutlookSidebarSettings.NotificationIcon.Value);
+            Assert.True(dialog.IsMeetingsUser);
+            Assert.Contains(nameof(dialog.IsMeetingsUser), changed);
         });
     }
 }

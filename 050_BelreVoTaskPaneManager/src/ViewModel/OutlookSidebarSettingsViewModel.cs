@@ -170,6 +170,7 @@ public class OutlookSidebarSettingsDialogViewModel : ViewModelBase
         if (config.ContainsKey(nameof(IsMeetingsUser)) && config[nameof(IsMeetingsUser)] is bool)
         {
             IsMeetingsUser = (bool)config[nameof(IsMeetingsUser)];
+            OnPropertyChanged(nameof(IsMeetingsUser));
         }
     }
 
