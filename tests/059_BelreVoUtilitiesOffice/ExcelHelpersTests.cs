@@ -29,6 +29,11 @@ namespace BelreVo.Utilities.Office.Tests
                 Assert.Equal(5.0, (double)excel.ActiveCell.Value);
                 Assert.Contains("B$2", excel.ActiveCellFullAddress(true, false));
                 Assert.False(excel.IsSelectedAllCells);
+
+                // The cell pickers' form ([Book1]Sheet1!$B$2) names its workbook's cell.
+                var picked = excel.ActiveCellFullAddress(true, true);
+                excel.AddWorkbook();
+                Assert.Equal(5.0, (double)excel.GetRange(picked).Value);
             });
         }
 

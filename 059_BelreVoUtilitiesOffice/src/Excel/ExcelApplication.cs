@@ -470,7 +470,8 @@ namespace BelreVo.Utilities.Office.Excel
       #region Ranges
 
       /// <summary>
-      /// A range by its address, on the active sheet or, as "Sheet!A1", on the sheet it names.
+      /// A range by its address, on the active sheet or, as "Sheet!A1", on the sheet it names, or,
+      /// as Excel gives an external address ("[Book1]Sheet1!$A$1"), on that workbook's sheet.
       /// </summary>
       public Range GetRange(string address)
       {
@@ -483,7 +484,9 @@ namespace BelreVo.Utilities.Office.Excel
          if (bang > 0 && this.XLApp.ActiveWorkbook != null)
          {
             var sheetName = address.Substring(0, bang).Trim('\'', '=');
-            var sheet = (Worksheet)this.XLApp.ActiveWorkbook.Worksheets[sheetName];
+            var close = sheetName.StartsWith("[") ? sheetName.IndexOf(']') : -1;
+            var book = close > 0 ? this.XLApp.Workbooks[sheetName.Substring(1, close - 1)] : this.XLApp.ActiveWorkbook;
+            var sheet = (Worksheet)book.Worksheets[sheetName.Substring(close + 1)];
             return sheet.Range[address.Substring(bang + 1)];
          }
 
