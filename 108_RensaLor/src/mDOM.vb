@@ -123,13 +123,15 @@ Module mDOM
 #Region " Load and Terminate "
 
     ''' <summary>
-    ''' Loads the VB library and the Excel library (GaldaTro) for the host Excel and registers the
+    ''' Loads the VB library and the Excel library (GaldaTro) for the host Excel, which becomes
+    ''' DMUtilities' Office application (read by its logging and Excel checks), and registers the
     ''' products by code name; each is instantiated on its first dispatch (DemandLoadedProduct).
     ''' The new book and sheet templates are put in place and changed default settings notified.
     ''' </summary>
     Public Function Create(ByVal vHostApp As Microsoft.Office.Interop.Excel.Application) As Boolean
         Try
             HostApp = vHostApp
+            DMUtilities.Globals.OfficeApplication = New BelreVo.Utilities.Office.Excel.ExcelApplication(vHostApp)
             FirstOperationInitTime.AppName = vHostApp.Name
             FirstOperationInitTime.AppVersion = vHostApp.Version
             FirstOperationInitTime.StartNew()

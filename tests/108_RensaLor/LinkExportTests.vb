@@ -2,7 +2,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The task pane's view of the workbook's links (110's DMCOMOffice), which finds the live dispatcher
-''' through DMCoiCom and calls it by the type the DM factory names.
+''' through DMCoiCom and calls it by the type the DM factory names; a context link's note.
 ''' </summary>
 Partial Public Class DispatcherTests
 
@@ -19,6 +19,20 @@ Partial Public Class DispatcherTests
                         Dim links = New BelreVo.TaskPane.RalroMex.DMCOMOffice().DMXLinkExportLinkInfoFromWkb(_excel.ActiveWorkbook)
 
                         Assert.Equal("Sheet1!B2", CType(Assert.Single(links), DMInterfaces.ILinkedItemPiece).FullAddress)
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AContextLinkNotesTheSourcesValueInTheCellUnderTheExcelUsersName()
+        _thread.Run(Sub()
+                        _excel.UserName = "Ann Analyst"
+                        Dim source As New DMLinkLibB.iSource With {.UpdateValue = "120"}
+                        _sheet.Range("C3").Select()
+                        Dim handler As Dispatcher = DMCoiCom.Globals.CoiLib.GetDMCoiHandler(_excel, True)
+
+                        Assert.True(handler.DMXLinkUpdateFromIE5(source.EncryptedXML(), False, visContext:=True))
+
+                        Assert.Equal("Ann Analyst:" & vbLf & "120", _sheet.Range("C3").Comment.Text().TrimEnd())
                     End Sub)
     End Sub
 

@@ -8,7 +8,8 @@ Namespace DMPresLinkPPT
 Friend Module mStart
 
     ''' <summary>
-    ''' Sets up the add-in's shared state for PowerPoint. rOK is True when the add-in may go on:
+    ''' Sets up the add-in's shared state for PowerPoint (also DMUtilities' Office application, which
+    ''' its logging and dialogs read). rOK is True when the add-in may go on:
     ''' PowerPoint is there and the libraries are connected.
     ''' </summary>
     Public Sub NewPublic(ByRef rOK As Boolean, ByVal vApp As Microsoft.Office.Interop.PowerPoint.Application, Optional ByVal vSilent As Boolean = False)
@@ -17,6 +18,7 @@ Friend Module mStart
         ' iGlobal's members run through the main thread's dispatcher: PowerPoint's thread, which starts the add-in.
         EvtaTra.Utilities.MainThreadExecutor.Init(New DMVBLibB.iIntl.RegionStateSaver())
         mDOM.HostApp = vApp
+        DMUtilities.Globals.OfficeApplication = New BelreVo.Utilities.Office.PowerPoint.PowerPointApplication(vApp)
         If mDOM.oDMVBLib Is Nothing Then mDOM.oDMVBLib = New diDMVBLib
         If mDOM.oDMPPTLib Is Nothing Then mDOM.oDMPPTLib = New diDMPPTLib
         If mDOM.oDMLinkLib Is Nothing Then mDOM.oDMLinkLib = New diDMLinkLib
