@@ -19,7 +19,6 @@ Partial Public Class iAutoColor
     Private Const NumberOfCellsTimingStatName As String = "numberOfCellsColored"
 
     'For showing a progress bar
-    Private ProgressBar As BrataRex.ProgressBarWindow
     Private Progress As Integer
     Private ProgressInterval As Integer
     Private Cancelled As Boolean
