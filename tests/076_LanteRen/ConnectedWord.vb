@@ -3,7 +3,6 @@ Imports BelreVo.Interop.BelreVoUserInfo
 Imports BelreVo.Interop.CoiAddin
 Imports Extensibility
 Imports LanteRen
-Imports Xunit
 Imports Word = Microsoft.Office.Interop.Word
 
 ''' <summary>
@@ -30,30 +29,6 @@ Public MustInherit Class ConnectedWord
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         _addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, _custom)
-        StandInSignIn.SignOut()
-    End Sub
-
-End Class
-
-''' <summary>
-''' The Word tests' collection. Under Mono the Excel add-in's libraries must load before the Word
-''' add-in touches the WPF assemblies Mono lacks: the Excel add-in is started once first, so that
-''' Excel's add-in (RensaLor's dispatcher) can serve the Word add-in's calls.
-''' </summary>
-<CollectionDefinition("Word")>
-Public Class WordCollection
-    Implements ICollectionFixture(Of ExcelAddinStartedFirst)
-End Class
-
-Public Class ExcelAddinStartedFirst
-
-    Public Sub New()
-        Dim custom As Array = New Object() {}
-        StandInSignIn.SignIn("jdoe", "123456")
-        OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-        Dim addin As New OfficeAddinClass()
-        addin.OnConnection(New Microsoft.Office.Interop.Excel.Application(), ext_ConnectMode.ext_cm_Startup, addin, custom)
-        addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
         StandInSignIn.SignOut()
     End Sub
 

@@ -5,8 +5,8 @@ Imports Xunit
 Imports Word = Microsoft.Office.Interop.Word
 
 ''' <summary>
-''' Ranges Excel sends to Word as embedded objects: Excel's add-in (connected to the Excel Word
-''' reaches) saves the range as a workbook of its own, which Word embeds.
+''' Ranges Excel sends to Word as embedded objects: Excel's add-in (connected, after Word's, to
+''' the Excel Word starts) saves the range as a workbook of its own, which Word embeds.
 ''' </summary>
 Partial Public Class WordLinkingTests
 
