@@ -49,12 +49,6 @@ Friend Module OfficeThread
                     settings.SetValue("DisableOfficeCache", 1)
                 End Using
                 OfficeHost.Program.Register(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HookKeys.reg"))
-                ' Under Mono the Excel add-in's libraries must load before the PowerPoint add-in
-                ' touches the WPF assemblies Mono lacks: the Excel add-in is started once first.
-                Dim firstAddin As New OfficeAddinClass()
-                firstAddin.OnConnection(New Excel.Application(), ext_ConnectMode.ext_cm_Startup, firstAddin, custom)
-                firstAddin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
-
                 Dim ppt As New PowerPoint.Application()
                 Dim slide = ppt.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
                 Dim pptAddin As New OfficeAddinClass()
