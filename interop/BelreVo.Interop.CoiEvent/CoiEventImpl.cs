@@ -1,7 +1,6 @@
 // Interop assembly of the program's native COI event, written from its callers: they create it
 // as `new CoiEventImplClass()`, `new CoiEventImpl()`, CreateObject("CoiEvent.CoiEventImpl") or by
 // its CLSID, fill in ActionID and properties, and post it to the director.
-using System;
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using BelreVo.Interop.CoiDirector;
@@ -17,7 +16,8 @@ namespace BelreVo.Interop.CoiEvent
     }
 
     /// <summary>
-    /// An ActionID and its named properties; names are matched exactly.
+    /// An ActionID and its named properties; names are matched exactly, and a property the event
+    /// lacks reads as null.
     /// </summary>
     [ComVisible(true), Guid("1BB6CE9C-DE18-4925-9BF1-D41575E61AFC"), ProgId("CoiEvent.CoiEventImpl")]
     [ClassInterface(ClassInterfaceType.None)]
@@ -35,11 +35,7 @@ namespace BelreVo.Interop.CoiEvent
         public object GetProperty(string name)
         {
             object value;
-            if (name == null || !_properties.TryGetValue(name, out value))
-            {
-                throw new ArgumentException("The COI event has no property " + name, nameof(name));
-            }
-            return value;
+            return name != null && _properties.TryGetValue(name, out value) ? value : null;
         }
 
         public bool PropertyExists(string name)

@@ -84,6 +84,15 @@ namespace BelreVo.LEO.CoiHook.Tests
         }
 
         [Fact]
+        public void AFormulaWithoutItsSymbolIsUncalculated()
+        {
+            Excel.Range cell = ((Excel.Worksheet)_excel.ActiveSheet).Range["A1"];
+            var result = ((Excel.ApplicationClass)_excel).CallFunction(cell,
+                () => Post("LEO.UDF", "NAME", "FDS", "REQUEST", "P_PRICE(0)").GetProperty("RESULT"));
+            Assert.Equal(ErrorCalc, Assert.IsType<ErrorWrapper>(result).ErrorCode);
+        }
+
+        [Fact]
         public void SavingTheCacheWritesTheResultsToTheCacheSheetAndTheXmlPartWhichTheWorkbookAnswersFromLater()
         {
             Macro("SET_AUTOCALC", true);
