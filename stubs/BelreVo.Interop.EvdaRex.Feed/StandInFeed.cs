@@ -1,5 +1,7 @@
 // Stand-in for the maker's real-time feed (the FDF of EvdaRex), which this program cannot reach.
-// It connects for a signed-in user only (control messages CONNECTED, DISCONNECTED). A subscription to a ticker is answered with the ticker's
+// It connects for a signed-in user only (control messages CONNECTED, DISCONNECTED); through the
+// workstation (workstation_connect) as the workstation's signed-in user, whatever account its callers
+// name (049 "belrevo1", 008 the Windows user's). A subscription to a ticker is answered with the ticker's
 // quote as the initial image, computed by the stand-in snapshot service (DFSnapshot) from the
 // trades in stubs/data/DataService/ticks; an unknown ticker gets an error message. The feed's
 // field map (name and type of each field) is stubs/data/realtime/fieldmap.csv (also when none was
@@ -36,7 +38,7 @@ namespace BelreVo.Interop.EvdaRex.Feed
 
         public void workstation_connect(string user, string passwd = "", bool async_connect = false)
         {
-            SetConnected(StandInSignIn.IsSignedIn && user == StandInSignIn.UserName);
+            SetConnected(StandInSignIn.IsSignedIn);
         }
 
         public void disconnect(bool keep_registration = false)

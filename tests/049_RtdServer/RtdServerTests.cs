@@ -22,7 +22,7 @@ namespace RtdServer.Tests
     {
         public RtdServerTests()
         {
-            StandInSignIn.SignIn("belrevo1", "123456");
+            StandInSignIn.SignIn("jdoe", "123456");
         }
 
         public void Dispose() => StandInSignIn.SignOut();
