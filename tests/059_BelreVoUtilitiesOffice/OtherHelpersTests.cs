@@ -89,6 +89,23 @@ namespace BelreVo.Utilities.Office.Tests
         }
 
         [Fact]
+        public void OutlookAppointment_ReportsTheUsersHookedSaveAndCancelsIt()
+        {
+            var app = new Outlook.ApplicationClass();
+            var item = (Outlook.AppointmentItem)app.CreateItem(Outlook.OlItemType.olAppointmentItem);
+            var appointment = new OutlookAppointment(new OutlookObjKey("store", item.EntryID), item);
+            OutlookAppointmentEventArgs reported = null;
+            appointment.ChangeHandler += (sender, args) => reported = args;
+
+            appointment.HookEvents(OutlookAppointmentEventType.Write);
+            item.Save();
+
+            Assert.Equal(OutlookAppointmentEventType.Write, reported.EventType);
+            Assert.True(reported.CanBeCancelled);
+            Assert.False(item.Saved);
+        }
+
+        [Fact]
         public void OutlookAppointment_LetsAnUnhookedCloseThrough()
         {
             var app = new Outlook.ApplicationClass();

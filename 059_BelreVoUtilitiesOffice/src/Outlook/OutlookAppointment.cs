@@ -231,7 +231,7 @@ namespace BelreVo.Utilities.Office.Outlook {
 
                     OfficeLogger.Error(ex);
                 } finally {
-                    if (pa != null) {
+                    if (pa != null && Marshal.IsComObject(pa)) {
                         Marshal.ReleaseComObject(pa);
                     }
 

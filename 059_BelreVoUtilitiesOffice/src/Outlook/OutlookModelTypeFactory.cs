@@ -609,7 +609,7 @@ namespace BelreVo.Utilities.Office.Outlook
             }
             finally
             {
-                if (propAccessor != null)
+                if (propAccessor != null && Marshal.IsComObject(propAccessor))
                 {
                     Marshal.ReleaseComObject(propAccessor);
                 }

@@ -22,6 +22,10 @@ namespace Microsoft.Office.Interop.Outlook
             _item = item;
             Session = session;
             Folder = session.Default(folder);
+            // The user's own item in the one local store: PidTagAccess read, modify and delete,
+            // PidTagAccessLevel read-write.
+            PropertyAccessor.SetProperty("http://schemas.microsoft.com/mapi/proptag/0x0FF40003", 0x07);
+            PropertyAccessor.SetProperty("http://schemas.microsoft.com/mapi/proptag/0x0FF70003", 1);
         }
 
         public NameSpaceClass Session { get; }
