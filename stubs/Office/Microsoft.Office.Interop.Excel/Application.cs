@@ -76,7 +76,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The chart being edited; this stand-in activates none.</summary>
         Chart ActiveChart { get; }
 
-        /// <summary>The active workbook's window; this stand-in opens none.</summary>
+        /// <summary>The active workbook's window; null when no workbook is open.</summary>
         Window ActiveWindow { get; }
 
         /// <summary>The area a window may take in Excel's window, in points; the stand-in's is the screen's working area.</summary>
@@ -281,7 +281,7 @@ namespace Microsoft.Office.Interop.Excel
                 throw A1.Error("The cells make several areas, which the stand-in's ranges do not hold.");
             return union;
         }
-        public Window ActiveWindow => null;
+        public Window ActiveWindow => ActiveBook?.Window;
         public double UsableWidth => System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width * 0.75;
         public double UsableHeight => System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height * 0.75;
         public Dialogs Dialogs { get; } = new DialogsClass();

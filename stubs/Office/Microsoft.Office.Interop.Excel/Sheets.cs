@@ -1,6 +1,7 @@
-// Stands in for Office (Excel): a workbook's sheets (Workbook.Worksheets and Workbook.Sheets), and the class behind it.
+// Stands in for Office (Excel): a workbook's sheets (Workbook.Worksheets and Workbook.Sheets, a window's SelectedSheets), and the class behind it.
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
@@ -28,13 +29,18 @@ namespace Microsoft.Office.Interop.Excel
     public class SheetsClass : Sheets
     {
         private readonly WorkbookClass _book;
+        private readonly List<WorksheetClass> _sheets;
 
-        internal SheetsClass(WorkbookClass book)
+        /// <summary>The workbook's sheets, or those given (a window's selected sheets, as they were when asked).</summary>
+        internal SheetsClass(WorkbookClass book, List<WorksheetClass> sheets = null)
         {
             _book = book;
+            _sheets = sheets;
         }
 
-        public int Count => _book.SheetList.Count;
+        private List<WorksheetClass> List => _sheets ?? _book.SheetList;
+
+        public int Count => List.Count;
 
         [IndexerName("_Default")]
         public dynamic this[object Index]
@@ -44,7 +50,7 @@ namespace Microsoft.Office.Interop.Excel
                 object index = A1.Given(Index);
                 WorksheetClass sheet = index is string name
                     ? _book.FindSheet(name)
-                    : A1.ToInt(index, 0) is int position && position >= 1 && position <= Count ? _book.SheetList[position - 1] : null;
+                    : A1.ToInt(index, 0) is int position && position >= 1 && position <= Count ? List[position - 1] : null;
                 return sheet ?? throw A1.Error("No sheet " + index + ".");
             }
         }
@@ -72,13 +78,13 @@ namespace Microsoft.Office.Interop.Excel
 
         public void Select([Optional] object Replace)
         {
-            if (_book.SheetList.Count > 0)
-                _book.SheetList[0].Activate();
+            if (List.Count > 0)
+                List[0].Activate();
         }
 
         public IEnumerator GetEnumerator()
         {
-            return _book.SheetList.ToArray().GetEnumerator();
+            return List.ToArray().GetEnumerator();
         }
     }
 }

@@ -131,6 +131,10 @@ namespace Microsoft.Office.Interop.Excel
         public bool Saved { get; set; }
         public string Path => _path;
         public Windows Windows { get; } = new WindowsClass();
+
+        /// <summary>The workbook's window, Application.ActiveWindow while it is active.</summary>
+        internal WindowClass Window => _window ?? (_window = new WindowClass(this));
+        private WindowClass _window;
         public dynamic Colors([Optional] object Index) => throw A1.Error("The workbook has no colour palette.");
         public Styles Styles { get; } = new StylesClass();
         /// <summary>Whether Workbooks.Open opened it read only.</summary>
