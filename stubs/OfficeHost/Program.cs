@@ -1,5 +1,6 @@
 // Stands in for Office, the host: the one short example that does Office's part. It makes the
-// stand-in Application named on its command line, registers the program's COI components from
+// stand-in Application named on its command line (Excel with the program's =FDS worksheet functions,
+// as Excel loads their add-in), registers the program's COI components from
 // HookKeys.reg as the installer would, connects the program's add-in (and hands it the task pane
 // factory), loads the ribbon the add-in gives, lists its commands, then reads ribbon commands or
 // ActionIDs typed on standard input, one a line, and prints what each did. OneNote (onenote) loads the program's OneNote add-in instead.
@@ -65,11 +66,15 @@ namespace OfficeHost
             return 0;
         }
 
-        private static object CreateApplication(string name)
+        /// <summary>The stand-in application of the name; Excel with the add-in of the program's =FDS worksheet functions loaded.</summary>
+        public static object CreateApplication(string name)
         {
             switch (name)
             {
-                case "excel": return new Microsoft.Office.Interop.Excel.Application();
+                case "excel":
+                    var excel = new Microsoft.Office.Interop.Excel.ApplicationClass();
+                    BelreVo.Interop.OfficeInterop.FdsFunctions.Register(excel);
+                    return excel;
                 case "powerpoint": return new Microsoft.Office.Interop.PowerPoint.Application();
                 case "word": return new Microsoft.Office.Interop.Word.Application();
                 case "outlook": return new Microsoft.Office.Interop.Outlook.Application();

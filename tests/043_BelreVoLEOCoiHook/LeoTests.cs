@@ -15,10 +15,9 @@ using Excel = Microsoft.Office.Interop.Excel;
 namespace BelreVo.LEO.CoiHook.Tests
 {
     /// <summary>
-    /// LEO in Excel as Office runs it: OfficeHost's add-in and director load it from HookKeys.reg,
-    /// the signed-in user's menus route its actions. The test plays the =FDS worksheet functions'
-    /// host: Excel calculates a cell's =FDS(...) by calling the function (the stand-in's
-    /// CallFunction), which posts LEO.UDF and gives its result.
+    /// LEO in Excel as Office runs it: OfficeHost's Excel, with the =FDS worksheet functions' add-in
+    /// loaded, whose calculation of a cell's =FDS(...) posts LEO.UDF and gives its result; OfficeHost's
+    /// add-in and director load LEO from HookKeys.reg, the signed-in user's menus route its actions.
     /// </summary>
     public class LeoTests : IDisposable
     {
@@ -27,7 +26,7 @@ namespace BelreVo.LEO.CoiHook.Tests
         /// <summary>The error value of a formula LEO has not calculated (#Calc).</summary>
         private const int ErrorCalc = -2147007993;
         private readonly OfficeAddinClass _addin = new OfficeAddinClass();
-        private readonly Excel.Application _excel = new Excel.Application();
+        private readonly Excel.Application _excel = (Excel.Application)global::OfficeHost.Program.CreateApplication("excel");
         private Array _custom = new object[0];
 
         public LeoTests()
@@ -66,8 +65,8 @@ namespace BelreVo.LEO.CoiHook.Tests
         {
             Excel.Range cell = ((Excel.Worksheet)_excel.ActiveSheet).Range[address];
             cell.Formula = "=FDS(\"" + symbol + "\",\"" + request + "\")";
-            return ((Excel.ApplicationClass)_excel).CallFunction(cell,
-                () => Post("LEO.UDF", "NAME", "FDS", "SYMBOL", symbol, "REQUEST", request).GetProperty("RESULT"));
+            cell.Calculate();
+            return cell.Value2;
         }
 
         [Fact]
@@ -87,9 +86,9 @@ namespace BelreVo.LEO.CoiHook.Tests
         public void AFormulaWithoutItsSymbolIsUncalculated()
         {
             Excel.Range cell = ((Excel.Worksheet)_excel.ActiveSheet).Range["A1"];
-            var result = ((Excel.ApplicationClass)_excel).CallFunction(cell,
-                () => Post("LEO.UDF", "NAME", "FDS", "REQUEST", "P_PRICE(0)").GetProperty("RESULT"));
-            Assert.Equal(ErrorCalc, Assert.IsType<ErrorWrapper>(result).ErrorCode);
+            cell.Formula = "=FDS(,\"P_PRICE(0)\")";
+            cell.Calculate();
+            Assert.Equal(ErrorCalc, Assert.IsType<ErrorWrapper>(cell.Value2).ErrorCode);
         }
 
         [Fact]

@@ -184,6 +184,7 @@ namespace Microsoft.Office.Interop.Excel
         public ApplicationClass()
         {
             _workbooks = new WorkbooksClass(this);
+            Functions = new WorksheetFunctions(this);
         }
 
         internal WorkbookClass ActiveBook { get; private set; }
@@ -214,7 +215,19 @@ namespace Microsoft.Office.Interop.Excel
         public bool ScreenUpdating { get; set; } = true;
         public bool Interactive { get; set; } = true;
         public bool DisplayFullScreen { get; set; }
-        public XlCalculation Calculation { get; set; } = XlCalculation.xlCalculationAutomatic;
+        private XlCalculation _calculation = XlCalculation.xlCalculationAutomatic;
+
+        /// <summary>Turned automatic (or semiautomatic), the cells marked dirty are calculated.</summary>
+        public XlCalculation Calculation
+        {
+            get => _calculation;
+            set
+            {
+                _calculation = value;
+                if (value != XlCalculation.xlCalculationManual)
+                    Functions.CalculateDirty();
+            }
+        }
         public string StartupPath => System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft", "Excel", "XLSTART");
         public XlCalculationInterruptKey CalculationInterruptKey { get; set; } = XlCalculationInterruptKey.xlAnyKey;
         public XlCutCopyMode CutCopyMode { get; set; }
@@ -301,6 +314,16 @@ namespace Microsoft.Office.Interop.Excel
 
         private Range _caller;
         public dynamic Caller => _caller;
+
+        /// <summary>The worksheet functions that add-ins registered, and the calculation of the cells that call them.</summary>
+        internal readonly WorksheetFunctions Functions;
+
+        /// <summary>
+        /// Registers an add-in's worksheet function under its name, as Excel does for an XLL's functions
+        /// when it loads the add-in: a cell's formula calling it is calculated by calling it with the
+        /// values of its arguments.
+        /// </summary>
+        public void RegisterFunction(string name, Func<object[], object> function) => Functions.Register(name, function);
 
         /// <summary>
         /// Calculates a worksheet function of an add-in for the cell, as Excel calls it while it

@@ -111,10 +111,10 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Empties the cells' values and formulas; their formats stay.</summary>
         object ClearContents();
 
-        /// <summary>Marks the cells for recalculation; the stand-in calculates nothing.</summary>
+        /// <summary>Marks the cells for recalculation (WorksheetFunctions), at once in automatic calculation.</summary>
         void Dirty();
 
-        /// <summary>Calculates the cells; the stand-in calculates nothing.</summary>
+        /// <summary>Calculates the cells that call a registered worksheet function (WorksheetFunctions).</summary>
         dynamic Calculate();
 
         /// <summary>Pastes what the clipboard holds; the stand-in has no clipboard, so this fails.</summary>

@@ -91,11 +91,13 @@ namespace Microsoft.Office.Interop.Excel
             return true;
         }
 
-        public void Dirty()
-        {
-        }
+        public void Dirty() => Sheet.Book.App.Functions.MarkDirty(this);
 
-        public dynamic Calculate() => true;
+        public dynamic Calculate()
+        {
+            Sheet.Book.App.Functions.Calculate(this);
+            return true;
+        }
 
         public dynamic PasteSpecial([Optional] object Paste, [Optional] object Operation, [Optional] object SkipBlanks, [Optional] object Transpose)
         {

@@ -20,7 +20,7 @@ namespace Microsoft.Office.Interop.Excel
         private const int ErrorNA = -2146826246;
 
         private static readonly Regex RtdFormula = new Regex(@"^=RTD\((.*)\)$", RegexOptions.IgnoreCase);
-        private static readonly Regex Argument = new Regex(@"\s*(?:""((?:[^""]|"""")*)""|([^,]*))\s*(?:,|$)");
+        internal static readonly Regex Argument = new Regex(@"\s*(?:""((?:[^""]|"""")*)""|([^,]*))\s*(?:,|$)");
 
         private readonly Dictionary<string, IRtdServer> _servers = new Dictionary<string, IRtdServer>(StringComparer.OrdinalIgnoreCase);
         private readonly Dictionary<int, Tuple<IRtdServer, WorksheetClass, int, int>> _topics = new Dictionary<int, Tuple<IRtdServer, WorksheetClass, int, int>>();

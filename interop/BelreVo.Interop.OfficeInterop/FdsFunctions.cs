@@ -1,0 +1,42 @@
+// The program's native Excel add-in (FDSXL32.XLL) that hosts LEO's =FDS worksheet functions, written
+// from LEO's callers (043 CoiHandler.ProcessUdf): Excel loads it and registers its functions; Excel's
+// calculation of a cell calls them. Each call posts LEO.UDF to the COI director (the BelreVo.CoiDirector
+// of the Office process) with the function's NAME, its first argument as SYMBOL, the second as REQUEST
+// and any further ones as PARAMETERS (an argument left empty is not set); LEO reads the cell as Excel's
+// Caller, and the RESULT it sets becomes the cell's value.
+using System;
+using System.Globalization;
+using System.Linq;
+using BelreVo.Interop.CoiDirector;
+using BelreVo.Interop.CoiEvent;
+using Excel = Microsoft.Office.Interop.Excel;
+
+namespace BelreVo.Interop.OfficeInterop
+{
+    public static class FdsFunctions
+    {
+        /// <summary>The =FDS worksheet functions whose requests LEO answers (FDSR's result transposed).</summary>
+        private static readonly string[] Names = { "FDS", "FDSR" };
+
+        /// <summary>Registers the functions with Excel, as Excel's loading of the add-in does.</summary>
+        public static void Register(Excel.ApplicationClass excel)
+        {
+            foreach (var name in Names)
+                excel.RegisterFunction(name, arguments => Call(name, arguments));
+        }
+
+        private static object Call(string name, object[] arguments)
+        {
+            var udf = new CoiEventImplClass { ActionID = "LEO.UDF" };
+            udf.SetProperty("NAME", name);
+            if (arguments.Length > 0 && arguments[0] != null)
+                udf.SetProperty("SYMBOL", Convert.ToString(arguments[0], CultureInfo.InvariantCulture));
+            if (arguments.Length > 1 && arguments[1] != null)
+                udf.SetProperty("REQUEST", Convert.ToString(arguments[1], CultureInfo.InvariantCulture));
+            if (arguments.Length > 2)
+                udf.SetProperty("PARAMETERS", arguments.Skip(2).ToArray());
+            ((ICoiDirectorInternal)Microsoft.VisualBasic.Interaction.CreateObject("BelreVo.CoiDirector")).PostCoiEvent(udf);
+            return udf.GetProperty("RESULT");
+        }
+    }
+}
