@@ -38,7 +38,7 @@ for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
     out=$(timeout 300 mono "$runner" "$dll" -nologo -noshadow -parallel none -xml "$xml" 2>&1)
     [ -s "$xml" ] && break
   done
-  echo "$out" | grep -E '^\s*\[FAIL\]|^\s+(Assert|Expected|Actual|at )|Total:' | head -200
+  echo "$out" | grep -E '\[FAIL\]|^\s+(Assert|Expected|Actual|at )|Total:' | head -200
   counts=$(python3 -c 'import sys, xml.etree.ElementTree as T
 a = T.parse(sys.argv[1]).getroot().find("assembly")
 print(int(a.get("passed")), int(a.get("failed")) + int(a.get("errors", "0")))' "$xml" 2>/dev/null)
