@@ -207,4 +207,44 @@ Public Class cStyle
         If Not bTransCellColor AndAlso CInt(vCell.Interior.Color) <> CellColor Then Return False
         Return True
     End Function
+
+    ''' <summary>
+    ''' The same style, its own object: the style window edits this, not a style the settings share.
+    ''' </summary>
+    Public Function Copy() As cStyle
+        Return CType(MemberwiseClone(), cStyle)
+    End Function
+
+    ''' <summary>
+    ''' Takes the formats of the range's first cell, those Apply gives: the borders on the sides
+    ''' where they are drawn, their line from the first such side (else the top). The name, category,
+    ''' comments and the parts marked transparent stay.
+    ''' </summary>
+    Public Sub Capture(ByVal vRange As Excel.Range)
+        Dim vCell As Excel.Range = vRange.Cells(1, 1)
+        NumberFormat = CStr(vCell.NumberFormat)
+        FontName = CStr(vCell.Font.Name)
+        Size = CInt(vCell.Font.Size)
+        Bold = CBool(vCell.Font.Bold)
+        Italics = CBool(vCell.Font.Italic)
+        Underline = CInt(vCell.Font.Underline)
+        FontColor = CInt(vCell.Font.Color)
+        FontStrikeThrough = CBool(vCell.Font.Strikethrough)
+        CellColor = CInt(vCell.Interior.Color)
+        HorizontalAlignment = CInt(vCell.HorizontalAlignment)
+        VerticalAlignment = CInt(vCell.VerticalAlignment)
+        Orientation = CInt(vCell.Orientation)
+        Indents = CInt(vCell.IndentLevel)
+        ShrinkToFit = CBool(vCell.ShrinkToFit)
+        WrapText = CBool(vCell.WrapText)
+        Dim vDrawn As Func(Of Excel.XlBordersIndex, Boolean) = Function(vSide) CInt(vCell.Borders(vSide).LineStyle) <> Excel.XlLineStyle.xlLineStyleNone
+        bBorderTop = vDrawn(Excel.XlBordersIndex.xlEdgeTop)
+        bBorderBottom = vDrawn(Excel.XlBordersIndex.xlEdgeBottom)
+        bBorderLeft = vDrawn(Excel.XlBordersIndex.xlEdgeLeft)
+        bBorderRight = vDrawn(Excel.XlBordersIndex.xlEdgeRight)
+        Dim vLine As Excel.Border = vCell.Borders({Excel.XlBordersIndex.xlEdgeTop, Excel.XlBordersIndex.xlEdgeBottom, Excel.XlBordersIndex.xlEdgeLeft, Excel.XlBordersIndex.xlEdgeRight}.Where(vDrawn).DefaultIfEmpty(Excel.XlBordersIndex.xlEdgeTop).First())
+        BorderStyle = CInt(vLine.LineStyle)
+        BorderWeight = CInt(vLine.Weight)
+        BorderColor = CInt(vLine.Color)
+    End Sub
 End Class

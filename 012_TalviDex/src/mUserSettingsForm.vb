@@ -97,4 +97,65 @@ Module mUserSettingsForm
         Return lTo
     End Function
 
+    ''' <summary>
+    ''' The 1-based place of the entry (that object) in the list, 0 when it is not there.
+    ''' </summary>
+    Private Function EntryIndex(ByVal vList As Collection, ByVal vEntry As Object) As Integer
+        For i As Integer = 1 To vList.Count
+            If vList(i) Is vEntry Then Return i
+        Next
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The entry at the 1-based vIndex becomes vEntry, under its name; with vIndex 0, vEntry joins
+    ''' the end.
+    ''' </summary>
+    Private Sub SetEntry(ByVal vList As Collection, ByVal vIndex As Integer, ByVal vEntry As Object)
+        If vIndex > 0 Then vList.Remove(vIndex)
+        If vIndex > 0 AndAlso vIndex <= vList.Count Then vList.Add(vEntry, EntryName(vEntry), vIndex) Else vList.Add(vEntry, EntryName(vEntry))
+    End Sub
+
+    ''' <summary>
+    ''' Puts the style a style window gives back among the styles (the settings' styles, table or
+    ''' row/column styles, each under its name): in vOld's place when it replaces vOld, else at the
+    ''' end. False, nothing put, when its name is empty or another style's (names match as the
+    ''' styles' keys do, whatever their case).
+    ''' </summary>
+    Friend Function PutStyle(ByVal vStyles As Collection, ByVal vStyle As Object, ByVal vOld As Object) As Boolean
+        Dim lName As String = EntryName(vStyle)
+        If String.IsNullOrWhiteSpace(lName) OrElse (vStyles.Contains(lName) AndAlso vStyles(lName) IsNot vOld) Then Return False
+        SetEntry(vStyles, If(vOld Is Nothing, 0, EntryIndex(vStyles, vOld)), vStyle)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Where the settings' toggles, and for a cell style the table and row/column styles' parts,
+    ''' hold vOld, they hold vNew, which took its place among the styles.
+    ''' </summary>
+    Friend Sub FollowStyle(ByVal vSettings As cUserSettings, ByVal vOld As Object, ByVal vNew As Object)
+        Dim lToggleType As Type = If(TypeOf vNew Is cStyle, GetType(cStyleToggle), If(TypeOf vNew Is cTableStyle, GetType(cTableStyleToggle), GetType(cRowColumnStyleToggle)))
+        For Each lToggle In SettingToggles(vSettings, lToggleType)
+            Dim lIndex As Integer = EntryIndex(ToggleEntries(lToggle), vOld)
+            If lIndex > 0 Then SetEntry(ToggleEntries(lToggle), lIndex, vNew)
+        Next
+        If Not TypeOf vNew Is cStyle Then Return
+        For Each lStyle As StyleBase In vSettings.TableStyles.Cast(Of StyleBase).Concat(vSettings.RowColumnStyles.Cast(Of StyleBase))
+            For Each lPart In lStyle.GetType().GetFields().Where(Function(f) f.FieldType Is GetType(cStyle) AndAlso f.GetValue(lStyle) Is vOld)
+                lPart.SetValue(lStyle, vNew)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The sample a style preview shows, as its option buttons choose (none: short data).
+    ''' </summary>
+    Friend Function PreviewSample(ByVal vDataLong As Boolean, ByVal vDataMedium As Boolean, ByVal vDate As Boolean, ByVal vText As Boolean) As Object
+        If vDataLong Then Return 1234567.89
+        If vDataMedium Then Return 12345.6
+        If vDate Then Return Date.Today
+        If vText Then Return "Text"
+        Return 12.3
+    End Function
+
 End Module

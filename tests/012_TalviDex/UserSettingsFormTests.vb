@@ -4,8 +4,8 @@ Imports Xunit
 
 ''' <summary>
 ''' The work under the user settings window (fUserSettings, WPF: followed through the code): the
-''' copy of the settings it edits, the toggles' lists as its buttons change them, and the
-''' preferences file its Export writes and Import reads.
+''' copy of the settings it edits, the toggles' lists as its buttons change them, the preferences
+''' file its Export writes and Import reads, and the styles its style windows give back.
 ''' </summary>
 Public Class UserSettingsFormTests
     Private ReadOnly _excel As New Excel.Application()
@@ -115,5 +115,101 @@ Public Class UserSettingsFormTests
         Finally
             IO.File.Delete(file)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub ACreatedStyleJoinsTheStylesUnderANameNoOtherStyleHas()
+        Dim copy = _settings.Copy()
+        ' A style as the style window's fields give it: those of "Thousands" with another number format.
+        Dim created = _settings.Styles.Item("Thousands").Copy()
+        created.NumberFormat = "#,##0,,"
+
+        created.FriendlyName = " "
+        Assert.False(mUserSettingsForm.PutStyle(copy.Styles.Collection, created, Nothing))
+        created.FriendlyName = "percent"
+        Assert.False(mUserSettingsForm.PutStyle(copy.Styles.Collection, created, Nothing))
+        created.FriendlyName = "Millions"
+        Assert.True(mUserSettingsForm.PutStyle(copy.Styles.Collection, created, Nothing))
+
+        Assert.Equal({"Whole", "Percent", "Thousands", "Millions"}, copy.Styles.GetStyleNames())
+        Assert.Equal("#,##0", _settings.Styles.Item("Thousands").NumberFormat)
+        Assert.Null(_settings.Styles.Item("Millions"))
+    End Sub
+
+    <Fact>
+    Public Sub AnEditedStyleTakesTheOldOnesPlaceInItsCycleAndTableStyle()
+        _settings.MyStyleToggle1 = New cStyleToggle("Numbers", DMVBLibB.iEnum.ConstAccessLevel.UserLevel)
+        _settings.MyStyleToggle1.Styles.Add(_settings.Styles.Item("Whole"))
+        _settings.MyStyleToggle1.Styles.Add(_settings.Styles.Item("Percent"))
+        _settings.TableStyles.Add(New cTableStyle With {.Name = "Banded", .TopRowStyle = _settings.Styles.Item("Whole")})
+        Dim copy = _settings.Copy()
+        Dim old = copy.Styles.Item("Whole")
+        Dim edited = old.Copy()
+        edited.FriendlyName = "Whole units"
+        edited.NumberFormat = "0 ""u"""
+
+        Assert.True(mUserSettingsForm.PutStyle(copy.Styles.Collection, edited, old))
+        mUserSettingsForm.FollowStyle(copy, old, edited)
+
+        Assert.Equal({"Whole units", "Percent", "Thousands"}, copy.Styles.GetStyleNames())
+        Assert.Equal({"Whole units", "Percent"}, mUserSettingsForm.ToggleEntryNames(copy.MyStyleToggle1))
+        Assert.Same(edited, CType(copy.TableStyles.Item("Banded"), cTableStyle).TopRowStyle)
+        Assert.Equal("0", _settings.Styles.Item("Whole").NumberFormat)
+        mDOM.UserSettings = copy.Copy()
+        _sheet.Range("A1").Select()
+        _global.ApplyStyleToggle("MyStyleToggle1")
+        Assert.Equal("0 ""u""", CStr(_sheet.Range("A1").NumberFormat))
+    End Sub
+
+    <Fact>
+    Public Sub ACapturedCellGivesItsFormatsToAnother()
+        With _sheet.Range("A1")
+            .NumberFormat = "0.0%"
+            .Font.Bold = True
+            .Font.Color = 255
+            .Interior.Color = 65535
+            .WrapText = True
+            .HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
+            .Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = Excel.XlLineStyle.xlDouble
+            .Borders(Excel.XlBordersIndex.xlEdgeBottom).Weight = Excel.XlBorderWeight.xlThick
+        End With
+        Dim captured As New cStyle With {.FriendlyName = "Captured"}
+
+        captured.Capture(_sheet.Range("A1"))
+        captured.Apply(_sheet.Range("C3"))
+
+        With _sheet.Range("C3")
+            Assert.Equal("0.0%", CStr(.NumberFormat))
+            Assert.True(CBool(.Font.Bold))
+            Assert.Equal(255, CInt(.Font.Color))
+            Assert.Equal(65535, CInt(.Interior.Color))
+            Assert.True(CBool(.WrapText))
+            Assert.Equal(Excel.XlHAlign.xlHAlignRight, CType(CInt(.HorizontalAlignment), Excel.XlHAlign))
+            Assert.Equal(Excel.XlLineStyle.xlDouble, CType(CInt(.Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle), Excel.XlLineStyle))
+            Assert.Equal(Excel.XlBorderWeight.xlThick, CType(CInt(.Borders(Excel.XlBordersIndex.xlEdgeBottom).Weight), Excel.XlBorderWeight))
+            Assert.Equal(Excel.XlLineStyle.xlLineStyleNone, CType(CInt(.Borders(Excel.XlBordersIndex.xlEdgeTop).LineStyle), Excel.XlLineStyle))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub AnEditedTableStyleTakesTheOldOnesPlaceInItsCycle()
+        _settings.TableStyles.Add(New cTableStyle With {.Name = "Banded", .TopRowStyle = _settings.Styles.Item("Thousands")})
+        _settings.TableStyles.Add(New cTableStyle With {.Name = "Plain"})
+        _settings.MyTableStyleToggle1 = New cTableStyleToggle("Tables")
+        _settings.MyTableStyleToggle1.Styles.Add(_settings.TableStyles.Item("Banded"))
+        _settings.MyTableStyleToggle1.Styles.Add(_settings.TableStyles.Item("Plain"))
+        Dim copy = _settings.Copy()
+        Dim old = copy.TableStyles.Item("Banded")
+        ' As the table style window's OK builds it from its name and the part styles chosen.
+        Dim edited As New cTableStyle("Striped", copy.Styles.Item("Percent"))
+
+        Assert.False(mUserSettingsForm.PutStyle(copy.TableStyles.Styles, New cTableStyle("plain"), old))
+        Assert.True(mUserSettingsForm.PutStyle(copy.TableStyles.Styles, edited, old))
+        mUserSettingsForm.FollowStyle(copy, old, edited)
+
+        Assert.Equal({"Striped", "Plain"}, copy.TableStyles.GetStyleNames())
+        Assert.Equal({"Striped", "Plain"}, mUserSettingsForm.ToggleEntryNames(copy.MyTableStyleToggle1))
+        Assert.Same(copy.Styles.Item("Percent"), CType(copy.MyTableStyleToggle1.Styles.Item(1), cTableStyle).TopRowStyle)
+        Assert.Equal({"Banded", "Plain"}, mUserSettingsForm.ToggleEntryNames(_settings.MyTableStyleToggle1))
     End Sub
 End Class
