@@ -183,6 +183,33 @@ Namespace VbaForms
             EnableApply()
         End Sub
 
+        Private Sub QAbtnCreateStyle_Click() Handles QAbtnCreateStyle.Click
+            EditStyle(Nothing)
+        End Sub
+
+        Private Sub QAbtnEditStyle_Click() Handles QAbtnEditStyle.Click
+            Dim lStyle As cStyle = gUserSettings.Styles.Item(QAlstAvailableStyles.Value)
+            If lStyle IsNot Nothing Then EditStyle(lStyle)
+        End Sub
+
+        ''' <summary>
+        ''' Opens the style window on the style, on a new one of the category shown for none; the
+        ''' style it puts among the settings' styles in the old one's place takes that place in the
+        ''' style toggles and the table styles too (with Save As New the old one stays), and its
+        ''' category's styles are shown.
+        ''' </summary>
+        Private Sub EditStyle(ByVal vStyle As cStyle)
+            Dim lForm As New fCreateStyle()
+            lForm.Init(gUserSettings.Styles, vStyle, QAcmbStyleCategory.ListIndex + 1, ScratchPadWorkbook)
+            lForm.ShowDialog()
+            If lForm.NewStyle Is Nothing Then Return
+            If vStyle IsNot Nothing AndAlso gUserSettings.Styles.Item(vStyle.FriendlyName) IsNot vStyle Then FollowStyle(gUserSettings, vStyle, lForm.NewStyle)
+            QAcmbStyleCategory.ListIndex = lForm.NewStyle.Category - 1
+            QAcmbStyleCategory_Change()
+            ShowEntries(QAtabStyleCycles)
+            EnableApply()
+        End Sub
+
         Private Sub QAbtnNewTableStyle_Click() Handles QAbtnNewTableStyle.Click
             EditTableStyle(Nothing)
         End Sub
@@ -223,11 +250,7 @@ Namespace VbaForms
         ''' The sample the style preview shows, as its option buttons choose.
         ''' </summary>
         Private Function PreviewSample() As Object
-            If QArbtnDataLong.Value Then Return 1234567.89
-            If QArbtnDataMedium.Value Then Return 12345.6
-            If QArbtnDate.Value Then Return Date.Today
-            If QArbtnText.Value Then Return "Text"
-            Return 12.3
+            Return mUserSettingsForm.PreviewSample(QArbtnDataLong.Value, QArbtnDataMedium.Value, QArbtnDate.Value, QArbtnText.Value)
         End Function
 
         ''' <summary>
