@@ -221,23 +221,22 @@ Namespace VbaForms
 
         ''' <summary>
         ''' Opens the table style window (row/column style window for every other row or column) on
-        ''' the style, on none for a new one; the style it gives back takes the old one's place among
-        ''' those available.
+        ''' the style, on none for a new one; the style it puts among those available in the old
+        ''' one's place takes that place in the toggles too (with Save As New the old one stays).
         ''' </summary>
         Private Sub EditTableStyle(ByVal vStyle As StyleBase)
             Dim lNewStyle As StyleBase
             If QArbtnEveryOtherSC.IsChecked = True Then
-                Dim lForm As New fCreateRowColumnStyle With {.Style = vStyle}
+                Dim lForm As New fCreateRowColumnStyle(gUserSettings, vStyle, ScratchPadWorkbook)
                 lForm.ShowDialog()
                 lNewStyle = lForm.NewStyle
             Else
-                Dim lForm As New fCreateTableStyle With {.Style = vStyle}
+                Dim lForm As New fCreateTableStyle(gUserSettings, vStyle, ScratchPadWorkbook)
                 lForm.ShowDialog()
                 lNewStyle = lForm.NewStyle
             End If
             If lNewStyle Is Nothing Then Return
-            If vStyle IsNot Nothing Then AvailableTableStyles().Styles.Remove(vStyle.Name)
-            AvailableTableStyles().Add(lNewStyle, "", 0, True)
+            If vStyle IsNot Nothing AndAlso AvailableTableStyles().Item(vStyle.Name) IsNot vStyle Then FollowStyle(gUserSettings, vStyle, lNewStyle)
             QAcmbTableStyleToggleName_Change()
             EnableApply()
         End Sub
