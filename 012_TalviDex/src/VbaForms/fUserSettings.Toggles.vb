@@ -183,6 +183,33 @@ Namespace VbaForms
             EnableApply()
         End Sub
 
+        Private Sub QAbtnCreateStyle_Click() Handles QAbtnCreateStyle.Click
+            EditStyle(Nothing)
+        End Sub
+
+        Private Sub QAbtnEditStyle_Click() Handles QAbtnEditStyle.Click
+            Dim lStyle As cStyle = gUserSettings.Styles.Item(QAlstAvailableStyles.Value)
+            If lStyle IsNot Nothing Then EditStyle(lStyle)
+        End Sub
+
+        ''' <summary>
+        ''' Opens the style window on the style, on a new one of the category shown for none; the
+        ''' style it puts among the settings' styles in the old one's place takes that place in the
+        ''' style toggles and the table styles too (with Save As New the old one stays), and its
+        ''' category's styles are shown.
+        ''' </summary>
+        Private Sub EditStyle(ByVal vStyle As cStyle)
+            Dim lForm As New fCreateStyle()
+            lForm.Init(gUserSettings.Styles, vStyle, QAcmbStyleCategory.ListIndex + 1, ScratchPadWorkbook)
+            lForm.ShowDialog()
+            If lForm.NewStyle Is Nothing Then Return
+            If vStyle IsNot Nothing AndAlso gUserSettings.Styles.Item(vStyle.FriendlyName) IsNot vStyle Then FollowStyle(gUserSettings, vStyle, lForm.NewStyle)
+            QAcmbStyleCategory.ListIndex = lForm.NewStyle.Category - 1
+            QAcmbStyleCategory_Change()
+            ShowEntries(QAtabStyleCycles)
+            EnableApply()
+        End Sub
+
         Private Sub QAbtnNewTableStyle_Click() Handles QAbtnNewTableStyle.Click
             EditTableStyle(Nothing)
         End Sub
@@ -194,23 +221,22 @@ Namespace VbaForms
 
         ''' <summary>
         ''' Opens the table style window (row/column style window for every other row or column) on
-        ''' the style, on none for a new one; the style it gives back takes the old one's place among
-        ''' those available.
+        ''' the style, on none for a new one; the style it puts among those available in the old
+        ''' one's place takes that place in the toggles too (with Save As New the old one stays).
         ''' </summary>
         Private Sub EditTableStyle(ByVal vStyle As StyleBase)
             Dim lNewStyle As StyleBase
             If QArbtnEveryOtherSC.IsChecked = True Then
-                Dim lForm As New fCreateRowColumnStyle With {.Style = vStyle}
+                Dim lForm As New fCreateRowColumnStyle(gUserSettings, vStyle, ScratchPadWorkbook)
                 lForm.ShowDialog()
                 lNewStyle = lForm.NewStyle
             Else
-                Dim lForm As New fCreateTableStyle With {.Style = vStyle}
+                Dim lForm As New fCreateTableStyle(gUserSettings, vStyle, ScratchPadWorkbook)
                 lForm.ShowDialog()
                 lNewStyle = lForm.NewStyle
             End If
             If lNewStyle Is Nothing Then Return
-            If vStyle IsNot Nothing Then AvailableTableStyles().Styles.Remove(vStyle.Name)
-            AvailableTableStyles().Add(lNewStyle, "", 0, True)
+            If vStyle IsNot Nothing AndAlso AvailableTableStyles().Item(vStyle.Name) IsNot vStyle Then FollowStyle(gUserSettings, vStyle, lNewStyle)
             QAcmbTableStyleToggleName_Change()
             EnableApply()
         End Sub
@@ -223,11 +249,7 @@ Namespace VbaForms
         ''' The sample the style preview shows, as its option buttons choose.
         ''' </summary>
         Private Function PreviewSample() As Object
-            If QArbtnDataLong.Value Then Return 1234567.89
-            If QArbtnDataMedium.Value Then Return 12345.6
-            If QArbtnDate.Value Then Return Date.Today
-            If QArbtnText.Value Then Return "Text"
-            Return 12.3
+            Return mUserSettingsForm.PreviewSample(QArbtnDataLong.Value, QArbtnDataMedium.Value, QArbtnDate.Value, QArbtnText.Value)
         End Function
 
         ''' <summary>
