@@ -192,7 +192,7 @@ namespace BelreVo.Utilities.OfficeProgressMeter
                         // The implementation survives here only if a previous instance left one
                         // behind. Complete normally nulls it at zero.
                         if (_progressMeterImpl == null)
-                            _progressMeterImpl = new ProgressMeterWindowImpl();
+                            _progressMeterImpl = NewWindowImpl();
 
                         // Parameters must be set before Show, because Show builds the window from
                         // these stored values on its own thread.
@@ -230,6 +230,11 @@ namespace BelreVo.Utilities.OfficeProgressMeter
             }
             return PROGRESSMETER_RESULT.PROGRESSMETER_RESULT_SUCCESS;
         }
+
+        /// <summary>
+        /// The WPF window, named only here, so StartImpl compiles where WPF is not to be had
+        /// </summary>
+        private static IProgressMeterImpl NewWindowImpl() => new ProgressMeterWindowImpl();
 
         /// <summary>
         /// Update the user interface with a new message and progress value

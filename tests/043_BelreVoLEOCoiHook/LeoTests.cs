@@ -83,6 +83,48 @@ namespace BelreVo.LEO.CoiHook.Tests
         }
 
         [Fact]
+        public void RefreshingTheWorkbookFillsItsFdsCellsFromTheFormulaService()
+        {
+            Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveSheet;
+            Assert.IsType<ErrorWrapper>(Fds("A1", "ACME-US", "P_PRICE(0)"));
+            Assert.IsType<ErrorWrapper>(Fds("A2", "GLOBEX-US", "P_PRICE(0)"));
+
+            Post("LEO.RecalcAll");
+
+            Assert.Equal(105.18, (object)sheet.Range["A1"].Value2);
+            Assert.Equal(43.56, (object)sheet.Range["A2"].Value2);
+        }
+
+        [Fact]
+        public void RefreshingTheSelectionFillsItsFdsCellsOnly()
+        {
+            Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveSheet;
+            Fds("A1", "ACME-US", "P_PRICE(0)");
+            Fds("A2", "GLOBEX-US", "P_PRICE(0)");
+            sheet.Range["A2"].Select();
+
+            Post("LEO.RecalcSelected");
+
+            Assert.IsType<ErrorWrapper>((object)sheet.Range["A1"].Value2);
+            Assert.Equal(43.56, (object)sheet.Range["A2"].Value2);
+        }
+
+        [Fact]
+        public void RefreshingTheWorksheetFillsTheFdsCellsOfTheSelectedSheetsOnly()
+        {
+            Excel.Worksheet first = (Excel.Worksheet)_excel.ActiveSheet;
+            Excel.Worksheet second = (Excel.Worksheet)_excel.ActiveWorkbook.Worksheets.Add();
+            Fds("A1", "GLOBEX-US", "P_PRICE(0)");
+            first.Activate();
+            Fds("A1", "ACME-US", "P_PRICE(0)");
+
+            Post("LEO.RecalcWorksheet");
+
+            Assert.Equal(105.18, (object)first.Range["A1"].Value2);
+            Assert.IsType<ErrorWrapper>((object)second.Range["A1"].Value2);
+        }
+
+        [Fact]
         public void AFormulaWithoutItsSymbolIsUncalculated()
         {
             Excel.Range cell = ((Excel.Worksheet)_excel.ActiveSheet).Range["A1"];

@@ -88,7 +88,7 @@ namespace BelreVo.LEO.CoiHook.Fql
                     else
                     {
                         //no-op invocation just to keep the thread looping
-                        Dispatcher.CurrentDispatcher.Invoke(() => { }, DispatcherPriority.Background);
+                        ThreadUtils.DoEvents();
                     }
                 }
 

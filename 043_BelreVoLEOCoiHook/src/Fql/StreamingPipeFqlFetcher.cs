@@ -96,7 +96,7 @@ namespace BelreVo.LEO.CoiHook.Fql
 					else
 					{
 						// This statement spins the message loop if STREAM_STATUS_PENDING
-						Dispatcher.CurrentDispatcher.Invoke(() => { }, DispatcherPriority.Background);
+						ThreadUtils.DoEvents();
 					}
 				}
 
