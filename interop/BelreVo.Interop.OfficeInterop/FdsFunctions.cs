@@ -3,7 +3,8 @@
 // calculation of a cell calls them. Each call posts LEO.UDF to the COI director (the BelreVo.CoiDirector
 // of the Office process) with the function's NAME, its first argument as SYMBOL, the second as REQUEST
 // and any further ones as PARAMETERS (an argument left empty is not set); LEO reads the cell as Excel's
-// Caller, and the RESULT it sets becomes the cell's value.
+// Caller, and the RESULT it sets becomes the cell's value. Its command FDS_GET_XLL_VER (Excel's Run)
+// answers the add-in's version: LEO, the =FDS whose requests LEO answers (the one 002 takes for LEO's).
 using System;
 using System.Globalization;
 using System.Linq;
@@ -18,11 +19,15 @@ namespace BelreVo.Interop.OfficeInterop
         /// <summary>The =FDS worksheet functions whose requests LEO answers (FDSR's result transposed).</summary>
         private static readonly string[] Names = { "FDS", "FDSR" };
 
-        /// <summary>Registers the functions with Excel, as Excel's loading of the add-in does.</summary>
+        /// <summary>The add-in's version, as its command FDS_GET_XLL_VER answers it.</summary>
+        private const string Version = "LEO";
+
+        /// <summary>Registers the functions and the version command with Excel, as Excel's loading of the add-in does.</summary>
         public static void Register(Excel.ApplicationClass excel)
         {
             foreach (var name in Names)
                 excel.RegisterFunction(name, arguments => Call(name, arguments));
+            excel.RegisterFunction("FDS_GET_XLL_VER", arguments => Version);
         }
 
         private static object Call(string name, object[] arguments)

@@ -5,6 +5,7 @@ using BelreVo.Interop.BelreVoUserInfo;
 using BelreVo.Interop.CoiAddin;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
+using BelreVo.TaskPane.Lib.Excel;
 using Extensibility;
 using Microsoft.Win32;
 using Xunit;
@@ -131,6 +132,19 @@ namespace BelreVo.LEO.CoiHook.Tests
             cell.Formula = "=FDS(,\"P_PRICE(0)\")";
             cell.Calculate();
             Assert.Equal(ErrorCalc, Assert.IsType<ErrorWrapper>(cell.Value2).ErrorCode);
+        }
+
+        [Fact]
+        public void TheSidebarsPrefetchOfAResultAsksLeoOnceTheFdsAddinAnswersItsVersion()
+        {
+            BelreVo.TaskPane.Lib.Globals.InitializeOfficeApplication(_excel);
+            BelreVo.TaskPane.Lib.Globals.CoiDirector = Director;
+            Macro("SET_AUTOCALC", true);
+
+            Assert.True(FdsXlInterface.TryPrefetchResult("ACME-US", "P_PRICE(0)", out int rows, out int cols, out object data));
+
+            Assert.Equal((1, 1), (rows, cols));
+            Assert.Equal(105.18, data);
         }
 
         [Fact]

@@ -244,8 +244,11 @@ namespace Microsoft.Office.Interop.Excel
             return union;
         }
 
+        /// <summary>Runs what an add-in registered under the macro's name (as Excel runs an XLL's command) and answers its result.</summary>
         public object Run([Optional] object Macro)
         {
+            if (Functions.TryRun(Convert.ToString(A1.Given(Macro)), out object result))
+                return result;
             throw A1.Error("Cannot run the macro '" + A1.Given(Macro) + "'. The macro may not be available in this workbook.");
         }
 

@@ -4,7 +4,7 @@
 // function with their values (CallFunction: Excel's Caller is the cell, the value the function gives
 // becomes the cell's). Range.Calculate calculates its cells; Range.Dirty marks them, calculated at
 // once in automatic calculation, else when the calculation turns automatic again. Other formulas the
-// stand-in does not calculate.
+// stand-in does not calculate. Application.Run runs a registered one by its name, as an add-in's command.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -30,6 +30,17 @@ namespace Microsoft.Office.Interop.Excel
         public void Register(string name, Func<object[], object> function)
         {
             _functions[name] = function;
+        }
+
+        /// <summary>Calls the function registered under the name with no arguments; false when none is.</summary>
+        public bool TryRun(string name, out object result)
+        {
+            Func<object[], object> function;
+            result = null;
+            if (!_functions.TryGetValue(name, out function))
+                return false;
+            result = function(new object[0]);
+            return true;
         }
 
         public void Calculate(RangeClass range)
