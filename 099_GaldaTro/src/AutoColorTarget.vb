@@ -144,7 +144,7 @@ Public Class AutoColorDirectTarget
 
         SourceFontColor = FontColorFromCell(vCell)
         ' Value returns Nothing for a blank cell.
-        IsSourceEmpty = IsNothing(vCell.Value(Type.Missing))
+        IsSourceEmpty = IsNothing(vCell.Value)
         Cell = vCell
         HasFormula = CType(vCell.HasFormula, Boolean)
     End Sub

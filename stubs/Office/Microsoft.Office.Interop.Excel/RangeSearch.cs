@@ -51,6 +51,9 @@ namespace Microsoft.Office.Interop.Excel
             set => Formula = value;
         }
 
+        /// <summary>Whether the cell is part of a dynamic array's spill (late-bound, as Formula2): the stand-in calculates no array, so none spills.</summary>
+        public bool HasSpill => false;
+
         /// <summary>The dynamic-array formula in R1C1 form (late-bound, as Formula2).</summary>
         public dynamic Formula2R1C1
         {
