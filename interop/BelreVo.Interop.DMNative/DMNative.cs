@@ -12,12 +12,13 @@ namespace BelreVo.Interop.DMNative
         FormulaR1C1,
         Formula2,
         Formula2R1C1,
-        // The names 099's AutoColor gives them: its formula read for a cell of a dynamic array
-        // (fpForASMT) and in the R1C1 array of a range (formulaR1C1FromArray) are Formula2's, the
-        // plain one (fpNone) is the R1C1 formula.
-        fpForASMT = Formula2R1C1,
+        // The names 099's AutoColor gives them: the formula it reads of a cell in dynamic-array
+        // Excel (fpForASMT) is Formula2, in older Excel (fpNone) the plain Formula, both in A1 form,
+        // as its rules read them ("]" only in a link to another workbook); the R1C1 array of a range
+        // (formulaR1C1FromArray) is Formula2R1C1.
+        fpForASMT = Formula2,
         formulaR1C1FromArray = Formula2R1C1,
-        fpNone = FormulaR1C1
+        fpNone = Formula
     }
 
     /// <summary>
