@@ -102,6 +102,34 @@ Public Class DispatcherTests
     End Sub
 
     <Fact>
+    Public Sub AutoColorOfTheSelectionColoursNumbersFormulasAndLinksAsTheSettingsSay()
+        _thread.Run(Sub()
+                        Dim other = CType(_excel.ActiveWorkbook.Worksheets.Add(), Excel.Worksheet)
+                        other.Range("A1").Value = 7
+                        _sheet.Activate()
+                        _sheet.Range("A1").Value = 5
+                        _sheet.Range("A2").Formula = "=A1*2"
+                        _sheet.Range("A3").Formula = "=A1"
+                        _sheet.Range("A4").Formula = "=" & other.Name & "!A1"
+                        _sheet.Range("A1:A4").Select()
+                        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\RalroMex\AutoColor")
+                            settings.SetValue("FormulaColor", "32768")
+                            settings.SetValue("WksLinkColor", "8388736")
+                        End Using
+                        Try
+                            Post("RalroMexExcel.AutoColorSelection")
+                        Finally
+                            Registry.CurrentUser.DeleteSubKeyTree("Software\BelreVo\RalroMex\AutoColor", False)
+                        End Try
+
+                        ' A number takes the input colour, a formula of a reference and a number the partial input
+                        ' colour (their defaults: blue, red); a formula of references the formula colour, a link to
+                        ' another sheet the sheet link colour (as set).
+                        Assert.Equal({16711680.0, 255.0, 32768.0, 8388736.0}, {1, 2, 3, 4}.Select(Function(row) CDbl(_sheet.Range("A" & row).Font.Color)))
+                    End Sub)
+    End Sub
+
+    <Fact>
     Public Sub QuickDivideAndMultiplyUseTheSettingsValueWhenTheSettingsAreNotLoadedYet()
         _thread.Run(Sub()
                         TalviDex.mDOM.UserSettings = Nothing

@@ -167,13 +167,13 @@ namespace Microsoft.Office.Interop.Excel
 
         public dynamic Value
         {
-            get => Read(cell => cell.GetValue(true));
+            get => Read(cell => cell.GetValue(true), true);
             set => Write(value);
         }
 
         public dynamic Value2
         {
-            get => Read(cell => cell.GetValue(false));
+            get => Read(cell => cell.GetValue(false), true);
             set => Write(value);
         }
 
@@ -302,8 +302,11 @@ namespace Microsoft.Office.Interop.Excel
                 yield return this[i];
         }
 
-        private object Read(Func<Cell, object> read)
+        /// <summary>The cells' values (calculated first where their formulas are the stand-in's to calculate) or another reading.</summary>
+        private object Read(Func<Cell, object> read, bool calculated = false)
         {
+            if (calculated)
+                Calculation.Calculate(this);
             if (Row1 == Row2 && Column1 == Column2)
                 return read(Sheet.Peek(Row1, Column1));
             var values = Array.CreateInstance(typeof(object), new[] { RowCount, ColumnCount }, new[] { 1, 1 });
