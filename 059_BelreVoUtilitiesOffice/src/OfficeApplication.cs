@@ -276,13 +276,23 @@ namespace BelreVo.Utilities.Office
             CoiContext context = coiDirector.Context;
             officeApp = context.Application;
             // Both are released right away, and only the application object is kept.
-            if (Marshal.IsComObject(context)) Marshal.ReleaseComObject(context);
-            if (Marshal.IsComObject(coiDirector)) Marshal.ReleaseComObject(coiDirector);
+            ReleaseComObject(context);
+            ReleaseComObject(coiDirector);
             // A null result is logged and returned, not thrown, so callers that pass it to the
             // constructor get its NullReferenceException.
             if (officeApp == null)
                 Log.Error("CoiDirector created outside of COM Addin init.  BelreVo Office functionality may not perform correctly.");
             return officeApp;
+        }
+
+        /// <summary>
+        /// Releases an Office object's COM reference. An object that is no COM object (a managed
+        /// Office object) holds none, so there is nothing to release.
+        /// </summary>
+        public static void ReleaseComObject(object comObject)
+        {
+            if (comObject != null && Marshal.IsComObject(comObject))
+                Marshal.ReleaseComObject(comObject);
         }
 
         public static void ConfirmMainThread()

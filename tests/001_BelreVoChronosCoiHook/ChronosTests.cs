@@ -1,8 +1,14 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Threading;
 using BelreVo.Chronos.Services;
+using BelreVo.Chronos.Services.Sync;
 using BelreVo.Interop.BelreVoUserInfo;
+using BelreVo.Interop.CoiAddin;
+using BelreVo.Interop.CoiDirector;
+using BelreVo.Utilities.Office.Outlook;
+using Extensibility;
 using Microsoft.Win32;
 using Xunit;
 using Outlook = Microsoft.Office.Interop.Outlook;
@@ -71,6 +77,39 @@ namespace BelreVo.Chronos.CoiHook.Tests
                 outlook.Session.SyncObjects.AppFolders.Start();
                 Assert.Equal(1, completed);
             });
+        }
+
+        /// <summary>
+        /// A subscription saved before 2016.71 names its calendar by path (\\mailbox\folder): Chronos,
+        /// in OfficeHost's Outlook for the signed-in user, reads it as the calendar's key, from which
+        /// the sync fetches the calendar (both walk and release Outlook's session and folders).
+        /// </summary>
+        [Fact]
+        public void AnOldSubscriptionsCalendarPathBecomesTheKeyTheSyncFetchesItsCalendarBy()
+        {
+            StandInSignIn.SignIn("jdoe", "123456");
+            try
+            {
+                Sta.Run(() =>
+                {
+                    var addin = new OfficeAddinClass();
+                    Array custom = new object[0];
+                    addin.OnConnection(global::OfficeHost.Program.CreateApplication("outlook"), ext_ConnectMode.ext_cm_Startup, addin, ref custom);
+                    SynchronizationContext.SetSynchronizationContext(new SynchronizationContext());
+                    var context = new ChronosContext((ICoiDirectorInternal)addin.GetCoiDirector());
+
+                    var calendar = SubscriptionManager.GetInstance(context)
+                        .Read(@"[{""Id"":3,""CalendarPath"":""\\\\Outlook\\Calendar"",""Owner"":""jdoe"",""Link"":""https://chronos.example/3""}]")
+                        .Single().Calendar;
+                    using (var folder = (OutlookFolder)context.Application.FetchObject(new OutlookObjKey(calendar.StoreID, calendar.EntryID)))
+                        Assert.Equal("Calendar", folder.Name);
+                    addin.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, ref custom);
+                });
+            }
+            finally
+            {
+                StandInSignIn.SignOut();
+            }
         }
     }
 }

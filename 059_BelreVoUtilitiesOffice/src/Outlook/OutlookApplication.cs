@@ -219,8 +219,8 @@ namespace BelreVo.Utilities.Office.Outlook
             }
             finally
             {
-                if (inspector != null && System.Runtime.InteropServices.Marshal.IsComObject(inspector))
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(inspector);
+                if (inspector != null)
+                    ReleaseComObject(inspector);
             }
         }
 
@@ -299,8 +299,8 @@ namespace BelreVo.Utilities.Office.Outlook
                 OutlookApp.Quit();
                 // Quit is called before the release. OfficeApp is then set to null, so AppIsValid
                 // reports false afterwards.
-                if (OutlookApp != null && System.Runtime.InteropServices.Marshal.IsComObject(OutlookApp))
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(OutlookApp);
+                if (OutlookApp != null)
+                    ReleaseComObject(OutlookApp);
                 OfficeApp = null;
             }
             catch (Exception e)
@@ -328,8 +328,8 @@ namespace BelreVo.Utilities.Office.Outlook
             }
             finally
             {
-                if (attachments != null && System.Runtime.InteropServices.Marshal.IsComObject(attachments))
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(attachments);
+                if (attachments != null)
+                    ReleaseComObject(attachments);
             }
         }
 
@@ -349,7 +349,7 @@ namespace BelreVo.Utilities.Office.Outlook
                     if (oleWindow == null)
                     {
                         OfficeLogger.Info("Couldn't cast as IOleWindow");
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(explorer);
+                        ReleaseComObject(explorer);
                         continue;
                     }
 
@@ -364,7 +364,7 @@ namespace BelreVo.Utilities.Office.Outlook
                         // it and must release it.
                         return explorer;
                     }
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(explorer);
+                    ReleaseComObject(explorer);
                 }
             }
             catch (Exception e)
@@ -374,7 +374,7 @@ namespace BelreVo.Utilities.Office.Outlook
             finally
             {
                 if (explorers != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(explorers);
+                    ReleaseComObject(explorers);
             }
             return null;
         }
@@ -402,7 +402,7 @@ namespace BelreVo.Utilities.Office.Outlook
                             return inspector;
                         }
                     }
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(inspector);
+                    ReleaseComObject(inspector);
                 }
             }
             catch (Exception e)
@@ -412,7 +412,7 @@ namespace BelreVo.Utilities.Office.Outlook
             finally
             {
                 if (inspectors != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(inspectors);
+                    ReleaseComObject(inspectors);
             }
             return null;
         }
@@ -461,7 +461,7 @@ namespace BelreVo.Utilities.Office.Outlook
                             if (null != inspector)
                             {
                                 @object = inspector.CurrentItem;
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(inspector);
+                                ReleaseComObject(inspector);
                             }
                         }
 
@@ -481,12 +481,12 @@ namespace BelreVo.Utilities.Office.Outlook
                 {
                     if (appointmentItem != null)
                     {
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(appointmentItem);
+                        ReleaseComObject(appointmentItem);
                     }
 
                     if (session != null)
                     {
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(session);
+                        ReleaseComObject(session);
                     }
                 }
 
@@ -517,7 +517,7 @@ namespace BelreVo.Utilities.Office.Outlook
                 if (inspector != null)
                 {
                     @object = inspector.CurrentItem;
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(inspector);
+                    ReleaseComObject(inspector);
                 }
                 else
                 {
@@ -645,7 +645,7 @@ namespace BelreVo.Utilities.Office.Outlook
                                 {
                                     parentFetch = parentAppointment.Parent;
                                     folder = parentFetch as Microsoft.Office.Interop.Outlook.Folder;
-                                    System.Runtime.InteropServices.Marshal.ReleaseComObject(parentAppointment);
+                                    ReleaseComObject(parentAppointment);
                                 }
                             }
 
@@ -720,30 +720,30 @@ namespace BelreVo.Utilities.Office.Outlook
                 // Release the selection COM object.
                 if (null != selection)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(selection);
+                    ReleaseComObject(selection);
                 }
 
                 // Release the explorer COM object.
                 if (null != explorer)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(explorer);
+                    ReleaseComObject(explorer);
                 }
 
                 // Release the inspector COM object.
                 if (null != inspector)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(inspector);
+                    ReleaseComObject(inspector);
                 }
 
                 // must be released last
                 if (null != oomObject)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oomObject);
+                    ReleaseComObject(oomObject);
                 }
 
                 if (null != parentFetch)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(parentFetch);
+                    ReleaseComObject(parentFetch);
                 }
             }
             return objKey;
@@ -786,7 +786,7 @@ namespace BelreVo.Utilities.Office.Outlook
                         {
                          // couldn't determine Outlook Object type
                          // objects will be discarded in the cache, so do that now
-                         System.Runtime.InteropServices.Marshal.ReleaseComObject(oomComObject);
+                         ReleaseComObject(oomComObject);
                         }
                     }
 
@@ -1243,7 +1243,7 @@ namespace BelreVo.Utilities.Office.Outlook
                         }
                         // The walk releases each parent as soon as its child takes over. The
                         // finally block then releases whichever folder it stopped on.
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(parentFolder);
+                        ReleaseComObject(parentFolder);
                         parentFolder = childFolder;
                     }
                     while (index < pathParts.Length);
@@ -1261,9 +1261,9 @@ namespace BelreVo.Utilities.Office.Outlook
             finally
             {
                 if (childFolder != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(childFolder);
+                    ReleaseComObject(childFolder);
                 if (parentFolder != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(parentFolder);
+                    ReleaseComObject(parentFolder);
             }
             return folderKey;
         }
@@ -1303,9 +1303,9 @@ namespace BelreVo.Utilities.Office.Outlook
             finally
             {
                 if (folderList != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(folderList);
+                    ReleaseComObject(folderList);
                 if (namespaceRoot != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(namespaceRoot);
+                    ReleaseComObject(namespaceRoot);
             }
             return folders;
         }
@@ -1373,12 +1373,12 @@ namespace BelreVo.Utilities.Office.Outlook
                         }
 
                         // cleanup
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(navigationFolders);
+                        ReleaseComObject(navigationFolders);
                         navigationFolders = null;
                     }
 
                     // cleanup
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(navigationGroups);
+                    ReleaseComObject(navigationGroups);
                     navigationGroups = null;
                 }
             }
@@ -1389,22 +1389,22 @@ namespace BelreVo.Utilities.Office.Outlook
             finally
             {
                 if (null != navigationFolders)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(navigationFolders);
+                    ReleaseComObject(navigationFolders);
 
                 if (null != navigationGroups)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(navigationGroups);
+                    ReleaseComObject(navigationGroups);
 
                 if (calendarModule != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(calendarModule);
+                    ReleaseComObject(calendarModule);
 
                 if (navModules != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(navModules);
+                    ReleaseComObject(navModules);
 
                 if (navPane != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(navPane);
+                    ReleaseComObject(navPane);
 
                 if (explorer != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(explorer);
+                    ReleaseComObject(explorer);
             }
         }
 
@@ -1426,7 +1426,7 @@ namespace BelreVo.Utilities.Office.Outlook
             finally
             {
                 if (explorer != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(explorer);
+                    ReleaseComObject(explorer);
             }
         }
 
@@ -1457,10 +1457,10 @@ namespace BelreVo.Utilities.Office.Outlook
             finally
             {
                 if (folder != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(folder);
+                    ReleaseComObject(folder);
 
                 if (@namespace != null)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(@namespace);
+                    ReleaseComObject(@namespace);
             }
 
             return result;
@@ -1526,7 +1526,7 @@ namespace BelreVo.Utilities.Office.Outlook
                             folderKey = OutlookModelTypeFactory.MakeFolderKey(folder);
                         }
 
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(folder);
+                        ReleaseComObject(folder);
                         return false;
                     }
                     return true;
@@ -1569,7 +1569,7 @@ namespace BelreVo.Utilities.Office.Outlook
                                 isPermissionMissing = true;
                             }
 
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(folder);
+                            ReleaseComObject(folder);
                             return false;
                         }
                         return true;

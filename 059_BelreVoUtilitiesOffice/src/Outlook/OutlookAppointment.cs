@@ -200,10 +200,10 @@ namespace BelreVo.Utilities.Office.Outlook {
                     OfficeLogger.Error(ex);
                 } finally {
                     if (recip != null) {
-                        Marshal.ReleaseComObject(recip);
+                        OfficeApplication.ReleaseComObject(recip);
                     }
                     if (pa != null) {
-                        Marshal.ReleaseComObject(pa);
+                        OfficeApplication.ReleaseComObject(pa);
                     }
 
                 }
@@ -231,8 +231,8 @@ namespace BelreVo.Utilities.Office.Outlook {
 
                     OfficeLogger.Error(ex);
                 } finally {
-                    if (pa != null && Marshal.IsComObject(pa)) {
-                        Marshal.ReleaseComObject(pa);
+                    if (pa != null) {
+                        OfficeApplication.ReleaseComObject(pa);
                     }
 
                 }
@@ -259,7 +259,7 @@ namespace BelreVo.Utilities.Office.Outlook {
                     OfficeLogger.Error(ex);
                 } finally {
                     if (pa != null) {
-                        Marshal.ReleaseComObject(pa);
+                        OfficeApplication.ReleaseComObject(pa);
                     }
 
                 }
@@ -298,7 +298,7 @@ namespace BelreVo.Utilities.Office.Outlook {
                     iov.GetWindow(out System.IntPtr handle);
                     isVisible = WinApi.IsWindowVisible(handle);
                 }
-                Marshal.ReleaseComObject(oomInspector);
+                OfficeApplication.ReleaseComObject(oomInspector);
             } catch (Exception ex) {
 
                 OfficeLogger.Error(ex);
@@ -322,7 +322,7 @@ namespace BelreVo.Utilities.Office.Outlook {
                         WinApi.SetFocus(hWnd.Handle);
                     }
                 }
-                Marshal.ReleaseComObject(oomInspector);
+                OfficeApplication.ReleaseComObject(oomInspector);
             } catch (Exception ex) {
 
                 OfficeLogger.Error(ex);
@@ -424,7 +424,7 @@ namespace BelreVo.Utilities.Office.Outlook {
                     if (iov != null) {
                         iov.GetWindow(out handle);
                     }
-                    Marshal.ReleaseComObject(oomInspector);
+                    OfficeApplication.ReleaseComObject(oomInspector);
                 } catch (Exception ex) {
 
                     OfficeLogger.Error(ex);
@@ -452,7 +452,7 @@ namespace BelreVo.Utilities.Office.Outlook {
             }
 
             bool retval = addressEntry.AddressEntryUserType == Microsoft.Office.Interop.Outlook.OlAddressEntryUserType.olOutlookDistributionListAddressEntry;
-            Marshal.ReleaseComObject(addressEntry);
+            OfficeApplication.ReleaseComObject(addressEntry);
 
             return retval;
         }
@@ -853,7 +853,7 @@ namespace BelreVo.Utilities.Office.Outlook {
                     }
                     // Each exception is released as it is visited. Its AppointmentItem, if kept,
                     // is returned to the caller, who owns it.
-                    Marshal.ReleaseComObject(exception);
+                    OfficeApplication.ReleaseComObject(exception);
                     if (retval != null) break;
                 }
                 if (retval == null) {
@@ -863,7 +863,7 @@ namespace BelreVo.Utilities.Office.Outlook {
                 OfficeLogger.Debug(comEx);
             } finally {
                 if (recPatt != null) {
-                    Marshal.ReleaseComObject(recPatt);
+                    OfficeApplication.ReleaseComObject(recPatt);
                 }
             }
             return retval;
@@ -899,7 +899,7 @@ namespace BelreVo.Utilities.Office.Outlook {
                     OfficeLogger.Error(ex);
                 } finally {
                     if (pa != null) {
-                        Marshal.ReleaseComObject(pa);
+                        OfficeApplication.ReleaseComObject(pa);
                     }
                 }
             }
@@ -949,7 +949,7 @@ namespace BelreVo.Utilities.Office.Outlook {
             if (OomAppointmentItem == null) return;
             try {
                 HookedEvents = OutlookAppointmentEventType.Unknown;
-                Marshal.ReleaseComObject(OomAppointmentItem);
+                OfficeApplication.ReleaseComObject(OomAppointmentItem);
                 OomAppointmentItem = null;
             } catch (System.Runtime.InteropServices.COMException comEx) {
 

@@ -239,7 +239,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
                         // Each property is released inside the loop so only one COM reference is
                         // held at a time; the finally block covers a throw mid-loop.
-                        Marshal.ReleaseComObject(oomProp);
+                        OfficeApplication.ReleaseComObject(oomProp);
                         oomProp = null;
                     }
                 }
@@ -254,12 +254,12 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 if (oomProp != null)
                 {
-                    Marshal.ReleaseComObject(oomProp);
+                    OfficeApplication.ReleaseComObject(oomProp);
                 }
 
                 if (oomProps != null)
                 {
-                    Marshal.ReleaseComObject(oomProps);
+                    OfficeApplication.ReleaseComObject(oomProps);
                 }
             }
         }
@@ -391,12 +391,12 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 if (oomProp != null)
                 {
-                    Marshal.ReleaseComObject(oomProp);
+                    OfficeApplication.ReleaseComObject(oomProp);
                 }
 
                 if (oomProps != null)
                 {
-                    Marshal.ReleaseComObject(oomProps);
+                    OfficeApplication.ReleaseComObject(oomProps);
                 }
             }
         }
@@ -458,7 +458,7 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 if (userProperty != null)
                 {
-                    Marshal.ReleaseComObject(userProperty);
+                    OfficeApplication.ReleaseComObject(userProperty);
                 }
             }
 

@@ -140,7 +140,7 @@ namespace BelreVo.Utilities.Office.Outlook {
 				{
 					// don't leave stale references around
 					if (recipient != null)
-						Marshal.ReleaseComObject(recipient);
+						OfficeApplication.ReleaseComObject(recipient);
 				}
 
 				// The recipient is released in finally, so the entity is built from it before that
@@ -210,7 +210,7 @@ namespace BelreVo.Utilities.Office.Outlook {
 				finally
 				{
 					if (calStore != null)
-						Marshal.ReleaseComObject(calStore);
+						OfficeApplication.ReleaseComObject(calStore);
 				}
 				// Null when building the name failed.
 				return calendarName;
@@ -295,7 +295,7 @@ namespace BelreVo.Utilities.Office.Outlook {
 			{
 				// release the hold we have on inner objects
 				if (apptItem != null)
-					Marshal.ReleaseComObject(apptItem);
+					OfficeApplication.ReleaseComObject(apptItem);
 			}
 
 			return key;
@@ -357,7 +357,7 @@ namespace BelreVo.Utilities.Office.Outlook {
 						}
 					}
 					// release the inline referenced items
-					Marshal.ReleaseComObject(restrictItem); // do NOT set to null otherwise we will release a second time
+					OfficeApplication.ReleaseComObject(restrictItem); // do NOT set to null otherwise we will release a second time
 				}
 			}
 			catch (Exception x)
@@ -369,10 +369,10 @@ namespace BelreVo.Utilities.Office.Outlook {
 			{
 				// release the inner ones we also hold a grip to
 				if (restrictedTo != null)
-					Marshal.ReleaseComObject(restrictedTo);
+					OfficeApplication.ReleaseComObject(restrictedTo);
 
 				if (outItems != null)
-					Marshal.ReleaseComObject(outItems);
+					OfficeApplication.ReleaseComObject(outItems);
 			}
 
 			return items;
@@ -415,7 +415,7 @@ namespace BelreVo.Utilities.Office.Outlook {
 			{
 				// The field is cleared so a second cleanup does not release the same COM object
 				// again.
-				Marshal.ReleaseComObject(_oomFolder);
+				OfficeApplication.ReleaseComObject(_oomFolder);
 				_oomFolder = null;
 			}
 			return;

@@ -183,12 +183,12 @@ namespace BelreVo.Utilities.Office.Outlook
                     // references are freed even when the save or parse throws.
                     if (wordEditor != null)
                     {
-                        Marshal.ReleaseComObject(wordEditor);
+                        OfficeApplication.ReleaseComObject(wordEditor);
                     }
 
                     if (insp != null)
                     {
-                        Marshal.ReleaseComObject(insp);
+                        OfficeApplication.ReleaseComObject(insp);
                     }
                 }
                 return content;
@@ -233,12 +233,12 @@ namespace BelreVo.Utilities.Office.Outlook
                     // the lookup failed early.
                     if (recipient != null)
                     {
-                        Marshal.ReleaseComObject(recipient);
+                        OfficeApplication.ReleaseComObject(recipient);
                     }
 
                     if (propertyAccessor != null)
                     {
-                        Marshal.ReleaseComObject(propertyAccessor);
+                        OfficeApplication.ReleaseComObject(propertyAccessor);
                     }
                 }
                 return outlookEntity;
@@ -408,7 +408,7 @@ namespace BelreVo.Utilities.Office.Outlook
                 // reading the property fails.
                 if (attachmentPropertyAccessor != null)
                 {
-                    Marshal.ReleaseComObject(attachmentPropertyAccessor);
+                    OfficeApplication.ReleaseComObject(attachmentPropertyAccessor);
                 }
             }
             return attachmentStringData;
@@ -704,7 +704,7 @@ namespace BelreVo.Utilities.Office.Outlook
                 // released, and the error is logged with false returned.
                 var inspector = OutlookModelObject.GetInspector();
                 inspector.Activate();
-                Marshal.ReleaseComObject(inspector);
+                OfficeApplication.ReleaseComObject(inspector);
                 showSuccess = true;
             }
             catch (Exception ex)

@@ -86,7 +86,7 @@ namespace BelreVo.Utilities.Office.Outlook
                 return;
             }
 
-            Marshal.ReleaseComObject(_oomMailItem);
+            OfficeApplication.ReleaseComObject(_oomMailItem);
             // Nulled after release so a second cleanup returns early instead of releasing an
             // already released object.
             _oomMailItem = null;

@@ -103,7 +103,7 @@ namespace BelreVo.Utilities.Office.Outlook
             if (string.IsNullOrEmpty(smtpEmailAddress))
             {
                 OfficeLogger.Debug("No SMTP address for " + addressEntry.Address);
-                Marshal.ReleaseComObject(propAccessor);
+                OfficeApplication.ReleaseComObject(propAccessor);
                 return null;
             }
 
@@ -131,7 +131,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
             // The property accessor is released on both success paths; the accessor is still
             // needed above for the attendee detail, so this release must stay after that call.
-            Marshal.ReleaseComObject(propAccessor);
+            OfficeApplication.ReleaseComObject(propAccessor);
             return outlookEntity;
         }
 
@@ -184,7 +184,7 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 if (propAccessor != null)
                 {
-                    Marshal.ReleaseComObject(propAccessor);
+                    OfficeApplication.ReleaseComObject(propAccessor);
                 }
             }
 
@@ -259,8 +259,8 @@ namespace BelreVo.Utilities.Office.Outlook
                     string smtpEmailAddress = OutlookModelTypeFactory.FetchEmailAddress(memberPropAccessor);
                     // Both member COM objects are released inside the loop so each iteration frees
                     // its references before the next CreateRecipient call.
-                    Marshal.ReleaseComObject(memberPropAccessor);
-                    Marshal.ReleaseComObject(memberRecipient);
+                    OfficeApplication.ReleaseComObject(memberPropAccessor);
+                    OfficeApplication.ReleaseComObject(memberRecipient);
 
                     if (string.IsNullOrEmpty(smtpEmailAddress))
                     {
@@ -282,22 +282,22 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 if (memberRecipient != null)
                 {
-                    Marshal.ReleaseComObject(memberRecipient);
+                    OfficeApplication.ReleaseComObject(memberRecipient);
                 }
 
                 if (propAccessor != null)
                 {
-                    Marshal.ReleaseComObject(propAccessor);
+                    OfficeApplication.ReleaseComObject(propAccessor);
                 }
 
                 if (addressEntryMembers != null)
                 {
-                    Marshal.ReleaseComObject(addressEntryMembers);
+                    OfficeApplication.ReleaseComObject(addressEntryMembers);
                 }
 
                 if (addressEntry != null)
                 {
-                    Marshal.ReleaseComObject(addressEntry);
+                    OfficeApplication.ReleaseComObject(addressEntry);
                 }
             }
 
@@ -488,12 +488,12 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 if (accounts != null)
                 {
-                    Marshal.ReleaseComObject(accounts);
+                    OfficeApplication.ReleaseComObject(accounts);
                 }
 
                 if (ns != null)
                 {
-                    Marshal.ReleaseComObject(ns);
+                    OfficeApplication.ReleaseComObject(ns);
                 }
             }
 
@@ -560,7 +560,7 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 if (propAccessor != null)
                 {
-                    Marshal.ReleaseComObject(propAccessor);
+                    OfficeApplication.ReleaseComObject(propAccessor);
                 }
             }
 
@@ -609,9 +609,9 @@ namespace BelreVo.Utilities.Office.Outlook
             }
             finally
             {
-                if (propAccessor != null && Marshal.IsComObject(propAccessor))
+                if (propAccessor != null)
                 {
-                    Marshal.ReleaseComObject(propAccessor);
+                    OfficeApplication.ReleaseComObject(propAccessor);
                 }
             }
 

@@ -127,7 +127,7 @@ namespace BelreVo.Utilities.Office.Outlook
                 if (_outlookInterface.IsNotifyEnabled(OutlookApplication.OutlookApplicationEvent.ExplorerEvents))
                     _outlookInterface.SetNotify(OutlookApplication.OutlookApplicationEvent.ExplorerEvents, false);
 
-                Marshal.ReleaseComObject(_oomUserInterface);
+                OfficeApplication.ReleaseComObject(_oomUserInterface);
                 _oomUserInterface = null;
             }
 
@@ -215,7 +215,7 @@ namespace BelreVo.Utilities.Office.Outlook
                                     // first selected item; only it is used.
                                     outlookItem = sel[1];
                                     // The Selection object is released only when it held items.
-                                    Marshal.ReleaseComObject(sel);
+                                    OfficeApplication.ReleaseComObject(sel);
                                 }
                             }
                             break;
@@ -261,7 +261,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
                 // Released here after the selection info stored the same reference, so the info
                 // object holds a released RCW.
-                Marshal.ReleaseComObject(outlookItem);
+                OfficeApplication.ReleaseComObject(outlookItem);
             }
 
             // Null is mapped to one shared no-selection instance so callers always get an object.
