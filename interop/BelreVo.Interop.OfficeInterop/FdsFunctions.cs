@@ -5,6 +5,8 @@
 // and any further ones as PARAMETERS (an argument left empty is not set); LEO reads the cell as Excel's
 // Caller, and the RESULT it sets becomes the cell's value. Its command FDS_GET_XLL_VER (Excel's Run)
 // answers the add-in's version: LEO, the =FDS whose requests LEO answers (the one 002 takes for LEO's).
+// Its command FDS_REMOVE_CACHE posts LEO's macro REMOVECACHE (LEO.Macro), which removes the active
+// workbook's =FDS cache, and answers its result (as 033's settings manager removes the cache).
 using System;
 using System.Globalization;
 using System.Linq;
@@ -28,6 +30,14 @@ namespace BelreVo.Interop.OfficeInterop
             foreach (var name in Names)
                 excel.RegisterFunction(name, arguments => Call(name, arguments));
             excel.RegisterFunction("FDS_GET_XLL_VER", arguments => Version);
+            excel.RegisterFunction("FDS_REMOVE_CACHE", arguments => RemoveCache());
+        }
+
+        private static object RemoveCache()
+        {
+            var macro = new CoiEventImplClass { ActionID = "LEO.Macro" };
+            macro.SetProperty("NAME", "REMOVECACHE");
+            return Post(macro);
         }
 
         private static object Call(string name, object[] arguments)
@@ -40,8 +50,14 @@ namespace BelreVo.Interop.OfficeInterop
                 udf.SetProperty("REQUEST", Convert.ToString(arguments[1], CultureInfo.InvariantCulture));
             if (arguments.Length > 2)
                 udf.SetProperty("PARAMETERS", arguments.Skip(2).ToArray());
-            ((ICoiDirectorInternal)Microsoft.VisualBasic.Interaction.CreateObject("BelreVo.CoiDirector")).PostCoiEvent(udf);
-            return udf.GetProperty("RESULT");
+            return Post(udf);
+        }
+
+        /// <summary>Posts the event to the COI director of the Office process and answers its RESULT.</summary>
+        private static object Post(CoiEventImplClass coiEvent)
+        {
+            ((ICoiDirectorInternal)Microsoft.VisualBasic.Interaction.CreateObject("BelreVo.CoiDirector")).PostCoiEvent(coiEvent);
+            return coiEvent.GetProperty("RESULT");
         }
     }
 }

@@ -1,11 +1,13 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Runtime.InteropServices;
 using BelreVo.Interop.BelreVoUserInfo;
 using BelreVo.Interop.CoiAddin;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
 using BelreVo.TaskPane.Lib.Excel;
+using BelreVo.TaskPane.Panes.Troubleshooting.ViewModel;
 using Extensibility;
 using Microsoft.Win32;
 using Xunit;
@@ -165,6 +167,22 @@ namespace BelreVo.LEO.CoiHook.Tests
             Macro("REMOVE_MEM_CACHE");
             Macro("SET_AUTOCALC", false);
             Assert.Equal(105.18, Fds("B1", "ACME-US", "P_PRICE(0)"));
+        }
+
+        [Fact]
+        public void TheTroubleshootingPanesDeleteCacheRemovesTheXmlPartAndTheCacheSheetThroughTheFdsAddin()
+        {
+            Macro("SET_AUTOCALC", true);
+            Fds("A1", "ACME-US", "P_PRICE(0)");
+            Macro("SAVECACHE");
+            BelreVo.TaskPane.Lib.Globals.InitializeOfficeApplication(_excel);
+            TreeLogViewModel.Initialize();
+
+            ActionHandlerViewModel.Run("3. Delete =FDS Cache");
+
+            Assert.Contains("Deleted: Sheet Cache", TreeLogViewModel.ToString());
+            Assert.Equal(0, _excel.ActiveWorkbook.CustomXMLParts.SelectByNamespace("urn:fdsformulacache").Count);
+            Assert.DoesNotContain(_excel.ActiveWorkbook.Worksheets.Cast<Excel.Worksheet>(), sheet => sheet.Name == "__FDSCACHE__");
         }
 
         [Fact]
