@@ -55,7 +55,12 @@ namespace EvtaTra.Utilities
                     }
                 });
 
-                _mainDispatcher.Invoke(a);              
+                // On the main thread the action runs at once, as Invoke runs it there; from another
+                // thread Invoke(Delegate, ...) waits for it (Mono's WindowsBase has no Invoke(Action)).
+                if (_mainDispatcher.CheckAccess())
+                    a();
+                else
+                    _mainDispatcher.Invoke((Delegate)a);
             }
             catch (Exception ex) { Logger.LogError(ex, 4); }
 
