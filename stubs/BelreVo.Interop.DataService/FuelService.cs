@@ -4,7 +4,8 @@
 // Result being the call's own JSON. The formula library is FuelSecure/formulas.json (the codes of the
 // formula stand-in, stubs/data/fql); the service information (routing of the calls) is
 // FuelSecure/service_information.json with the signed-in user; the quick reports' HTML states are
-// FuelSecure/html_info.json; any other call answers the file
+// FuelSecure/html_info.json; the audit of an output (detail_tab_master) is computed by
+// FormulaAudit; any other call answers the file
 // FuelSecure/<service_id>.json where there is one, and is unimplemented otherwise.
 using System;
 using System.Collections.Generic;
@@ -75,6 +76,9 @@ namespace BelreVo.Interop.DataService
                             asked[keyword] = states[keyword];
                     answer = Envelope("Ok", 0, "", asked.ToString(Formatting.None));
                     break;
+                case "detail_tab_master":
+                    answer = Envelope("Ok", 0, "", FormulaAudit.Detail(Formulas(folder), args).ToString(Formatting.None));
+                    break;
                 default:
                     var file = Path.Combine(folder, (serviceId ?? "") + ".json");
                     answer = File.Exists(file)
@@ -104,7 +108,7 @@ namespace BelreVo.Interop.DataService
         /// <summary>
         /// A formula answers to its name and its alternate names, in any case.
         /// </summary>
-        private static bool Named(JObject formula, string name)
+        internal static bool Named(JObject formula, string name)
         {
             return name != null && new[] { (string)formula["Name"] }
                 .Concat((formula["AlternateNames"] as JArray ?? new JArray()).Select(n => (string)n))
