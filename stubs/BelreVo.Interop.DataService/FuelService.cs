@@ -5,7 +5,8 @@
 // formula stand-in, stubs/data/fql); the service information (routing of the calls) is
 // FuelSecure/service_information.json with the signed-in user; the quick reports' HTML states are
 // FuelSecure/html_info.json; the audit of an output (detail_tab_master) is computed by
-// FormulaAudit; any other call answers the file
+// FormulaAudit; the identifier calls (validate_identifier, get_company_info, get_security_info,
+// named_entity_recognition) by IdentifierService; any other call answers the file
 // FuelSecure/<service_id>.json where there is one, and is unimplemented otherwise.
 using System;
 using System.Collections.Generic;
@@ -80,8 +81,10 @@ namespace BelreVo.Interop.DataService
                     answer = Envelope("Ok", 0, "", FormulaAudit.Detail(Formulas(folder), args).ToString(Formatting.None));
                     break;
                 default:
+                    var identifiers = IdentifierService.Answer(serviceId, args);
                     var file = Path.Combine(folder, (serviceId ?? "") + ".json");
-                    answer = File.Exists(file)
+                    answer = identifiers != null ? Envelope("Ok", 0, "", identifiers.ToString(Formatting.None))
+                        : File.Exists(file)
                         ? Envelope("Ok", 0, "", File.ReadAllText(file))
                         : Envelope("Unimplemented", 501, "The service does not implement " + serviceId, "");
                     break;

@@ -86,6 +86,25 @@ namespace BelreVo.TaskPane.FuelService.Tests
         }
 
         [Fact]
+        public void IdentifiersGiveTheirCompaniesAndATextsNounsTheirEntities()
+        {
+            Assert.Equal("equity", ServiceManager.GetIdentifierType("acme-usa"));
+            Assert.False(ServiceManager.IsValidIdentifier("NO-SUCH"));
+            var company = ServiceManager.GetCompanyInfo(new CompanyInfoServiceArgs("GLBX-US", true));
+            Assert.Equal(new[] { "GLOBEX-US", "Globex Inc", "equity" }, new[] { company.Symbol, company.Name, company.InfoTypeaheadCategory });
+
+            var security = Assert.Single(ServiceManager.GetSecurityInfo(new SecurityInfoServiceArgs(new HashSet<string> { "ACME", "THE" })).Results);
+            Assert.Equal(new[] { "ACME", "ACME-US", "Acme Corporation" }, new[] { security.Symbol, security.UniqueID, security.Name });
+
+            var entities = ServiceManager.NamedEntityRecognition(new NamedEntityRecognitionServiceArgs(new HashSet<string> { "Globex", "Monday" }));
+            Assert.Equal(new[] { "Globex", "Monday" }, entities.Results.Select(r => r.Symbol));
+            var globex = Assert.Single(entities.Results[0].Matches);
+            Assert.Equal(new[] { "GLOBEX-US", "equity", "GLOBEX-US" }, new[] { globex.UniqueID, globex.Type, globex.ExtraFields.Single() });
+            Assert.Empty(entities.Results[1].Matches);
+            Assert.Equal("Ticker", entities.ReturnTypes.Single(t => t.Name == "equity").ExtraFieldNames.Single());
+        }
+
+        [Fact]
         public void AnswersAreCachedForTheHoursTheRoutingGives()
         {
             ServiceManager.GetFormula(new FormulaServiceArgs("P_VOLUME", false, null, false));

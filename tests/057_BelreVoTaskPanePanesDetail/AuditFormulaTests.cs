@@ -14,7 +14,8 @@ namespace BelreVo.TaskPane.Panes.Detail.Tests
     /// The detail pane's audit of the selected cell: its =FDS formula parsed as the pane parses it,
     /// its detail asked of the formula service (the stand-in, for the signed-in user, computing it
     /// from the stand-in's prices) in the background, and shown as the data item, the breakdown,
-    /// the related formulas and the formula's definition.
+    /// the related formulas and the formula's definition; the company guide for a selected value
+    /// that the formula service knows as an identifier.
     /// </summary>
     public class AuditFormulaTests
     {
@@ -57,5 +58,17 @@ namespace BelreVo.TaskPane.Panes.Detail.Tests
             Assert.Equal(new[] { "P_PRICE", "P_PRICE_OPEN" }, definitions);
             Assert.Equal("P_PRICE(0)/P_PRICE_OPEN(0)-1", audit.FormulaInfo.FormulaTooltip);
         });
+
+        [Fact]
+        public void TheCompanyGuideIsOfferedOnlyForAnIdentifierTheFormulaServiceKnows()
+        {
+            StandInSignIn.SignIn("jdoe", "123456");
+            ServiceManager.Reset();
+            var guide = new CompanyGuideViewModel();
+
+            Assert.True(guide.Refresh("", "acme"));
+            Assert.True(guide.HasCompanyGuideReport);
+            Assert.False(guide.Refresh("P_PRICE(0)", "105.18"));
+        }
     }
 }
