@@ -5,7 +5,8 @@
 // formula stand-in, stubs/data/fql); the service information (routing of the calls) is
 // FuelSecure/service_information.json with the signed-in user; the quick reports' HTML states are
 // FuelSecure/html_info.json; the audit of an output (detail_tab_master) is computed by
-// FormulaAudit; the identifier calls (validate_identifier, get_company_info, get_security_info,
+// FormulaAudit; a code's validity (validate_fql_codes) and a formula's name and arguments
+// (parse_formula) come from the library; the identifier calls (validate_identifier, get_company_info, get_security_info,
 // named_entity_recognition) by IdentifierService; any other call answers the file
 // FuelSecure/<service_id>.json where there is one, and is unimplemented otherwise.
 using System;
@@ -77,6 +78,22 @@ namespace BelreVo.Interop.DataService
                             asked[keyword] = states[keyword];
                     answer = Envelope("Ok", 0, "", asked.ToString(Formatting.None));
                     break;
+                case "validate_fql_codes":
+                    // A code is valid when the library names it; the definitions come along.
+                    var library = Formulas(folder);
+                    var validated = new JObject { { "Results", new JArray() }, { "Formulas", new JObject() } };
+                    foreach (var code in Strings(args["FqlCodes"]))
+                    {
+                        var known = library.FirstOrDefault(f => Named(f, code));
+                        ((JArray)validated["Results"]).Add(known != null);
+                        if (known != null)
+                            validated["Formulas"][code] = known;
+                    }
+                    answer = Envelope("Ok", 0, "", validated.ToString(Formatting.None));
+                    break;
+                case "parse_formula":
+                    answer = Envelope("Ok", 0, "", Parse(Formulas(folder), (string)args["Formula"] ?? "").ToString(Formatting.None));
+                    break;
                 case "detail_tab_master":
                     answer = Envelope("Ok", 0, "", FormulaAudit.Detail(Formulas(folder), args).ToString(Formatting.None));
                     break;
@@ -116,6 +133,43 @@ namespace BelreVo.Interop.DataService
             return name != null && new[] { (string)formula["Name"] }
                 .Concat((formula["AlternateNames"] as JArray ?? new JArray()).Select(n => (string)n))
                 .Any(n => string.Equals(n, name, StringComparison.OrdinalIgnoreCase));
+        }
+
+        /// <summary>
+        /// A formula NAME(arguments) of the library: its name and its arguments, split at the
+        /// commas outside quotes and parentheses, as written; anything else says why it is invalid.
+        /// </summary>
+        private static JObject Parse(List<JObject> formulas, string text)
+        {
+            text = text.Trim();
+            var open = text.IndexOf('(');
+            var name = open < 0 ? text : text.Substring(0, open).Trim();
+            var formula = formulas.FirstOrDefault(f => Named(f, name));
+            if (formula == null || (open >= 0 && !text.EndsWith(")")))
+                return new JObject { { "WhyInvalid", formula == null ? "Unknown formula: " + name : "Unbalanced parentheses: " + text } };
+
+            var parameters = new JArray();
+            if (open >= 0 && text.Length - open > 2)
+            {
+                int depth = 0, start = open + 1;
+                var quoted = false;
+                for (int i = start; i < text.Length; i++)
+                {
+                    var c = text[i];
+                    quoted ^= c == '"' || c == '\'';
+                    if (quoted)
+                        continue;
+                    if (c == '(')
+                        depth++;
+                    else if ((c == ',' && depth == 0) || (c == ')' && depth-- == 0))
+                    {
+                        var value = text.Substring(start, i - start).Trim();
+                        parameters.Add(new JObject { { "OriginalValue", value }, { "ProcessedValue", value } });
+                        start = i + 1;
+                    }
+                }
+            }
+            return new JObject { { "WhyInvalid", "" }, { "FormName", (string)formula["Name"] }, { "ParameterList", parameters }, { "CommandList", new JArray() } };
         }
 
         private static IEnumerable<string> Strings(JToken list)
