@@ -37,6 +37,33 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Tests
         }
 
         [Fact]
+        public void TheUsersFeaturesFromTheFormulaServicePermitParsing()
+        {
+            var mode = ParsingModeType.None;
+            Sta.Run(() =>
+            {
+                StandInSignIn.SignIn("jdoe", "123456");
+                FuelService.ServiceManager.Reset();
+                Globals.InitializeOfficeApplication(new Microsoft.Office.Interop.Outlook.ApplicationClass());
+                OutlookSidebarSettings.ParsingMode.Value = ParsingModeType.Automatic;
+                var controller = new OutlookMainController();
+                var initialized = false;
+                controller.Initialized += (sender, e) => initialized = true;
+
+                // The answers come back on this thread's (Windows Forms) message loop.
+                controller.InitializeAsync();
+                var waited = System.Diagnostics.Stopwatch.StartNew();
+                while (!initialized && waited.ElapsedMilliseconds < 10000)
+                    System.Windows.Forms.Application.DoEvents();
+
+                Assert.True(initialized);
+                Assert.True(controller.IsInitialized);
+                mode = ParsingModeSetting.Create(controller.AvailableFeatures).ActualMode;
+            });
+            Assert.Equal(ParsingModeType.Automatic, mode);
+        }
+
+        [Fact]
         public void TheContextFactsGiveTheSelectedItemsPropertiesMemberByMember()
         {
             var evaluator = new CipEvaluator(null);
