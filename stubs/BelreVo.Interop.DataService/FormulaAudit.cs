@@ -98,6 +98,8 @@ namespace BelreVo.Interop.DataService
             var whole = terms.Count == 1 && pieces.All(p => p.IsTerm || p.Text.Trim().Length == 0) ? (string)parts[0]["Value"] : Compute(expression.ToString());
             if (whole != NotAvailable)
                 naReason = null;
+            else if (naReason == null)
+                naReason = "The formula's parts give no number";
             var audit = new JObject
             {
                 { "CompanyName", Evaluate(client, symbol, "FWC_SEC_NAME()") },
@@ -194,7 +196,7 @@ namespace BelreVo.Interop.DataService
                 var value = Convert.ToDouble(new DataTable().Compute(expression, null), CultureInfo.InvariantCulture);
                 return double.IsNaN(value) || double.IsInfinity(value) ? NotAvailable : value.ToString("R", CultureInfo.InvariantCulture);
             }
-            catch (Exception e) when (e is EvaluateException || e is SyntaxErrorException || e is InvalidCastException || e is OverflowException || e is DivideByZeroException)
+            catch (Exception)
             {
                 return NotAvailable;
             }
