@@ -38,9 +38,10 @@ namespace BelreVo.TaskPane.Panes.Detail.Tests
 
             var audit = new AuditFormulaViewModel();
             Assert.True(audit.Refresh(new ExcelFormulaParser(cell)));
-            Assert.True(SpinWait.SpinUntil(() => audit.HasAuditableFormula, 10000));
+            // The background fetch sets the data item's flag after the auditable formula's.
+            Assert.True(SpinWait.SpinUntil(() => audit.HasDataItemAudit, 10000));
 
-            Assert.True(audit.HasDataItemAudit);
+            Assert.True(audit.HasAuditableFormula);
             var info = audit.AuditInfo;
             Assert.Equal("Acme Corporation", info.CompanyName);
             Assert.Equal("Prices", info.Source);
