@@ -158,6 +158,17 @@ Public Class SmartCommandsTests
         Assert.Equal("$C$1:$C$3", CStr(precedents(2).Value.Address))
     End Sub
 
+    <Fact>
+    Public Sub TheHighlighterCrossesAPrecedentWithItsRowAndColumnAndThenSelectsItAgain()
+        Assert.True(TalviDex.CellHighlighter.TryHighlightRange(_sheet.Range("C5")))
+
+        Assert.Equal("$5:$5,$C:$C", CStr(DirectCast(_excel.Selection, Excel.Range).Address))
+        Assert.Equal("$C$5", CStr(_excel.ActiveCell.Address))
+
+        TalviDex.CellHighlighter.RemoveHighlightAndRestoreSelection()
+        Assert.Equal("$C$5", CStr(DirectCast(_excel.Selection, Excel.Range).Address))
+    End Sub
+
     Private Shared Function NumberStyle(vName As String, vFormat As String) As TalviDex.cStyle
         Return New TalviDex.cStyle With {.FriendlyName = vName, .NumberFormat = vFormat, .bTransFontSetting = True, .bTransFontSize = True,
             .bTransFontStyle = True, .bTransUnderline = True, .bTransFontColor = True, .bTransStrikeThrough = True, .bTransCellColor = True,

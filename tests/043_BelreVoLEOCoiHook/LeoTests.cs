@@ -210,5 +210,22 @@ namespace BelreVo.LEO.CoiHook.Tests
             Assert.Contains("button LEO.RecalcAll \"Refresh Workbook\" (command)", output.ToString());
             Assert.Contains("LEO.RecalcAll: clicked", output.ToString());
         }
+
+        [Fact]
+        public void RefreshingTheWorkbookFillsFdsCellsThatLieApartOnTwoSheets()
+        {
+            Excel.Worksheet first = (Excel.Worksheet)_excel.ActiveSheet;
+            Excel.Worksheet second = (Excel.Worksheet)_excel.ActiveWorkbook.Worksheets.Add(After: first);
+            Fds("B2", "ACME-US", "P_PRICE_OPEN(0)");
+            first.Activate();
+            Fds("A1", "ACME-US", "P_PRICE(0)");
+            Fds("C3", "GLOBEX-US", "P_PRICE(0)");
+
+            Post("LEO.RecalcAll");
+
+            Assert.Equal(105.18, (object)first.Range["A1"].Value2);
+            Assert.Equal(43.56, (object)first.Range["C3"].Value2);
+            Assert.Equal(104.36, (object)second.Range["B2"].Value2);
+        }
     }
 }

@@ -52,8 +52,7 @@ namespace Microsoft.Office.Interop.Excel
         Microsoft.Office.Core.MsoAutomationSecurity AutomationSecurity { get; set; }
         int Hwnd { get; }
 
-        /// <summary>The cells of both ranges, when together they make one area of one sheet.</summary>
-        /// <summary>The ranges (two to thirty) as one; the stand-in's ranges hold one block of cells.</summary>
+        /// <summary>The ranges (two to thirty, of one sheet) as one: their areas, joined where together they make one rectangle.</summary>
         Range Union(Range Arg1, Range Arg2, [Optional] object Arg3, [Optional] object Arg4, [Optional] object Arg5, [Optional] object Arg6, [Optional] object Arg7, [Optional] object Arg8, [Optional] object Arg9, [Optional] object Arg10, [Optional] object Arg11, [Optional] object Arg12, [Optional] object Arg13, [Optional] object Arg14, [Optional] object Arg15, [Optional] object Arg16, [Optional] object Arg17, [Optional] object Arg18, [Optional] object Arg19, [Optional] object Arg20, [Optional] object Arg21, [Optional] object Arg22, [Optional] object Arg23, [Optional] object Arg24, [Optional] object Arg25, [Optional] object Arg26, [Optional] object Arg27, [Optional] object Arg28, [Optional] object Arg29, [Optional] object Arg30);
 
         /// <summary>A name or reference evaluated: the range it names; the stand-in calculates no formulas.</summary>
@@ -95,7 +94,7 @@ namespace Microsoft.Office.Interop.Excel
         Range Rows { get; }
         Range Columns { get; }
 
-        /// <summary>The cells both ranges hold; null when they don't overlap.</summary>
+        /// <summary>The cells both ranges hold (of each pair of their areas); null when they don't overlap.</summary>
         Range Intersect(Range Arg1, Range Arg2);
 
         /// <summary>The status bar's text; false: Excel's own.</summary>
@@ -285,17 +284,7 @@ namespace Microsoft.Office.Interop.Excel
             var second = (RangeClass)Arg2;
             if (first.Sheet != second.Sheet)
                 throw A1.Error("Union method of Application class failed: the ranges are on different sheets.");
-            int r1 = Math.Min(first.Row1, second.Row1), c1 = Math.Min(first.Column1, second.Column1);
-            int r2 = Math.Max(first.Row2, second.Row2), c2 = Math.Max(first.Column2, second.Column2);
-            var union = new RangeClass(first.Sheet, r1, c1, r2, c2);
-            long covered = 0;
-            for (int row = r1; row <= r2; row++)
-                for (int column = c1; column <= c2; column++)
-                    if (first.Holds(row, column) || second.Holds(row, column))
-                        covered++;
-            if (covered != (long)(r2 - r1 + 1) * (c2 - c1 + 1))
-                throw A1.Error("The cells make several areas, which the stand-in's ranges do not hold.");
-            return union;
+            return RangeClass.Join(first.AreaList.Concat(second.AreaList));
         }
         public Window ActiveWindow => ActiveBook?.Window;
         public double UsableWidth => System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width * 0.75;
@@ -378,9 +367,15 @@ namespace Microsoft.Office.Interop.Excel
             var second = (RangeClass)Arg2;
             if (first.Sheet != second.Sheet)
                 throw A1.Error("Intersect method of Application class failed: the ranges are on different sheets.");
-            int r1 = Math.Max(first.Row1, second.Row1), c1 = Math.Max(first.Column1, second.Column1);
-            int r2 = Math.Min(first.Row2, second.Row2), c2 = Math.Min(first.Column2, second.Column2);
-            return r1 > r2 || c1 > c2 ? null : new RangeClass(first.Sheet, r1, c1, r2, c2);
+            var common = (from a in first.AreaList
+                          from b in second.AreaList
+                          let r1 = Math.Max(a.Row1, b.Row1)
+                          let c1 = Math.Max(a.Column1, b.Column1)
+                          let r2 = Math.Min(a.Row2, b.Row2)
+                          let c2 = Math.Min(a.Column2, b.Column2)
+                          where r1 <= r2 && c1 <= c2
+                          select new RangeClass(first.Sheet, r1, c1, r2, c2)).ToList();
+            return common.Count == 0 ? null : RangeClass.Join(common);
         }
 
         public void Calculate()

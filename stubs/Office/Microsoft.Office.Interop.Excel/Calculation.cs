@@ -38,7 +38,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Calculates the formulas of the range's cells that the stand-in can calculate, keeping each one's value.</summary>
         public static void Calculate(RangeClass range)
         {
-            if (range.Row1 == range.Row2 && range.Column1 == range.Column2)
+            if (range.AreaList.Count == 1 && range.Row1 == range.Row2 && range.Column1 == range.Column2)
                 Calculate(range.Sheet, range.Row1, range.Column1, 0);
             else
                 foreach (var (row, column) in range.Sheet.UsedCells().Where(cell => range.Holds(cell.Row, cell.Column)).ToList())

@@ -2,6 +2,8 @@
 // the copy in 033_BelreVoCOIWidgetsCoiHook (Rows, Count, Columns); this part adds what the callers use.
 using System;
 using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
@@ -82,7 +84,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The array a cell belongs to; with no array formulas in the stand-in, this throws as Excel does.</summary>
         Range CurrentArray { get; }
 
-        /// <summary>The cells that this range's formulas refer to on its sheet, when they make one area.</summary>
+        /// <summary>The cells that this range's formulas refer to on its sheet.</summary>
         dynamic Precedents { get; }
 
         /// <summary>The first cell after After (or the range's first) whose formula or value holds What; null if none.</summary>
@@ -92,7 +94,7 @@ namespace Microsoft.Office.Interop.Excel
         bool Replace(object What, object Replacement, [Optional] object LookAt, [Optional] object SearchOrder, [Optional] object MatchCase,
                      [Optional] object MatchByte, [Optional] object SearchFormat, [Optional] object ReplaceFormat);
 
-        /// <summary>The cells of a type (constants, formulas, blanks, last cell), when they make one area; none found throws, as in Excel.</summary>
+        /// <summary>The cells of a type (constants, formulas, blanks, with validation, last cell); none found throws, as in Excel.</summary>
         Range SpecialCells(XlCellType Type, [Optional] object Value);
 
         /// <summary>The width of the cells' columns, in characters; null when they differ.</summary>
@@ -132,11 +134,19 @@ namespace Microsoft.Office.Interop.Excel
         Columns
     }
 
+    /// <summary>
+    /// A range: one rectangle of cells (Row1..Column2), or several (Union, SpecialCells, Intersect), as
+    /// Excel's areas: Row1..Column2 is then its first area, which its values, formulas and formats are read
+    /// from, as in Excel; counting, walking, addressing, writing, selecting and calculating go through all.
+    /// </summary>
     public partial class RangeClass : Range
     {
         internal readonly WorksheetClass Sheet;
         internal readonly int Row1, Column1, Row2, Column2;
         private readonly RangeUnit _unit;
+
+        /// <summary>The areas of a range of several, in order; null for one rectangle.</summary>
+        private readonly RangeClass[] _areas;
 
         internal RangeClass(WorksheetClass sheet, int row1, int column1, int row2, int column2, RangeUnit unit = RangeUnit.Cells)
         {
@@ -150,6 +160,16 @@ namespace Microsoft.Office.Interop.Excel
             _unit = unit;
         }
 
+        /// <summary>A range of the areas (one sheet's rectangles of cells), the first its own rectangle.</summary>
+        internal RangeClass(IList<RangeClass> areas)
+            : this(areas[0].Sheet, areas[0].Row1, areas[0].Column1, areas[0].Row2, areas[0].Column2)
+        {
+            if (areas.Count > 1)
+                _areas = areas.ToArray();
+        }
+
+        internal IList<RangeClass> AreaList => _areas ?? new[] { this };
+
         private int RowCount => Row2 - Row1 + 1;
         private int ColumnCount => Column2 - Column1 + 1;
 
@@ -160,10 +180,10 @@ namespace Microsoft.Office.Interop.Excel
         public int Row => Row1;
         public int Column => Column1;
 
-        public int Count => _unit == RangeUnit.Rows ? RowCount : _unit == RangeUnit.Columns ? ColumnCount : unchecked(RowCount * ColumnCount);
+        public int Count => _areas != null ? _areas.Sum(area => area.Count) : _unit == RangeUnit.Rows ? RowCount : _unit == RangeUnit.Columns ? ColumnCount : unchecked(RowCount * ColumnCount);
         public Range Rows => new RangeClass(Sheet, Row1, Column1, Row2, Column2, RangeUnit.Rows);
         public Range Columns => new RangeClass(Sheet, Row1, Column1, Row2, Column2, RangeUnit.Columns);
-        public Range Cells => new RangeClass(Sheet, Row1, Column1, Row2, Column2);
+        public Range Cells => _areas != null ? new RangeClass(_areas) : new RangeClass(Sheet, Row1, Column1, Row2, Column2);
 
         public dynamic Value
         {
@@ -207,6 +227,8 @@ namespace Microsoft.Office.Interop.Excel
 
         public string get_Address([Optional] object RowAbsolute, [Optional] object ColumnAbsolute, XlReferenceStyle ReferenceStyle = XlReferenceStyle.xlA1, object External = null, object RelativeTo = null)
         {
+            if (_areas != null)
+                return string.Join(",", _areas.Select(area => area.get_Address(RowAbsolute, ColumnAbsolute, ReferenceStyle, External, RelativeTo)));
             var relativeTo = A1.Given(RelativeTo) as RangeClass;
             string address = A1.Format(Row1, Column1, Row2, Column2, A1.ToBool(RowAbsolute, true), A1.ToBool(ColumnAbsolute, true),
                                        ReferenceStyle, relativeTo?.Row1 ?? 1, relativeTo?.Column1 ?? 1);
@@ -289,7 +311,7 @@ namespace Microsoft.Office.Interop.Excel
         public object Activate()
         {
             var selection = Sheet.SelectedRange;
-            if (Row1 == Row2 && Column1 == Column2 && selection.Row1 <= Row1 && Row1 <= selection.Row2 && selection.Column1 <= Column1 && Column1 <= selection.Column2)
+            if (_areas == null && Row1 == Row2 && Column1 == Column2 && selection.Holds(Row1, Column1))
                 Sheet.Select(selection, this);
             else
                 Sheet.Select(this, this);
@@ -298,8 +320,9 @@ namespace Microsoft.Office.Interop.Excel
 
         public IEnumerator GetEnumerator()
         {
-            for (int i = 1; i <= Count; i++)
-                yield return this[i];
+            foreach (var area in AreaList)
+                for (int i = 1; i <= area.Count; i++)
+                    yield return area[i];
         }
 
         /// <summary>The cells' values (calculated first where their formulas are the stand-in's to calculate) or another reading.</summary>
@@ -322,6 +345,12 @@ namespace Microsoft.Office.Interop.Excel
         /// </summary>
         private void Write(object value)
         {
+            if (_areas != null)
+            {
+                foreach (var area in _areas)
+                    area.Write(value);
+                return;
+            }
             if (value is Array values && values.Rank <= 2)
             {
                 int rows = values.Rank == 2 ? values.GetLength(0) : 1, columns = values.GetLength(values.Rank - 1);

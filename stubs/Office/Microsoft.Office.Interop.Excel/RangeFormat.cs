@@ -46,12 +46,13 @@ namespace Microsoft.Office.Interop.Excel
 
         internal void SetFormat(string key, object value)
         {
-            for (int row = Row1; row <= Row2; row++)
-                for (int column = Column1; column <= Column2; column++)
-                {
-                    var cell = Sheet.WritableCell(row, column);
-                    (cell.Formats ?? (cell.Formats = new Dictionary<string, object>()))[key] = A1.Given(value);
-                }
+            foreach (var area in AreaList)
+                for (int row = area.Row1; row <= area.Row2; row++)
+                    for (int column = area.Column1; column <= area.Column2; column++)
+                    {
+                        var cell = Sheet.WritableCell(row, column);
+                        (cell.Formats ?? (cell.Formats = new Dictionary<string, object>()))[key] = A1.Given(value);
+                    }
         }
 
         public dynamic ColumnWidth { get => GetFormat("ColumnWidth"); set => SetFormat("ColumnWidth", value); }
@@ -85,9 +86,10 @@ namespace Microsoft.Office.Interop.Excel
 
         public object ClearContents()
         {
-            for (int row = Row1; row <= Row2; row++)
-                for (int column = Column1; column <= Column2; column++)
-                    Sheet.WritableCell(row, column).Enter(null);
+            foreach (var area in AreaList)
+                for (int row = area.Row1; row <= area.Row2; row++)
+                    for (int column = area.Column1; column <= area.Column2; column++)
+                        Sheet.WritableCell(row, column).Enter(null);
             return true;
         }
 

@@ -1,6 +1,6 @@
 // Stands in for Office (Excel): the range's members that read across its cells (entire rows and columns,
-// areas, formulas in R1C1 form, search and replace, special cells and precedents). A range of the stand-in
-// is one rectangle, so an answer that would make several areas throws.
+// areas, formulas in R1C1 form, search and replace, special cells and precedents), over all of a range's
+// areas; cells found, or ranges joined, make as few areas as their rectangles allow.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -19,14 +19,15 @@ namespace Microsoft.Office.Interop.Excel
         public Range EntireColumn => new RangeClass(Sheet, 1, Column1, A1.MaxRows, Column2, RangeUnit.Columns);
         public Areas Areas => new AreasClass(this);
 
-        internal bool Holds(int row, int column) => row >= Row1 && row <= Row2 && column >= Column1 && column <= Column2;
+        internal bool Holds(int row, int column) =>
+            _areas != null ? _areas.Any(area => area.Holds(row, column)) : row >= Row1 && row <= Row2 && column >= Column1 && column <= Column2;
 
         public dynamic HasFormula
         {
             get
             {
                 int withFormula = AllCells().Count(c => Sheet.Peek(c.Row, c.Column).Formula != null);
-                return withFormula == 0 ? false : withFormula == RowCount * ColumnCount ? (object)true : null;
+                return withFormula == 0 ? false : withFormula == AreaList.Sum(area => (long)area.RowCount * area.ColumnCount) ? (object)true : null;
             }
         }
 
@@ -90,7 +91,7 @@ namespace Microsoft.Office.Interop.Excel
                                 cells.Add(Tuple.Create(r, c));
                     }
                 }
-                return OneArea(cells, "No cells were found.");
+                return Found(cells.Select(c => (c.Item1, c.Item2)), "No cells were found.");
             }
         }
 
@@ -153,6 +154,9 @@ namespace Microsoft.Office.Interop.Excel
                 case XlCellType.xlCellTypeBlanks:
                     found = AllCells().Where(c => Sheet.Peek(c.Row, c.Column).Formula == null && Sheet.Peek(c.Row, c.Column).Constant == null);
                     break;
+                case XlCellType.xlCellTypeAllValidation:
+                    found = AllCells().Where(c => Sheet.Peek(c.Row, c.Column).Formats?.ContainsKey(ValidationClass.Key) == true);
+                    break;
                 case XlCellType.xlCellTypeLastCell:
                     var used = Sheet.UsedCells().ToList();
                     found = used.Count == 0 ? new[] { (1, 1) } : new[] { (used.Max(c => c.Row), used.Max(c => c.Column)) };
@@ -161,25 +165,58 @@ namespace Microsoft.Office.Interop.Excel
                     found = AllCells();
                     break;
             }
-            return OneArea(found.Select(c => Tuple.Create(c.Row, c.Column)).ToList(), "No cells were found.");
+            return Found(found, "No cells were found.");
         }
 
         private IEnumerable<(int Row, int Column)> AllCells()
         {
+            if (_areas != null)
+                return _areas.SelectMany(area => area.AllCells());
             // A whole sheet is read through its used cells only.
             if ((long)RowCount * ColumnCount > 100000)
                 return Sheet.UsedCells().Where(c => c.Row >= Row1 && c.Row <= Row2 && c.Column >= Column1 && c.Column <= Column2).OrderBy(c => c.Row).ThenBy(c => c.Column);
             return from row in Enumerable.Range(Row1, RowCount) from column in Enumerable.Range(Column1, ColumnCount) select (row, column);
         }
 
-        private RangeClass OneArea(List<Tuple<int, int>> cells, string noneMessage)
+        /// <summary>The cells found on the sheet, in as few areas as they make; none found throws, as in Excel.</summary>
+        private RangeClass Found(IEnumerable<(int Row, int Column)> cells, string noneMessage)
         {
-            if (cells.Count == 0)
+            var areas = cells.Distinct().OrderBy(c => c.Row).ThenBy(c => c.Column).Select(c => new RangeClass(Sheet, c.Row, c.Column, c.Row, c.Column)).ToList();
+            if (areas.Count == 0)
                 throw A1.Error(noneMessage);
-            int r1 = cells.Min(c => c.Item1), r2 = cells.Max(c => c.Item1), c1 = cells.Min(c => c.Item2), c2 = cells.Max(c => c.Item2);
-            if (cells.Distinct().Count() != (r2 - r1 + 1) * (c2 - c1 + 1))
-                throw A1.Error("The cells make several areas, which the stand-in's ranges do not hold.");
-            return new RangeClass(Sheet, r1, c1, r2, c2);
+            return Join(areas);
+        }
+
+        /// <summary>
+        /// The areas as one range: an area is joined to another when together they make one rectangle
+        /// (the one holds the other, or they share their rows or columns and touch), else it is one more area.
+        /// </summary>
+        internal static RangeClass Join(IEnumerable<RangeClass> areas)
+        {
+            var joined = new List<RangeClass>();
+            foreach (var next in areas)
+            {
+                var area = new RangeClass(next.Sheet, next.Row1, next.Column1, next.Row2, next.Column2);
+                int at = joined.Count;
+                for (int i = 0; i < joined.Count; i++)
+                {
+                    var other = joined[i];
+                    bool sameRows = other.Row1 == area.Row1 && other.Row2 == area.Row2, sameColumns = other.Column1 == area.Column1 && other.Column2 == area.Column2;
+                    if ((other.Holds(area.Row1, area.Column1) && other.Holds(area.Row2, area.Column2)) ||
+                        (area.Holds(other.Row1, other.Column1) && area.Holds(other.Row2, other.Column2)) ||
+                        (sameRows && area.Column1 <= other.Column2 + 1 && other.Column1 <= area.Column2 + 1) ||
+                        (sameColumns && area.Row1 <= other.Row2 + 1 && other.Row1 <= area.Row2 + 1))
+                    {
+                        area = new RangeClass(area.Sheet, Math.Min(area.Row1, other.Row1), Math.Min(area.Column1, other.Column1),
+                                              Math.Max(area.Row2, other.Row2), Math.Max(area.Column2, other.Column2));
+                        joined.RemoveAt(i);
+                        at = Math.Min(at, i);
+                        i = -1;
+                    }
+                }
+                joined.Insert(Math.Min(at, joined.Count), area);
+            }
+            return new RangeClass(joined);
         }
 
         private object Read2(Func<Cell, int, int, object> read)
@@ -236,23 +273,20 @@ namespace Microsoft.Office.Interop.Excel
         Range Item(int Index);
     }
 
-    /// <summary>A stand-in range is one rectangle: its one area.</summary>
+    /// <summary>The rectangles of cells a range is made of, in order.</summary>
     public class AreasClass : Areas
     {
-        private readonly RangeClass _range;
+        private readonly IList<RangeClass> _areas;
 
         internal AreasClass(RangeClass range)
         {
-            _range = range;
+            _areas = range.AreaList;
         }
 
-        public int Count => 1;
+        public int Count => _areas.Count;
 
-        public Range Item(int Index) => Index == 1 ? _range : throw A1.Error("No area " + Index + ".");
+        public Range Item(int Index) => Index >= 1 && Index <= _areas.Count ? _areas[Index - 1] : throw A1.Error("No area " + Index + ".");
 
-        public IEnumerator GetEnumerator()
-        {
-            yield return _range;
-        }
+        public IEnumerator GetEnumerator() => _areas.GetEnumerator();
     }
 }

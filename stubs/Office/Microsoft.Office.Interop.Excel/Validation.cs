@@ -44,7 +44,7 @@ namespace Microsoft.Office.Interop.Excel
 
     public class ValidationClass : Validation
     {
-        private const string Key = "Validation";
+        internal const string Key = "Validation";
         private readonly RangeClass _range;
 
         internal ValidationClass(RangeClass range)

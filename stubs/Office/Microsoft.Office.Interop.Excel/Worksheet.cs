@@ -346,8 +346,7 @@ namespace Microsoft.Office.Interop.Excel
         {
             if (Book.App.ActiveBook != Book || Book.ActiveSheetObject != this)
                 throw A1.Error("Select method of Range class failed: the sheet isn't active.");
-            bool changed = selection.Row1 != SelectedRange.Row1 || selection.Column1 != SelectedRange.Column1 ||
-                           selection.Row2 != SelectedRange.Row2 || selection.Column2 != SelectedRange.Column2;
+            bool changed = selection.get_Address() != SelectedRange.get_Address();
             SelectedRange = selection;
             SelectedChart = null;
             ActiveCellRange = new RangeClass(this, activeCell.Row1, activeCell.Column1, activeCell.Row1, activeCell.Column1);
