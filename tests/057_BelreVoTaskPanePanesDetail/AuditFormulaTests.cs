@@ -27,14 +27,9 @@ namespace BelreVo.TaskPane.Panes.Detail.Tests
             var excel = new Excel.ApplicationClass();
             Globals.InitializeOfficeApplication(excel);
             excel.Workbooks.Add();
-            // The parser has Excel evaluate each argument, and the stand-in evaluates references,
-            // not text: the NA text, identifier and FQL stand in cells.
-            var sheet = (Excel.Worksheet)excel.ActiveSheet;
-            sheet.Range["A1"].Value2 = "ACME-US";
-            sheet.Range["A2"].Value2 = "P_PRICE(0)/P_PRICE_OPEN(0)-1";
-            sheet.Range["A3"].Value2 = "NA";
-            var cell = sheet.Range["B2"];
-            cell.Formula = "=FDSC(A3,A1,A2)";
+            // The parser has Excel evaluate each argument (the custom NA, left out, is empty).
+            var cell = ((Excel.Worksheet)excel.ActiveSheet).Range["B2"];
+            cell.Formula = "=FDS(\"ACME-US\",\"P_PRICE(0)/P_PRICE_OPEN(0)-1\")";
 
             var audit = new AuditFormulaViewModel();
             Assert.True(audit.Refresh(new ExcelFormulaParser(cell)));

@@ -746,10 +746,15 @@ namespace BelreVo.Utilities.Office.Excel
       }
 
       /// <summary>
-      /// What Excel makes of the expression, as text; Excel's error values throw.
+      /// What Excel makes of the expression, as text; Excel's error values throw. An expression that
+      /// is empty (an argument a formula leaves out, such as =FDS's custom NA) is empty text.
       /// </summary>
       public string Evaluate(string expression)
       {
+         if (string.IsNullOrEmpty(expression))
+         {
+            return "";
+         }
          object result = ((dynamic)this.XLApp).Evaluate(expression);
          if (result is int)
          {

@@ -55,7 +55,10 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The ranges (two to thirty, of one sheet) as one: their areas, joined where together they make one rectangle.</summary>
         Range Union(Range Arg1, Range Arg2, [Optional] object Arg3, [Optional] object Arg4, [Optional] object Arg5, [Optional] object Arg6, [Optional] object Arg7, [Optional] object Arg8, [Optional] object Arg9, [Optional] object Arg10, [Optional] object Arg11, [Optional] object Arg12, [Optional] object Arg13, [Optional] object Arg14, [Optional] object Arg15, [Optional] object Arg16, [Optional] object Arg17, [Optional] object Arg18, [Optional] object Arg19, [Optional] object Arg20, [Optional] object Arg21, [Optional] object Arg22, [Optional] object Arg23, [Optional] object Arg24, [Optional] object Arg25, [Optional] object Arg26, [Optional] object Arg27, [Optional] object Arg28, [Optional] object Arg29, [Optional] object Arg30);
 
-        /// <summary>A name or reference evaluated: the range it names; the stand-in calculates no formulas.</summary>
+        /// <summary>
+        /// A name or reference evaluated: the range it names; else the value of a formula the stand-in calculates
+        /// (Calculation), or Excel's error value: #NAME? for a name it does not know, #VALUE! for no formula.
+        /// </summary>
         dynamic Evaluate(object Name);
 
         /// <summary>Runs a workbook's macro; the stand-in holds no macros and refuses, as Excel does for a macro it cannot find.</summary>
@@ -251,17 +254,26 @@ namespace Microsoft.Office.Interop.Excel
             throw A1.Error("Cannot run the macro '" + A1.Given(Macro) + "'. The macro may not be available in this workbook.");
         }
 
+        /// <summary>Excel's error values #NAME? and #VALUE!, as Evaluate answers them.</summary>
+        private const int ErrorName = -2146826259, ErrorValue = -2146826273;
+
         public dynamic Evaluate(object Name)
         {
-            string text = Convert.ToString(Name).TrimStart('=');
+            string text = (Convert.ToString(A1.Given(Name)) ?? "").Trim().TrimStart('=');
+            if (text.Length == 0)
+                return ErrorValue;
             try
             {
                 return ActiveWorksheetOrFail.Resolve(text, null, null);
             }
             catch (COMException)
             {
-                throw A1.Error("The stand-in calculates no formulas: " + text + ".");
             }
+            if (Microsoft.Office.Interop.Excel.Calculation.TryCalculate(ActiveWorksheetOrFail, text, 0, out object value))
+                return value;
+            if (System.Text.RegularExpressions.Regex.IsMatch(text, @"^[A-Za-z_\\][\w.]*$"))
+                return ErrorName;
+            throw A1.Error("The stand-in calculates no such formula: " + text + ".");
         }
 
         public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBarsClass();

@@ -3,7 +3,8 @@
 // operators + - * / ^ & with parentheses and signs, as Excel's automatic calculation keeps it: its value
 // is calculated when the cell's value is read. A formula holding anything else (a function, a name,
 // another workbook, a range of several cells), or one that refers back to itself, is not calculated:
-// its value stays what was stored (a registered function's result, or none).
+// its value stays what was stored (a registered function's result, or none). Application.Evaluate
+// calculates its text the same way.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -50,21 +51,28 @@ namespace Microsoft.Office.Interop.Excel
             var cell = sheet.Peek(row, column);
             if (cell.Formula == null || depth > MaxDepth)
                 return;
+            if (TryCalculate(sheet, cell.Formula.Substring(1), depth, out object value))
+                cell.Constant = value;
+        }
+
+        /// <summary>The value of a formula's text (without its "=") on the sheet; false when the stand-in does not calculate it.</summary>
+        public static bool TryCalculate(WorksheetClass sheet, string text, int depth, out object value)
+        {
+            value = null;
             var tokens = new List<Match>();
-            string text = cell.Formula.Substring(1);
             for (Match token = Token.Match(text); token.Success && token.Length > 0; token = token.NextMatch())
                 tokens.Add(token);
             if (tokens.Sum(token => token.Length) != text.Length)
-                return;
+                return false;
             var calculation = new Calculation(sheet, tokens, depth);
             try
             {
-                object value = calculation.Concatenation();
-                if (calculation._next == tokens.Count)
-                    cell.Constant = value;
+                value = calculation.Concatenation();
+                return calculation._next == tokens.Count;
             }
             catch (NotCalculated)
             {
+                return false;
             }
         }
 
