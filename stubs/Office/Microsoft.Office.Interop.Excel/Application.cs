@@ -254,14 +254,11 @@ namespace Microsoft.Office.Interop.Excel
             throw A1.Error("Cannot run the macro '" + A1.Given(Macro) + "'. The macro may not be available in this workbook.");
         }
 
-        /// <summary>Excel's error values #NAME? and #VALUE!, as Evaluate answers them.</summary>
-        private const int ErrorName = -2146826259, ErrorValue = -2146826273;
-
         public dynamic Evaluate(object Name)
         {
             string text = (Convert.ToString(A1.Given(Name)) ?? "").Trim().TrimStart('=');
             if (text.Length == 0)
-                return ErrorValue;
+                return Microsoft.Office.Interop.Excel.Calculation.ErrorValue;
             try
             {
                 return ActiveWorksheetOrFail.Resolve(text, null, null);
@@ -272,7 +269,7 @@ namespace Microsoft.Office.Interop.Excel
             if (Microsoft.Office.Interop.Excel.Calculation.TryCalculate(ActiveWorksheetOrFail, text, 0, out object value))
                 return value;
             if (System.Text.RegularExpressions.Regex.IsMatch(text, @"^[A-Za-z_\\][\w.]*$"))
-                return ErrorName;
+                return Microsoft.Office.Interop.Excel.Calculation.ErrorName;
             throw A1.Error("The stand-in calculates no such formula: " + text + ".");
         }
 

@@ -3,8 +3,8 @@
 // operators + - * / ^ & with parentheses and signs, as Excel's automatic calculation keeps it: its value
 // is calculated when the cell's value is read. A formula holding anything else (a function, a name,
 // another workbook, a range of several cells), or one that refers back to itself, is not calculated:
-// its value stays what was stored (a registered function's result, or none). Application.Evaluate
-// calculates its text the same way.
+// its value stays what was stored (a registered function's result, or none). A division by zero gives
+// Excel's error value #DIV/0!, arithmetic on text #VALUE!. Application.Evaluate calculates its text the same way.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -20,6 +20,9 @@ namespace Microsoft.Office.Interop.Excel
             @"\G\s*(?:(?<number>(?:\d+\.?\d*|\.\d+)(?:[eE][-+]?\d+)?)|""(?<text>(?:[^""]|"""")*)""|(?<flag>TRUE|FALSE)(?![\w.(!])" +
             @"|(?<reference>(?:'(?:[^']|'')+'!|[A-Za-z_][\w.]*!)?\$?[A-Za-z]{1,3}\$?\d+)(?![\w.(!:])|(?<op>[-+*/^&()]))\s*",
             RegexOptions.IgnoreCase);
+
+        /// <summary>Excel's error values (the Int32 codes a cell holds): #DIV/0!, #VALUE!, #NAME?.</summary>
+        internal const int ErrorDivZero = -2146826281, ErrorValue = -2146826273, ErrorName = -2146826259;
 
         /// <summary>How deep references to other formulas go before the formula counts as referring to itself.</summary>
         private const int MaxDepth = 100;
@@ -74,10 +77,26 @@ namespace Microsoft.Office.Interop.Excel
             {
                 return false;
             }
+            catch (Failed failed)
+            {
+                value = failed.Code;
+                return true;
+            }
         }
 
         private sealed class NotCalculated : Exception
         {
+        }
+
+        /// <summary>An error value that, as in Excel, becomes the whole formula's.</summary>
+        private sealed class Failed : Exception
+        {
+            public readonly int Code;
+
+            public Failed(int code)
+            {
+                Code = code;
+            }
         }
 
         private string Op => _next < _tokens.Count && _tokens[_next].Groups["op"].Success ? _tokens[_next].Groups["op"].Value : null;
@@ -111,7 +130,7 @@ namespace Microsoft.Office.Interop.Excel
             for (string op = Op; op == "*" || op == "/"; op = Op)
             {
                 _next++;
-                value = Arithmetic(value, Power(), (a, b) => op == "*" ? a * b : b == 0 ? throw new NotCalculated() : a / b);
+                value = Arithmetic(value, Power(), (a, b) => op == "*" ? a * b : b == 0 ? throw new Failed(ErrorDivZero) : a / b);
             }
             return value;
         }
@@ -184,6 +203,7 @@ namespace Microsoft.Office.Interop.Excel
                 case bool flag: return flag ? 1 : 0;
                 case double number: return number;
                 case string text when double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, out double number): return number;
+                case string _: throw new Failed(ErrorValue);
                 default: throw new NotCalculated();
             }
         }
