@@ -3,7 +3,8 @@
 // operators + - * / ^ & with parentheses and signs, as Excel's automatic calculation keeps it: its value
 // is calculated when the cell's value is read. A formula holding anything else (a function, a name,
 // another workbook, a range of several cells), or one that refers back to itself, is not calculated:
-// its value stays what was stored (a registered function's result, or none).
+// its value stays what was stored (a registered function's result, or none). A division by zero gives
+// Excel's error value #DIV/0!, arithmetic on text #VALUE!. Application.Evaluate calculates its text the same way.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -19,6 +20,9 @@ namespace Microsoft.Office.Interop.Excel
             @"\G\s*(?:(?<number>(?:\d+\.?\d*|\.\d+)(?:[eE][-+]?\d+)?)|""(?<text>(?:[^""]|"""")*)""|(?<flag>TRUE|FALSE)(?![\w.(!])" +
             @"|(?<reference>(?:'(?:[^']|'')+'!|[A-Za-z_][\w.]*!)?\$?[A-Za-z]{1,3}\$?\d+)(?![\w.(!:])|(?<op>[-+*/^&()]))\s*",
             RegexOptions.IgnoreCase);
+
+        /// <summary>Excel's error values (the Int32 codes a cell holds): #DIV/0!, #VALUE!, #NAME?.</summary>
+        internal const int ErrorDivZero = -2146826281, ErrorValue = -2146826273, ErrorName = -2146826259;
 
         /// <summary>How deep references to other formulas go before the formula counts as referring to itself.</summary>
         private const int MaxDepth = 100;
@@ -38,7 +42,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Calculates the formulas of the range's cells that the stand-in can calculate, keeping each one's value.</summary>
         public static void Calculate(RangeClass range)
         {
-            if (range.Row1 == range.Row2 && range.Column1 == range.Column2)
+            if (range.AreaList.Count == 1 && range.Row1 == range.Row2 && range.Column1 == range.Column2)
                 Calculate(range.Sheet, range.Row1, range.Column1, 0);
             else
                 foreach (var (row, column) in range.Sheet.UsedCells().Where(cell => range.Holds(cell.Row, cell.Column)).ToList())
@@ -50,26 +54,49 @@ namespace Microsoft.Office.Interop.Excel
             var cell = sheet.Peek(row, column);
             if (cell.Formula == null || depth > MaxDepth)
                 return;
+            if (TryCalculate(sheet, cell.Formula.Substring(1), depth, out object value))
+                cell.Constant = value;
+        }
+
+        /// <summary>The value of a formula's text (without its "=") on the sheet; false when the stand-in does not calculate it.</summary>
+        public static bool TryCalculate(WorksheetClass sheet, string text, int depth, out object value)
+        {
+            value = null;
             var tokens = new List<Match>();
-            string text = cell.Formula.Substring(1);
             for (Match token = Token.Match(text); token.Success && token.Length > 0; token = token.NextMatch())
                 tokens.Add(token);
             if (tokens.Sum(token => token.Length) != text.Length)
-                return;
+                return false;
             var calculation = new Calculation(sheet, tokens, depth);
             try
             {
-                object value = calculation.Concatenation();
-                if (calculation._next == tokens.Count)
-                    cell.Constant = value;
+                value = calculation.Concatenation();
+                return calculation._next == tokens.Count;
             }
             catch (NotCalculated)
             {
+                return false;
+            }
+            catch (Failed failed)
+            {
+                value = failed.Code;
+                return true;
             }
         }
 
         private sealed class NotCalculated : Exception
         {
+        }
+
+        /// <summary>An error value that, as in Excel, becomes the whole formula's.</summary>
+        private sealed class Failed : Exception
+        {
+            public readonly int Code;
+
+            public Failed(int code)
+            {
+                Code = code;
+            }
         }
 
         private string Op => _next < _tokens.Count && _tokens[_next].Groups["op"].Success ? _tokens[_next].Groups["op"].Value : null;
@@ -103,7 +130,7 @@ namespace Microsoft.Office.Interop.Excel
             for (string op = Op; op == "*" || op == "/"; op = Op)
             {
                 _next++;
-                value = Arithmetic(value, Power(), (a, b) => op == "*" ? a * b : b == 0 ? throw new NotCalculated() : a / b);
+                value = Arithmetic(value, Power(), (a, b) => op == "*" ? a * b : b == 0 ? throw new Failed(ErrorDivZero) : a / b);
             }
             return value;
         }
@@ -176,6 +203,7 @@ namespace Microsoft.Office.Interop.Excel
                 case bool flag: return flag ? 1 : 0;
                 case double number: return number;
                 case string text when double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, out double number): return number;
+                case string _: throw new Failed(ErrorValue);
                 default: throw new NotCalculated();
             }
         }
