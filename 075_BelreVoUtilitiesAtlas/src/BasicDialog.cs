@@ -308,8 +308,8 @@ namespace BelreVo.Utilities.Atlas
         }
 
         /// <summary>
-        /// Grid of 2x2: icon at column 0, row 0; text at column 1, row 0; buttons in row 1.
-        /// Controls.Add takes column before row.
+        /// Grid of 2x2: icon at column 0, row 0; text at column 1, row 0; buttons in row 1, across
+        /// both columns. Controls.Add takes column before row.
         /// </summary>
         protected virtual void AssembleComponents()
         {
@@ -319,7 +319,7 @@ namespace BelreVo.Utilities.Atlas
             this.tableLayoutPanel1.RowCount = 2;
             this.tableLayoutPanel1.RowStyles.Add(new RowStyle(SizeType.AutoSize));
             this.tableLayoutPanel1.RowStyles.Add(new RowStyle(SizeType.AutoSize));
-            this.tableLayoutPanel1.Controls.Add(this.flowLayoutPanel1, 1, 1);
+            this.tableLayoutPanel1.Controls.Add(this.flowLayoutPanel1, 0, 1);
             this.tableLayoutPanel1.Controls.Add(this.label1, 1, 0);
             this.tableLayoutPanel1.SetColumnSpan(this.flowLayoutPanel1, 2);
             this.Controls.Add(this.tableLayoutPanel1);

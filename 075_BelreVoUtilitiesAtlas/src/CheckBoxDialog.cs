@@ -81,7 +81,7 @@ namespace BelreVo.Utilities.Atlas
             this.tableLayoutPanel1.RowStyles.Add(new RowStyle(SizeType.AutoSize));
             this.tableLayoutPanel1.RowStyles.Add(new RowStyle(SizeType.AutoSize));
             this.tableLayoutPanel1.RowStyles.Add(new RowStyle(SizeType.AutoSize));
-            this.tableLayoutPanel1.Controls.Add(this.flowLayoutPanel1, 1, 2);
+            this.tableLayoutPanel1.Controls.Add(this.flowLayoutPanel1, 0, 2);
             // Column 1 keeps the checkbox aligned under the message text rather than under the
             // icon.
             this.tableLayoutPanel1.Controls.Add(this.checkBox1, 1, 1);

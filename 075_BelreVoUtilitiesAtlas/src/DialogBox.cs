@@ -237,8 +237,10 @@ namespace BelreVo.Utilities.Atlas
 			nativeWindow.AssignHandle(mainWindowHandle);
 			
 			// Focus is saved before the modal dialog and restored after it, so the caller's
-			// control gets keyboard focus back.
-			var currentFocusWindowHandle = WinApi.GetFocus();
+			// control gets keyboard focus back. Where user32 has no GetFocus (Mono), none is saved.
+			var currentFocusWindowHandle = IntPtr.Zero;
+			try { currentFocusWindowHandle = WinApi.GetFocus(); }
+			catch (EntryPointNotFoundException) { }
 			if (forceDialogWindowOnTop)
 			{
 				dialog.ShowDialogWithPolling(nativeWindow);

@@ -143,4 +143,14 @@ namespace BelreVo.Utilities.Atlas.Tests
             Assert.Equal("user:secret", Log.DecryptString(encrypted));
         }
     }
+
+    public class CustomDialogTests
+    {
+        [Fact]
+        public void ShowDialogGivesBackTheIndexOfTheClickedButton()
+        {
+            using (new DialogAnswerer(1))
+                Assert.Equal(1u, CustomDialog.ShowDialog("BelreVo", "Go on?", new[] { "Yes", "No", "Cancel" }, IconType.Question));
+        }
+    }
 }
