@@ -8,6 +8,7 @@ using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
 using BelreVo.TaskPane.Lib.Excel;
 using BelreVo.TaskPane.Panes.Troubleshooting.ViewModel;
+using BelreVo.Utilities.Atlas.Tests;
 using Extensibility;
 using Microsoft.Win32;
 using Xunit;
@@ -185,6 +186,48 @@ namespace BelreVo.LEO.CoiHook.Tests
             Assert.DoesNotContain(_excel.ActiveWorkbook.Worksheets.Cast<Excel.Worksheet>(), sheet => sheet.Name == "__FDSCACHE__");
         }
 
+        [Fact(Skip = "Needs the Excel stand-in's clipboard (Copy with no destination, PasteSpecial of values and notes) and null texts of validation on cells without a rule (issue 32)")]
+        public void DeactivatingReplacesTheFdsFormulasWithTheirValuesKeptInValidationAndReactivatingPutsThemBack()
+        {
+            Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveWorkbook.Worksheets.Add();
+            Fds("D1", "ACME-US", "P_PRICE(0)");
+            Fds("D2", "GLOBEX-US", "P_PRICE(0)");
+            Post("LEO.RecalcWorksheet");
+
+            using (var answerer = new DialogAnswerer(0))
+            {
+                Post("LEO.DeactivateFDSCodes");
+                Assert.Equal("Please save this spreadsheet as an Excel Template before using Template Management.", answerer.Texts.Single());
+            }
+            Assert.Equal(105.18, (object)sheet.Range["D1"].Value2);
+            Assert.Equal(43.56, (object)sheet.Range["D2"].Value2);
+            Assert.False((bool)sheet.Range["D1"].HasFormula);
+            Assert.Equal("=FDS(\"ACME-US\",\"P_PRICE(0)\")", sheet.Range["D1"].Validation.InputMessage);
+
+            using (var answerer = new DialogAnswerer(0))
+            {
+                Post("LEO.ReactivateFDSCodes");
+                Assert.Equal("SUCCESS. LEO Run has been restored.", answerer.Texts.Single());
+            }
+            Assert.Equal("=FDS(\"ACME-US\",\"P_PRICE(0)\")", (string)sheet.Range["D1"].Formula);
+            Assert.Equal("=FDS(\"GLOBEX-US\",\"P_PRICE(0)\")", (string)sheet.Range["D2"].Formula);
+        }
+
+        [Fact]
+        public void DeactivatingAnsweredWithCancelChangesNothing()
+        {
+            Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveSheet;
+            Fds("A1", "ACME-US", "P_PRICE(0)");
+            Post("LEO.RecalcWorksheet");
+
+            using (var answerer = new DialogAnswerer(1))
+            {
+                Post("LEO.DeactivateFDSCodes");
+                Assert.Single(answerer.Texts);
+            }
+            Assert.Equal("=FDS(\"ACME-US\",\"P_PRICE(0)\")", (string)sheet.Range["A1"].Formula);
+        }
+
         [Fact]
         public void ACellIsPartOfACydaDexTableWhenASheetNameOfTheTableCoversIt()
         {
@@ -205,7 +248,9 @@ namespace BelreVo.LEO.CoiHook.Tests
         public void OfficeHostsExcelShowsLeosRibbonAndPassesItsCommandsToLeo()
         {
             var output = new StringWriter();
-            global::OfficeHost.Program.Run(new[] { "excel" }, new StringReader("LEO.RecalcAll\n"), output);
+            // Its Excel has no workbook open: the refresh's error box is closed.
+            using (new DialogAnswerer())
+                global::OfficeHost.Program.Run(new[] { "excel" }, new StringReader("LEO.RecalcAll\n"), output);
 
             Assert.Contains("button LEO.RecalcAll \"Refresh Workbook\" (command)", output.ToString());
             Assert.Contains("LEO.RecalcAll: clicked", output.ToString());

@@ -7,6 +7,7 @@ using BelreVo.Interop.BelreVoUserInfo;
 using BelreVo.Interop.CoiAddin;
 using BelreVo.Interop.CoiDirector;
 using BelreVo.Interop.CoiEvent;
+using BelreVo.Utilities.Atlas.Tests;
 using Extensibility;
 using Microsoft.Office.Core;
 using Microsoft.Win32;
@@ -160,8 +161,11 @@ namespace BelreVo.TemplateLibrary.Tests
         {
             Post("TemplateLibrary.UpdateMenu");
 
-            Post("TemplateLibrary.Template", "Financial Models/Unknown.xlsx");
-
+            using (var answerer = new DialogAnswerer(0))
+            {
+                Post("TemplateLibrary.Template", "Financial Models/Unknown.xlsx");
+                Assert.StartsWith("Failed to download template 'Financial Models/Unknown.xlsx'.", answerer.Texts.Single());
+            }
             Assert.Null(_excel.ActiveWorkbook);
         }
     }
