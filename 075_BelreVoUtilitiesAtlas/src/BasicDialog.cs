@@ -457,6 +457,11 @@ namespace BelreVo.Utilities.Atlas
                 Log.Info("Bringing modal dialog back to the top");
                 Activate();
             }
+            catch (EntryPointNotFoundException)
+            {
+                // Where user32 has no GetForegroundWindow (Mono), there is nothing to check.
+                StopPolling();
+            }
             catch (Exception ex)
             {
                 Log.Error(ex);
