@@ -186,7 +186,7 @@ namespace BelreVo.LEO.CoiHook.Tests
             Assert.DoesNotContain(_excel.ActiveWorkbook.Worksheets.Cast<Excel.Worksheet>(), sheet => sheet.Name == "__FDSCACHE__");
         }
 
-        [Fact(Skip = "Needs the Excel stand-in's clipboard (Copy with no destination, PasteSpecial of values and notes) and null texts of validation on cells without a rule (issue 32)")]
+        [Fact]
         public void DeactivatingReplacesTheFdsFormulasWithTheirValuesKeptInValidationAndReactivatingPutsThemBack()
         {
             Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveWorkbook.Worksheets.Add();

@@ -233,6 +233,9 @@ namespace Microsoft.Office.Interop.Excel
         public string StartupPath => System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft", "Excel", "XLSTART");
         public XlCalculationInterruptKey CalculationInterruptKey { get; set; } = XlCalculationInterruptKey.xlAnyKey;
         public XlCutCopyMode CutCopyMode { get; set; }
+
+        /// <summary>The cells that Copy put on the clipboard, which PasteSpecial pastes while CutCopyMode is xlCopy.</summary>
+        internal RangeClass CopiedCells;
         public Microsoft.Office.Core.MsoAutomationSecurity AutomationSecurity { get; set; } = Microsoft.Office.Core.MsoAutomationSecurity.msoAutomationSecurityLow;
         public int Hwnd => 0;
         public Chart ActiveChart => ActiveWorksheet?.SelectedChart?.Chart;

@@ -119,7 +119,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Calculates the cells that call a registered worksheet function (WorksheetFunctions).</summary>
         dynamic Calculate();
 
-        /// <summary>Pastes what the clipboard holds; the stand-in has no clipboard, so this fails.</summary>
+        /// <summary>Pastes the values (a formula's as its value) or the notes of the cells Copy put on the clipboard, from the range's top-left cell.</summary>
         dynamic PasteSpecial([Optional] object Paste, [Optional] object Operation, [Optional] object SkipBlanks, [Optional] object Transpose);
 
         /// <summary>The table (list object) that holds the range's first cell; null when none does.</summary>

@@ -71,7 +71,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Inserts empty cells; the cells move down (xlShiftDown) or right (xlShiftToRight).</summary>
         object Insert([Optional] object Shift, [Optional] object CopyOrigin);
 
-        /// <summary>Copies the cells to the destination's top-left cell; with none, the stand-in has no clipboard and refuses.</summary>
+        /// <summary>Copies the cells to the destination's top-left cell; with none, onto the clipboard (CutCopyMode xlCopy), which PasteSpecial pastes.</summary>
         object Copy([Optional] object Destination);
 
         /// <summary>Moves the cells to the destination's top-left cell.</summary>
@@ -351,7 +351,13 @@ namespace Microsoft.Office.Interop.Excel
 
         public object Copy([Optional] object Destination)
         {
-            var destination = A1.Given(Destination) as RangeClass ?? throw A1.Error("The stand-in has no clipboard: Copy needs a destination.");
+            var destination = A1.Given(Destination) as RangeClass;
+            if (destination == null)
+            {
+                Sheet.Book.App.CopiedCells = this;
+                Sheet.Book.App.CutCopyMode = XlCutCopyMode.xlCopy;
+                return true;
+            }
             var copies = AllCells().Select(c => (c.Item1 - Row1, c.Item2 - Column1, Sheet.Peek(c.Item1, c.Item2).Copy())).ToList();
             destination.Sheet.ThrowIfProtected();
             foreach (var (rows, columns, cell) in copies)

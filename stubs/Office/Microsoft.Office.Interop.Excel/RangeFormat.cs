@@ -103,7 +103,33 @@ namespace Microsoft.Office.Interop.Excel
 
         public dynamic PasteSpecial([Optional] object Paste, [Optional] object Operation, [Optional] object SkipBlanks, [Optional] object Transpose)
         {
-            throw A1.Error("PasteSpecial method of Range class failed: the stand-in has no clipboard.");
+            var copied = Sheet.Book.App.CutCopyMode == XlCutCopyMode.xlCopy ? Sheet.Book.App.CopiedCells : null;
+            var paste = (XlPasteType)A1.ToInt(Paste, (int)XlPasteType.xlPasteAll);
+            if (copied == null)
+                throw A1.Error("PasteSpecial method of Range class failed: no cells were copied.");
+            if (paste != XlPasteType.xlPasteValues && paste != XlPasteType.xlPasteComments)
+                throw A1.Error("PasteSpecial method of Range class failed: the stand-in pastes the values or the notes of copied cells.");
+            Sheet.ThrowIfProtected();
+            Calculation.Calculate(copied);
+            var pasted = copied.AllCells().Select(c => (Row: Row1 + c.Row - copied.Row1, Column: Column1 + c.Column - copied.Column1,
+                                                        copied.Sheet.Peek(c.Row, c.Column).Constant, Note: copied.Sheet.NoteList.Find(n => n.Row == c.Row && n.Column == c.Column))).ToList();
+            foreach (var (row, column, value, note) in pasted)
+            {
+                if (paste == XlPasteType.xlPasteValues)
+                {
+                    var cell = Sheet.WritableCell(row, column);
+                    cell.Formula = null;
+                    cell.Constant = value;
+                    Sheet.Book.App.Rtd.Entered(Sheet, row, column);
+                }
+                else if (note != null)
+                {
+                    string text = note.Text();
+                    Sheet.NoteList.RemoveAll(n => n.Row == row && n.Column == column);
+                    Sheet.NoteList.Add(new CommentClass(Sheet, row, column, text));
+                }
+            }
+            return true;
         }
 
         /// <summary>The stand-in's sheets hold no tables.</summary>

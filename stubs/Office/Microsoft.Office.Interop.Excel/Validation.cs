@@ -1,5 +1,5 @@
 // Stands in for Office (Excel): the data validation rule of a range's cells, kept on each cell, and the
-// class behind it. A range without a rule fails on reading its Type, as in Excel.
+// class behind it. A range without a rule fails on reading its Type, as in Excel, and reads its texts as null.
 using System;
 using System.Globalization;
 using System.Linq;
@@ -61,10 +61,13 @@ namespace Microsoft.Office.Interop.Excel
         public int Operator => Rule.Operator;
         public string Formula1 => Rule.Formula1;
         public string Formula2 => Rule.Formula2;
-        public string ErrorMessage { get => Rule.ErrorMessage; set => Rule.ErrorMessage = value; }
-        public string ErrorTitle { get => Rule.ErrorTitle; set => Rule.ErrorTitle = value; }
-        public string InputMessage { get => Rule.InputMessage; set => Rule.InputMessage = value; }
-        public string InputTitle { get => Rule.InputTitle; set => Rule.InputTitle = value; }
+        /// <summary>The rule's texts; a range without a rule reads them as null.</summary>
+        private ValidationRule RuleOrNull => _range.Sheet.Peek(_range.Row1, _range.Column1).Formats?.TryGetValue(Key, out object rule) == true ? rule as ValidationRule : null;
+
+        public string ErrorMessage { get => RuleOrNull?.ErrorMessage; set => Rule.ErrorMessage = value; }
+        public string ErrorTitle { get => RuleOrNull?.ErrorTitle; set => Rule.ErrorTitle = value; }
+        public string InputMessage { get => RuleOrNull?.InputMessage; set => Rule.InputMessage = value; }
+        public string InputTitle { get => RuleOrNull?.InputTitle; set => Rule.InputTitle = value; }
         public bool IgnoreBlank { get => Rule.IgnoreBlank; set => Rule.IgnoreBlank = value; }
         public bool InCellDropdown { get => Rule.InCellDropdown; set => Rule.InCellDropdown = value; }
         public bool ShowError { get => Rule.ShowError; set => Rule.ShowError = value; }
