@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Runtime.InteropServices;
 using BelreVo.Interop.BelreVoUserInfo;
 using BelreVo.Interop.CoiAddin;
 using BelreVo.Interop.CoiDirector;
@@ -27,8 +26,8 @@ namespace BelreVo.LEO.CoiHook.Tests
     {
         private const string ExcelLink = @"Software\BelreVo\Excel Link";
 
-        /// <summary>The error value of a formula LEO has not calculated (#Calc).</summary>
-        private const int ErrorCalc = -2147007993;
+        /// <summary>What a cell shows for a formula LEO has not calculated.</summary>
+        private const string NotCalculated = "#Calc";
         private readonly OfficeAddinClass _addin = new OfficeAddinClass();
         private readonly Excel.Application _excel = (Excel.Application)global::OfficeHost.Program.CreateApplication("excel");
         private Array _custom = new object[0];
@@ -77,7 +76,7 @@ namespace BelreVo.LEO.CoiHook.Tests
         public void AFormulaIsFetchedFromTheFormulaServiceOnceAutoRecalcIsOnAndThenAnsweredFromTheCache()
         {
             // Auto recalc is off by default: a formula not cached stays uncalculated.
-            Assert.Equal(ErrorCalc, Assert.IsType<ErrorWrapper>(Fds("A1", "ACME-US", "P_PRICE(0)")).ErrorCode);
+            Assert.Equal(NotCalculated, Fds("A1", "ACME-US", "P_PRICE(0)"));
 
             Macro("SET_AUTOCALC", true);
             Assert.Equal(105.18, Fds("A1", "ACME-US", "P_PRICE(0)"));
@@ -90,8 +89,8 @@ namespace BelreVo.LEO.CoiHook.Tests
         public void RefreshingTheWorkbookFillsItsFdsCellsFromTheFormulaService()
         {
             Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveSheet;
-            Assert.IsType<ErrorWrapper>(Fds("A1", "ACME-US", "P_PRICE(0)"));
-            Assert.IsType<ErrorWrapper>(Fds("A2", "GLOBEX-US", "P_PRICE(0)"));
+            Assert.Equal(NotCalculated, Fds("A1", "ACME-US", "P_PRICE(0)"));
+            Assert.Equal(NotCalculated, Fds("A2", "GLOBEX-US", "P_PRICE(0)"));
 
             Post("LEO.RecalcAll");
 
@@ -109,7 +108,7 @@ namespace BelreVo.LEO.CoiHook.Tests
 
             Post("LEO.RecalcSelected");
 
-            Assert.IsType<ErrorWrapper>((object)sheet.Range["A1"].Value2);
+            Assert.Equal(NotCalculated, (object)sheet.Range["A1"].Value2);
             Assert.Equal(43.56, (object)sheet.Range["A2"].Value2);
         }
 
@@ -125,7 +124,7 @@ namespace BelreVo.LEO.CoiHook.Tests
             Post("LEO.RecalcWorksheet");
 
             Assert.Equal(105.18, (object)first.Range["A1"].Value2);
-            Assert.IsType<ErrorWrapper>((object)second.Range["A1"].Value2);
+            Assert.Equal(NotCalculated, (object)second.Range["A1"].Value2);
         }
 
         [Fact]
@@ -134,7 +133,7 @@ namespace BelreVo.LEO.CoiHook.Tests
             Excel.Range cell = ((Excel.Worksheet)_excel.ActiveSheet).Range["A1"];
             cell.Formula = "=FDS(,\"P_PRICE(0)\")";
             cell.Calculate();
-            Assert.Equal(ErrorCalc, Assert.IsType<ErrorWrapper>(cell.Value2).ErrorCode);
+            Assert.Equal(NotCalculated, cell.Value2);
         }
 
         [Fact]
@@ -214,16 +213,16 @@ namespace BelreVo.LEO.CoiHook.Tests
         }
 
         [Fact]
-        public void DeactivatingAnsweredWithCancelChangesNothing()
+        public void DeactivatingAnUncalculatedWorkbookAsksFirstAndAnsweredWithCancelChangesNothing()
         {
             Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveSheet;
             Fds("A1", "ACME-US", "P_PRICE(0)");
-            Post("LEO.RecalcWorksheet");
 
-            using (var answerer = new DialogAnswerer(1))
+            using (var answerer = new DialogAnswerer(0, 1))
             {
                 Post("LEO.DeactivateFDSCodes");
-                Assert.Single(answerer.Texts);
+                Assert.Equal(2, answerer.Texts.Count);
+                Assert.StartsWith("There are formulas already containing incompatible calculation flags.", answerer.Texts[0]);
             }
             Assert.Equal("=FDS(\"ACME-US\",\"P_PRICE(0)\")", (string)sheet.Range["A1"].Formula);
         }
