@@ -4,8 +4,9 @@
 // of the Office process) with the function's NAME, its first argument as SYMBOL, the second as REQUEST
 // and any further ones as PARAMETERS (an argument left empty is not set); LEO reads the cell as Excel's
 // Caller, and the RESULT it sets becomes the cell's value; LEO's error value for a formula it has not
-// calculated shows as the text #Calc, which LEO looks for in cells' values and arguments. Its command FDS_GET_XLL_VER (Excel's Run)
-// answers the add-in's version: LEO, the =FDS whose requests LEO answers (the one 002 takes for LEO's).
+// calculated shows as the text #Calc, which LEO looks for in cells' values and arguments. Its command
+// FDS_GET_XLL_VER (Excel's Run) answers the add-in's version: LEO, the =FDS whose requests LEO answers
+// (the one 002 takes for LEO's).
 // Its command FDS_REMOVE_CACHE posts LEO's macro REMOVECACHE (LEO.Macro), which removes the active
 // workbook's =FDS cache, and answers its result (as 033's settings manager removes the cache).
 using System;

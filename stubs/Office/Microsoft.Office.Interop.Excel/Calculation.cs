@@ -21,8 +21,8 @@ namespace Microsoft.Office.Interop.Excel
             @"|(?<reference>(?:'(?:[^']|'')+'!|[A-Za-z_][\w.]*!)?\$?[A-Za-z]{1,3}\$?\d+)(?![\w.(!:])|(?<op>[-+*/^&()]))\s*",
             RegexOptions.IgnoreCase);
 
-        /// <summary>Excel's error values (the Int32 codes a cell holds): #DIV/0!, #VALUE!, #NAME?.</summary>
-        internal const int ErrorDivZero = -2146826281, ErrorValue = -2146826273, ErrorName = -2146826259;
+        /// <summary>Excel's error values (the Int32 codes a cell holds, as Excel hands them over COM): #DIV/0!, #VALUE!, #NAME?, #N/A.</summary>
+        internal const int ErrorDivZero = -2146826281, ErrorValue = -2146826273, ErrorName = -2146826259, ErrorNA = -2146826246;
 
         /// <summary>How deep references to other formulas go before the formula counts as referring to itself.</summary>
         private const int MaxDepth = 100;

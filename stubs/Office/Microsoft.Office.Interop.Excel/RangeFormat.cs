@@ -86,10 +86,8 @@ namespace Microsoft.Office.Interop.Excel
 
         public object ClearContents()
         {
-            foreach (var area in AreaList)
-                for (int row = area.Row1; row <= area.Row2; row++)
-                    for (int column = area.Column1; column <= area.Column2; column++)
-                        Sheet.WritableCell(row, column).Enter(null);
+            foreach (var (row, column) in AllCells().ToList())
+                Sheet.WritableCell(row, column).Enter(null);
             return true;
         }
 
@@ -111,22 +109,21 @@ namespace Microsoft.Office.Interop.Excel
                 throw A1.Error("PasteSpecial method of Range class failed: the stand-in pastes the values or the notes of copied cells.");
             Sheet.ThrowIfProtected();
             Calculation.Calculate(copied);
-            var pasted = copied.AllCells().Select(c => (Row: Row1 + c.Row - copied.Row1, Column: Column1 + c.Column - copied.Column1,
-                                                        copied.Sheet.Peek(c.Row, c.Column).Constant, Note: copied.Sheet.NoteList.Find(n => n.Row == c.Row && n.Column == c.Column))).ToList();
-            foreach (var (row, column, value, note) in pasted)
+            var pasted = copied.AllCells().Select(c => (Target: (RangeClass)this[c.Row - copied.Row1 + 1, c.Column - copied.Column1 + 1], copied.Sheet.Peek(c.Row, c.Column).Constant,
+                                                        Note: new RangeClass(copied.Sheet, c.Row, c.Column, c.Row, c.Column).Comment?.Text())).ToList();
+            foreach (var (target, value, note) in pasted)
             {
                 if (paste == XlPasteType.xlPasteValues)
                 {
-                    var cell = Sheet.WritableCell(row, column);
+                    var cell = Sheet.WritableCell(target.Row1, target.Column1);
                     cell.Formula = null;
                     cell.Constant = value;
-                    Sheet.Book.App.Rtd.Entered(Sheet, row, column);
+                    Sheet.Book.App.Rtd.Entered(Sheet, target.Row1, target.Column1);
                 }
                 else if (note != null)
                 {
-                    string text = note.Text();
-                    Sheet.NoteList.RemoveAll(n => n.Row == row && n.Column == column);
-                    Sheet.NoteList.Add(new CommentClass(Sheet, row, column, text));
+                    target.ClearComments();
+                    target.AddComment(note);
                 }
             }
             return true;

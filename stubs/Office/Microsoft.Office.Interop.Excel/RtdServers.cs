@@ -16,9 +16,6 @@ namespace Microsoft.Office.Interop.Excel
 {
     internal sealed class RtdServers : IRTDUpdateEvent
     {
-        /// <summary>The value #N/A, as Excel hands it over COM.</summary>
-        private const int ErrorNA = -2146826246;
-
         private static readonly Regex RtdFormula = new Regex(@"^=RTD\((.*)\)$", RegexOptions.IgnoreCase);
         internal static readonly Regex Argument = new Regex(@"\s*(?:""((?:[^""]|"""")*)""|([^,]*))\s*(?:,|$)");
 
@@ -44,7 +41,7 @@ namespace Microsoft.Office.Interop.Excel
             var server = arguments.Length > 2 ? Server(arguments[0]) : null;
             if (server == null)
             {
-                cell.Constant = new ErrorWrapper(ErrorNA);
+                cell.Constant = new ErrorWrapper(Calculation.ErrorNA);
                 return;
             }
 

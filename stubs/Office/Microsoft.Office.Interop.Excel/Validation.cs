@@ -52,16 +52,14 @@ namespace Microsoft.Office.Interop.Excel
             _range = range;
         }
 
-        private ValidationRule Rule => _range.Sheet.Peek(_range.Row1, _range.Column1).Formats?.TryGetValue(Key, out object rule) == true && rule is ValidationRule given
-            ? given
-            : throw A1.Error("The cells have no data validation.");
+        private ValidationRule Rule => RuleOrNull ?? throw A1.Error("The cells have no data validation.");
 
         public int Type => (int)Rule.Type;
         public int AlertStyle => Rule.AlertStyle;
         public int Operator => Rule.Operator;
         public string Formula1 => Rule.Formula1;
         public string Formula2 => Rule.Formula2;
-        /// <summary>The rule's texts; a range without a rule reads them as null.</summary>
+        /// <summary>The rule of the range's first cell; null without one, whose texts read as null.</summary>
         private ValidationRule RuleOrNull => _range.Sheet.Peek(_range.Row1, _range.Column1).Formats?.TryGetValue(Key, out object rule) == true ? rule as ValidationRule : null;
 
         public string ErrorMessage { get => RuleOrNull?.ErrorMessage; set => Rule.ErrorMessage = value; }
