@@ -175,8 +175,8 @@ namespace BelreVo.Platform.Application.ICS.General.Utilities
             Contract.Requires(propertyValue != null);
 
             // Only JsonSerializationException is handled here; other exceptions reach the caller.
-            // While user class or position is known, the value must serialize to a JSON object,
-            // since a primitive or array makes JObject.Parse throw.
+            // A value that does not serialize to a JSON object, such as a primitive or array,
+            // is sent without user class or position.
             try
             {
                 string logType = InteractiveChartingProductNamePefix + eventName;
@@ -259,7 +259,11 @@ namespace BelreVo.Platform.Application.ICS.General.Utilities
                 return valueAsJsonString;
             }
 
-            var jsonObject = JObject.Parse(valueAsJsonString);
+            var jsonObject = JToken.Parse(valueAsJsonString) as JObject;
+            if (jsonObject == null)
+            {
+                return valueAsJsonString;
+            }
             // JObject.Add throws if the payload already has a UserClass or Position property.
             jsonObject.Add("UserClass", UserClass);
             jsonObject.Add("Position", Position);
