@@ -94,11 +94,12 @@ namespace BelreVo.LEO.CoiHook.Stach
 
                     _dataRows.Add(dataRow);
 
-                    // Set only when a data row is seen, so a package holding only header rows ends
-                    // with RowCount 0 while header rows stay listed.
+                    // Kept current while rows are read; set again once every row is read.
                     RowCount = _headerRows.Count + _dataRows.Count;
                 }
             }
+
+            RowCount = _headerRows.Count + _dataRows.Count;
 
             // Header rows fill the grid before data rows, whatever their order in the package.
             Values = new object[RowCount, ColCount];
