@@ -1,6 +1,7 @@
 using System;
 using System.Dynamic;
 using System.Reflection;
+using System.Runtime.ExceptionServices;
 
 namespace OMSAPIs.WelleliaInterop
 {
@@ -56,11 +57,10 @@ namespace OMSAPIs.WelleliaInterop
                         }
                         catch (Exception e)
                         {
-                            // On failure the exception message becomes the result while false
-                            // reports the call as failed.
-                            string s = e.Message;
-                            result = s;
-                            return false;
+                            // On failure the wrapped method's own exception reaches the caller.
+                            Exception inner = (e is TargetInvocationException && e.InnerException != null) ? e.InnerException : e;
+                            ExceptionDispatchInfo.Capture(inner).Throw();
+                            throw;
                         }
 
                         return true;    // done!

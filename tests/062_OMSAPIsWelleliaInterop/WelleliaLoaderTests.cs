@@ -43,7 +43,7 @@ namespace CT.API
             return new Response { Results = new object[] { new Result { Rows = rows } } };
         }
     }
-    public class OrderAPI { public string processOrders3(string xml, bool validate) { return ""<processed validate='"" + validate + ""'>"" + xml + ""</processed>""; } }
+    public class OrderAPI { public string processOrders3(string xml, bool validate) { if (xml == ""<bad/>"") throw new System.ArgumentException(""not an order list""); return ""<processed validate='"" + validate + ""'>"" + xml + ""</processed>""; } }
 }";
 
         [Fact]
@@ -64,6 +64,11 @@ namespace CT.API
             Assert.Equal(new[] { "A_FDSAUDS", "A_ACCID", "AUD1", "ACC1", "AUD2", "ACC2" }, ids);
             Assert.Equal("<processed validate='True'><orders/></processed>", retXml);
             Assert.Equal("", ordersError);
+
+            // The order service's own refusal reaches the caller, not the dynamic call's.
+            loader.LoadOrders("<bad/>", out var refusedXml, out var refusal);
+            Assert.Equal("", refusedXml);
+            Assert.Equal("not an order list", refusal);
         }
 
         [Fact]
