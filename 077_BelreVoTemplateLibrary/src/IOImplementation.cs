@@ -188,8 +188,8 @@ namespace BelreVo.TemplateLibrary
                 return true;
             }
                 
-            // Exceptions that are neither HttpRequestException nor AggregateException fall through
-            // and are swallowed here.
+            // Exceptions that are neither HttpRequestException nor AggregateException are
+            // rethrown as is.
             try
             {
                 action();
@@ -215,6 +215,10 @@ namespace BelreVo.TemplateLibrary
                             throw;
                         }
                     }
+                }
+                else
+                {
+                    throw;
                 }
             }
         }
@@ -286,6 +290,7 @@ namespace BelreVo.TemplateLibrary
                                     // Blocking on Result wraps failures in AggregateException,
                                     // which RunWithProxyHandling unwraps. A response without an
                                     // ETag header throws here before the body is copied.
+                                    response.Result.EnsureSuccessStatusCode();
                                     tempEtag = response.Result.Headers.ETag.Tag.Trim(new[] {'"'});
                                     response.Result.Content.CopyToAsync(fs).Wait();
                                 }   
