@@ -90,7 +90,7 @@ namespace BelreVo.Platform.Application.ICS.Application.BatchJobApplication {
 			MemoryStream outputStream;
 			switch(Format) {
 			case ExportFormatType.PNG:
-				outputStream = chart.CreateBitmapStream(outputSize, outputResolution);
+				outputStream = chart.CreatePngStream(outputSize, outputResolution);
 				break;
 			case ExportFormatType.GIF:
 				outputStream = chart.CreateGifStream(outputSize, outputResolution);
