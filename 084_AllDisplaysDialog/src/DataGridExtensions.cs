@@ -50,14 +50,14 @@ namespace AllDisplaysDialog
 		}
 
 		/// <summary>
-		/// Returns null if the row container still can't be generated after scrolling. An index
-		/// outside Items throws when the first lookup misses.
+		/// Returns null if the row container still can't be generated after scrolling, or if the
+		/// index is outside Items.
 		/// </summary>
 		public static DataGridRow GetRow(this DataGrid grid, int index)
 		{
 			DataGridRow row = grid.ItemContainerGenerator.ContainerFromIndex(index) as DataGridRow;
 
-			if (row == null)
+			if (row == null && index >= 0 && index < grid.Items.Count)
 			{
 				// Containers are generated lazily under virtualization, so layout is forced and
 				// the row scrolled into view before asking again.
@@ -91,8 +91,8 @@ namespace AllDisplaysDialog
 		}
 
 		/// <summary>
-		/// With no selection the index is -1, and an out-of-range index makes the row lookup throw,
-		/// not return null.
+		/// With no selection the index is -1, and an out-of-range index makes the row lookup return
+		/// null, so the cell is null too.
 		/// </summary>
 		private static DataGridCell GetCell(this DataGrid grid, int row, int column)
 		{
