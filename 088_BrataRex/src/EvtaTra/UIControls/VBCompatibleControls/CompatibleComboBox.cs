@@ -114,14 +114,14 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 			set
 			{
 				// When the value is not in Items, an editable box shows its text; a null value
-				// there throws at ToString.
+				// there clears the text.
 				if (Items.Contains(value))
 				{
 					SelectedItem = value;
 				}
 				else if (IsEditable)
 				{
-					Text = value.ToString();
+					Text = value?.ToString() ?? string.Empty;
 				}
 				else
 				{
