@@ -37,6 +37,9 @@ namespace QuickReportUI
 			if (optCompanyReport_ != null && optCompanyReport_.settings != null)
 				controllersettings_.Mode = FQLModeTools.FQLModeToWidgetMode(optCompanyReport_.settings.fqlMode);
 
+            if (optCompanyReport_ == null)
+                return;
+
             var fltparams  = new RemoteFctParams(optCompanyReport_.usefuelservice);
 
             // Companyreport alow this list of externalArguments

@@ -38,7 +38,9 @@ namespace QuickReportUI
         //##################################################################################
         void Initialize(OptEconRpt opteconrpt, InvokeMode invokeMode, string stTicker)
         {
-            // Service choice comes from the caller's options, so opteconrpt must be non-null here.
+            if (opteconrpt == null)
+                return;
+            // Service choice comes from the caller's options.
             RemoteFctParams rParams = new RemoteFctParams(opteconrpt.usefuelservice);
             AllOptEconRpt alloptecon_ = ConstituentsEcon.Fetch(stTicker, rParams);
             // The two objects are linked both ways before the view model is built, because its

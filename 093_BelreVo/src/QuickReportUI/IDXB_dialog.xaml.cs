@@ -50,6 +50,8 @@ namespace QuickReportUI
             // formulaBar.Initialize, so the bar starts in that mode.
             if (optIndexBreakdown_ != null && optIndexBreakdown_.settings != null)
                 controllersettings_.Mode = FQLModeTools.FQLModeToWidgetMode(optIndexBreakdown_.settings.fqlMode);
+            if (optIndexBreakdown_ == null)
+                return;
             RemoteFctParams remfctparam = new RemoteFctParams(optIndexBreakdown_.usefuelservice);
             formulaBar.Initialize(this,
                                controllersettings_,

@@ -39,8 +39,9 @@ namespace QuickReportUI
 				controllersettings_.Mode = FQLModeTools.FQLModeToWidgetMode(optSeriesAnalysis_.settings.fqlMode);
 			}
 
-			// From here on optSeriesAnalysis_ is dereferenced without a check, so the options
-			// object must be present.
+			if (optSeriesAnalysis_ == null)
+				return;
+
 			var param = new RemoteFctParams(optSeriesAnalysis_.usefuelservice);
 			formulaBar.Initialize(this, controllersettings_, "SA_externalArguments", new List<string>() { "currency" , "date", "sdate", "edate" }, param, "SA_referencelookup", "SA_controllersettings");
 			this.dldToCtrl.Init(optSeriesAnalysis_);

@@ -39,9 +39,6 @@ namespace QuickReportUI
         public MER_dialog()
         {
             InitializeComponent();
-            // The parameterless constructor passes nulls, but Initialize reads
-            // optminibase_.usefuelservice and optminibase_.settings without a null check, so in
-            // practice an OptMinibase is required.
             Initialize(null, null, null);
         }
 
@@ -57,6 +54,8 @@ namespace QuickReportUI
             // controllersettings_ keeps the mode it was given.
             if (optminibase_ != null && optminibase_.settings != null)
                 controllersettings_.Mode = FQLModeTools.FQLModeToWidgetMode(optminibase_.settings.fqlMode);
+            if (optminibase_ == null)
+                return;
             // Both property lookups for peer groups and the formula bar reuse these service
             // parameters, so they hit the same service type.
             BelreVo.QRLib.Service.RemoteFctParams remotefctparams = new BelreVo.QRLib.Service.RemoteFctParams(optminibase_.usefuelservice);
