@@ -1,4 +1,0 @@
-namespace BelreVo.Utilities.Office.OiRemote.Excel.Models {
-  public partial class ChartInfo : IWorkbookObject {
-  }
-}
