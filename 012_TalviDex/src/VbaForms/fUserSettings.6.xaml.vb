@@ -1,7 +1,0 @@
-Namespace VbaForms
-
-    Partial Public Class fUserSettings
-        Inherits DMVBLibB.ValidSettingCompatibleWindow
-
-    End Class
-End Namespace
