@@ -1,5 +1,6 @@
-' The FastTrack toolbar commands that Dispatcher.2 and Dispatcher.3 override: each hands on to
-' TalviDex's iGlobal (FastTrackDispatcher) under an iDMState, as the commands in DispatcherBase.vb do.
+' The FastTrack toolbar commands that Dispatcher.StyleToggles and Dispatcher.RowsAndColumns
+' override: each hands on to TalviDex's iGlobal (FastTrackDispatcher) under an iDMState, as the
+' commands in DispatcherBase.vb do.
 
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core
@@ -7,7 +8,7 @@ Imports DMVBLibB
 
 Partial Public Class DispatcherBase
 
-    ' --- overridden in Dispatcher.2.vb ---
+    ' --- overridden in Dispatcher.StyleToggles.vb ---
     Public Overridable Sub NextBookmark()
         Dim st As New iDMState
         FastTrackDispatcher.NextBookmark()
@@ -248,7 +249,7 @@ Partial Public Class DispatcherBase
         st.Dispose()
     End Sub
 
-    ' --- overridden in Dispatcher.3.vb ---
+    ' --- overridden in Dispatcher.RowsAndColumns.vb ---
     Public Overridable Sub ApplyMyColorToggle5()
         Dim st As New iDMState
         FastTrackDispatcher.ApplyLongToggle("MyColorToggle5")

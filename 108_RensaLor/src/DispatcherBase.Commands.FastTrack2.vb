@@ -1,6 +1,6 @@
-' The FastTrack commands that Dispatcher.4 and Dispatcher.5 override: each hands on to the product
-' that holds it (TalviDex's iGlobal; GaldaTro's AutoColor) under a DM state, as DispatcherBase's
-' own commands do.
+' The FastTrack commands that Dispatcher.WindowsAndTables and Dispatcher.TogglePopups override:
+' each hands on to the product that holds it (TalviDex's iGlobal; GaldaTro's AutoColor) under a DM
+' state, as DispatcherBase's own commands do.
 
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core
@@ -8,7 +8,7 @@ Imports DMVBLibB
 
 Partial Public Class DispatcherBase
 
-    ' --- overridden in Dispatcher.4.vb ---
+    ' --- overridden in Dispatcher.WindowsAndTables.vb ---
     Public Overridable Sub MaxWindowSize()
         Dim st As New iDMState
         FastTrackDispatcher.MaxWindowSize()
@@ -235,7 +235,7 @@ Partial Public Class DispatcherBase
         st.Dispose()
     End Sub
 
-    ' --- overridden in Dispatcher.5.vb ---
+    ' --- overridden in Dispatcher.TogglePopups.vb ---
     Public Overridable Sub PasteRowColInfo()
         Dim st As New iDMState
         FastTrackDispatcher.PasteRowColInfo()

@@ -1,6 +1,6 @@
-' The commands of Dispatcher.6.vb and Dispatcher.vb: each hands on to the product that holds it
-' (TalviDex through FastTrackDispatcher, TalnoNia through PresLinkDispatcher, GaldaTro and the VB
-' library directly) inside an iDMState, as the commands of DispatcherBase.vb do.
+' The commands of Dispatcher.ExportsAndCharts.vb and Dispatcher.vb: each hands on to the product
+' that holds it (TalviDex through FastTrackDispatcher, TalnoNia through PresLinkDispatcher, GaldaTro
+' and the VB library directly) inside an iDMState, as the commands of DispatcherBase.vb do.
 
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core
@@ -8,7 +8,7 @@ Imports DMVBLibB
 
 Partial Public Class DispatcherBase
 
-    ' --- overridden in Dispatcher.6.vb ---
+    ' --- overridden in Dispatcher.ExportsAndCharts.vb ---
     Public Overridable Sub UpdateMyColorToggle5Popup()
         UpdateFastTrackTogglePopup("UpdateMyColorToggle5Popup", "MyColorToggle5")
     End Sub

@@ -1,6 +1,7 @@
-' The Excel side of presentation linking (the commands Dispatcher.7, .8 and .9 override): each
-' command opens a DM state and hands on to PresLink's global object (TalnoNia's iGlobal), as the
-' PresLinkXL region of DispatcherBase.vb does; the chart tool's pastes go to its ChartTool.
+' The Excel side of presentation linking (the commands Dispatcher.ChartsAndLandmarks,
+' .OpenSources and .SendsAndColors override): each command opens a DM state and hands on to
+' PresLink's global object (TalnoNia's iGlobal), as the PresLinkXL region of DispatcherBase.vb does;
+' the chart tool's pastes go to its ChartTool.
 
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core
@@ -8,7 +9,7 @@ Imports DMVBLibB
 
 Partial Public Class DispatcherBase
 
-    ' --- overridden in Dispatcher.7.vb ---
+    ' --- overridden in Dispatcher.ChartsAndLandmarks.vb ---
     Public Overridable Sub ResizeChartToPPTPL()
         Dim st As New iDMState
         PresLinkDispatcher.ResizeChartToPPTPL()
@@ -185,7 +186,7 @@ Partial Public Class DispatcherBase
         st.Dispose()
     End Function
 
-    ' --- overridden in Dispatcher.8.vb ---
+    ' --- overridden in Dispatcher.OpenSources.vb ---
     Public Overridable Function LocateSourceRange(ByVal vFileName As String, ByVal vPath As String, ByVal vDMWksName As String, ByVal vLandmark As String, ByVal vLMFriendly As String, ByVal vAddrActual As String, ByVal vAddrAdjusted As String, ByVal vReadOnly As Boolean, ByVal vActivate As Integer, ByVal vTagIfUntagged As Boolean) As Object
         Dim st As New iDMState
         LocateSourceRange = PresLinkDispatcher.LocateSourceRangeA(vFileName, vPath, "", vDMWksName, vLandmark, vLMFriendly, vAddrActual, vAddrAdjusted, vReadOnly, vActivate, vTagIfUntagged)
@@ -339,7 +340,7 @@ Partial Public Class DispatcherBase
         st.Dispose()
     End Sub
 
-    ' --- overridden in Dispatcher.9.vb ---
+    ' --- overridden in Dispatcher.SendsAndColors.vb ---
     Public Overridable Sub ApplyStandardFont()
         Dim st As New iDMState
         PresLinkDispatcher.ApplyStandardFont()

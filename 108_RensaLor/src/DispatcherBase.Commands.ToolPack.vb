@@ -2,8 +2,9 @@ Imports Microsoft.Office.Interop
 Imports DMVBLibB
 
 ''' <summary>
-''' The modeling tool pack's commands (Dispatcher.10 and .11 run them on Excel's thread): each hands
-''' on to the tool pack (ModelingDispatcher); the window commands act on the host Excel.
+''' The modeling tool pack's commands (Dispatcher.XLinkAndToolPack and .PassThroughs run them on
+''' Excel's thread): each hands on to the tool pack (ModelingDispatcher); the window commands act on
+''' the host Excel.
 ''' </summary>
 Partial Public Class DispatcherBase
 
