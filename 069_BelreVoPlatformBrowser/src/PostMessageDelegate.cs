@@ -1,27 +1,10 @@
 namespace BelreVo.Platform.Browser
 {
     /// <summary>
-    /// Discards messages when no host application is available.
+    /// Sends a message string to the page.
     /// </summary>
-    public class NullPostMessageDelegate : PostMessageDelegate
+    public interface PostMessageDelegate
     {
-        public void Send(string message)
-        {
-        }
-    }
-
-    public class PostMessageDelegateImpl : PostMessageDelegate
-    {
-        private readonly BrowserApplicationInterface app;
-
-        public PostMessageDelegateImpl(BrowserApplicationInterface app)
-        {
-            this.app = app;
-        }
-
-        public void Send(string message)
-        {
-            app.SendBrowserMessage(message);
-        }
+        void Send(string message);
     }
 }

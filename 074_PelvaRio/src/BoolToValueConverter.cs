@@ -2,55 +2,43 @@ using System;
 using System.Globalization;
 using System.Windows;
 using System.Windows.Data;
+using System.Windows.Markup;
 
 namespace PelvaRio
 {
     /// <summary>
-    /// Yields FalseValue if any bound value is a false bool; non-bool values such as UnsetValue are
-    /// ignored, and an empty list yields TrueValue.
+    /// One-way converter that maps a bound bool to one of two values set from XAML.
     /// </summary>
-    public class MultiBoolToValueConverter<T> : IMultiValueConverter
+    public class BoolToValueConverter<T>: IValueConverter
     {
-        protected T TrueValue;
-        protected T FalseValue;
-        
-        public object Convert(object[] values, Type targetType, object parameter, CultureInfo culture)
-        {
-            foreach (var v in values)
-            {
-                if (v is bool && !(bool)v)
-                {
-                    return FalseValue;
-                }
-            }
+        public T TrueValue { get; set; }
 
-            return TrueValue;
+        public T FalseValue { get; set; }
+
+        #region IValueConverter Members
+
+        public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
+        {
+            // Anything not a bool, including null, counts as false and yields FalseValue.
+            bool realValue = false;
+            if (value is bool)
+                realValue = (bool)value;
+
+            return realValue ? TrueValue : FalseValue;
         }
 
-        /// <summary>
-        /// Used one-way only; binding back throws.
-        /// </summary>
-        public object[] ConvertBack(object value, Type[] targetType, object parameter, CultureInfo culture) { throw new NotImplementedException(); }
+        public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
+        {
+            // Only for one-way bindings; a two-way binding would throw here.
+            throw new NotImplementedException();
+        }
+
+        #endregion
     }
 
-    /// <summary>
-    /// All conditions true shows the element; any false collapses it.
-    /// </summary>
-    public class MultiBoolToVisibilityConverter : MultiBoolToValueConverter<Visibility>
-    {
-        public MultiBoolToVisibilityConverter()
-        {
-            TrueValue = Visibility.Visible;
-            FalseValue = Visibility.Collapsed;
-        }
-    }
+    public class BoolToVisibilityConverter : BoolToValueConverter<Visibility> { }
 
-    public class MultiBoolToBoolConverter : MultiBoolToValueConverter<bool>
-    {
-        public MultiBoolToBoolConverter()
-        {
-            TrueValue = true;
-            FalseValue = false;
-        }
-    }
+    public class BoolToTextConverter : BoolToValueConverter<string> { }
+
+    public class BoolToStyleConverter : BoolToValueConverter<Style> { }
 }
