@@ -1,411 +1,387 @@
 using System;
 using System.Collections.Generic;
-using System.Threading;
 using System.Windows.Threading;
 using BelreVo.TaskPane.Lib;
+using BelreVo.TaskPane.Lib.Controls;
+using BelreVo.TaskPane.Lib.Outlook;
 using BelreVo.TaskPane.Manager.Containers;
+using BelreVo.TaskPane.Manager.Controls;
+using BelreVo.TaskPane.Panes.OutlookMain;
 using BelreVo.Utilities.Atlas;
+using BelreVo.Utilities.Office;
+using BelreVo.Utilities.Office.Outlook;
 
 namespace BelreVo.TaskPane.Manager
 {
-
     /// <summary>
-    /// Monitors pane visibility and provides this information to interested parties.
+    /// Pane manager for the mail client. It routes ribbon actions to context snapshots, shows the
+    /// pane in the active window, and hides the pane when the window holding it closes.
     /// </summary>
-    public class OutlookWindowTracker
+    public class OutlookPaneManager : PaneManager
     {
-        /// <summary>
-        /// Arguments for a window closure.
-        /// </summary>
-        public class ClosureEventArgs : EventArgs
-        {
-            /// <summary>
-            /// Handle to the window that just closed.
-            /// </summary>
-            public IntPtr Handle { get; private set; }
+        private readonly OutlookPaneRelocator _paneRelocator;
+        private OutlookWindowTracker _windowTracker;
 
-            /// <summary>
-            /// Constructor.
-            /// </summary>
-            /// <param name="handle">Window handle.</param>
-            public ClosureEventArgs(IntPtr handle)
+        public int OAPageID
+        {
+            get
             {
-                this.Handle = handle;
+                // Any failure falls back to the fixed value below instead of throwing. This covers
+                // a missing current pane, a null link in the chain, or a current pane that is not
+                // an OutlookMainControl.
+                try
+                {
+                    return ((OutlookMainControl)Container.PanesControl.AllPanes.CurrentPane.Pane).OAPageID;
+                }
+                catch
+                {
+                    return 17466;
+                }
             }
         }
 
-        private readonly ISet<IntPtr> _handles;
-        private Timer _windowClosurePollTimer;
-
-        /// <summary>
-        /// Constructor.
-        /// </summary>
-        public OutlookWindowTracker()
+        internal OutlookPaneManager(bool suppressLoadOnInit) : base(suppressLoadOnInit, OutlookSidebarSettings.Language, false)
         {
-            this._handles = new HashSet<IntPtr>();
-            this._windowClosurePollTimer = null;
+            // The relocator reads Container through a delegate, so it gets whatever the base class
+            // holds at call time rather than a value captured during construction.
+            _paneRelocator = new OutlookPaneRelocator(() => this.Container, DoShowInWindow);
+            _windowTracker = new OutlookWindowTracker();
+            _windowTracker.ClosureDetected += WindowTrackerClosureDetected;
+            // Removed again in Dispose. A subscription left behind would keep this manager
+            // reachable from the connection monitor.
+            FuelService.ConnectionMonitor.AddEventHandlerAndFire(this.OnConnectionStatusChanged);
         }
 
-        /// <summary>
-        /// Raise a <see cref="ClosureDetected"/> event notification.
-        /// </summary>
-        /// <param name="args">Window closure arguments.</param>
-        private void OnClosureDetected(ClosureEventArgs args)
-        {
-            if (this.ClosureDetected != null)
-            {
-                this.ClosureDetected(this, args);
-            }
-        }
+        #region overrides and virtuals
 
-        /// <summary>
-        /// Performs the actual window closure check.
-        /// </summary>
-        private void DoCheckForWindowClosure()
+        private void OnConnectionStatusChanged(object sender, FuelService.ConnectionStatusChangedEventArgs args)
         {
             try
             {
-                // The timer can still fire after the last handle was removed; the timer stops and
-                // is cleared here so Register can create a new one.
-                if (this._handles.Count <= 0)
+                // Losing the connection skips the pending startup timed event. Exceptions are
+                // logged and not rethrown, since this runs as an event handler.
+                if (args.IsConnected == false)
                 {
-                    //This can happen when there's a lag after turning off a pane.
-                    //Essentially, the window closure handler is still calling the function
-                    //while it was already shut off.
-                    this._windowClosurePollTimer.Change(Timeout.Infinite, Timeout.Infinite);
-                    this._windowClosurePollTimer.Dispose();
-                    this._windowClosurePollTimer = null;
-                    return;
+                    TimedEvents.SkipRunningStartupEvent();
                 }
+            }
+            catch (Exception ex)
+            {
+                TPLogger.Error(ex);
+            }
+        }
 
-                IList<IntPtr> deadHandles = null;
+        protected override PaneLoaderBase GetPaneLoader()
+        {
+            return new OutlookPaneLoader();
+        }
 
-                // Dead handles are collected first because DeRegister changes _handles, which
-                // cannot happen while it is being enumerated.
-                foreach (IntPtr handle in this._handles)
+        protected override ContainerBase GetTopLevelContainer(PanesControl panesControl)
+        {
+            // The first delegate gives the active client window and the second the floating
+            // window. Each returns IntPtr.Zero when no such window exists, so zero means "none".
+            return new CustomTaskPaneContainer(
+                panesControl,
+                () =>
                 {
-                    // A handle that still exists but is hidden counts as closed too.
-                    if (!WinApi.IsWindow(handle) || !WinApi.IsWindowVisible(handle))
+                    OutlookWindowRef window = OutlookWindowDetector.GetActiveWindow(WantedComponent.ExifClient, WantedSubComponent.All);
+                    if (window == null)
                     {
-                        if (deadHandles == null)
-                        {
-                            deadHandles = new List<IntPtr>();
-                        }
-
-                        deadHandles.Add(handle);
+                        return IntPtr.Zero;
+                    }
+                    else
+                    {
+                        return window.Handle;
+                    }
+                },
+                () =>
+                {
+                    OutlookWindowRef window = OutlookWindowDetector.GetFloatingWindow();
+                    if (window == null)
+                    {
+                        return IntPtr.Zero;
+                    }
+                    else
+                    {
+                        return window.Handle;
                     }
                 }
+                );
+        }
 
-                if (deadHandles == null)
+        protected override PanesControl GetPanesControl(PaneLoaderBase loader)
+        {
+            return new PanesControl(loader, AllPanesViewModel.HeaderMode.HideForSinglePane);
+        }
+
+        protected override ModalDialog GetSettingsWindow()
+        {
+            return new OutlookSidebarSettingsDialog();
+        }
+
+        #endregion
+
+        /// <summary>
+        /// All actions except AppointmentSnapshot load the panes, time the call and initialize the
+        /// tab's service first. AppointmentSnapshot does none of these and only forwards its
+        /// parameters.
+        /// </summary>
+        protected override List<ActionIDCaller> GetActionIDCallers()
+        {
+            return new List<ActionIDCaller>
+            {
+                new ActionIDCaller("ShowInCurrentWindow", ShowInCurrentWindow, LoadFlag.Load, TimeFlag.Time, () => InitializeTab(FuelService.ServiceManager.InitializeService)),
+                new StringArgActionIDCaller("ShowAndAction", ShowAndAction, LoadFlag.Load, TimeFlag.Time, () => InitializeTab(FuelService.ServiceManager.InitializeService)),
+                new StringArgActionIDCaller("AppointmentSnapshot", AppointmentSnapshotEvent, LoadFlag.DoNotLoad, TimeFlag.DoNotTime),
+                new ActionIDCaller("AnalyzeTextOfSelection", AnalyzeTextOfSelection, LoadFlag.Load, TimeFlag.Time, () => InitializeTab(FuelService.ServiceManager.InitializeService)),
+                new ActionIDCaller("CreateNoteFromSelection", CreateNoteFromSelection, LoadFlag.Load, TimeFlag.Time, () => InitializeTab(FuelService.ServiceManager.InitializeService)),
+                new ActionIDCaller("LaunchEventCalendarInterface", LaunchEventCalendarInterface, LoadFlag.Load, TimeFlag.Time, () => InitializeTab(FuelService.ServiceManager.InitializeService)),
+                new StringArgActionIDCaller("ProcessLink", ProcessLink, LoadFlag.Load, TimeFlag.Time, () => InitializeTab(FuelService.ServiceManager.InitializeService)),
+            };
+        }
+
+        protected override string DefaultTabId => Globals.Constants.TabIdOutlookMain;
+
+        private void DoShowInWindow(IntPtr handle)
+        {
+            // While IgnoreBounceBack is set, a relocation request is dropped, so the window is not
+            // activated and the pane is not shown.
+            if (Globals.IgnoreBounceBack)
+                return;
+
+            WinApi.SetForegroundWindow(handle);
+            ShowInCurrentWindow();
+        }
+
+        protected void ShowInCurrentWindow()
+        {
+            if(!(Container is CustomTaskPaneContainer container))
+            {
+                TPLogger.Error("ShowInCurrentWindow not supported.");
+                return;
+            }
+            
+            // An out-of-scope container, or one with no selected pane, is re-shown in the current
+            // window. In every other case the call simply toggles.
+            if (!container.InScope || String.IsNullOrEmpty(container.SelectedPaneId))
+            {
+                // A pane that was already shown goes through a hide/show cycle, so
+                // OnVisibilityChanged registers the current window again. The snapshot is taken
+                // while the pane is hidden.
+                bool wasOut = !Visible;
+                if(!wasOut)
                 {
-                    return;
+                    Visible = false;
                 }
-
-                // DeRegister may dispose the timer while this runs; that is fine because this pass
-                // was already posted to the UI thread.
-                foreach (IntPtr deadHandle in deadHandles)
+                container.InScope = true;
+                Globals.OutlookApplication?.TakeContextSnapshot("ShowInCurrentWindow");
+                if(wasOut)
                 {
-                    //Stop attempting to track the window that just got closed once we do detect its doom
-                    DeRegister(deadHandle);
-                    OnClosureDetected(new ClosureEventArgs(deadHandle));
+                    ToggleVisibility();
                 }
+                else
+                {
+                    Visible = true;
+                }
+                return;
             }
-            catch (Exception e)
-            {
-                TPLogger.Error(e);
-            }
+            ToggleVisibility();
         }
 
         /// <summary>
-        /// Timer action to periodically check if a window (identified via its handle) still exists or has been closed.
-        /// 
-        /// The periodic nature is due how an MFC browser control within the pane tends spawn an un-parented window
-        /// that actually hosts the panel we're interested in.
+        /// Each ribbon handler logs and returns when no mail application is present. Otherwise it
+        /// records a context snapshot named after the action before bringing the pane forward.
         /// </summary>
-        /// <param name="state">Unused.</param>
-        private void CheckForWindowClosure(object state)
+        private void ShowAndAction(string actionType)
         {
-            //Marshal the call to the UI thread as UI object re-parenting is occurring below and we don't know the calling thread
-            //to determine if the UI object interrogations therein are thread-safe.
-            try
+            SidebarOutlookApplication outlook = Globals.OutlookApplication;
+            if (outlook == null)
             {
-                // Runs every 125 ms on a thread-pool thread; the check itself is posted to the UI
-                // thread so _handles is only read there.
-                MainThread.Post(obj => DoCheckForWindowClosure(), null);
-            }
-            catch (Exception e)
-            {
-                TPLogger.Error(e);
-            }
-        }
-
-        /// <summary>
-        /// Determines if the specified handle is being actively monitored for visibility status.
-        /// </summary>
-        /// <param name="handle">Window handle.</param>
-        /// <returns>true if the window handle is being monitored, false otherwise.</returns>        
-        public bool IsTracking(IntPtr handle)
-        {
-            return this._handles.Contains(handle);
-        }
-
-        /// <summary>
-        /// Ceases monitoring the visibility status of the specified window handle.
-        /// </summary>
-        /// <param name="handle">Window handle.</param>
-        public void DeRegister(IntPtr handle)
-        {
-            _handles.Remove(handle);
-            // The timer runs only while two or more handles are tracked; dropping below two stops
-            // polling, matching the start rule in Register.
-            if ((_windowClosurePollTimer == null) || (_handles.Count >= 2))
-            {
+                TPLogger.Error("Outlook application not present.");
                 return;
             }
 
-            _windowClosurePollTimer.Change(Timeout.Infinite, Timeout.Infinite);
-            _windowClosurePollTimer.Dispose();
-            _windowClosurePollTimer = null;
+            outlook.TakeContextSnapshot("ShowAndAction", actionType);
+            BringContainerToTheFore();
         }
 
-        /// <summary>
-        /// Tracks the visibility status for the specified window handle.
-        /// </summary>
-        /// <param name="handle">Window handle.</param>
-        public void Register(IntPtr handle)
+        private void AppointmentSnapshotEvent(string eventParams)
         {
-            if (this._handles.Contains(handle))
+            SidebarOutlookApplication outlook = Globals.OutlookApplication;
+            if (outlook == null)
             {
-                //handle is already being monitored.
+                TPLogger.Error("Can't process appointment snapshot event, Outlook application is not present.");
                 return;
             }
 
-            this._handles.Add(handle);
-
-            // Polling starts with the second handle, so a single tracked window is never polled
-            // for closure.
-            if ((this._handles.Count > 1) && (this._windowClosurePollTimer == null))
+            // Null or empty parameters are rejected here and never reach
+            // OnAppointmentSnapshotEvent.
+            if (String.IsNullOrEmpty(eventParams))
             {
-                // First check after 125 ms, then every 125 ms until stopped.
-                this._windowClosurePollTimer = new Timer(this.CheckForWindowClosure, null, 125, 125);
-            }
-        }
-
-        /// <summary>
-        /// Raised when one or more panes disappears.
-        /// </summary>
-        public event EventHandler<ClosureEventArgs> ClosureDetected;
-    }
-
-
-    /// <summary>
-    /// A stack-like container structure where each neighboring entry is unique.
-    /// </summary>
-    /// <typeparam name="T">Type of entry.</typeparam>
-    public class BounceBackStack<T>
-    {
-        private Stack<T> _stack;
-
-        /// <summary>
-        /// Indicates whether the stack is empty or not.
-        /// </summary>
-        public bool IsEmpty => _stack.Count <= 0;
-
-        /// <summary>
-        /// Number of entries in the stack.
-        /// </summary>
-        public int Count => _stack.Count;
-
-        /// <summary>
-        /// Constructor.
-        /// </summary>
-        public BounceBackStack()
-        {
-            this._stack = new Stack<T>();
-        }
-
-        /// <summary>
-        /// Add an item to the stack such that neighboring entries are different.
-        /// 
-        /// If a matching entry is located deeper in the stack, it is removed from its old position
-        /// and the item is placed on top. If the item is already on top, nothing changes.
-        /// </summary>
-        /// <param name="element">Item to add.</param>
-        public void Push(T element)
-        {
-            bool okayToPush = false;
-            // Contains and Equals use default equality for T; for IntPtr this compares handle
-            // values.
-            if (!_stack.Contains(element))
-            {
-                okayToPush = true;
-            }
-            else if (!element.Equals(_stack.Peek()))
-            {
-                // Rebuilds the stack without the element, keeping the others in order; for stack
-                // [A,B,C] with C on top, pushing A gives [B,C,A].
-                var safeStack = new Stack<T>(_stack.Count);
-                var temp = _stack.ToArray();
-                // ToArray returns top first, so walking it backwards pushes the bottom entries
-                // first and keeps the original order.
-                for (var index = temp.Length - 1; index >= 0; index--)
-                {
-                    if (!element.Equals(temp[index]))
-                    { 
-                        safeStack.Push(temp[index]);
-                    }
-                }
-                _stack = safeStack;
-                okayToPush = true;
+                TPLogger.Error("Can't process appointment snapshot event if no params provided.");
+                return;
             }
 
-            if (okayToPush)
-            {
-                this._stack.Push(element);
-            }
+            outlook.OnAppointmentSnapshotEvent(eventParams);
         }
 
-        /// <summary>
-        /// Returns but does not remove the last item from the stack.
-        /// </summary>
-        public T Peek()
+        protected override void OnVisibilityChanged(VisibilityChangedEventArgs e)
         {
-            // Throws InvalidOperationException when empty; callers check IsEmpty first.
-            return this._stack.Peek();
-        }
-
-        /// <summary>
-        /// Removes and returns the last item from the stack.
-        /// </summary>
-        /// <returns>The last item.</returns>
-        public T Pop()
-        {
-            return this._stack.Pop();
-        }
-    }
-
-    /// <summary>
-    /// A convenience object for ensuring Outlook panes only remain visible in the current window.
-    /// </summary>
-    public class OutlookPaneRelocator
-    {
-        private readonly BounceBackStack<IntPtr> _bounceBackStack;
-        private readonly Func<ContainerBase> _fetchContainerFunc;
-        private readonly Action<IntPtr> _relocatePaneAction;
-
-        /// <summary>
-        /// Constructor.
-        /// </summary>
-        /// <param name="fetchContainerFunc">Function that retrieves a valid <see cref="ContainerBase"/> instance.</param>
-        /// <param name="relocatePaneAction">Action invoked when a pane visibility matches its desired state but needs to be relocated to the current window.</param>
-        public OutlookPaneRelocator(Func<ContainerBase> fetchContainerFunc, Action<IntPtr> relocatePaneAction)
-        {
-            this._fetchContainerFunc = fetchContainerFunc;
-            this._relocatePaneAction = relocatePaneAction;
-            this._bounceBackStack = new BounceBackStack<IntPtr>();
-        }
-
-        /// <summary>
-        /// Called when we receive notification of visibility change for the monitored pane.
-        /// </summary>
-        /// <param name="handle">Pane handle.</param>
-        /// <param name="paneIsVisible">Indicates whether the pane is visible or not. True if visible, false otherwise.</param>
-        public void VisibilityChange(IntPtr handle, bool paneIsVisible)
-        {
-            if (paneIsVisible)
-            {
-                // Each newly visible window goes on top, so the top is the most recently shown
-                // one.
-                this._bounceBackStack.Push(handle);
-            }
-            else
-            {
-                if (!this._bounceBackStack.IsEmpty)
-                {
-                    // Deferred to application idle so the active window has settled before the
-                    // check runs.
-                    SidebarUtilities.InvokeOnDispatcher(this.CheckForBounceBack, DispatcherPriority.ApplicationIdle);
-                }
-            }
-        }
-
-        /// <summary>
-        /// Checks if a previously visible pane has been closed and should be brought back to view on the current window (one that's being interacted with).
-        /// </summary>
-        private void CheckForBounceBack()
-        {
+            // Order matters. On show, the relocator and tracker learn the active window before the
+            // base handler runs. On hide, the relocator is told only after the base handler runs.
+            // Registering the window lets WindowTrackerClosureDetected hide the pane when that
+            // window closes.
             try
             {
-                if (this._bounceBackStack.IsEmpty)
+                if (e.Visible == false)
                 {
-                    return;
+                    TimedEvents.SkipRunningStartupEvent();
+                }
+                
+                OutlookWindowRef window = OutlookWindowDetector.GetActiveWindow(WantedComponent.ExifClient, WantedSubComponent.All);
+                if (window != null && e.Visible)
+                {
+                    _paneRelocator.VisibilityChange(window.Handle, true);
+                    _windowTracker.Register(window.Handle);
                 }
 
-                // Only a CustomTaskPaneContainer exposes the active window handle; other
-                // containers skip relocation.
-                var customContainer = _fetchContainerFunc() as CustomTaskPaneContainer;
-                if (customContainer == null)
+                base.OnVisibilityChanged(e);
+
+                if (window != null && !e.Visible)
                 {
-                    return;
-                }
-
-                IntPtr activeHandle = customContainer.ActiveWindowHandle;
-                if (WinApi.IsWindowVisible(activeHandle))
-                {
-                    // The pane was probably closed because the handle associated with its window became invalid.
-                    // At this point, we believe we still have a valid active handle associated with the top of the
-                    // stack. This could arise in response to a closure from a pane that previously had the top-of stack
-                    // and the two handles are the same. In this case, we clean up the stack overly aggressively as there is
-                    // no guarantee that the handle at the top of the stack is associated with a (recently) open pane.
-                    // If we encounter such a pane, the loop below will eventually clean them up.
-                    // regardless, the handle at the top of the bouncing stack is now identified as actively visible so
-                    // it's no longer in jeopardy of being closed.
-
-                    if (!customContainer.Visible && (activeHandle == this._bounceBackStack.Peek()))
-                    {
-                        this._bounceBackStack.Pop();
-                    }
-
-                    // Nothing else to do.
-                    return;
-                }
-
-                // It is possible that the active handle (window) differs from the window where the closure occurred.
-                // We check if the top of the stack is alive. The fundamental assumption here is that the active
-                // handle could be a floating window managed by the task pane host as opposed to a foreground
-                // window like the excel or outlook window.
-                while (!this._bounceBackStack.IsEmpty)
-                {
-                    activeHandle = this._bounceBackStack.Peek();
-                    // Minimized windows are also discarded, so a pane is never moved into an
-                    // iconic window.
-                    if (!WinApi.IsWindow(activeHandle) || !WinApi.IsWindowVisible(activeHandle) || WinApi.IsIconic(activeHandle))
-                    {
-                        //The pane `activeHandle` references (actually just referenced since technically not an ambiguous handle) has been closed,
-                        //but the stack entry never got updated.
-                        this._bounceBackStack.Pop();
-
-                        // Continue the loop.
-                        continue;
-                    }
-
-                    // found a window to bounce back to, break out of the loop.
-                    break;
-                }
-
-                // If the loop emptied the stack, no live window remains and the pane is left
-                // closed.
-                if (!_bounceBackStack.IsEmpty)
-                {
-                    // activeHandle now holds the top live entry found by the loop; relocation is
-                    // deferred again to idle time.
-                    SidebarUtilities.InvokeOnDispatcher(() => this._relocatePaneAction(activeHandle), DispatcherPriority.ApplicationIdle);
+                    _paneRelocator.VisibilityChange(window.Handle, false);
                 }
             }
-            catch (Exception e)
+            catch (Exception ex)
             {
-                TPLogger.Error(e);
+                TPLogger.Error(ex);
             }
         }
+
+        /// <summary>
+        /// Callers must have checked Globals.OutlookApplication for null. A minimized window is
+        /// restored first, because bringing it to the foreground alone leaves it minimized.
+        /// </summary>
+        private void BringOutlookToTheFore()
+        {
+            IntPtr windowHandle = Globals.OutlookApplication.Hwnd;
+            if (WinApi.IsIconic(windowHandle))
+            {
+                WinApi.ShowWindow(windowHandle, WinApi.ShowWindowCmd.SW_RESTORE);
+            }
+
+            WinApi.SetForegroundWindow(windowHandle);
+            WinApi.SetFocus(windowHandle);
+        }
+
+        /// <summary>
+        /// A hidden pane is shown and nothing more happens. A visible but out-of-scope pane is
+        /// hidden, marked in scope and shown again, so it moves to the current window. A visible
+        /// in-scope pane is left as is.
+        /// </summary>
+        private void BringContainerToTheFore()
+        {
+            if (!Visible)
+            {
+                ToggleVisibility();
+                return;
+            }
+
+            if ((Container is CustomTaskPaneContainer customContainer) && (customContainer.InScope == false))
+            {
+                Visible = false;
+                customContainer.InScope = true;
+                Visible = true;
+            }
+        }
+
+        private void AnalyzeTextOfSelection()
+        {
+            SidebarOutlookApplication outlook = Globals.OutlookApplication;
+            if (outlook == null)
+            {
+                TPLogger.Error("Outlook application not present.");
+                return;
+            }
+
+            outlook.TakeContextSnapshot("AnalyzeTextOfSelection");
+            BringContainerToTheFore();
+        }
+
+        private void ProcessLink(string url)
+        {
+            SidebarOutlookApplication outlook = Globals.OutlookApplication;
+            if (outlook == null)
+            {
+                TPLogger.Error("Outlook application not present.");
+                return;
+            }
+
+            outlook.TakeContextSnapshot("ProcessLink", url);
+            // Only link processing also brings the main window forward before the pane.
+            BringOutlookToTheFore();
+            BringContainerToTheFore();
+        }
+
+        private void LaunchEventCalendarInterface()
+        {
+            SidebarOutlookApplication outlook = Globals.OutlookApplication;
+            if (outlook == null)
+            {
+                TPLogger.Error("Outlook application not present.");
+                return;
+            }
+
+            outlook.TakeContextSnapshot("LaunchEventCalendarInterface");
+            BringContainerToTheFore();
+        }
+
+        private void CreateNoteFromSelection()
+        {
+            SidebarOutlookApplication outlook = Globals.OutlookApplication;
+            if (outlook == null)
+            {
+                TPLogger.Error("Outlook application not present.");
+                return;
+            }
+
+            outlook.TakeContextSnapshot("CreateNoteFromSelection");
+            BringContainerToTheFore();
+        }
+
+        private void WindowTrackerClosureDetected(object sender, OutlookWindowTracker.ClosureEventArgs eventArgs)
+        {
+            // Closures of windows other than the one holding the pane are ignored.
+            if (!(Container is CustomTaskPaneContainer container))
+                return;
+
+            if (eventArgs.Handle != container.ActiveWindowHandle)
+                return;
+
+            // The hide runs at ApplicationIdle. IsDisposed and Visible are checked again at that
+            // point, because either may change between detection and execution.
+            SidebarUtilities.InvokeOnDispatcher(() =>
+            {
+                if (!IsDisposed && Visible)
+                    Visible = false;
+            }, DispatcherPriority.ApplicationIdle);
+        }
+
+        #region IDisposable
+
+        public override void Dispose()
+        {
+            // Nulling the tracker makes a repeated Dispose skip the unsubscription.
+            if (_windowTracker != null)
+            {
+                _windowTracker.ClosureDetected -= WindowTrackerClosureDetected;
+                _windowTracker = null;
+            }
+
+            FuelService.ConnectionMonitor.ConnectionStatusChanged -= this.OnConnectionStatusChanged;
+            base.Dispose();
+        }
+
+        #endregion
     }
 }

@@ -1,297 +1,148 @@
-using System.ComponentModel;
 using BelreVo.Interop.DataService;
 using BelreVo.Utilities.Atlas;
-using Google.Protobuf.Collections;
-using Google.Protobuf.WellKnownTypes;
 using Newtonsoft.Json;
-using Newtonsoft.Json.Linq;
 using System;
+using System.Collections.Generic;
+using System.Data;
 using System.Globalization;
+
 using System.Linq;
-using Type = System.Type;
+using System.Text;
+
+using IExecutor = BelreVo.Interop.DataService.IExecutor;
 
 namespace BelreVo.LEO.CoiHook.Fql
 {
-    /// <summary>
-    /// Wraps formula and response
-    /// </summary>
-    internal class PipeFqlResponse
-    {
-        public PipeFqlResponse(FdsFormula formula, IFqlResponse response)
-        {
-            Formula = formula;
-            Response = response;
-        }
+	/// <summary>
+	/// Sends =FDS requests through BelreVo's DataService PIPE.
+	/// </summary>
+	internal class BasePipeFqlApi
+	{
+		protected PipeFqlSession _session;
 
-        public FdsFormula Formula { get; private set; }
+		protected readonly IExecutor _executor = new ExecutorClass();
 
-        public IFqlResponse Response { get; private set; }
-    }
+		/// <summary>
+		/// The DataService Interop uses the BelreVo Connection Center.
+		/// <para>
+		/// If this is the first time using the DataService Interop, it may trigger
+		/// BelreVo Connection Center to try and authenticate a user, which pops
+		/// up a window and could cancel the save/load operation. Manually calling
+		/// GetOnline() before a save or load will authenticate the user properly. 
+		/// </para>
+		/// </summary>
+		public bool GetOnline()
+		{
+			try
+			{
+				IResponse response;
+				// The formula has an empty name and the text "1", so the session is tied to a
+				// request that holds one formula.
+				return RefreshSession(new FdsFormula("", "1", null), out response);
+			}
+			catch (Exception ex)
+			{
+				// Any failure while connecting, including a cancelled sign-in window, is logged
+				// and reported as being offline, never thrown.
+				BelreVo.Utilities.Atlas.Log.Error("Error getting online", ex);
+				return false;
+			}
+		}
 
-    internal class FqlJsonConverter : JsonConverter
-    {
+		/// <summary>
+		/// Creates a request to FQL Server
+		/// </summary>
+		protected IRequest CreateRequest(IEnumerable<FdsFormula> formulas, bool allowResync = false)
+		{
+			IRequest req = _executor.CreateRequest("equalsfdsfql", "");
+			req.SetParameter(ParameterType_t.PARAMTYPE_HEADER, "STRING_NA", "true");
+			req.SetParameter(ParameterType_t.PARAMTYPE_HEADER, "APP", "DATA_REQUEST_STREAM");
+			req.SetParameter(ParameterType_t.PARAMTYPE_HEADER, "PRESERVE_ORDER", "");
+			req.SetParameter(ParameterType_t.PARAMTYPE_HEADER, "FQL_REPORT_STATUS", "");
+			req.SetParameter(ParameterType_t.PARAMTYPE_HEADER, "ATTRIBUTES", "links");
 
-        private const string StringNa = "@NA";
-        public override bool CanWrite { get { return false; } }
+			// Formulas that fail quote validation are dropped here, so the server can receive
+			// fewer expressions than were passed in.
+			req.SetParameter(ParameterType_t.PARAMTYPE_HEADER, "SYMBOL_EXPRS", CreateQueryParameter(formulas));
+			req.SetParameter(ParameterType_t.PARAMTYPE_HEADER, "CODEPAGE", Convert.ToString(WinApi.GetACP(), CultureInfo.InvariantCulture));
 
-        public override void WriteJson(JsonWriter writer, object value, JsonSerializer serializer)
-        {
-            throw new NotSupportedException();
-        }
+			// The three values are milliseconds handed to the DataService library's long-running
+			// request support.
+			req.EnableLongRunningRequest(3000, 15000, 30000);
+			req.SetAllowResync(allowResync);
 
-        public override bool CanConvert(Type objectType)
-        {
-            return (objectType == typeof(PipeFqlResponse) || objectType == typeof(object));
-        }
+			return req;
+		}
 
-        public override object ReadJson(JsonReader reader, Type objectType, object existingValue, JsonSerializer serializer)
-        {
-            if (objectType == typeof(PipeFqlResponse))
-            {
-                return CreateFqlResult(reader, serializer);
-            }
+		/// <summary>
+		/// Aggregates a sequence of queries into a string that we can send in the
+		/// SYMBOL_EXPRS header portion of the request.
+		/// </summary>
+		private static string CreateQueryParameter(IEnumerable<FdsFormula> formulas)
+		{
+			// Each valid query key is followed by ";;", so two keys a and b become "a;;b;;", and
+			// an empty or fully rejected list gives "".
+			return string.Concat(formulas
+				.Select(formula => formula.QueryKey)
+				.Where(FqlSyntaxValidation.IsValid)
+				.Aggregate(new StringBuilder(), (builder, s) => builder.Append($"{s};;")));
+		}
 
-            // reader.Value is null for tokens such as JSON null or arrays, so ToString would throw
-            // on them.
-            if (string.Equals(reader.Value.ToString(), StringNa, StringComparison.OrdinalIgnoreCase))
-            {
-                return null;
-            }
+		/// <summary>
+		/// Checks if we have an open session with FQL Server otherwise it creates a new session with FQL server.
+		/// If for some reason our session gets invalidated forex when we go offline we will undergo resync
+		/// </summary>
+		protected bool RefreshSession(FdsFormula formula, out IResponse response)
+		{
+			try
+			{
+				// N.B. we need to have a single formula in our request before establishing the
+				// session with DataService so that the session is properly tied to LEO.
+				IRequest request = CreateRequest(new [] { formula }, true);
 
-            return reader.Value;
-        }
+				// The first call only creates the session and does not check its state.
+				if (_session == null)
+				{
+					_session = new PipeFqlSession(_executor, request);
+					return true;
+				}
 
-        private PipeFqlResponse CreateFqlResult(JsonReader reader, JsonSerializer serializer)
-        {
-            JObject response = JObject.Load(reader);
-            var formula = new FdsFormula(response.Value<string>("$symbol"), response.Value<string>("$expression"), null);
-
-            // Any non-zero error code gives an error response without reading the value.
-            var error = response.Value<int>("$error");
-            if (error != 0)
-            {
-                return new PipeFqlResponse(formula, new FqlError());
-            }
-
-            var result = GetValue(response, serializer);
-            var links = GetLinks(response, result, serializer);
-
-            // Links must match the value shape exactly; a mismatch is logged and returned as an
-            // error.
-            if (links != null && (result.GetLength(0) != links.GetLength(0) || result.GetLength(1) != links.GetLength(1)))
-            {
-                Log.Error($"Value dimensions of [{result.GetLength(0)},{result.GetLength(1)}] do not match links dimensions of [{links.GetLength(0)},{links.GetLength(1)}] " +
-                   $"for query {formula.QueryKey}");
-
-                return new PipeFqlResponse(formula, new FqlError());
-            }
-
-            // Values and links are collapsed by the value's shape, so both end up as a scalar, a
-            // 1-D array or the 2-D grid together.
-            var collapsedResult = ArrayResizing.CoCollapse(result, links);
-
-            return new PipeFqlResponse(formula, new FqlResponse(collapsedResult.Item1, collapsedResult.Item2));
-        }
-
-        private object[,] GetValue(JToken response, JsonSerializer serializer)
-        {
-            return response["$value"].ToObject<object[][]>(serializer).MakeSquareObject();
-        }
-
-        private static object[,] GetLinks(JToken response, object[,] result, JsonSerializer serializer)
-        {
-            var linksToken = response["$value.links"];
-            // Links are padded to the value's column count, not their own widest row.
-            return linksToken?.ToObject<string[][]>(serializer).MakeSquareObject(result);
-        }
-    }
-
-
-    internal static class ArrayResizing
-    {
-
-        /// <summary>
-        /// A 1x1 shape gives the single cell, 1xN or Nx1 gives a 1-D array, anything else is
-        /// returned as-is. Input must be at least as large as sizeMatch.
-        /// </summary>
-        public static object Collapse(this object[,] input, object[,] sizeMatch)
-        {
-            if (input == null)
-            {
-                return null;
-            }
-
-            int sizeMatchRows = sizeMatch.GetLength(0);
-            int sizeMatchCols = sizeMatch.GetLength(1);
-
-            if (sizeMatchRows == 1 && sizeMatchCols == 1)
-            {
-                return input[0, 0];
-            }
-
-            if (sizeMatchRows == 1)
-            {
-                object[] result = new object[sizeMatchCols];
-                for (int col = 0; col < sizeMatchCols; col++)
-                {
-                    result[col] = input[0, col];
-                }
-
-                return result;
-            }
-
-            if (sizeMatchCols == 1)
-            {
-                object[] result = new object[sizeMatchRows];
-                for (int row = 0; row < sizeMatchRows; row++)
-                {
-                    result[row] = input[row, 0];
-                }
-                return result;
-            }
-
-            return input;
-        }
-
-        public static object Collapse(this object[,] input)
-        {
-            return Collapse(input, input);
-        }
-
-        public static Tuple<object, object> CoCollapse(object[,] mainInput, object[,] secondaryInput)
-        {
-            var collapsed = Collapse(mainInput);
-            return Tuple.Create(
-                collapsed,
-                Collapse(secondaryInput, mainInput));
-        }
-
-        private static object[,] MakeSquareObject<T>(this T[][] input, int cols)
-        {
-            if (input == null)
-            {
-                return null;
-            }
-            // Ragged rows are padded with null; a null row stays all null. A row longer than cols
-            // throws.
-            var output = new object[input.Length, cols];
-
-            for (int i = 0; i < input.Length; i++)
-            {
-                T[] array = input[i];
-                if (array == null)
-                {
-                    continue;
-                }
-
-                for (int j = 0; j < array.Length; j++)
-                {
-                    output[i, j] = array[j];
-                }
-            }
-
-            return output;
-        }
-
-        public static object[,] MakeSquareObject<T>(this T[][] input, object[,] colsMatch)
-        {
-            return MakeSquareObject(input, colsMatch.GetLength(1));
-        }
-
-        public static object[,] MakeSquareObject<T>(this T[][] input)
-        {
-            if (input == null)
-            {
-                return null;
-            }
-            // The trailing 0 keeps Max from throwing when all rows are null or there are none.
-            var colMaxEnumerable = input.Where(column => column != null).Select(column => column.Length).Concat(new int[] { 0 });
-            int columns = colMaxEnumerable.Max();
-            return MakeSquareObject(input, columns);
-        }
-
-
-
-    }
-
-    class FqlResponseException : Exception
-    {
-        public FqlResponseException(BelreVo.Interop.DataService.IResponse response)
-            : base(string.Format(CultureInfo.InvariantCulture, "FQL response code is {0} with status {1}", response.StatusCode, response.StatusText))
-        {
-        }
-    }
-
-    class PipeFqlSession
-    {
-        private readonly string _sessionId;
-        public BelreVo.Interop.DataService.IResponse LastResponse { get; private set; }
-
-        public enum State
-        {
-            [Description("The session still has valid state")]
-            Valid,
-            [Description("The session's state cannot be read, possible because of expiration")]
-            Invalid,
-            [Description("The session's state is unknown because the request failed for some other reason")]
-            Unknown
-        }
-
-        private const string InvalidStateMessage = @"SERVICE CANNOT READ/SET FQL STATE";
-
-        /// <summary>
-        /// Backed by a registry value, read on each use; defaults to false.
-        /// </summary>
-        private bool _useLegacyFqlStateCheck
-        {
-            get => RegistryHelper.GetRegistryBoolSetting("Excel Link", "UseLegacyFqlStateCheck", false);
-            set => RegistryHelper.SetRegistryBoolSetting("Excel Link", "UseLegacyFqlStateCheck", value);
-        }
-
-        public PipeFqlSession(BelreVo.Interop.DataService.IExecutor executor, BelreVo.Interop.DataService.IRequest request)
-        {
-            LastResponse = executor.Execute(request);
-            if (LastResponse.RequestSucceeded())
-            {
-                // The state ID header read here is sent back on later requests by AddSessionId.
-                _sessionId = LastResponse.GetHeaderValue("X-Fql-Service-State-Id");
-            }
-            else
-            {
-                throw new FqlResponseException(LastResponse);
-            }
-        }
-
-        public void AddSessionId(BelreVo.Interop.DataService.IRequest request)
-        {
-            request.SetParameter(ParameterType_t.e_POST_BODY, "FQL_STATE_ID", _sessionId);
-        }
-
-        public State CheckState(BelreVo.Interop.DataService.IExecutor executor, BelreVo.Interop.DataService.IRequest request)
-        {
-            AddSessionId(request);
-            LastResponse = executor.Execute(request);
-
-            if (LastResponse.RequestSucceeded())
-            {
-                return State.Valid;
-            }
-
-            Log.Warn(string.Format(CultureInfo.InvariantCulture, "CheckState did not succeed, FQL response code is {0} with status {1}", LastResponse.StatusCode, LastResponse.StatusText));
-            // The legacy check tells expiry by the exact status text; otherwise a 404 means the
-            // state is gone. Any other failure is Unknown.
-            if (_useLegacyFqlStateCheck)
-            {
-                return LastResponse.StatusText == InvalidStateMessage
-                      ? State.Invalid
-                      : State.Unknown;
-            }
-
-            return LastResponse.StatusCode == 404
-                ? State.Invalid
-                : State.Unknown;
-        }
-
-
-    }
+				// SessionID and other required header values have been
+				// successfully negotiated at this point.
+				var status = _session.CheckState(_executor, request);
+				switch (status)
+				{
+					case PipeFqlSession.State.Valid:
+						return true;
+					// The replacement request is built without resync, so a second resync attempt
+					// is never made.
+					case PipeFqlSession.State.Invalid:
+						// In this case we want to re-send the request, this time without resync.
+						// If we allow resync a second time the user will see that weird banner that
+						// says "failed session resynchronization".
+						request = CreateRequest(new [] { formula });
+						_session = new PipeFqlSession(_executor, request);
+						return true;
+					case PipeFqlSession.State.Unknown:
+						Utilities.Atlas.Log.Warn("Unhandled status code encountered, unable to re-establish the connection");
+						return false;
+					default:
+						// This is raised outside the catch below, which only handles
+						// FqlResponseException, so it reaches the caller.
+						throw new Exception("Unknown session state encountered: " + status);
+				}
+			}
+			catch (FqlResponseException ex)
+			{
+				Utilities.Atlas.Log.Error("Could not get create a new FQL session", ex);
+				return false;
+			}
+			finally
+			{
+				// This runs on every path, including an exception, so response always reflects
+				// whatever session exists, or null if none does.
+				response = _session == null ? null : _session.LastResponse;
+			}
+		}
+	}
 }

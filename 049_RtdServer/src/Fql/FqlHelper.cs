@@ -1,136 +1,91 @@
+using BelreVo.Utilities.Atlas;
 using System;
-using System.Threading;
+using System.Collections.Concurrent;
 
 namespace RtdServer.Fql
 {
-	public class FqlUpdateEventArgs : EventArgs
-	{
-		public FqlUpdateEventArgs(IFqlResponse response)
-		{
-			Response = response;
-		}
+    /// <summary>
+    /// This class keeps track of the objects that need FQL updates. Subscribing and unsubscribing from an 
+    /// FQL subscription update the set of FQL requests to send.  The Core RtdServer class will periodically
+    /// call to refresh the set of FQL requests down to the lowest level concrete FQL class.
+    /// </summary>
+    public abstract class FqlHelper : IFqlHelper
+    {
+        /// <summary>
+        /// Keys act as a set of live subscriptions; the byte value is never read, so a concurrent
+        /// dictionary gives thread-safe add and remove without a separate lock.
+        /// </summary>
+        private readonly ConcurrentDictionary<IFqlSubscription, byte> _refreshList =
+            new ConcurrentDictionary<IFqlSubscription, byte>();
+        private const byte DummyValue = 0; // The concurrent dictionary doesn't have a set, so this is a hack.
+        private DateTimeOffset _refreshTimeStamp = DateTimeOffset.UtcNow;
 
-		public IFqlResponse Response { get; private set; }
-	}
+        public abstract void MakeAsyncFqlRequest(IFqlSubscription request);
 
-	public abstract class FqlResponse : IFqlResponse
-	{
-		protected FqlResponse(object result)
-		{
-			Result = result;
-		}
-		
-		public object Result { get; private set; }
+        public void Dispose()
+        {
+            Dispose(true);
+            GC.SuppressFinalize(this);
+        }
 
-		public abstract bool IsNa { get; }
-	}
+        protected virtual void Dispose(bool disposing)
+        {
+            // Do nothing.
+        }
 
-	/// <summary>
-	/// Pending becomes Done or Canceled exactly once; the lock makes completion and cancellation
-	/// race safely.
-	/// </summary>
-	public class FqlRequest : IFqlRequest
-	{
-		enum State
-		{
-			Pending,
-			Done,
-			Canceled,
-		}
+        public void AddToRefreshList(IFqlSubscription subscription)
+        {
+            // TryAdd ignores a subscription that is already present, so adding twice does not
+            // double its refreshes.
+            _refreshList.TryAdd(subscription, DummyValue);
 
-		CancellationTokenRegistration _cancelCallback;
-		readonly Action<IFqlResponse> _resultCallback;
-		State _state;
-		readonly object _lock = new object();
-		
-		public FqlRequest(CancellationToken cancelToken, Action<IFqlResponse> resultCallback)
-		{
-			_state = State.Pending;
-			// If the token is already canceled, Register runs Cancel at once, leaving the request
-			// canceled from the start.
-			_cancelCallback = cancelToken.Register(Cancel);
-			_resultCallback = resultCallback;
-		}
+            // When the underlying client object unsubscribes, it should not receive any more FQL updates in order to
+            // not build up stale FQL responses in memory. Hence, remove it from the list.
+            subscription.CancelToken.Register(() =>
+                                                  {
+                                                      byte unusedVariable;
+                                                      // The removed value is discarded; only the key
+                                                      // matters.
+                                                      _refreshList.TryRemove(subscription, out unusedVariable);
+                                                  });
+        }
 
-		public void Dispose()
-		{
-			_cancelCallback.Dispose();
-		}
+        /// <summary>
+        /// Called by the Core RtdServer class to update all registered clients in the FQL Refresh List
+        /// </summary>
+        public void RefreshFqlTopicsIfRequired()
+        {
+            var now = DateTimeOffset.UtcNow;
+            // Callers may invoke this as often as they like; work happens at most once per
+            // FqlFetchInterval.
+            if (!IsItTimeToRefreshFql(now)) return;
 
-		public bool Done { 
-			get { lock (_lock) { return _state == State.Done; } }
-		}
+            Log.Info("Performing FQL update because " + Constants.FqlFetchInterval + " has elapsed");
+            // The timestamp is set before refreshing, so a slow or throwing Refresh does not cause
+            // an immediate retry on the next call.
+            _refreshTimeStamp = now;
+            // Enumerating a ConcurrentDictionary tolerates concurrent adds and removes, so a
+            // cancellation mid-loop does not throw here.
+            foreach (var pair in _refreshList)
+            {
+                pair.Key.Refresh();
+            }
+        }
 
-		public bool Canceled {
-			get { lock (_lock) { return _state == State.Canceled; } }
-		}
+        #region IFqlSubscriptionFactory Overrides
+        public IFqlSubscription MakeSubscription(string ticker, string query)
+        {
+            return new FqlSubscription(ticker, query, this);
+        }
+        #endregion
 
-		public void SetResult(IFqlResponse result)
-		{
-			lock (_lock)
-			{
-				if (_state == State.Pending)
-				{
-					_state = State.Done;
-					// The callback runs inside the lock, so a cancel waits until subscribers have
-					// handled the result.
-					_resultCallback(result);
-				}
-			}
-		}
-
-		void Cancel()
-		{
-			lock (_lock)
-			{
-				if (_state == State.Pending)
-					_state = State.Canceled;
-			}
-		}
-	}
-
-	public class FqlSubscription : IFqlSubscription
-	{
-		readonly IFqlRequester _fqlHelper;
-		readonly CancellationTokenSource _cts = new CancellationTokenSource();
-
-		public FqlSubscription(string ticker, string query, IFqlRequester fqlHelper)
-		{
-			Ticker = ticker;
-			Query = query;
-			_fqlHelper = fqlHelper;
-			// The constructor registers itself with the requester before the Update event has any
-			// handlers.
-			_fqlHelper.AddToRefreshList(this);
-		}
-		
-		public void Dispose()
-		{
-			// Canceling the token cancels every request still pending for this subscription.
-			_cts.Cancel();
-		}
-
-		public string Ticker { get; private set; }
-
-		public string Query { get; private set; }
-
-		public CancellationToken CancelToken { get { return _cts.Token; } }
-
-		public void Refresh()
-		{
-			_fqlHelper.MakeAsyncFqlRequest(this);
-		}
-
-		public event EventHandler<FqlUpdateEventArgs> Update;
-
-		public void OnResponseReceived(IFqlResponse response)
-		{
-			OnUpdate(new FqlUpdateEventArgs(response));
-		}
-
-		protected virtual void OnUpdate(FqlUpdateEventArgs args)
-		{
-			Update.Raise(this, args);
-		}
-	}
+        #region Private Methods
+        private bool IsItTimeToRefreshFql(DateTimeOffset utcNow)
+        {
+            // Strictly greater: a call exactly one interval after the last refresh does not
+            // refresh yet.
+            return (utcNow - _refreshTimeStamp) > Constants.FqlFetchInterval;
+        }
+        #endregion
+    }
 }

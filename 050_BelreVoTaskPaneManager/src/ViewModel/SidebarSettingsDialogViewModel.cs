@@ -1,255 +1,269 @@
-using System;
-using System.Collections.ObjectModel;
-using System.ComponentModel;
-using System.Drawing;
-using System.Globalization;
-using System.Linq;
-using System.Reflection;
-using System.Resources;
 using BelreVo.TaskPane.Lib;
+using BelreVo.TaskPane.Manager.Settings;
+using BelreVo.TaskPane.Popout;
 using BelreVo.Utilities.Atlas;
+using System;
+using System.Globalization;
+using System.Windows.Input;
 
-namespace BelreVo.TaskPane.Manager.ViewModel;
-
-/// <summary>
-/// View model class for a single sidebar setting
-/// </summary>
-public class SettingItemViewModel : ViewModelBase
+namespace BelreVo.TaskPane.Manager.ViewModel
 {
-    public string Display { get; set; }
+	/// <summary>
+	/// MVVM Sidebar View Model that is used as the DataContext
+	/// for the SidebarSettingsWindow object.
+	/// </summary>
+	public class SidebarSettingsDialogViewModel : ViewModelBase
+	{
+		private readonly BelreVo.Utilities.Atlas.Settings.IAtlasSettingsClient _settingsClient;
 
-    private bool _isVisible = true;
+		/// <summary>
+		/// Built once per process and shared by all dialogs; a failed construction is logged and
+		/// cached as null, and callers then fall back to defaults.
+		/// </summary>
+		private static readonly System.Lazy<IPaneOrderSettings> _paneOrderSettings = new System.Lazy<IPaneOrderSettings>(() =>
+		{
+			try
+			{
+				return new PaneOrderSettings();
+			}
+			catch (Exception ex)
+			{
+				TPLogger.Error(ex);
+				return null;
+			}
+		});
 
-    public bool IsVisible
-    {
-        get
-        {
-            return _isVisible;
-        }
-        set
-        {
-            if (value != _isVisible)
-            {
-                _isVisible = value;
-                OnPropertyChanged("IsVisible");
-            }
-        }
-    }
+		private static IPaneOrderSettings PaneOrderSettings => _paneOrderSettings.Value;
 
-    public SettingItemViewModel(string displayItem)
-    {
-        Display = displayItem;
-    }
-}
+		private bool _allowDragAndDropTabs;
+		private readonly bool _isInHouse = AtlasProductValidity.IsInhouseUser;
+		private ICommand _setFocusColor;
+		private ICommand _okCommand;
+		private ICommand _clearPopStateCommand;
 
-public class ComboBoxSettingViewModel : ViewModelBase
-{
-    /// <summary>
-    /// -1 stands for no selection, as WPF selectors use it.
-    /// </summary>
-    private const int InvalidComboBoxIndex = -1;
-    
-    private int _selectedComboBoxIndex = InvalidComboBoxIndex;
 
-    protected static readonly ResourceManager TaskPaneResourceManager = new ResourceManager("BelreVo.TaskPane.Manager.Properties.Resources", Assembly.GetExecutingAssembly());
-    private readonly int _savedSelectedIndex = InvalidComboBoxIndex;
+		/// <summary>
+		/// Initializes a new instance of the SidebarSettingsViewModel class.
+		/// </summary>
+		public SidebarSettingsDialogViewModel()
+		{
+			// Drag and drop defaults to allowed when the tab order settings could not be created.
+			AllowDragAndDropTabs = PaneOrderSettings?.GetAllowDragAndDropTabsSetting() ?? true;
+			CultureInfo currentCulture = SidebarSettings.Language;
+			Language = new ComboBoxSettingViewModel(currentCulture, SidebarSettings.LanguageSetting.Value);
+			Mode = new ComboBoxSettingViewModel(currentCulture, SidebarSettings.Mode.Value);
+			// Changing mode rebuilds the DataNA combo, so this handler has to be attached before
+			// the user can change the mode.
+			Mode.SelectedComboBoxIndexChanged += Mode_PropertyChanged;
+			DataNA = new ComboBoxSettingViewModel(currentCulture, SidebarSettings.DataNA.Value);
+			//All values should be set after DataNA 
+			//because DataNA comboBox and the value of editbox are logical dependant
+			DataNACustomString = SidebarSettings.DataNACustomString.Value;
+			IsDataNACustomized = DataNAType.Custom == SidebarSettings.DataNA.Value;
+			// Outside Insert mode the Custom entry is removed from the DataNA choices.
+			UpdateDataNAComboItems(Mode.SelectedComboBoxIndex != (int)ModeType.EqFds); // remove when this is not Insert mode
+			DataPreview = new ComboBoxSettingViewModel(currentCulture, SidebarSettings.DataPreview.Value);
+			PowerPointDataPreview =
+				new ComboBoxSettingViewModel(currentCulture, SidebarSettings.PowerPointDataPreview.Value);
+			DateFormat = new ComboBoxSettingViewModel(currentCulture, SidebarSettings.DateFormat.Value);
+			DecimalFormat = new ComboBoxSettingViewModel(currentCulture, BoolDisplayMode.OnOffMode,
+				SidebarSettings.DecimalFormat.Value);
+			ListSyntaxView = new ComboBoxSettingViewModel(currentCulture, SidebarSettings.ListSyntaxView.Value);
+			TopFormulaGroup = new ComboBoxSettingViewModel(currentCulture, SidebarSettings.TopFormulaGroup.Value);
+			FocusColor = new ColorSelectorViewModel(PowerPointSidebarSettings.SelectorHighlightColor.Value);
+		}
 
-    protected void SetDisplayFromEnum(CultureInfo languageCultureInfo, Enum comboBoxEnum)
-    {
-        ObservableCollection<SettingItemViewModel> comboBoxItems = new ObservableCollection<SettingItemViewModel>();
+		public bool AllowDragAndDropTabs
+		{
+			get => _allowDragAndDropTabs;
+			set
+			{
+				if (value == _allowDragAndDropTabs)
+					return;
 
-        var type = comboBoxEnum.GetType();
+				_allowDragAndDropTabs = value;
+				OnPropertyChanged(nameof(AllowDragAndDropTabs));
+			}
+		}
 
-        // One item per value, under the name that comes first (the panes' other names for a value
-        // are not shown again); item i is looked up for member value i-1, which assumes values run
-        // 0, 1, 2 and so on.
-        var names = type.GetFields(BindingFlags.Public | BindingFlags.Static)
-            .GroupBy(field => field.GetRawConstantValue()).Select(group => group.First().Name).ToList();
-        for (int i = 1; i <= names.Count; i++)
-        {
-            var item = new SettingItemViewModel(""); //item.Display is set below.
+		/// <summary>
+		/// Gets or sets the IsHelpVisible value.
+		/// </summary>
+		public static bool IsHelpVisible
+		{
+			get => SidebarSettings.ShowHelpTab;
+			set => SidebarSettings.ShowHelpTab = value;
+		}
 
-            var name = comboBoxEnum.GetType().ToString();
-            var lastIndex = name.LastIndexOf(".", StringComparison.Ordinal) + 1;
-            name = name.Substring(lastIndex);
-            // Resource keys take the form "EnumTypeName_MemberName", e.g. "OnOff_Off".
-            var key = string.Format("{0}_{1}", name, names[i - 1]);
-            // A missing key yields null, and the item shows blank.
-            item.Display = TaskPaneResourceManager.GetString(key, languageCultureInfo);
-            comboBoxItems.Add(item);
-        }
+		/// <summary>
+		/// Gets the IsInHouse value.
+		/// </summary>
+		public bool IsInHouse => _isInHouse;
 
-        ComboBoxItems = comboBoxItems;       
-        // While items are built in a constructor the saved index is still -1, so this clears the
-        // selection; the constructor sets the real index afterwards.
-        SelectedComboBoxIndex = _savedSelectedIndex;
-    }
+		public ComboBoxSettingViewModel Language { get; set; }
 
-    public ObservableCollection<SettingItemViewModel> ComboBoxItems { get; set; }
+		public ComboBoxSettingViewModel Mode { get; set; }
 
-    public int SelectedComboBoxIndex
-    {
-        get
-        {
-            return _selectedComboBoxIndex;
-        }
-        set
-        {
-            if (value != _selectedComboBoxIndex)
-            {
-                _selectedComboBoxIndex = value;
-                // The dedicated event fires before PropertyChanged so listeners can update
-                // dependent state first.
-                OnSelectedComboBoxIndexChanged("SelectedComboBoxIndex");
-                OnPropertyChanged("SelectedComboBoxIndex");
-            }
-        }
-    }
+		public bool IsAdvancedOptionsSupported
+		{
+			get
+			{
+				// The Insert mode (EqFds) alone shows the advanced options.
+				return Mode.SelectedComboBoxIndex == (int)ModeType.EqFds;
+			}
+		}
 
-    public event PropertyChangedEventHandler SelectedComboBoxIndexChanged;
+		public bool IsDataFormattingSupported
+		{
+			get { return Mode.SelectedComboBoxIndex == (int)ModeType.EqFds; }
+		}
 
-    private void OnSelectedComboBoxIndexChanged(string e)
-    {
-        if (SelectedComboBoxIndexChanged != null)
-        {
-            SelectedComboBoxIndexChanged(this, new PropertyChangedEventArgs(e));
-        }
-    }
+		public bool IsDbOrderLinkVisible
+		{
+			get
+			{
+				var url = FuelService.ServiceManager.CurrentServiceInfo.DatabaseOrderDialogUrl;
+				return !string.IsNullOrEmpty(url);
+			}
+		}
 
-    public void SetSelectedItemToDefault()
-    {
-        // Throws if the saved index is -1 or past the end, e.g. when construction failed.
-        if (ComboBoxItems[_savedSelectedIndex].IsVisible)
-        {
-            SelectedComboBoxIndex = _savedSelectedIndex;
-            return;
-        }
-        SelectFirstVisibleItem();
-    }
+		public bool IsHighlightColorSupported
+		{
+			// Compared against the exact host name string, so this is true only inside PowerPoint.
+			get { return Globals.OfficeAppInfo.Name.Equals("Microsoft PowerPoint"); }
+		}
 
-    /// <summary>
-    /// This function is used to programatically set the selected index to the first
-    /// visible combobox item
-    /// </summary>
-    public void SelectFirstVisibleItem()
-    {
-        // Reset first so the selection ends at -1 when no item is visible.
-        SelectedComboBoxIndex = InvalidComboBoxIndex;
+		public bool IsPowerPoint
+		{
+			get { return Globals.OfficeAppInfo.Name.Equals("Microsoft PowerPoint"); }
+		}
 
-        for (int i = 0; i < ComboBoxItems.Count; i++)
-        {
-            if (ComboBoxItems[i].IsVisible)
-            {
-                SelectedComboBoxIndex = i;
-                return;
-            }
-        }
-    }
+		public ComboBoxSettingViewModel DataNA { get; set; }
 
-    public ComboBoxSettingViewModel(CultureInfo languageCultureInfo, BoolDisplayMode displayMode, bool currentSetting)
-    {
-        try
-        {
-            ComboBoxItems = new ObservableCollection<SettingItemViewModel>();
+		public string DataNACustomString { get; set; }
 
-            if (displayMode == BoolDisplayMode.OnOffMode)
-            {
-                SetDisplayFromEnum(languageCultureInfo, OnOff.Off);
-                // The enum value is used as the item index, so OnOff's values must follow its item
-                // order.
-                _selectedComboBoxIndex = currentSetting ? (int)OnOff.On : (int)OnOff.Off;
-            }
-            else // Default to YesNoMode.
-            {
-                SetDisplayFromEnum(languageCultureInfo, YesNo.Yes);
-                // As above, the YesNo value doubles as the item index.
-                _selectedComboBoxIndex = currentSetting ? (int)YesNo.Yes : (int)YesNo.No;
-            }
+		public bool IsDataNACustomized { get; set; }
 
-            // Construction failures are logged, leaving the viewmodel with no selection or
-            // partially filled.
-            _savedSelectedIndex = _selectedComboBoxIndex; // Save off the default to reference in bottom right corner buttons.
-        }
-        catch (Exception ex)
-        {
-            TPLogger.Error(ex);
-        }
-    }
+		public ComboBoxSettingViewModel DateFormat { get; set; }
 
-    public ComboBoxSettingViewModel(CultureInfo languageCultureInfo, Enum comboBoxEnum)
-    {
-        try
-        {
-            ComboBoxItems = new ObservableCollection<SettingItemViewModel>();
+		public ComboBoxSettingViewModel DecimalFormat { get; set; }
 
-            SetDisplayFromEnum(languageCultureInfo, comboBoxEnum);
+		public ComboBoxSettingViewModel ListSyntaxView { get; set; }
 
-            // Parsing the enum's own name returns the same value; the check below keeps undefined
-            // values, such as combined flags, from becoming an index.
-            object parsedValue = Enum.Parse(comboBoxEnum.GetType(), comboBoxEnum.ToString());
+		public ComboBoxSettingViewModel TopFormulaGroup { get; set; }
 
-            if (Enum.IsDefined(comboBoxEnum.GetType(), parsedValue))
-            {
-                _selectedComboBoxIndex = (int)parsedValue;
-            }
+		public ComboBoxSettingViewModel DataPreview { get; set; }
 
-            _savedSelectedIndex = _selectedComboBoxIndex; // Save off the default to reference in bottom right corner buttons.
-        }
-        catch (Exception ex)
-        {
-            TPLogger.Error(ex);
-        }
-    }
+		public ComboBoxSettingViewModel PowerPointDataPreview { get; set; }
 
-    protected override void OnDispose()
-    {
-        foreach (var item in ComboBoxItems)
-        {
-            item.Dispose();
-        }
+		public ColorSelectorViewModel FocusColor { get; set; }
 
-        base.OnDispose();
-    }
-}
+		public ICommand SetFocusColor
+		{
+			get
+			{
+				return _setFocusColor ??
+				       (_setFocusColor = new RelayCommand(param => { this.FocusColor.SetColorThroughDialog(); }));
+			}
+		}
 
-public class ColorSelectorViewModel : ViewModelBase
-{
-    public Color Color { get; private set; }
+		public ICommand OkCommand
+		{
+			get { return _okCommand ?? (_okCommand = new SaveSidebarSettingDialogCommand(this)); }
+		}
 
-    public ColorSelectorViewModel(int colorAsInt)
-    {
-        // The int is read as 0xAARRGGBB, so an alpha byte of 0 gives a fully transparent color.
-        Color = Color.FromArgb(colorAsInt);
-    }
+		public ICommand ClearPopStateCommand
+		{
+			get { return _clearPopStateCommand ?? (_clearPopStateCommand = new RelayCommand(param => { this.ClearPopState(); })); }
+		}
 
-    public System.Windows.Media.SolidColorBrush Brush
-    {
-        get
-        {
-            // A new brush is built on every read; callers hold no shared instance.
-            return new System.Windows.Media.SolidColorBrush(
-                System.Windows.Media.Color.FromArgb(Color.A, Color.R, Color.G, Color.B));
-        }
-    }
+		private void ClearPopState()
+		{
+			PopoutManager.PopInAllControls();
+			Globals.PopoutRegistry.ClearPop();
+		}
 
-    public int ColorAsInt
-    {
-        get { return Color.ToArgb(); }
-    }
+		private void DataNA_PropertyChanged(object sender, EventArgs e)
+		{
+			try
+			{
+				IsDataNACustomized = (int)DataNAType.Custom == DataNA.SelectedComboBoxIndex;
+				OnPropertyChanged(nameof(IsDataNACustomized));
+			}
+			catch (Exception ex)
+			{
+				TPLogger.Error(ex);
+			}
+		}
 
-    public void SetColorThroughDialog()
-    {
-        System.Windows.Forms.ColorDialog colorPicker = new System.Windows.Forms.ColorDialog();
-        colorPicker.AllowFullOpen = true;
+		/// <summary>
+		/// Rebuilds DataNA with the previous selection; when removeCustomNA is true and Custom was
+		/// selected, the selection falls back to the default before the Custom item is removed by
+		/// its enum index.
+		/// </summary>
+		public void UpdateDataNAComboItems(bool removeCustomNA)
+		{
+			// Recreate DataNA (type of IndexedComboBox) 
+			// because if you only remove items, the internal binding is ignored
+			// and you get a runtimebindungexception the next time the type is changed
+			var selectedIndex = DataNA.SelectedComboBoxIndex;
+			// DataNA is dereferenced the line above, so this check never sees null here.
+			if (DataNA != null)
+				DataNA.SelectedComboBoxIndexChanged -= DataNA_PropertyChanged;
 
-        // Cancelling leaves the color as it was and raises no change.
-        if (colorPicker.ShowDialog() != System.Windows.Forms.DialogResult.OK)
-        {
-            return;
-        }
+			DataNA.Dispose();
+			DataNA = new ComboBoxSettingViewModel(SidebarSettings.Language, SidebarSettings.DataNA.Value)
+			{
+				SelectedComboBoxIndex = selectedIndex
+			};
+			DataNA.SelectedComboBoxIndexChanged += DataNA_PropertyChanged;
+			if (removeCustomNA)
+			{
+				if ((int)DataNAType.Custom == selectedIndex)
+					DataNA.SetSelectedItemToDefault();
 
-        Color = colorPicker.Color;
-        OnPropertyChanged("Color");
-        OnPropertyChanged("Brush");
-    }
+				// Assumes the items are still in enum order so that the Custom value equals its
+				// list position.
+				DataNA.ComboBoxItems.RemoveAt((int)DataNAType.Custom);
+			}
+			OnPropertyChanged(nameof(DataNA));
+		}
+
+		private void Mode_PropertyChanged(object sender, EventArgs e)
+		{
+			try
+			{
+				UpdateDataNAComboItems(Mode.SelectedComboBoxIndex != (int)ModeType.EqFds);
+				OnPropertyChanged(nameof(IsAdvancedOptionsSupported));
+				OnPropertyChanged(nameof(IsDataFormattingSupported));
+			}
+			catch (Exception ex)
+			{
+				TPLogger.Error(ex);
+			}
+		}
+
+		protected override void OnDispose()
+		{
+			// Handlers are detached before disposal so a late index change cannot reach a disposed
+			// view model.
+			if ((Mode) != null)
+			{
+				Mode.SelectedComboBoxIndexChanged -= Mode_PropertyChanged;
+				Mode.Dispose();
+			}
+			if (DataNA != null)
+			{
+				DataNA.SelectedComboBoxIndexChanged -= DataNA_PropertyChanged;
+				DataNA.Dispose();
+			}
+			Language.Dispose();
+			DataPreview.Dispose();
+			DateFormat.Dispose();
+			DecimalFormat.Dispose();
+			ListSyntaxView.Dispose();
+
+			base.OnDispose();
+		}
+	}
 }

@@ -1,23 +1,31 @@
-Imports DMLinkLib
+Imports EvtaTra.Utilities
 
 Namespace DMPresLinkPPT
-Partial Public Class AppendixFormats
-    Inherits ToCShapeFormatsBase
+Public Class ToCShapeFormatsBase
+    Protected _lineFormats As New Dictionary(Of Integer, cLineFormatInfo)
+    Protected _indentMapping As New IndentMapping
+    Public Indents
+
+    Public ReadOnly LineFormatsCollection As New Collection
 
     ''' <summary>
-    ''' Both constructors only delegate to the base LoadFromShape overload that matches their
-    ''' arguments.
+    ''' Protected, so only subclasses can be created.
     ''' </summary>
-    Public Sub New(vAppendix As Microsoft.Office.Interop.PowerPoint.Shape, vBody As Microsoft.Office.Interop.PowerPoint.Shape, ByRef rBuffer As Integer)
-        LoadFromShape(vAppendix, vBody, rBuffer)
+    Protected Sub New()
     End Sub
-End Class
 
-Partial Public Class BodyFormats
-    Inherits ToCShapeFormatsBase
+    Public Function IsFormatSaved(ByVal formatCount As Integer) As Boolean
+        Return _lineFormats.ContainsKey(formatCount)
+    End Function
 
-    Public Sub New(vBody As Microsoft.Office.Interop.PowerPoint.Shape, vTempTOCSlide As Microsoft.Office.Interop.PowerPoint.Slide, vListAllPages As Boolean)
-        LoadFromShape(vBody, vTempTOCSlide, vListAllPages)
+    Public Sub ReApplyIndentsForOffice07AndAbove(ByVal targetShape As Microsoft.Office.Interop.PowerPoint.Shape)
+        ' _indentMapping is created with the object, so this branch runs only if a subclass clears
+        ' it.
+        If (_indentMapping Is Nothing) Then
+            Logger.LogWarning("Trying to re-apply left indents while the indents haven't been captured.")
+            Return
+        End If
+        _indentMapping.ApplyToShape(targetShape)
     End Sub
 End Class
 End Namespace
