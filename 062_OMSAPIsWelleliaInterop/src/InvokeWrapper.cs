@@ -55,11 +55,10 @@ namespace OMSAPIs.WelleliaInterop
                         {
                             result = m.Invoke(wrap_obj, args);
                         }
-                        catch (Exception e)
+                        catch (TargetInvocationException e) when (e.InnerException != null)
                         {
                             // On failure the wrapped method's own exception reaches the caller.
-                            Exception inner = (e is TargetInvocationException && e.InnerException != null) ? e.InnerException : e;
-                            ExceptionDispatchInfo.Capture(inner).Throw();
+                            ExceptionDispatchInfo.Capture(e.InnerException).Throw();
                             throw;
                         }
 

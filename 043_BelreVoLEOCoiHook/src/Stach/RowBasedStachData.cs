@@ -93,9 +93,6 @@ namespace BelreVo.LEO.CoiHook.Stach
                     };
 
                     _dataRows.Add(dataRow);
-
-                    // Kept current while rows are read; set again once every row is read.
-                    RowCount = _headerRows.Count + _dataRows.Count;
                 }
             }
 
