@@ -33,12 +33,12 @@ namespace BelreVo.TaskPane.Lib
         {
             try
             {
-                XmlNode chart = _chartRoot.SelectSingleNode("/fdsch:FDSChart", _chartNamespaces);
+                XmlDocument chartCopy = (XmlDocument)_chart.CloneNode(true);
+                XmlNode chart = chartCopy.SelectSingleNode("/fdsch:FDSChart", _chartNamespaces);
                 XmlNode templateData = chart.SelectSingleNode("fdsch:FDSData[contains(@ID,'XMLTemplate')]", _chartNamespaces);
-                // This removes the template node from the cached _chart itself, so later calls see
-                // a chart without it until InitXmlRoots reloads.
+                // This removes the template node from a copy, so the cached _chart keeps it.
                 chart.RemoveChild(templateData);
-                return GetChartXml();
+                return XmlToString(chartCopy);
             }
             catch (Exception e)
             {
