@@ -281,7 +281,7 @@ namespace BelreVo.TaskPane.Lib
             // here, so the request turns into a virtuous little loop which causes the most
             // severe instances of MHDFACT-3995 (recurring CPU spikes). Will let that loop
             // continue to run until Excel's data cell refresh process has finished looping.
-            if (e.IsConnected && app.AppIsBusy)
+            if (e.IsConnected && app != null && app.AppIsBusy)
             {
                 // Retry after a delay if this conn change attempt had to wait because the
                 // app was busy processing data cell exits from presentation mode
@@ -292,6 +292,8 @@ namespace BelreVo.TaskPane.Lib
                 return;
             }
 
+            // A status that is forwarded now supersedes any pending connection retry.
+            DisposeRefreshRetryTimer(ref _connectionStatusChangedRetryTimer);
             AlertConnectionStatusChanged(e);
         }
 
