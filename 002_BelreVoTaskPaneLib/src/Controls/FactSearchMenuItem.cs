@@ -250,6 +250,7 @@ namespace BelreVo.TaskPane.Lib.Controls
             // The id is read from EntityTypeAndID at click time, not when the item was built. An
             // empty id opens nothing.
             string itemId = null;
+            if (this.EntityTypeAndID == null) { return; }
             string[] subStrings = this.EntityTypeAndID.Split('|');
             if (subStrings.Length == 2) { itemId = subStrings[1]; }
             if (itemId == null || itemId.Length <= 0) { return; }
