@@ -27,6 +27,7 @@ namespace BelreVo.TaskPane.Lib.Controls
             try
             {
                 if (e.Key != Key.Space && e.Key != Key.Return) { return; }
+                if (!ReferenceEquals(e.OriginalSource, sender)) { return; }
 
                 ButtonAutomationPeer peer = new ButtonAutomationPeer(this);
                 IInvokeProvider invokeProvider = peer.GetPattern(PatternInterface.Invoke) as IInvokeProvider;
