@@ -108,9 +108,8 @@ namespace BelreVo.TaskPane.Lib.Excel
                     return false;
                 }
 
-                // Checks Excel's active cell, not _cell, so the result is only meaningful when the
-                // parsed cell is the active one.
-                var selectedCell = Globals.ExcelApplication.ActiveCell;
+                // Checks the parsed cell, which need not be Excel's active cell.
+                var selectedCell = _cell;
 
                 iCoiEvent.ActionID = "LEO.CheckCydaDexBody";
                 iCoiEvent.SetProperty("SELECTED_CELL", selectedCell);
@@ -429,9 +428,9 @@ namespace BelreVo.TaskPane.Lib.Excel
                         string resolvedText;
                         if (range != null && range.Text is String)
                         {
-                            resolvedText = isFqlValue ? range.Value2.ToString() : range.Text.ToString();
+                            resolvedText = isFqlValue ? Convert.ToString((object)range.Value2) : range.Text.ToString();
                             if (!cellReferences.ContainsKey(token.Value))
-                                cellReferences[token.Value] = new CellReferenceValue(range.Value2.ToString(), range.Text.ToString());
+                                cellReferences[token.Value] = new CellReferenceValue(Convert.ToString((object)range.Value2), range.Text.ToString());
                         }
                         else
                             resolvedText = token.Value;
