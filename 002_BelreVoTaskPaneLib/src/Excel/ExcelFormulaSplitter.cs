@@ -284,7 +284,7 @@ namespace BelreVo.TaskPane.Lib.Excel
 
                 // Map all the location and length of start range index of each potential range
                 Dictionary<int, int> cellRefStartIndexToLength = new Dictionary<int, int>();
-                string remainingFormulaToSearch = section.Text;
+                string remainingFormulaToSearch = Regex.Replace(section.Text, "\"[^\"]*\"", m => new string('\0', m.Length));
                 // Process bigger ranges first
                 foreach (string validRange in validRanges.OrderByDescending(x => x.Length))
                 {
@@ -294,6 +294,7 @@ namespace BelreVo.TaskPane.Lib.Excel
                         if (!cellRefStartIndexToLength.ContainsKey(rangeIndex))
                         {
                             cellRefStartIndexToLength[rangeIndex] = validRange.Length;
+                            remainingFormulaToSearch = remainingFormulaToSearch.Remove(rangeIndex, validRange.Length).Insert(rangeIndex, new string('\0', validRange.Length));
                         }
                     }
                 }
