@@ -313,8 +313,7 @@ namespace BelreVo.TaskPane.Lib.Excel
             {
                 try
                 {
-                    // If saving fails, the preview is still written. Clear then only empties the
-                    // cells and cannot restore them.
+                    // If saving fails, no preview is written, so the cells keep their contents.
                     _originalOutputRange = range.GetCurrentFormulaRange(false, true);
                     Range notShifted = _originalOutputRange.GenerateRangeObject();
                     Globals.ExcelApplication.ClearRangeOrCellContents(notShifted);
@@ -323,6 +322,8 @@ namespace BelreVo.TaskPane.Lib.Excel
                 {
                     TPLogger.Error("Error saving original contents and clearing it", ex);
                     _originalOutputRange = null;
+                    _previewRange = null;
+                    return false;
                 }
                 // return output range on success, null on failure
                 return outRange.SetContentsToExcel();
