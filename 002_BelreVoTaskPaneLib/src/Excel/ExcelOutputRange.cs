@@ -215,6 +215,11 @@ namespace BelreVo.TaskPane.Lib.Excel
             foreach (var excelOutputArea in Areas)
             {
                 var outputRange = excelOutputArea.GenerateRangeObject();
+                if (outputRange == null)
+                {
+                    continue;
+                }
+
                 Range cell = outputRange.Cells[1, 1];
                 if (cell.HasArray)
                 {
