@@ -33,11 +33,12 @@ namespace BelreVo.TaskPane.Lib
     }
 
     /// <summary>
-    /// The patterns are not anchored, so IsMatch succeeds whenever any single allowed character
-    /// appears: "a/b" passes, and only strings with no allowed character fail.
+    /// The report pattern is anchored, so a report passes only when every character is allowed:
+    /// "a/b" fails. The caption pattern is not, so a caption passes when any allowed character
+    /// appears.
     /// </summary>
     private const String CaptionRegexPattern = @"[A-Za-z0-9 -]+";
-    private const String ReportRegexPattern = @"[A-Za-z0-9 ]+";
+    private const String ReportRegexPattern = @"\A[A-Za-z0-9 ]+\z";
     private const String SyvaRelUriPrefix = "syvarel://belrevo/";
     private readonly Func<Object> _getMenuItemStreamDelegate;
 
@@ -108,8 +109,9 @@ namespace BelreVo.TaskPane.Lib
         IList<Option> collectedOptions = new List<Option>();
         foreach (PersistedConfigEntityEntry entry in persistedConfig.Entities[entityType])
         {
-          // A null Caption or Report makes IsMatch throw, and that exception is not caught here.
-          if (!captionRegex.IsMatch(entry.Caption) || !reportRegex.IsMatch(entry.Report))
+          // A null Caption or Report is treated as malconfigured and the entry is skipped.
+          if (entry.Caption is null || entry.Report is null
+              || !captionRegex.IsMatch(entry.Caption) || !reportRegex.IsMatch(entry.Report))
           {
             TPLogger.Error(@"Malconfigured FactSearch Menu Config.");
             continue;
