@@ -24,8 +24,7 @@ namespace BelreVo.TaskPane.Lib
     }
 
     /// <summary>
-    /// Stays null until the setter is called; FireEvent(MethodBase, ...) returns early while it is
-    /// null, but FireEvent(string, string, ...) does not check it.
+    /// Stays null until the setter is called; firing an event while it is null does nothing.
     /// </summary>
     private JSEventCallbackRegistry _eventCallbackRegistry;
 
@@ -394,6 +393,8 @@ namespace BelreVo.TaskPane.Lib
       String fullNameSpace = this.BuildFullyQualifiedNameSpace(nameSpace, subNameSpace);
       // The full namespace has to match the one used in RegisterEvents, or Get finds nothing and
       // the event is silently dropped.
+      if (_eventCallbackRegistry is null)
+        return;
       IJavaScriptFunction func = _eventCallbackRegistry.Get(eventName, fullNameSpace);
       if (func is null)
         return;
@@ -421,14 +422,13 @@ namespace BelreVo.TaskPane.Lib
       }
       int registryFlags = _methodsInRegistryMapping[key];
 
-      // When both flags are set, only the standard registry is fired; the promise branch runs only
-      // for promise-only events.
+      // When both flags are set, the event is fired in both the standard and the promise registry.
       if ((registryFlags & (int)RegistryType.InStandardRegistry) != 0)
       {
         String nameSpace = this.FetchJavaScriptNameSpace(RegistryType.InStandardRegistry);
         TryFireEvent(nameSpace, subNameSpace, eventHandlerName, parameters);
       }
-      else if ((registryFlags & (int)RegistryType.InPromiseRegistry) != 0)
+      if ((registryFlags & (int)RegistryType.InPromiseRegistry) != 0)
       {
         String nameSpace = this.FetchJavaScriptNameSpace(RegistryType.InPromiseRegistry);
         TryFireEvent(nameSpace, subNameSpace, eventHandlerName, parameters);
