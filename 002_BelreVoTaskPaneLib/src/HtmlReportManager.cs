@@ -17,9 +17,9 @@ namespace BelreVo.TaskPane.Lib
 		public static bool IsInitialized { get; private set; }
 
 		/// <summary>
-		/// Idempotent once it succeeds; returns false only while there is no current service info.
-		/// If the service info has no report states, it still marks itself initialized and
-		/// ReportStates stays null.
+		/// Idempotent once it has stored the report states; returns false only while there is no
+		/// current service info. If the service info has no report states yet, it returns true
+		/// without marking itself initialized, and ReportStates stays null until a later call finds them.
 		/// </summary>
 		public static bool Initialize()
 		{
@@ -70,11 +70,11 @@ namespace BelreVo.TaskPane.Lib
 
 					PendingInitialization.Clear();
 				}
+
+				IsInitialized = true;
 			}
 
-			IsInitialized = true;
-
-			return IsInitialized;
+			return true;
 		}
 
 		/// <summary>
