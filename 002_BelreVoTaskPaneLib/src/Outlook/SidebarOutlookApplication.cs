@@ -498,7 +498,7 @@ namespace BelreVo.TaskPane.Lib.Outlook
 			// for any older or skipped number.
 			_contextSnapshots.Clear();
 			_contextSnapshots.Add(seqNo, contextData);
-			if (String.CompareOrdinal(actionId, "ShowAndAction") == 0)
+			if (key != null && String.CompareOrdinal(actionId, "ShowAndAction") == 0)
 			{
 				// Dictionary.Add throws if a ShowAndAction snapshot for the same key is already
 				// stored. RemoveContextSnapshotShowAndAction must be called before another one is
