@@ -251,7 +251,7 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
         private void IncrementDecrementSelection(SelectionMove choice)
         {
             // This assumes AvailableContexts is not null. If CurrentSelection is not in the list,
-            // IndexOf gives -1, so Increment moves to index 0 and Decrement throws.
+            // IndexOf gives -1, so Increment moves to index 0 and Decrement moves to the last index.
             var currentIndex = AvailableContexts.IndexOf(CurrentSelection);
             var totalAvailableContexts = AvailableContexts.Count;
 
@@ -259,7 +259,7 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
             // goes to 2.
             if (currentIndex + 1 == totalAvailableContexts && choice == SelectionMove.Increment)
                 CurrentSelection = AvailableContexts[0];
-            else if (choice == SelectionMove.Decrement && currentIndex == 0)
+            else if (choice == SelectionMove.Decrement && currentIndex <= 0)
                 CurrentSelection = AvailableContexts[totalAvailableContexts - 1];
             else
             {
