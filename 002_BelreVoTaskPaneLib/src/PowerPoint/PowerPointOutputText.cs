@@ -38,7 +38,7 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
                         if (brace1 > 0 && brace2 > brace1)
                         {
                             // select the last character of the last settings string
-                            var characterRange = activeTextRange.Characters(brace2, 0);
+                            var characterRange = activeTextRange.Characters(brace2 + 2, 0);
                             characterRange?.Select();
                         }
                         else
