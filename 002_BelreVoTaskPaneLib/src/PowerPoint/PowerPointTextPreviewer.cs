@@ -189,12 +189,12 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
                     else if (_previewMode == PreviewMode.Edit)
                     {
                         var previousOutput = new PowerPointOutputText(_previousState.Ticker, _previousState.Formula, _previousState.Format, _previousState.Layout);
-                        // The previous field is written back first. Then the preview ranges get
+                        // The previous field is written back first. Then the rewritten ranges get
                         // their recorded colors.
                         previousOutput.ReplaceInPowerPoint(_previousState.Guid, out List<TextRange> textRange);
-                        if (_previewTextRange is not null)
+                        if (textRange is not null)
                         {
-                            foreach (var (tr, i) in _previewTextRange.Select((tr, i) => (tr, i)))
+                            foreach (var (tr, i) in textRange.Select((tr, i) => (tr, i)))
                             {
                                 if (tr is not null && _previousState.FontColors.Count > i)
                                 {
