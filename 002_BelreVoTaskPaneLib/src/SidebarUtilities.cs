@@ -239,10 +239,13 @@ namespace BelreVo.TaskPane.Lib
 				catch (Exception e) { TPLogger.Error(e); }
 			};
 
-			// Uses the calling thread's dispatcher, not the UI thread's; with none the action runs
-			// at once and synchronously, ignoring priority.
+			// Uses the calling thread's dispatcher; a thread without one, such as a background
+			// thread, hands the action to the main thread, ignoring priority. With neither the action
+			// runs at once and synchronously.
 			Dispatcher dispatcher = Dispatcher.FromThread(Thread.CurrentThread);
-			if (dispatcher == null)
+			if (dispatcher == null && MainThread.IsReady)
+				MainThread.Post(o => action1.Invoke());
+			else if (dispatcher == null)
 			{
 				action1.Invoke();
 				TPLogger.Warn("No dispatcher found");
