@@ -40,12 +40,12 @@ namespace BelreVo.TaskPane.Lib
 		}
 
 		/// <summary>
-		/// Only Debug-level messages can be copied to the usage log; each setting below can veto
+		/// Only Error-level messages can be copied to the usage log; each setting below can veto
 		/// the copy, and the server flag decides before the in-house check is reached.
 		/// </summary>
 		public override bool ShouldCopyMessageToUsageLog(AtlasLoggingLevel severity)
 		{
-			if (severity != AtlasLoggingLevel.Debug)
+			if (severity != AtlasLoggingLevel.Error)
 				return false;
 
 			if (Logger.ExcludeErrorsFromUsageLog)
