@@ -182,13 +182,11 @@ namespace BelreVo.TaskPane.Lib.Word
                         start = fieldEnd + 1;
                     }
 
-                    int lastIndex = paragraphIndices[paragraphIndices.Count - 1];
-                    int lastEnd = paraResultEnds[lastIndex];
-                    if (lastEnd < paraEnd)
+                    if (start < paraEnd)
                     {
-                        // The trailing text after the last field is added; if the last field was
-                        // skipped as nested, that text is taken from its end.
-                        AddRange(document, lastEnd, paraEnd);
+                        // The trailing text after the last field is added; it is taken from the
+                        // cursor, so a nested last field does not repeat the outer field's tail.
+                        AddRange(document, start, paraEnd);
                     }
                 }
                 else
