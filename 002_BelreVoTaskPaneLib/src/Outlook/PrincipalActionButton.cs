@@ -84,6 +84,9 @@ namespace BelreVo.TaskPane.Lib.Outlook
 
                         g.FillRectangle(fill, winDims.Left, winDims.Top, winDims.Width, winDims.Height);
                         g.DrawRectangle(pen, winDims.Left, winDims.Top, winDims.Width, winDims.Height);
+                        pen.Dispose();
+                        fill.Dispose();
+                        g.Dispose();
 
                         break;
                     case WinApi.WM_TIMER:

@@ -106,6 +106,7 @@ namespace BelreVo.TaskPane.Lib.Word
                     var boundsRect = WinApi.GetClientRect(Handle);
 
                     g.FillRectangle(outerFillBrush, boundsRect.Left, boundsRect.Top, boundsRect.Width, boundsRect.Height);
+                    outerFillBrush.Dispose();
 
                     foreach (var highlight in _viewModel.Highlights)
                     {
@@ -117,7 +118,9 @@ namespace BelreVo.TaskPane.Lib.Word
                         WinApi.ScreenToClient(Handle, ref rect);
 
                         g.FillRectangle(brush, rect.Left, rect.Top, rect.Width, rect.Height);
+                        brush.Dispose();
                     }
+                    g.Dispose();
                 }
 
                 // The base handler still runs so that WM_PAINT is validated and Windows stops
