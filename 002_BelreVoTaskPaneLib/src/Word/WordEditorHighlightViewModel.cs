@@ -287,6 +287,7 @@ namespace BelreVo.TaskPane.Lib.Word
 
         public void ClearHighlights()
         {
+            _highlightPositions.Clear();
             _highlights.Clear();
             RebuildHighlightsList();
             ShowHighlights = false;
