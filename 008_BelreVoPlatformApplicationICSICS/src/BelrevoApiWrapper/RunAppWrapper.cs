@@ -27,12 +27,17 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper {
 
             // The `as string` cast turns a null or non-string reply into null, so access is
             // granted only on an exact "_YES" match.
-            var cmdString = GetFdsApi().RunApplication(MacroFunctionsAppName, ref functionCode) as string;
+            var fdsApi = GetFdsApi();
+            if (fdsApi == null) {
+                return false;
+            }
+            var cmdString = fdsApi.RunApplication(MacroFunctionsAppName, ref functionCode) as string;
             return HasCAccessCodeResponse == cmdString;
         }
 
         public object RunIcsService(ref object[] argsArray) {
-            return GetFdsApi().RunApplication(IcsServiceAppName, ref argsArray);
+            // Without an IBelreVo2 there is no reply; the caller reports a null reply as a failure.
+            return GetFdsApi()?.RunApplication(IcsServiceAppName, ref argsArray);
         }
 
         public bool IsOnline() {
