@@ -129,9 +129,10 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             }
             catch (OperationCanceledException)
             {
-                // After NA filling, the loop below still reads each task's Result, which blocks
-                // until that task finishes and then overwrites the NA with real data.
+                // After NA filling, execution returns without reading any task's Result, so the
+                // NA values stay in place.
                 PopulateRequestsWithNA(fqlRequests);
+                return;
             }
 
             foreach (var fetcherTask in fetcherTasks)
