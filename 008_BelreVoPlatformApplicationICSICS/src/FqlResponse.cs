@@ -71,10 +71,14 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                     if (firstRow is string)
                     {
                         // Strings are measured by total character count, not item count; a
-                        // non-string item later would give a null cast and throw.
+                        // non-string item later is skipped.
                         foreach (var str in Response)
                         {
-                            itemSize += (str as string).Length;
+                            var text = str as string;
+                            if (text != null)
+                            {
+                                itemSize += text.Length;
+                            }
                         }
 
                         return itemSize;
