@@ -60,10 +60,10 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.FxRateConve
         {
             Contract.Requires(fieldInfo != null);
 
-            // Both fields are resolved before the empty checks, so an empty name must still
-            // satisfy the Requires of the string overload.
-            FieldType realTimeType = GetFieldType(fieldInfo.RealTimeField);
-            FieldType timeSalesType = GetFieldType(fieldInfo.TimeSalesField);
+            // An empty or missing name is not resolved, since the string overload requires a
+            // non-empty name.
+            FieldType realTimeType = String.IsNullOrEmpty(fieldInfo.RealTimeField) ? FieldType.Error : GetFieldType(fieldInfo.RealTimeField);
+            FieldType timeSalesType = String.IsNullOrEmpty(fieldInfo.TimeSalesField) ? FieldType.Error : GetFieldType(fieldInfo.TimeSalesField);
 
             // When only one field is given its type wins; when both are given they must agree or
             // the call throws.
