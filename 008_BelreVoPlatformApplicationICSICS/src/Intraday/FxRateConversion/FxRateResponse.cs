@@ -68,6 +68,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.FxRateConve
                     if (dt > lastDateTime)
                     {
                         _fxRates.AddLast(dataElement);
+                        lastDateTime = dt;
                     }
                     else if (dt == lastDateTime)
                     {
