@@ -474,7 +474,6 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             }
             
             var tsEndDateTime = ir.EndTime.TimeSalesDateTime;
-            var tsStartDateTime = ir.StartTime.TimeSalesDateTime;
 
             // An end time with neither date nor time means an open end, so the subscription is
             // never cancelled by time.
@@ -495,9 +494,9 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
 
             var compare = GetComparatorForDateTime(tsEndDateTime);
 
-            // A tick inside [start, end] keeps the subscription; one before start or after end
-            // cancels it, with both bounds compared at the end time's precision.
-            if (compare(lastDateTime, tsEndDateTime.DateTime) <= 0 && compare(lastDateTime, tsStartDateTime.DateTime) >= 0)
+            // A tick at or before end keeps the subscription; one after end cancels it, compared
+            // at the end time's precision.
+            if (compare(lastDateTime, tsEndDateTime.DateTime) <= 0)
             {
                 return false;
             }
