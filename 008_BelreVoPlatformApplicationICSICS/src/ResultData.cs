@@ -25,19 +25,23 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         private readonly bool _isOffHours;
         /// <summary>
         /// Caches the last conversion by target type, so asking for the same type again skips
-        /// NaConvert. This cache is not synchronized.
+        /// NaConvert. Access to this cache is synchronized through _cacheLock.
         /// </summary>
         private Type _lastTypeChecked;
         private object _lastValueReturned;
+        private readonly object _cacheLock = new object();
         public T ValueAs<T>()
         {
             var type = typeof(T);
-            if (type != _lastTypeChecked)
+            lock (_cacheLock)
             {
-                _lastValueReturned = NaConvert.Convert<T>(_value);
-                _lastTypeChecked = type;
+                if (type != _lastTypeChecked)
+                {
+                    _lastValueReturned = NaConvert.Convert<T>(_value);
+                    _lastTypeChecked = type;
+                }
+                return (T)_lastValueReturned;
             }
-            return (T)_lastValueReturned;
         }
 
         protected ResultData(object value, bool createdNewBin, bool isOffHours)
