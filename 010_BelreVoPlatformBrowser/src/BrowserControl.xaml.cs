@@ -492,6 +492,7 @@ namespace BelreVo.Platform.Browser
                 toolbar = browserToolbar;
                 if (toolbar == null)
                     return;
+                toolbar.Visibility = Visibility.Collapsed;
             }
 
             SetToolbarVisiblity(toolbar.Visibility != Visibility.Visible);
