@@ -29,7 +29,7 @@ namespace BelreVo.Platform.Browser
                 { LogSeverity.LOGSEVERITY_VERBOSE     , (AtlasLoggingLevel)AtlasLogging.AtlasLoggingConstants.ATLAS_LOGGING_LEVEL_DEBUG},
                 { LogSeverity.LOGSEVERITY_INFO        , (AtlasLoggingLevel)AtlasLogging.AtlasLoggingConstants.ATLAS_LOGGING_LEVEL_INFO},
                 { LogSeverity.LOGSEVERITY_WARNING     , (AtlasLoggingLevel)AtlasLogging.AtlasLoggingConstants.ATLAS_LOGGING_LEVEL_WARN},
-                { LogSeverity.LOGSEVERITY_ERROR       , (AtlasLoggingLevel)AtlasLogging.AtlasLoggingConstants.ATLAS_LOGGING_LEVEL_WARN}
+                { LogSeverity.LOGSEVERITY_ERROR       , (AtlasLoggingLevel)AtlasLogging.AtlasLoggingConstants.ATLAS_LOGGING_LEVEL_ERROR}
             };
         public static readonly Dictionary<LogSeverity, string> MapLogSeverityToString =
             new Dictionary<LogSeverity, string>
