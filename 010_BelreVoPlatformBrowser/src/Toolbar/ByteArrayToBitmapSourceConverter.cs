@@ -47,9 +47,9 @@ namespace BelreVo.Platform.Browser.Toolbar
             int stride = width * BytesPerPixel;
 
             byte[] pixelData = new byte[stride * height];
-            // CopyPixels converts to the bitmap's own format. If that format is not 32 bits per
-            // pixel, the buffer or stride will not match.
-            bitmapImage.CopyPixels(pixelData, stride, 0);
+            // The bitmap is first converted to Bgra32 so the buffer and stride match its pixels.
+            new FormatConvertedBitmap(bitmapImage, System.Windows.Media.PixelFormats.Bgra32, null, 0)
+                .CopyPixels(pixelData, stride, 0);
 
             // Same pixels, with only the DPI metadata replaced by 96.
             return BitmapSource.Create(width, height, DPIConstant.CorrectDPI, DPIConstant.CorrectDPI, 
