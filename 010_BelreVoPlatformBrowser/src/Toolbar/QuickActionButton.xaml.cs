@@ -76,7 +76,7 @@ namespace BelreVo.Platform.Browser.Toolbar
 		private void SetEnabled(Array arguments, ref object result)
 		{
 			// A missing or non-boolean first argument returns without calling the callback.
-			bool? isEnabled = arguments.GetValue(0) as bool?;
+			bool? isEnabled = arguments.Length > 0 ? arguments.GetValue(0) as bool? : null;
 
 			if (isEnabled == null)
 			{
@@ -92,7 +92,7 @@ namespace BelreVo.Platform.Browser.Toolbar
 		[FunctionSupport]
 		private void GetMenuEntry(Array arguments, ref object result)
 		{
-			string id = arguments.GetValue(0) as string;
+			string id = arguments.Length > 0 ? arguments.GetValue(0) as string : null;
 
 			if (string.IsNullOrEmpty(id))
 			{

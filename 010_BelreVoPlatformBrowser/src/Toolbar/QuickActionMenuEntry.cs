@@ -44,7 +44,7 @@ namespace BelreVo.Platform.Browser.Toolbar
       {
          // A missing or non-boolean first argument leaves visibility unchanged and the callback in
          // argument 1 is not invoked.
-         bool? value = arguments.GetValue(0) as bool?;
+         bool? value = arguments.Length > 0 ? arguments.GetValue(0) as bool? : null;
          if (!value.HasValue)
          {
             return;
@@ -64,7 +64,7 @@ namespace BelreVo.Platform.Browser.Toolbar
       private void SetLabel(Array arguments, ref object result)
       {
          // Null or empty labels are ignored, so a label can never be cleared through this call.
-         string label = arguments.GetValue(0) as string;
+         string label = arguments.Length > 0 ? arguments.GetValue(0) as string : null;
          if (String.IsNullOrEmpty(label))
          {
             return;
