@@ -953,6 +953,7 @@ namespace BelreVo.Platform.Dialogs
             get { return _resizable; }
             set 
             {
+                if (_resizable == value) return;
                 _resizable = value;
                 RaisePropertyChanged("Resizable");            
             }
