@@ -186,7 +186,7 @@ namespace BelreVo.Platform.Dialogs {
             CleanTheme();
 
             // set the browser's application HWND so the events from this window will come to the browser.
-            _browserControlViewModel.SetAppHwnd(_htmlDialogWindowHelper.Handle);
+            _browserControlViewModel.SetAppHwnd(_htmlDialogWindowHelper.EnsureHandle());
 
             // give the browser information from the caller.
             _browserControlViewModel.FallbackHtml = FallbackHtml;
