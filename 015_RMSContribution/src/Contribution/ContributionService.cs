@@ -180,7 +180,7 @@ namespace RMSContribution.Contribution
 
 			string url = this.ContributionHost + "/contribution/removeFile.rms";
 			url = url + "?contribution=" + ContributionId;
-			url = url + "&filename=" + name;
+			url = url + "&filename=" + Uri.EscapeDataString(name);
 			url = url + "&type=" + type;
 
 			if (this.ContributionAuth != null)
@@ -249,7 +249,7 @@ namespace RMSContribution.Contribution
 
 			string url = contributionService.ContributionHost + "/contribution/downloadFile.rms";
 			url = url + "?contribution=" + contributionService.ContributionId;
-			url = url + "&filename=" + name;
+			url = url + "&filename=" + Uri.EscapeDataString(name);
 			url = url + "&type=" + type;
 			if (contributionService.ContributionAuth != null)
 			{
@@ -280,6 +280,12 @@ namespace RMSContribution.Contribution
 		{
 			try
 			{
+				if (e.Error != null || e.Cancelled)
+				{
+					Logger.Error("Download of \"" + localFile + "\" failed.", e.Error);
+					return;
+				}
+
 				Logger.Debug("Download complete!");
 
 				if (fileTransferDelegate != null)
@@ -319,7 +325,7 @@ namespace RMSContribution.Contribution
 
 			string url = contributionService.ContributionHost + "/contribution/uploadFile.rms";
 			url = url + "?contribution=" + contributionService.ContributionId;
-			url = url + "&filename=" + name;
+			url = url + "&filename=" + Uri.EscapeDataString(name);
 			url = url + "&type=" + type;
 
 			if (contributionService.ContributionAuth != null)
@@ -351,6 +357,12 @@ namespace RMSContribution.Contribution
 		{
 			try
 			{
+				if (e.Error != null || e.Cancelled)
+				{
+					Logger.Error("Upload of \"" + localFile + "\" failed.", e.Error);
+					return;
+				}
+
 				Logger.Debug("Upload complete!");
 
 				if (fileTransferDelegate != null)
