@@ -347,6 +347,8 @@ namespace RMSContribution.Controls
 			if (SearchIndex >= this.Text.Length)
 			{
 				MessageBox.Show("Reached Page End \nUnable to find Specified Text \"" + SearchText + "\"");
+				SearchIndex = 0;
+				return;
 			}
 
 			if (this.Text.Length > 0 && !string.IsNullOrEmpty(SearchText))
