@@ -287,6 +287,7 @@ namespace RMSContribution
             }
             catch (Exception e)
             {
+                hasChangedSinceLastSave = true;
                 Logger.Error("Error uploading description.", e);
             }
 
