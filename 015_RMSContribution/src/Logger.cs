@@ -15,7 +15,7 @@ namespace RMSContribution
 
         private static bool DoLog(String level)
         {
-            if (LogLevel == null)
+            if (LogLevel == null || LogLevel == "NONE")
             {
                 return false;
             }
