@@ -118,8 +118,8 @@ namespace TelneTec
         public ApplicationViewModel()
         {
             ViewModelBase viewModelToDisplay = null;
-            // Runs a blocking network call in the constructor; a thrown WebException is not caught
-            // here.
+            // Runs a blocking network call in the constructor; a WebException gives the default
+            // result.
             RetirementCheckResult checkResult = this.GetRetirementCheckResult();
             
             switch (checkResult.Reason)
@@ -252,25 +252,32 @@ namespace TelneTec
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
             HttpWebRequest retirementCheckRequest = (HttpWebRequest)HttpWebRequest.Create(GetRetirementCheckUrl());
             string jsonResponse = string.Empty;
-            using (HttpWebResponse response = (HttpWebResponse)retirementCheckRequest.GetResponse())
+            try
             {
-                // Non-2xx codes make GetResponse throw instead, so this branch is reached only by
-                // other non-OK success codes.
-                if (response.StatusCode != HttpStatusCode.OK)
+                using (HttpWebResponse response = (HttpWebResponse)retirementCheckRequest.GetResponse())
                 {
-                    return RetirementCheckResult.DefaultResult();
-                }
+                    // Non-2xx codes make GetResponse throw instead, so this branch is reached only by
+                    // other non-OK success codes.
+                    if (response.StatusCode != HttpStatusCode.OK)
+                    {
+                        return RetirementCheckResult.DefaultResult();
+                    }
 
-                using (StreamReader reader = new StreamReader(response.GetResponseStream()))
-                {
-                    jsonResponse = reader.ReadToEnd();
+                    using (StreamReader reader = new StreamReader(response.GetResponseStream()))
+                    {
+                        jsonResponse = reader.ReadToEnd();
+                    }
                 }
+            }
+            catch (WebException)
+            {
+                return RetirementCheckResult.DefaultResult();
             }
             try
             {
-                // An empty or literal "null" body deserializes to null, which the constructor then
-                // dereferences.
-                return JsonConvert.DeserializeObject<RetirementCheckResult>(jsonResponse);
+                // An empty or literal "null" body deserializes to null, which falls back to the
+                // default result.
+                return JsonConvert.DeserializeObject<RetirementCheckResult>(jsonResponse) ?? RetirementCheckResult.DefaultResult();
             }
             catch (JsonReaderException)
             {
