@@ -70,7 +70,18 @@ namespace TelneTec
             {
                 foreach (Process p in Process.GetProcessesByName(procName))
                 {
-                    p.Kill();
+                    try
+                    {
+                        p.Kill();
+                    }
+                    catch (System.ComponentModel.Win32Exception)
+                    {
+                        // Process could not be terminated (e.g. running elevated); leave it.
+                    }
+                    catch (System.InvalidOperationException)
+                    {
+                        // Process has already exited.
+                    }
                 }
             }
         }
