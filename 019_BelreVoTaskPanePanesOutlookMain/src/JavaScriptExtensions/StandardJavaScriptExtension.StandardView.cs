@@ -655,7 +655,17 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.JavaScriptExtensions
         {
             TPLogger.Debug("Executing function 'JavaScript_GetMatchedEntities'");
 
-            result = JsonConvert.SerializeObject(_link.SioContext.CurrentMatchedEntities);
+            try
+            {
+                if (_link == null)
+                    return;
+
+                result = JsonConvert.SerializeObject(_link.SioContext.CurrentMatchedEntities);
+            }
+            catch (Exception ex)
+            {
+                TPLogger.Error(ex);
+            }
         }
 
         [HtmlReportJavaScriptFunctionAttribute(SubNameSpace = "StandardView", ScriptName = "GetContentSelection")]
