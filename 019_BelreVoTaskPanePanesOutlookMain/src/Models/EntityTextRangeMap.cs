@@ -256,6 +256,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Models
             _textRanges.Clear();
             _entities.Clear();
             _possibleEntities.Clear();
+            _sortedEntities!.Clear();
 
             foreach (var key in possibleEntities.Keys)
             {
