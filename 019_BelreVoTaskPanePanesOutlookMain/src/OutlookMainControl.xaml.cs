@@ -209,6 +209,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain
                    // thread.
                    MainThread.Post(o =>
                     {
+                        if (ViewModel == null) return;
                         ViewModel.IsNetWorkAvailable = _isNetworkAvailable;
                         // When the network returns before the view model has finished
                         // initializing, the panel check waits for this control's Initialized
