@@ -572,6 +572,9 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
                 }
             }
 
+            if (contentSource == null)
+                return;
+
             LaunchContentUpdateChecking(contentSource, LaunchParsing);
         }
 
@@ -1110,7 +1113,8 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
 
         private void ContextSnapshotTakenHandler(object sender, EventArgs eventArgs)
         {
-            _outlookMonitor.ResetSelection(1);
+            if (_outlookMonitor != null)
+                _outlookMonitor.ResetSelection(1);
         }
 
         private void SelectionChanged(object sender, SelectionChangedEventArgs args)
