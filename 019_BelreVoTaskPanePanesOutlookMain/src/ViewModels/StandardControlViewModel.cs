@@ -827,17 +827,17 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.ViewModels
                         // Only Main reports on equity entities and Calendar reports take their
                         // anchor from the selection model and push it to the page through a
                         // location.href script. In every other case the anchor comes from the
-                        // fragment of the new address. _selectedEntity is dereferenced here, so
-                        // this branch expects an entity when the class is Main.
+                        // fragment of the new address. With no entity selected, the category
+                        // reads as "-", so the Main case does not match.
                         if ((string.CompareOrdinal(_reportClass, "Main") == 0
-                            && string.CompareOrdinal(_selectedEntity.Category, "equity") == 0)
+                            && string.CompareOrdinal(SelectedEntityCategory, "equity") == 0)
                         || string.CompareOrdinal(_reportClass, "Calendar") == 0)
                         {
                             _urlAnchor = _reportSelectionViewModel.UrlAnchor;
 
                             if (_urlAnchor != null)
                             {
-                                ReportRefreshScript = "location.href = \"#" + _urlAnchor + "\";";
+                                ReportRefreshScript = "location.href = \"#" + HttpUtility.JavaScriptStringEncode(_urlAnchor) + "\";";
                                 OnPropertyChanged("ReportRefreshScript");
                             }
                             // The flag is cleared only after the anchor has been applied once.
