@@ -42,7 +42,7 @@ namespace BelreVo.SDM.Lib.Models
                 }
 
                 var maxRows = 0;
-                for (var i = 1; i < RowCount; i++)
+                for (var i = 1; i <= RowCount; i++)
                 {
                     var tr = Items[i] as PdfTableTR;
                     if (tr != null &&
