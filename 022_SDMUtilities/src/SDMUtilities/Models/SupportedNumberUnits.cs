@@ -37,7 +37,7 @@ namespace SDMUtilities.Models
                 {
                     // The search window is exactly unit.Length characters from startIndex, so a
                     // unit only matches if it starts at startIndex.
-                    if ((source.Length - startIndex - 1) >= unit.Length &&
+                    if ((source.Length - startIndex) >= unit.Length &&
                         source.IndexOf(unit, startIndex, unit.Length, System.StringComparison.OrdinalIgnoreCase) >= 0)
                     {
                         return unit;
