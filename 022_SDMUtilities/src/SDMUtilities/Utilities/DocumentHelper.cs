@@ -580,9 +580,9 @@ namespace SDMUtilities.Utilities
 				if (IsFdsDocumentUri(uri))
 				{
 					var urlWithoutPath = uri.GetLeftPart(UriPartial.Path);
-					// Cuts the last path segment, e.g. for ".../download/12345678/fds.pdf?x" it
-					// keeps everything up to "download/12345678/".
-					var pathRoot = urlWithoutPath.Remove(urlWithoutPath.Length - uri.Segments.Last().Length);
+					// Cuts the whole path, e.g. for "http://someUrl.com/download/12345678/fds.pdf?x"
+					// it keeps only "http://someUrl.com".
+					var pathRoot = urlWithoutPath.Remove(urlWithoutPath.Length - uri.AbsolutePath.Length);
 					// Strips the scheme and host part, leaving the path plus query as the relative
 					// part.
 					relativeUrl = fullUrl.Remove(0, pathRoot.Length);
