@@ -123,13 +123,21 @@ namespace SDMUtilities.Utilities
         /// <summary>
         /// Removes text from the first ordinal match of key up to, but not including, the next ';',
         /// or to the end. "color: red; width: 5px" with key "color" gives "; width: 5px". A key
-        /// that appears inside a longer name, such as "width" inside "max-width", also matches.
+        /// must start the text or follow ';' or whitespace, so "width" inside "max-width" is skipped.
         /// </summary>
         private static string RemoveStyleAttribute(string styleString, string key)
         {
             if (!String.IsNullOrEmpty(styleString) && styleString.Contains(key))
             {
                 var startIndex = styleString.IndexOf(key, StringComparison.Ordinal);
+                while (startIndex > 0 && styleString[startIndex - 1] != ';' && !Char.IsWhiteSpace(styleString[startIndex - 1]))
+                {
+                    startIndex = styleString.IndexOf(key, startIndex + 1, StringComparison.Ordinal);
+                }
+                if (startIndex < 0)
+                {
+                    return styleString;
+                }
                 var endIndex = styleString.IndexOf(';', startIndex);
                 if (endIndex < 0)
                 {
