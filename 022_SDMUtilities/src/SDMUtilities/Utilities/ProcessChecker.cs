@@ -92,9 +92,9 @@ namespace SDMUtilities.Utilities
                         Logger.LogError("Exception happened when trying to check " + process + " process existance", e);
                     }
                     _shouldLogException = false;
-                    // A lookup error counts as "none running" and ends the loop, so remaining
-                    // names are not checked and the not-running event can fire.
-                    return false;
+                    // A lookup error skips only this name; the remaining names are still
+                    // checked.
+                    continue;
                 }
             }
             return false;
