@@ -37,7 +37,7 @@ namespace SDMUtilities.Utilities
 				// Registry.GetValue requires backslash separators, and it returns null when the
 				// key does not exist, rather than the default value.
 				var data = Microsoft.Win32.Registry.GetValue(ReplaceForwardSlash(keyName), valueName, defaultValue);
-				return data?.ToString();
+				return data?.ToString() ?? defaultValue;
 			}
 
 			protected override void SetValue(string keyName, string valueName, string value)
