@@ -218,6 +218,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             if (annot.NodeType == XmlNodeType.Element)
             {
               AnnotationInfo annotattions = default(AnnotationInfo);
+              // Empty until the attribute and checkbox replies fill them, which may not happen.
+              annotattions.Attributes = new Dictionary<string, string>();
+              annotattions.Checkboxes = new List<string>();
               XmlElement e = annot as XmlElement;
 
               annotattions.Name = e.GetAttribute("name").ToUpper(CultureInfo.InvariantCulture);
