@@ -154,7 +154,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         }
                         else if (t.Equals("FLOAT") || t.Equals("DOUBLE"))
                         {
-                            value = Convert.ToDouble(value).ToString();
+                            value = Convert.ToDouble(value, CultureInfo.InvariantCulture).ToString();
                         }
                         filterValues.Add(new KeyValuePair<string, object>("Values", value));
                     }
