@@ -48,9 +48,9 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
             }
 
             axis = Create(type, axisId);
-            // The cache key is the created axis's own identifier; for Default this is always 0
-            // because NoopAxis is a shared singleton, whatever axisId was passed.
-            _axes.Add(axis.AxisIdentifier, axis);
+            // The cache key is the requested identifier; for Default the axis's own identifier is
+            // always 0 because NoopAxis is a shared singleton, whatever axisId was passed.
+            _axes.Add(axisId, axis);
 
             // Tracks one past the highest id seen; checked makes ulong.MaxValue throw
             // OverflowException instead of wrapping to zero.
