@@ -44,14 +44,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         }
 
         /// <summary>
-        /// This reads CurrentChart with no null check, so it needs a current chart. Only the LOCAL
+        /// With no current chart, the DUMMY ticker is used. Only the LOCAL
         /// calendar queries against the primary ticker; every other calendar uses the DUMMY ticker.
         /// </summary>
         private string EffectiveTicker
         {
             get
             {
-                return _engine.CurrentChart.Calendar == "LOCAL" ? _engine.CurrentChart.PrimaryTicker : "DUMMY";
+                return _engine.CurrentChart?.Calendar == "LOCAL" ? _engine.CurrentChart.PrimaryTicker : "DUMMY";
             }
         }
 
