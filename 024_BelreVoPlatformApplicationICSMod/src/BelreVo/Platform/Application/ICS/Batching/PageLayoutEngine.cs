@@ -932,8 +932,8 @@ namespace BelreVo.Platform.Application.ICS.Batching
         /// The top chart spans the full width and counts as two height units. Each bottom row
         /// counts as one unit, so there are bottomRows + 2 units in total. Example: an available
         /// height of 600, padding 10 and one bottom row give 590 × 2/3 ≈ 393.3 for the top chart
-        /// and 590/3 ≈ 196.7 for the row. Only one padding is removed from the height before it is
-        /// split.
+        /// and 590/3 ≈ 196.7 for the row. One padding per bottom row is removed from the height
+        /// before it is split.
         /// </summary>
         private void DoCharts1OnTopOfNWithMRows(int bottomRowChartsWide, int bottomRows)
         {
@@ -944,8 +944,8 @@ namespace BelreVo.Platform.Application.ICS.Batching
             double placeHolderPageHeight = FigureOutPageHeight();
             double placeHolderPageWidth = FigureOutPageWidth();
 
-            double tallChartHeight = ((placeHolderPageHeight - _chartPadding) * (2.0 / (bottomRows + 2)));
-            double bottomChartHeights = ((placeHolderPageHeight - _chartPadding) * (1.0 / (bottomRows + 2)));
+            double tallChartHeight = ((placeHolderPageHeight - _chartPadding * bottomRows) * (2.0 / (bottomRows + 2)));
+            double bottomChartHeights = ((placeHolderPageHeight - _chartPadding * bottomRows) * (1.0 / (bottomRows + 2)));
             double width = DoMathForChartWidth(1);
             double x = PageEdgePadding;
             double y = DoInitialYValueMath();
@@ -981,9 +981,8 @@ namespace BelreVo.Platform.Application.ICS.Batching
             double chartHeight0 = ((adjustedPageHeight) * (2.0 / (chartsPerPage + 1)));
             double chartHeights = ((adjustedPageHeight) * (1.0 / (chartsPerPage + 1)));
             double width = DoMathForChartWidth(1);
-            // The width here equals placeHolderPageWidth, so x works out to 0 instead of
-            // PageEdgePadding.
-            double x = (placeHolderPageWidth - width) / 2;
+            // The width here equals placeHolderPageWidth, so x works out to PageEdgePadding.
+            double x = PageEdgePadding + (placeHolderPageWidth - width) / 2;
             double y = DoInitialYValueMath();
 
             PayloadRects.Add(new Rect() { X = x, Y = y, Height = chartHeight0, Width = width });
