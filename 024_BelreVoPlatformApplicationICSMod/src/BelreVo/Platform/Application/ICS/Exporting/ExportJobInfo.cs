@@ -120,23 +120,23 @@ namespace BelreVo.Platform.Application.ICS.Exporting
             Size pageSize = pageSetup.PageSize;
             switch (orientation)
             {
-                // Landscape keeps the stored width and height as they are; the page setups passed
-                // in are taken to be landscape already.
+                // Landscape puts the longer side across, whatever the orientation of the page
+                // setup passed in.
                 case PageLayoutInfo.PageOrientationType.Landscape:
                     {
                         return new Size()
                         {
-                            Width = pageSize.Width,
-                            Height = pageSize.Height,
+                            Width = Math.Max(pageSize.Width, pageSize.Height),
+                            Height = Math.Min(pageSize.Width, pageSize.Height),
                         };
                     }
-                // Portrait swaps width and height, so a page of 11 by 8.5 becomes 8.5 by 11.
+                // Portrait puts the shorter side across, so a page of 11 by 8.5 becomes 8.5 by 11.
                 case PageLayoutInfo.PageOrientationType.Portrait:
                     {
                         return new Size()
                         {
-                            Width = pageSize.Height,
-                            Height = pageSize.Width,
+                            Width = Math.Min(pageSize.Width, pageSize.Height),
+                            Height = Math.Max(pageSize.Width, pageSize.Height),
                         };
                     }
                 // Any orientation not listed here throws, which means a job cannot be built for
