@@ -63,9 +63,9 @@ namespace BelreVo.Platform.Application.ICS.Exporting
                 // Next, write the block to file using the page's output path...
                 try
                 {
-                    // GetBuffer returns the whole internal buffer, which can be longer than the
-                    // data written to the stream.
-                    File.WriteAllBytes(pageInfo.OutputFilePath, block.GetBuffer());
+                    // ToArray returns only the data written to the stream, not the spare
+                    // capacity of the internal buffer.
+                    File.WriteAllBytes(pageInfo.OutputFilePath, block.ToArray());
                 }
                 catch (Exception ex)
                 {
