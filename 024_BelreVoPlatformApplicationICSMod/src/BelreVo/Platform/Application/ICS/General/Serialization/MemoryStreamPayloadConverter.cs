@@ -40,7 +40,7 @@ namespace BelreVo.Platform.Application.ICS.General.Serialization
                 new Dictionary<string, object>
                 {
                     { "Bounds", new Dictionary<string, double> {{"Left", block.Bounds.Left}, {"Top", block.Bounds.Top}, {"Width", block.Bounds.Width}, {"Height", block.Bounds.Height}} },
-                    { "Payload", block.Payload.GetBuffer() }
+                    { "Payload", block.Payload.ToArray() }
                 });
         }
 
