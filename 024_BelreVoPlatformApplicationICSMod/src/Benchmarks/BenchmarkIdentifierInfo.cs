@@ -144,10 +144,9 @@ namespace BelreVo.Platform.Application.ICS.Model.Benchmarks
         /// </returns>
         public override int GetHashCode()
         {
-            // Hashes the ResolvedIDs list reference, not its contents, so two equal instances with
-            // separate lists usually hash differently and hash-based set operations may not treat
-            // them as equal.
-            return (this.DynamicID != null ? this.DynamicID.GetHashCode() : 0) ^ this.IsActive.GetHashCode() ^ this.IsResolved.GetHashCode() ^ this.ResolvedIDs.GetHashCode();
+            // Hashes the ResolvedIDs contents in order, so equal instances with separate lists
+            // hash alike.
+            return (this.DynamicID != null ? this.DynamicID.GetHashCode() : 0) ^ this.IsActive.GetHashCode() ^ this.IsResolved.GetHashCode() ^ this.ResolvedIDs.Aggregate(17, (hash, id) => unchecked((hash * 31) + (id != null ? id.GetHashCode() : 0)));
         }
 
         /// <summary>
