@@ -36,8 +36,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
         private CustomDataSourceStore()
         {
             // Only the executing assembly is scanned, so marked types elsewhere are never found.
+            // Only the marked types themselves are taken; a subclass would repeat its base's name.
             var types = Assembly.GetExecutingAssembly().GetTypes()
-                                .Where(x => System.Attribute.IsDefined(x, typeof(CustomDataItemDefinitionAttribute)));
+                                .Where(x => System.Attribute.IsDefined(x, typeof(CustomDataItemDefinitionAttribute), false));
             // Two types with the same definition name make ToDictionary throw, which fails the
             // whole store.
             _dataItemDefinitions = types.ToDictionary(
