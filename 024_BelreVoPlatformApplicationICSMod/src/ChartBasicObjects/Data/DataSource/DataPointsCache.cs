@@ -344,8 +344,12 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                         {
                             // Takes the last first.Count points of the first x value. For example,
                             // with five points at x=3 and first.Count 2, the last two are kept.
-                            dataPoints.AddRange(firstListPoints.GetRange(firstListPoints.Count - first.Count, first.Count));
+                            dataPoints.AddRange(firstListPoints.GetRange(Math.Max(0, firstListPoints.Count - first.Count), Math.Min(first.Count, firstListPoints.Count)));
                             //done trying with the first value.
+                            break;
+                        }
+                        else if (x.Value.CompareTo(first.XValue.Value) > 0)
+                        {
                             break;
                         }
                     }
@@ -363,8 +367,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                         }
 
                         // Once the last x value has been reached, any different x after it ends
-                        // the range.
-                        if (hasPassedFirst && !x.Value.Equals(last.XValue.Value))
+                        // the range, as does any x beyond the last x value.
+                        if ((hasPassedFirst && !x.Value.Equals(last.XValue.Value)) || x.Value.CompareTo(last.XValue.Value) > 0)
                         {
                             break; // this means, we have found more data points with the right last x Value and more. Therefore we should not add them.
                         }
@@ -436,7 +440,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                         }
 
                         // case bigger
-                        firstOriginalListPointIndex = start + 1;
+                        firstOriginalListPointIndex = start;
                         break;
                     }
 
