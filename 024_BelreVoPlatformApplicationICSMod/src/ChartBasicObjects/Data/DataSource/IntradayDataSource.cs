@@ -293,7 +293,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
                             new RealTimeDataSourceUpdatedEventArgs(primList, updateType)
                         );
                     },
-                    SupportsRtFxConversion());
+                    SupportsRtFxConversion(_tickerMetadataCache, relTicker));
 
                 igroup.AddRequest(_relRequest);
             }
