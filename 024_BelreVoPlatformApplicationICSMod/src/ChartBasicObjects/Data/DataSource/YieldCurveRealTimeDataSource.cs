@@ -199,8 +199,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 
 			/// <summary>
 			/// Ids and tenors are paired by position and cut to the shorter list; for 5 tenors and
-			/// 4 ids, 4 points come out. NA entries were filtered out separately beforehand, so one
-			/// missing id shifts every later pairing.
+			/// 4 ids, 4 points come out. Pairs in which either the id or the tenor is NA are
+			/// skipped.
 			/// </summary>
 			public IList<YieldPoint> ToYieldPoints ()
 			{
@@ -209,7 +209,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 				var ids = _ids.GetEnumerator ();
 				var tenors = _tenors.GetEnumerator ();
 				while (ids.MoveNext () && tenors.MoveNext ()) {
-					result.Add (new YieldPoint (tenors.Current, ids.Current));
+					if (ids.Current != NA.Val && tenors.Current != NA.Val) {
+						result.Add (new YieldPoint (tenors.Current, ids.Current));
+					}
 				}
 				return result;
 			}
@@ -226,8 +228,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.DataSour
 			public void ProcessUpdate (FqlGroup fqlRequests)
 			{
 				// Both lists are replaced wholesale on each update.
-				_ids = fqlRequests.GetResult (_idsRequest).Select (NaConvert.Convert<string>).Where (id => id != NA.Val).ToList ();
-				_tenors = fqlRequests.GetResult (_tenorsRequest).Select (NaConvert.Convert<double>).Where (tenor => tenor != NA.Val).ToList ();
+				_ids = fqlRequests.GetResult (_idsRequest).Select (NaConvert.Convert<string>).ToList ();
+				_tenors = fqlRequests.GetResult (_tenorsRequest).Select (NaConvert.Convert<double>).ToList ();
 			}
 
 			private readonly FqlDataItemDefinitions _dataItemDefinitions;
