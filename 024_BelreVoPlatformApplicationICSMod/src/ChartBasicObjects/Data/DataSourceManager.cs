@@ -59,7 +59,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
                 if (_needToResoveTransformations)
                 {
                     _transformedDataItemDefinition = (_absoluteDataItemDefinition.FqlDataItem).With(null,
-                        new FqlDataItemDefinition(_services.GetServiceOrThrow<GroupFetcherCacheManager<FormulaDescriptor, FormulaMetadata.FormulaMetadata>>().GetData(new FormulaDescriptor(SeriesTransformationsList, _absoluteDataItemDefinition.FqlDataItem.Y.FqlCode), false).FormulaWithTransformations, _absoluteDataItemDefinition.FqlDataItem.X.CacheTime));
+                        new FqlDataItemDefinition(_services.GetServiceOrThrow<GroupFetcherCacheManager<FormulaDescriptor, FormulaMetadata.FormulaMetadata>>().GetData(new FormulaDescriptor(SeriesTransformationsList, _absoluteDataItemDefinition.FqlDataItem.Y.FqlCode), false).FormulaWithTransformations, _absoluteDataItemDefinition.FqlDataItem.Y.CacheTime));
                     _needToResoveTransformations = false;
                 }
                 return (_transformedDataItemDefinition);
