@@ -35,6 +35,11 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
         private DateTime? _prevXValue;
 
         /// <summary>
+        /// Used to store last color assigned in transformed series.
+        /// </summary>
+        private int? _prevColor;
+
+        /// <summary>
         /// Initializes a new instance of the <see cref="AlternatingDaysTransformation"/> class.
         /// </summary>
         /// <param name="color1">The color1.</param>
@@ -93,9 +98,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
             // The last date from the previous call is kept, so the color alternation continues
             // across batches instead of restarting.
             var prevX = _prevXValue.HasValue ? _prevXValue.Value : (DateTime)rtTicksIn["Value"].First().X.Value;
-            // Each call starts from color1, so a batch whose first tick is on the same day as the
-            // last one is still colored color1.
-            var nextColor = _color1;
+            // Each call continues from the last color used, so a batch whose first tick is on the
+            // same day as the last one keeps that color.
+            var nextColor = _prevColor ?? _color1;
 
             for (var i = 0; i < rtTicksIn["Value"].Length; i++)
             {
@@ -115,6 +120,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
 
             // Stored for the next call so a day change at the batch boundary is still detected.
             _prevXValue = prevX;
+            _prevColor = nextColor;
             return rtTicksOut;
         }
 
