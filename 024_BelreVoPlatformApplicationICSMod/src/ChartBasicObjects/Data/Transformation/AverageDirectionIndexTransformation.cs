@@ -82,9 +82,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
                 var diPositive = up/trv*100;
                 var diNegative = down/trv*100;
                 var dyNum = Math.Abs(diPositive - diNegative);
-                // If both direction values are 0, this is 0 and the division gives NaN.
+                // If both direction values are 0, this is 0 and DX counts as 0.
                 var dyDen = diPositive + diNegative;
-                dx = dyNum/dyDen*100;
+                dx = dyDen.AlmostEqual(0) ? 0 : dyNum/dyDen*100;
             }
 
             return dx;
