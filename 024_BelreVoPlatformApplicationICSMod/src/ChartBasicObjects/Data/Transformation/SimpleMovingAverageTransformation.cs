@@ -93,8 +93,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
     /// </param>
     public SimpleMovingAverageTransformation(int backwardFacingPeriod, bool append = false)
     {
-      // The period must be at least 2.
-      Contract.Requires(backwardFacingPeriod > 1);
+      // The period must be at least 1.
+      Contract.Requires(backwardFacingPeriod > 0);
 
       _backwardFacingPeriods = backwardFacingPeriod;
       _append = append;
