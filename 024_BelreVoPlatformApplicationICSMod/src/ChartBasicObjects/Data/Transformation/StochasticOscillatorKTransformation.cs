@@ -281,8 +281,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
         return NA.Val;
       }
 
-      // a zero or NA average yields NA
-      if (priceSma.AlmostEqual(0) || highSma.AlmostEqual(0) || priceSma == NA.Val || highSma == NA.Val)
+      // a zero high-low average or an NA average yields NA
+      if (highSma.AlmostEqual(0) || priceSma == NA.Val || highSma == NA.Val)
       {
         return NA.Val;
       }
