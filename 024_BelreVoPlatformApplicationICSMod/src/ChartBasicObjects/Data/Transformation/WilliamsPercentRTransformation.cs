@@ -206,11 +206,15 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
             double top = hi - price;
             double bottom = hi - lo;
             double result;
-            // A close at the high (top 0) or a flat range (bottom 0) yields NA instead of 0 or a
-            // division by zero.
-            if (top.AlmostEqual(0) || bottom.AlmostEqual(0))
+            // A flat range (bottom 0) yields NA instead of a division by zero; a close at the
+            // high (top 0) yields 0.
+            if (bottom.AlmostEqual(0))
             {
                 result = NA.Val;
+            }
+            else if (top.AlmostEqual(0))
+            {
+                result = 0;
             }
             else
             {
