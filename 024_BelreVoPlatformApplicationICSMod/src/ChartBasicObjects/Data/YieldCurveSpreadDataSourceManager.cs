@@ -26,7 +26,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 		private string _ticker;
 
 		private readonly YieldCurveSpreadDataItemDefinition _dataItemDefinition;
-		private IEnumerable<IIntradayTransformation> _intradayTransformations;
+		private IEnumerable<IIntradayTransformation> _intradayTransformations = Enumerable.Empty<IIntradayTransformation>();
 		private bool _isDisposed;
 		private ICS_Data _curveBase;
 		private ICS_Data _curveAgainst;
