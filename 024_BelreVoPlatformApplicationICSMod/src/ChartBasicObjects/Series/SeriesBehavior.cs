@@ -86,9 +86,8 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series
     {
       get
       {
-        // Only the empty string falls back; a null label is returned as null, and With then keeps
-        // it through "label ?? Label".
-        if (string.Empty == _label)
+        // A null or empty label falls back to MenuTitle.
+        if (string.IsNullOrEmpty(_label))
         {
           return MenuTitle;
         }
@@ -437,7 +436,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series
     {
       Contract.Requires(dataSources == null || (dataSources.Count() > 0 && dataSources.Count(ds => ds.IsPrimary) == 1));
       Contract.Ensures(Contract.Result<SeriesBehavior>() != null);
-      // Synonyms are not copied and start empty in the result.
+      // Synonyms are copied by reference into the result.
       var seriesBehavior = new SeriesBehavior(id ?? Id, menuTitle ?? MenuTitle, dataSources ?? DataSourceReferences)
       {
         AxisGroupName = AxisGroupName,
@@ -454,6 +453,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Series
         SupportsCompositeWeightings = SupportsCompositeWeightings,
         UseDivideRelativeCalcOverride = UseDivideRelativeCalcOverride,
         DefaultStats = DefaultStats,
+        Synonyms = Synonyms,
         SupportsYAxis = SupportsYAxis,
         SupportsPeriod = SupportsPeriod,
         SupportsAnnotations = SupportsAnnotations,
