@@ -122,7 +122,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes
         public override int GetHashCode()
         {
             return ValueType.GetHashCode() ^
-                   CustomTicker.GetHashCode();
+                   (CustomTicker == null ? 0 : CustomTicker.GetHashCode());
         }
 
         /// <summary>
