@@ -203,7 +203,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
                 return;
             }
 
-            var curvesPlotName = Plots.Last().Name;
+            var curvesPlotName = Plots.First().Name;
             var tenorLabels = _tenorAxis.GetTenorLabels();
             XAxisState = new YieldCurveXAxisState(curvesPlotName, tenorLabels);
         }
@@ -743,7 +743,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve
                 return string.Empty;
             }
 
-            YieldCurveXAxisState existingXAxisState = null;
+            YieldCurveXAxisState existingXAxisState = XAxisState;
             if (wantValidActiveGraph)
             {
                 var requests = new DataRequestGroup();
