@@ -128,6 +128,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve {
                         _serf.RemoveSeries(series);
                     }
                 }
+                _curveToSpreadMappings.Clear();
                 ManageSpreadSeries();
                 return;
             }
@@ -235,17 +236,17 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve {
             SpreadAgainstSeriesName = seriesAgainst.Name;
             
             for (var i = 0; i < Curves.Count; ++i) {
-                // This indexes Serf.Series directly, while the association uses enumerable spread
-                // series. The two line up only when every series is plot-enumerable.
-                Serf.Series[i].InvalidForCurrentYCSpreadMode = false;
-                Serf.Series[i].ClearAllFqlVariableOverrides();
+                // The flags, the overrides and the association all use the i-th enumerable spread
+                // series.
+                GetSpreadSeriesAtIndex(i).InvalidForCurrentYCSpreadMode = false;
+                GetSpreadSeriesAtIndex(i).ClearAllFqlVariableOverrides();
 
                 var association = new SpreadAssociation(GetSpreadSeriesAtIndex(i), Curves[i], seriesAgainst);
                 association.Hookup();
                 _spreadAssociations.Add(association);
 
                 if (seriesAgainst == Curves[i]) {
-                    Serf.Series[i].InvalidForCurrentYCSpreadMode = true;
+                    GetSpreadSeriesAtIndex(i).InvalidForCurrentYCSpreadMode = true;
                 }
             }
         }
