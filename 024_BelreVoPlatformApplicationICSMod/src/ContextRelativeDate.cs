@@ -25,15 +25,16 @@ namespace BelreVo.Platform.Application.ICS.Model
 	[DataContract]
 	public class ContextRelativeDate : IEquatable<ContextRelativeDate>
 	{
-		public static readonly ContextRelativeDate Default = new ContextRelativeDate(ContextRelativeDateEnum.None, "None", "");
-		public static readonly ContextRelativeDate Na = new ContextRelativeDate(ContextRelativeDateEnum.None, "Chart", NA.NAFromT<string>());
-
-		private readonly TimeSpan _time;
 		/// <summary>
 		/// TimeSpan.MinValue stands for "no time", so that value itself cannot be stored as a real
 		/// time of day.
 		/// </summary>
 		private static readonly TimeSpan UnusedTimeSentinalValue = TimeSpan.MinValue;
+
+		public static readonly ContextRelativeDate Default = new ContextRelativeDate(ContextRelativeDateEnum.None, "None", "");
+		public static readonly ContextRelativeDate Na = new ContextRelativeDate(ContextRelativeDateEnum.None, "Chart", NA.NAFromT<string>());
+
+		private readonly TimeSpan _time;
 
 		private const string FQLStringDateFormat = "yyyyMMdd";
 		private static readonly Regex DigitRegex = new Regex(@"\d+");
@@ -117,14 +118,14 @@ namespace BelreVo.Platform.Application.ICS.Model
 				return true;
 			}
 
-			// Falls back to every short-date pattern of the given culture. The null provider means
-			// TryParseExact reads the current culture's separators.
-			if (!DateTime.TryParseExact(dateExpression, format.GetAllDateTimePatterns('d'), null, DateTimeStyles.None, out dt))
+			// Falls back to every short-date pattern of the given culture. The given format also
+			// supplies the separators that TryParseExact reads.
+			if (!DateTime.TryParseExact(dateExpression, format.GetAllDateTimePatterns('d'), format, DateTimeStyles.None, out dt))
 			{
 				return false;
 			}
 
-			//we already known DateTime.TryParseExact succeeded and therefore this string is valid for the current culture...
+			//we already known DateTime.TryParseExact succeeded and therefore this string is valid for the given culture...
 			// the outstanding problem is that certain cultures accept dates of the format YYYY.MM or MM/DD or DD/YYYY
 			// we would like to avoid these partial dates
 			// for example - 2014/222/1/1 for  yyyy/DD/MM/dd would result in January 1st, 2014
