@@ -1845,7 +1845,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // The list is created only once at least one period key is present in the state.
                 // If no key is present, the list stays null, DefaultEnabledPeriods is returned,
                 // and the next read scans again. Once the list is built, later reads return it
-                // without reading the state again.
+                // without reading the state again until the next set.
                 if (_enabledPeriods == null)
                 {
                     foreach (var kvp in PeriodInfo.LookupByPeriod)
@@ -1883,6 +1883,8 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {
                     throw new ArgumentNullException("value");
                 }
+
+                _enabledPeriods = null;
 
                 // Every known period is first written as false, so after a set every period key
                 // exists in the state. A later fresh scan therefore never falls back to
