@@ -161,11 +161,11 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
         public bool Equals(CalculationDataItemDefinition other)
         {
             if ((object)other == null) return false;
-            // Arguments are compared by count only, so different values with the same count still
-            // compare equal.
+            // Arguments are compared by their keys and values, regardless of order.
             return DataItemId == other.DataItemId &&
               Transformation.Equals(other.Transformation) &&
               _args.Count == other._args.Count &&
+              !_args.Except(other._args).Any() &&
               Intraday.Equals(other.Intraday) &&
               Historical.Equals(other.Historical);
         }
