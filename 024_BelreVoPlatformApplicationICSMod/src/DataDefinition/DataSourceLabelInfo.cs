@@ -9,8 +9,8 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
   public sealed class DataSourceLabelInfo : IEquatable<DataSourceLabelInfo>
   {
     /// <summary>
-    /// Label may be null when set through the constructor, and GetHashCode would then throw because
-    /// it calls Label.GetHashCode directly.
+    /// Label may be null when set through the constructor, and GetHashCode then uses zero as the
+    /// label hash.
     /// </summary>
     [JsonPropertyAttribute("Label")]
     public string Label { get; private set; }
@@ -49,7 +49,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
     public override int GetHashCode()
     {
       // Label and flag are combined as Label hash times 17, then XOR with the flag hash.
-      return Label.GetHashCode() * 17 ^ IsFqlFetchable.GetHashCode();
+      return (Label == null ? 0 : Label.GetHashCode()) * 17 ^ IsFqlFetchable.GetHashCode();
     }
 
     public static bool operator ==(DataSourceLabelInfo lhs, DataSourceLabelInfo rhs)
