@@ -46,9 +46,9 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
         private int GetHashCodeInternal()
         {
             var fnvAlgorithm = new FnvMessageDigest();
-            // HashSet enumeration order is not fixed, so two equal sets may produce different
-            // hashes here.
-            foreach (var item in _technicalParameters)
+            // HashSet enumeration order is not fixed, so items are sorted ordinally to give
+            // equal sets the same hash.
+            foreach (var item in _technicalParameters.OrderBy(p => p, StringComparer.Ordinal))
             {
                 fnvAlgorithm.Update(System.Text.Encoding.UTF8.GetBytes(item));
             }
