@@ -171,6 +171,11 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 // Assume no compare series yet
                 var primaryData = series.GetDefaultPrimaryDataSource();
+                if (primaryData == null)
+                {
+                    return;
+                }
+
                 // The label event carries a series name, and only the title of its primary data
                 // source is refreshed.
                 this.RaiseProcessorEvent(
@@ -351,9 +356,9 @@ namespace BelreVo.Platform.Application.ICS.Model
         private void OnICSDataUpdate(DataUpdatedEventArgs dataUpdateArgs)
         {
             var data = this.GetDataRef(dataUpdateArgs.DataName);
-            // GetDataRef returns null for data that has become invalid for the grid, so this line
-            // needs a valid lookup first.
-            if (!data.IsDataValidForDataGrid())
+            // GetDataRef returns null for data that has become invalid for the grid, so a null
+            // lookup means the column is removed.
+            if (data == null || !data.IsDataValidForDataGrid())
             {
                 this.RaiseProcessorEvent(
                             this,
