@@ -811,8 +811,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
             foreach (var document in chartDocuments)
             {
                 // Read-only documents are not sent and add an error line. If every document was
-                // read-only, the method returns early with error still null, so callers only see
-                // the problem through their own checks.
+                // read-only, the method returns early with error built from those lines.
                 if (document.DocumentInfo.IsReadOnly)
                 {
                     // dont update any file path making the read only chart
@@ -835,6 +834,10 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
             // if save dict is empty
             if (!saveDict.Any())
             {
+                if (errorBuilder.Length > 0)
+                {
+                    error = new InvalidOperationException(errorBuilder.ToString());
+                }
                 return;
             }
 
@@ -898,6 +901,11 @@ namespace BelreVo.Platform.Application.ICS.Model.DocumentsManager
                 // Re-adding places the document in the clean LRU store, because its state was just
                 // set to Saved.
                 DocumentCache.UpdateCachedDocument(document);
+            }
+
+            if (errorBuilder.Length > 0)
+            {
+                error = new InvalidOperationException(errorBuilder.ToString());
             }
         }
 
