@@ -138,9 +138,12 @@ namespace BelreVo.Platform.Application.ICS.Model
                         continue;
                     }
 
-                    // Add throws if two candidates map to the same role, so duplicate roles among
-                    // candidates must not reach this point.
-                    roleToDataMapping.Add(role, data);
+                    // The first candidate mapped to a role is kept; later candidates for the same
+                    // role are skipped.
+                    if (!roleToDataMapping.ContainsKey(role))
+                    {
+                        roleToDataMapping.Add(role, data);
+                    }
                 }
             }
 
