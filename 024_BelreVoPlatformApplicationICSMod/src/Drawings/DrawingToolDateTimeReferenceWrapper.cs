@@ -13,13 +13,14 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
 		public void Set(DateTime dateTime)
 		{
 			_dateTimeReferenceSetter(dateTime);
+			_dateTimeReference = dateTime;
 		}
 
 		/// <summary>
-		/// The date is captured once when the wrapper is built; Set passes through to the tool but
-		/// Get keeps returning the captured value.
+		/// The date is captured when the wrapper is built; Set passes through to the tool and
+		/// updates the value that Get returns.
 		/// </summary>
-		private readonly DateTime _dateTimeReference;
+		private DateTime _dateTimeReference;
 		public DateTime Get()
 		{
 			return _dateTimeReference;
