@@ -874,7 +874,6 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
                         // old-out, new-in.
                         var oldTool = _activeChartTool.Value;
                         DeactivateChart(oldTool);
-                        PushExpectedCancel(oldTool);
                         _activeChartTool = value;
                         OnToolActivationStateChanged(oldTool, false);
                         ActivateChart(_activeChartTool.Value);
