@@ -2,6 +2,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
 {
     using System.Collections.Generic;
     using System.Diagnostics.Contracts;
+    using System.Globalization;
     using System.Linq;
     using ConfigurationOptions;
     using Utilities;
@@ -82,7 +83,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
             {
                 // Add throws if a transparency attribute name also appears among the fill
                 // attributes.
-                returnAttributes.Add(attr, seriesFillTransparency.ToString("F2"));
+                returnAttributes.Add(attr, seriesFillTransparency.ToString("F2", CultureInfo.InvariantCulture));
             }
             return returnAttributes;
         }
