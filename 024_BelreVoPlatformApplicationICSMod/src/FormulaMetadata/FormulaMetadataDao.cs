@@ -142,7 +142,7 @@ namespace BelreVo.Platform.Application.ICS.Model.FormulaMetadata
             foreach (var formula in noTransFormulas)
             {
                 // Build Formula Metadata without the service. The Service ignores no transformation formulas
-                var md = new FormulaMetadata(formula.FqlFormula, formula.FqlFormula, string.Empty, false);
+                var md = new FormulaMetadata(formula.FqlFormula, formula.FqlFormula, formula.FqlFormula, false);
                 // Add throws on duplicate descriptors, so callers must pass each formula at most
                 // once.
                 formulaMetadataDictionary.Add(formula, md);
