@@ -43,9 +43,8 @@ namespace BelreVo.Platform.Application.ICS.Model.FormulaMetadata
                 if (arg.Key.StartsWith("FORMULA_"))
                 {
                     var baseDescriptor = FormulaDescriptor.CreateFormulaDescriptorFromJsonString(arg.Value);
-                    // This checks the constant name "CHART_PLOT_MODE", not the parsed formula, so
-                    // the flag does not depend on baseDescriptor.
-                    if (PlotModeTransformation.ContainsPlotModeTransformation("CHART_PLOT_MODE"))
+                    // This checks the parsed formula, so the flag reflects baseDescriptor.
+                    if (PlotModeTransformation.ContainsPlotModeTransformation(baseDescriptor.FqlFormula))
                     {
                         containsPlotMode = true;
                     }
