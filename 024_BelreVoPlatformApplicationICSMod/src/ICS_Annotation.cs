@@ -46,10 +46,10 @@ namespace BelreVo.Platform.Application.ICS.Model
         public string FetchedFQLCode => m_sFetchedFQLCode;
         public string ParentName => m_sParentName;
         /// <summary>
-        /// This returns the parent name, not the parent plot; for a plot annotation the two are
-        /// equal, but for a series annotation they can differ.
+        /// This returns the parent plot; for a plot annotation it equals the parent name, but for
+        /// a series annotation they can differ.
         /// </summary>
-        public string ParentPlot => m_sParentName;
+        public string ParentPlot => m_sParentPlot;
         public string AnnotName => m_sAnnotName;
         public string AnnotLabel => m_sAnnotLabel;
 
