@@ -813,9 +813,9 @@ namespace BelreVo.Platform.Application.ICS.Model
                 newIndex = Plots.Count;
             }
             int oldPlotNumber;
-            // oldPlotNumber is the number of the plot before the insert point, or 0 for an empty
-            // list; the new plot takes that number plus one.
-            if (Plots.Count == 0)
+            // oldPlotNumber is the number of the plot before the insert point, or 0 when no plot
+            // comes before it; the new plot takes that number plus one.
+            if (Plots.Count == 0 || newIndex == 0)
             {
                 oldPlotNumber = 0;
             }
