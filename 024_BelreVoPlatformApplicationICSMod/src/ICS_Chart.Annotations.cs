@@ -446,11 +446,11 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             else
             {
-                // This branch is reached only when newFreq is not less than auto_freq, so the
-                // inner IsLessThan test cannot be true here and CheckSmallestFrequency is not
-                // reached.
+                // This branch is reached only when newFreq is not less than auto_freq; the
+                // smallest frequency is rechecked when the series was previously finer than the
+                // automatic one.
                 series.UpdateIndividualFrequency(wanted_freq);
-                if (newFreq.IsLessThan(auto_freq))
+                if (old_freq.IsLessThan(auto_freq))
                 {
                     CheckSmallestFrequency();
                 }
@@ -677,6 +677,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             return true;
         }
 
+        private bool _changingOtherSeriesAxes;
+
         public void ChangeAxis(string seriesName, AxisType newAxis)
         {
             ICS_Series series = GetSeries(seriesName);
@@ -699,17 +701,26 @@ namespace BelreVo.Platform.Application.ICS.Model
                     }
                 }
 
-                // When no other series in the plot shares this series' axis, every other series in
-                // the plot is moved to the new axis too.
-                bool bNeedToDetermineAxis = !plot.Series.Any(s => series.Name != s.Name && series.GetAxis() == s.GetAxis());
+                // When no other series in the plot shares this series' axis, and the other series
+                // are not already being moved, every other series in the plot is moved to the new
+                // axis too.
+                bool bNeedToDetermineAxis = !_changingOtherSeriesAxes && !plot.Series.Any(s => series.Name != s.Name && series.GetAxis() == s.GetAxis());
                 if (bNeedToDetermineAxis)
                 {
-                    foreach (var otherSeries in plot.Series)
+                    _changingOtherSeriesAxes = true;
+                    try
                     {
-                        if (otherSeries.Name != series.Name)
+                        foreach (var otherSeries in plot.Series)
                         {
-                            this.ChangeAxis(otherSeries.Name, newAxis);
+                            if (otherSeries.Name != series.Name)
+                            {
+                                this.ChangeAxis(otherSeries.Name, newAxis);
+                            }
                         }
+                    }
+                    finally
+                    {
+                        _changingOtherSeriesAxes = false;
                     }
                 }
             }
