@@ -277,12 +277,12 @@ namespace BelreVo.Platform.Application.ICS.Model
         }
 
         /// <summary>
-        /// True only when the Y dimension's name begins with "X(". The check is ordinal and
+        /// True only when the Y dimension's name begins with "X:". The check is ordinal and
         /// case-sensitive.
         /// </summary>
         public bool AreXYReversed()
         {
-            return Y.Name.StartsWith("X(", StringComparison.Ordinal);
+            return Y.Name.StartsWith("X:", StringComparison.Ordinal);
         }
 
         /// <summary>
@@ -557,9 +557,9 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// <remarks>Do not store the enumerator, retrieve again</remarks>
         public IEnumerable<DataPoint> GetScaledDataPointsFromIndex(int index)
         {
-            // This returns bucket points without any axis translation, despite the name.
+            // This returns bucket points translated through the X axis.
             Contract.Requires(index >= 0, "index >= 0");
-            var items = _dataBucket.Skip(index);
+            var items = XAxis.TranslatePoints(_dataBucket.Skip(index));
             return items;
         }
 
