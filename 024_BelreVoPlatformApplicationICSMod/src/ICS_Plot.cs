@@ -1026,8 +1026,8 @@ namespace BelreVo.Platform.Application.ICS.Model {
             // Only the default plot writes the global variables, so other plots cannot overwrite
             // the chart-wide index value.
             if (parent.DefaultPlot == this) {
-                _state.SetGlobalVariable("varINDEX_VALUE", value.ToString());
-                _state.SetGlobalVariable("varREL_VAL", value.ToString());
+                _state.SetGlobalVariable("varINDEX_VALUE", value.ToString(CultureInfo.InvariantCulture));
+                _state.SetGlobalVariable("varREL_VAL", value.ToString(CultureInfo.InvariantCulture));
             }
             _calculationIndexValue = value;
         }
@@ -1227,14 +1227,14 @@ namespace BelreVo.Platform.Application.ICS.Model {
             var yRef = new StringBuilder("Y").Append(axName).Append("Reference");
             var yRefLine = new StringBuilder("Y").Append(axName).Append("ReferenceLine");
 
-            ObjectAttributes.ChangeUserAttribute(yRef.ToString(), refValue.ToString());
+            ObjectAttributes.ChangeUserAttribute(yRef.ToString(), refValue.ToString(CultureInfo.InvariantCulture));
             ObjectAttributes.ChangeUserAttribute(yRefLine.ToString(), "true");
 
             IList<string> attributeChanges = new List<string>();
 
             // The name builders are extended in place here, so their plain names must be read, as
             // above, before this point.
-            attributeChanges.Add(yRef.Append("=").Append(refValue.ToString()).ToString());
+            attributeChanges.Add(yRef.Append("=").Append(refValue.ToString(CultureInfo.InvariantCulture)).ToString());
             attributeChanges.Add(yRefLine.Append("=true").ToString());
             _state.GetChart().SetAttributes(Name, SetFlags.SET_NO_FLAGS | SetFlags.SET_APP_FLAGS, attributeChanges);
         }

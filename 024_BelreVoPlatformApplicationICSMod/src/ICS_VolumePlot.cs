@@ -117,7 +117,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         // An NA or non-positive limit leaves the earlier thresholds in place.
                         if(thresholdMax.AlmostGreaterThan(0))
                         {
-                            ObjectAttributes.ChangeStyleAttribute(tMax, thresholdMax.ToString());
+                            ObjectAttributes.ChangeStyleAttribute(tMax, thresholdMax.ToString(System.Globalization.CultureInfo.InvariantCulture));
                             ObjectAttributes.ChangeStyleAttribute(tMin, "0.0");
                             _state.GetChart().SetAttribute(Name, BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS, tMax, thresholdMax);
                             _state.GetChart().SetAttribute(Name, BelreVo.Interop.WelleDorUnicode.SetFlags.SET_NO_FLAGS, tMin, 0);
