@@ -155,8 +155,8 @@ namespace BelreVo.Platform.Application.ICS.Model
 
             UpdateSettingsVariables();
 
-            // Any host setting change redraws the chart. The handler calls GetIcsChart() without a
-            // null check, so a chart must be set before settings change.
+            // Any host setting change redraws the chart. Before a chart is set, the handler does
+            // nothing.
             HostProperties.SubscribeToAll(ServiceProvider.GetServiceOrThrow<Services.IHostSettingsService>(),
                 OnHostSettingChanged,
                 ThreadType.Model);
@@ -169,7 +169,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         private void OnHostSettingChanged(object sender, System.ComponentModel.PropertyChangedEventArgs propertyChangedEventArgs)
         {
-            GetIcsChart().Update();
+            GetIcsChart()?.Update();
         }
 
         /// <summary>
