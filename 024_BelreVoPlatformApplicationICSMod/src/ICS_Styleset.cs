@@ -202,7 +202,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             bool snap = _state.Wrapper.SnapToSeries;
             bool enabled = _state.Wrapper.IsCrosshairActive;
             bool tooltip = _state.Wrapper.ShowCrosshairTooltip;
-            CrosshairsStylesChange(enabled, point, cross, snap, track, tooltip);
+            CrosshairsStylesChange(enabled, track, cross, snap, point, tooltip);
         }
 
         public void ClearCrosshairsTooltip()
