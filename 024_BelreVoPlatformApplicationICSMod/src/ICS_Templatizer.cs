@@ -287,10 +287,12 @@ namespace BelreVo.Platform.Application.ICS.Model
                 // then it is a textbox series that should be deleted.
                 Dictionary<string, string> seriesAttrs = series.Attributes.Select(FdsChartUtilities.GenerateAttributePair).ToDictionary(y => y.Key, y => y.Value);
 
-                // The indexer throws KeyNotFoundException if the series lacks any of these three
-                // attributes; the values are compared with exact case.
-                if (seriesAttrs["AnnotationMode"] == "1" && seriesAttrs["AnnotationSeriesValue"] == "true"
-                    && seriesAttrs["IsAnnotation"] == "true")
+                // A series that lacks any of these three attributes is not treated as a textbox
+                // series; the values are compared with exact case.
+                string annotMode, annotSeriesValue, isAnnotation;
+                if (seriesAttrs.TryGetValue("AnnotationMode", out annotMode) && annotMode == "1"
+                    && seriesAttrs.TryGetValue("AnnotationSeriesValue", out annotSeriesValue) && annotSeriesValue == "true"
+                    && seriesAttrs.TryGetValue("IsAnnotation", out isAnnotation) && isAnnotation == "true")
                 {
                     badSeries.Add(originalName);
                     return true;
