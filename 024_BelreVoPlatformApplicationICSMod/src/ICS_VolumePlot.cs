@@ -89,7 +89,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public void HandleOutliers()
         {
             Func<ICS_Series, int> sortByVolumeSeriesLast = (series => {
-                return (series as ICS_VolumeSeries) == null ? 1 : 0;
+                return (series as ICS_VolumeSeries) == null ? 0 : 1;
             });
 
             // The order matters: a non-volume series that shares an axis clears the threshold
