@@ -270,7 +270,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
                 FdsChartPropertyDefinition propDef = new FdsChartPropertyDefinition(
                         name,
-                        FdsChartPropertyResultType.Price,
+                        FdsChartPropertyResultType.Decimal,
                         sourceDef,
                         displayName,
                         string.Empty,
