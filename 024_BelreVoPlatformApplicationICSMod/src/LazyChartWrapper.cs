@@ -793,19 +793,33 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Blocks other threads from enqueueing until EndGetCheckpoint. The checkpoint
             // therefore covers a fixed set of changes.
             EnterWriteLock();
-            // Applies everything queued so far, so the checkpoint includes every change already
-            // requested.
-            RunAllTasks();
-            return _chart.BeginGetCheckpoint();
+            try
+            {
+                // Applies everything queued so far, so the checkpoint includes every change already
+                // requested.
+                RunAllTasks();
+                return _chart.BeginGetCheckpoint();
+            }
+            catch
+            {
+                ExitWriteLock();
+                throw;
+            }
         }
 
         /// <inheritdoc />
         public void EndGetCheckpoint(ICheckpointResult checkpointResult)
         {
             _coordinator.VerifyUIAccess();
-            _chart.EndGetCheckpoint(checkpointResult);
-            // Releases blocked enqueuers. Any tasks they add are drained in the next step.
-            ExitWriteLock();
+            try
+            {
+                _chart.EndGetCheckpoint(checkpointResult);
+            }
+            finally
+            {
+                // Releases blocked enqueuers. Any tasks they add are drained in the next step.
+                ExitWriteLock();
+            }
             // Applies changes the UI thread queued while the checkpoint was open, and any that
             // were queued right after the lock was released.
             RunAllTasks();
