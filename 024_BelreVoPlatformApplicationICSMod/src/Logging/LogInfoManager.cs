@@ -172,23 +172,26 @@ namespace BelreVo.Platform.Application.ICS.Model.Logging
         }
 
         /// <summary>
-        /// The dictionary is read and changed here without taking the lock.
+        /// The dictionary is read and changed here under the lock.
         /// </summary>
         public override void AddCompositeEntry<TLog>(string key, TLog logEntry, long milliseconds)
         {
             Contract.Requires(!String.IsNullOrWhiteSpace(key));
-            var value = _loggingItemsDictionary.GetOrAdd(key, k => new CompositeLogEntry()) as CompositeLogEntry;
-            // The key already holds something other than a composite entry, so that value is moved
-            // to a suffixed key and a new composite entry takes the key.
-            if ((value) == null)
+            lock (_lockObject)
             {
-                AddEntry(key, _loggingItemsDictionary[key]);
+                var value = _loggingItemsDictionary.GetOrAdd(key, k => new CompositeLogEntry()) as CompositeLogEntry;
+                // The key already holds something other than a composite entry, so that value is moved
+                // to a suffixed key and a new composite entry takes the key.
+                if ((value) == null)
+                {
+                    AddEntry(key, _loggingItemsDictionary[key]);
 
-                value = new CompositeLogEntry();
-                _loggingItemsDictionary[key] = value;
+                    value = new CompositeLogEntry();
+                    _loggingItemsDictionary[key] = value;
+                }
+
+                value.AddObjectEntry(logEntry, milliseconds);
             }
-
-            value.AddObjectEntry(logEntry, milliseconds);
         }
 
         public void FlushLoggingContents()
