@@ -296,6 +296,13 @@ namespace BelreVo.Platform.Application.ICS.Model {
                 _pumpThread.Join();
             }
 
+            lock (_flushLock) {
+                if (null != _flushTask) {
+                    _flushTask.TrySetResult(_lastPumpedRealTimeMessage);
+                    _flushTask = null;
+                }
+            }
+
             _isDisposed = true;
         }
     }
