@@ -149,9 +149,13 @@ namespace BelreVo.Platform.Application.ICS.Model
             var dataObj = GetMovableSeriesDrawingData();
 
             var defaultDataSource = GetDefaultPrimaryDataSource();
-            // Unlike SeriesMoved, this always uses the host time zone, whatever the chart
-            // frequency.
-            var currentChartTimezone = _state.ServiceProvider.GetServiceOrThrow<IHostSettingsService>().TimeZone;
+            // As in SeriesMoved, only intraday charts use the host time zone; daily and longer
+            // frequencies are treated as UTC.
+            var currentChartTimezone = TimeZoneInfo.Utc;
+            if (_state.GetIcsChart().Frequency.Type == FrequencyType.Intraday)
+            {
+                currentChartTimezone = _state.ServiceProvider.GetServiceOrThrow<IHostSettingsService>().TimeZone;
+            }
 
             //convert start index and end index
             var indexList = new List<object>
