@@ -489,6 +489,7 @@ namespace BelreVo.Platform.Application.ICS.Model.PcmHelpers
         {
             _priceChart = priceChart;
             _state = state;
+            _dataFactory = new PcmDataFactory(priceChart, state);
             Ticker = tickerIn;
             IdName = _state.ServiceProvider.GetServiceOrThrow<TickerMetadataCache>().
                 GetMetadata(Ticker).CompanyName;
