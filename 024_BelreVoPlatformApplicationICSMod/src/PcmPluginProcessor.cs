@@ -585,9 +585,9 @@ namespace BelreVo.Platform.Application.ICS.Model
             var availableDates = data.DateDataVector.Select<DataPoint, DateTime>(x => x.Y.ValueAs<DateTime>()).ToList();
             int beginDateIndex = GetClosestDateIndex(startDate, availableDates);
             int endDateIndex = GetClosestDateIndex(endDate, availableDates);
-            // Only the case where both lookups fail returns here. It keeps the caller's dates and
+            // If either lookup fails this returns here. It keeps the caller's dates and
             // sets indices of -1.
-            if (beginDateIndex < 0 && endDateIndex < 0)
+            if (beginDateIndex < 0 || endDateIndex < 0)
             {
                 outDatesChanged = false;
                 return new PcmDateInfo(chartDates.StartDate.GetValueOrDefault(DateTime.MinValue), chartDates.EndDate.GetValueOrDefault(DateTime.MaxValue), -1, -1);
@@ -857,9 +857,9 @@ namespace BelreVo.Platform.Application.ICS.Model
                 return returnVal;
             }
 
-            // GetRange includes beginDateIndex and excludes endDateIndex, with a count of end
-            // minus begin. Example: begin 2 and end 6 take items 2 to 5.
-            var range = dataVector.ToList().GetRange(dates.beginDateIndex, dates.endDateIndex - dates.beginDateIndex);
+            // GetRange includes beginDateIndex and endDateIndex, with a count of end
+            // minus begin plus one. Example: begin 2 and end 6 take items 2 to 6.
+            var range = dataVector.ToList().GetRange(dates.beginDateIndex, dates.endDateIndex - dates.beginDateIndex + 1);
             List<T> valuesInRange = null;
             if (typeof(T) == typeof(double))
             {
@@ -920,8 +920,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 // The divisor equals the range length taken above, so this is a plain mean of
                 // those items. Example: four closes of 10, 12, 14 and 16 average to 13. When the
-                // indices are equal, neededVal stays default(T).
-                int numInRange = dates.endDateIndex - dates.beginDateIndex;
+                // indices are equal, the single value is its own average.
+                int numInRange = dates.endDateIndex - dates.beginDateIndex + 1;
                 if (numInRange != 0)
                 {
                     if (typeof(T) == typeof(double))
