@@ -46,11 +46,14 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Calculation
                 }
             }
 
-            // A missing or NA last point leaves _lastPoint at its previous value, which starts as
-            // 0.
+            // A missing or NA last point leaves no current point, so nothing extra is counted.
             if (baseValue.LastOrDefault() != null && baseValue.LastOrDefault().ValueAs<double>() != NA.Val)
             {
                 _lastPoint = baseValue.LastOrDefault();
+            }
+            else
+            {
+                _lastPoint = null;
             }
 
             // store the running sum
@@ -67,14 +70,18 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Calculation
                 {
                     // only add single point of data if it is not missing
                     // and if it is at a date larger than the current date
-                    runningSumCount++;
-                    BaseValue = dataPoint.With(GetRunningSum() + _lastPoint.ValueAs<double>());
+                    if (_lastPoint != null)
+                    {
+                        runningSumCount++;
+                    }
+                    BaseValue = dataPoint.With(GetRunningSum() + (_lastPoint != null ? _lastPoint.ValueAs<double>() : 0));
                 }
                 _lastPoint = dataPoint;
             }
-            // The +1 counts _lastPoint. Example: sum 6, count 2, last 6 gives 12 / 3 = 4. An NA
-            // point leaves the sum untouched and still returns the current average.
-            var value = (BaseValue.ValueAs<double>() + _lastPoint.ValueAs<double>()) / (runningSumCount + 1);
+            // The +1 counts _lastPoint, if there is one. Example: sum 6, count 2, last 6 gives
+            // 12 / 3 = 4. An NA point leaves the sum untouched and still returns the current average.
+            int count = runningSumCount + (_lastPoint != null ? 1 : 0);
+            var value = count == 0 ? NA.Val : (BaseValue.ValueAs<double>() + (_lastPoint != null ? _lastPoint.ValueAs<double>() : 0)) / count;
 
             // calculate new value with running sum and store data with running sum
             return dataPoint.With(value);
