@@ -1,5 +1,6 @@
 using BelreVo.Platform.Application.ICS.ICS_Data_Fetcher;
 using BelreVo.Platform.Application.ICS.Extensions.DoubleExtensions;
+using BelreVo.Platform.Application.ICS.Utilities;
 
 namespace BelreVo.Platform.Application.ICS.Model.Property.Calculation
 {
@@ -14,7 +15,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Calculation
         protected override ResultData CalculateSinglePointOfData(ResultData data)
         {
             double baseValue = BaseValue.ValueAs<double>();
-            if (baseValue.AlmostEqual(0))
+            if (baseValue.AlmostEqual(0) || data.Value == NA.Val)
             {
                 return data.With(ResultData.NaData.Value);
             }
