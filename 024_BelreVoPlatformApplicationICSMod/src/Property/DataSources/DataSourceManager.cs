@@ -87,8 +87,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.DataSources
                              || _definition.Id == FdsChartPropertyIdType.NotAFormula
                              || !string.IsNullOrEmpty(_ticker);
 
-            // Subscribers are told the value is NA right away, but execution carries on. The
-            // end-of-day branch below can still build a source with the empty ticker.
+            // Subscribers are told the value is NA right away, but execution carries on. Neither
+            // branch below builds a source without a usable ticker.
             if (!supportedType)
                 RaiseValueUpdated(this, new ValueUpdatedEventArg(new[] { ResultData.NaData }));
 
@@ -99,7 +99,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.DataSources
                 if (_definition.IntradayDefinition != null && supportedType)
                     _perModeDataSource = new PerModeDataSourceManager(_definition.IntradayDefinition, _services, _ticker);
             }
-            else if (_definition.EndOfDayDefinition != null)
+            else if (_definition.EndOfDayDefinition != null && supportedType)
                 _perModeDataSource = new PerModeDataSourceManager(_definition.EndOfDayDefinition, _services, _ticker);
 
             if (_perModeDataSource != null)
