@@ -97,9 +97,9 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Definition
         /// <returns>The enriched instance of the <see cref="FqlDefinition"/> class.</returns>
         public FqlDefinition With(string fqlFormula = null, TimeSpan? cacheTime = null, bool? isTimeFormat = null)
         {
-            // The zone id is passed as empty, so the copy always loses the time zone, even when
+            // The zone id of this instance is passed on, so the copy keeps the time zone when
             // this instance has one.
-            return new FqlDefinition(fqlFormula ?? FqlFormula, cacheTime ?? CacheTime, isTimeFormat ?? IsTimeFormat, "");
+            return new FqlDefinition(fqlFormula ?? FqlFormula, cacheTime ?? CacheTime, isTimeFormat ?? IsTimeFormat, _timeZone != null ? _timeZone.Id : "");
         }
 
         /// <summary>
