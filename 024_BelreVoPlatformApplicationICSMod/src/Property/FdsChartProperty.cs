@@ -652,7 +652,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property
         public void SerializeMe(XmlWriter writer)
         {
             writer.WriteElementString("Name", this.Name);
-            writer.WriteElementString("Formula", this.Formula);
+            writer.WriteElementString("Formula", this.UnformattedFormula);
             // A custom id type is saved as the custom id text itself, not as a type description.
             string idTypeString = this.IdType == FdsChartPropertyIdType.CustomId ? this.CustomId : this.IdType.GetDescription();
             writer.WriteElementString("IdType", idTypeString);
