@@ -174,7 +174,12 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
         /// </summary>
         bool dig(Task a)
         {
-            return IsDeletable = CategoryType == FdsChartPropertyCategoryType.User;
+            var del = CategoryType == FdsChartPropertyCategoryType.User;
+            if (CategoryType != FdsChartPropertyCategoryType.Template)
+            {
+                Coordinator.ScheduleOnUI(() => IsDeletable = del);
+            }
+            return del;
         }
 
         #endregion
