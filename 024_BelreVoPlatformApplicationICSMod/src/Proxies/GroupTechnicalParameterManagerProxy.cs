@@ -17,9 +17,9 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
             : base(groupManager, coordinator, proxyFactory)
         {
             this._groupTechnicalParameter = groupManager;
-            // The proxy property name and the model property name must both stay
-            // "GroupTechnicalParameters" for the binding to follow changes.
-            this._technicalParameters = this.BindCollection<KeyValuePair<string, string>>("GroupTechnicalParameters", groupManager, "GroupTechnicalParameters");
+            // The proxy property name must stay "TechnicalParameters" and the model property name
+            // must stay "GroupTechnicalParameters" for the binding to follow changes.
+            this._technicalParameters = this.BindCollection<KeyValuePair<string, string>>("TechnicalParameters", groupManager, "GroupTechnicalParameters");
         }
 
         #region Public Properties

@@ -22,7 +22,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
         {
             this._seriesTechnicalParameter = seriesManager;
 
-            this._technicalParameters = this.BindCollection<KeyValuePair<string, string>>(Spr.SeriesTechnicalParameterManagerProperty, seriesManager, Spr.SeriesTechnicalParameterManagerProperty);
+            this._technicalParameters = this.BindCollection<KeyValuePair<string, string>>("TechnicalParameters", seriesManager, Spr.SeriesTechnicalParameterManagerProperty);
             // True whenever the series manager currently refers to a group manager; updates when
             // the model's group-manager property changes.
             this._hasGroupTechnicalParameters = this.TransformProperty<TechnicalParameters.GroupTechnicalParameterManager, bool>(HasGroupParameterManagerProperty, seriesManager, manager => manager != null, Spr.GroupTechnicalParameterManagerProperty);
