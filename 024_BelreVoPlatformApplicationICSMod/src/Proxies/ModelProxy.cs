@@ -324,15 +324,14 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
                 // The snapshot and the listener attachment happen in one model-thread step. A
                 // change raised after the snapshot is then always delivered through the listener,
                 // and none falls between the two.
-                Task<TSource[]> source = Coordinator.ScheduleOnModel(
+                Task<TSource[]> source = new Task<TSource[]>(
                     () =>
                     {
                         var retval = Source.Value.ToArray();
                         AttachSourceListener();
 
                         return retval;
-                    },
-                    TaskCreationOptions.None);
+                    });
 
                 Task<T[]> result = Coordinator.ContinueOnUI(
                     source,
@@ -346,6 +345,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
                 // Item changes are chained behind the initial reset. An add or remove at some
                 // index is then applied to a list that already holds the snapshot.
                 _CurrentModifyTask = result;
+                source.Start(Coordinator.ModelScheduler);
                 return result;
             }
 
