@@ -938,7 +938,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
 
         public virtual Task PostViewModelInitializationTasks()
         {
-            return new Task(() => { return; });
+            return Tasks.NoOp;
         }
 
         /// <summary>
