@@ -303,7 +303,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SYVAREL.ContentGenerator
                     // An unparsable VAL is not an error; indexParsed stays false and the default
                     // index value is restored below, since TryParse sets the out value to zero on
                     // failure.
-                    indexParsed = double.TryParse(valIndexString, out valIndex);
+                    indexParsed = double.TryParse(valIndexString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out valIndex);
                     indexValueType = IndexValueType.Value;
                 }
 
