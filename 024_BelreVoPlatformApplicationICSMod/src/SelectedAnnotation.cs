@@ -391,9 +391,8 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 return true;
             }
-            // Compares the stored filter field rather than the Filter property, so equality does
-            // not trigger a rebuild.
-            return string.Equals(_filter, other._filter) && AnnotColor.Equals(other.AnnotColor)
+            // Compares through the Filter property, so equality may rebuild empty filter text.
+            return string.Equals(Filter, other.Filter) && AnnotColor.Equals(other.AnnotColor)
                    && TextColor.Equals(other.TextColor) && AnnotID == other.AnnotID && Filters.SequenceEqual(other.Filters)
                    && TextSize == other.TextSize && string.Equals(Text, other.Text)
                    && MarkerIndexSize == other.MarkerIndexSize && TextIndexSize == other.TextIndexSize
