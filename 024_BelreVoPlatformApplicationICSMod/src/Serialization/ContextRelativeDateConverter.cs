@@ -23,14 +23,14 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization
             JToken contextRelativeDateEnum = JObj["CRDEnum"];
 
             // "FQL" may be a string, null or absent; any other token type is rejected.
-            if (contextRelativeDateString.Type != JTokenType.String && contextRelativeDateString != null && contextRelativeDateString.Type != JTokenType.Null)
+            if (contextRelativeDateString != null && contextRelativeDateString.Type != JTokenType.String && contextRelativeDateString.Type != JTokenType.Null)
               throw new FormatException("Unable to get 'FQL' Json Key");
 
             // "CRDEnum" must always be a string, even when "FQL" is set.
             if (contextRelativeDateEnum.Type != JTokenType.String)
                 throw new FormatException("Unable to get 'CRDEnum' Json Key");
 
-            string objCalcEndDateStr = contextRelativeDateString.Value<string>();
+            string objCalcEndDateStr = contextRelativeDateString == null ? null : contextRelativeDateString.Value<string>();
 
             string crdEnumValue = contextRelativeDateEnum.Value<string>();
             ContextRelativeDateEnum enumValue;
