@@ -26,15 +26,15 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             newRtDef = rtDef;
             bool result = false;
 
-            // Both the bin strategy and the field are checked separately, so a definition that has
-            // only one of them still counts as having the feature.
-            if (rtDef.BinStrategy == RepeatFirstValue)
+            // The bin strategy and the field are checked together, so a definition that has
+            // only one of them does not count as having the feature.
+            if (rtDef.BinStrategy == RepeatFirstValue && rtDef.RealTimeField == PREV_CLOSE)
             {
                 newRtDef = newRtDef.With(binStrategy: BinStrategy.RepeatFirstValue);
                 result = true;
             }
 
-            if (rtDef.RealTimeField == PREV_CLOSE)
+            if (result)
             {
                 // The field is cleared to an empty string, not null; on loading,
                 // ApplyFeatureToRealTimeDefinition sets the field and strategy back together.
@@ -64,8 +64,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
         protected override RealTimeDataItemDefinition ApplyFeatureToRealTimeDefinition(
             RealTimeDataItemDefinition rtDef)
         {
-            // Restores both field and bin strategy, regardless of which of the two was present
-            // when it was stripped.
+            // Restores both field and bin strategy, which are only stripped when both
+            // were present.
             return rtDef.With(PREV_CLOSE, RepeatFirstValue);
         }
 
