@@ -35,9 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SeriesColorSettings {
 		/// </summary>
 		public bool IsSettingValidForSeries( [NotNull]ICS_Series series, IcsDrawStyle desiredDrawStyle ) {
 			Contract.Requires(null != series);
-			// Unlike AssociatedRoleName, the role is taken from the series' active draw style,
-			// while RoleExists matches it against the desired style's category type.
-			return series.IsIntradayMode && ColorSettingHelpers.RoleExists(series.ActiveDrawStyle.DrawStyleCategory.AlternatingDaysColorRole, series, desiredDrawStyle);
+			return series.IsIntradayMode && ColorSettingHelpers.RoleExists(AssociatedRoleName(desiredDrawStyle), series, desiredDrawStyle);
 		}
 
 		public ColorParameters GetTransformationParameters( IcsDrawStyle seriesDrawStyle )

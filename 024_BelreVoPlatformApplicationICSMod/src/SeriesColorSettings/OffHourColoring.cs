@@ -30,9 +30,8 @@ namespace BelreVo.Platform.Application.ICS.Model.SeriesColorSettings {
 
 		public bool IsSettingValidForSeries( [NotNull]ICS_Series series, IcsDrawStyle desiredDrawStyle ) {
 			Contract.Requires(null != series);
-			// Like alternating days, valid only in intraday mode, with the role read from the
-			// active draw style.
-			return series.IsIntradayMode && ColorSettingHelpers.RoleExists(series.ActiveDrawStyle.DrawStyleCategory.OffHourColorRole, series, desiredDrawStyle);
+			// Like alternating days, valid only in intraday mode.
+			return series.IsIntradayMode && ColorSettingHelpers.RoleExists(AssociatedRoleName(desiredDrawStyle), series, desiredDrawStyle);
 		}
 
 		public ColorParameters GetTransformationParameters( IcsDrawStyle seriesDrawStyle )

@@ -14,7 +14,7 @@ namespace BelreVo.Platform.Application.ICS.Model.SeriesColorSettings {
 			if (series is ICS_CompSeries) {
 				return false;
 			}
-			var upDownMakesSenseForDrawStyle = SupportsUpDownColorsSpecializedForPriceVolume(series);
+			var upDownMakesSenseForDrawStyle = SupportsUpDownColorsSpecializedForPriceVolume(series, desiredDrawStyle);
 
 			var thresholdsAreEmpty = string.IsNullOrEmpty(series.ColorThreshold);
 
@@ -26,16 +26,16 @@ namespace BelreVo.Platform.Application.ICS.Model.SeriesColorSettings {
 
 
 		/// <summary>
-		/// Series that are neither price nor volume always pass. Price or volume series fail with
-		/// the HiLo draw style and outside the time-dates data mode.
+		/// Series that are neither price nor volume always pass. Price or volume series fail when
+		/// the given draw style is HiLo, and outside the time-dates data mode.
 		/// </summary>
-		private static bool SupportsUpDownColorsSpecializedForPriceVolume( ICS_Series series ) {
+		private static bool SupportsUpDownColorsSpecializedForPriceVolume( ICS_Series series, IcsDrawStyle drawStyle ) {
 			Contract.Requires(null != series);
 
 			bool isValid;
 			if (!series.IsPriceSeries && !series.IsVolumeSeries) {
 				isValid = true;
-			} else if (series.ActiveDrawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAW_HLC) {
+			} else if (drawStyle.FdsChartDrawStyle == DrawStyle.FC_DRAW_HLC) {
 
 				isValid = false;
 			} else if (series.GetMode() != DataMode.DM_TIMEDATES) {
