@@ -184,9 +184,9 @@ namespace BelreVo.Platform.Application.ICS.Model.SystemWidePreferences
       {
         resourceManagerCache[resourceType] = new ResourceManager(resourceType);
       }
-      // GetString uses the current UI culture of the thread, not UserCulture, so the language
-      // shown follows the thread setting.
-      string translated = resourceManagerCache[resourceType].GetString(resourceKey);
+      // GetString first uses UserCulture, then falls back to the current UI culture of the
+      // thread when no string is found.
+      string translated = resourceManagerCache[resourceType].GetString(resourceKey, UserCulture);
       if (translated == null)
       {
         translated = resourceManagerCache[resourceType].GetString(resourceKey);
