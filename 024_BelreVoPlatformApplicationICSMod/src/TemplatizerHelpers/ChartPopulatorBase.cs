@@ -112,15 +112,6 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
         /// </summary>
         private static readonly List<Pair<string, string>> _formulaReplacements = new List<Pair<string, string>>
         {
-            new Pair<string, string>("#SD", "varSD"),
-            new Pair<string, string>("#ED", "varED"),
-            new Pair<string, string>("#FRQ", "varFRQ"),
-            new Pair<string, string>("#CCY", "varCCY"),
-            new Pair<string, string>("#SPL", "varSPL"),
-            new Pair<string, string>("#SPN", "varSPN"),
-            new Pair<string, string>("#TMZ", "varTMZ"),
-            new Pair<string, string>("#RET", "varRET"),
-            new Pair<string, string>("#CAL", "varCAL"),
             new Pair<string, string>("#ZOOM_SD", "varZOOM_SD"),
             new Pair<string, string>("#ZOOM_ED", "varZOOM_ED"),
             new Pair<string, string>("#REL_BM", "varREL_BM"),
@@ -152,7 +143,16 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             new Pair<string, string>("#SPINOFF", "varSPN"),
             new Pair<string, string>("#CALENDAR", "varCAL"),
             new Pair<string, string>("#ZOOM_START", "varZOOM_SD"),
-            new Pair<string, string>("#ZOOM_END", "varZOOM_ED")
+            new Pair<string, string>("#ZOOM_END", "varZOOM_ED"),
+            new Pair<string, string>("#SD", "varSD"),
+            new Pair<string, string>("#ED", "varED"),
+            new Pair<string, string>("#FRQ", "varFRQ"),
+            new Pair<string, string>("#CCY", "varCCY"),
+            new Pair<string, string>("#SPL", "varSPL"),
+            new Pair<string, string>("#SPN", "varSPN"),
+            new Pair<string, string>("#TMZ", "varTMZ"),
+            new Pair<string, string>("#RET", "varRET"),
+            new Pair<string, string>("#CAL", "varCAL")
         };
 
         protected readonly FdsChartToIcsSeriesDataMap FdsChartHierarchyAndSeriesToDataMap;
