@@ -83,15 +83,14 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
         {
             get
             {
-                // Cross join: each plot's child set is unioned with every series' child set, once
-                // per combination of a plot and a series. The result can repeat a series, and it
-                // is empty if either map is empty. No distinct step is applied.
-                var fromPlotChildren = from fdsChartPlotToChildSet in _hierarchyMap.PlotChildrenMap
-                    let seriesChildrenOfPlot = fdsChartPlotToChildSet.Value
-                    from fdsChartSeriesToSeriesSet in _hierarchyMap.SeriesToSeriesChildrenMap
-                    let seriesChildrenOfSeries = fdsChartSeriesToSeriesSet.Value
-                    from seriesItem in seriesChildrenOfPlot.Union(seriesChildrenOfSeries)
-                    select seriesItem;
+                // All plot children are unioned with all series children. Union yields each
+                // series once, and either map may be empty.
+                var fromPlotChildren = (from fdsChartPlotToChildSet in _hierarchyMap.PlotChildrenMap
+                    from seriesItem in fdsChartPlotToChildSet.Value
+                    select seriesItem)
+                    .Union(from fdsChartSeriesToSeriesSet in _hierarchyMap.SeriesToSeriesChildrenMap
+                        from seriesItem in fdsChartSeriesToSeriesSet.Value
+                        select seriesItem);
 
                 return fromPlotChildren;
             }
