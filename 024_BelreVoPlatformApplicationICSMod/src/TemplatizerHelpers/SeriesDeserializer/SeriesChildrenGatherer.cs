@@ -29,9 +29,8 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeseri
 
             children = null;
 
-            // Both parts are tested separately, so 7.0 fails the Minor >= 5 test and takes the
-            // older path, while 6.5 and 6.9 take this one.
-            if (chartTemplate.Version.Major >= 6 && chartTemplate.Version.Minor >= 5)
+            // Templates from 6.5 onwards, including any later major version, take this path.
+            if (chartTemplate.Version.Major > 6 || (chartTemplate.Version.Major == 6 && chartTemplate.Version.Minor >= 5))
             {
                 if (icsSeries != null)
                 {
@@ -72,7 +71,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeseri
 
             IEnumerable<ICS_Data> children;
             // Same version test as TryGetChildren; keep the two in step.
-            if (chartTemplate.Version.Major >= 6 && chartTemplate.Version.Minor >= 5)
+            if (chartTemplate.Version.Major > 6 || (chartTemplate.Version.Major == 6 && chartTemplate.Version.Minor >= 5))
             {
                 if (icsSeries != null)
                 {
