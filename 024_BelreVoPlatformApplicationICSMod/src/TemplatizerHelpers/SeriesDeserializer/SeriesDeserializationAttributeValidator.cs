@@ -40,9 +40,9 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeseri
 			// always passes.
 			if (!series.ChildIds.Any() && !TemplatizerUtils.IsAnnotation(series.Name))
             {
-                // This compares the whole attribute string to "AnnotationMode", so an attribute
-                // carrying a value only matches if it is written exactly that way.
-                var annotationMode = attributes.Where(attribute => attribute.Equals("AnnotationMode", StringComparison.Ordinal)).FirstOrDefault();
+                // This matches the attribute whose string starts with "AnnotationMode", so an
+                // attribute carrying a value is found as well.
+                var annotationMode = attributes.Where(attribute => attribute != null && attribute.StartsWith("AnnotationMode", StringComparison.Ordinal)).FirstOrDefault();
                 // With no AnnotationMode attribute the childless series is rejected; it is kept
                 // only when the attribute exists with a value other than "0".
                 bool isAnnotationMode = true;
@@ -51,7 +51,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeseri
                 {
                     string name, value;
                     General.Globals.SplitAttribute(annotationMode, out name, out value);
-                    isAnnotationMode = value.Equals("0", StringComparison.Ordinal);
+                    isAnnotationMode = value == null || value.Equals("0", StringComparison.Ordinal);
                 }
 
                 if (isAnnotationMode)
