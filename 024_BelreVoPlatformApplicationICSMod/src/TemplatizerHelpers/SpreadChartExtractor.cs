@@ -77,9 +77,9 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 else
                 {
                     toRet.Type = "User";
-                    // First() throws InvalidOperationException when a non-dynamic benchmark has no
-                    // resolved IDs, unlike the FirstOrDefault used in the price chart extractor.
-                    toRet.CurrentValue = allBM.ResolvedIDs.First();
+                    // FirstOrDefault yields an empty value when a non-dynamic benchmark has no
+                    // resolved IDs, as in the price chart extractor.
+                    toRet.CurrentValue = allBM.ResolvedIDs.FirstOrDefault();
                 }
             }
             return toRet;
