@@ -150,10 +150,10 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             IList<SeriesDrawingData> tools = GetSeriesDrawingToolsFromTemplate();
 
             // Add data objects using the main FDSChart template.
-            if (_chartTemplate.Version.Major >= 6 && _chartTemplate.Version.Minor >= 5)
+            if (_chartTemplate.Version.Major > 6 || (_chartTemplate.Version.Major == 6 && _chartTemplate.Version.Minor >= 5))
             {
-                // The condition requires Major >= 6 and Minor >= 5 together, so 7.0 takes the else
-                // branch while 6.5 and 7.5 take this one.
+                // The condition accepts 6.5 and any later version, so 6.5, 7.0 and 7.5 all take
+                // this branch.
                 AddIcsDataUsingFdsChartTemplate(tools);
 
                 // ICS Variables for annotations are contained in chart.data, but not in Chart.DataPrioritized.

@@ -64,8 +64,8 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             UpgradeIcsObjectBeforeAdding();
 
             IList<SeriesDrawingData> tools = GetSeriesDrawingToolsFromTemplate();
-            // Same version rule as the spread chart: Major >= 6 and Minor >= 5, so 7.0 takes the
-            // prioritized-data path.
+            // Same version rule as the spread chart: 6.5 and any later version, 7.0 included,
+            // take the template-data path.
             AddChartDataObjects(tools);
 
             SetChartXAxis();
@@ -114,7 +114,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
         protected void AddChartDataObjects(IEnumerable<SeriesDrawingData> seriesDrawingData)
         {
             // will retain this behavior for now
-            if (_chartTemplate.Version.Major >= 6 && _chartTemplate.Version.Minor >= 5)
+            if (_chartTemplate.Version.Major > 6 || (_chartTemplate.Version.Major == 6 && _chartTemplate.Version.Minor >= 5))
             {
                 AddIcsDataUsingFdsChartTemplate(seriesDrawingData);
 
