@@ -136,7 +136,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             }
             // Truncates to hundredths, so 0.259 and 0.25 share a key; Convert.ToInt32 throws
             // OverflowException for tenors at or above about 21.47 million.
-            return System.Convert.ToInt32(System.Math.Floor(rawTenor*100));
+            return System.Convert.ToInt32(System.Math.Floor(System.Convert.ToDecimal(rawTenor)*100));
         }
 
         private double CalculatorTenorToRawTenor(int calculatorTenor)
