@@ -144,9 +144,10 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         private double GetParentSeriesLastYOrNA()
         {
-            var dataSource = GetDefaultPrimaryDataSource();
+            var parentSeries = ParentSeries;
+            var dataSource = parentSeries == null ? null : parentSeries.GetDefaultPrimaryDataSource();
 
-            if (null == ParentSeries)
+            if (null == parentSeries)
             {
                 return NA.Val;
             }
