@@ -183,10 +183,11 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {
                     // The request is the only place where the data can be stored
                     string ticker = result.Request.Ticker;
-                    // This indexer throws if the ticker's request did not list
-                    // RtExchangeCurrencyIso among its fields.
-                    RealTimeMetaDataRequest currentVal =
-                        requests[ticker][IdResolutionDao.MetadataField.RtExchangeCurrencyIso];
+                    // A ticker whose request did not list RtExchangeCurrencyIso among its
+                    // fields is skipped.
+                    RealTimeMetaDataRequest currentVal;
+                    if (!requests[ticker].TryGetValue(IdResolutionDao.MetadataField.RtExchangeCurrencyIso, out currentVal))
+                        continue;
                     // Requests are immutable, so the entry is replaced with a copy that carries
                     // the currency.
                     requests[ticker][IdResolutionDao.MetadataField.RtExchangeCurrencyIso] =
