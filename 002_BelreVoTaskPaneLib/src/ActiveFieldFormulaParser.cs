@@ -131,33 +131,30 @@ namespace BelreVo.TaskPane.Lib
                 //check for escaped references first. i.e. <$ref$>
                 var escapedRefString = "<$" + refName + "$>";
                 // Escaped forms go first. If they didn't, "$name" would match inside "<$name$>"
-                // and leave "<" and "$>" in the text. Each loop searches from the start again
-                // until no match is left.
-                while (symbol.IndexOf(escapedRefString, StringComparison.OrdinalIgnoreCase) >= 0)
-                {
-                    var start = symbol.IndexOf(escapedRefString, StringComparison.OrdinalIgnoreCase);
-                    symbol = ResolveAndNoteReference(symbol, start, escapedRefString, refName);
-                }
+                // and leave "<" and "$>" in the text.
+                symbol = ResolveAllReferences(symbol, escapedRefString, refName);
 
                 var refString = "$" + refName;
-                while (symbol.IndexOf(refString, StringComparison.OrdinalIgnoreCase) >= 0)
-                {
-                    var start = symbol.IndexOf(refString, StringComparison.OrdinalIgnoreCase);
-                    symbol = ResolveAndNoteReference(symbol, start, refString, refName);
-                }
+                symbol = ResolveAllReferences(symbol, refString, refName);
                 
-                while (formula.IndexOf(escapedRefString, StringComparison.OrdinalIgnoreCase) >= 0)
-                {
-                    var start = formula.IndexOf(escapedRefString, StringComparison.OrdinalIgnoreCase);
-                    formula = ResolveAndNoteReference(formula, start, escapedRefString, refName);
-                }
+                formula = ResolveAllReferences(formula, escapedRefString, refName);
 
-                while (formula.IndexOf(refString, StringComparison.OrdinalIgnoreCase) >= 0)
-                {
-                    var start = formula.IndexOf(refString, StringComparison.OrdinalIgnoreCase);
-                    formula = ResolveAndNoteReference(formula, start, refString, refName);
-                }
+                formula = ResolveAllReferences(formula, refString, refName);
             }
+        }
+
+        // Each search resumes after the value put in, so a value that holds the reference is not
+        // replaced again.
+        private string ResolveAllReferences(string baseString, string referenceString, string referenceName)
+        {
+            var start = baseString.IndexOf(referenceString, StringComparison.OrdinalIgnoreCase);
+            while (start >= 0)
+            {
+                var length = baseString.Length;
+                baseString = ResolveAndNoteReference(baseString, start, referenceString, referenceName);
+                start = baseString.IndexOf(referenceString, start + referenceString.Length + baseString.Length - length, StringComparison.OrdinalIgnoreCase);
+            }
+            return baseString;
         }
 
         private string ResolveAndNoteReference(string baseString, int indexInString, string referenceString, string referenceName)

@@ -78,14 +78,15 @@ namespace BelreVo.TaskPane.Panes.Insert
                     foreach (var refName in referenceNames)
                     {
                         // Each <$name$> token is replaced by the reference's value, matched
-                        // without regard to case. The search restarts from the start after each
-                        // replacement, so a value that itself contains the token would never end.
+                        // without regard to case. The search resumes after each inserted value,
+                        // so a value that itself contains the token is not replaced again.
                         var original = "<$" + refName + "$>";
                         int position = this.Fql.IndexOf(original, StringComparison.OrdinalIgnoreCase);
                         while (position >= 0) {
                             this.Fql = this.Fql.Remove(position, original.Length);
-                            this.Fql = this.Fql.Insert(position, this._referenceManagerWrapper.Singleton.GetReferenceValue(refName));
-                            position = this.Fql.IndexOf(original, StringComparison.OrdinalIgnoreCase);
+                            var value = this._referenceManagerWrapper.Singleton.GetReferenceValue(refName);
+                            this.Fql = this.Fql.Insert(position, value);
+                            position = this.Fql.IndexOf(original, position + value.Length, StringComparison.OrdinalIgnoreCase);
                         }
                     }
                 }
