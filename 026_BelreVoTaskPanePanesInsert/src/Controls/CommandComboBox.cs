@@ -95,7 +95,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
             oldCommand.CanExecuteChanged -= handler;
         }
 
-        private static EventHandler _canExecuteChangedHandler;
+        private EventHandler _canExecuteChangedHandler;
 
         /// <summary>
         /// Adds the command event handler.
