@@ -85,7 +85,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
                 // its flag makes the repeats no-ops.
                 Initialize();
 
-                if (!this.IsInitialized)
+                if (!this._isInitialized)
                     ConnectionMonitor.AddEventHandlerAndFire(OnConnectionStatusChanged);
             }
             catch (Exception ex)
@@ -294,6 +294,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
                 if (vm != null)
                 {
                     vm.PropertyChanged += insertViewModel_PropertyChanged;
+                    vm.IdentifierEnterRequest += IdentifierEnterRequest;
 
                     if (vm.IdLookupArgs != null)
                         SetTypes(vm.IdLookupArgs);
@@ -389,7 +390,8 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
 
             if (insertVm == null) return;
             insertVm.ClearIdentifiersCommand.Execute(null);
-            _wpfIdWidget.Focus();
+            if (_wpfIdWidget != null)
+                _wpfIdWidget.Focus();
         }
 
         private void EnterTextAsIdentifier()
