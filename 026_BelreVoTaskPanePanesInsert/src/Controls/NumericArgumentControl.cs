@@ -33,7 +33,8 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
         public static readonly DependencyProperty DefaultProperty = DependencyProperty.Register(
             name:         "Default",
             propertyType: typeof(string),
-            ownerType:    typeof(NumericArgumentControl));
+            ownerType:    typeof(NumericArgumentControl),
+            typeMetadata: new PropertyMetadata(OnDefaultChanged));
 
         #endregion
 
@@ -83,6 +84,11 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
         #endregion
 
         #region Methods
+
+        private static void OnDefaultChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+        {
+            ((NumericArgumentControl)d).Default = (string)e.NewValue;
+        }
 
         /// <summary>
         /// Decrements by Step; text that does not parse as a number resets to 0 instead of
