@@ -91,6 +91,7 @@ namespace BelreVo.TaskPane.Panes.Insert
                 {
                     nameStart = navigator;
                     nameEnd = nameStart;
+                    isFirst = true;
                 }
                 else
                 {
