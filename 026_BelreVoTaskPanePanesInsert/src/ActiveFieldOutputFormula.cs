@@ -95,10 +95,8 @@ namespace BelreVo.TaskPane.Panes.Insert
                 string blankAndZero = "";
                 if (!string.IsNullOrEmpty(blankzeroMatch.Value))
                 {
-                    blankAndZero = blankzeroMatch.Value.Trim();
+                    blankAndZero = blankzeroMatch.Value.Trim().ToUpperInvariant();
                 }
-                // The comparison is case-sensitive even though the regex is not, so a lowercase
-                // "b" or "z" falls through to Default.
                 if (blankAndZero == "B")
                 {
                     this.NaValue = OutputFormula.NaValueType.Blank;
@@ -117,9 +115,9 @@ namespace BelreVo.TaskPane.Panes.Insert
                 string axis = "";
                 if (!string.IsNullOrEmpty(axisMatch.Value))
                 {
-                    axis = axisMatch.Value.Trim();
+                    axis = axisMatch.Value.Trim().ToUpperInvariant();
                 }
-                // Anything other than an uppercase "R", including no flag, means column.
+                // Anything other than "R", including no flag, means column.
                 this.Orientation = axis == "R" ? OutputFormula.OrientationType.Row : OutputFormula.OrientationType.Column;
                 string format = formatMatch.Value;
 

@@ -107,7 +107,7 @@ namespace BelreVo.TaskPane.Panes.Insert
                     tmpString = "";
                     if (!string.IsNullOrEmpty(g2.Value))
                     {
-                        tmpString = g2.Value.Trim();
+                        tmpString = g2.Value.Trim().ToUpperInvariant();
                     }
                     if (tmpString == "B")
                     {
@@ -129,7 +129,7 @@ namespace BelreVo.TaskPane.Panes.Insert
                     tmpString = "";
                     if (!string.IsNullOrEmpty(g3.Value))
                     {
-                        tmpString = g3.Value.Trim();
+                        tmpString = g3.Value.Trim().ToUpperInvariant();
                     }
                     if (tmpString == "R")
                     {
