@@ -93,8 +93,11 @@ namespace BelreVo.TaskPane.Panes.Insert
             {
                 switch (this.Type)
                 {
-                    // A Formula type has no case here and reaches the default branch, so this
-                    // getter throws for Formula.
+                    // A Formula type returns the formula held in Reference.
+                    case ArgumentType.Formula:
+                        {
+                            return this.Reference;
+                        }
                     case ArgumentType.Text:
                         {   
                             return this.Value;
