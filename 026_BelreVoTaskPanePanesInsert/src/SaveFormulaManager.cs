@@ -43,11 +43,12 @@ namespace BelreVo.TaskPane.Panes.Insert
             {
                 try
                 {
-                    // On a worker error the failure is only logged and runOnComplete is never
-                    // called, so callers get no signal that the save failed.
+                    // On a worker error the failure is logged and shown to the user, and
+                    // runOnComplete is not called, as with the other failures below.
                     if (args.Error != null)
                     {
                         TPLogger.Error("Error saving formula service", args.Error);
+                        FdsMessageBox.Show(args.Error.Message);
                         return;
                     }
 

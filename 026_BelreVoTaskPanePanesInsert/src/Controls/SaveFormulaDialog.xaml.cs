@@ -170,6 +170,7 @@ namespace BelreVo.TaskPane.Panes.Insert.Controls
                     TPLogger.Error("Error saving formula", e1.Error);
                     // Re-enable on error so the user can retry or cancel; the dialog stays open.
                     IsEnabled = true;
+                    FdsMessageBox.Show(e1.Error.Message);
                     return;
                 }
                 try
