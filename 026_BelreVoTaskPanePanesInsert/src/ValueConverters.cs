@@ -114,7 +114,7 @@ namespace BelreVo.TaskPane.Panes.Insert
                 if (DateTime.TryParse(dateText, out date))
                 {
                     // store the date in the US short date format
-                    dateText = date.ToString(new CultureInfo(1033).DateTimeFormat.ShortDatePattern);
+                    dateText = date.ToString(new CultureInfo(1033).DateTimeFormat.ShortDatePattern, new CultureInfo(1033));
                 }
 
                 return dateText;
