@@ -90,6 +90,18 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Tests
         }
 
         [Fact]
+        public void TickerListWhoseFirstTickerHasNoValueIsFetchedAndCached()
+        {
+            // The unknown ticker gives an empty text and ACME its last price: a text, then a number.
+            var request = new FqlRequest("ACME-US", "GET_FQL_ARRAY(TICKER_LIST(\"NOBODY-US ACME-US\"),\"P_PRICE()\")");
+            var group = Group(request);
+
+            _fetcher.Execute(group);
+
+            Assert.Equal(new object[] { string.Empty, 105.18 }, group.GetResult(request).ToArray());
+        }
+
+        [Fact]
         public void CachedFormulaIsNotFetchedAgainUnlessTheGroupRefusesTheCache()
         {
             var request = new FqlRequest("GLOBEX-US", "P_VOLUME(20231220,20231222,D)");
