@@ -97,6 +97,50 @@ namespace RMSContribution.Tests
         }
 
         [Fact]
+        public void AnAttachmentWhoseNameHoldsAnAmpersandKeepsItsName()
+        {
+            var local = Path.Combine(Path.GetTempPath(), "rms-upload-" + Guid.NewGuid().ToString("N") + ".txt");
+            File.WriteAllText(local, "R and D");
+            try
+            {
+                var done = new ManualResetEventSlim();
+                _service.UploadFileAsync(local, "R&D #1.txt", "ATTACHMENT", (file, percent) => { if (percent == 100) done.Set(); });
+                Assert.True(done.Wait(TimeSpan.FromSeconds(20)));
+                var stored = Path.Combine(_server.Folder, "C100", "ATTACHMENT", "R&D #1.txt");
+                Assert.True(File.Exists(stored));
+
+                _service.RemoveFile("R&D #1.txt", "ATTACHMENT");
+                WaitFor(() => !File.Exists(stored));
+            }
+            finally
+            {
+                File.Delete(local);
+            }
+        }
+
+        [Fact]
+        public void AFailedTransferIsNotReportedAsComplete()
+        {
+            var progress = new List<int>();
+            _service.DownloadAsync("missing.txt", _service.GetWorkDir() + "\\missing.txt", "ATTACHMENT", (file, percent) => { lock (progress) progress.Add(percent); });
+            WaitFor(() => _service.OngoingDownloads == 0);
+
+            var local = Path.Combine(Path.GetTempPath(), "rms-upload-" + Guid.NewGuid().ToString("N") + ".txt");
+            File.WriteAllText(local, "new figures");
+            try
+            {
+                _service.ContributionAuth = null;
+                _service.UploadFileAsync(local, "figures.txt", "ATTACHMENT", (file, percent) => { lock (progress) progress.Add(percent); });
+                WaitFor(() => _service.OngoingUploads == 0);
+            }
+            finally
+            {
+                File.Delete(local);
+            }
+            Assert.DoesNotContain(100, progress);
+        }
+
+        [Fact]
         public void TheConnectionTestSucceedsOnlyAgainstAServer()
         {
             _service.TestConnectionAsync();
