@@ -129,6 +129,23 @@ namespace TelneTec.Tests
         }
 
         [Fact]
+        public void AnErrorStatusFromTheRetirementCheckStillOpensTheDialog()
+        {
+            StandInSignIn.SignIn("jdoe", "123456");
+            _fixture.InstallPackage("9.1.0", 19045);
+            var url = Registry.GetValue(@"HKEY_CURRENT_USER\Software\BelreVo\Update", "OCRetirementCheckUrl", null);
+            Registry.SetValue(@"HKEY_CURRENT_USER\Software\BelreVo\Update", "OCRetirementCheckUrl", _fixture.Server.Url + "Missing.aspx");
+            try
+            {
+                Assert.IsType<IpRestrictedViewModel>(new ApplicationViewModel().CurrentViewModel);
+            }
+            finally
+            {
+                Registry.SetValue(@"HKEY_CURRENT_USER\Software\BelreVo\Update", "OCRetirementCheckUrl", url);
+            }
+        }
+
+        [Fact]
         public void ANewerConfigurationIsDownloadedAsThePendingUpgrade()
         {
             _fixture.InstallPackage("9.0.5", 19045);
