@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.Linq;
 using BelreVo.Interop.BelreVoUserInfo;
 using BelreVo.TaskPane.Lib;
@@ -73,6 +74,20 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Tests
 
             Assert.Equal(ContextItemProperties.CanBeAnalysed | ContextItemProperties.IsSubjectOfEditor | ContextItemProperties.CanAddResearchData, properties);
             Assert.Equal(ContextItemProperties.None, evaluator.SetPropertiesFromFacts(CipEvaluatorFact.None));
+        }
+
+        [Fact]
+        public void AMapResetWithAnotherMailsResultListsOnlyThatMailsEntities()
+        {
+            var map = new EntityTextRangeMap();
+            map.AddTextRangeWithEntities(new TextRange { Index = 0, Length = 4, Contents = "ACME" }, new HashSet<Entity> { new Entity("ACME-US", "ACME Corp", "equity") });
+
+            var jones = new Entity("JONES-US", "Jones Inc", "equity");
+            map.Reset(new Dictionary<int, TextRange> { { 6, new TextRange { Index = 6, Length = 5, Contents = "Jones" } } },
+                new Dictionary<int, Entity> { { 6, jones } },
+                new Dictionary<string, ISet<Entity>> { { "Jones", new HashSet<Entity> { jones } } });
+
+            Assert.Equal(new[] { "JONES-US" }, map.ListOfEntities.Select(entity => entity.Identity));
         }
 
         [Fact]
