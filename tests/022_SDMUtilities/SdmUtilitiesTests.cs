@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Xml.Serialization;
+using BelreVo.SDM.Lib.Models;
 using DMUtilities.SDM;
 using Microsoft.Win32;
 using SDMUtilities.Models;
@@ -37,6 +39,20 @@ namespace SDMUtilities.Tests
             Assert.Equal(factor, number.Factor);
             Assert.Equal(value * factor, number.DisplayValue);
             Assert.False(NumberWithUnit.TryParse("2.5", out _));
+        }
+    }
+
+    public class PdfTableTests
+    {
+        [Fact]
+        public void ATablesColumnCountIncludesItsLastRow()
+        {
+            const string xml = "<PdfTable><Location><Page>1</Page></Location><TR><TD><Value>Sales</Value></TD></TR>"
+                + "<TR><TD><Value>2023</Value></TD><TD><Value>2024</Value></TD></TR></PdfTable>";
+            var table = (PdfTable)new XmlSerializer(typeof(PdfTable)).Deserialize(new StringReader(xml));
+
+            Assert.Equal(2, table.RowCount);
+            Assert.Equal(2, table.Columncount);
         }
     }
 
