@@ -54,5 +54,15 @@ namespace BelreVo.TaskPane.Panes.Insert.Tests
             Assert.False(new ExcelOutputFormula("=FDS(\"IBM\",\"P_PRICE\")&\"x\"").IsValid);
             Assert.False(new ExcelOutputFormula("=FDS(\"IBM\")").IsValid);
         });
+
+        [Fact]
+        public void ACaretCodesFlagsAreReadInEitherCase()
+        {
+            var caret = new ExcelOutputFormula("^=P_PRICE(0) z r");
+
+            Assert.Equal("P_PRICE(0)", caret.Fql);
+            Assert.Equal(OutputFormula.NaValueType.Zero, caret.NaValue);
+            Assert.Equal(OutputFormula.OrientationType.Horizontal, caret.Orientation);
+        }
     }
 }
