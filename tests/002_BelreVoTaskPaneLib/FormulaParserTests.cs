@@ -1,6 +1,7 @@
 using System;
 using System.Globalization;
 using System.Linq;
+using System.Threading.Tasks;
 using BelreVo.TaskPane.Lib;
 using BelreVo.Utilities.Office.ReferenceManagerWrapper;
 using Xunit;
@@ -23,6 +24,7 @@ namespace BelreVo.TaskPane.Lib.Tests
             references.AddReference("TICK", "GLOBEX-US");
             references.AddReference("TICKER", "ACME-US");
             references.AddReference("START", "-1Y");
+            references.AddReference("ECHO", "$ECHO");
         }
 
         private static ActiveFieldFormulaParser Parse(string field)
@@ -42,6 +44,11 @@ namespace BelreVo.TaskPane.Lib.Tests
             Assert.Equal("ACME-US", parser.Symbol);
             Assert.Equal("P_PRICE(-1Y)", parser.FqlFormula);
             Assert.Equal(new[] { "TICKER=ACME-US", "START=-1Y" }, parser.ReferencesUsed.Select(r => r.Name + "=" + r.Value));
+
+            // A value that holds its own reference is put in once.
+            var echo = Task.Run(() => Parse("$TICKER ^= p_price(<$ECHO$>)"));
+            Assert.True(echo.Wait(TimeSpan.FromSeconds(10)), "the field was still being parsed");
+            Assert.Equal("P_PRICE($ECHO)", echo.Result.FqlFormula);
         }
 
         [Fact]
