@@ -50,13 +50,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // get index values from chart. We request these each time to avoid sync issues with the chart.
             var startIndex = _state.GetChart().GetAttribute<double>(Name, GetFlags.GET_NO_FLAGS, StartDatapoint);
             var endIndex = _state.GetChart().GetAttribute<double>(Name, GetFlags.GET_NO_FLAGS, EndDatapoint);
-            // Daily and longer frequencies are treated as UTC; only intraday charts use the host
-            // time zone to turn chart values back into dates.
-            var currentChartTimezone = TimeZoneInfo.Utc;
-            if (_state.GetIcsChart().Frequency.Type == FrequencyType.Intraday)
-            {
-                currentChartTimezone = _state.ServiceProvider.GetServiceOrThrow<IHostSettingsService>().TimeZone;
-            }
+            var currentChartTimezone = GetCurrentChartTimezone();
             // Gets the same object as drawingData and is used only for its date data type, which
             // selects the add flag for denormalizing.
             var dataObj = GetMovableSeriesDrawingData();
@@ -143,19 +137,25 @@ namespace BelreVo.Platform.Application.ICS.Model
             return blacklist;
         }
 
+        // Daily and longer frequencies are treated as UTC; only intraday charts use the host
+        // time zone to turn chart values into dates and back.
+        private TimeZoneInfo GetCurrentChartTimezone()
+        {
+            var currentChartTimezone = TimeZoneInfo.Utc;
+            if (_state.GetIcsChart().Frequency.Type == FrequencyType.Intraday)
+            {
+                currentChartTimezone = _state.ServiceProvider.GetServiceOrThrow<IHostSettingsService>().TimeZone;
+            }
+            return currentChartTimezone;
+        }
+
         protected override void ApplyConfigurationOptionsDataToFdsChart()
         {
             // add movableward properties
             var dataObj = GetMovableSeriesDrawingData();
 
             var defaultDataSource = GetDefaultPrimaryDataSource();
-            // As in SeriesMoved, only intraday charts use the host time zone; daily and longer
-            // frequencies are treated as UTC.
-            var currentChartTimezone = TimeZoneInfo.Utc;
-            if (_state.GetIcsChart().Frequency.Type == FrequencyType.Intraday)
-            {
-                currentChartTimezone = _state.ServiceProvider.GetServiceOrThrow<IHostSettingsService>().TimeZone;
-            }
+            var currentChartTimezone = GetCurrentChartTimezone();
 
             //convert start index and end index
             var indexList = new List<object>

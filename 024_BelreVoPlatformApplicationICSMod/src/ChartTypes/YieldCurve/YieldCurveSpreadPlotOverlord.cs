@@ -238,15 +238,16 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartTypes.YieldCurve {
             for (var i = 0; i < Curves.Count; ++i) {
                 // The flags, the overrides and the association all use the i-th enumerable spread
                 // series.
-                GetSpreadSeriesAtIndex(i).InvalidForCurrentYCSpreadMode = false;
-                GetSpreadSeriesAtIndex(i).ClearAllFqlVariableOverrides();
+                ICS_Series incomingSpreadSeries = GetSpreadSeriesAtIndex(i);
+                incomingSpreadSeries.InvalidForCurrentYCSpreadMode = false;
+                incomingSpreadSeries.ClearAllFqlVariableOverrides();
 
-                var association = new SpreadAssociation(GetSpreadSeriesAtIndex(i), Curves[i], seriesAgainst);
+                var association = new SpreadAssociation(incomingSpreadSeries, Curves[i], seriesAgainst);
                 association.Hookup();
                 _spreadAssociations.Add(association);
 
                 if (seriesAgainst == Curves[i]) {
-                    GetSpreadSeriesAtIndex(i).InvalidForCurrentYCSpreadMode = true;
+                    incomingSpreadSeries.InvalidForCurrentYCSpreadMode = true;
                 }
             }
         }

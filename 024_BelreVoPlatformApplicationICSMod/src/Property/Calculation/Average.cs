@@ -66,22 +66,19 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Calculation
             {
                 // Only a point that opens a new bin folds the previous current point into the sum.
                 // Otherwise the point is an update of the same bin and only replaces _lastPoint.
-                if (dataPoint.CreatedNewBin)
+                if (dataPoint.CreatedNewBin && _lastPoint != null)
                 {
                     // only add single point of data if it is not missing
                     // and if it is at a date larger than the current date
-                    if (_lastPoint != null)
-                    {
-                        runningSumCount++;
-                    }
-                    BaseValue = dataPoint.With(GetRunningSum() + (_lastPoint != null ? _lastPoint.ValueAs<double>() : 0));
+                    runningSumCount++;
+                    BaseValue = dataPoint.With(GetRunningSum() + _lastPoint.ValueAs<double>());
                 }
                 _lastPoint = dataPoint;
             }
             // The +1 counts _lastPoint, if there is one. Example: sum 6, count 2, last 6 gives
             // 12 / 3 = 4. An NA point leaves the sum untouched and still returns the current average.
             int count = runningSumCount + (_lastPoint != null ? 1 : 0);
-            var value = count == 0 ? NA.Val : (BaseValue.ValueAs<double>() + (_lastPoint != null ? _lastPoint.ValueAs<double>() : 0)) / count;
+            var value = count == 0 ? NA.Val : (BaseValue.ValueAs<double>() + (_lastPoint?.ValueAs<double>() ?? 0)) / count;
 
             // calculate new value with running sum and store data with running sum
             return dataPoint.With(value);
