@@ -493,6 +493,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 					return;
 				}
 
+				string deleteLibrary = this.SelectedLibrary;
 				BackgroundWorker bgw = new ContextCheckingBackgroundWorker();
 				bgw.DoWork += delegate(Object o, DoWorkEventArgs e)
 				{
@@ -508,8 +509,18 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 							amountToDelete = formulas.Count - i;
 						}
 						List<string> subset = formulas.GetRange(i, amountToDelete);
-						// Every batch targets SelectedLibrary as it is when that batch starts.
-						DeleteFormulasResult tempResult = ServiceManager.DeleteFormulas(new DeleteFormulasServiceArgs(this.SelectedLibrary, subset, this.IsScreening));
+						// Every batch targets SelectedLibrary as it was when the delete started.
+						DeleteFormulasResult tempResult;
+						try
+						{
+							tempResult = ServiceManager.DeleteFormulas(new DeleteFormulasServiceArgs(deleteLibrary, subset, this.IsScreening));
+						}
+						catch (Exception ex)
+						{
+							TPLogger.Error(ex);
+							result.ErrorMessage = Resources.DeleteFormulaErrorDeleting;
+							break;
+						}
 						if (tempResult.DeletedFormulas != null)
 						{
 							result.DeletedFormulas.AddRange(tempResult.DeletedFormulas);
@@ -614,10 +625,16 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 						break;
 					}
 				}
-				// If the deletes removed the whole library it no longer appears, and the selection
-				// is left as SetupLists set it.
+				// If the deletes removed the whole library it no longer appears, and the first
+				// remaining library is selected instead.
 				if (!hasFoundLibrary)
 				{
+					SelectedLibrary = Libraries.Count > 0 ? Libraries[0] : null;
+					if (Libraries.Count == 0)
+					{
+						Categories = new ObservableCollection<string>();
+						SelectedCategory = null;
+					}
 					return;
 				}
 
