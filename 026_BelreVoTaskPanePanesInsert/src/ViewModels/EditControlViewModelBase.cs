@@ -445,7 +445,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
             }
 
             // A superseded worker also ends here, so nothing on the panel is changed for it.
-            if (args.Cancelled)
+            if (args.Cancelled || !ReferenceEquals(sender, _worker))
             {
                 TPLogger.Info("Editing canceled");
                 return;
@@ -547,8 +547,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                     FormulaWorkspaceViewModel.Reset(fullFqlFromActive);
                     FormulaWorkspaceViewModel.RefreshOptions();
 
-                    // Normal is written only in the finally block, after references have been
-                    // updated.
+                    // Normal is written after references have been updated.
                     statusValue = StatusHandler.StatusValue.Normal;
                     // update references
                     UpdateReferences();
@@ -556,6 +555,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
                 if (Active)
                 {
+                    Status = statusValue;
                     UpdatePreview();
                 }
             }
