@@ -71,15 +71,19 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                             if (!String.IsNullOrWhiteSpace(outsideArgument)
                             )
                             {
-                                // Each external argument is marked invalid as a formula name for
-                                // both screening and non-screening. At this point the key still
-                                // holds only the arguments before it, so these entries use a key
-                                // that later lookups will not produce.
-                                PrepopulateValidity(outsideArgument, false, true); // ! ------ For some reason, all the external arguments treated as Screening, so caching as both for now
-                                PrepopulateValidity(outsideArgument, false, false);
                                 if (!string.IsNullOrEmpty(_externalArgumentsKey))
                                     _externalArgumentsKey += ",";
                                 _externalArgumentsKey += outsideArgument;
+                            }
+                        }
+                        foreach (string outsideArgument in _externalArguments)
+                        {
+                            if (!String.IsNullOrWhiteSpace(outsideArgument))
+                            {
+                                // Each external argument is marked invalid as a formula name for
+                                // both screening and non-screening, under the complete key.
+                                PrepopulateValidity(outsideArgument, false, true); // ! ------ For some reason, all the external arguments treated as Screening, so caching as both for now
+                                PrepopulateValidity(outsideArgument, false, false);
                             }
                         }
                     }
@@ -163,9 +167,9 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                             FormulaCache.Remove(cacheKey);
                         }
 
-                        // When skipCache is set, the cache is still read here. ForceRefresh is
-                        // passed to the service only when the formula is missing.
-                        if (FormulaCache.ContainsKey(cacheKey))
+                        // When skipCache is set, the cache is not read here, so the service is
+                        // always called with ForceRefresh.
+                        if (!skipCache && FormulaCache.ContainsKey(cacheKey))
                         {
                             fr = FormulaCache[cacheKey];
                             foundInCache = true;
