@@ -136,6 +136,8 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
             catch (Exception e)
             {
                 TPLogger.Error(e);
+                if (Arguments == null) { Arguments = new Dictionary<string, ArgumentInstanceViewModel>(); }
+                _suspendOutputChange = false;
             }
         }
 
@@ -313,6 +315,8 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
         {
             foreach (ArgumentInstanceViewModel arg in Arguments.Values)
             {
+                arg.PropertyChanged -= OnArgumentPropertyChanged;
+                arg.CurrentValueChanged -= OnArgumentCurrentValueChanged;
                 arg.PropertyChanged += OnArgumentPropertyChanged;
                 arg.CurrentValueChanged += OnArgumentCurrentValueChanged;
                 arg.CurrentValueChangeInitiating += OnArgumentCurrentValueChangeInitiating;
@@ -783,12 +787,14 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                     // The delimiter is added only when both sides are non-empty.
                     if (postProcessingInfo.Merge && postProcessingInfo.Arguments.Count >= 2)
                     {
+                        string mergeTargetID = null;
                         for (int index = 0; index < postProcessingInfo.Arguments.Count - 1; index++)
                         {
-                            var arg1ID = postProcessingInfo.Arguments[index];
+                            var arg1ID = mergeTargetID ?? postProcessingInfo.Arguments[index];
                             var arg2ID = postProcessingInfo.Arguments[index + 1];
-                            if (argsMap.ContainsKey(arg1ID) && argsMap[arg1ID].IsPartOfOutput
-                                && argsMap.ContainsKey(arg2ID) && argsMap[arg2ID].IsPartOfOutput)
+                            mergeTargetID = null;
+                            if (argsMap.ContainsKey(arg1ID) && argsMap[arg1ID].IsPartOfOutput && !argIDsToIgnore.Contains(arg1ID)
+                                && argsMap.ContainsKey(arg2ID) && argsMap[arg2ID].IsPartOfOutput && !argIDsToIgnore.Contains(arg2ID))
                             {
                                 if (!string.IsNullOrEmpty(argsMap[arg1ID].ProcessedOutput) && !string.IsNullOrEmpty(argsMap[arg2ID].ProcessedOutput))
                                 {
@@ -799,6 +805,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                                 argsMap[arg1ID].ProcessedOutput += argsMap[arg2ID].ProcessedOutput;
                                 argsMap[arg2ID].ProcessedOutput = string.Empty;
                                 argIDsToIgnore.Add(arg2ID);
+                                mergeTargetID = arg1ID;
                             }
                         }
                     }
