@@ -119,6 +119,8 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                 if (Formulas[i] == oldFormula)
                 {
                     Formulas[i] = newFormula;
+                    oldFormula.FormulaSelected -= FormulaDefinitionViewModelFormulaSelected;
+                    newFormula.FormulaSelected += FormulaDefinitionViewModelFormulaSelected;
                 }
             }
         }
