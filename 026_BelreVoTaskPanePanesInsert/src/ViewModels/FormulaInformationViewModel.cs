@@ -32,10 +32,14 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
         {
             // The factory event can be raised on a worker thread, so the handler is posted to the
             // main thread before it touches bound properties.
-            FormulaFactory.FormulaDefinitionChanged += (o, e) => 
-                MainThread.Post(state => FormulaDefinitionChanged(o, e), null);
+            FormulaFactory.FormulaDefinitionChanged += OnFactoryFormulaDefinitionChanged;
             
             FuelService.ServiceManager.ServiceInfoInitialized += ServiceInfoInitialized;
+        }
+
+        private void OnFactoryFormulaDefinitionChanged(object o, FormulaFactory.FormulaDefinitionChangedEventArgs e)
+        {
+            MainThread.Post(state => FormulaDefinitionChanged(o, e), null);
         }
         
         private void ServiceInfoInitialized(object sender, System.EventArgs e)
@@ -227,6 +231,8 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
         protected override void OnDispose()
         {
+            FormulaFactory.FormulaDefinitionChanged -= OnFactoryFormulaDefinitionChanged;
+            FuelService.ServiceManager.ServiceInfoInitialized -= ServiceInfoInitialized;
             ClearFormula();
             base.OnDispose();
         }

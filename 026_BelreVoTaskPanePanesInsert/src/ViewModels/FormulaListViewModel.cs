@@ -339,6 +339,11 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                 startMode = insertDisplayMode;
             }
 
+            if (RecentFormulas == null)
+            {
+                RecentFormulas = new RecentlyUsedFormulas();
+            }
+
             // select the starting display option
             SelectDisplay(startMode);
 
@@ -350,11 +355,6 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                 TypeDisplayMode,
                 RecentDisplayMode
             };
-
-            if (RecentFormulas == null)
-            {
-                RecentFormulas = new RecentlyUsedFormulas();
-            }
 
             SearchString = "";
 
@@ -371,10 +371,12 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
             RefreshOptions();
 
             // subscribe  to formula changes in the factory
-            FormulaFactory.FormulaDefinitionChanged += (o, e) =>
-            {
-                MainThread.Post(state => FormulaDefinitionChanged(o, e), null);
-            };
+            FormulaFactory.FormulaDefinitionChanged += OnFactoryFormulaDefinitionChanged;
+        }
+
+        private void OnFactoryFormulaDefinitionChanged(object o, FormulaFactory.FormulaDefinitionChangedEventArgs e)
+        {
+            MainThread.Post(state => FormulaDefinitionChanged(o, e), null);
         }
 
         public void SetupEventListeners()
@@ -400,6 +402,7 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
 
         protected override void OnDispose()
         {
+            FormulaFactory.FormulaDefinitionChanged -= OnFactoryFormulaDefinitionChanged;
             ClearRecentFormulas();
             ClearFormulas();
             RemoveEventListeners();
