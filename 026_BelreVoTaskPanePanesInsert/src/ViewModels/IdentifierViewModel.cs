@@ -411,9 +411,10 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                         }
                         catch (Exception ex)
                         {
-                            // Exceptions are caught here, so e.Error stays null and e.Result stays
-                            // null; the completion handler then changes neither Name nor IsValid.
+                            // Exceptions are logged here and rethrown, so the completion handler
+                            // receives them in e.Error and marks the identifier invalid.
                             Error(ex);
+                            throw;
                         }
                     };
                     bw.RunWorkerCompleted += (o, e) =>
