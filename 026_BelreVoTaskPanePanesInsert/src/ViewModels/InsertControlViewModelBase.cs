@@ -397,6 +397,11 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
             // unhook to the event to the service layer
             RemoveConnectionStatusEventListener();
 
+            SidebarSettings.DataPreview.SettingChanged -= UpdatePreview;
+            SidebarSettings.PowerPointDataPreview.SettingChanged -= UpdatePreview;
+            SidebarSettings.DateFormat.SettingChanged -= UpdatePreview;
+            SidebarSettings.DecimalFormat.SettingChanged -= UpdatePreview;
+
             StatusMessage?.Dispose();
 
             if (PreviewManager != null)
