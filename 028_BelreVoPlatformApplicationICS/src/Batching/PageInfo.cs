@@ -186,9 +186,8 @@ namespace BelreVo.Platform.Application.ICS.Batching
 
         public override int GetHashCode()
         {
-            // The hash is by reference while Equals is by value, so two equal instances can hash
-            // differently; such instances do not match each other as dictionary or set keys.
-            return base.GetHashCode();
+            // The hash is built from the same four values that Equals compares.
+            return (((int)_pageOrientation * 31 + (int)_groupType) * 31 + (int)_layout) * 31 + _chartsPerPage;
         }
 
         public bool Equals(PageLayoutInfo other)
@@ -420,9 +419,8 @@ namespace BelreVo.Platform.Application.ICS.Batching
 
         public override int GetHashCode()
         {
-            // Equality is by value but the hash is by reference, so equal headings can give
-            // different hash codes.
-            return base.GetHashCode();
+            // The hash uses the font alone, which Equals compares, so equal headings share it.
+            return FontInfo != null ? FontInfo.GetHashCode() : 0;
         }
 
         public override string ToString()
@@ -625,8 +623,8 @@ namespace BelreVo.Platform.Application.ICS.Batching
 
         public override int GetHashCode()
         {
-            // Equal options can have different hash codes, because the hash is by reference.
-            return base.GetHashCode();
+            // The hash uses the page layout alone, which Equals compares, so equal options share it.
+            return _pageLayout != null ? _pageLayout.GetHashCode() : 0;
         }
 
         public bool Equals(BatchOptions other)

@@ -176,8 +176,19 @@ namespace BelreVo.Platform.Application.ICS.Batching
 
         public override int GetHashCode()
         {
-            // The hash is by reference, so equal margins can have different hash codes.
-            return base.GetHashCode();
+            // The hash is built from the same seven values that Equals compares.
+            unchecked
+            {
+                int hash = 17;
+                hash = hash * 31 + LeftMargin.GetHashCode();
+                hash = hash * 31 + RightMargin.GetHashCode();
+                hash = hash * 31 + TopMargin.GetHashCode();
+                hash = hash * 31 + BottomMargin.GetHashCode();
+                hash = hash * 31 + HeaderMargin.GetHashCode();
+                hash = hash * 31 + FooterMargin.GetHashCode();
+                hash = hash * 31 + ChartSpacing.GetHashCode();
+                return hash;
+            }
         }
 
         public bool Equals(PageMarginInfo other)
