@@ -54,12 +54,16 @@ namespace BelreVo.Platform.Application.ICS.Exporting
                 && string.Equals(_outputFilePath, other._outputFilePath);
         }
         /// <summary>
-        /// The hash is reference-based while Equals compares values, so equal instances can hash
-        /// differently.
+        /// The hash is computed from the same values that Equals compares, so equal instances hash
+        /// alike.
         /// </summary>
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            unchecked
+            {
+                return (_outputFormat.GetHashCode() * 397)
+                    ^ (_outputFilePath != null ? _outputFilePath.GetHashCode() : 0);
+            }
         }
         #endregion
     }
