@@ -1086,7 +1086,7 @@ namespace BelreVo.Platform.Application.ICS.General {
                     string menuPlot;
                     string menuSeries;
                     GetPlotAndSeriesNameFromEventInfo(dataArr[2], out menuPlot, out menuSeries);
-                    var menuCustomText = dataArr[3];
+                    var menuCustomText = dataArr.ElementAtOrDefault(3) ?? string.Empty;
 
                    var args = new UserMenuEventArgs(menuPlot, menuSeries, itemId, menuCustomText, dataArr);
 
@@ -1207,7 +1207,7 @@ namespace BelreVo.Platform.Application.ICS.General {
 
                     // The snapping JSON is the ninth item. If it cannot be parsed, the result is
                     // an empty object whose YAxis is null.
-                    var snappedObject = SnappedSeriesObject.TryFromJson(arr[8]);
+                    var snappedObject = SnappedSeriesObject.TryFromJson(arr.ElementAtOrDefault(8));
                     string yAxis = FdsChartUtilities.GetFDSChartYAxis(this, snappedObject.YAxis);
 
                     var pickPointEventArgs = new PickPointEventArgs(plotID, chartX, chartY, yAxis);
@@ -1224,7 +1224,7 @@ namespace BelreVo.Platform.Application.ICS.General {
                     string trendID = arr[3];
                     string trendSeries = string.Empty;
 
-                    var trendLineSnappedObject = SnappedSeriesObject.TryFromJson(arr[8]);
+                    var trendLineSnappedObject = SnappedSeriesObject.TryFromJson(arr.ElementAtOrDefault(8));
 
                     // The series is filled in only when the trend line is snapped to one.
                     // Otherwise it stays empty.
