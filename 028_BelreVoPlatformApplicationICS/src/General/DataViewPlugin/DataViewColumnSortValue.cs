@@ -126,12 +126,16 @@ namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
         }
 
         /// <summary>
-        /// Equality compares only hash codes, so two different keys whose hashes collide count as
-        /// equal.
+        /// Equality compares all fields, using the hash code as a quick first check.
         /// </summary>
         public bool Equals(DataViewColumnSortValue other)
         {
-            return !ReferenceEquals(other, null) && _hashCode == other._hashCode;
+            return !ReferenceEquals(other, null) && _hashCode == other._hashCode
+                && _plotNum == other._plotNum
+                && _seriesNum == other._seriesNum
+                && _compNum == other._compNum
+                && _isReportViewOptionalData == other._isReportViewOptionalData
+                && string.Equals(_dataName, other._dataName, StringComparison.Ordinal);
         }
 
         public override int GetHashCode()
