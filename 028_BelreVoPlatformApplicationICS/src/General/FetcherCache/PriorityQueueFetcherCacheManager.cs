@@ -4,6 +4,7 @@ using System.Diagnostics.Contracts;
 using System.Linq;
 using System.Threading;
 using System.Windows.Threading;
+using BelreVo.Platform.Application.ICS.Core.Logging;
 
 namespace BelreVo.Platform.Application.ICS.General.FetcherCache
 {
@@ -198,7 +199,17 @@ namespace BelreVo.Platform.Application.ICS.General.FetcherCache
             //In the event the data pipeline becomes massively non-responsive that starts to occur
             if (_cache.KeyExists(k, true)) return;
 
-            var data = DefaultFetchDao.DoFetch(k);
+            V data;
+            try
+            {
+                data = DefaultFetchDao.DoFetch(k);
+            }
+            catch (Exception ex)
+            {
+                AtlasLogger.Error("Priority Queue Fetcher Cache Fetch failed", ex);
+                // A failed fetch leaves the key uncached, so a later request can fetch it again.
+                return;
+            }
             // A null result still writes an entry: an empty V marked invalid.
             if (data == null)
             {
