@@ -118,7 +118,12 @@ namespace BelreVo.Platform.Application.ICS.General.Frequency
 		{
 			if (objectType == typeof(FrequencySetting))
 			{
-				// Reading assumes a string token. A null or non-string value makes this cast or
+				if (reader.TokenType == JsonToken.Null)
+				{
+					return null;
+				}
+
+				// Reading assumes a string token. A non-string value makes this cast or
 				// the deserialization fail.
 				var frequencyKey = JsonConvert.DeserializeObject<FrequencyKey>((string)reader.Value);
 				// GetOrCreate is used so units and settings are looked up first and only created
