@@ -158,8 +158,8 @@ namespace BelreVo.Platform.Application.ICS.General.Frequency
 				var name = pair.Key;
 
 				// Splits the leading number from the unit suffix at the last digit: "30S" gives 30
-				// and "S", "10M" gives 10 and "M". A name with no digit makes Last throw.
-				var splitIndex = name.IndexOf(name.Last(char.IsDigit)) + 1;
+				// and "S", "10M" gives 10 and "M". A name with no digit gives an empty count and is skipped.
+				var splitIndex = Array.FindLastIndex(name.ToCharArray(), char.IsDigit) + 1;
 
 				var freqNumber = 0;
 
