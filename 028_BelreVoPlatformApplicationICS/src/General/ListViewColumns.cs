@@ -193,8 +193,8 @@ namespace BelreVo.Platform.Application.ICS.General
                     originalColumns = new List<GridViewColumn>();
                     foreach (GridViewColumn column in viewAsGrid.Columns)
                     {
-                        // Only Width is copied. A detached column's ActualWidth stays 0, so on
-                        // later calls every column counts as stretchable.
+                        // Only Width is copied. A detached column's ActualWidth stays 0, so later
+                        // calls read the cached Width instead.
                         GridViewColumn temp = new GridViewColumn();
                         temp.Width = column.Width;
                         originalColumns.Add(temp);
@@ -213,13 +213,20 @@ namespace BelreVo.Platform.Application.ICS.General
                 }
                 else
                 {
+                    for (int j = originalColumns.Count; j < viewAsGrid.Columns.Count; ++j)
+                    {
+                        GridViewColumn temp = new GridViewColumn();
+                        temp.Width = viewAsGrid.Columns[j].Width;
+                        originalColumns.Add(temp);
+                    }
+
                     foreach (GridViewColumn column in originalColumns)
                     {
                         if (column.Width > 0)
                         {
-                            sumKnownColumnsWidth += column.ActualWidth;
-                            if (column.ActualWidth > maxKnownColumnWidth)
-                                maxKnownColumnWidth = column.ActualWidth;
+                            sumKnownColumnsWidth += column.Width;
+                            if (column.Width > maxKnownColumnWidth)
+                                maxKnownColumnWidth = column.Width;
                         }
                         else
                             ++numAutoStretchable;
@@ -241,7 +248,7 @@ namespace BelreVo.Platform.Application.ICS.General
 
                 // When the space is negative the columns are left unchanged and the cache is not
                 // saved.
-                if (horizontalSpaceLeftover >= 0)
+                if (numAutoStretchable > 0 && horizontalSpaceLeftover >= 0)
                 {
                     //Not to much room, just re-compute number of column and redo
                     if (horizontalSpaceLeftover < maxKnownColumnWidth)
@@ -253,8 +260,8 @@ namespace BelreVo.Platform.Application.ICS.General
                         {
                             // Fixed columns wider than the share are shrunk to the share and join
                             // the stretch group.
-                            if (horizontalSpaceLeftover < originalColumns[i].ActualWidth ||
-                                originalColumns[i].ActualWidth == 0)
+                            if (horizontalSpaceLeftover < originalColumns[i].Width ||
+                                double.IsNaN(originalColumns[i].Width))
                                 ++numAutoStretchable;
                             else
                                 sumKnownColumnsWidth += viewAsGrid.Columns[i].ActualWidth;
@@ -268,10 +275,10 @@ namespace BelreVo.Platform.Application.ICS.General
                     for (int i = 0; i < viewAsGrid.Columns.Count; ++i)
                     {
                         //fixed width, allow it to retain its size
-                        if (originalColumns[i].ActualWidth == 0 || horizontalSpaceLeftover < originalColumns[i].ActualWidth)
+                        if (double.IsNaN(originalColumns[i].Width) || horizontalSpaceLeftover < originalColumns[i].Width)
                             viewAsGrid.Columns[i].Width = horizontalSpaceLeftover;
                         else
-                            viewAsGrid.Columns[i].Width = originalColumns[i].ActualWidth;
+                            viewAsGrid.Columns[i].Width = originalColumns[i].Width;
                     }
 
                     // The cache is saved only after a successful layout pass.
