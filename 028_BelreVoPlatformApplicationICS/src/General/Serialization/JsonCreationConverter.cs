@@ -56,6 +56,14 @@ namespace BelreVo.Platform.Application.ICS.General.Serialization
 		}
 
 		/// <summary>
+		/// Returns false so that writing falls back to the default serialization.
+		/// </summary>
+		public override bool CanWrite
+		{
+			get { return false; }
+		}
+
+		/// <summary>
 		/// Reads the json.
 		/// </summary>
 		/// <param name="reader">The reader.</param>
