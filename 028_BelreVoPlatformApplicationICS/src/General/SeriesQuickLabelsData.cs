@@ -15,8 +15,8 @@ namespace BelreVo.Platform.Application.ICS.General
     {
         #region Preset Values
         /// <summary>
-        /// The Position value set here is overwritten by GetQuickLabelData based on the axis and
-        /// the reversal.
+        /// The Position value set here is overwritten in the copy returned by GetQuickLabelData
+        /// based on the axis and the reversal.
         /// </summary>
         public static readonly SeriesQuickLabelsData LastValueOnAxisLabelType = new SeriesQuickLabelsData( new Dictionary<SeriesQuickLabelAttribute, object>
         {
@@ -69,6 +69,13 @@ namespace BelreVo.Platform.Application.ICS.General
             {SeriesQuickLabelAttribute.Enabled, false },
         } );
         #endregion // Preset Values
+
+        /// <summary>
+        /// Creates an independent copy of the given label data.
+        /// </summary>
+        internal SeriesQuickLabelsData( SeriesQuickLabelsData source ) : base( source )
+        {
+        }
 
         /// <summary>
         /// Writes one entry for every enum value, which keeps the key set the same across all
@@ -141,15 +148,16 @@ namespace BelreVo.Platform.Application.ICS.General
         }
 
         /// <summary>
-        /// This returns the shared preset instance itself. For LatestValueOnAxis the Position entry
-        /// of that shared object is overwritten, so the last caller's axis setting wins for all
-        /// holders. It also throws for UseChartLabels and Custom.
+        /// This returns the shared preset instance itself, except for LatestValueOnAxis, where a
+        /// copy is returned with its own Position entry set from the axis setting.
+        /// It also throws for UseChartLabels and Custom.
         /// </summary>
         public SeriesQuickLabelsData GetQuickLabelData()
         {
             SeriesQuickLabelsData retVal = this.ModeSentToChart.QuickLabelData();
             if (this.ModeSentToChart == EndOfLineLabelsType.LatestValueOnAxis)
             {
+                retVal = new SeriesQuickLabelsData( retVal );
                 // Sigh hack, the display modes string values are 1/2. Which the chart counts left vs. right. Except no one ever reverses the left/right scale.
                 // this means that we need to flip to right. We could just add additional modes, but we don't intend this object to be used beyond a small number of levels of indirection/
                 // so it should be difficult to update in our current code.
