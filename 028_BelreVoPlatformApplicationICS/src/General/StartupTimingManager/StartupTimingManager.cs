@@ -285,17 +285,23 @@ namespace BelreVo.Platform.Application.ICS.General.StartupTimingManager
                 }
 
                 if (IsPrintingAllowedForThisMode (timerPrintTicket.TicketTimingMode)) {
-                    var fileName = timerPrintTicket.FileName;
-                    var flags = timerPrintTicket.PrintFlags;
-                    // The folder name is built from the current time per ticket, so tickets
-                    // printed in different seconds go to different folders.
-                    var fullDirectoryPath = GetFullDirectoryPath (logsDirectory);
+                    try {
+                        var fileName = timerPrintTicket.FileName;
+                        var flags = timerPrintTicket.PrintFlags;
+                        // The folder name is built from the current time per ticket, so tickets
+                        // printed in different seconds go to different folders.
+                        var fullDirectoryPath = GetFullDirectoryPath (logsDirectory);
 
-                    if (!Directory.Exists (fullDirectoryPath)) {
-                        Directory.CreateDirectory (fullDirectoryPath);
+                        if (!Directory.Exists (fullDirectoryPath)) {
+                            Directory.CreateDirectory (fullDirectoryPath);
+                        }
+
+                        PrintTimingLogs (timer, flags, fullDirectoryPath, fileName);
+                    } catch (IOException e) {
+                        Log.Error ("Couldn't print timing file.", e);
+                    } catch (UnauthorizedAccessException e) {
+                        Log.Error ("Couldn't print timing file.", e);
                     }
-
-                    PrintTimingLogs (timer, flags, fullDirectoryPath, fileName);
                 }
 
                 // The print thread owns the copied timer and disposes it after use, whether or not
