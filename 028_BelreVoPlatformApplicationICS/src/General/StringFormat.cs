@@ -118,9 +118,15 @@ namespace BelreVo.Platform.Application.ICS.General
 
         public override int GetHashCode()
         {
-            // The hash uses the list reference, so values that are equal can hash differently. Do
-            // not use them as keys without changing this.
-            return Format.GetHashCode() ^ Arguments.GetHashCode();
+            // The hash combines the format with each argument, so values that are equal hash the
+            // same.
+            unchecked
+            {
+                int hash = Format.GetHashCode();
+                foreach (string arg in Arguments)
+                    hash = hash * 31 + (arg == null ? 0 : arg.GetHashCode());
+                return hash;
+            }
         }
 
         public bool Equals(StringFormat other)
