@@ -45,8 +45,8 @@ namespace BelreVo.Platform.Application.ICS.General
 
             // Go N nodes deep until we start popping them off the stack
             int curIndex = 0;
-            // The key is not normalized here, so with a case-insensitive tree the caller must pass
-            // an already lower-cased key.
+            // The key is normalized the same way as on insert.
+            key = Normalize( key );
             while( node != null )
             {
                 if(key[curIndex] < node.SplitChar)
@@ -213,8 +213,12 @@ namespace BelreVo.Platform.Application.ICS.General
         /// <returns>True if there is a best match for the key, false if not</returns>
         public bool TryGetBestMatchingValue( String key, int keyStart, int keyEnd, bool normalize, out int lengthOfKeyMatched, ref T bestMatch)
         {
-            // No null check and no normalization happen here, whatever the normalize argument
-            // says; the match length counts only characters from keyStart onward.
+            // No null check happens here; the key is normalized only if the normalize argument
+            // says so. The match length counts only characters from keyStart onward.
+            if ( normalize )
+            {
+                key = Normalize( key );
+            }
             TernarySearchNode<T> curNode = GetNodeAtPrefix( key, keyStart, keyEnd, ref bestMatch, out lengthOfKeyMatched );
 
             if( lengthOfKeyMatched > 0 )
@@ -255,7 +259,21 @@ namespace BelreVo.Platform.Application.ICS.General
             prefix = Normalize( prefix );
             // Returns the values of every word that starts with the prefix, the prefix itself
             // included; an unknown prefix gives an empty list.
-            return GetAllItemsUnderNode( GetNodeAtPrefix( prefix, 0, prefix.Length ) );
+            if ( prefix.Length == 0 )
+            {
+                return GetAllItemsUnderNode( _rootNode );
+            }
+            TernarySearchNode<T> prefixNode = GetNodeAtPrefix( prefix, 0, prefix.Length );
+            if ( prefixNode == null )
+            {
+                return new List<T>( );
+            }
+            IList<T> matches = GetAllItemsUnderNode( prefixNode.EqualChild );
+            if ( prefixNode.IsLeaf )
+            {
+                matches.Insert( 0, prefixNode.ItemStored );
+            }
+            return matches;
         }
 
         private TernarySearchNode<T> GetNodeAtPrefix( String prefix, int startInd, int endInd )
