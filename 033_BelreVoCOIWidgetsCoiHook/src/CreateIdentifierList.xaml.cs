@@ -262,12 +262,13 @@ namespace BelreVo.COIWidgets.CoiHook
                     List<double> sharesCol = _excel.GetRange(SharesRangeSelection).GetContents<double>()
                         .ToList();
 
-                    // A count mismatch only shows an error; processing goes on, and Zip stops at
-                    // the shorter list, so 5 identifiers and 3 shares give 3 entries.
+                    // A count mismatch shows an error and stops the upload, so no identifier is
+                    // silently dropped.
                     if (sharesCol.Count() != identifierCol.Count())
                     {
                         CustomDialog.ShowError(Properties.Resources.SharesListNotMatchIdentifierListErrorMsg);
                         Log.Warn($"Shares list count: {sharesCol.Count()} doesn't match with Identifier list count: {identifierCol.Count()}. {Properties.Resources.SharesListNotMatchIdentifierListErrorMsg}");
+                        return string.Empty;
                     }
 
                     pJson = identifierCol.Zip(sharesCol, (first, second) => new PortfolioInfo { symbol = first, shares = second})
