@@ -384,8 +384,8 @@ namespace BelreVo.COIWidgets.CoiHook.ReferenceManagerDialog
             var alpha = match.Groups["Alpha"].Value;
             var numeric = match.Groups["Numeric"].Value;
             
-            // For example, sheet Data and cell B7 give "='Data'$B$7".
-            return string.Format("='{0}'${1}${2}", filename, alpha, numeric);
+            // For example, sheet Data and cell B7 give "='Data'!$B$7".
+            return string.Format("='{0}'!${1}${2}", filename, alpha, numeric);
         }
 
         /// <summary>
