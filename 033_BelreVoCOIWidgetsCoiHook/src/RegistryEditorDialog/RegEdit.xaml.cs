@@ -121,7 +121,7 @@ namespace BelreVo.COIWidgets.CoiHook.RegistryEditorDialog
             {
                 // Raising Closed disposes every subscribed element; base.OnClosed is skipped if
                 // that throws.
-                SettingsManagerViewModel.DialogEvents.OnClosed(e);
+                RegistryEditorViewModel.DialogEvents.OnClosed(e);
                 base.OnClosed(e);
             }
             catch (Exception ex)
