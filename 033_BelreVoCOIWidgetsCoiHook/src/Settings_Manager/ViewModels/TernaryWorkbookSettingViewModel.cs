@@ -106,9 +106,12 @@ namespace BelreVo.COIWidgets.CoiHook.Settings_Manager.ViewModels
                 // int, and neither catch below handles that exception.
                 var rawValue = (int)leoMacroEvent.GetProperty("RESULT");
 
-                // First throws InvalidOperationException for a value missing from the mapping;
-                // only invalid-enum and COM errors are caught below, so that exception escapes
-                // this method.
+                // A value missing from the mapping is treated as an invalid macro result.
+                if (!_valueMapping.ContainsValue(rawValue))
+                {
+                    throw new InvalidEnumArgumentException("RESULT", rawValue, typeof(TernaryElementSettings));
+                }
+
                 var optionSelection = _valueMapping.First(keyValuePair => rawValue == keyValuePair.Value);
                 var selectedValue = optionSelection.Key;
                 var selectedIndex = (int)selectedValue;
