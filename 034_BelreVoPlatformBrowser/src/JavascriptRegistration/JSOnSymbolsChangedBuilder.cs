@@ -27,7 +27,7 @@ namespace BelreVo.Platform.Browser.JavascriptRegistration
             // The JSON goes into a single-quoted script string literal, so the page receives text
             // and not an object.
             javaScript.Append("'");
-            javaScript.Append(param);
+            javaScript.Append(param.Replace("\\", "\\\\").Replace("'", "\\'"));
             javaScript.Append("'");
         }
     }
