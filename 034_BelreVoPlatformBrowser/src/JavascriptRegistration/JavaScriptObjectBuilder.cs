@@ -64,14 +64,11 @@ namespace BelreVo.Platform.Browser.JavascriptRegistration
             }
             case JTokenType.Integer:
             {
-               // Integers beyond int range throw here rather than becoming doubles.
-               return jtoken.ToObject<int>();
+               // Integers beyond int range become doubles.
+               var value = jtoken.ToObject<double>();
+               return value >= int.MinValue && value <= int.MaxValue ? (object)(int)value : value;
             }
             case JTokenType.Object:
-            // Uri and TimeSpan tokens are not JObjects, so the cast gives null and FromJObject
-            // throws on it.
-            case JTokenType.Uri:
-            case JTokenType.TimeSpan:
             {
                return FromJObject(jtoken as JObject);
             }
@@ -84,7 +81,9 @@ namespace BelreVo.Platform.Browser.JavascriptRegistration
                return null;
             }
             case JTokenType.Date:
-            // Dates arrive as strings, in whatever text form Json.NET gives them.
+            // Dates, Uris and TimeSpans arrive as strings, in whatever text form Json.NET gives them.
+            case JTokenType.Uri:
+            case JTokenType.TimeSpan:
             case JTokenType.String:
             {
                return jtoken.ToObject<string>();
