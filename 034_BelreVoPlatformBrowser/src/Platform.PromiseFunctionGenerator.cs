@@ -56,8 +56,8 @@ namespace BelreVo.Platform.Browser
 				// CurrentDispatcher creates a dispatcher if this thread had none.
 				var dispatcher = System.Windows.Threading.Dispatcher.CurrentDispatcher;
 				var callback = new ReturnValueCallback();
-				callback.OnSuccessEvent += (value) => dispatcher.Invoke(() => success.AsyncExecute(new[] { value }));
-				callback.OnErrorEvent += message => dispatcher.Invoke(() => failure.AsyncExecute(new object[] { message }));
+				callback.OnSuccessEvent += (value) => dispatcher.Invoke(() => AsyncExecute(success, new[] { value }));
+				callback.OnErrorEvent += message => dispatcher.Invoke(() => AsyncExecute(failure, new object[] { message }));
 			    
 				try
 				{
