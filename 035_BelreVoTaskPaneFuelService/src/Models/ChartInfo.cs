@@ -125,8 +125,8 @@ namespace BelreVo.TaskPane.FuelService.Models
       {
         DataAxis = DataAxis,
         ColumnType = ColumnType,
-        ColumnID = string.Copy(ColumnID),
-        ColumnFormula = string.Copy(ColumnFormula)
+        ColumnID = ColumnID == null ? null : string.Copy(ColumnID),
+        ColumnFormula = ColumnFormula == null ? null : string.Copy(ColumnFormula)
       };
       foreach (var item in DataElements)
       {
