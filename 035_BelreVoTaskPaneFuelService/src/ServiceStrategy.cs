@@ -226,6 +226,9 @@ namespace BelreVo.TaskPane.FuelService
                     _primaryIsValid = false;
                 }
 
+                if (Secondary == null)
+                    ThrowOnFailure(result);
+
                 result = Secondary.Invoke(service, input,
                     serviceInvokeOverrides.Override(ServiceInvokeOverrides.ServiceOrder.Secondary),
                     progressCallbackAction);
