@@ -176,7 +176,7 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting
         /// function call is replaced, not the bare word.
         /// </summary>
         public static string OffsetSearchExpr = "OFFSET(";
-        public static string OffsetReplaceExpr = "FDSOFFST(";
+        public static string OffsetReplaceExpr = "FDSOFFSET(";
 
         /// <summary>
         /// Row order here sets the listing order, not the StatisticsId declaration order; the first
