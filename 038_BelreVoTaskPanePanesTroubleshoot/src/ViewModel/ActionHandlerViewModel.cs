@@ -564,8 +564,12 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting.ViewModel
             var app = Globals.ExcelApplication.GetApp();
 
             // Alerts are turned off so Excel's prompts during paste and merge do not stop the
-            // loop. This is not in a finally block, so an exception leaves alerts off.
+            // loop. The earlier value is restored in finally, even when an exception is thrown.
+            bool prevDisplayAlerts = app.DisplayAlerts;
             app.DisplayAlerts = false;
+
+            try
+            {
 
             foreach (var sheet in activeWorkbook.Worksheets)
             {
@@ -592,7 +596,11 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting.ViewModel
                 }
             }
 
-            app.DisplayAlerts = true;
+            }
+            finally
+            {
+                app.DisplayAlerts = prevDisplayAlerts;
+            }
             TreeLogViewModel.Current.AddMessage("ActiveFields successfully restored");
         }
 
