@@ -13,8 +13,8 @@ using System.Text;
 namespace BelreVo.TaskPane.Panes.Troubleshooting.ViewModel
 {
     /// <summary>
-    /// Renders a TreeLogViewModel tree as nested DIV/Span HTML. Node text is inserted without
-    /// HTML-escaping, so any markup characters in messages reach the file unchanged.
+    /// Renders a TreeLogViewModel tree as nested DIV/Span HTML. Node descriptions and messages
+    /// are HTML-encoded before they are inserted.
     /// </summary>
     public class TreeLogToHTMLViewModel
     {
@@ -177,7 +177,7 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting.ViewModel
             if (node.IsMeasurement && node.Value != null)
             {
                 //Append the measurement description and its value
-                result += node.Description;
+                result += System.Net.WebUtility.HtmlEncode(node.Description);
                 result += ": <Span class=\"StatValue\"> ";
 
                 //Append the value and its unit of measurements.
@@ -187,7 +187,7 @@ namespace BelreVo.TaskPane.Panes.Troubleshooting.ViewModel
             }
             else
             {
-                result += node.Message;
+                result += System.Net.WebUtility.HtmlEncode(node.Message);
             }
             //Close out the span class.
             result += "</Span>";
