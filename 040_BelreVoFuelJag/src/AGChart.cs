@@ -52,7 +52,11 @@ namespace BelreVo.Fuel.Jag
         private void ChartEventHandler(object sender, _DWelleDorEvents_ChartEventEvent e)
         {
             // Only the event name is forwarded, with this wrapper as the sender.
-            ChartEvent(this, new ChartObjectEventArgs(e.eventName));
+            ChartHandler handler = ChartEvent;
+            if (handler != null)
+            {
+                handler(this, new ChartObjectEventArgs(e.eventName));
+            }
         }
 
         /// <summary>
