@@ -54,7 +54,11 @@ namespace BelreVo.Fuel.Jag
         private void ChartEventHandler(object sender, _DFDSChartEvents_ChartEventEvent e)
         {
             // Only the event name is forwarded, with this wrapper as the sender.
-            ChartEvent(this, new ChartObjectEventArgs(e.eventName));
+            ChartHandler handler = ChartEvent;
+            if (handler != null)
+            {
+                handler(this, new ChartObjectEventArgs(e.eventName));
+            }
         }
 
         /// <summary>
