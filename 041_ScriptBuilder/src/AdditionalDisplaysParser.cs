@@ -44,6 +44,8 @@ namespace ScriptBuilder
         private void ProcessChildren(XmlNode node, AdditionalDisplaysTree current)
         {
             AdditionalDisplaysTree newItem = new AdditionalDisplaysTree();
+            if (node.Attributes == null)
+                return;
             XmlNode type = node.Attributes.GetNamedItem("Type");
             string sType = type != null ? type.Value : "";
 
