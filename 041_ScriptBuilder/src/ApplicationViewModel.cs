@@ -968,12 +968,13 @@ namespace ScriptBuilder
         private void AddComponent(String componentString)
         {
             Component component = _model.CreateComponent(componentString, null);
-            // The error is only reported; execution goes on and a null component is still passed
-            // to the add and remove actions.
+            // The error is reported when a handler is set, and nothing is added or recorded for a
+            // null component.
             if (component == null && ShowError != null)
             {
                 ShowError("Error adding component to Script.", "");
             }
+            if (component == null) { return; }
             Action redo = Curryer.Curry(_model.AddComponent, component);
             Action undo = Curryer.Curry(_model.RemoveComponent, component);
             this.OnCommandExecuted(new ScriptBuilderCommandExecutedEventArgs()
@@ -1051,7 +1052,9 @@ namespace ScriptBuilder
 
         private void UndoRemoveTicker(Ticker ticker)
         {
-            _model.AddTicker(ticker);
+            _identifierStore.SetTickers(this.WidgetTickers.Select(x => x.Symbol).Concat(new[] { ticker.Symbol }).ToList(), null);
+            UpdateResolvedTickers();
+            this.OnPropertyChanged("TickersLoaded");
         }
 
         private bool CanRemoveTicker(Ticker unusedParam)
