@@ -122,19 +122,16 @@ namespace ScriptBuilder
         public void RemoveTicker(Ticker widgetTicker)
         {
             _widgetTickers.Remove(widgetTicker);
-            _unmatchedInputSymbols.Remove(widgetTicker.Symbol);
             if (widgetTicker.Type == Ticker.TickerType.IDENTIFIER)
             {
                 _instructionTickers.Remove(widgetTicker);
-                _simpleTickerMap.Remove(widgetTicker.Symbol);
             }
             else
             {
                 List<Ticker> flattenedComposite = _flattenedCompositesMap[widgetTicker.Symbol];
-                // Removes every leaf of this composite, including copies that another input also
-                // supplied, since Ticker equality is by value.
-                _instructionTickers.RemoveAll(flattenedComposite.Contains);
-                _flattenedCompositesMap.Remove(widgetTicker.Symbol);
+                // Removes one copy per leaf of this composite, so copies that another input also
+                // supplied remain, since Ticker equality is by value.
+                flattenedComposite.ForEach(leaf => _instructionTickers.Remove(leaf));
             }
         }
 
@@ -309,9 +306,9 @@ namespace ScriptBuilder
             }
            
 
-            // Pairs every screen with every returned symbol, so each screen yields as many tickers
-            // as there are symbols.
-            foreach (Ticker t in screens.SelectMany(screen => symbols, (screen, sym) => new Ticker(screen, (string)sym)))
+            // Pairs each screen with the symbol at the same position, so each screen yields one
+            // ticker.
+            foreach (Ticker t in screens.Select((screen, i) => new Ticker(screen, (string)symbols[i])))
             {
                 // run the app to resolve the screens to bloomberg formatted identifiers
                 object[] appargs = { "ACTION=CALCULATE_SCREEN", "SCREEN_NAME=" + t.Name };
