@@ -53,7 +53,11 @@ namespace ScriptBuilder
       else
       {
         // A leaf without attributes, such as a text or whitespace node, has null Attributes and
-        // would throw here.
+        // is skipped.
+        if (node.Attributes == null)
+        {
+          return;
+        }
         XmlNode captionAttribute = node.Attributes.GetNamedItem("Caption");
         XmlNode idAttribute = node.Attributes.GetNamedItem("Id");
         if (captionAttribute != null && idAttribute != null)
