@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -251,7 +252,7 @@ namespace ScriptBuilder
                     script.AppendFormat("if({0}.appId~=nil) then {1}={0} else {1}=nil end\n", item.baseComponent, varname);
                     break;
                 case ComponentType.FILE:
-                    script.AppendFormat("{0}=OpenFile({{fileName={1}}})\n", varname, item.fileName);
+                    script.AppendFormat("{0}=OpenFile({{fileName=\"{1}\"}})\n", varname, item.fileName.Replace(@"\", @"\\").Replace("\"", "\\\""));
                     break;
             }
         }
@@ -303,7 +304,7 @@ namespace ScriptBuilder
                             script.Append((int)jVar.Value);
                             break;
                         case JTokenType.Float:
-                            script.Append((float)jVar.Value);
+                            script.Append(((double)jVar.Value).ToString("R", CultureInfo.InvariantCulture));
                             break;
                         case JTokenType.Null:
                             script.Append("{}"); // Our convention is that we ignore null values but we need to maintain index for arrays so we use an empty object
@@ -319,7 +320,7 @@ namespace ScriptBuilder
                                 switch(str[1])
                                 {
                                     case '!':
-                                        script.AppendFormat("\"{0}\"",str.Remove(0,1));
+                                        script.AppendFormat("\"{0}\"",str.Remove(0,1).Replace(@"\", @"\\").Replace("\"", "\\\""));
                                         break;
                                     case 'b':
                                         script.AppendFormat("Data(\"{0}\")",str.Remove(0,2));
@@ -378,11 +379,17 @@ namespace ScriptBuilder
                     case JTokenType.Integer:
                         script.Append((int)jVal);
                         break;
+                    case JTokenType.Float:
+                        script.Append(((double)jVal).ToString("R", CultureInfo.InvariantCulture));
+                        break;
+                    case JTokenType.Null:
+                        script.Append("{}");
+                        break;
                     case JTokenType.Object:
                         ConvertToLuaTable((JObject)jVal, script);
                         break;
                     case JTokenType.String:
-                        script.AppendFormat("\"{0}\"", (string)jVal);
+                        script.AppendFormat("\"{0}\"", ((string)jVal).Replace(@"\", @"\\").Replace("\"", "\\\""));
                         break;
                     default:
                         throw new ArgumentException("Unexpected JTokenType in component definition:" + jVal.Type.ToString());
