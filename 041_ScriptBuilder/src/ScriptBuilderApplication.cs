@@ -78,7 +78,7 @@ namespace ScriptBuilder
         {
           // With nothing pending, this is the first activation, so it records the marker. A later
           // empty call applies the pending value.
-          if (string.IsNullOrEmpty(_deferredTitle))
+          if (string.IsNullOrEmpty(_deferredTitle) || _deferredTitle == Activated)
           {
             _deferredTitle = Activated;
           }
