@@ -599,6 +599,7 @@ namespace ScriptBuilder
             // The legacy output field, when it is set, takes precedence over outputType.
             OutputType = scriptActionArgs.legacyOutputType != OutputType.NONE ?
                     scriptActionArgs.legacyOutputType : scriptActionArgs.outputType;
+            UpdateSupportedAction();
             GroupBy = scriptActionArgs.groupBy;
             SendResultToVault = scriptActionArgs.useVault;
 
@@ -927,7 +928,7 @@ namespace ScriptBuilder
             //Done to ensure that instructions which ignore tickers are at the top
             for(int i = 0; i < Components.Count; i++)
             {
-                if(Components[i].IgnoresTickers)
+                if(Components[i].IgnoresTickers && Tickers.Count > 0)
                 {
                     Instructions.Add(UpdateInstructionHelper(i, 0));
                 }
@@ -1540,7 +1541,16 @@ namespace ScriptBuilder
 
             // Filtering works on clones, so removing nodes never changes the unfiltered tree.
             List<AdditionalDisplaysTree> tree = _unfilteredDisplays.Select(twig => (AdditionalDisplaysTree)twig.Clone()).ToList();
-            FilterHelper(tree, null, _additionalDisplaysFilter, tree);
+            string pattern = _additionalDisplaysFilter;
+            try
+            {
+                new Regex(pattern, RegexOptions.IgnoreCase);
+            }
+            catch (ArgumentException)
+            {
+                pattern = Regex.Escape(pattern);
+            }
+            FilterHelper(tree, null, pattern, tree);
             _additionalDisplays = tree;
         }
 
