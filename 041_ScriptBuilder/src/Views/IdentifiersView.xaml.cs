@@ -47,6 +47,14 @@ namespace ScriptBuilder.Views
 
     private void IdentifiersViewLoaded(object sender, RoutedEventArgs eargs)
     {
+      if (_appVM != null)
+      {
+        IDWidget.IdentifierChanged -= _widgetChangedHandler;
+        IDWidget.ClearedWidget -= _widgetClearedHandler;
+        _appVM.PropertyChanged -= _appVmChangedHandler;
+      }
+      Messenger.Default.Unregister<ApplicationViewModel.TickerMessage>(this);
+
       //set up the widget
       _appVM = this.DataContext as ApplicationViewModel;
       if (_appVM != null)
@@ -164,11 +172,17 @@ namespace ScriptBuilder.Views
     /// </summary>
     private void UpdateActions()
     {
-      List<String> updatedList = this.IDWidget.GetAllIdentsInOrder();
-      SyneTia.SortType widgetSortType = this.IDWidget.CurrentSortType;
-      SortType mappedSortType = SortEnumMap[widgetSortType];
-      _appVM.UpdateTickers(updatedList.ToList(), mappedSortType);
-      this.Dispatcher.BeginInvoke((Action)(() => { FinishUpdate(); }));
+      try
+      {
+        List<String> updatedList = this.IDWidget.GetAllIdentsInOrder();
+        SyneTia.SortType widgetSortType = this.IDWidget.CurrentSortType;
+        SortType mappedSortType = SortEnumMap[widgetSortType];
+        _appVM.UpdateTickers(updatedList.ToList(), mappedSortType);
+      }
+      finally
+      {
+        this.Dispatcher.BeginInvoke((Action)(() => { FinishUpdate(); }));
+      }
     }
 
     private void PrepForUpdate()
