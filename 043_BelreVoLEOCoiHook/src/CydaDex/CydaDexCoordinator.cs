@@ -189,7 +189,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                         // The work must be added to _pendingFormulaWork before Task.Run starts. If
                         // it were added after, the wait loop could see an empty set and return
                         // before the task had registered.
-                        _pendingFormulaWork.Add(work);
+                        lock (_pendingFormulaWork) { _pendingFormulaWork.Add(work); }
 
                         // The old output and labels are cleared before fetching. A failed or
                         // cancelled refresh therefore leaves the range empty rather than showing
@@ -235,7 +235,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                         {
                             // Removing the work is what lets the wait loop finish, so it happens
                             // in finally on success, cancellation and failure alike.
-                            _pendingFormulaWork.Remove(work);
+                            lock (_pendingFormulaWork) { _pendingFormulaWork.Remove(work); }
                             tableSpan.Finish();
                         }
                     }); // task.Run
@@ -246,7 +246,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                 // This loop pumps on the calling thread until every table task has finished. Work
                 // queued through EnqueueAsync only runs here. If a task awaits EnqueueAsync after
                 // this loop has exited, that task never completes.
-                while (_pendingFormulaWork.Any())
+                while (HasPendingFormulaWork())
                 {
                     // A negative PumpingSleepMs skips the sleep entirely, so the loop spins.
                     if (sleepValue > -1) { Thread.Sleep(sleepValue); }
@@ -356,6 +356,14 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             {
                 Log.Error("Failed to get audit information for the table", e);
                 throw;
+            }
+        }
+
+        private bool HasPendingFormulaWork()
+        {
+            lock (_pendingFormulaWork)
+            {
+                return _pendingFormulaWork.Count > 0;
             }
         }
 
