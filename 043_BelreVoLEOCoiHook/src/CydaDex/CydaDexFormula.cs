@@ -305,7 +305,7 @@ public class CydaDexFormula
                 var app = formulaCell.Application;
 
                 // Convert the R1C1 to an A1 style address
-                a1Address = app.ConvertFormula(r1C1Address, XlReferenceStyle.xlR1C1, XlReferenceStyle.xlA1);
+                a1Address = app.ConvertFormula(r1C1Address, XlReferenceStyle.xlR1C1, XlReferenceStyle.xlA1, System.Type.Missing, formulaCell);
             }
             catch (Exception)
             {
