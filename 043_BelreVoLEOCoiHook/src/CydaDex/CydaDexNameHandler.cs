@@ -98,9 +98,11 @@ namespace BelreVo.LEO.CoiHook.CydaDex
 
         private void DeleteCydaDexNamesFromWorksheet(Excel._Worksheet sheet)
         {
-            // Names are deleted while enumerating the collection being changed.
-            foreach (Excel.Name possibleCydaDexName in sheet.Names)
+            // Names are walked from the end, so a deletion does not shift those still to check.
+            Excel.Names names = sheet.Names;
+            for (int i = names.Count; i >= 1; i--)
             {
+                Excel.Name possibleCydaDexName = names.Item(i);
                 if (CydaDexNameInterpreter.IsCydaDexName(possibleCydaDexName))
                     possibleCydaDexName.Delete();
             }
@@ -114,8 +116,11 @@ namespace BelreVo.LEO.CoiHook.CydaDex
         {
             if (newNameRange == null) return;
             Excel.Worksheet worksheet = newNameRange.Worksheet;
-            foreach (Excel.Name name in worksheet.Names)
+            // Walked from the end, as in DeleteCydaDexNamesFromWorksheet.
+            Excel.Names names = worksheet.Names;
+            for (int i = names.Count; i >= 1; i--)
             {
+                Excel.Name name = names.Item(i);
                 // Per-Name try lets one unreadable Name fail without stopping the rest of the
                 // scan.
                 try
