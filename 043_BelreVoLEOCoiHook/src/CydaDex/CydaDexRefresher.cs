@@ -253,9 +253,14 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                         // Captures refreshMsg, so progress updates from the coordinator repeat the
                         // same text.
                         _tableCoordinator.UpdateProgressMeter = () => { progMeter.UpdateStatus(refreshMsg); };
-                        _tableCoordinator.RefreshQueuedTablesTraced(_operationId);
-
-                        filterSaver.RestoreFilters(true);
+                        try
+                        {
+                            _tableCoordinator.RefreshQueuedTablesTraced(_operationId);
+                        }
+                        finally
+                        {
+                            filterSaver.RestoreFilters(true);
+                        }
                         _cydaDexsCurrentlyRefreshing = 0;
                         // The recalculation started by the next line then makes each formula
                         // return its fetched result.
