@@ -571,6 +571,11 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                         continue;
                     }
 
+                    if (!response.RequestSucceeded())
+                    {
+                        throw new Exception(FailureMessage(response));
+                    }
+
                     Package chunk = Package.Parser.ParseFrom((byte[])response.DataAsBinary);
                     if (chunk == null)
                     {
