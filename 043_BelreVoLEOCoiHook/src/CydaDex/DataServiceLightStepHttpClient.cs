@@ -139,9 +139,11 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                 // back; the request Timeout is the only bound.
                 var response = await ExecuteRequestAsync(executor, request, null);
                 ThrowOnFailure(response);
-                // The body is always parsed as binary protobuf, even when the request was sent as
-                // JSON.
-                var result = ReportResponse.Parser.ParseFrom((byte[])response.DataAsBinary);
+                // The body is parsed in the same encoding the request asked for in its Accept
+                // header.
+                var result = (_options.Transport & TransportOptions.JsonProto) != 0
+                    ? ReportResponse.Parser.ParseJson(Encoding.UTF8.GetString((byte[])response.DataAsBinary))
+                    : ReportResponse.Parser.ParseFrom((byte[])response.DataAsBinary);
                 _logger.Debug($"Report HTTP Response {response.StatusCode}");
                 return result;
             }
