@@ -7,6 +7,7 @@ using System.Text.RegularExpressions;
 using BelreVo.Utilities.Atlas;
 using BelreVo.Protobuf.Stach.V2.Table;
 using BelreVo.LEO.CoiHook.Stach;
+using Point = System.Drawing.Point;
 
 namespace BelreVo.LEO.CoiHook.CydaDex
 {

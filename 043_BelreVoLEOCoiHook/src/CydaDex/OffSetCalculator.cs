@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using Microsoft.Office.Interop.Excel;
+using Point = System.Drawing.Point;
 
 namespace BelreVo.LEO.CoiHook.CydaDex
 {
