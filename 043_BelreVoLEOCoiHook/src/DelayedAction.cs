@@ -21,8 +21,11 @@ namespace BelreVo.LEO.CoiHook
         public void ExecuteActions()
         {
             // Each action runs in its own try, so one failure does not stop the rest; an action
-            // that queues another during the run makes the foreach throw.
-            foreach (System.Action action in _queuedDelayedAction)
+            // that queues another during the run adds it to the next execution.
+            // Clearing before the run makes each queued action run at most once per execution.
+            List<Action> actions = new List<Action>(_queuedDelayedAction);
+            _queuedDelayedAction.Clear();
+            foreach (System.Action action in actions)
             {
                 try
                 {
@@ -33,8 +36,6 @@ namespace BelreVo.LEO.CoiHook
                     Log.Error("Unable to execute the delayed action", exception);
                 }
             }
-            // Clearing after the run makes each queued action run at most once per execution.
-            _queuedDelayedAction.Clear();
         }
     }
 }
