@@ -65,7 +65,7 @@ namespace BelreVo.LEO.CoiHook.Fql
 				return _roundedEqual.Equals(Convert.ToDouble(x), Convert.ToDouble(y));
 			}
 
-			return Equals(x, y);
+			return object.Equals(x, y);
 		}
 
 		public int GetHashCode(object obj)
