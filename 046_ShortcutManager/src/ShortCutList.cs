@@ -139,7 +139,7 @@ namespace ShortcutManager
 				}
 			}
 			else if (currItem.Parent == null)
-				Items[index] = shortcut;
+				this[index] = shortcut;
 			OnCollectionChanged(new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset));
 		}
 	}
