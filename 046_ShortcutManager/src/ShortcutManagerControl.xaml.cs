@@ -515,8 +515,8 @@ namespace ShortcutManager
 			var currentItem = row.Item as ShortcutItem;
 			var category = currentItem as ShortcutCategory;
 			// A category cannot be dropped onto an expanded category, since categories never nest.
-			if (category != null && (currentItem.IsCategory && category.CategoryExpanded
-			    || currentItem.Parent != null))
+			if (category != null && category.CategoryExpanded
+			    || currentItem != null && currentItem.Parent != null)
 			{
 				var incomingItem = GetData<ShortcutItem>(e.Data);
 				if (incomingItem != null && incomingItem.IsCategory)
