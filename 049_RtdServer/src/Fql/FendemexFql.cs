@@ -76,14 +76,21 @@ namespace RtdServer.Fql
 					// Canceled requests are skipped without waiting on or fetching their results.
 					if (!request.Canceled)
 					{
-						// The worker blocks here until the result is ready, so requests are
-						// handled one at a time in queue order.
-						_fdsApi.WaitFor(request.RequestId, 0);
-						var result = new FendemexFqlResponse(_fdsApi.GetResultsWithHyperlink(request.RequestId, out _));
-						// SetResult fires the callback only if the request is still pending, so a
-						// late cancel still drops the result.
-						request.SetResult(result);
-						request.Dispose();
+						try
+						{
+							// The worker blocks here until the result is ready, so requests are
+							// handled one at a time in queue order.
+							_fdsApi.WaitFor(request.RequestId, 0);
+							var result = new FendemexFqlResponse(_fdsApi.GetResultsWithHyperlink(request.RequestId, out _));
+							// SetResult fires the callback only if the request is still pending, so a
+							// late cancel still drops the result.
+							request.SetResult(result);
+							request.Dispose();
+						}
+						catch (Exception e)
+						{
+							BelreVo.Utilities.Atlas.Log.Error("Error in FENDEMEX fql request", e);
+						}
 					}
 				}
 			}

@@ -236,7 +236,15 @@ namespace RtdServer.Fql
                     // is sent.
                     cde.Wait(batchIntervalMs, ct);
 
-                    PipeBatch.MakeBatchRequest(GetCurrentRequests(currentRequest, _requestsToBatch, batchSize), ct, client);
+                    try
+                    {
+                        PipeBatch.MakeBatchRequest(GetCurrentRequests(currentRequest, _requestsToBatch, batchSize), ct, client);
+                    }
+                    catch (Exception e)
+                    {
+                        if (ct.IsCancellationRequested) throw;
+                        Log.Error("Error in 3rd pipe FQL batch", e);
+                    }
                 }
             }
             catch (OperationCanceledException)
