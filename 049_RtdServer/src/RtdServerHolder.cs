@@ -23,17 +23,13 @@ namespace RtdServer
         {
             lock (RtdLock)
             {
-                Object rtdObject;
+                Object rtdObject = _weakReferenceToRtdServer == null ? null : _weakReferenceToRtdServer.Target;
                 // The target is copied into a local under the lock, so an object that is still
                 // alive cannot be collected between the check and the return.
-                if (_weakReferenceToRtdServer == null || _weakReferenceToRtdServer.Target == null)
+                if (rtdObject == null)
                 {
                     rtdObject = new Rtd();
                     _weakReferenceToRtdServer = new WeakReference(rtdObject);
-                }
-                else
-                {
-                    rtdObject = _weakReferenceToRtdServer.Target;
                 }
 
                 return rtdObject;
