@@ -46,7 +46,7 @@ namespace RtdServer.TopicFactory
         {
             new TokenDefinition<Symbols>(@"[^_\s]+", Symbols.TS_Symbol),  // Split on everything not space or underscore.
             new TokenDefinition<Symbols>(@"_", Symbols.TS_Underscore),
-            new TokenDefinition<Symbols>(@"\s", Symbols.TS_Space),
+            new TokenDefinition<Symbols>(@"\s", Symbols.TS_Space, true),
         };
 
         /// <summary>
