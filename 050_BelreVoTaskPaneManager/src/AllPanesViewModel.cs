@@ -276,12 +276,21 @@ namespace BelreVo.TaskPane.Manager
                 }
             }
 
+            var selectedPane = CurrentPane;
+
             // Moving in ascending target order means slots below i are already final, so each Move
             // only disturbs later positions.
             for (var i = 0; i < _allPanes.Count; i++)
             {
                 if (newPositions.TryGetValue(i, out var pane))
                     _allPanes.Move(_allPanes.IndexOf(pane), i);
+            }
+
+            if (selectedPane != null)
+            {
+                _selectedPaneIndex = _allPanes.IndexOf(selectedPane);
+                OnPropertyChanged(nameof(SelectedPaneIndex));
+                OnPropertyChanged(nameof(CurrentPane));
             }
         }
 
