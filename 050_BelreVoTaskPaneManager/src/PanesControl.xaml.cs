@@ -72,9 +72,15 @@ namespace BelreVo.TaskPane.Manager
                     _apvm = new AllPanesViewModel(Loader, _headerMode, Resources);
                     DataContext = _apvm;
                 }
-                // If a DataContext was supplied, _apvm stays null here and this throws, which the
-                // catch below only logs.
-                _apvm.PropertyChanged += DataContextPropertyChanged;
+                else
+                {
+                    _apvm = DataContext as AllPanesViewModel;
+                }
+                // If a DataContext was supplied, it is used as the view model when it is one.
+                if (_apvm != null)
+                {
+                    _apvm.PropertyChanged += DataContextPropertyChanged;
+                }
             }
             catch (Exception ex)
             {
