@@ -573,7 +573,29 @@ namespace BelreVo.Interop.LorraNex
 		{
 			if (m_ConnectionPoint != null)
 			{
+				try
+				{
+					UnadviseAll();
+				}
+				catch (Exception)
+				{
+				}
 				Marshal.ReleaseComObject(m_ConnectionPoint);
+			}
+		}
+
+		/// <summary>
+		/// Detaches every sink still registered on the connection point and clears the list.
+		/// </summary>
+		private void UnadviseAll()
+		{
+			if (m_aEventSinkHelpers != null)
+			{
+				foreach (_DLorraNexEvents_SinkHelper sinkHelper in m_aEventSinkHelpers)
+				{
+					m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+				}
+				m_aEventSinkHelpers = null;
 			}
 		}
 
@@ -583,9 +605,14 @@ namespace BelreVo.Interop.LorraNex
 		/// </summary>
 		public void Dispose()
 		{
-			if (m_ConnectionPoint != null)
+			lock (this)
 			{
-				Marshal.ReleaseComObject(m_ConnectionPoint);
+				if (m_ConnectionPoint != null)
+				{
+					UnadviseAll();
+					Marshal.ReleaseComObject(m_ConnectionPoint);
+					m_ConnectionPoint = null;
+				}
 			}
 			GC.SuppressFinalize(this);
 		}
