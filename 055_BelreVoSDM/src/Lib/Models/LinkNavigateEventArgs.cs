@@ -255,6 +255,7 @@ namespace BelreVo.SDM.Lib.Models
             // The target control is written as its integer value, so it parses back through the
             // same path as external arguments.
             var args = new[] { UrlArgPrefix + url, TargetControlArgPrefix + Convert.ToString((int)targetControl)};
+            _originalParameters = args;
             Initialize(args);
         }
 
