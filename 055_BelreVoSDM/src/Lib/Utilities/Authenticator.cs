@@ -165,7 +165,7 @@ namespace BelreVo.SDM.Lib.Utilities
                 get
                 {
                     // add safety tolerance of 1h
-                    return _expiry.AddHours(-1).CompareTo(DateTime.Now) < 0;
+                    return _expiry.CompareTo(DateTime.Now.AddHours(1)) < 0;
                 }
             }
         }
