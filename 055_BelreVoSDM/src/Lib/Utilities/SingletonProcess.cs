@@ -36,8 +36,9 @@ namespace BelreVo.SDM.Lib.Utilities
         ~SingletonProcess()
         {
             // ReleaseMutex must run on the owning thread, so release through Dispose on that
-            // thread, not the finaliser.
-            Release();
+            // thread, not the finaliser. Here only the handle is closed.
+            if (_processMutex != null)
+                _processMutex.Dispose();
         }
 
         internal void ActivateProcess()
