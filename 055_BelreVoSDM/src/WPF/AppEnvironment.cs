@@ -49,8 +49,8 @@ namespace BelreVo.SDM.WPF
         private FavoritesViewModel _favoritesViewModel;
         private SettingsViewModel _settingsViewModel;
         /// <summary>
-        /// Entries are added on registration but never removed here, so a closed window's pair
-        /// stays in the map after WindowOnClosed unhooks its events.
+        /// Entries are added on registration and removed by WindowOnClosed when the window
+        /// closes.
         /// </summary>
         private readonly Dictionary<SdmWindowViewModel, SdmMainWindow> _sdmWindowViewModelWindowMapping = new Dictionary<SdmWindowViewModel, SdmMainWindow>();
 
@@ -494,8 +494,19 @@ namespace BelreVo.SDM.WPF
             }
 
             // Unhooking on close stops a closed window from becoming active again and lets the
-            // handlers go, but the mapping entry remains.
+            // handlers go, and the mapping entry is removed.
             UnhookWindowEvents(window);
+
+            var closedViewModels = _sdmWindowViewModelWindowMapping.Where(p => p.Value == window).Select(p => p.Key).ToList();
+            foreach (var closedViewModel in closedViewModels)
+            {
+                _sdmWindowViewModelWindowMapping.Remove(closedViewModel);
+            }
+
+            if (ActiveWindow == window)
+            {
+                ActiveWindow = null;
+            }
         }
 
         private void WindowOnActivated(object sender, EventArgs eventArgs)
