@@ -178,6 +178,7 @@ namespace BelreVo.SDM.WPF.Controls.Document {
             UnderlyingDocument.MouseMove += DocumentMouseMove;
             UnderlyingDocument.MouseUp += DocumentMouseUp;
             UnderlyingDocument.Click += DocumentMouseClick;
+            Browser.DocumentDoubleClicked -= BrowserOnDocumentDoubleClicked;
             Browser.DocumentDoubleClicked += BrowserOnDocumentDoubleClicked;
             if (UnderlyingDocument.Body != null) {
                 UnderlyingDocument.Body.KeyDown += DocumentKeyDown;
@@ -280,7 +281,7 @@ namespace BelreVo.SDM.WPF.Controls.Document {
                 if (dialog.ShowDialog() == System.Windows.Forms.DialogResult.OK) {
                     var stream = dialog.OpenFile();
                     if (stream != System.IO.Stream.Null) {
-                        var bytes = System.Text.Encoding.ASCII.GetBytes(Browser.DocumentText);
+                        var bytes = System.Text.Encoding.UTF8.GetBytes(Browser.DocumentText);
                         stream.Write(bytes, 0, bytes.Length);
                         stream.Close();
                     }
