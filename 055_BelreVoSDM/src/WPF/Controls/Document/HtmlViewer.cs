@@ -78,8 +78,8 @@ namespace BelreVo.SDM.WPF.Controls.Document
         public HtmlViewer()
         {
             InitializeUiState();
-            // The client site is set up after the UI state, using the ActiveX instance as it is
-            // available at construction.
+            // The client site is set up after the UI state, and again once the ActiveX instance is
+            // attached.
             InitializeComInterface();
         }
 
@@ -112,6 +112,7 @@ namespace BelreVo.SDM.WPF.Controls.Document
             // The base must attach first. The native interfaces, BHO and event sinks all depend on
             // the ActiveX object being bound.
             base.AttachInterfaces(nativeActiveXObject);
+            InitializeComInterface();
 
             _iwb = nativeActiveXObject as IWebBrowser2;
             _wbv1 = nativeActiveXObject as WebBrowser_V1;
