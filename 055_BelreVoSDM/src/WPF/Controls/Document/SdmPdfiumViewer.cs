@@ -218,9 +218,8 @@ namespace BelreVo.SDM.WPF.Controls.Document
         }
 
         /// <summary>
-        /// The rotation is read once per page and then never refreshed. If a different document is
-        /// loaded, the cached values from the earlier one are still returned for the same page
-        /// numbers.
+        /// The rotation is read once per page and cached until a different document is opened
+        /// through OpenFile, which clears the cache.
         /// </summary>
         private Dictionary<int, PdfRotation> _cachedPageRotations = new Dictionary<int, PdfRotation>();
         private PdfRotation GetRotationFromPdfFile(int page)
@@ -347,6 +346,8 @@ namespace BelreVo.SDM.WPF.Controls.Document
                     // is returned instead of the error being thrown.
                     if (doc == null) { return null; }
                     Load(doc);
+                    _cachedPageRotations.Clear();
+                    _pageNumberPageMapping.Clear();
                     FilePath = filePath;
                     return doc;
                 }
