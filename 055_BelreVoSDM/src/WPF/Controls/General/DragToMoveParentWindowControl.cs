@@ -24,6 +24,11 @@ namespace BelreVo.SDM.WPF.Controls.General
         {
             base.OnMouseDown(e);
 
+            if (e.ChangedButton != MouseButton.Left)
+            {
+                return;
+            }
+
             var windowParent = this.TryFindParent<SdmMainWindow>();
             if (windowParent == null)
             {
