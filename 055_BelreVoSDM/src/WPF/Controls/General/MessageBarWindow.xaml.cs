@@ -73,9 +73,9 @@ namespace BelreVo.SDM.WPF.Controls.General
             base.ParentWindowOnStateChanged(sender, eventArgs);
             if (_autoCloseTimer != null)
             {
-                // Disposed but not nulled, so a later ShowMessage calls Change on a disposed
-                // timer.
+                // Disposed and nulled, so a later ShowMessage starts a new timer.
                 _autoCloseTimer.Dispose();
+                _autoCloseTimer = null;
             }
         }
 
