@@ -43,6 +43,7 @@ namespace BelreVo.SDM.WPF.Controls
 
 		private void OnOkClick(object sender, EventArgs e)
 		{
+			bool close = true;
 			try
 			{
 				Button button = sender as Button;
@@ -53,6 +54,7 @@ namespace BelreVo.SDM.WPF.Controls
 				if (!_viewModel.IsValidAdjustment())
 				{
 					System.Windows.Forms.MessageBox.Show("The adjustment you entered is not valid.  The only adjustments currently allowed consist of a basic operator ('+', '-', '*' or '/') followed by a numeric value.  Please try again..", "BelreVo");
+					close = false;
 					return;
 				}
 				UsageLogger.Log(SdmUsageEvent.SettingsChanged);
@@ -64,7 +66,10 @@ namespace BelreVo.SDM.WPF.Controls
 			}
 			finally
 			{
-				Close();
+				if (close)
+				{
+					Close();
+				}
 			}
 		}
 
