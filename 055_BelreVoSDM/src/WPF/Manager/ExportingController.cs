@@ -160,8 +160,8 @@ namespace BelreVo.SDM.WPF.Manager
                 var modifiers = new ParameterModifier(6);
                 modifiers[5] = modifiers[3] = true;
                 object[] args = { formulaBuilderViewModel.Formula, tempVar, moveActiveCell, "", false, "" };
-                // The COM result is negated here to give ret; the retry after confirmation uses it
-                // without negation.
+                // The COM result is negated here to give ret; the retry after confirmation negates it
+                // the same way.
                 bool ret = !Convert.ToBoolean(linkAppObj.GetType().InvokeMember("UpdateFromXLinkApp2",
               BindingFlags.InvokeMethod, null, linkAppObj, args, new[] { modifiers }, null, null));
 
@@ -173,8 +173,8 @@ namespace BelreVo.SDM.WPF.Manager
                           MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) == MessageBoxResult.Yes)
                     {
                         args[4] = true;
-                        ret = Convert.ToBoolean(linkAppObj.GetType().InvokeMember("UpdateFromXLinkApp2",
-                      BindingFlags.InvokeMethod, null, linkAppObj, args));
+                        ret = !Convert.ToBoolean(linkAppObj.GetType().InvokeMember("UpdateFromXLinkApp2",
+                      BindingFlags.InvokeMethod, null, linkAppObj, args, new[] { modifiers }, null, null));
                     }
                 }
 
