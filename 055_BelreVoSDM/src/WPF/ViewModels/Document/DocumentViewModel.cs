@@ -71,7 +71,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Document
             SdmWindowViewModel = sdmWindowViewModel;
             KeyDownHandler = new DocumentViewerKeyDownHandler(this);
             DocumentDefinition = docDefinition;
-            // This subscription to the shared formula builder is not removed in OnDispose.
+            // This subscription to the shared formula builder is removed in OnDispose.
             SdmWindowViewModel.FormulaBuilderViewModel.PropertyChanged += FormulaBuilderViewModelOnPropertyChanged;
         }
 
@@ -1065,6 +1065,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Document
         {
             OnWorkloadFinished();
             UnhookEvents();
+            SdmWindowViewModel.FormulaBuilderViewModel.PropertyChanged -= FormulaBuilderViewModelOnPropertyChanged;
             _navigator?.Dispose();
             _searcher?.Dispose();
             base.OnDispose();
