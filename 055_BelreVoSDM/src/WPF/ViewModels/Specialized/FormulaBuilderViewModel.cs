@@ -182,15 +182,18 @@ namespace BelreVo.SDM.WPF.ViewModels.Specialized
             if (clear)
             {
                 Formula = "";
+                CaretIndex = 0;
+                SelectionLength = 0;
                 LinkedParts = null;
                 ProcessFormulaWithStringToInsert(text);
             }else if (param == VkBack)
             {
                 if (SelectionLength > 0)
                 {
-                    // Unlike the delete branch, CaretIndex is not moved after removing the
+                    // As in the delete branch, CaretIndex moves to the start of the removed
                     // selection.
                     Formula = Formula.Remove(SelectionStartIndex, SelectionLength);
+                    CaretIndex = SelectionStartIndex;
                 }
                 else
                 {
