@@ -138,9 +138,9 @@ namespace BelreVo.Platform.Application.ICS.Core
 
             try
             {
-                // WaitingToRun, which follows Start, is not checked here. A second call in that
-                // window falls through to the retry path.
-                if (_initializationTask.Status == TaskStatus.Running || _initializationTask.Status == TaskStatus.RanToCompletion)
+                // WaitingToRun, which follows Start, is treated like Running, so a second call in
+                // that window returns without touching the retry path.
+                if (_initializationTask.Status == TaskStatus.WaitingToRun || _initializationTask.Status == TaskStatus.Running || _initializationTask.Status == TaskStatus.RanToCompletion)
                     return;
 
                 // A faulted or canceled task is replaced only while retries remain. For example,
