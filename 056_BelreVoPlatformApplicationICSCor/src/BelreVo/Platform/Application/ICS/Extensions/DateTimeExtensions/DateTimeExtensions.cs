@@ -528,9 +528,9 @@ namespace BelreVo.Platform.Application.ICS.Extensions.DateTimeExtensions
 
             //2. Subtract the difference between the hours/days to the given datetime to get the local time adjusted
             var diff = (dateTime.Date - timezoneAdjusted.Date).TotalDays;
-            // Adds that day difference to the original UTC value, so only the date moves and the
+            // Subtracts that day difference from the original UTC value, so only the date moves and the
             // time of day stays. An NA input is not checked here and shifts the sentinel.
-            timezoneAdjusted = dateTime.AddDays(diff);
+            timezoneAdjusted = dateTime.AddDays(-diff);
 
             //3. And return the adjusted time
             return timezoneAdjusted;
