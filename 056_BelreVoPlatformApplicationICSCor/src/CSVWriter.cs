@@ -20,12 +20,13 @@ namespace BelreVo.Platform.Application.ICS.Core
 
         private static string CleanseString(string entry)
         {
-            // Cells are quoted only if they contain a comma or a quote, and inner quotes are
+            // Cells are quoted only if they contain a comma, a quote or a line break, and inner quotes are
             // doubled. For example, a"b becomes "a""b".
-            if (entry.IndexOf(Deliminitor, StringComparison.Ordinal) == -1 && entry.IndexOf("\"", StringComparison.Ordinal) == -1)
+            if (entry.IndexOf(Deliminitor, StringComparison.Ordinal) == -1 && entry.IndexOf("\"", StringComparison.Ordinal) == -1
+                && entry.IndexOfAny(new[] { '\r', '\n' }) == -1)
                 return entry;
 
-            // Line breaks inside a cell are not a reason to quote.
+            // Line breaks inside a quoted cell are kept as they are.
             return string.Format(CultureInfo.InvariantCulture, "\"{0}\"", entry.Replace("\"", "\"\""));
         }
         
