@@ -47,8 +47,21 @@ namespace BelreVo.Platform.Application.ICS.Core
 			{
 				var tasks = state.Waitees.Select(p => p.EnsureInitializedAsync()).ToArray();
 
-				// After any waitee finishes the whole check is rerun; faulted or cancelled waits
-				// never continue, leaving the task incomplete.
+				// A waitee whose initialization faulted or was cancelled passes that outcome on.
+				var failed = tasks.FirstOrDefault(t => t.IsFaulted || t.IsCanceled);
+				if (failed != null)
+				{
+					_Waiting.TryRemove(state.Waiter, out state);
+
+					if (failed.IsFaulted)
+						initTaskSrc.SetException(failed.Exception.InnerExceptions);
+					else
+						initTaskSrc.SetCanceled();
+
+					return;
+				}
+
+				// After any waitee finishes the whole check is rerun.
 				Tasks.WhenAny(tasks)
 					.ContinueWith(
 						t =>

@@ -65,10 +65,20 @@ namespace BelreVo.Platform.Application.ICS.Core
             var initTask = initTcs.Task;
             _InitializationTask = initTask;
 
-            // Runs only when the core step succeeds; if it faults or is canceled this continuation
-            // is skipped and the returned task never completes.
+            // Runs when the core step finishes; if it faults or is canceled that outcome is passed
+            // on to the returned task.
             InitializeCoreAsync().ContinueWith(t =>
             {
+                if (t.IsFaulted)
+                {
+                    initTcs.SetException(t.Exception.InnerExceptions);
+                    return;
+                }
+                if (t.IsCanceled)
+                {
+                    initTcs.SetCanceled();
+                    return;
+                }
                 // When the dependent objects still need work, completing the task and setting
                 // IsInitialized is handed to InitializationGraph; otherwise it happens here
                 // directly.
@@ -83,14 +93,14 @@ namespace BelreVo.Platform.Application.ICS.Core
                 }
             },
                 CancellationToken.None,
-                TaskContinuationOptions.NotOnFaulted | TaskContinuationOptions.NotOnCanceled | TaskContinuationOptions.ExecuteSynchronously,
+                TaskContinuationOptions.ExecuteSynchronously,
                 TaskScheduler.Default);
 
-            // Drops the task once it completes so it is not held afterwards; from then on callers
-            // rely on IsInitialized.
+            // Drops the task once it succeeds so it is not held afterwards; from then on callers
+            // rely on IsInitialized. A faulted or canceled task is kept for EnsureInitializedAsync.
             initTask.ContinueWith(_ => _InitializationTask = null,
                 CancellationToken.None,
-                TaskContinuationOptions.ExecuteSynchronously,
+                TaskContinuationOptions.OnlyOnRanToCompletion | TaskContinuationOptions.ExecuteSynchronously,
                 TaskScheduler.Default);
 
             return initTask;
