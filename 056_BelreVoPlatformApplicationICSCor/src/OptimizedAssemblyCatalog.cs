@@ -62,11 +62,12 @@ namespace BelreVo.Platform.Application.ICS.Core
             if (TryReadTypeNames(assembly, typeNames))
             {
                 Log.InfoFormat("Optimized export data for '{0}' found; creating a catalog of {1} types", assembly.FullName, typeNames.Count);
-                // GetType returns null for a listed name the assembly does not contain, and that
-                // null goes into the TypeCatalog array; blank lines in the resource are listed
-                // names too.
-                var typesToCatalog = typeNames.Select(n => assembly.GetType(n)).ToArray();
-                _innerCatalog = new TypeCatalog(typesToCatalog);
+                // Blank lines in the resource are skipped; if GetType returns null for a listed name
+                // the assembly does not contain, the default catalog is used instead.
+                var typesToCatalog = typeNames.Where(n => !string.IsNullOrWhiteSpace(n)).Select(n => assembly.GetType(n)).ToArray();
+                _innerCatalog = typesToCatalog.Any(t => t == null)
+                    ? (ComposablePartCatalog)new AssemblyCatalog(assembly)
+                    : new TypeCatalog(typesToCatalog);
             }
             else
             {
