@@ -47,8 +47,10 @@ namespace BelreVo.Platform.Application.ICS.Core.Serialization.Json
          JsonSerializer serializer )
       {
          var kvps = serializer.Deserialize<KeyValuePair<TKey, TValue>[]>(reader);
-         // Duplicate keys in the array make ToDictionary throw; a JSON null array throws here as
-         // well.
+         if (kvps == null)
+            return null;
+         // Duplicate keys in the array make ToDictionary throw; a JSON null array yields null
+         // above.
          IDictionary<TKey, TValue> result = kvps.ToDictionary(kvp => kvp.Key, kvp => kvp.Value);
 
          // Converted only when the requested type is ConcurrentDictionary; every other type gets a
