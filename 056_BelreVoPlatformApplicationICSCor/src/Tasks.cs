@@ -555,7 +555,10 @@ namespace BelreVo.Platform.Application.ICS.Core
 
             // Reading Exception marks a fault as observed, so it is not raised again when the task
             // is finalized.
-            GC.KeepAlive(@this.Exception);
+            @this.ContinueWith(t => GC.KeepAlive(t.Exception),
+                CancellationToken.None,
+                TaskContinuationOptions.OnlyOnFaulted | TaskContinuationOptions.ExecuteSynchronously,
+                TaskScheduler.Default);
         }
     }
 }
