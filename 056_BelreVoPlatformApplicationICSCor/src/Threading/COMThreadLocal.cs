@@ -28,7 +28,10 @@ namespace BelreVo.Platform.Application.ICS.Core.Threading
          {
             if (PostInit != null)
                PostInit();
-            foreach (var a in _replayActions)
+            Action[] replay;
+            lock (_replayActions)
+               replay = _replayActions.ToArray();
+            foreach (var a in replay)
             {
                a();
             }
@@ -40,7 +43,8 @@ namespace BelreVo.Platform.Application.ICS.Core.Threading
          ReinitializeComObject();
          // Recorded before running, so the action is replayed on other threads even if it fails
          // here.
-         _replayActions.Add(action);
+         lock (_replayActions)
+            _replayActions.Add(action);
          try
          {
             action.Invoke();
@@ -83,7 +87,8 @@ namespace BelreVo.Platform.Application.ICS.Core.Threading
 
       public void ClearReplayActions()
       {
-         _replayActions.Clear();
+         lock (_replayActions)
+            _replayActions.Clear();
       }
    }
 }
