@@ -256,16 +256,18 @@ namespace BelreVo.Platform.Application.ICS.Core
 
         public TimerSection GetSection(string token)
         {
-            // GetSection does not take the lock, unlike the other readers. The messages are
-            // enumerated lazily by TimerSection or its caller.
+            // The messages are copied out under the lock, so TimerSection holds a snapshot.
             Contract.Requires(!String.IsNullOrWhiteSpace(token));
 
-            var messages = this.ProjectFromMessages(row => row.Field<string>(SectionTokenName).Equals(token, StringComparison.Ordinal),
-                                                    ConvertDataRowToTimerMessage);
+            lock (this._lockObject)
+            {
+                var messages = this.ProjectFromMessages(row => row.Field<string>(SectionTokenName).Equals(token, StringComparison.Ordinal),
+                                                        ConvertDataRowToTimerMessage).ToList();
 
-            var timerSection = new TimerSection(token, messages);
+                var timerSection = new TimerSection(token, messages);
 
-            return timerSection;
+                return timerSection;
+            }
         }
 
         public void SealSection(string token)
@@ -313,11 +315,14 @@ namespace BelreVo.Platform.Application.ICS.Core
         /// <param name="tag">thread tag</param>
         public void AddAndTagThread(Thread thread, ThreadTag tag)
         {
-            // AddThread runs here outside the lock. TagThread adds the thread again under the
+            // AddThread runs here under the lock. TagThread adds the thread again under the
             // lock, so the result does not depend on this call.
-            this.AddThread(thread);
+            lock (this._lockObject)
+            {
+                this.AddThread(thread);
 
-            this.TagThread(thread, tag);
+                this.TagThread(thread, tag);
+            }
         }
 
         public bool TrySetGuid(Guid guid)
@@ -546,10 +551,10 @@ namespace BelreVo.Platform.Application.ICS.Core
             {
                 DataRow row = query.Single();
 
-                // BeginEdit is called but never ended, so the row stays in edit mode holding a
-                // proposed value.
+                // The edit is ended right after the write, so the value becomes current.
                 row.BeginEdit();
                 row[columnName] = updateResponseValue(row.Field<T>(columnName));
+                row.EndEdit();
             }
             else
             {
