@@ -99,12 +99,12 @@ namespace BelreVo.TaskPane.Panes.Detail.Controls
                 // spreadsheet fills a selection.
                 foreach (DataGridCellInfo cell in this.SelectedCells)
                 {
-                    // The row comes from CurrentItem, not from the cell, so every selected cell is
-                    // written on the current row with its own column.
-                    int rowIndex = this.Items.IndexOf(this.CurrentItem);
+                    // The row comes from the cell, so each selected cell is written on its own row
+                    // and column.
+                    int rowIndex = this.Items.IndexOf(cell.Item);
                     if (rowIndex == -1)
                     {
-                        // With no current item there is no row to paste into, so each cell is
+                        // A cell whose item is not in Items has no row to paste into, so it is
                         // skipped.
                         continue;
                     }
@@ -120,6 +120,10 @@ namespace BelreVo.TaskPane.Panes.Detail.Controls
             {
                 // This is the default paste behavior, it just puts as much into the datagrid as will fit. This currently won't grow the grid, and it doesn't remove double quote escape characters automatically.
                 int rowIndex = this.Items.IndexOf(this.CurrentItem);
+                if (rowIndex == -1)
+                {
+                    return;
+                }
 
                 // this is where we will stop overwriting cells if there are more rows of data than there is space in the grid
                 int finalRowIndexToCopyInto = this.Items.Count - 1;
@@ -135,21 +139,21 @@ namespace BelreVo.TaskPane.Panes.Detail.Controls
                     // The padding row has two empty strings, so it is written as empty text into
                     // the first two columns it reaches.
                     rowData.Add(newRow);
-                    // This raises the upper bound, but the loop below also indexes Items, which
-                    // this method never grows.
+                    // This raises the upper bound, but the loop below also stops at the last item
+                    // in Items, which this method never grows.
                     finalRowIndexToCopyInto += rowData.Count - expectedRowCount;
                 }
 
                 // With whole-row selection there is no current column, so the paste starts at the
                 // first column.
-                int currentCellColumnDisplayIndex = this.SelectionUnit != DataGridSelectionUnit.FullRow ? this.Columns.IndexOf(this.CurrentColumn) : 0;
+                int currentCellColumnDisplayIndex = this.SelectionUnit != DataGridSelectionUnit.FullRow ? this.CurrentColumn.DisplayIndex : 0;
 
                 // this is the display index of the last column, which, when combined with the current cell's display index, indicates where we will stop overwriting cells on the datagrid
                 // important for data where the row doesn't actually have the data for all the columns
                 int finalColumnIndexToCopyInto = this.Columns.Count - 1;
 
                 // the checks of columns and rows being less than the clipboard data are both necessary for the edge cases where its just too big to store in the datagrid and must stop. This can only happen in a one or 2d edge scenario
-                for (int j = 0, rowPos = rowIndex; rowPos <= finalRowIndexToCopyInto && j < rowData.Count; rowPos++, j++)
+                for (int j = 0, rowPos = rowIndex; rowPos <= finalRowIndexToCopyInto && rowPos < this.Items.Count && j < rowData.Count; rowPos++, j++)
                 {
                     // Columns past the last one are cut off; rows shorter than the block fill only
                     // their own width.
@@ -203,7 +207,7 @@ namespace BelreVo.TaskPane.Panes.Detail.Controls
                     // First row, remember for the rest of the rows
                     copyFromRow = cellContent;
                 }
-                else
+                else if (copyFromRow != null)
                 {
                     int rowIndex = this.Items.IndexOf(cellContent);
                     int columnIndex = cell.Column.DisplayIndex;
