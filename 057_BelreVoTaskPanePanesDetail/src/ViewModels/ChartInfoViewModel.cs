@@ -815,19 +815,19 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                 switch (columnType)
                 {
                     case "X":
-                        // While a deletion is pending, the new column takes the deleted column's
-                        // type (see GetChartDataColumnType), even for a fresh add.
-                        c = new UserDefinedXDataColumn(columnID) { ColumnType = GetChartDataColumnType(columnType) };
+                        // An undo restore takes the deleted column's type (see
+                        // GetChartDataColumnType). A fresh add uses the requested axis type.
+                        c = new UserDefinedXDataColumn(columnID) { ColumnType = isColumnUndo ? GetChartDataColumnType(columnType) : ChartDataColumnType.Axis };
                         c.ColumnFormula = c.DataElements[0];
                         break;
 
                     case "Y":
-                        c = new UserDefinedYDataColumn(columnID) { ColumnType = GetChartDataColumnType(columnType) };
+                        c = new UserDefinedYDataColumn(columnID) { ColumnType = isColumnUndo ? GetChartDataColumnType(columnType) : ChartDataColumnType.Y };
                         c.ColumnFormula = c.DataElements[0];
                         break;
 
                     default:
-                        c = new UserDefinedY2DataColumn(columnID) { ColumnType = GetChartDataColumnType(columnType) };
+                        c = new UserDefinedY2DataColumn(columnID) { ColumnType = isColumnUndo ? GetChartDataColumnType(columnType) : ChartDataColumnType.Y };
                         c.ColumnFormula = c.DataElements[0];
                         break;
                 }
@@ -963,14 +963,18 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                                     adjustedCell.Add(cell);
                                 }
 
-                                // Unlike the axis case, Y columns are reformatted in place. Each
-                                // rebuild rounds the stored values to two decimals, for example
-                                // "3.14159" becomes "3.14", and that rounding is also written back
-                                // to the chart on later edits.
-                                column.DataElements = adjustedCell;
+                                // Like the axis case, a formatted copy is shown for Y columns so
+                                // the stored values in ChartDataColumns keep their precision.
+                                ChartDataColumn adjustedY = new ChartDataColumn
+                                {
+                                    ColumnID = column.ColumnID,
+                                    ColumnFormula = column.ColumnFormula,
+                                    ColumnType = column.ColumnType,
+                                    DataElements = adjustedCell
+                                };
 
                                 // add to the list of adjusted columns
-                                dataColumns.Add(column);
+                                dataColumns.Add(adjustedY);
                                 continue;
                         }
                         dataColumns.Add(column);
@@ -991,10 +995,7 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                         // column then gets neither a grid column nor data, which keeps
                         // dataElements aligned with the table columns.
                         dataTable.Columns.Add(c);
-                        if (column.DataElements != null)
-                        {
-                            dataElements.Add(column.DataElements);
-                        }
+                        dataElements.Add(column.DataElements ?? new ObservableCollection<string>());
                     }
                     catch (Exception e)
                     {
