@@ -83,8 +83,10 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
         {
             foreach (TreeViewViewModelBase child in Children)
             {
-                // Only direct children are set; deeper nodes keep their own state.
+                // Each child is set, then its own descendants.
                 child.IsExpandedWithNoUsageLogging = isExpanded;
+                RelatedFormulasViewModel relatedFormula = child as RelatedFormulasViewModel;
+                if (relatedFormula != null) relatedFormula.ExpandChildren(isExpanded);
             }
         }
 
