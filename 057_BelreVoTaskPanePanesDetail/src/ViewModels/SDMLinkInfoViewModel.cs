@@ -92,7 +92,7 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                 // now process them
                 var linkedItemsInCell = false;
                 // The first link found in the active cell replaces the old part list and cell
-                // text. Links for other cells are skipped, so the old parts stay when none match.
+                // text. Links for other cells are skipped; when none match, the old parts are cleared.
                 var firstSdmLink = true;
 
                 // for each sdm string in the list look for ones that are in the active cell
@@ -136,8 +136,14 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                     }
                 }
 
-                // Sorting runs even when nothing matched, and the pane is still marked expanded,
-                // although the method then returns false.
+                if (!linkedItemsInCell)
+                {
+                    LinkedItemsInCell.Clear();
+                    CellContents = string.Empty;
+                    return false;
+                }
+
+                // Sorting and expanding run only when something matched.
                 SortLinkedParts();
             
                 // preserve collapse/expand state
