@@ -356,8 +356,11 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                                 else
                                 {
                                     // find part name and replace with value
-                                    formulaPartName = fullText.Replace(formulaParts[_linkPart.PartIndex],
-                                        _linkPart.PieceValue);
+                                    var partStart = 1;
+                                    for (var p = 1; p < _linkPart.PartIndex; p++)
+                                        partStart += formulaParts[p].Length + 1;
+                                    formulaPartName = fullText.Substring(0, partStart) + _linkPart.PieceValue +
+                                        fullText.Substring(partStart + formulaParts[_linkPart.PartIndex].Length);
                                 }
                             }
                             else
