@@ -22,8 +22,8 @@ namespace BelreVo.TaskPane.Panes.Detail
         {
             _contextManager = Globals.ContextManager;
 
-            // Unlike PowerPoint, the selector is not a region here, so only UnregisterHandlers
-            // reaches it.
+            // Unlike PowerPoint, the selector is not a region here, so RegisterHandlers and
+            // UnregisterHandlers reach it themselves.
             _contextSelector = new WordDetailContextSelectorWrapper();
             List<RegionManagerControlBase> regions = new List<RegionManagerControlBase>
                 {
@@ -33,6 +33,12 @@ namespace BelreVo.TaskPane.Panes.Detail
                     new DelayedLoadRegionManagerControl(new LinkedItemControlLoader())
                 };
             InitializeControls(regions);
+        }
+
+        protected override void RegisterHandlers()
+        {
+            _contextSelector.Register(Globals.ContextManager);
+            base.RegisterHandlers();
         }
 
         /// <summary>
