@@ -113,7 +113,7 @@ public class SharePointOnlineFilesDownloader : IAsyncSharePointOnlineFilesDownlo
             Logger.LogError(e.Message, e);
         }
 
-        // Only cancellation surfaces as a task exception here, since other failures are caught and
+        // Cancellation and failed downloads both surface as task exceptions here, after being
         // logged per file.
         foreach (var ex in tasks.Where(x => x.Exception != null))
         {
@@ -128,8 +128,8 @@ public class SharePointOnlineFilesDownloader : IAsyncSharePointOnlineFilesDownlo
     }
 
     /// <summary>
-    /// Non-cancellation failures are logged and swallowed so sibling downloads continue;
-    /// cancellation is rethrown.
+    /// Failures and cancellation are logged and rethrown; sibling downloads still continue
+    /// because the caller awaits every task.
     /// </summary>
     internal virtual async Task HandleFetchFileTaskAsync((string DownloadUrl, string TargetFullName) fileDownloadUrl, Action? onProgress, CancellationToken cancellationToken = default)
     {
@@ -147,6 +147,7 @@ public class SharePointOnlineFilesDownloader : IAsyncSharePointOnlineFilesDownlo
         catch (Exception e)
         {
             Logger.LogError($"File '{fileDownloadUrl.TargetFullName}' retrieval failed: ", e);
+            throw;
         }
         finally
         {
