@@ -24,10 +24,10 @@ namespace BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Interceptors
 
                 timer.Stop();
 
-                // The full response body is written to the log on success.
+                // Only the response body length is written to the log on success.
                 Logger.LogInfo($"The data service request completed in {timer.ElapsedMilliseconds} ms - " +
                                $"{RequestInformation(context.Request)}" +
-                               $", response: {response.DataAsString}");
+                               $", response length: {response.DataAsString?.Length ?? 0}");
                 return response;
             }
             // Log about exceptions and rethrow them.
