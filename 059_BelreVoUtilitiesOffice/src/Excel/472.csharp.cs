@@ -233,9 +233,9 @@ namespace BelreVo.Utilities.Office.Excel
         private static (string, int) GetRangeStart(Excel.Range range)
         {
             // The "$" signs are removed so the letters and digits can be split. The ordering key
-            // then compares column letters as strings, so "AA" sorts before "B".
+            // then compares column letters as strings padded to equal length, so "B" sorts before "AA".
             var address = ((string)range.Cells[1, 1].Address).Replace("$", "");
-            var column = new string(address.TakeWhile(c => char.IsLetter(c)).ToArray());
+            var column = new string(address.TakeWhile(c => char.IsLetter(c)).ToArray()).PadLeft(3, '0');
             var numberString = new string(address.SkipWhile(c => char.IsLetter(c)).ToArray());
 
             // int.Parse throws if the address has no row digits, for example when the range covers
