@@ -293,10 +293,10 @@ namespace BelreVo.Utilities.Office.Excel
         public static Excel.Range GetLastCellInArrayColumn(this Excel.Range range)
         {
             // The row count comes from the whole array formula block. The offset is taken from
-            // this range's own top-left cell, so the result is the block's last row only when
-            // range starts at the block's top row.
+            // this range's own top-left cell and adjusted by the distance to the block's top row,
+            // so the result is the block's last row in this range's first column.
             var numRows = range.CurrentArray.Rows.Count;
-            return range.Cells[numRows, 1] as Excel.Range;
+            return range.Cells[range.CurrentArray.Row - range.Row + numRows, 1] as Excel.Range;
         }
 
         /// <summary>
@@ -598,7 +598,7 @@ namespace BelreVo.Utilities.Office.Excel
             {
                 // Reading this property throws for some documents, so failures give an empty
                 // string.
-                return (string)workbook.BuiltinDocumentProperties[Constants.BuiltinDocumentProperty.LastSaveTime];
+                return OfficeUtilities.GetDocumentPropertyValue((Office.DocumentProperty)workbook.BuiltinDocumentProperties[Constants.BuiltinDocumentProperty.LastSaveTime]);
             }
             catch (Exception ex)
             {
