@@ -97,6 +97,9 @@ namespace BelreVo.Utilities.Office.Finster.Operations
                 }
             }
 
+            if (operationsList.Count > 0)
+                result = OperationStatus.Success;
+
             foreach (var runFirst in operationsList.Where(x => x.Item2 == OperationPriority.RunFirst))
             {
                 if (runFirst.Item1.Perform(powerPointUtils, slideModification, shapeId, container, action, context) == OperationStatus.Failure)
