@@ -85,7 +85,7 @@ namespace BelreVo.Utilities.Office.Finster.Operations.TableOperations
                 }
 
                 // Ensure that the new row is the same heigh as the preceeding row
-                newRow.Height = table.Rows[Math.Max(rowIndex - 1, 1)].Height;
+                newRow.Height = table.Rows[Math.Min(Math.Max(rowIndex - 1, 1), table.Rows.Count - 1)].Height;
             }
         }
 
@@ -156,9 +156,9 @@ namespace BelreVo.Utilities.Office.Finster.Operations.TableOperations
             int colCount = JsonUtilities.Mandatory(operation.ColumnCount, "columnCount");
 
             var startCell = table.Cell(rowIndex, colIndex);
-            // The end cell is offset by the full counts. For example, rowIndex 0 and rowCount 1
-            // give start row 1 and end row 2.
-            var endCell = table.Cell(rowIndex + rowCount, colIndex + colCount);
+            // The end cell is offset by the counts less one. For example, rowIndex 0 and rowCount 1
+            // give start row 1 and end row 1.
+            var endCell = table.Cell(rowIndex + rowCount - 1, colIndex + colCount - 1);
 
             // We can't choose whether we merge vertically or horizontally, we have to do single cell operations
             startCell.Merge(endCell);
@@ -198,7 +198,7 @@ namespace BelreVo.Utilities.Office.Finster.Operations.TableOperations
             startCell.Split(1, 1);
 
             // Then merge the group of cells back to this one
-            var endCell = table.Cell(rowIndex + rowCount, colIndex + colCount);
+            var endCell = table.Cell(rowIndex + rowCount - 1, colIndex + colCount - 1);
 
             // We can't choose whether we merge vertically or horizontally, we have to do single cell operations
             startCell.Merge(endCell);
