@@ -75,9 +75,16 @@ namespace BelreVo.Utilities.Office.Finster.Operations
                 {
                     // This uses the TextRange.Replace defaults for the remaining options, such as
                     // match case and whole words.
-                    shape.TextFrame.TextRange.Replace(
+                    var found = shape.TextFrame.TextRange.Replace(
                         FindWhat: replacement.Find,
                         ReplaceWhat: replacement.Replace);
+                    while (found != null)
+                    {
+                        found = shape.TextFrame.TextRange.Replace(
+                            FindWhat: replacement.Find,
+                            ReplaceWhat: replacement.Replace,
+                            After: found.Start + found.Length - 1);
+                    }
                 }
             }
 
