@@ -40,15 +40,20 @@ namespace BelreVo.Utilities.Office.OiRemote.Charting {
                         break;
                     case nameof(ChartAxisInfo.HasMajorGridlines):
                         // The gridline flag is written before the gridline format is touched,
-                        // because MajorGridlines is reached through the same axis right after.
+                        // because MajorGridlines is reached through the same axis right after
+                        // when the flag is set.
                         axis.HasMajorGridlines = info.HasMajorGridlines;
-                        ApplyLine(axis.MajorGridlines.Format.Line, info.MajorGridLine);
+                        if (info.HasMajorGridlines) {
+                            ApplyLine(axis.MajorGridlines.Format.Line, info.MajorGridLine);
+                        }
                         break;
                     case nameof(ChartAxisInfo.HasMinorGridlines):
                         // Same ordering as the major gridlines: the flag goes first, and the minor
-                        // gridline line is formatted straight after it.
+                        // gridline line is formatted straight after it when the flag is set.
                         axis.HasMinorGridlines = info.HasMinorGridlines;
-                        ApplyLine(axis.MinorGridlines.Format.Line, info.MinorGridLine);
+                        if (info.HasMinorGridlines) {
+                            ApplyLine(axis.MinorGridlines.Format.Line, info.MinorGridLine);
+                        }
                         break;
                     default:
                         // Each overload accepts only the names it has a case for, so a property
