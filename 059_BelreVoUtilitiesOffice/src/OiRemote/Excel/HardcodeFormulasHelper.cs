@@ -69,9 +69,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
 
                         // Error values are replaced by their displayed text, so the error stays
                         // visible as a plain string instead of a live error.
-                        target.Value2 = SpreadsheetHandler.IsErrorValue(target.Value2) 
-                            ? target.Text 
-                            : target.Value2;
+                        target.Value2 = ReplaceErrorsWithText(target, target.Value2);
                     }
                     else
                     {
@@ -95,18 +93,40 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                         // Writing a constant into the anchor removes its formula and clears the
                         // spilled cells, so the spilled values are read first and written back
                         // afterwards to keep them as fixed values.
-                        object spillValuesHolder = target.Value2;
+                        object spillValuesHolder = ReplaceErrorsWithText(target, target.Value2);
                         cell.Value2 = SpreadsheetHandler.IsErrorValue(cell.Value2) 
                             ? cell.Text 
                             : cell.Value2;
 
                         // This restores the spilled values captured before the anchor was
-                        // overwritten, including the anchor's own position, so an error in the
-                        // anchor is written back as its raw value.
+                        // overwritten, including the anchor's own position, with error values
+                        // already replaced by their displayed text.
                         target.Value2 = spillValuesHolder;
                     }
                 }
             }
+        }
+
+        private static object ReplaceErrorsWithText(Range range, object values)
+        {
+            if (values is object[,] array)
+            {
+                int rowBase = array.GetLowerBound(0);
+                int colBase = array.GetLowerBound(1);
+                for (int r = rowBase; r <= array.GetUpperBound(0); r++)
+                {
+                    for (int c = colBase; c <= array.GetUpperBound(1); c++)
+                    {
+                        if (SpreadsheetHandler.IsErrorValue(array[r, c]))
+                        {
+                            array[r, c] = ((Range)range.Cells[r - rowBase + 1, c - colBase + 1]).Text;
+                        }
+                    }
+                }
+                return array;
+            }
+
+            return SpreadsheetHandler.IsErrorValue(values) ? range.Text : values;
         }
 
         private IEnumerable<string> ExtractFunctionNames(Range cell)
