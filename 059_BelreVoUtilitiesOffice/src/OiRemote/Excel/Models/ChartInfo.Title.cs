@@ -17,8 +17,8 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models {
             }, v => Position = v);
 
             bool isExcel = false;
-            WithChart(chart, Mode.Attributes, v => isExcel = v);
-            return WithChart(chart, () => {
+            WithChart((object)chart, Mode.Attributes, v => isExcel = v);
+            return WithChart((object)chart, () => {
                 var title = new ChartTitleInfo {
                     HasTitle = chart.HasTitle,
                 };
