@@ -53,10 +53,10 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
             }
             set {
                 chartxpath = value;
-                // The series path nests the full chart path inside a //Chart step. It is
+                // The series path appends a Series step to the full chart path. It is
                 // recomputed on every assignment, including from the ChartName setter.
                 if (value != null) {
-                    SeriesXPath = string.Format("//Chart{0}/Series", value);
+                    SeriesXPath = string.Format("{0}/Series", value);
                 }
                 else {
                     SeriesXPath = null;
