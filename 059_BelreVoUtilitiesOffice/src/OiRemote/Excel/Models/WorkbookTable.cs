@@ -59,9 +59,8 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
             // Range is the full list object range, requested in A1 style so it reads like
             // "$B$2:$E$10".
             this.Range = table.Range.Address[System.Type.Missing, System.Type.Missing, XlReferenceStyle.xlA1, System.Type.Missing, System.Type.Missing];
-            // The style name is read without a null check on TableStyle, so a missing style makes
-            // construction throw.
-            this.Style = table.TableStyle.Name;
+            // A table without an applied style reports an empty style name.
+            this.Style = (table.TableStyle as TableStyle)?.Name ?? string.Empty;
             var columns = new List<string>();
             // Column names keep the table's column order.
             foreach (ListColumn column in table.ListColumns)
