@@ -48,6 +48,9 @@ namespace BelreVo.Utilities.Office.OiRemote.PowerPoint {
             }
 
             var targetSlide = _slideSelector.FindSlideById(pres, slideId);
+            if (targetSlide == null) {
+                throw new PowerPointSlideNotFoundException(PowerPointId.ParseOrNull(slideId));
+            }
             _pptApplication.ActiveWindow.View.GotoSlide(targetSlide.SlideIndex);
 
             // The current selection is cleared first, so it is cleared even when no shape IDs are
