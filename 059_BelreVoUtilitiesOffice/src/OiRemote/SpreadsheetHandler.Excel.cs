@@ -215,8 +215,8 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // Capture the application's active window and sheet and the workbook's own active
                 // sheet before anything is activated, so all three can be restored afterwards.
                 var originalWindow = _excelInteropApp.ActiveWindow;
-                Worksheet originalWorksheet = _excelInteropApp.ActiveSheet;
-                Worksheet originalWorkbookActiveSheet = workbook.ActiveSheet;
+                object originalWorksheet = _excelInteropApp.ActiveSheet;
+                object originalWorkbookActiveSheet = workbook.ActiveSheet;
                 var originalScreenUpdating = _excelInteropApp.ScreenUpdating;
 
                 try
@@ -256,11 +256,11 @@ namespace BelreVo.Utilities.Office.OiRemote
                         // workbook, so it ends up in front.
                         if (originalWorkbookActiveSheet != worksheet)
                         {
-                            originalWorkbookActiveSheet.Activate();
+                            ((dynamic)originalWorkbookActiveSheet).Activate();
                         }
                         if (originalWorksheet != originalWorkbookActiveSheet)
                         {
-                            originalWorksheet.Activate();
+                            ((dynamic)originalWorksheet).Activate();
                         }
 
                         // Activating sheets can switch windows, so the original window is brought

@@ -371,8 +371,8 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // Both the application-wide active sheet and the target workbook's own active
                 // sheet are captured. Activating the target changes both, and the finally block
                 // restores each one.
-                Worksheet currentActiveSheet = _excelInteropApp.ActiveSheet;
-                Worksheet targetActiveSheet = targetWorkbook.ActiveSheet;
+                object currentActiveSheet = _excelInteropApp.ActiveSheet;
+                object targetActiveSheet = targetWorkbook.ActiveSheet;
 
                 // The original value is kept so the finally block can restore it even if the
                 // operation throws.
@@ -432,11 +432,11 @@ namespace BelreVo.Utilities.Office.OiRemote
                         // Whatever is activated last is what the user ends up seeing.
                         if (targetActiveSheet != targetWorksheet)
                         {
-                            targetActiveSheet.Activate();
+                            ((dynamic)targetActiveSheet).Activate();
                         }
                         if (currentActiveSheet != targetActiveSheet)
                         {
-                            currentActiveSheet.Activate();
+                            ((dynamic)currentActiveSheet).Activate();
                         }
                         // Restore original window if it was different
                         if (windowToRestore != null && _excelInteropApp.ActiveWindow != windowToRestore)
