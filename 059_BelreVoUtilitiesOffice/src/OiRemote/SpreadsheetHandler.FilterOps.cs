@@ -186,10 +186,22 @@ namespace BelreVo.Utilities.Office.OiRemote
                     }
                 }
 
+                // With no autofilter touching the range there is nothing to clear.
+                if (!worksheet.AutoFilterMode || _excelInteropApp.Intersect(range, worksheet.AutoFilter.Range) == null)
+                {
+                    return new ClearFilterResult(true, null);
+                }
+
+                Range autoFilterRange = worksheet.AutoFilter.Range;
                 foreach (int columnOffset in columnOffsets)
                 {
-                    // Calling AutoFilter with only a field index clears that column's criteria.
-                    range.AutoFilter(columnOffset);
+                    // Offsets count from the range's first column; map them onto the autofilter.
+                    int field = range.Column + columnOffset - autoFilterRange.Column;
+                    if (field >= 1 && field <= autoFilterRange.Columns.Count)
+                    {
+                        // Calling AutoFilter with only a field index clears that column's criteria.
+                        autoFilterRange.AutoFilter(field);
+                    }
                 }
 
                 return new ClearFilterResult(true, null);
