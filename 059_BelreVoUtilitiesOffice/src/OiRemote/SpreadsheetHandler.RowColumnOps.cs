@@ -513,7 +513,10 @@ namespace BelreVo.Utilities.Office.OiRemote
                 targetWindow.FreezePanes = false;
             }
 
-            // Set the split position to the requested column and row
+            // Set the split position to the requested column and row. The split is measured from
+            // the visible top-left cell, so the window is scrolled to the first row and column.
+            targetWindow.ScrollRow = 1;
+            targetWindow.ScrollColumn = 1;
             targetWindow.SplitColumn = options.Column.Value;
             targetWindow.SplitRow = options.Row.Value;
 
