@@ -146,6 +146,10 @@ namespace BelreVo.Utilities.Office.OiRemote
                     // Sheet-qualified reference: mark the matching sheet-local candidate.
                     MarkScope(group, targetSheetIndex);
                 }
+                else {
+                    // Workbook-qualified reference, as chart series write "Book1.xlsx!Name".
+                    MarkScope(group, scope: -1);
+                }
             }
         }
 

@@ -317,7 +317,8 @@ namespace BelreVo.Utilities.Office.OiRemote
         }
 
         /// <summary>
-        /// Marks named ranges that are referenced by worksheet formulas.
+        /// Marks named ranges that are referenced by worksheet formulas, other names' definitions,
+        /// validation rules, conditional formats or chart series.
         /// </summary>
         private void MarkReferencedNamedRanges(Workbook workbook, List<NamedRangeCandidate> candidates)
         {
@@ -353,6 +354,25 @@ namespace BelreVo.Utilities.Office.OiRemote
                 sheetScope[(string)sheet.Name] = (int)sheet.Index - 1;
             }
 
+            // A name can be used only inside another name's definition, so every definition is
+            // scanned as well, resolved in the scope of the name that holds it.
+            var allNames = workbook.Names;
+            int nameCount = allNames.Count;
+            for (var i = 1; i <= nameCount; i++)
+            {
+                Name n = allNames.Item(i);
+                var nameScope = n.Parent is Worksheet nameWs ? nameWs.Index - 1 : -1;
+                MarkFromTexts(new string?[] { n.RefersTo?.ToString() }, byBareName, sheetScope, nameScope);
+            }
+
+            // Chart sheets have no cell formulas, but their series can refer to names.
+            foreach (Microsoft.Office.Interop.Excel.Chart chartSheet in workbook.Charts)
+            {
+                var chartFormulas = new List<string?>();
+                AddSeriesFormulas(chartSheet, chartFormulas);
+                MarkFromTexts(chartFormulas, byBareName, sheetScope, chartSheet.Index - 1);
+            }
+
             // Formulas are read only from the Worksheets collection, since chart sheets have no
             // cell formulas.
             var worksheets = workbook.Worksheets;
@@ -371,6 +391,50 @@ namespace BelreVo.Utilities.Office.OiRemote
                     if (ContainsAnyName(formula, byBareName.Keys))
                         MarkFromFormula(formula, byBareName, sheetScope, ownerScope);
                 }
+
+                // Validation rules, conditional formats and embedded chart series can also use names.
+                var extraFormulas = new List<string?>();
+                try
+                {
+                    foreach (Range cell in ws.Cells.SpecialCells(XlCellType.xlCellTypeAllValidation))
+                        AddRuleFormulas(cell.Validation, extraFormulas);
+                }
+                catch (System.Runtime.InteropServices.COMException)
+                {
+                    // SpecialCells raises an error when the sheet has no validation rules.
+                }
+                foreach (dynamic condition in ws.Cells.FormatConditions)
+                    AddRuleFormulas(condition, extraFormulas);
+                foreach (Microsoft.Office.Interop.Excel.ChartObject chartObject in
+                         (Microsoft.Office.Interop.Excel.ChartObjects)ws.ChartObjects())
+                    AddSeriesFormulas(chartObject.Chart, extraFormulas);
+                MarkFromTexts(extraFormulas, byBareName, sheetScope, ownerScope);
+            }
+        }
+
+        private void MarkFromTexts(IEnumerable<string?> texts, Dictionary<string, List<NamedRangeCandidate>> byBareName,
+            Dictionary<string, int> sheetScope, int ownerScope)
+        {
+            foreach (var text in texts)
+            {
+                if (!string.IsNullOrEmpty(text) && ContainsAnyName(text, byBareName.Keys))
+                    MarkFromFormula(text, byBareName, sheetScope, ownerScope);
+            }
+        }
+
+        private static void AddRuleFormulas(dynamic rule, List<string?> formulas)
+        {
+            // Formula1 and Formula2 do not apply to every rule type and raise an error when absent.
+            try { formulas.Add((string)rule.Formula1); } catch (Exception) { }
+            try { formulas.Add((string)rule.Formula2); } catch (Exception) { }
+        }
+
+        private static void AddSeriesFormulas(Microsoft.Office.Interop.Excel.Chart chart, List<string?> formulas)
+        {
+            foreach (Microsoft.Office.Interop.Excel.Series series in
+                     (Microsoft.Office.Interop.Excel.SeriesCollection)chart.SeriesCollection())
+            {
+                try { formulas.Add(series.Formula); } catch (System.Runtime.InteropServices.COMException) { }
             }
         }
     }

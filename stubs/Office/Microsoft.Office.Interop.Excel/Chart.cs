@@ -103,6 +103,7 @@ namespace Microsoft.Office.Interop.Excel
         public void Activate() => _holder.Activate();
         public Shapes Shapes => throw NoPart("Shapes");
         public dynamic Axes([Optional] object Type, XlAxisGroup AxisGroup = XlAxisGroup.xlPrimary) => throw NoPart("Axes");
-        public dynamic SeriesCollection([Optional] object Index) => throw NoPart("SeriesCollection");
+        public dynamic SeriesCollection([Optional] object Index) =>
+            A1.Given(Index) == null ? new SeriesCollectionClass() : throw NoPart("SeriesCollection");
     }
 }

@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 namespace Microsoft.Office.Interop.Excel
 {
     [ComImport, Guid("707B66E4-BA80-4108-BD25-D45EDFDE17EA")]
-    public interface FormatConditions
+    public interface FormatConditions : System.Collections.IEnumerable
     {
         int Count { get; }
 
@@ -16,6 +16,11 @@ namespace Microsoft.Office.Interop.Excel
     public class FormatConditionsClass : FormatConditions
     {
         public int Count => 0;
+
+        public System.Collections.IEnumerator GetEnumerator()
+        {
+            yield break;
+        }
 
         public void Delete()
         {

@@ -13,6 +13,9 @@ namespace Microsoft.Office.Interop.Excel
         Application Application { get; }
         Sheets Worksheets { get; }
         Sheets Sheets { get; }
+
+        /// <summary>The workbook's chart sheets; the stand-in makes none.</summary>
+        Sheets Charts { get; }
         dynamic ActiveSheet { get; }
         Names Names { get; }
 
@@ -123,6 +126,7 @@ namespace Microsoft.Office.Interop.Excel
         public Application Application => App;
         public Sheets Worksheets => new SheetsClass(this);
         public Sheets Sheets => new SheetsClass(this);
+        public Sheets Charts => new SheetsClass(this, new List<WorksheetClass>());
         public dynamic ActiveSheet => ActiveSheetObject;
         public Names Names => new NamesClass(this, null);
         public dynamic CustomDocumentProperties { get; private set; } = new Microsoft.Office.Core.DocumentPropertiesClass();
