@@ -149,12 +149,11 @@ namespace BelreVo.Utilities.Office.Outlook
 
 
             // categories
-            oomStr = oomAppItem.Categories;
+            oomStr = oomAppItem.Categories ?? string.Empty;
             var summaries = data.Categories;
-            // Outlook's category string is split on commas and each entry is trimmed, although
-            // populate joins with the regional list separator; both must match for counts to
-            // agree.
-            lines = oomStr.Split(new[] { ',' });
+            // Outlook's category string is split on commas and on the regional list separator that
+            // populate joins with, and each entry is trimmed.
+            lines = oomStr.Split(new[] { ",", CategoryListDelimiter }, StringSplitOptions.RemoveEmptyEntries);
 
             difference = summaries.Count - lines.Length;
             if (difference != 0)
@@ -177,7 +176,8 @@ namespace BelreVo.Utilities.Office.Outlook
             // Despite the variable name, the value is in minutes and is compared with
             // ReminderMinutesBeforeStart.
             var reminderSeconds = data.ReminderInMinutes;
-            if (reminderSeconds.HasValue)
+            if (reminderSeconds.HasValue && data.SetReminder && reminderSeconds.Value >= 0 &&
+                !IsUserDefinedField(oomAppItem, "x-belrevo-utilities-reminder"))
             {
                 var oomReminderTimeBeforeStart = oomAppItem.ReminderMinutesBeforeStart;
 
@@ -317,7 +317,7 @@ namespace BelreVo.Utilities.Office.Outlook
                     // is treated like no prior note.
                     if (delimIndex > 0)
                     {
-                        body.Append(oomBody.Remove(delimIndex));
+                        body.Append(oomBody.Remove(delimIndex).TrimEnd());
                         noteAdded = true;
                     }
                 }
@@ -392,6 +392,32 @@ namespace BelreVo.Utilities.Office.Outlook
                 if (oomProp != null)
                 {
                     OfficeApplication.ReleaseComObject(oomProp);
+                }
+
+                if (oomProps != null)
+                {
+                    OfficeApplication.ReleaseComObject(oomProps);
+                }
+            }
+        }
+
+        private static bool IsUserDefinedField(Outlook.AppointmentItem oomAppItem, string propName)
+        {
+            Outlook.UserProperties? oomProps = null;
+            Outlook.UserProperty? userProperty = null;
+
+            try
+            {
+                oomProps = oomAppItem.UserProperties;
+                userProperty = oomProps.Find(propName);
+                return userProperty != null &&
+                    string.Equals(userProperty.Value as string, _userDefinedField, StringComparison.Ordinal);
+            }
+            finally
+            {
+                if (userProperty != null)
+                {
+                    OfficeApplication.ReleaseComObject(userProperty);
                 }
 
                 if (oomProps != null)
