@@ -133,7 +133,7 @@ namespace BelreVo.Utilities.Office.Outlook
                 // the invariant culture.
                 if (doLdap)
                     x = String.Compare(_addressLDAP, other._addressLDAP, true, System.Globalization.CultureInfo.InvariantCulture);
-                if (doSmtp && !(x == 0 && doLdap))
+                if (doSmtp && x == 0)
                     x = String.Compare(_addressSMTP, other._addressSMTP, true, System.Globalization.CultureInfo.InvariantCulture);
             }
 
