@@ -362,8 +362,9 @@ namespace BelreVo.Utilities.Office.Outlook {
 			}
 			catch (Exception x)
 			{
-				// On an exception the map built so far is returned, possibly partial.
+				// On an exception null is returned, since a partial map is unusable for bulk operations.
 				OfficeLogger.Info(x);
+				items = null;
 			}
 			finally
 			{
