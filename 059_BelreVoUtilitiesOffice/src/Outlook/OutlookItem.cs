@@ -702,7 +702,7 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 // The inspector is released right after activation; if Activate throws it is not
                 // released, and the error is logged with false returned.
-                var inspector = OutlookModelObject.GetInspector();
+                var inspector = OutlookModelObject.GetInspector;
                 inspector.Activate();
                 OfficeApplication.ReleaseComObject(inspector);
                 showSuccess = true;
