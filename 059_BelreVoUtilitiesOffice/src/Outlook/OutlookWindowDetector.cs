@@ -314,12 +314,11 @@ namespace BelreVo.Utilities.Office.Outlook
         /// <returns></returns>
         public static OutlookWindowRef GetEditorWindow(IntPtr parentHandle)
         {
-            // When parentHandle has no nested frame, FindWindowEx on a zero parent searches
-            // top-level windows instead. The first match there can differ from a frame inside the
-            // passed handle.
+            // When parentHandle has no nested frame, the second search is skipped, because
+            // FindWindowEx on a zero parent would search top-level windows instead.
             IntPtr outlookFrameHandle = WinApi.FindWindowEx(parentHandle, IntPtr.Zero, OutlookFrameClass, IntPtr.Zero);
 
-            IntPtr anotherOutlookFrameHandle =
+            IntPtr anotherOutlookFrameHandle = outlookFrameHandle == IntPtr.Zero ? IntPtr.Zero :
                 WinApi.FindWindowEx(outlookFrameHandle, IntPtr.Zero,
                     OutlookFrameClass, IntPtr.Zero);
 
@@ -426,7 +425,7 @@ namespace BelreVo.Utilities.Office.Outlook
                 outlookFrameHandle = handleInHierarchy;
             }
 
-            var windowClassNameBuilder = new StringBuilder();
+            var windowClassNameBuilder = new StringBuilder(ClassNameMaxLength);
 
             // Climbs parents until a window of the Outlook frame class is reached. The passed
             // handle may sit anywhere below that frame, and the loop stops with zero at the top.
