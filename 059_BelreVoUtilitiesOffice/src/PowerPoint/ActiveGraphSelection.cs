@@ -25,7 +25,7 @@ namespace BelreVo.Utilities.Office.PowerPoint
             _slide = shape.Parent as Slide;
             // The slide index is captured once here, so Index stays the index at selection time
             // even if slides are later reordered; SlideID reads the live slide instead.
-            _slideIndex = _slide.SlideIndex;
+            _slideIndex = _slide?.SlideIndex ?? 0;
         }
 
         public string Name => _name;
