@@ -57,7 +57,7 @@ namespace BelreVo.Utilities.Office.PowerPoint.Formatting
 
 			// RelativeSize is a fraction of the text size, so 1.0 equals 100%.
 			if (Size != null)
-				bullet.RelativeSize = Size.Value;
+				bullet.RelativeSize = Size.Value / 100f;
 
 			if (!string.IsNullOrEmpty(Font))
 				bullet.Font.Name = Font;
