@@ -388,7 +388,7 @@ namespace BelreVo.Utilities.Office.PowerPoint
             int indexCloseBracket = title.Substring(indexOpenBracket).IndexOf(']') + indexOpenBracket;
 
             // A title that begins with " [" has indexOpenBracket 0 and is returned as it is.
-            if (indexOpenBracket > 0 && indexCloseBracket > 0)
+            if (indexOpenBracket > 0 && indexCloseBracket > indexOpenBracket)
             {
                string titlePart1 = title.Substring(0, indexOpenBracket);
                // The offset simplifies to indexCloseBracket + 1, so the text resumes just after
@@ -416,13 +416,17 @@ namespace BelreVo.Utilities.Office.PowerPoint
             try
             {
                //check for what is selected within a PowerPoint Document                  
-               if (this.ActiveWindow.Selection.ShapeRange != null
-                   && this.ActiveWindow.Selection.ShapeRange.Count == 1
-                   && this.ActiveWindow.Selection.ShapeRange[1].Type == MsoShapeType.msoEmbeddedOLEObject
-                   && this.ActiveWindow.Selection.ShapeRange[1].OLEFormat.ProgID != "FDSCCHART.FDSChartCtrl.1")
+               try
                {
-                  return true;
+                  if (this.ActiveWindow.Selection.ShapeRange != null
+                      && this.ActiveWindow.Selection.ShapeRange.Count == 1
+                      && this.ActiveWindow.Selection.ShapeRange[1].Type == MsoShapeType.msoEmbeddedOLEObject
+                      && this.ActiveWindow.Selection.ShapeRange[1].OLEFormat.ProgID != "FDSCCHART.FDSChartCtrl.1")
+                  {
+                     return true;
+                  }
                }
+               catch (Exception) { }
 
                this.ActiveWindow.Parent.GetType().ToString();
                this.ActivePresentation.Parent.ToString();
