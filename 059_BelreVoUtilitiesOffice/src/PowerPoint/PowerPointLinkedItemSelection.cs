@@ -38,7 +38,7 @@ namespace BelreVo.Utilities.Office.PowerPoint
 
         /// <summary>
         /// Every field below is filled in once by the constructor; if any step there throws, the
-        /// later fields keep their default values (null or 0).
+        /// later fields keep their default values (null or 0), except the type info, which is Invalid.
         /// </summary>
         private readonly IPowerPointLinkedItem _linkedItem;
 
@@ -66,9 +66,9 @@ namespace BelreVo.Utilities.Office.PowerPoint
         /// <param name="linkedItem">The linked item.</param>
         public PowerPointLinkedItemSelection(PowerPointApplication pptApplication, IPowerPointLinkedItem linkedItem)
         {
-            // The steps run in order and share one try block, so a failure part-way leaves
-            // _typeInfo null, and members that read it (DescriptiveName, LinkedItemType,
-            // Highlight) will then throw or log.
+            // The steps run in order and share one try block, so a failure part-way sets
+            // _typeInfo to Invalid, and members that read it (DescriptiveName, LinkedItemType,
+            // Highlight) will then report the selection as invalid.
             try
             {
                 _linkedItem = linkedItem;
@@ -86,6 +86,7 @@ namespace BelreVo.Utilities.Office.PowerPoint
             catch (Exception ex)
             {
                 OfficeLogger.Error(ex);
+                _typeInfo = new LinkedItemTypeInfo(LinkedItemCategory.Invalid, Properties.Resources.LinkedInvalid);
             }
         }
 
