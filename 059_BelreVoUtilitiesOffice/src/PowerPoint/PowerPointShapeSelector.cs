@@ -29,9 +29,16 @@ namespace BelreVo.Utilities.Office.PowerPoint
             try
             {
                 // Base on selection Determine if the active window in Outline view or in slide view.
-                var activeSlide = currentPresentation.Slides.FindBySlideID(currentSlideId);
-                // A slide that is not found usually makes FindBySlideID throw, which goes to the
-                // catch below rather than to this fallback.
+                Slide activeSlide = null;
+                try
+                {
+                    activeSlide = currentPresentation.Slides.FindBySlideID(currentSlideId);
+                }
+                catch (System.Exception) when (findWithoutSlideId)
+                {
+                }
+                // A slide that is not found usually makes FindBySlideID throw; when findWithoutSlideId
+                // is set that leads to this fallback, otherwise to the catch below.
                 var anyView = activeSlide != null;
 
                 if (anyView)
