@@ -911,7 +911,8 @@ namespace BelreVo.Utilities.Office.ReferenceManagerWrapper
                     if (referenceEdit.ReferenceAction == ReferenceUpdate.UpdateTypes.Modify &&
                         !referenceEdit.IsNameChange)
                     {
-                        var activeObjectsForRef = GetActiveObjectsContainingReference(referenceEdit.OldReference.Name);
+                        var activeObjectsForRef = GetActiveObjectsContainingReference(
+                            (referenceEdit.OldReference ?? referenceEdit.Reference).Name);
                         if (activeObjectsForRef != null)
                         {
                             activeObjectsContainingUpdatedReferences.AddRange(activeObjectsForRef);
