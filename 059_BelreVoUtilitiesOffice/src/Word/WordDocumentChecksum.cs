@@ -40,9 +40,9 @@ namespace BelreVo.Utilities.Office.Word
             StringBuilder builder = new StringBuilder();
             builder.Append(wordRange.Text);
             md5.Initialize();
-            // The ASCII encoder turns every non-ASCII character into '?', so edits that only swap
-            // one non-ASCII character for another leave the hash unchanged.
-            byte[] data = UTF8Encoding.ASCII.GetBytes(builder.ToString());
+            // The UTF-8 encoder keeps every character distinct, so edits that only swap
+            // one non-ASCII character for another change the hash.
+            byte[] data = UTF8Encoding.UTF8.GetBytes(builder.ToString());
             byte[] hash = md5.ComputeHash(data);
 
             StringBuilder sb = new StringBuilder();
