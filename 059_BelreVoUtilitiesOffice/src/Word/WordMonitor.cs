@@ -99,6 +99,8 @@ namespace BelreVo.Utilities.Office.Word
                 return;
 
             var curSelect = GetSelection();
+            if (curSelect == null)
+                return;
             // A change resets the counter, and the event fires only after the selection stays the
             // same for _selectionChangedBuffer ticks. Because it fires on equality and not above
             // it, it fires once per stable selection.
@@ -131,7 +133,9 @@ namespace BelreVo.Utilities.Office.Word
             {
                 selection = window.Selection;
             }
-            // Assumes an active window, since a null window leaves the selection null here.
+            // A null window leaves the selection null here, so there is nothing to report.
+            if (selection == null)
+                return null;
             return selection.Type == Word.WdSelectionType.wdNoSelection ? new WordNoSelection(selection) : new WordSelectionInfoRange(selection);
         }
         #endregion
