@@ -48,10 +48,9 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extractors.Filtering
         private static bool ShouldIncludeSlide(Office.Slide slide, int slideIndex, int totalSlideCount, ExtractorFilterOptions? options)
         {
             // If no range filtering is specified, include all slides
-            if (options!.IncludeSlideRanges == null)
+            if (options?.IncludeSlideRanges == null)
             {
-                // The options value is dereferenced without a null check, so a null options
-                // argument throws here on the first slide.
+                // A null options value also includes every slide.
                 return true;
             }
 
