@@ -86,7 +86,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicate
             {
                 // The comparison flags a mismatch. IsNull = true with a value present, or IsNull =
                 // false with null, gives true == true or false == false, so the method rejects.
-                if (this.IsNull.Value == (!value.HasValue))
+                if (this.IsNull.Value == value.HasValue)
                 {
                     return false;
                 }
@@ -193,7 +193,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicate
             {
                 // IsNull disagreeing with the value's null state rejects. IsNull = true with null
                 // matches, and IsNull = false with a non-null string continues.
-                if (this._source.IsNull.Value == (value == null))
+                if (this._source.IsNull.Value == (value != null))
                 {
                     return false;
                 }
@@ -383,7 +383,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicate
             {
                 // A mismatch between the requested null state and the actual one rejects. For
                 // example, IsNull = false with a null value gives false == false.
-                if (this.IsNull.Value == (!value.HasValue))
+                if (this.IsNull.Value == value.HasValue)
                 {
                     return false;
                 }
@@ -555,7 +555,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicate
             {
                 // IsNull rejects a value whose null state disagrees with it. IsNull = true with
                 // null matches without further checks.
-                if (this.IsNull.Value == (!value.HasValue))
+                if (this.IsNull.Value == value.HasValue)
                 {
                     return false;
                 }
@@ -724,7 +724,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicate
             {
                 // IsNull rejects a value whose null state disagrees with it. IsNull = true with
                 // null matches without further checks.
-                if (this.IsNull.Value == (!value.HasValue))
+                if (this.IsNull.Value == value.HasValue)
                 {
                     return false;
                 }
@@ -892,7 +892,7 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicate
             {
                 // IsNull rejects a value whose null state disagrees with it. IsNull = true with
                 // null matches without further checks.
-                if (this.IsNull.Value == (!value.HasValue))
+                if (this.IsNull.Value == value.HasValue)
                 {
                     return false;
                 }
