@@ -12,8 +12,8 @@ namespace BelreVo.Chronos.Services
         /// Values mirror the base enum so the first two cast across; FolderSyncCompletion follows
         /// them and has no base counterpart.
         /// </summary>
-        ExplorerEvents = OutlookApplication.OutlookApplicationEvent.ExplorerEvents,
-        InspectorEvents = OutlookApplication.OutlookApplicationEvent.InspectorEvents,
+        ExplorerEvents = (int)OutlookApplication.OutlookApplicationEvent.ExplorerEvents,
+        InspectorEvents = (int)OutlookApplication.OutlookApplicationEvent.InspectorEvents,
         FolderSyncCompletion
     }
 
