@@ -139,7 +139,7 @@ namespace BelreVo.Chronos.Services.Component
         private void NotifyIcon_OnMouseClick(object sender, MouseEventArgs args)
         {
             // A left click shows the last balloon again with its existing text and icon.
-            if (args.Button == MouseButtons.Left)
+            if (args.Button == MouseButtons.Left && !string.IsNullOrEmpty(this._notifyIcon.BalloonTipText))
             {
                 // Ensure the notification bubble is shown
                 this._notifyIcon.ShowBalloonTip(BalloonTipShowTimeInMs);
