@@ -310,7 +310,7 @@ namespace BelreVo.Chronos.Services.Monitoring
                 // If the inspector has been closed, focus on it and cancel delete event.
                 // Push back the ball in the user court.
                 appointment.SetFocus();
-                args.EventHasBeenProcessed = false;
+                args.EventHasBeenProcessed = true;
                 return;
             }
 
