@@ -27,8 +27,8 @@ namespace BelreVo.Chronos.Services.Research
         /// <returns></returns>
         private static string GenerateTempAttachmentFile(string content)
         {
-            // The temp file is written before being attached; a failed write is only logged and
-            // the path is still returned.
+            // The temp file is written before being attached; a failed write is logged and null
+            // is returned.
             string path = Exporting.GetTemporaryFilePath(TempFilenamePrefix, AttachmentFilenameExtension);
             try
             {
@@ -37,6 +37,7 @@ namespace BelreVo.Chronos.Services.Research
             catch (Exception e)
             {
                 OfficeLogger.Error(e);
+                return null;
             }
             return path;
         }
@@ -115,7 +116,7 @@ namespace BelreVo.Chronos.Services.Research
         {
             UpdateAttachmentsContainer(delegate(OutlookAppointment item)
             {
-                item.RemoveAttachments(GetAttachmentFilter(item));
+                item.RemoveAttachments(GetAttachmentFilter(_appointment));
             });
         }
 
