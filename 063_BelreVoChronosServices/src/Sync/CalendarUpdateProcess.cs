@@ -240,9 +240,11 @@ namespace BelreVo.Chronos.Services.Sync
                     _usageProps.Add(BusyStatusKey, busyStatus.HasValue ? busyStatus.ToString() : OutlookAppointmentBusyStatus.olOutOfOffice.ToString());
                     FeedParser parser = new FeedParser();
                     parser.Read(sr);
-                    // An incomplete or empty parse leaves _calendarDataList as it was. In Sync
+                    if (!parser.IsParsingComplete)
+                        throw new InvalidDataException("Feed parsing did not complete.");
+                    // An empty parse leaves _calendarDataList as it was. In Sync
                     // mode that is the empty list from the constructor, so every existing item
-                    // would be deleted.
+                    // would be deleted. An incomplete parse is treated as an error.
                     if (parser.IsParsingComplete && parser.Results != null && parser.Results.Count > 0)
                     {
                         _calendarDataList = parser.Results;
