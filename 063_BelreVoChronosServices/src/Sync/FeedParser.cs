@@ -101,9 +101,13 @@ namespace BelreVo.Chronos.Services.Sync
         IAppointmentData ProcessPendingEventEntries()
         {
             var result = new AppointmentData();
+            var nestedDepth = 0;
 
             foreach (var entry in _pendingFeedEntries)
             {
+                if (entry.FieldName.Equals(FieldBegin, StringComparison.Ordinal)) { nestedDepth++; continue; }
+                if (entry.FieldName.Equals(FieldEnd, StringComparison.Ordinal)) { nestedDepth--; continue; }
+                if (nestedDepth > 0) { continue; }
                 Action<AppointmentData, FeedEntry> applyField;
                 if (_appointmentFieldParseActions.TryGetValue(entry.FieldName, out applyField))
                 {
@@ -317,7 +321,8 @@ namespace BelreVo.Chronos.Services.Sync
             {
                 // Top level → BEGIN:VCALENDAR → calendar level → BEGIN:VEVENT → in event, and the
                 // END lines step back out. Lines that do not fit the current state are ignored.
-                // Nested blocks inside an event, such as VALARM, are collected as event fields.
+                // Nested blocks inside an event, such as VALARM, are collected with the event's
+                // lines, but their fields are not applied to the event.
                 switch (_parsingState)
                 {
                     default:
