@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using BelreVo.Utilities.Office;
 using BelreVo.Utilities.Office.Outlook;
 using BelreVo.Utilities.Atlas;
@@ -313,7 +314,7 @@ namespace BelreVo.Chronos.Services.Sync
                     if (sub.Id == 0)
                     {
                         // Assign a generated Id.
-                        while (_subscriptions.ContainsKey(possibleId))
+                        while (_subscriptions.ContainsKey(possibleId) || subs.Any(s => s.Id == possibleId))
                         {
                             possibleId++;
                         }
