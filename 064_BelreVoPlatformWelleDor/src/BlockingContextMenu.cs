@@ -273,6 +273,11 @@ namespace BelreVo.Platform.WelleDor
             // KillMenu runs both from Closed and by direct call. Setting IsOpen to false can raise
             // Closed while the handler is still attached, which re-enters this method.
             _contextMenu.IsOpen = false;
+            if (_contextMenu == null)
+            {
+                // the re-entered call has already torn the menu down
+                return;
+            }
             // Ends the nested loop in Show. Show's caller resumes only after this handler returns.
             _pump.Stop();
 
