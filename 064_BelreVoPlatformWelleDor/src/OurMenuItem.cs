@@ -34,6 +34,7 @@ namespace BelreVo.Platform.WelleDor
         public OurMenuItem()
         {
             _clickCmd = new RelayCommand<MenuItem>(click);
+            SetValue(ItemsSourceProperty, new List<OurMenuItem>());
         }
 
         /// <summary>
