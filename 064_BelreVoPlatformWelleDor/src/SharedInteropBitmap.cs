@@ -96,7 +96,10 @@ namespace BelreVo.Platform.WelleDor
             }
 
             // Free unmanaged resources
-            GC.RemoveMemoryPressure(_size);
+            if (_size > 0)
+            {
+                GC.RemoveMemoryPressure(_size);
+            }
             // Setting the size to 0 makes a second call remove no further pressure, so Dispose
             // followed by the finalizer does not subtract twice.
             _size = 0;
