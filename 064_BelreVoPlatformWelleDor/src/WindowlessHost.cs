@@ -386,9 +386,9 @@ namespace BelreVo.Platform.WelleDor
                 if (e.Source is WindowlessTextHost)
                     return;
 
-                // The wheel position is not DPI-scaled, unlike the button and move handlers, so on
-                // scaled screens the chart receives device-independent units here.
-                Point point = e.GetPosition((IInputElement)s);
+                // The wheel position is DPI-scaled like the button and move handlers, so the chart
+                // receives device pixels here.
+                Point point = EventArgExtension.GetPositionDPI(e, (UIElement)s, _dpiScale);
                 WindowlessControl.MouseWheel(EventArgExtension.GetFlags(e), (short)e.Delta, (int)(point.X + 0.5), (int)(point.Y + 0.5));
             };
 
@@ -892,6 +892,12 @@ namespace BelreVo.Platform.WelleDor
             }
 
             RemoveEventHandlers();
+
+            foreach (DispatcherTimer timer in _timerMap.Values)
+            {
+                timer.Stop();
+            }
+            _timerMap.Clear();
 
             if (WindowlessControl != null)
             {
