@@ -216,11 +216,11 @@ namespace BelreVo.Platform.WelleDor
         protected override void OnMouseEnter(MouseEventArgs e)
         {
             //make sure to set the source of the new OnMouseLeave event to avoid causing a recursive OnMouseMove event
-            var mouseLeaveEventHandlerArgs = e;
-            // The args are re-sent to the host as MouseLeave, so the chart stops tracking the
+            var mouseLeaveEventHandlerArgs = new MouseEventArgs(e.MouseDevice, e.Timestamp, e.StylusDevice);
+            // A copy of the args is sent to the host as MouseLeave, so the chart stops tracking the
             // pointer while it is over the text box.
-            mouseLeaveEventHandlerArgs.Source = _hostElement;
             mouseLeaveEventHandlerArgs.RoutedEvent = UIElement.MouseLeaveEvent;
+            mouseLeaveEventHandlerArgs.Source = _hostElement;
             _hostElement.RaiseEvent(mouseLeaveEventHandlerArgs);
             base.OnMouseEnter(e);
         }
