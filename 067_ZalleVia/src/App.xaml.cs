@@ -289,7 +289,7 @@ namespace ZalleVia
         {
             using (var setupKey = Registry.LocalMachine.OpenSubKey(@"Software\BelreVo\Setup"))
             {
-                if (Convert.ToInt32(setupKey.GetValue("EnableWorkstation64Bit", 0)) == 1)
+                if (setupKey != null && Convert.ToInt32(setupKey.GetValue("EnableWorkstation64Bit", 0)) == 1)
                 {
                     return Path.Combine(FileLocations.ProgramDir, "FDSDiagnostics_x64.exe");
                 }
