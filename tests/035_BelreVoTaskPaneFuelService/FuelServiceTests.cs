@@ -163,6 +163,15 @@ namespace BelreVo.TaskPane.FuelService.Tests
         }
 
         [Fact]
+        public void AFailedPrimaryWithNoSecondaryGivesAServiceException()
+        {
+            var primary = new ScriptedService();
+            primary.Answers.Enqueue(ServiceResult.StatusType.Error);
+
+            Assert.Throws<ServiceException>(() => new PrimaryFailoverSecondaryServiceStrategy(primary, null, false).Invoke("call", "{}", new ServiceInvokeOverrides(), null));
+        }
+
+        [Fact]
         public void NumbersAreReadAsIntAndDecimalAndARepliesTextKeptWhenItIsNoEnvelope()
         {
             var values = IntDecimalJsonConvert.DeserializeObject<Dictionary<string, object>>("{\"count\": 3, \"share\": 0.1, \"name\": \"x\"}");
