@@ -90,6 +90,18 @@ namespace RtdServer.Tests
         }
     }
 
+    public class FormulaParserTests
+    {
+        [Fact]
+        public void SpacesInAnEcFormulaAreDiscarded()
+        {
+            var parsed = global::RtdServer.TopicFactory.FormulaParser.ParseFormula("EC_P_PRICE _USD ");
+
+            Assert.Equal("EC_P", parsed.Item1);
+            Assert.Equal(new[] { "PRICE", "USD" }, parsed.Item2);
+        }
+    }
+
     /// <summary>Excel's part: the server for =RTD("RtdServer.Rtd",,ticker,formula) in a session of the add-in.</summary>
     public class RtdTests : IDisposable
     {
