@@ -90,6 +90,26 @@ namespace RtdServer.Tests
         }
     }
 
+    public class PipeFqlTests
+    {
+        [Fact]
+        public void AfterABatchFailsLaterRequestsAreStillAnswered()
+        {
+            using (var helper = new PipeFqlHelper(10, 1))
+            using (var answered = new ManualResetEventSlim())
+            {
+                var failing = new FqlSubscription("ACME-US", "P_PRICE(LAST,0,D)", helper);
+                var later = new FqlSubscription("ACME-US", "P_PRICE()", helper);
+                later.Update += (sender, args) => answered.Set();
+
+                failing.Refresh();
+                later.Refresh();
+
+                Assert.True(answered.Wait(10000), "the later request got no answer");
+            }
+        }
+    }
+
     public class FormulaParserTests
     {
         [Fact]
