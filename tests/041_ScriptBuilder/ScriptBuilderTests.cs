@@ -7,6 +7,7 @@ using System.Xml;
 using BelreVo.Interop.BelreVoApp;
 using BelreVo.Interop.BelreVoUserInfo;
 using Microsoft.Win32;
+using Newtonsoft.Json.Linq;
 using ScriptBuilder.ComponentLibrary;
 using Xunit;
 
@@ -77,6 +78,60 @@ namespace ScriptBuilder.Tests
 
             Assert.Equal("A&B > Risk > Beta", paths["beta"]);
             Assert.Equal("Top", paths["top"]);
+        }
+
+        [Fact]
+        public void CommentsInTheMenusAreSkipped()
+        {
+            const string menu = "<Insert><Folder DisplayName=\"Risk\"><!-- betas --><Item Caption=\"Beta\" Id=\"beta\" /></Folder></Insert>";
+            Assert.Equal("Risk > Beta", new InsertXmlParser().Parse(new XmlTextReader(new StringReader(menu)))["beta"]);
+
+            const string displays = "<Displays><Menu><Item Type=\"Menu\" DisplayName=\"Company\"><!-- news --><Item Type=\"Component\" Id=\"News\" Caption=\"News\" /></Item></Menu></Displays>";
+            var tree = new AdditionalDisplaysParser((id, action) => true).Parse(new XmlTextReader(new StringReader(displays)));
+            Assert.Equal(new[] { "News" }, tree[0].Children[0].Children.Select(d => d.Label));
+        }
+
+        [Fact]
+        public void AnUnknownComponentAddsNothingAndAFilterThatIsNoPatternMatchesNothing()
+        {
+            var application = new ApplicationViewModel();
+
+            application.AddComponentCommand.Execute("No such display");
+            application.AdditionalDisplaysFilterString = "Snapshot (";
+
+            Assert.Empty(application.Components);
+            Assert.Empty(application.AdditionalDisplays);
+        }
+
+        [Fact]
+        public void UndoingATickerRemovalBringsItBackAndRedoRemovesItAgain()
+        {
+            var application = new ApplicationViewModel();
+            application.UpdateTickers(new List<string> { "ACME", "SP500" }, SortType.NONE);
+
+            application.RemoveTickerCommand.Execute(application.WidgetTickers[0]);
+            application.UndoCommand.Execute(null);
+            Assert.Equal(new[] { "SP50", "ACME-US" }, application.WidgetTickers.Select(t => t.Symbol));
+
+            application.RedoCommand.Execute(null);
+            Assert.Equal(new[] { "SP50" }, application.WidgetTickers.Select(t => t.Symbol));
+        }
+
+        [Fact]
+        public void NumbersNullsAndQuotesOfADefinitionBecomeLua()
+        {
+            var application = new ApplicationViewModel();
+            application.AddComponentCommand.Execute("Price Chart");
+            application.UpdateTickers(new List<string> { "ACME" }, SortType.NONE);
+            application.Components[0].CompDef = JObject.Parse("{\"levels\":[0.25,null,\"say \\\"hi\\\"\"],\"scale\":1.23456789}");
+
+            application.RunCommand.Execute(null);
+
+            string script;
+            lock (StandInWorkstation.Scripts)
+                script = StandInWorkstation.Scripts.Values.Last().Key;
+            Assert.Contains("levels={0.25,{},\"say \\\"hi\\\"\"},scale=1.23456789", script);
+            application.CancelCommand.Execute(null);
         }
 
         [Fact]
