@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -89,6 +90,25 @@ namespace ZalleVia.Tests
             Assert.Contains("fdsxl32.xll", _reenabled[0]);
             Assert.Empty(_ignored);
             Assert.Contains("ReenableActionEnable", File.ReadAllText(Path.Combine(_logs, "AtlasUsage.log")));
+        }
+
+        [Fact]
+        public void AnAddinIsReenabledWhereTheDecimalSeparatorIsAComma()
+        {
+            var culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("fr-FR");
+            try
+            {
+                Disable("Excel", "A1", BelreVoAddin, "BelreVo Excel add-in");
+
+                DisabledAddins.CheckClearedItems();
+
+                Assert.Empty(DisabledValues("Excel"));
+            }
+            finally
+            {
+                CultureInfo.CurrentCulture = culture;
+            }
         }
 
         [Fact]
