@@ -1,10 +1,15 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
+using System.IO.Abstractions;
 using System.Linq;
+using System.Net;
+using System.Net.Http;
 using System.Threading;
 using System.Threading.Tasks;
 using BelreVo.Interop.BelreVoUserInfo;
 using BelreVo.Interop.DataService;
+using BelreVo.Office.Productivity.Core.Clients.Downloads;
 using BelreVo.Office.Productivity.Core.Clients.SharePointOnline;
 using BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Exceptions;
 using BelreVo.Office.Productivity.Core.DataService;
@@ -90,6 +95,27 @@ namespace BelreVo.Office.Productivity.Core.Tests
 
             await Assert.ThrowsAsync<SharePointOnlineAuthenticationCanceledException>(() =>
                 client.GetLatestVersionFileAsync("https://contoso.sharepoint.com/:p:/s/deals/EaB1", silent: true));
+        }
+    }
+
+    public class FilesDownloaderTests
+    {
+        private class NotFoundHandler : HttpMessageHandler
+        {
+            protected override Task<HttpResponseMessage> SendAsync(HttpRequestMessage request, CancellationToken cancellationToken)
+                => Task.FromResult(new HttpResponseMessage(HttpStatusCode.NotFound));
+        }
+
+        [Fact]
+        public async Task AFailedDownloadMakesTheBatchReportFalse()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), "downloader-tests-" + Guid.NewGuid().ToString("N"));
+            var downloader = new SharePointOnlineFilesDownloader(new HttpClient(new NotFoundHandler()), new FileSystem());
+
+            var result = await downloader.DownloadSharePointFilesAsync(new[] { ("https://contoso.sharepoint.com/deck.pptx", Path.Combine(folder, "deck.pptx")) }, new Progress<(double, string)>());
+
+            Directory.Delete(folder, true);
+            Assert.False(result);
         }
     }
 }
