@@ -90,6 +90,14 @@ namespace BelreVo.Platform.Browser.JavascriptRegistration.Tests
             }, script.Run);
         }
 
+        [Fact]
+        public void LargeIntegersAndUrisConvertToScriptValues()
+        {
+            Assert.Equal(1700000000000d, JavaScriptObjectBuilder.FromObjectWithNoSpecialCasing(1700000000000L));
+            Assert.Equal(42, JavaScriptObjectBuilder.FromObjectWithNoSpecialCasing(42L));
+            Assert.Equal("http://example.com/a", JavaScriptObjectBuilder.FromObjectWithNoSpecialCasing(new Uri("http://example.com/a")));
+        }
+
         private class Function : IJavaScriptFunction
         {
             public readonly List<object[]> Calls = new List<object[]>();
