@@ -244,6 +244,36 @@ namespace BelreVo.LEO.CoiHook.Tests
         }
 
         [Fact]
+        public void ACydaDexInputAddressIsReadRelativeToTheFormulaCell()
+        {
+            Excel.Worksheet sheet = (Excel.Worksheet)_excel.ActiveSheet;
+            sheet.Range["A1"].Select();
+            var udf = new CoiEventImplClass();
+            udf.SetProperty("NAME", "CYDADEX");
+            udf.SetProperty("IDENTIFIERS", "R[1]C");
+            udf.SetProperty("IDENTIFIERS_IS_ADDRESS", true);
+            udf.SetProperty("DATA_ITEMS", "=P_PRICE");
+
+            var formula = CydaDex.CydaDexFormula.Create(sheet.Range["D5"], udf);
+
+            Assert.Equal("$D$6", formula.Identifiers.Range.get_Address());
+        }
+
+        [Fact]
+        public void AnActionQueuedWhileDelayedActionsRunRunsNextTime()
+        {
+            var delayed = new DelayedAction();
+            var runs = 0;
+            delayed.QueueAction(() => { runs++; delayed.QueueAction(() => runs += 10); });
+            delayed.QueueAction(() => runs++);
+
+            delayed.ExecuteActions();
+            Assert.Equal(2, runs);
+            delayed.ExecuteActions();
+            Assert.Equal(12, runs);
+        }
+
+        [Fact]
         public void OfficeHostsExcelShowsLeosRibbonAndPassesItsCommandsToLeo()
         {
             var output = new StringWriter();
