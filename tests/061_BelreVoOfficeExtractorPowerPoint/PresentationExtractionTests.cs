@@ -6,6 +6,7 @@ using BelreVo.OfficeExtractor.PowerPoint.Core.Filtering;
 using BelreVo.OfficeExtractor.PowerPoint.Core.Schema.Enums;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2;
+using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Predicates;
 using BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.V2.Querying.Queries;
 using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;
@@ -115,6 +116,17 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Tests
             Assert.Equal("#0000FF", slide.Shapes[0].Fill.ForeColor.Rgb);
             Assert.Null(slide.Shapes[0].Left);
             Assert.Equal("42", slide.Shapes[1].Table.Rows[1].Cells[1].Shape.TextFrame.Text);
+        }
+
+        [Fact]
+        public void IsNullRulesMatchNullOnlyWhenTrueAndSetValuesOnlyWhenFalse()
+        {
+            Assert.True(new IntPredicate { IsNull = true }.Matches(null));
+            Assert.False(new IntPredicate { IsNull = true }.Matches(3));
+            Assert.True(new IntPredicate { IsNull = false }.Matches(3));
+            Assert.False(new IntPredicate { IsNull = false }.Matches(null));
+            Assert.True(new CompiledStringPredicate(new StringPredicate { IsNull = false }).Matches("Title"));
+            Assert.False(new CompiledStringPredicate(new StringPredicate { IsNull = false }).Matches(null));
         }
     }
 }
