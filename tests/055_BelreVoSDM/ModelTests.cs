@@ -1,4 +1,6 @@
+using System;
 using System.Linq;
+using System.Reflection;
 using System.Xml.Serialization;
 using BelreVo.SDM.Lib.Models;
 using BelreVo.SDM.Lib.Utilities;
@@ -69,6 +71,26 @@ namespace BelreVo.SDM.Tests
             Assert.Contains("report.pdf", args.LinkUrl);
             // The link counts pages from 1, the PDF control from 0.
             Assert.Equal(2, args.PdfPage);
+        }
+
+        [Fact]
+        public void LinkForATargetControl_IsForwardedAsItsArguments()
+        {
+            var args = new LinkNavigateEventArgs("https://portal.example/doc.pdf", TargetControlType.NewTab);
+
+            Assert.Equal("/url:https://portal.example/doc.pdf /targetControl:1 ", args.ToOriginalString());
+            Assert.False(args.IsEmptyArgs);
+        }
+
+        [Fact]
+        public void SessionCookieWithoutExpiry_ReadsAsExpired()
+        {
+            // A Set-Cookie value with no Expires part leaves the expiry unset; the session then
+            // fetches a fresh cookie instead of failing.
+            var cookie = typeof(Authenticator).GetNestedType("Cookie", BindingFlags.NonPublic);
+            var value = Activator.CreateInstance(cookie, "sid=abc; Path=/");
+
+            Assert.True((bool)cookie.GetProperty("IsExpired").GetValue(value));
         }
     }
 }
