@@ -45,6 +45,43 @@ namespace BelreVo.Utilities.Office.Tests
             Assert.Equal(32, first.Length);
             Assert.NotEqual(first, WordDocumentChecksum.Calc(document));
             Assert.Null(WordDocumentChecksum.Calc(null));
+
+            document.Content.Text = "Caf\u00e9";
+            string accented = WordDocumentChecksum.Calc(document);
+            document.Content.Text = "Caf\u00e8";
+            Assert.NotEqual(accented, WordDocumentChecksum.Calc(document));
+        }
+
+        [Fact]
+        public void OutlookAppointment_KeepsTheUsersNoteAboveTheSyncedDescriptionWithoutABlankLine()
+        {
+            var app = new Outlook.ApplicationClass();
+            var item = (Outlook.AppointmentItem)app.CreateItem(Outlook.OlItemType.olAppointmentItem);
+            string delimiter = new string('=', 72);
+            item.Body = "My note\r\n" + delimiter + "\r\nOld agenda";
+            item.Save();
+            var appointment = new OutlookAppointment(new OutlookObjKey("store", item.EntryID), item);
+
+            Assert.True(appointment.PopulateFields(new AppointmentData(), out bool noteAdded));
+
+            Assert.True(noteAdded);
+            string line = System.Environment.NewLine;
+            Assert.Equal("My note" + line + delimiter + line + "New agenda", item.Body);
+        }
+
+        private class AppointmentData : IAppointmentData
+        {
+            public System.DateTime? StartTime => new System.DateTime(2026, 12, 17, 9, 0, 0);
+            public System.TimeSpan? Duration => System.TimeSpan.FromHours(1);
+            public System.Collections.Generic.IList<string> Categories => new string[0];
+            public string UniqueId => "1";
+            public string Summary => "Review";
+            public string Description => "New agenda";
+            public string Location => "";
+            public bool SetReminder => false;
+            public int? ReminderInMinutes { get; set; }
+            public OutlookAppointmentBusyStatus? BusyStatus { get; set; }
+            public System.Collections.Generic.IDictionary<string, string> Properties => null;
         }
 
         [Fact]
