@@ -1,5 +1,7 @@
 using System.Linq;
+using BelreVo.Interop.CoiDirector;
 using BelreVo.Utilities.Office.Excel;
+using BelreVo.Utilities.Office.OiRemote;
 using Microsoft.Office.Interop.Excel;
 using Xunit;
 
@@ -120,6 +122,39 @@ namespace BelreVo.Utilities.Office.Tests
 
             Assert.Single(tokens);
             Assert.Equal(ExcelFormulaTokenSubtype.Text, tokens[0].Subtype);
+        }
+
+        private sealed class NoDirector : ICoiDirectorInternal
+        {
+            public CoiContext Context => null;
+            public void PostCoiEvent(ICoiEvent coiEvent) { }
+            public bool PostEventIfComponentLoaded(ICoiEvent coiEvent) => false;
+            public void SetSetting(string name, object value) { }
+            public object GetSetting(string name) => null;
+            public int GetActiveWindow() => 0;
+        }
+
+        [Fact]
+        public void RemoveUnusedNamedRanges_KeepsNamesUsedByAnotherNameOrAValidationRule()
+        {
+            Sta.Run(() =>
+            {
+                var app = new ApplicationClass();
+                var book = app.Workbooks.Add();
+                var sheet = (Worksheet)book.Worksheets[1];
+                book.Names.Add("Base", "=Sheet1!$A$1");
+                book.Names.Add("Derived", "=Base*2");
+                book.Names.Add("Choices", "=Sheet1!$D$1:$D$3");
+                book.Names.Add("Spare", "=Sheet1!$E$1");
+                sheet.Range["B1"].Formula = "=Derived";
+                sheet.Range["C1"].Validation.Add(XlDVType.xlValidateList, Formula1: "=Choices");
+                sheet.Range["C1"].Value = "b";
+
+                var result = new SpreadsheetHandler(app, new NoDirector()).RemoveUnusedNamedRanges();
+
+                Assert.True(result.Success, result.Error);
+                Assert.Equal(new[] { "Spare" }, result.RemovedNames);
+            });
         }
     }
 }

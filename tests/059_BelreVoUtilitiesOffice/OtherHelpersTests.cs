@@ -1,5 +1,6 @@
 using BelreVo.Utilities.Office.Outlook;
 using BelreVo.Utilities.Office.PowerPoint;
+using BelreVo.Utilities.Office.PowerPoint.Formatting;
 using BelreVo.Utilities.Office.Word;
 using DMInterfaces;
 using Microsoft.Office.Core;
@@ -166,6 +167,32 @@ namespace BelreVo.Utilities.Office.Tests
             IRedoUndoHandler handler = new UndoConnector.UndoHandler();
 
             Assert.Equal("OfficeUndo", handler.DMProductName);
+        }
+
+        [Fact]
+        public void BulletFormat_TakesItsSizeAsAPercentageOfTheText()
+        {
+            var app = new PowerPoint.ApplicationClass();
+            var slide = app.Presentations.Add().Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank);
+            var shape = PowerPointShapeAdder.AddRectangleToSlide(slide, 10, 20, 100, 50);
+            shape.TextFrame.TextRange.Text = "Point";
+
+            new BulletFormat { Type = "ppBulletUnnumbered", Size = 150 }.Apply(shape);
+
+            Assert.Equal(1.5f, shape.TextFrame.TextRange.ParagraphFormat.Bullet.RelativeSize);
+        }
+
+        [Fact]
+        public void PowerPointShapeSelector_SearchesTheWholePresentationForAnUnknownSlide()
+        {
+            var app = new PowerPoint.ApplicationClass();
+            var presentation = app.Presentations.Add();
+            var slide = presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank);
+            var shape = PowerPointShapeAdder.AddRectangleToSlide(slide, 10, 20, 100, 50);
+
+            var found = new PowerPointShapeSelector().GetShapeByID(presentation, shape.Id, slide.SlideID + 100, true);
+
+            Assert.Equal(shape.Id, found.Id);
         }
     }
 }
