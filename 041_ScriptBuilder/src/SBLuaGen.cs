@@ -240,6 +240,14 @@ namespace ScriptBuilder
             script.AppendFormat("ReportProgress(\"REPORT_PROGRESS;{0};{1}\")\n",tickerNo, itemNo);
         }
 
+        /// <summary>
+        /// Escapes backslashes and double quotes, so the text can stand inside a Lua string literal.
+        /// </summary>
+        private static string LuaString(string text)
+        {
+            return text.Replace(@"\", @"\\").Replace("\"", "\\\"");
+        }
+
         static void OpenApp(ScriptItem item, string varname, StringBuilder script)
         {
             switch (item.type)
@@ -252,7 +260,7 @@ namespace ScriptBuilder
                     script.AppendFormat("if({0}.appId~=nil) then {1}={0} else {1}=nil end\n", item.baseComponent, varname);
                     break;
                 case ComponentType.FILE:
-                    script.AppendFormat("{0}=OpenFile({{fileName=\"{1}\"}})\n", varname, item.fileName.Replace(@"\", @"\\").Replace("\"", "\\\""));
+                    script.AppendFormat("{0}=OpenFile({{fileName=\"{1}\"}})\n", varname, LuaString(item.fileName));
                     break;
             }
         }
@@ -320,7 +328,7 @@ namespace ScriptBuilder
                                 switch(str[1])
                                 {
                                     case '!':
-                                        script.AppendFormat("\"{0}\"",str.Remove(0,1).Replace(@"\", @"\\").Replace("\"", "\\\""));
+                                        script.AppendFormat("\"{0}\"",LuaString(str.Remove(0,1)));
                                         break;
                                     case 'b':
                                         script.AppendFormat("Data(\"{0}\")",str.Remove(0,2));
@@ -389,7 +397,7 @@ namespace ScriptBuilder
                         ConvertToLuaTable((JObject)jVal, script);
                         break;
                     case JTokenType.String:
-                        script.AppendFormat("\"{0}\"", ((string)jVal).Replace(@"\", @"\\").Replace("\"", "\\\""));
+                        script.AppendFormat("\"{0}\"", LuaString((string)jVal));
                         break;
                     default:
                         throw new ArgumentException("Unexpected JTokenType in component definition:" + jVal.Type.ToString());
