@@ -383,14 +383,7 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // ownerScope lets an unqualified name in a formula resolve to the local name of
                 // the sheet that holds the formula.
                 var ownerScope = ws.Index - 1;
-                foreach (var formula in GetWorksheetFormulas(ws))
-                {
-                    // ContainsAnyName is a cheap text pre-filter, so the more detailed
-                    // MarkFromFormula runs only on formulas that mention at least one candidate
-                    // name.
-                    if (ContainsAnyName(formula, byBareName.Keys))
-                        MarkFromFormula(formula, byBareName, sheetScope, ownerScope);
-                }
+                MarkFromTexts(GetWorksheetFormulas(ws), byBareName, sheetScope, ownerScope);
 
                 // Validation rules, conditional formats and embedded chart series can also use names.
                 var extraFormulas = new List<string?>();
@@ -417,6 +410,9 @@ namespace BelreVo.Utilities.Office.OiRemote
         {
             foreach (var text in texts)
             {
+                // ContainsAnyName is a cheap text pre-filter, so the more detailed
+                // MarkFromFormula runs only on formulas that mention at least one candidate
+                // name.
                 if (!string.IsNullOrEmpty(text) && ContainsAnyName(text, byBareName.Keys))
                     MarkFromFormula(text, byBareName, sheetScope, ownerScope);
             }

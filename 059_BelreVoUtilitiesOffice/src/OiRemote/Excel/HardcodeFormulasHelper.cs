@@ -84,9 +84,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                         if (target is null)
                         {
                             // Default case
-                            cell.Value2 = SpreadsheetHandler.IsErrorValue(cell.Value2) 
-                                ? cell.Text 
-                                : cell.Value2;
+                            cell.Value2 = ReplaceErrorsWithText(cell, cell.Value2);
                             return;
                         }
 
@@ -94,9 +92,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                         // spilled cells, so the spilled values are read first and written back
                         // afterwards to keep them as fixed values.
                         object spillValuesHolder = ReplaceErrorsWithText(target, target.Value2);
-                        cell.Value2 = SpreadsheetHandler.IsErrorValue(cell.Value2) 
-                            ? cell.Text 
-                            : cell.Value2;
+                        cell.Value2 = ReplaceErrorsWithText(cell, cell.Value2);
 
                         // This restores the spilled values captured before the anchor was
                         // overwritten, including the anchor's own position, with error values
