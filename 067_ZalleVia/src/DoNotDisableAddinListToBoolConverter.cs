@@ -30,11 +30,11 @@ namespace ZalleVia
         {
             if (value is bool && (bool)value)
             {
-                // Unchecking gives back None rather than Binding.DoNothing, so every control that
-                // is unchecked writes None.
+                // Unchecking gives back Binding.DoNothing, so a control that is unchecked leaves
+                // the value as it is.
                 return Enum.Parse(targetType, parameter.ToString());
             }
-            return DoNotDisableAddinList.None;
+            return Binding.DoNothing;
         }
     }
 }
