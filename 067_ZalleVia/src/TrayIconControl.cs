@@ -57,7 +57,7 @@ namespace ZalleVia
 
         internal Drawing.Icon Icon => trayIcon.Icon;
 
-        internal WinForms.MenuItem SendDiagnosticsMenuItem => trayIcon.ContextMenu.MenuItems[SendDiagnosticsMenuItemName];
+        internal WinForms.MenuItem SendDiagnosticsMenuItem => trayIcon.ContextMenu?.MenuItems[SendDiagnosticsMenuItemName];
 
         public TrayIconControl()
         {
