@@ -1327,17 +1327,17 @@ namespace BelreVo.Platform.Browser
             if (urlSegments.Contains("navigator/"))
             {
                 navigatorIndex = Array.IndexOf(urlSegments, "navigator/");
-                // The length checks count every segment of the path, not just the ones after the
-                // marker. Using the example above, the length is 5 and navigatorIndex is 1, so the
+                // The length checks are measured from the marker's position. Using the example
+                // above, the length is 5 and navigatorIndex is 1, so the
                 // report is "rpt" (index 3) and the identifier is "ABC" (index 4).
-                if (urlSegments.Length >= 4)
+                if (urlSegments.Length > navigatorIndex + 2)
                 {
                     _reportLink = urlSegments[navigatorIndex + 2];
                     _reportLink = _reportLink.Trim('/');
                     _reportLink = "?_REPORT=" + _reportLink;
                     // The identifier is not trimmed. When it is the last segment it has no slash;
                     // when it is a middle segment it keeps its slash.
-                    if (urlSegments.Length >= 5)
+                    if (urlSegments.Length > navigatorIndex + 3)
                     {
                         _identifierLink = urlSegments[navigatorIndex + 3];
                         _identifierLink = "&action=set_identifier&identifier=" + _identifierLink;
@@ -1356,7 +1356,7 @@ namespace BelreVo.Platform.Browser
                 // "esg-dashboard/", "company/", "overview/", "ABC". With index 1, the tab is
                 // "company", the nav item is "overview" and the identifier is "ABC".
                 navigatorIndex = Array.IndexOf(urlSegments, "esg-dashboard/");
-                if (urlSegments.Length >= 3)
+                if (urlSegments.Length > navigatorIndex + 1)
                 {
                     _reportLink = urlSegments[navigatorIndex + 1];
                     _reportLink = _reportLink.Trim('/');
@@ -1369,7 +1369,7 @@ namespace BelreVo.Platform.Browser
                     else
                         _page = "agg-";
 
-                 if (urlSegments.Length >= 4)
+                 if (urlSegments.Length > navigatorIndex + 2)
                  {
                      _navigationitemlink = urlSegments[navigatorIndex + 2];
                      _navigationitemlink = _navigationitemlink.Trim('/');
@@ -1377,7 +1377,7 @@ namespace BelreVo.Platform.Browser
                      _navigationitemlink = "&_selectedNavItem=" + _page + _navigationitemlink;
                  }
            
-                 if (urlSegments.Length >= 5)
+                 if (urlSegments.Length > navigatorIndex + 3)
                  {
                      _identifierLink = urlSegments[navigatorIndex + 3];
                      _identifierLink = "&action=set_identifier&identifier=" + _identifierLink;
@@ -1394,7 +1394,7 @@ namespace BelreVo.Platform.Browser
             else if (urlSegments.Contains("pmhub/"))
             {
                 navigatorIndex = Array.IndexOf(urlSegments, "pmhub/");
-                if (urlSegments.Length >= 3)
+                if (urlSegments.Length > navigatorIndex + 2)
                 {
                     _reportLink = urlSegments[navigatorIndex + 2];
                     if (urlSegments.Contains("monitor/"))
@@ -1422,7 +1422,7 @@ namespace BelreVo.Platform.Browser
                 navigatorIndex = Array.IndexOf(urlSegments, "internal-research/");
                 // For "/internal-research/r", there are 3 segments and the report becomes "r". A
                 // path that ends at the marker itself falls back to the fixed report "irn".
-                if (urlSegments.Length > 2)
+                if (urlSegments.Length > navigatorIndex + 1)
                 {
                     _reportLink = "?_report=" + urlSegments[navigatorIndex + 1];
                 }
