@@ -5,7 +5,7 @@ namespace BelreVo.Platform.Browser
 		public string Format(string html)
 		{
 			ClipboardHtmlFormatComponents template = new ClipboardHtmlFormatComponents(html);
-			string template2 = template.GetTemplate();
+			string template2 = new ClipboardHtmlFormatComponents(html.Replace("{", "{{").Replace("}", "}}")).GetTemplate();
 			ClipboardHtmlFormatOffsets clipboardHtmlFormatOffsets = template.ComputeByteOffsets();
 			return string.Format(template2, clipboardHtmlFormatOffsets.StartHtmlByteOffset, clipboardHtmlFormatOffsets.EndHtmlByteOffset, clipboardHtmlFormatOffsets.StartFragmentByteOffset, clipboardHtmlFormatOffsets.EndFragmentByteOffset);
 		}
