@@ -59,7 +59,7 @@ namespace BelreVo.Platform.Browser {
             this.UpdateProperty(IsLockedName, this.navigationProperties.IsLocked);
             // Updates the property before firing the event, so a page callback that reads IsLocked
             // sees the new value.
-            this.InvokeEventHelper(JSNamespace.PromisesController, NavigationPropertiesDispatcher.OnLockedChangedName, this.navigationProperties.IsLocked);
+            this.InvokeEventHelper(JSNamespace.PromisesControllerEvents, NavigationPropertiesDispatcher.OnLockedChangedName, this.navigationProperties.IsLocked);
         }
 
         // PropertyNotary Implementation
