@@ -36,7 +36,7 @@ namespace BelreVo.Platform.Browser
                 this.isDoneLoading = !navStateChanged;
                 if (this.isDoneLoading)
                 {
-                    Monitor.Pulse(this.thisLock);
+                    Monitor.PulseAll(this.thisLock);
                 }
             }
         }
