@@ -52,7 +52,7 @@ namespace BelraFen.CompletionLogging
                 { "atlasSre", "@JSON:" + JsonConvert.SerializeObject(SubFields, OmitNullValues) },
                 { "COIComponent", CoiComponent },
                 { "ActionID", ActionId },
-                { "includeInSre", "@JSON:" + ShouldIncludeInSre.ToString() },
+                { "includeInSre", "@JSON:" + JsonConvert.SerializeObject(ShouldIncludeInSre) },
                 { "APP", OfficeAppName },
                 { "appPid", "@JSON:" + AppPid.ToString() },
                 };
