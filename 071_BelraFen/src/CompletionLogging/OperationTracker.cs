@@ -43,7 +43,10 @@ namespace BelraFen.CompletionLogging
             LogDiagnosticInfo(LogEntryType.START, operationId, operationInfo);
             // Throws on a duplicate id; CompletionMonitor catches it and hands back an unlogged
             // id.
-            _pendingOperations.Add(operationId, operationInfo);
+            lock (_completionLock)
+            {
+                _pendingOperations.Add(operationId, operationInfo);
+            }
         }
 
         public void Completed(string operationId, OperationEndParams endArgs = null)
@@ -106,18 +109,21 @@ namespace BelraFen.CompletionLogging
             try
             {
                 Log.Debug("...... Checking for orphaned senders");
-                // Operations are grouped by process, so each process is checked once however many
-                // operations it has pending.
-                var allProcesses = new HashSet<ProcessIdentification>(_pendingOperations.Values.Select(operation => operation.AppInfo));
-                Log.Debug($"{_pendingOperations.Count} pending operations " +
-                        $"from {allProcesses.Count} process(es):\n{string.Join("\n", allProcesses)}");
-                foreach (var process in allProcesses)
+                lock (_completionLock)
                 {
-                    if (!process.IsRunning())
+                    // Operations are grouped by process, so each process is checked once however many
+                    // operations it has pending.
+                    var allProcesses = new HashSet<ProcessIdentification>(_pendingOperations.Values.Select(operation => operation.AppInfo));
+                    Log.Debug($"{_pendingOperations.Count} pending operations " +
+                            $"from {allProcesses.Count} process(es):\n{string.Join("\n", allProcesses)}");
+                    foreach (var process in allProcesses)
                     {
-                        // Any operation still pending when its process has exited counts as
-                        // failed.
-                        HandlePendingFailureMessagesForProcess(process);
+                        if (!process.IsRunning())
+                        {
+                            // Any operation still pending when its process has exited counts as
+                            // failed.
+                            HandlePendingFailureMessagesForProcess(process);
+                        }
                     }
                 }
             }
