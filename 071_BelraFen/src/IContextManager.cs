@@ -44,8 +44,8 @@ namespace BelraFen
     /// </summary>
     public enum SettingsLayer
     {
-        ResolvedDefault = Layer.ResolvedDefault,
-        UserCustomization = Layer.UserCustomization
+        ResolvedDefault = (int)Layer.ResolvedDefault,
+        UserCustomization = (int)Layer.UserCustomization
     };
 
     public interface ISettingsStore
