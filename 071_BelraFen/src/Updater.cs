@@ -61,14 +61,13 @@ namespace BelraFen
                     Context = GetCurrentContext(), // Get the settings that are active before syncing
                     PromptForLogin = false
                 };
-                var oldContext = updateContext.Context;
                 var result = CompareSettingsWithServer(updateContext);
 
                 // Replace the current context (chiefly: the settings).  Guards against a user changing the settings
                 // since the time of syncing. (In which case it's not appropriate to overwrite new current settings with
                 // the old ones.)
                 if (result.WasUpdated)
-                    SetCurrentContext(new Context(result.NewSettings ?? oldContext.Settings.Duplicate(
+                    SetCurrentContext(new Context(result.NewSettings ?? GetCurrentContext().Settings.Duplicate(
                                result.NewDefaults, result.NewCustomizations)));
             }
         }
