@@ -41,7 +41,7 @@ namespace BelraFen
                             "User info requests are disabled because of a DataDirect failure.  This is probably due to a fresh install.");
                     }
 
-                    return MakeServiceCall(promptToLogIn: false);
+                    return MakeServiceCall(promptToLogIn: !shouldBePrompted);
                 }
                 catch (NotAuthenticatedException)
                 {
