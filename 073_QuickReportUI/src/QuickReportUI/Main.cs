@@ -250,9 +250,9 @@ namespace QuickReportUI
             string sParent = (string)inputJson.SelectToken("command[0].parameters.Parent");
 
             IntPtr hParent;
-            // Parent is a hex window handle. Up to 16 characters are parsed as Int32; only longer
+            // Parent is a hex window handle. Up to 8 characters are parsed as Int32; only longer
             // strings reach the Int64 branch. For example, "1A2B" gives 0x1A2B.
-            if (sParent != null && sParent.Length <= 16)
+            if (sParent != null && sParent.Length <= 8)
             {
                 hParent = (IntPtr)Convert.ToInt32(sParent, 16);
             }

@@ -358,12 +358,12 @@ namespace QuickReportUI
             string stReportOption = jCommand.SelectToken("command[0].parameters.reportopt").ToString();
             string stParent = (string)jCommand.SelectToken("command[0].parameters.Parent");
             IntPtr hwndParent;
-            // Parent is a hex window handle. Up to 16 characters it is parsed as Int32, so a value
+            // Parent is a hex window handle. Up to 8 characters it is parsed as Int32, so a value
             // such as "1A2B" becomes 0x1A2B; longer text is parsed as Int64. A missing Parent
             // gives a zero handle.
             if (stParent == null)
                 hwndParent = IntPtr.Zero;
-            else if (stParent.Length <= 16)
+            else if (stParent.Length <= 8)
                 hwndParent = (IntPtr)Convert.ToInt32(stParent, 16);
             else
                 hwndParent = (IntPtr)Convert.ToInt64(stParent, 16);
