@@ -130,6 +130,11 @@ namespace QuickReportUI
         }
         void BrowserContainerWindow_Closed(object sender, EventArgs e)
         {
+            browserControl.TitleChanged -= new BrowserControl.TitleChangedHandler(browserControl_TitleChanged);
+            browserControl.Closed -= new EventHandler(browserControl_RequestClose);
+            browserControl.Closing -= new EventHandler(browserControl_RequestClose);
+            browserControl.LoadEnded -= new BrowserControl.LoadEndedHandler(browserControl_LoadEnded);
+
             if (bUsingDedicatedBrowser)
             {
                 // Detaches the cached control from this window so it can be hosted again by the
