@@ -162,12 +162,12 @@ namespace PelvaRio
         }
 
         /// <summary>
-        /// A Win32 mutex is reentrant, so a zero-timeout probe from the owning thread would succeed
+        /// A Win32 mutex is reentrant, so a probe or wait from the owning thread would succeed
         /// and wrongly report no dialog; the owner check makes it report "busy" instead.
         /// </summary>
         private static bool TryToLockAuthDialogMutex(int timeout)
         {
-            if (timeout == 0 && Thread.CurrentThread.ManagedThreadId == _owningThreadId)
+            if (Thread.CurrentThread.ManagedThreadId == _owningThreadId)
             {
                 return false;
             }
