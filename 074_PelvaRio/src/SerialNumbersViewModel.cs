@@ -197,8 +197,11 @@ namespace PelvaRio
                     account.IsChecked = false;
                 }
             }
-            // Unchecking the selected account does not clear the selection, so Continue stays
-            // enabled.
+            else if (propertyChangeEvent.PropertyName == "IsChecked" && selection == this._selectedAccount)
+            {
+                this._selectedAccount = null;
+            }
+            // Unchecking the selected account clears the selection, so Continue is disabled.
             this.IsContinueButtonEnabled = this._selectedAccount != null;
         }
     }
