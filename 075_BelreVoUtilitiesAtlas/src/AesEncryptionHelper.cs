@@ -56,7 +56,11 @@ namespace BelreVo.Utilities.Atlas
                 using (CryptoStream cryptoStream = new CryptoStream(memoryStream, symmetricAlgorithm.CreateDecryptor(), CryptoStreamMode.Read))
                 {
                     byte[] bytesDecrypted = new byte[bytesToDecrypt.Length];
-                    cryptoStream.Read(bytesDecrypted, 0, bytesDecrypted.Length);
+                    int totalRead = 0, read;
+                    while ((read = cryptoStream.Read(bytesDecrypted, totalRead, bytesDecrypted.Length - totalRead)) > 0)
+                    {
+                        totalRead += read;
+                    }
                     string decryptedString = Encoding.Unicode.GetString(bytesDecrypted);
                     return decryptedString.Replace("\0", string.Empty);
                 }                
