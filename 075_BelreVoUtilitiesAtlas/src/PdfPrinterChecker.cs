@@ -46,7 +46,8 @@ namespace BelreVo.Utilities.Atlas
 
                             if ((printerName.StartsWith("Microsoft Print To PDF:", StringComparison.OrdinalIgnoreCase) &&
                                  printerName.IndexOf("xps", StringComparison.OrdinalIgnoreCase) == -1) ||
-                                printerPort.StartsWith("PORTPROMPT", StringComparison.OrdinalIgnoreCase))
+                                (printerPort.StartsWith("PORTPROMPT", StringComparison.OrdinalIgnoreCase) &&
+                                 printerName.IndexOf("pdf", StringComparison.OrdinalIgnoreCase) != -1))
                             {
                                 isPdfPrinterInstalled = true;
                             }
@@ -54,7 +55,8 @@ namespace BelreVo.Utilities.Atlas
                             if (printerName.StartsWith("Microsoft XPS Document Writer", StringComparison.OrdinalIgnoreCase) ||
                                 printerName.StartsWith("XPSWriter", StringComparison.OrdinalIgnoreCase) ||
                                 printerPort.IndexOf("XPSPort", StringComparison.OrdinalIgnoreCase) != -1 ||
-                                printerPort.IndexOf("PORTPROMPT", StringComparison.OrdinalIgnoreCase) != -1)
+                                (printerPort.IndexOf("PORTPROMPT", StringComparison.OrdinalIgnoreCase) != -1 &&
+                                 printerName.IndexOf("xps", StringComparison.OrdinalIgnoreCase) != -1))
                             {
                                 isXpsPrinterInstalled = true;
                             }
