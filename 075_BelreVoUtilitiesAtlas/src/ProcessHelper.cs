@@ -115,6 +115,16 @@ namespace BelreVo.Utilities.Atlas
                     // matching the given identification
                     return false;
                 }
+                catch (System.ComponentModel.Win32Exception)
+                {
+                    // The start time of a process owned by another user or elevated process cannot be read
+                    return false;
+                }
+                catch (InvalidOperationException)
+                {
+                    // The process exited before its start time could be read
+                    return false;
+                }
             }
         }
     }
