@@ -23,6 +23,8 @@ public partial class HorizontalSelect : UserControl
     private bool _isSliderLayoutPending;
     private int _focusedIndex = -1;
     private bool _isKeyboardNavigating;
+    private bool _hasReplacedItem;
+    private object? _replacedItem;
     /// <summary>
     /// Each instance gets its own group name so that radio buttons in separate selectors do not
     /// uncheck one another.
@@ -137,6 +139,7 @@ public partial class HorizontalSelect : UserControl
     {
         // The source is copied into a snapshot list. Later changes are seen only through
         // OnItemsCollectionChanged.
+        object? previousItem = this.GetItemForIndex(this._selectedIndex);
         this._items = items?.Cast<object>().ToList() ?? [];
 
         int newIndex = this._items.Count > 0
@@ -146,6 +149,8 @@ public partial class HorizontalSelect : UserControl
         // force rewrites SelectedItem even when the index is unchanged, because the items may be
         // new instances. updateUI is false because RegenerateControl rebuilds the buttons with
         // IsChecked taken from _selectedIndex.
+        this._replacedItem = previousItem;
+        this._hasReplacedItem = true;
         this.SetSelection(newIndex, updateBinding: true, updateUI: false, animate: false, force: true);
         this.RegenerateControl();
     }
@@ -298,7 +303,9 @@ public partial class HorizontalSelect : UserControl
             return;
         }
 
-        object? oldItem = this.GetItemForIndex(this._selectedIndex);
+        object? oldItem = this._hasReplacedItem ? this._replacedItem : this.GetItemForIndex(this._selectedIndex);
+        this._hasReplacedItem = false;
+        this._replacedItem = null;
         object? newItem = this.GetItemForIndex(index);
 
         this._selectedIndex = index;
