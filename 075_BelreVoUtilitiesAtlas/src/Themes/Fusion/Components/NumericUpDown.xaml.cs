@@ -358,7 +358,7 @@ namespace BelreVo.Utilities.Atlas.Themes.Fusion.Components
                 return;
             }
 
-            if (!double.TryParse(combinedText, out var newValue))
+            if (!double.TryParse(combinedText, out _))
             {
                 // Block input if it's not parsable as a double and not a partial input.
                 e.Handled = true;
@@ -366,8 +366,9 @@ namespace BelreVo.Utilities.Atlas.Themes.Fusion.Components
                 return;
             }
 
-            // Block input if it would result in an out-of-range value.
-            e.Handled = !IsValueInRange(newValue);
+            // The range is not checked per keystroke, because intermediate text such as the first
+            // digit of an in-range value may lie outside it. CommitOrRevertValue checks the range.
+            e.Handled = false;
         }
 
         private void NumberInputTextBox_Pasting(object sender, DataObjectPastingEventArgs e)
