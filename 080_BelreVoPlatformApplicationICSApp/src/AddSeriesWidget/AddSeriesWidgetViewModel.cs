@@ -174,8 +174,8 @@ namespace BelreVo.Platform.Application.ICS.Application.AddSeriesWidget
 
       CanAddSeries = false;
       Task t = AddSeriesAsync(SeriesBrowserVM.SelectedSeries.SeriesId);
-      // Only on success is the flag restored; a failed or cancelled add leaves adding disabled.
-      Services.GetService<ICoordinator>().ContinueOnUI(t, () => CanAddSeries = true, TaskContinuationOptions.OnlyOnRanToCompletion);
+      // The flag is restored however the add ends, including failure or cancellation.
+      Services.GetService<ICoordinator>().ContinueOnUI(t, () => CanAddSeries = true, TaskContinuationOptions.None);
     }
 
     /// <summary>
