@@ -58,9 +58,9 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.LabelEditor
         public string Formula
         {
             get { return _formula.Value; }
-            // Trimming means a trailing space typed by the user is dropped at once, so type-ahead
-            // is always driven by the last word still being typed. A null value throws here.
-            set { _formula.Value = value.Trim(); FindMatches(); }
+            // The value is kept as typed, so spaces stay and type-ahead is driven by the last
+            // word still being typed. A null value throws in FindMatches.
+            set { _formula.Value = value; FindMatches(); }
         }
 
         private readonly ObservableProperty<bool> _resolvingPreview;
@@ -114,7 +114,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartLabels.LabelEditor
 
         /// <summary>
         /// Replaces the last space-separated word of the formula with the selected property's tag
-        /// plus a trailing space, which the setter then trims away.
+        /// plus a trailing space, so the next word can be typed straight after it.
         /// </summary>
         public void IntelliReplaceFormula()
         {
