@@ -132,16 +132,15 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartlistEditor
             };
             if (openTask != null)
             {
-                // This continuation runs only if the open completed; on a fault or cancellation it
-                // never runs and _isLoading stays true, so later calls keep returning this same
-                // task.
+                // This continuation runs however the open ends; on a fault or cancellation no
+                // document is kept, so the error child is shown and loading is cleared.
                 _isLoadingTask = Coordinator.ContinueOnModel(openTask,
                  () =>
                  {
-                     _chartlist = openTask.Result;
+                     _chartlist = openTask.Status == System.Threading.Tasks.TaskStatus.RanToCompletion ? openTask.Result : null;
                      loadChildren();
                  },
-                System.Threading.Tasks.TaskContinuationOptions.OnlyOnRanToCompletion);
+                System.Threading.Tasks.TaskContinuationOptions.None);
             }
             else
             {
