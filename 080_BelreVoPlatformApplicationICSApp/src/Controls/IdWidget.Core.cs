@@ -149,9 +149,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
 			if (this.WatermarkText != null)
 				widget.SetDefaultWidgetText(this.WatermarkText);
 
-			// The primary-only filter is added when IsTypeAheadPrimaryOnly is false, the opposite
-			// of what the property's name suggests; the condition is left as written.
-			if (this.IsTypeAheadPrimaryOnly == false)
+			// The primary-only filter is added when IsTypeAheadPrimaryOnly is true.
+			if (this.IsTypeAheadPrimaryOnly == true)
 				widget.SetTypeaheadAdditionalParams(IdWidget.TypeAheadPrimaryOnlyArgValue);
 
 			if (this.ToolTip != null)
