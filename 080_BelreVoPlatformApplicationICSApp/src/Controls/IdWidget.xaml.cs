@@ -912,7 +912,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
 			{
 				string arg = String.Format(CultureInfo.InvariantCulture, "{0}={1}",
 					IdWidget.LocalExchangeArgName, value);
-				SelectionApi.SetArgs(new string[] { arg });
+				this._SelectionApi = new MidaTiaClass();
+				this._SelectionApi.SetArgs(new string[] { arg });
 			}
 
 			// Resolve the identifiers with the new local exchange if needed
