@@ -279,7 +279,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
         {
             // in the special case where the current identifier is not the first in the active set,
             // we need to force the current to be first
-            if (_Active.Length > 1 && _Current != _Active[0])
+            if (_Active.Length > 1 && _Current != "" && _Current != _Active[0])
             {
                 var idList = new List<string>(_Active);
                 idList.Remove(_Current);
@@ -303,7 +303,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
             var all    = state.Identifiers       ?? Enumerable.Empty<string>();
             // The first active entry becomes current, matching the order ToIdentifiersState
             // writes.
-            return new IdentifierCollection(active.FirstOrDefault() ?? "", active, all);
+            var allList = all.ToList();
+            return new IdentifierCollection(active.FirstOrDefault() ?? "", active.OrderBy(s => allList.IndexOf(s)), allList);
         }
         
         // Equatable contract

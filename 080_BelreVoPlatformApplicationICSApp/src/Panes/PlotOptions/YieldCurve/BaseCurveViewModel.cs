@@ -52,10 +52,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
         private static IdentifierCollection IdentifierStateToCollection(IdentifiersState state)
         {
             var activeIdentifiers = state.ActiveIdentifiers ?? Enumerable.Empty<string>();
-            var identifiers = state.Identifiers ?? Enumerable.Empty<string>();
+            var identifiers = (state.Identifiers ?? Enumerable.Empty<string>()).ToList();
 
-            // The first active identifier, or empty, becomes the collection's selected value.
-            return new IdentifierCollection(activeIdentifiers.FirstOrDefault() ?? String.Empty, activeIdentifiers,
+            // The first active identifier, or empty, becomes the collection's selected value. The
+            // active list is put back into the order of the full list, which the state may not
+            // keep.
+            return new IdentifierCollection(activeIdentifiers.FirstOrDefault() ?? String.Empty, activeIdentifiers.OrderBy(s => identifiers.IndexOf(s)),
                 identifiers);
         }
         #endregion
