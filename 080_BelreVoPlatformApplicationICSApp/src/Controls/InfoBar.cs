@@ -150,12 +150,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
         /// <param name="e">Event data.</param>
         private void OnIsMessageVisibleChanged(DependencyPropertyChangedEventArgs e)
         {
-            // Only starts the timer. Becoming hidden leaves it running, and the next tick then
-            // just sets false again and stops it. Starting while hovering is left to OnMouseLeave.
+            // Stops the timer on every change, so becoming hidden cancels any pending tick.
+            // Starting while hovering is left to OnMouseLeave.
+            _autoCloseTimer.Stop();
             if (IsMessageVisible && !IsMouseOver)
             {
-                // Start on a timer that is already running does not reset its interval, so showing
-                // the bar again does not give it a fresh 20 seconds.
+                // Start after the Stop above waits the full interval, so showing the bar again
+                // gives it a fresh 20 seconds.
                 _autoCloseTimer.Start();
             }
         }
@@ -182,8 +183,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
         /// <param name="e">Event data.</param>
         private void OnDismissButtonClick(object sender, RoutedEventArgs e)
         {
-            // The timer is not stopped here; a pending tick later only sets false again and stops
-            // it.
+            // The timer is not stopped here; the change handler run by setting false stops it.
             IsMessageVisible = false;
         }
 
