@@ -170,11 +170,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
         // Added for editing
         private int _editingindex = -1;
         /// <summary>
-        /// Set by EditSelectedAnnotation so that the selection change it causes in the annotation
-        /// dropdown is skipped once by AvailableAnnotationsSelectionChange. That avoids a second
-        /// prompt and a reset of the annotation being edited.
+        /// Set by EditSelectedAnnotation when the label it selects in the annotation dropdown is
+        /// not the one already selected, so that the selection change this causes is skipped once
+        /// by AvailableAnnotationsSelectionChange. That avoids a second prompt and a reset of the
+        /// annotation being edited.
         /// </summary>
         private bool _edithack;
+        /// <summary>
+        /// The value last selected in the annotation dropdown.
+        /// </summary>
+        private object _selectedLabel;
         private bool _fetching;
 
         public bool Fetching
@@ -286,6 +291,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
             }
 
             _edithack = false;
+            _selectedLabel = sv;
         }
 
         public void SelectOFDB(Object sv)
@@ -457,8 +463,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
                 // being edited first resets the editor and leaves edit mode.
                 if (!Editing || !annot.Equals(_selectedAnnotations[_editingindex]))
                 {
+                    int removedindex = _selectedAnnotations.IndexOf(annot);
                     RemoveAnnotation(annot, SelectedSeries.Series.Name);
                     _selectedAnnotations.Remove(annot);
+                    if (Editing && removedindex != -1 && removedindex < _editingindex)
+                        _editingindex--;
                 }
                 else if (System.Windows.MessageBox.Show("Are you sure that you want to delete the annotation you are editing?", "", MessageBoxButton.YesNo) == MessageBoxResult.Yes)
                 {
@@ -483,7 +492,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
 
                 if (checkEditing(false))
                 {
-                    _edithack = true;
+                    _edithack = !Equals(_selectedLabel, LabelString[annot.AnnotID]);
 
                     // IndexOf gives -1 if annot is not in the list, and the indexer below would
                     // then throw.
@@ -494,7 +503,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
                     OnPropertyChanged(nameof(Editing));
                     _selectedAnnotations[_editingindex].Editing = true;
 
-                    AnnotationVM = annot;
+                    AnnotationVM = new SelectedAnnotationViewModel(annot.selectedAnnotation.DeepClone<SelectedAnnotation>(), Services);
                 }
             }
 
