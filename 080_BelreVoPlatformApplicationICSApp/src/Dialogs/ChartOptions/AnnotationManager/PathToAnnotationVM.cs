@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
                     // a leaf at the next level.
                     if (pair.Value.Contains("/"))
                     {
-                        temp[subpath[0]].Add(new KeyValuePair<int, string>(pair.Key, pair.Value.Replace((subpath[0] + "/"), "")));
+                        temp[subpath[0]].Add(new KeyValuePair<int, string>(pair.Key, pair.Value.Substring(subpath[0].Length + 1)));
                     }
                     else
                     {
@@ -47,7 +47,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions.Anno
                     IDictionary<int, string> nextlevel = new Dictionary<int, string>();
                     if (pair.Value.Contains("/"))
                     {
-                        nextlevel.Add(new KeyValuePair<int, string>(pair.Key, pair.Value.Replace((subpath[0] + "/"), "")));
+                        nextlevel.Add(new KeyValuePair<int, string>(pair.Key, pair.Value.Substring(subpath[0].Length + 1)));
                     }
                     else
                     {
