@@ -120,7 +120,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
         /// </summary>
         internal void OkButton_Click()
         {
-            var temp = _resultString;
+            var temp = _resultString.ToUpper(CultureInfo.InvariantCulture);
             temp = temp.Replace("AND", "&").Replace("OR", "|");
             // Names are replaced in reverse order so that longer names such as E10 are handled
             // before E1, which is a prefix of them.
@@ -129,7 +129,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
 
             // The presentation string keeps the words AND/OR but has its names replaced by filter
             // text. The escaped string uses the & and | symbols instead.
-            temp = _resultString;
+            temp = _resultString.ToUpper(CultureInfo.InvariantCulture);
             _filters.Reverse().ToList().ForEach(a => temp = temp.Replace(a.Key, a.Value.ToFilter()));
             _resultString = temp;
         }
