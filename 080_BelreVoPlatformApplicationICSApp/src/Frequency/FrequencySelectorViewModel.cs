@@ -90,6 +90,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Frequency
         private ContextRelativeDate _dateRangeEnd;
 
         /// <summary>
+        /// Number of the most recently started date range resolution.
+        /// </summary>
+        private int _dateRangeVersion;
+
+        /// <summary>
         /// The chart this frequency viewmodel belongs to
         /// </summary>
         protected readonly ChartProxy _chart;
@@ -188,8 +193,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Frequency
                 .ContinueOnUI(
                     EnsureInitializedAsync(),
                     () => {
-                              SetFrequencyUnit(ModelBoundFrequency.FreqUnit);
-                              SetFrequencyInterval(ModelBoundFrequency.Interval);
+                              if (ModelBoundFrequency != null)
+                              {
+                                  SetFrequencyUnit(ModelBoundFrequency.FreqUnit);
+                                  SetFrequencyInterval(ModelBoundFrequency.Interval);
+                              }
                               // The date range is resolved last, so the validity check in
                               // OnDateRangeChange sees the model's unit and interval rather than
                               // the defaults.
@@ -231,8 +239,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Frequency
             set
             {
                 _dateRangeStart = value;
-                // Every start date change triggers a new asynchronous range resolution; whichever
-                // resolution finishes last sets DateRange.
+                // Every start date change triggers a new asynchronous range resolution; only the
+                // most recently started resolution sets DateRange.
                 RecomputeDateRange();
             }
         }
@@ -496,13 +504,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Frequency
             }
 
             //trigger async _dateRange operation
+            var version = ++_dateRangeVersion;
             var spanTask = this.Services.GetServiceOrThrow<IDateResolutionService>()
                 .ResolveTimeBetweenDatesAsync(DateRangeStart, DateRangeEnd);
             // DateRange is assigned on the UI thread only after successful resolution; failed or
             // cancelled lookups leave the previous range unchanged.
             this.Services.GetServiceOrThrow<ICoordinator>()
                 .ContinueOnUI(spanTask,
-                span => { DateRange = span; }, TaskContinuationOptions.OnlyOnRanToCompletion);
+                span => { if (version == _dateRangeVersion) { DateRange = span; } }, TaskContinuationOptions.OnlyOnRanToCompletion);
                 
         }
 
