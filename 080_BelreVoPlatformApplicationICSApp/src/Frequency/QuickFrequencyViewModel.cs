@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Frequency
             {
                 // With no chart the answer is true, so the control stays enabled and does not
                 // block the user.
-                return this.Parameter.Chart?.ChartTypeBehavior.CanChangeChartFrequency ?? true;
+                return this.Parameter.Chart?.ChartTypeBehavior?.CanChangeChartFrequency ?? true;
             }
         }
 
