@@ -219,12 +219,12 @@ namespace BelreVo.Platform.Application.ICS.Application
         }
 
         /// <summary>
-        /// This is a no-op until LoadingApplicationTask has finished, because _uiServiceProvider
+        /// This is a no-op until LoadingApplicationTask has succeeded, because _uiServiceProvider
         /// and _shellViewModel's chart are only set by the startup continuation.
         /// </summary>
         private void RefreshChartHack()
         {
-            if (LoadingApplicationTask == null || !LoadingApplicationTask.IsCompleted)
+            if (LoadingApplicationTask == null || LoadingApplicationTask.Status != TaskStatus.RanToCompletion)
             {
                 return;
             }
@@ -283,7 +283,7 @@ namespace BelreVo.Platform.Application.ICS.Application
 
         /// <summary>
         /// This is the synchronous variant: it runs the operation only if loading has already
-        /// completed, and otherwise drops it without queueing. Exceptions are rethrown on a new
+        /// succeeded, and otherwise drops it without queueing. Exceptions are rethrown on a new
         /// thread so they crash rather than unwind into the caller.
         /// </summary>
         private void InvokeComponentApplicationEntryPointAction(Action operation)
@@ -295,7 +295,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                 return;
             }
 
-            if (LoadingApplicationTask.IsCompleted)
+            if (LoadingApplicationTask.Status == TaskStatus.RanToCompletion)
             {
                 using(_coordinator.Synchronize())
                 {
@@ -496,7 +496,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                 return;
             }
             
-            if(e.PropertyName == "ToolbarVisible")
+            if(e.PropertyName == "ToolbarVisible" && LoadingApplicationTask.Status == TaskStatus.RanToCompletion)
             {
                 _uiServiceProvider.GetServiceOrThrow<IProxyFactory>()
                     .GetEngineProxy(_engine)
@@ -511,6 +511,11 @@ namespace BelreVo.Platform.Application.ICS.Application
             if (!LoadingApplicationTask.IsCompleted)
             {
                 QueueToRunAfterInitializationCompletes(() => OnHostSettingsPropertyChanged(sender, e));
+                return;
+            }
+
+            if (LoadingApplicationTask.Status != TaskStatus.RanToCompletion)
+            {
                 return;
             }
 
