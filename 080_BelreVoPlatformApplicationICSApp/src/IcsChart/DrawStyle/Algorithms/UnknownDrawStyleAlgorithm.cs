@@ -194,6 +194,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle.Algori
         {
             foreach (var childXValue in candidateChildren)
             {
+                if (childXValue == null) continue;
                 var indexes = brokenUpIndexes[childXValue];
                 var primaryDimensionIndex = indexes[0];
                 IList<string> childrenNames;
