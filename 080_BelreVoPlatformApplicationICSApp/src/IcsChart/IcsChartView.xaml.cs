@@ -34,6 +34,11 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         private void OnDataContextChanged(object sender, DependencyPropertyChangedEventArgs args)
         {
             this._viewModel = (IcsChartViewModel)args.NewValue;
+            if (this._viewModel == null)
+            {
+                return;
+            }
+
             // The shared chart control can have only one parent, so it is detached from any other
             // ContentControl before being hosted here.
             if (this._viewModel.ChartControl.Parent != null && this._viewModel.ChartControl.Parent != this._ChartHost)
