@@ -86,14 +86,13 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             // The token is taken before building the operation so the cleanup closure removes
             // exactly this entry.
             var operationToken = GenerateNextOperationToken();
-            // Dequeue runs only after the action returns; if the action throws, the entry stays
-            // queued and HasOperations stays true.
-            var dispatchOperationAction = new Action(() => { operationAction(); DequeueOperation(operationToken); });
+            // Dequeue runs after the action returns or throws, so the entry never stays queued.
+            var dispatchOperationAction = new Action(() => { try { operationAction(); } finally { DequeueOperation(operationToken); } });
             var lastOperationTask = GetLastOperationTask();
-            // Chained on the last queued task with OnlyOnRanToCompletion, so a faulted or
-            // cancelled predecessor cancels this action instead of running it out of order.
+            // Chained on the last queued task, so this action runs in order after the predecessor
+            // finishes, whether it succeeded or not.
             var operation = new Operation(this._coordinator.ContinueOnUI(lastOperationTask, dispatchOperationAction,
-                TaskContinuationOptions.OnlyOnRanToCompletion), operationToken);
+                TaskContinuationOptions.None), operationToken);
 
             // Must be enqueued after GetLastOperationTask is read, otherwise the operation would
             // wait on itself.
@@ -112,17 +111,19 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             Contract.Requires(operationTask != null);
 
             var operationToken = GenerateNextOperationToken();
-            // Cleanup is attached to the given task directly, so it runs on the UI scheduler when
-            // that task finishes, whether it succeeded or not.
-            var cleanupOperation = operationTask.ContinueWith(
-                antecedentTask => DequeueOperation(operationToken),
+            var lastOperationTask = GetLastOperationTask();
+            // Cleanup waits for both the previous operation and the given task, so it runs on the UI
+            // scheduler in queue order, whether they succeeded or not.
+            var cleanupOperation = Task.Factory.ContinueWhenAll(
+                new[] { lastOperationTask, operationTask },
+                antecedentTasks => DequeueOperation(operationToken),
                 System.Threading.CancellationToken.None,
                 TaskContinuationOptions.ExecuteSynchronously,
                 this._coordinator.UIScheduler
             );
-            // The returned task waits for the previous operation and then for cleanup, keeping its
-            // place in the queue order.
-            var overallOperation = new Operation(GetLastOperationTask().Then(() => cleanupOperation), operationToken);
+            // The returned task is the cleanup itself, so a later operation never starts before
+            // this one is dequeued, even when the previous operation failed.
+            var overallOperation = new Operation(cleanupOperation, operationToken);
 
             EnqueueOperationCore(overallOperation);
 
