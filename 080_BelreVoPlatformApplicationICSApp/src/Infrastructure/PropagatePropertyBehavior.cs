@@ -111,7 +111,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Infrastructure
             var binding = new Binding
             {
                 Source = AssociatedObject,
-                Path = new PropertyPath(property)
+                Path = new PropertyPath(property),
+                Mode = BindingMode.OneWay
             };
 
             // This replaces any binding or local value the target had for this property.
