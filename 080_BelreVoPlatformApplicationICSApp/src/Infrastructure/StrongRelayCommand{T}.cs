@@ -75,9 +75,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Infrastructure
                 return true;
             }
 
-            // A null parameter is passed to the predicate; for a value-type T the cast throws
-            // instead of returning false.
-            return (parameter is T || parameter == null) && _canExecute((T) parameter);
+            // A null parameter is passed to the predicate only when T can hold null; for a
+            // value-type T the result is false.
+            return (parameter is T || (parameter == null && default(T) == null)) && _canExecute((T) parameter);
         }
 
         /// <inheritdoc />
