@@ -19,7 +19,7 @@ namespace BelreVo.Platform.Application.ICS.Application.InputMasks
             {
                 err = MaskStrings.InputIsNotInteger;
             }
-            else if (value < 0)
+            else if (value <= 0)
             {
                 err = MaskStrings.NumberMustBePositiveInteger;
             }
