@@ -153,8 +153,7 @@ namespace BelreVo.Platform.Application.ICS.Application.MessageManagers
                 {
                     vm.CancelEdit();
                 }
-                // Not reached if anything above throws, and then every later chart options request
-                // is ignored.
+                // Not reached if anything above throws; the caller clears the flag in that case.
                 _dialogAlreadyLaunched = false;
             }
         }
@@ -178,14 +177,22 @@ namespace BelreVo.Platform.Application.ICS.Application.MessageManagers
             var task = proxy.EnsureInitializedAsync();
 
             // The library is built on the model side only when initialization completed; on fault
-            // or cancel the dialog never opens and the flag is never cleared.
+            // or cancel the dialog never opens and the flag is cleared by the continuation below.
             var libTask = coordinator.ContinueOnModel(task, () => new AnnotationsLibrary(wrapper, proxy, _provider), TaskContinuationOptions.OnlyOnRanToCompletion);
+            libTask.ContinueWith(t => { _dialogAlreadyLaunched = false; }, TaskContinuationOptions.NotOnRanToCompletion);
 
             // Defer the launch until both have completed.
             coordinator.ContinueOnUI(libTask, annotationsLibrary =>
             {
-                var newTabs = GenerateTabViewModels(proxy, annotationsLibrary);
-                LaunchChartOptionsDialog(newTabs, message.TabPredicate);
+                try
+                {
+                    var newTabs = GenerateTabViewModels(proxy, annotationsLibrary);
+                    LaunchChartOptionsDialog(newTabs, message.TabPredicate);
+                }
+                finally
+                {
+                    _dialogAlreadyLaunched = false;
+                }
             }, TaskContinuationOptions.OnlyOnRanToCompletion);
         }
 
