@@ -51,7 +51,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes
         /// Default constructor builds a service provider based on make services.
         /// </summary>
         protected BaseViewModel()
-            : base(new ServiceProvider())
+            : this(new ServiceProvider())
         {
 
         }
