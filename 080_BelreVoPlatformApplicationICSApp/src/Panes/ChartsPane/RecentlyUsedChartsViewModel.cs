@@ -38,8 +38,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
             {
                 _chartsMgr.PropertyChangedWithData += ModelPropertyChanged;
                 // "CurrentChart" is requested before "OpenedDocuments"; items created later still
-                // receive the selection, because each item keeps a pending path until its own path
-                // arrives.
+                // receive the selection, because the list passes the current chart to each new item
+                // and the item keeps it pending until its own path arrives.
                 _chartsMgr.RequestForCopyOfData("CurrentChart");
                 _chartsMgr.RequestForCopyOfData("OpenedDocuments");
             });
@@ -52,6 +52,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
         private readonly ChartDocumentsManager _chartsMgr;
 
         private BoundProperty<Model.Documents.ChartDocument> _currentChartDocument;
+
+        private FilePathInfo _currentChart = FilePathInfo.Empty;
 
         #endregion
 
@@ -89,7 +91,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
                         break;
                     }
                 }
-                vm = vm ?? new RecentlyUsedChartViewModel(Services, chart);
+                if(vm == null)
+                {
+                    vm = new RecentlyUsedChartViewModel(Services, chart);
+                    vm.SetSelectedChart(_currentChart);
+                }
                 newRecentlyUsedCharts.Add(vm);
             }
             // Replacing the whole collection raises a single property change instead of many
@@ -99,6 +105,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
 
         protected void ChangeSelectedChart(FilePathInfo chart)
         {
+            _currentChart = chart;
             foreach(RecentlyUsedChartViewModel vm in RecentlyUsedCharts)
             {
                 vm.SetSelectedChart(chart);
