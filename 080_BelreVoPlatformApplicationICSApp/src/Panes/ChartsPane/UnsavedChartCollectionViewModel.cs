@@ -110,12 +110,20 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.ChartsPane
             UpdateTabBasedProperties();
 
             // Adding or removing tabs can change whether any hidden tab remains.
-            _tabs.CollectionChanged += (_, __) =>
+            _tabs.CollectionChanged += (_, e) =>
             {
+                // A reset (tab state loaded, several tabs added) rebuilds every view model.
+                if (e.NewItems != null || e.Action == System.Collections.Specialized.NotifyCollectionChangedAction.Reset)
+                {
+                    foreach (UnsavedChartViewModel added in e.NewItems ?? _tabs.ToList())
+                    {
+                        added.PropertyChanged += (__, ___) => UpdateTabBasedProperties();
+                    }
+                }
                 UpdateTabBasedProperties();
             };
-            // Handlers are attached only to the view models that exist now; view models added to
-            // the collection later get no PropertyChanged handler here.
+            // Handlers are attached here to the view models that exist now; view models added to
+            // the collection later get their PropertyChanged handler in CollectionChanged above.
             _tabs.ForEach(x =>
             {
                 x.PropertyChanged += (_, __) =>
