@@ -603,14 +603,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions
                 int busyCount = BusyCount;
                 BusyCount =  busyCount + 1 ;
                 task = this._Plot.SetDataModeAsync(dataMode);
-                // Resynchronizes and decrements BusyCount only if the task ran to completion. If
-                // it faults or is cancelled, BusyCount stays above zero and every later apply
-                // returns at once.
+                // Decrements BusyCount and resynchronizes once the task finishes, whether it ran
+                // to completion, faulted or was cancelled.
                 return this.Services.GetService<ICoordinator>().ContinueOnUI(task, () =>
                 {
-                    this.Synchronize();
                     BusyCount -= 1;
-                }, TaskContinuationOptions.OnlyOnRanToCompletion);
+                    this.Synchronize();
+                }, TaskContinuationOptions.None);
             }
         }
 
