@@ -296,12 +296,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions {
 			// applying do not start a second apply.
 			this.BusyCount = busyCount + 1;
 			Task task = this.ApplyCoreAsync().Then(() => this._Chart.GenerateUpdateAsyncTask());
+			base.Services.GetService<ICoordinator>().ContinueOnUI(task, delegate
+			{
+				this.BusyCount = this.BusyCount - 1;
+			}, TaskContinuationOptions.NotOnRanToCompletion);
 			return base.Services.GetService<ICoordinator>().ContinueOnUI(task, delegate
 			{
 				this.Refresh();
 				int busyCount2 = this.BusyCount;
-				// The continuation runs only when the task ran to completion, so after a fault or
-				// cancellation the count is never decremented and IsBusy stays true.
+				// The continuation runs only when the task ran to completion; a fault or
+				// cancellation lowers the count in the continuation registered above.
 				this.BusyCount = busyCount2 - 1;
 			}, TaskContinuationOptions.OnlyOnRanToCompletion);
 		}
