@@ -69,10 +69,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
             // so no other call can slip in between.
             _addingCurve = true;
 
-            // The flag is cleared only when the add completes successfully; if the task faults or
-            // is cancelled it stays set and later adds are ignored.
+            // The flag is cleared when the add finishes, whether it succeeds, faults or is
+            // cancelled.
             this.Services.GetServiceOrThrow<ICoordinator>()
-                .ContinueOnUI(addSeriesAsync, () => _addingCurve = false, TaskContinuationOptions.OnlyOnRanToCompletion);
+                .ContinueOnUI(addSeriesAsync, () => _addingCurve = false, TaskContinuationOptions.None);
         }
     }
 }
