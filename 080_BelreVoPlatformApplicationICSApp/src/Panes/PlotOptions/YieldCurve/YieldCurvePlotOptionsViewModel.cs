@@ -71,8 +71,8 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
         }
 
         /// <summary>
-        /// If the add task faults or is cancelled the continuation never runs, AddingSpreadPlot
-        /// stays true and the add command remains disabled.
+        /// AddingSpreadPlot is cleared when the add task finishes, whether it succeeds, faults
+        /// or is cancelled.
         /// </summary>
         private void AddSpreadPlotCommandHandler()
         {
@@ -81,7 +81,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
             // reset on the UI thread.
             var task = this.Chart.AddSpreadPlotAsync();
             this.Services.GetServiceOrThrow<ICoordinator>()
-                .ContinueOnUI(task, () => AddingSpreadPlot = false, TaskContinuationOptions.OnlyOnRanToCompletion);
+                .ContinueOnUI(task, () => AddingSpreadPlot = false, TaskContinuationOptions.None);
         }
 
         /// <summary>
