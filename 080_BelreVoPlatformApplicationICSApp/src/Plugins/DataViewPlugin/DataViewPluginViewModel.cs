@@ -61,7 +61,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
         #endregion
 
         // precision stored as number of decimal places.
-        public IDictionary<string, int> DecimalPrecision;
+        public IDictionary<string, int> DecimalPrecision = new Dictionary<string, int>();
         internal DatumTable Data { get; private set; }
         internal IDictionary<string, AxisType> DataAxis = new Dictionary<string, AxisType>();
         internal ObservableCollection<SortableDataGridTextColumn> ColumnCollection { get; private set; }
