@@ -670,7 +670,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
             if(xDP != null && xDP.TreatDataAsIndexValues && double.TryParse(result, out dbl))
             {
                 var data = xDP.Data;
-                if(dbl < 0 || dbl > data.Count())
+                if(dbl < 0 || dbl >= data.Count())
                     return (data.FirstOrDefault() ?? string.Empty).ToString();
                 return data.ElementAt((int)dbl).ToString();
             }
@@ -963,7 +963,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
 
                 // Re-activation happens only when replacing an existing plot. The initial plot is
                 // handled by the constructor.
-                if (oldTopPlot != null)
+                if (oldTopPlot != null && PcmActivated)
                     ActivatePcmImpl();
             }
         }
