@@ -140,9 +140,13 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
                 case NotifyCollectionChangedAction.Remove:
                     foreach (FdsChartPropertyProxy proxToRemove in args.OldItems)
                     {
-                        // First throws if no view model presents the removed proxy, for example a
-                        // hidden one that was never added.
-                        DoRemove(PropertiesInCategory.First(propVM => propVM.IsPresenting(proxToRemove)));
+                        // A removed proxy that no view model presents, for example a hidden one
+                        // that was never added, is skipped.
+                        var vmToRemove = PropertiesInCategory.FirstOrDefault(propVM => propVM.IsPresenting(proxToRemove));
+                        if (vmToRemove != null)
+                        {
+                            DoRemove(vmToRemove);
+                        }
                     }
                     break;
                 case NotifyCollectionChangedAction.Reset:
