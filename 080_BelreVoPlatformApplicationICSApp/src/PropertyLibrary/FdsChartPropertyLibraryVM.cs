@@ -138,7 +138,7 @@ namespace BelreVo.Platform.Application.ICS.Application.PropertyLibrary
         /// </summary>
         private void OnDispose(bool disposing)
         {
-            if (disposed)
+            if (disposed || _propertyCategories == null)
             {
                 return;
             }
