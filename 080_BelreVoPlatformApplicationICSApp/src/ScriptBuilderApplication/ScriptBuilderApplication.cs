@@ -231,10 +231,9 @@ namespace BelreVo.Platform.Application.ICS.Application.ScriptBuilderApplication
                     //and save it if necessary.  This can throw if the user cancels the save request.
                     if (!info.IsSaved)
                     {
-                        // The save task is not awaited, so the info read right after can still
-                        // show the document as unsaved; the check further down then writes the
-                        // not-saved error.
-                        docService.SaveActiveDocumentAsync();
+                        // The save is waited on, so the info read right after reflects its
+                        // outcome, and a failed save surfaces here.
+                        docService.SaveActiveDocumentAsync().GetAwaiter().GetResult();
                         info = docService.GetActiveChartDocumentInfo();
                     }
                     FilePathInfo documentInfo = info.GuiFilePathInfo;
