@@ -187,13 +187,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                 }
 
                 // print to the version of the print queue prepared for this job
+                BatchingServiceChartUpdater chartUpdater = null;
+                try
+                {
                 jobInfo.Printer = printQueue;
 
                 // A different version of the batching components that use a private instance of chart.
                 var spooler = new BitmapChartSpooler(Services);
                 // The updater is disposed on every path that completes the task: in the completed
-                // handler and in the failed-to-start branch.
-                var chartUpdater = new BatchingServiceChartUpdater(Services, jobInfo, currentChart);
+                // handler, in the failed-to-start branch and when setting up the job throws.
+                chartUpdater = new BatchingServiceChartUpdater(Services, jobInfo, currentChart);
 
                 var printJob = new PrintJobManager(jobInfo, spooler, chartUpdater, _token);
 
@@ -214,6 +217,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                     SendBatchJobMessage(BatchJobMessage.CreateCompletedMessage(BatchJobType.Print, jobId, completedArgs));
                     chartUpdater.Dispose();
                     CompleteTask(printTcs, completedArgs);
+                }
+                }
+                catch (Exception ex)
+                {
+                    Log.LogException(ex);
+                    var failedArgs = new PrintCompletedEventArgs(ex, cancelled: false);
+                    SendBatchJobMessage(BatchJobMessage.CreateCompletedMessage(BatchJobType.Print, jobId, failedArgs));
+                    if (chartUpdater != null) chartUpdater.Dispose();
+                    CompleteTask(printTcs, failedArgs);
                 }
             },
             TaskContinuationOptions.None
@@ -348,9 +360,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             // straight onto the UI thread.
             coordinator.ScheduleOnUI(() =>
             {
+                BatchingServiceChartUpdater chartUpdater = null;
+                try
+                {
                 // A different version of the batching components that use a private instance of chart.
                 var spooler = new MemoryStreamChartSpooler(Services, jobInfo.ExportOptions.OutputFormat);
-                var chartUpdater = new BatchingServiceChartUpdater(Services, jobInfo, currentChart);
+                chartUpdater = new BatchingServiceChartUpdater(Services, jobInfo, currentChart);
                 var reader = new ChartlistBatcher(jobInfo.BatchOptions, jobInfo.ChartGuiFilePaths, chartUpdater);
 
                 // Chartlist Batching -cache tickers/Date Params. 
@@ -384,6 +399,15 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                     SendBatchJobMessage(BatchJobMessage.CreateCompletedMessage(BatchJobType.Export, jobId, completedArgs));
                     chartUpdater.Dispose();
                     CompleteTask(exportTcs, completedArgs);
+                }
+                }
+                catch (Exception ex)
+                {
+                    Log.LogException(ex);
+                    var failedArgs = new ExportCompletedEventArgs(ex, cancelled: false);
+                    SendBatchJobMessage(BatchJobMessage.CreateCompletedMessage(BatchJobType.Export, jobId, failedArgs));
+                    if (chartUpdater != null) chartUpdater.Dispose();
+                    CompleteTask(exportTcs, failedArgs);
                 }
             }, TaskCreationOptions.None);
 
