@@ -286,11 +286,14 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                             LogUsageUtilities.TryLogAsJsonValue(LogUsageUtilities.LogConstants.ChartOps,
                 () => new { operation = "Econ" } );
 
+                                                            if (response == null || response.Status != IcsServiceStatus.Success) {
+                                                                return;
+                                                            }
+
                                                             EaServiceTorvozoProtocolFactory protocolServiceFactory = _ModelServices.GetServiceOrThrow<EaServiceTorvozoProtocolFactory>();
                                                             EaServiceOpenChartRequest request = EaServiceOpenChartRequest.CreatePostRequest();
-                                                            // The chosen path is sent as-is; the model step does
-                                                            // not inspect the dialog status before building the
-                                                            // request.
+                                                            // The chosen path is sent as-is once the dialog has
+                                                            // returned OK.
                                                             request.Chart = response.FilePath.ToString();
 
                                                             var protocol = protocolServiceFactory.CreateProtocol<EaServiceOpenChartResponse>();
@@ -940,8 +943,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Services {
                                                                    }
                                                                }
 
-                                                               // A successful plain save leaves response null,
-                                                               // which GetSaveResult reports as NotSaved.
+                                                               // A successful plain save leaves response null and
+                                                               // is reported as Saved.
+                                                               if (error == null && response == null) {
+                                                                   return SaveOperationResult.Saved;
+                                                               }
                                                                return GetSaveResult(response, error);
                                                            }, TaskContinuationOptions.OnlyOnRanToCompletion);
         }
