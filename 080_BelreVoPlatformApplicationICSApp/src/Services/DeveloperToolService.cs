@@ -555,6 +555,10 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             return ReadFileContentFromLocalDiskAsync( new[] { FileType.JSON, FileType.All } ).Then(
                 jsonString =>
                 {
+                    // A null content from a cancelled or failed read completes without changes.
+                    if ( jsonString == null )
+                        return Tasks.NoOp;
+
                     // The text read from disk is handed to the helper, which deserialises it and
                     // sets the result as the new default options.
                     ConfigurationOptionSerializationHelper.DeserializeConfigurationOptionsAndSetAsDefault( UiServices.GetServiceOrThrow<IDrawingToolConfigurationOptionService>(), jsonString );
