@@ -150,9 +150,13 @@
                             name = dialogResultsJObject[0]?.description ?? String.Empty;
                         }
 
-                        // The first result element is always taken as the path, for both open and
-                        // save.
-                        response = new HtmlFileDialogResponse(dialogResult[0], false, name);
+                        // For open the first result element is the path. For save the directory in
+                        // the first element is joined with the file name in the second, with the
+                        // GUI path separator.
+                        string path = dialogAction == HtmlFileDialogAction.SAVE && dialogResult.Length > 1
+                            ? dialogResult[0].TrimEnd(GuiPath.DirectorySeparatorChar) + GuiPath.DirectorySeparatorChar + dialogResult[1]
+                            : dialogResult[0];
+                        response = new HtmlFileDialogResponse(path, false, name);
                     }
                     else
                     {
