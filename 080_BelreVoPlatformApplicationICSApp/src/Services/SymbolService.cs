@@ -91,9 +91,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
         {
             lock (_queueLock)
             {
-                // An empty batch returns early, so queueing stays switched on until some symbol
-                // change arrives.
-                if (!_queueIdChanges || !_queuedActiveIds.Any())
+                // Stopping when not queueing does nothing. An empty batch still switches queueing
+                // off below and applies nothing.
+                if (!_queueIdChanges)
                     return;
 
                 var activeIds = _queuedActiveIds;
@@ -103,7 +103,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                 // batch away.
                 _queueIdChanges = false;
 
-                if (!propagateQueuedTickers)
+                if (!propagateQueuedTickers || !activeIds.Any())
                     return;
 
                 _coordinator.ScheduleOnModel(() =>
