@@ -360,7 +360,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                 TaskContinuationOptions.OnlyOnRanToCompletion);
 
             // Don't forget to hook up the continuation points.
-            HookUpFailureContinuations(groupZeroUITaskP2, groupThreeP1, groupTasks);
+            HookUpFailureContinuations(groupZeroUITaskP2, modelTaskP2, uiTaskP2, modelTaskP3, groupThreeP1, hydrateModelTask, groupTasks);
             return bagOTools;
         }
 
