@@ -48,6 +48,11 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
             {
                 // this will throw if any expected properties are missing
                 ChartTabCollection tabs = JsonConvert.DeserializeObject<ChartTabCollection>(json);
+                if (tabs == null)
+                {
+                    Log.Error("Failed to load chart tab state");
+                    return false;
+                }
                 // Reset replaces the contents of the existing collection instead of swapping in
                 // the deserialized one, so anything holding the Tabs reference keeps seeing the
                 // live collection.
@@ -65,7 +70,7 @@ namespace BelreVo.Platform.Application.ICS.Application.TDI
                     CreateTab();
                 }
             }
-            catch (JsonSerializationException e)
+            catch (JsonException e)
             {
                 Log.Error("Failed to load chart tab state", e);
                 return false;
