@@ -104,9 +104,14 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
             }
             set
             {
-                // Overwrites only the first slot, so the array must already exist and hold at
-                // least one entry.
-                this.XmlElement.CurrentValue.SetValue(value, 0);
+                // Overwrites only the first slot; with no stored values a single entry is created.
+                var converted = new[] { value }.ToXStrings();
+                if (this.XmlElement.CurrentValue == null || this.XmlElement.CurrentValue.Length == 0)
+                {
+                    this.XmlElement.CurrentValue = converted;
+                    return;
+                }
+                this.XmlElement.CurrentValue.SetValue(converted.First(), 0);
             }
         }
 
