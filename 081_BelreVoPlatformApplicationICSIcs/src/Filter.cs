@@ -193,6 +193,15 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
                 this.Filt.Equals(other.Filt);
         }
 
-        public override int GetHashCode() => base.GetHashCode();
+        public override int GetHashCode()
+        {
+            unchecked
+            {
+                int hash = this.Category.GetHashCode();
+                hash = hash * 31 + (this.Operator?.GetHashCode() ?? 0);
+                hash = hash * 31 + (this.Filt?.GetHashCode() ?? 0);
+                return hash;
+            }
+        }
     }
 }
