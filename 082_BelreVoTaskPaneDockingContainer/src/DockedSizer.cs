@@ -145,6 +145,8 @@ namespace BelreVo.TaskPane.DockingContainer {
 						// Docked right, the bar is on the container's left edge, so dragging right
 						// (positive X) narrows the pane. Example: width 300, X 20 gives 280.
 						newWidth = this.DockMngr.Container.Width - xpos;
+						//keep us from going too small
+						newWidth = newWidth < this.DockMngr.DpiAdjustedMinimumWidth ? this.DockMngr.DpiAdjustedMinimumWidth : newWidth;
 						this.DockMngr.DockedWidth = newWidth;
 						break;
 				}
