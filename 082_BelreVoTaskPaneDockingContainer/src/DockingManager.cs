@@ -191,9 +191,8 @@ namespace BelreVo.TaskPane.DockingContainer {
 			} else {
 				//Load new settings with appropriate defaults
 				Rectangle r = DocumentArea.Rect;
-				_dockSettings = new DockingSettings(SettingsRegistryKey) {
-					FloatLocation = new Point(r.Right - DockedWidth, r.Top)
-				};
+				_dockSettings = new DockingSettings(SettingsRegistryKey);
+				_dockSettings.FloatLocation = new Point(r.Right - DockedWidth, r.Top);
 			}
 
 			// Default to not being visible. Will be displayed when a pane is chosen
@@ -571,6 +570,9 @@ namespace BelreVo.TaskPane.DockingContainer {
 				// The document area moves left by the container width, into the gap left docking
 				// made; its width stays as is.
 				if (_isCurrentlyVisible) MoveDocumentArea(-Container.Width);
+				PositionContainer();
+			} else if (oldDockPos == DockPosition.Right && DockPos == DockPosition.Left) {
+				if (_isCurrentlyVisible) MoveDocumentArea(Container.Width);
 				PositionContainer();
 			} else {
 				// Make sure we save the existing position before updating it
