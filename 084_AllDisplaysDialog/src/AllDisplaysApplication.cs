@@ -27,12 +27,13 @@ namespace AllDisplaysDialog
         {
             // Replaces the placeholder state from CreateRootVisual with the state read from the
             // host.
-            State = new ApplicationState(base.State); 
+            var state = new ApplicationState(base.State);
+            State = state;
 
             // Queued on the dispatcher so the dialog fills after Load returns and not inside it.
             Dispatcher.CurrentDispatcher.BeginInvoke(
                 DispatcherPriority.Normal,
-                new ThreadStart(() => Control.Load(State))
+                new ThreadStart(() => Control.Load(state))
             );
         }
     }
