@@ -1112,9 +1112,9 @@ namespace AllDisplaysDialog
             ComponentNode root = node;
             // A menu with exactly one child is replaced in its parent by that child, at the same
             // index. The loop then repeats on the child, so a chain of single-child menus
-            // collapses to its first node with more than one child, or to a leaf. root.Parent must
-            // be non-null here, so the top node passed in must not have exactly one child.
-            if (root.Children.Count == 1)
+            // collapses to its first node with more than one child, or to a leaf. A node with no
+            // parent is not collapsed; its children are rearranged instead.
+            if (root.Children.Count == 1 && root.Parent != null)
             {
                 while (root.Children.Count == 1)
                 {
