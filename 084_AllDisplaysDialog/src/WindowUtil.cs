@@ -21,8 +21,9 @@ namespace AllDisplaysDialog
 		/// </summary>
 		public static void CenterWindow(UserControl parent, Window child)
 		{
-			Point pointParentBegin = parent.PointToScreen(new Point(0, 0));
-			Point pointParentEnd = parent.PointToScreen(new Point(parent.ActualWidth, parent.ActualHeight));
+			PresentationSource source = PresentationSource.FromVisual(parent);
+			Point pointParentBegin = source.CompositionTarget.TransformFromDevice.Transform(parent.PointToScreen(new Point(0, 0)));
+			Point pointParentEnd = source.CompositionTarget.TransformFromDevice.Transform(parent.PointToScreen(new Point(parent.ActualWidth, parent.ActualHeight)));
 			double parentLeft = pointParentBegin.X;
 			double parentWidth = pointParentEnd.X - pointParentBegin.X;
 			double parentTop = pointParentBegin.Y;
