@@ -130,7 +130,7 @@ namespace BrataRex.FilePicker
                     .Select(token => token.ToObject<FilePickerDriveItemResponse>())
                     .Select(response => new PickedDriveItem(response.Id,
                         response.ParentReference.DriveId,
-                        HttpUtility.UrlDecode(response.WebDavUrl),
+                        response.WebDavUrl == null ? null : Uri.UnescapeDataString(response.WebDavUrl),
                         response.DownloadUrl))
                     .ToList();
             }
