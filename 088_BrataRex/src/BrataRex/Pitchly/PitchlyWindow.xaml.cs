@@ -126,11 +126,13 @@ namespace BrataRex.Pitchly
         {
             base.OnClosed(e);
             PitchlyWindow.OpenedWindow = null;
+            this.Dispatcher.ShutdownStarted -= this.Dispatcher_ShutdownStarted;
+            this._pitchlyBrowserControl?.Dispose();
         }
 
         /// <summary>
-        /// The browser control is disposed when the dispatcher shuts down, not when the window
-        /// closes.
+        /// The browser control is disposed when the window closes, or when the dispatcher shuts
+        /// down while the window is still open.
         /// </summary>
         private void Dispatcher_ShutdownStarted(object sender, EventArgs e)
         {
