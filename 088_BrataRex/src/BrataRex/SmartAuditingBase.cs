@@ -404,7 +404,7 @@ namespace BrataRex
                             var modifiers = e.KeyboardDevice.Modifiers;
                             // Checks whether Tab caused the focus change; focus arriving by mouse
                             // or code is not redirected.
-                            var tabDown = ((byte)e.KeyboardDevice.GetKeyStates(Key.Tab) & (byte)(KeyStates.Down | KeyStates.Toggled)) > 0;
+                            var tabDown = ((byte)e.KeyboardDevice.GetKeyStates(Key.Tab) & (byte)KeyStates.Down) > 0;
                             var shiftDown = ((int)modifiers & (int)ModifierKeys.Shift) > 0;
 
                             if (tabDown)
