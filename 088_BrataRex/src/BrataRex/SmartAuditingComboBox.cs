@@ -52,13 +52,13 @@ namespace BrataRex
             base.OnPropertyChanged(e);
 
             // this allows the control to programmatically decide the position and length of the highlighted selection
-            if (e.Property == SelectionStartProperty)
+            if (e.Property == SelectionStartProperty && UnderlyingTextBox is TextBox startTextBox)
             {
-                UnderlyingTextBox.SelectionStart = (int)e.NewValue;
+                startTextBox.SelectionStart = (int)e.NewValue;
             }
-            if (e.Property == SelectionLengthProperty)
+            if (e.Property == SelectionLengthProperty && UnderlyingTextBox is TextBox lengthTextBox)
             {
-                UnderlyingTextBox.SelectionLength = (int) e.NewValue;
+                lengthTextBox.SelectionLength = (int) e.NewValue;
             }
         }
     }
