@@ -24,6 +24,7 @@ namespace BrataRex.TypeaheadSearch
         private object _selectedResult;
         private string _queryText;
         private bool _isDisposed;
+        private int _searchVersion;
 
         public enum SearchStatus
         {
@@ -81,6 +82,7 @@ namespace BrataRex.TypeaheadSearch
                 return;
             }
 
+            var version = ++this._searchVersion;
             this.IsProgressBarVisible = true;
             this.ActiveSearchStatus = SearchStatus.InProgress;
             try
@@ -119,8 +121,11 @@ namespace BrataRex.TypeaheadSearch
             }
 
             // Reached after every catch as well, so the progress bar hides even when a search was
-            // cancelled or failed.
-            this.IsProgressBarVisible = false;
+            // cancelled or failed, unless a newer search has started since.
+            if (version == this._searchVersion)
+            {
+                this.IsProgressBarVisible = false;
+            }
         }
 
         public ObservableCollection<object> SearchResults
