@@ -448,9 +448,10 @@ namespace EvtaTra.UIControls
 			try
 			{
 				_threadWindowIntPtrs = new EnumThreadWindows(Win.GetCurrentThreadId()).HWnds;
+				nint ownHandle = new WindowInteropHelper(this).Handle;
 				foreach (nint hWnd in _threadWindowIntPtrs)
 				{
-					if (Win.IsWindow(hWnd))
+					if (hWnd != ownHandle && Win.IsWindow(hWnd))
 					{
 						Win.EnableWindow(hWnd, false);
 					}
