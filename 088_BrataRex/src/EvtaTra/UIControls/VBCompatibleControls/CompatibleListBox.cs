@@ -21,12 +21,22 @@ namespace EvtaTra.UIControls.VBCompatibleControls
         private Dictionary<string, int> _textIndexMapping;
         private SelectedCollection _selectedCollection;
 
-        public CompatibleListBox()
+        static CompatibleListBox()
         {
-            // Class handlers apply to every ListBoxItem in the application, and one more is added
-            // each time an instance is built. OnListBoxItemDoubleClicked filters each event down
+            // Class handlers apply to every ListBoxItem in the application; a single one is
+            // registered for the type. OnListBoxItemDoubleClicked filters each event down
             // to items under this list.
-            EventManager.RegisterClassHandler(typeof(ListBoxItem), Control.MouseDoubleClickEvent, new RoutedEventHandler(OnListBoxItemDoubleClicked));
+            EventManager.RegisterClassHandler(typeof(ListBoxItem), Control.MouseDoubleClickEvent, new RoutedEventHandler(OnAnyListBoxItemDoubleClicked));
+        }
+
+        private static void OnAnyListBoxItemDoubleClicked(object sender, RoutedEventArgs e)
+        {
+            ListBoxItem item = sender as ListBoxItem;
+            CompatibleListBox owner = item == null ? null : ItemsControl.ItemsControlFromItemContainer(item) as CompatibleListBox;
+            if (owner != null)
+            {
+                owner.OnListBoxItemDoubleClicked(sender, e);
+            }
         }
 
         public event RoutedEventHandler ListBoxItemDoubleClicked
@@ -193,8 +203,7 @@ namespace EvtaTra.UIControls.VBCompatibleControls
 
             SetDisplayMemberBindingForGridView();
             ArrayVisitor<string> rows = new ArrayVisitor<string>(array);
-            // The first column is used as a key. A repeated key makes Dictionary.Add throw after
-            // the mapping has been partly rebuilt, and then ItemsSource is never set.
+            // The first column is used as a key. A repeated key keeps the index of its first row.
             PreparePrimaryKeyIndexMapping(rows);
             this.ItemsSource = rows;
             _bound2DArray = array;
@@ -221,7 +230,10 @@ namespace EvtaTra.UIControls.VBCompatibleControls
             int index = 0;
             foreach (string[] row in convertedArray)
             {
-                _textIndexMapping.Add(row[0], index);
+                if (!_textIndexMapping.ContainsKey(row[0]))
+                {
+                    _textIndexMapping.Add(row[0], index);
+                }
                 index++;
             }
         }
