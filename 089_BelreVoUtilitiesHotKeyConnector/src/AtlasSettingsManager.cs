@@ -107,9 +107,9 @@ namespace BelreVo.Utilities.HotKeyConnector
 
                 foreach( var setting in DefaultSettings )
                 {
-                    // Plain case-insensitive prefix match on the path as passed in; "X/Ab" also
+                    // Plain case-insensitive prefix match on the path with forward slashes; "X/Ab" also
                     // matches when "X/A" is requested.
-                    if( setting.Name.StartsWith( path, StringComparison.OrdinalIgnoreCase ) )
+                    if( setting.Name.StartsWith( FixPath( path ), StringComparison.OrdinalIgnoreCase ) )
                     {
                         subset.Add( setting );
                     }
