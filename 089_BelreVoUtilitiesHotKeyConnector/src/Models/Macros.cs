@@ -24,9 +24,16 @@ namespace BelreVo.Utilities.HotKeyConnector.Models
         {
             foreach( var macroItem in settings )
             {
-                // Macro's constructor runs before SafeAdd, so a malformed item throws out of this
-                // loop instead of being logged and skipped.
-                SafeAdd( new Macro( macroItem ) );
+                // Macro's constructor runs before SafeAdd, so a malformed item is logged and
+                // skipped here.
+                try
+                {
+                    SafeAdd( new Macro( macroItem ) );
+                }
+                catch( Exception e )
+                {
+                    OfficeLogger.Error( e );
+                }
             }
         }
 
