@@ -33,7 +33,7 @@ namespace BelreVo.Platform.Presentation
 			// With no explicit parent width the full desired width is used; otherwise it is capped
 			// at the parent's actual width. For example, base 20 plus item 80 gives 100, but a
 			// parent that is 90 wide gives 90.
-			Width = double.IsNaN(parent.Width)
+			Width = parent == null || double.IsNaN(parent.Width)
 				? desiredWidth
 				: Math.Min( desiredWidth, parent.ActualWidth );
 		}
