@@ -120,8 +120,8 @@ namespace BelreVo.Platform.Presentation
 
             try
             {
-                // The finally block re-enables the search on every path, including the early
-                // return for non-dataset items.
+                // The finally block re-enables the search on every path, including the path
+                // for non-dataset items.
                 Search.IsEnabled = false;
 
                 // Take the active item and update the editable text part to use it
@@ -129,18 +129,20 @@ namespace BelreVo.Platform.Presentation
                 {
                     // Non-dataset items, such as UnknownTypeaheadItem, leave the text as typed.
                     // The finally still runs, and the event is still raised below.
-                    return;
                 }
-                if (newActiveItem != null
-                    && ItemStringFormatConverter != null)
+                else
                 {
-                    var content = ItemStringFormatConverter.Convert(newActiveItem, null, null, CultureInfo.CurrentCulture) as string;
-                    if (content != null)
+                    if (newActiveItem != null
+                        && ItemStringFormatConverter != null)
                     {
-                        EditableTextBoxPart.Text = content;
+                        var content = ItemStringFormatConverter.Convert(newActiveItem, null, null, CultureInfo.CurrentCulture) as string;
+                        if (content != null)
+                        {
+                            EditableTextBoxPart.Text = content;
+                        }
                     }
+                    EditableTextBoxPart.SelectAll();
                 }
-                EditableTextBoxPart.SelectAll();
             }
             finally
             {
