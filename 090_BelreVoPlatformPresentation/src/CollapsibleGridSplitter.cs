@@ -180,6 +180,8 @@ namespace BelreVo.Platform.Presentation
         private void OnCollapsibleGridSplitterLoaded(object sender, RoutedEventArgs e)
         {
             // Mode stays Auto unless the effective direction resolves to Columns or Rows.
+            // Before the first Loaded a change to IsCollapsed was ignored, so it is applied below.
+            var isFirstLoad = Mode == GridResizeDirection.Auto;
             effectiveDirection = GetEffectiveResizeDirection();
             switch (effectiveDirection)
             {
@@ -223,6 +225,11 @@ namespace BelreVo.Platform.Presentation
                     }
                 }
 
+                if (isFirstLoad && IsCollapsed && IsCorrectCollapseDirection())
+                {
+                    OnCollapsed();
+                }
+
                 // OneWay binding feeds size changes into AssociatedSizeInternal so drags can drive
                 // IsCollapsed; Loaded can fire more than once and replaces the binding each time.
                 CreateBinding("Width", CollapsibleGridSplitter.AssociatedSizeInternalProperty, GetResizeableRowOrColumn() as ColumnDefinition);
@@ -243,6 +250,11 @@ namespace BelreVo.Platform.Presentation
                             SetColumnOrRowNumbers(row - 1, row + 1);
                             break;
                     }
+                }
+
+                if (isFirstLoad && IsCollapsed && IsCorrectCollapseDirection())
+                {
+                    OnCollapsed();
                 }
 
                 CreateBinding("Height", CollapsibleGridSplitter.AssociatedSizeInternalProperty, GetResizeableRowOrColumn() as RowDefinition);
@@ -330,7 +342,11 @@ namespace BelreVo.Platform.Presentation
             var resizeableElement = (T)GetResizeableRowOrColumn();
             var otherElement = (T)GetOtherRowOrColumn();
 
-            resizeableElementExpandedSize = getElementExpandedSize.Invoke(resizeableElement);
+            var currentSize = getElementExpandedSize.Invoke(resizeableElement);
+            if (currentSize.Value != 0)
+            {
+                resizeableElementExpandedSize = currentSize;
+            }
             otherElementExpandedSize = getElementExpandedSize.Invoke(otherElement);
 
             // The other element must be a nonzero star size to take the freed space; Auto or pixel
@@ -369,7 +385,7 @@ namespace BelreVo.Platform.Presentation
         private bool IsCorrectCollapseDirection()
         {
             // Mode is Auto until Loaded has run, so any change to IsCollapsed before that is
-            // ignored.
+            // applied when Loaded runs.
             if (Mode != GridResizeDirection.Auto && CollapsibleAreaDirection != null)
             {
                 if ((Mode == GridResizeDirection.Columns && (CollapsibleAreaDirection == ExpandDirection.Left || CollapsibleAreaDirection == ExpandDirection.Right)) ||
