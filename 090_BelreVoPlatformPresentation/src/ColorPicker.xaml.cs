@@ -15,8 +15,8 @@ namespace BelreVo.Platform.Presentation
         #region Dependency Properties
 
         /// <summary>
-        /// This default collection is one instance shared by every ColorPicker that does not set
-        /// its own list.
+        /// Each ColorPicker that does not set its own list is given a new collection in its
+        /// constructor.
         /// </summary>
         public static readonly DependencyProperty ColorsListProperty =
             DependencyProperty.Register("ColorsList",
@@ -197,6 +197,7 @@ namespace BelreVo.Platform.Presentation
         {
             InitializeComponent();
             _colorDialog.FullOpen = true;
+            SetCurrentValue(ColorsListProperty, new ObservableCollection<Color>());
             // With an empty list this assigns the all-zero default, which OnCurrentColorChanged
             // ignores because its alpha is 0.
             CurrentColor = ColorsList.FirstOrDefault();
