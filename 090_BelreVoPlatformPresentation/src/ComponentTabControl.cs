@@ -272,8 +272,7 @@ namespace BelreVo.Platform.Presentation
             }
 
             // This block runs after the add, remove and move branches for every command. It only
-            // changes results for the four scroll commands, and only when the template supplied a
-            // scroll part.
+            // changes results for the four scroll commands.
             var iScrollInfo = tabControl.PART_IScrollInfo;
             if (iScrollInfo != null)
             {
@@ -344,7 +343,7 @@ namespace BelreVo.Platform.Presentation
                     e.Handled = true;
                 }
             }
-            else
+            else if (e.Command == ScrollTabLeft || e.Command == ScrollTabRight || e.Command == ScrollTabUp || e.Command == ScrollTabDown)
             {
                 e.CanExecute = false;
                 e.Handled = true;
