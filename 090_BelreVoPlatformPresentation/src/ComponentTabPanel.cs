@@ -1479,17 +1479,17 @@ namespace BelreVo.Platform.Presentation
         protected void MakeVisibleAtEnd(FrameworkElement element)
         {
             // Uses the position cached during the last arrange. If the element was not arranged,
-            // this is (-1, -1) before the axis coordinate is replaced.
+            // this is (-1, -1) before the axis coordinate is adjusted.
             Point top = TranslateChildToPanelUsingCachedPoints(element);
             if (IsTabStripHorizontal)
             {
-                // Puts the element's left edge at viewport width minus its width. After negation
-                // this makes its right edge land at the viewport's end.
-                top.X = this._viewport.Width - element.DesiredSize.Width;
+                // Shifts the element's layout position back by viewport width minus its width.
+                // After negation this makes its right edge land at the viewport's end.
+                top.X = top.X - this._offset.X + element.DesiredSize.Width - this._viewport.Width;
             }
             else
             {
-                top.Y = this._viewport.Height - element.DesiredSize.Height;
+                top.Y = top.Y - this._offset.Y + element.DesiredSize.Height - this._viewport.Height;
             }
             MakeVisible(top);
         }
