@@ -8,9 +8,9 @@ namespace BelreVo.Platform.Presentation.Converters
     {
         public override object Convert(object value, Type targetType, object parameter, CultureInfo culture)
         {
-            // A null value is rejected here, so string.IsNullOrEmpty only ever decides emptiness:
-            // "" gives true, "a" gives false.
-            if (!(value is string))
+            // A null value is accepted here, so string.IsNullOrEmpty decides null or emptiness:
+            // null or "" gives true, "a" gives false.
+            if (value != null && !(value is string))
             {
                 throw new ArgumentException("value must be of type string");
             }
