@@ -456,7 +456,7 @@ namespace BelreVo.Platform.Presentation
             // A null focused element also counts, so focus leaving to nowhere still closes the
             // drop-down.
             bool newFocusInPopup = newFocus == null ||
-                (newFocus != null && IsDescendant(this, newFocus as DependencyObject));
+                (newFocus != null && !IsDescendant(this, newFocus as DependencyObject));
 
 
             if ((IsOpen && !IsKeyboardFocusWithin) &&
