@@ -130,6 +130,10 @@ namespace BelreVo.Platform.Presentation
             this.adorner.AdornerTextBox.GotKeyboardFocus += this.AdornerTextBox_GotKeyboardFocus;
             this.timer = new DispatcherTimer();
             this.timer.Tick += this.timer_Tick;
+            if (this.IsExpanded)
+            {
+                this.ExpandTextBox();
+            }
         }
 
         protected override void OnMouseEnter(MouseEventArgs e)
@@ -195,6 +199,12 @@ namespace BelreVo.Platform.Presentation
         private static void IsExpandedPropertyChanged(DependencyObject sender, DependencyPropertyChangedEventArgs args)
         {
             ExpandableTextBox expandableTextBox = sender as ExpandableTextBox;
+            if (expandableTextBox.adorner == null)
+            {
+                // OnInitialized applies the value once the adorner exists.
+                return;
+            }
+
             if ((bool)args.NewValue)
             {
                 expandableTextBox.ExpandTextBox();
