@@ -44,8 +44,8 @@ namespace BelreVo.Platform.Presentation
                 {
                     screenTopLeft = screenRect.TopLeft;
                     // Usable area above the target runs from the screen top to the target top, so
-                    // its height is the target's Top value.
-                    screenHeight = placementTargetRect.Top;
+                    // its height is the target's Top minus the screen's Top.
+                    screenHeight = placementTargetRect.Top - screenRect.Top;
 
                     toolTipOrigin = new Point(
                         (placementTargetRect.Left + placementTargetRect.Right) / 2 - toolTipSize.Width / 2,
@@ -106,7 +106,7 @@ namespace BelreVo.Platform.Presentation
                 if (currentPlacement == PlacementMode.Left)
                 {
                     screenTopLeft = screenRect.TopLeft;
-                    screenWidth = placementTargetRect.Left;
+                    screenWidth = placementTargetRect.Left - screenRect.Left;
 
                     toolTipOrigin = new Point(
                         placementTargetRect.Left - toolTipSize.Width,
