@@ -127,14 +127,12 @@ namespace BelreVo.Platform.Presentation
                         // would fire it twice.
                         if (!link.IsMouseDirectlyOver)
                         {
-                            // With no parent MenuItem the click is not forwarded at all, even when
-                            // closing is turned off.
-                            if (ParentMenuItem == null)
-                                return;
+                            // With no parent MenuItem there is no submenu to close, but the click
+                            // is still forwarded.
 
                             // The submenu is closed before the link runs, so any window the link
                             // opens is not under an open menu.
-                            if (CloseMenuWhenChildIsClicked)
+                            if (CloseMenuWhenChildIsClicked && ParentMenuItem != null)
                                 ParentMenuItem.IsSubmenuOpen = false;
 
                             var peer = new HyperlinkAutomationPeer(link);
