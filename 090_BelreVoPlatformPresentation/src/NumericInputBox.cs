@@ -594,7 +594,7 @@ namespace BelreVo.Platform.Presentation
       // ValueInternal at its last good text.
       if (inputValue < Min || inputValue > Max)
       {
-        SetValue(ValueProperty, inputValue);
+        SetCurrentValue(ValueProperty, inputValue);
         SetValue(_statePropertyKey, NumericInputBoxState.OutOfRange);
         return new ValidationResult(false, null);
       }
@@ -612,25 +612,25 @@ namespace BelreVo.Platform.Presentation
       // Each step is allowed only if Step is non-zero, the current text is within range and the
       // result stays within range. With Min 0, Max 10 and Step 3, text "9" would give 12, so Up is
       // disabled.
-      CommandManager.RegisterClassCommandBinding(typeof(NumericInputBox), new CommandBinding(IncreaseCommand, OnIncreaseCommand, (s, e) => CanExecuteCommand((NumericInputBox)s, e,
+      CommandBindings.Add(new CommandBinding(IncreaseCommand, OnIncreaseCommand, (s, e) => CanExecuteCommand((NumericInputBox)s, e,
                                                                                               inputBox =>
                                                                                               inputBox.Step != decimal.Zero &&
                                                                                               decimal.Parse(inputBox.RawValue) + inputBox.Step <=
                                                                                               inputBox.Max && decimal.Parse(inputBox.RawValue) >= inputBox.Min)));
 
-      CommandManager.RegisterClassCommandBinding(typeof(NumericInputBox), new CommandBinding(ShiftIncreaseCommand, OnShiftIncreaseCommand, (s, e) => CanExecuteCommand((NumericInputBox)s, e,
+      CommandBindings.Add(new CommandBinding(ShiftIncreaseCommand, OnShiftIncreaseCommand, (s, e) => CanExecuteCommand((NumericInputBox)s, e,
                                                                                               inputBox =>
                                                                                               inputBox.ShiftStep != decimal.Zero &&
                                                                                               decimal.Parse(inputBox.RawValue) + inputBox.ShiftStep <=
                                                                                               inputBox.Max && decimal.Parse(inputBox.RawValue) >= inputBox.Min)));
 
-      CommandManager.RegisterClassCommandBinding(typeof(NumericInputBox), new CommandBinding(DecreaseCommand, OnDecreaseCommand, (s, e) => CanExecuteCommand((NumericInputBox)s, e,
+      CommandBindings.Add(new CommandBinding(DecreaseCommand, OnDecreaseCommand, (s, e) => CanExecuteCommand((NumericInputBox)s, e,
                                                                                               inputBox =>
                                                                                               inputBox.Step != decimal.Zero &&
                                                                                               decimal.Parse(inputBox.RawValue) - inputBox.Step >=
                                                                                               inputBox.Min && decimal.Parse(inputBox.RawValue) <= inputBox.Max)));
 
-      CommandManager.RegisterClassCommandBinding(typeof(NumericInputBox), new CommandBinding(ShiftDecreaseCommand, OnShiftDecreaseCommand, (s, e) => CanExecuteCommand((NumericInputBox)s, e,
+      CommandBindings.Add(new CommandBinding(ShiftDecreaseCommand, OnShiftDecreaseCommand, (s, e) => CanExecuteCommand((NumericInputBox)s, e,
                                                                                               inputBox =>
                                                                                               inputBox.ShiftStep != decimal.Zero &&
                                                                                               decimal.Parse(inputBox.RawValue) - inputBox.ShiftStep >=
