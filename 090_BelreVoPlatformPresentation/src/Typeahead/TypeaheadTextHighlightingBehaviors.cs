@@ -91,6 +91,7 @@ namespace BelreVo.Platform.Presentation.Typeahead
 
             var inlines = new List<Inline>();
 
+            if (GetSearchPattern(textBlock) == null) return;
             //For some reason we end up with "results-highlight\nresults-highlight" when highlighting search terms that start with a number if we don't escape them
             string searchPattern = Regex.Escape(GetSearchPattern(textBlock));
 
