@@ -253,7 +253,7 @@ namespace BelreVo.Platform.Presentation
                                 && source.Items.Count > 1
                                 && source.ArrowKeysOpen)
                             {
-                                isDropDownOpen = true;
+                                source.IsDropDownOpen = true;
                             }
 
                             // Resetting to -1 first forces a selection change even when the index
@@ -273,7 +273,7 @@ namespace BelreVo.Platform.Presentation
                                 && source.Items.Count > 1
                                 && source.ArrowKeysOpen)
                             {
-                                isDropDownOpen = true;
+                                source.IsDropDownOpen = true;
                             }
 
                             // Up selects the last item; -1 first forces the selection-change
