@@ -118,12 +118,16 @@ namespace BelreVo.Platform.Presentation
         }
 
         /// <summary>
-        /// Uses the screen's pixel bounds directly as WPF units, with no DPI conversion.
+        /// Converts the screen's pixel bounds to WPF units when a presentation source is available.
         /// </summary>
         private static void CenterOnScreen(Window window, Screen screenToCenterOn)
         {
-            double left = (screenToCenterOn.Bounds.Left + screenToCenterOn.Bounds.Right) / 2d - window.ActualWidth / 2d;
-            double top = (screenToCenterOn.Bounds.Top + screenToCenterOn.Bounds.Bottom) / 2d - window.ActualHeight / 2d;
+            Point topLeft = ScreenPixelsToWpfPoint(window, new Point(screenToCenterOn.Bounds.Left, screenToCenterOn.Bounds.Top))
+                ?? new Point(screenToCenterOn.Bounds.Left, screenToCenterOn.Bounds.Top);
+            Point bottomRight = ScreenPixelsToWpfPoint(window, new Point(screenToCenterOn.Bounds.Right, screenToCenterOn.Bounds.Bottom))
+                ?? new Point(screenToCenterOn.Bounds.Right, screenToCenterOn.Bounds.Bottom);
+            double left = (topLeft.X + bottomRight.X) / 2d - window.ActualWidth / 2d;
+            double top = (topLeft.Y + bottomRight.Y) / 2d - window.ActualHeight / 2d;
             window.Top = top;
             window.Left = left;
         }
