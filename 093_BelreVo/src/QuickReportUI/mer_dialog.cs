@@ -297,8 +297,9 @@ namespace QuickReportUI
         public object ConvertBack(object value, Type targetType,
             object parameter, System.Globalization.CultureInfo culture)
         {
-            // Returns the parameter whatever the checked state, so it suits radio-style bindings
-            // where only a checked control writes back.
+            // Only a control that stands for the parameter (checked, or unchecked when Inverse)
+            // writes it back; the other controls leave the value as it is.
+            if (!(value is bool) || (bool)value == Inverse) return Binding.DoNothing;
             return parameter as ExcelOutput?;
         }
     }

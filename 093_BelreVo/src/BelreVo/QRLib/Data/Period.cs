@@ -377,7 +377,7 @@ namespace BelreVo.QRLib.Data
 
         public object ConvertBack(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
-            return parameter as PeriodType?;
+            return (value as bool?) == true ? (object)(parameter as PeriodType?) : Binding.DoNothing;
         }
     }
 
@@ -396,7 +396,7 @@ namespace BelreVo.QRLib.Data
         public object ConvertBack(object value, Type targetType,
           object parameter, System.Globalization.CultureInfo culture)
         {
-            return parameter as PeriodSlice?;
+            return (value as bool?) == true ? (object)(parameter as PeriodSlice?) : Binding.DoNothing;
         }
     }
 
