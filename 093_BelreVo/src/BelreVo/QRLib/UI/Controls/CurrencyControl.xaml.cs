@@ -159,7 +159,12 @@ namespace BelreVo.QRLib.UI.Controls
             {
                 return;
             }
-            ((CurrencyControl)obj).SelectedItem = ((CurrencyControl)obj).LsCurrency.First(c => c.id == currency.id);
+            Identifier match = ((CurrencyControl)obj).LsCurrency.FirstOrDefault(c => c.id == currency.id);
+            if (match == null)
+            {
+                return;
+            }
+            ((CurrencyControl)obj).SelectedItem = match;
         }
 
         #endregion
