@@ -176,19 +176,19 @@ namespace BelreVo.QRLib.UI.Controls
             };
             this.controller.FormulaArgumentsLoaded += (object o, EventArgs e) =>
             {
-                if (this.functionEventHandlerAMF != null)
-                {
-                    // stop the timer
-                    functionTimerAMF.Enabled = false;
-                    this.functionEventHandlerAMF(o, e);
-                    this.functionEventHandlerAMF = null; // one time processing
-                }
                 if (this.functionEventHandlerOOC != null)
                 {
                     // stop the timer
                     functionTimerOOC.Enabled = false;
                     this.functionEventHandlerOOC(o, e);
                     this.functionEventHandlerOOC = null; // one time processing
+                }
+                if (this.functionEventHandlerAMF != null)
+                {
+                    // stop the timer
+                    functionTimerAMF.Enabled = false;
+                    this.functionEventHandlerAMF(o, e);
+                    this.functionEventHandlerAMF = null; // one time processing
                 }
             };
 
@@ -433,6 +433,10 @@ namespace BelreVo.QRLib.UI.Controls
             // false so it cannot defer again.
             if (calledFromButton && (ls_formula[0].FqlCodes[0].Arguments.Count == 0 && ls_formula[0].FullOutput.IndexOf('(') != -1))
             {
+                if (functionTimerAMF != null)
+                {
+                    functionTimerAMF.Enabled = false;
+                }
                 functionTimerAMF = null;
                 functionTimerAMF = new System.Timers.Timer(2500);
                 // Hook up the Elapsed event for the timer. 
@@ -495,6 +499,10 @@ namespace BelreVo.QRLib.UI.Controls
             // retry once without deferring.
             if (calledFromButton && (ls_formula[0].FqlCodes[0].Arguments.Count == 0 && ls_formula[0].FullOutput.IndexOf('(') != -1))
             {
+                if (functionTimerAMF != null)
+                {
+                    functionTimerAMF.Enabled = false;
+                }
                 functionTimerAMF = null;
                 functionTimerAMF = new System.Timers.Timer(2500);
                 // Hook up the Elapsed event for the timer. 
