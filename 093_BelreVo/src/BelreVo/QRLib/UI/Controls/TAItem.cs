@@ -329,9 +329,9 @@ namespace BelreVo.QRLib.UI.Controls
             set
             {
                 this._taitem = value;
-                // The change is raised as "taitem" in lower case, while the property is named
-                // TAItem, so a binding on TAItem is not notified by this setter.
-                OnPropertyChanged("taitem");
+                // The change is raised under the property name TAItem, so a binding on TAItem is
+                // notified by this setter.
+                OnPropertyChanged("TAItem");
             }
         }
         System.Collections.ObjectModel.ObservableCollection<TAItem> _lsTAItem = new System.Collections.ObjectModel.ObservableCollection<TAItem>();
