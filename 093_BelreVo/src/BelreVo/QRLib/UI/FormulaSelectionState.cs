@@ -339,7 +339,7 @@ namespace BelreVo.QRLib.UI
             } else if (state.ls_formulaState == ls_formulaState) {
                 return true;
             }
-            return ls_formulaState.SequenceEqual(state.ls_formulaState);
+            return ls_formulaState != null && state.ls_formulaState != null && ls_formulaState.SequenceEqual(state.ls_formulaState);
         }
 
         public Metadata metadata { get; set; }
