@@ -290,10 +290,8 @@ namespace QuickReportUI
             string sTo = ls[ls.Count - 1].period;
 
             {
-               // The cache is trusted when both ends of the range are present; any period inside
-               // the range that is missing from the cache would throw on .enddate.
-               if (null != lsCache.Find(delegate(TString tsF) { return tsF.period == sFrom; })
-                && null != lsCache.Find(delegate(TString tsF) { return tsF.period == sTo; }))
+               // The cache is trusted only when every period of the range is present.
+               if (ls.TrueForAll(delegate(TString tsL) { return null != lsCache.Find(delegate(TString tsF) { return tsF.period == tsL.period; }); }))
                {
                   foreach (TString ts in ls)
                      ts.enddate = lsCache.Find(delegate(TString tsF) { return tsF.period == ts.period; }).enddate;
