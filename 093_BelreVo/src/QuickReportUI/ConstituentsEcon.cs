@@ -29,6 +29,8 @@ namespace QuickReportUI
             return null;
 
          Newtonsoft.Json.Linq.JToken tok_value = resultRemote.parsedJson.SelectToken("result[0].value", false);
+         if (tok_value == null)
+            return null;
          // The value token must be a JSON string holding the serialized options; a missing token
          // gives null, and properties left at their defaults are skipped when reading.
          return Newtonsoft.Json.JsonConvert.DeserializeObject<AllOptEconRpt>((string)tok_value, new JsonSerializerSettings { DefaultValueHandling = DefaultValueHandling.Ignore });
