@@ -339,7 +339,7 @@ namespace QuickReportUI
                 warningTimer.Elapsed += (object o, ElapsedEventArgs e) =>
                 {
                     popupWarningOpen = false;
-                    warningTimer.Enabled = false;
+                    ((System.Timers.Timer)o).Dispose();
                 };
                 warningTimer.Enabled = true;
             }

@@ -424,7 +424,7 @@ namespace QuickReportUI
                 warningTimer.Elapsed += (object o, System.Timers.ElapsedEventArgs e) =>
                 {
                     popupWarningOpen = false; //Set it to false hide the warning/info popup
-                    warningTimer.Enabled = false; 
+                    ((System.Timers.Timer)o).Dispose();
                 };
                 warningTimer.Enabled = true;
             }
