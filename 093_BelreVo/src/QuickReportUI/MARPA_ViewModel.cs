@@ -198,6 +198,8 @@ namespace QuickReportUI
         {
             _lsXReportPAVisible.Remove(xreportPADel);
             _lsXReportPADeleted.Add(xreportPADel);
+            if (xreportToEdit == xreportPADel)
+                xreportToEdit = null;
         }
 
         public void EditXReport(MARPA_dialog marpa_dialog, XReportPA xreportPAEdit)
