@@ -109,6 +109,7 @@ namespace QuickReportUI
         {
             // Checking a bound control writes back the mode it stands for. The binding never
             // reverts to an earlier mode.
+            if (!(value is bool) || (bool)value == Inverse) return Binding.DoNothing;
             return parameter as eChartMode?;
         }
     }
@@ -158,6 +159,7 @@ namespace QuickReportUI
 
         public object ConvertBack(object value, System.Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
+            if (!(value is bool) || !(bool)value) return Binding.DoNothing;
             return parameter as eFQLMode?;
         }
     }
