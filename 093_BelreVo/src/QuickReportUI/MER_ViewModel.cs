@@ -69,7 +69,7 @@ namespace QuickReportUI
 
 			// Leaving eEqualFDS removes the ticker column before the formulas are converted, so
 			// the conversion never sees it.
-			if (oldMode == eFQLMode.eEqualFDS)
+			if (oldMode == eFQLMode.eEqualFDS && newMode != eFQLMode.eEqualFDS)
 			{
 				LsColumns.Remove(QuickReportUI.OptMinibase.tickerColumn);
 				RefreshLsColumns();
@@ -438,7 +438,7 @@ namespace QuickReportUI
 			}
 
 			//update position of basedon item with new id
-			if (basedOnColPos > 0)
+			if (basedOnColPos >= 0)
 				LsIdentifiers[basedOnColPos] = new MERIdentifier(idRef, true);
 			
 			// New members go in one after another just after the last kept ordinary line; prevPos
