@@ -153,6 +153,7 @@ namespace QuickReportUI
                             NotifyPropertyChanged("basedOnIsEnabled");
                             break;
                         case "type":
+                            NotifyPropertyChanged("basedOnIsEnabled");
                             break;
                         default:
                             return;
