@@ -271,8 +271,8 @@ namespace QuickReportUI
 
             LsLines.Clear();
 
-            // IPO has no start date, so only blank rows are shown.
-            if (settings.periodSlice == PeriodSlice.eIPO)
+            // With no start date (as for IPO), only blank rows are shown.
+            if (settings.periodSlice == PeriodSlice.eIPO || settings.dateMin == null)
             {
                 for (int i = 0; i < LinesCountMin(); i++)
                     LsLines.Add(new PeriodString { label = "" });
@@ -281,8 +281,8 @@ namespace QuickReportUI
 
             DateSlice dateSlice = settings.dateSlice;
 
-            // Casts a nullable value, so dateMin must be set here; that holds for every period
-            // slice except IPO.
+            // Casts a nullable value; the check above has already returned when dateMin is not
+            // set.
             DateTime dt = (DateTime)settings.dateMin;
 
             // Moves the first row back to a period end. For example, with the monthly frequency a
@@ -339,10 +339,10 @@ namespace QuickReportUI
                         }
                         break;
                     case DateSlice.Type.Month:
-                        date = date.AddMonths(1);
+                        date = DateHelper.EndOfMonth(date.AddMonths(1));
                         break;
                     case DateSlice.Type.Quarter:
-                        date = date.AddMonths(3);
+                        date = DateHelper.EndOfMonth(date.AddMonths(3));
                         break;
                     case DateSlice.Type.Year:
                         date = date.AddYears(1);
@@ -350,9 +350,9 @@ namespace QuickReportUI
                 }
             }
 
-            // Makes sure dateMax is always the last row, even when the stepping overshoots it.
-            // This assumes the loop added at least one date.
-            if (datesList[datesList.Count - 1].label != ((DateTime)settings.dateMax).ToString(frm))
+            // Makes sure dateMax is always the last row, even when the stepping overshoots it
+            // or the loop added no date.
+            if (datesList.Count == 0 || datesList[datesList.Count - 1].label != ((DateTime)settings.dateMax).ToString(frm))
                 datesList.Add(new PeriodString { label = ((DateTime)settings.dateMax).ToString(frm) });
 
             // Reversed only after the dateMax row is appended, so that date ends up first when the
