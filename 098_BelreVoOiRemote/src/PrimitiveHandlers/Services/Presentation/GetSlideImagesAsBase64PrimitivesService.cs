@@ -67,7 +67,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Presentation
 				return SingleErrorResult("MissingActiveSlide", "No active slide.");
 			}
 
-			var presentation = _presentationByRefLocator.FindByRefOrActive(options?.PresentationRef);
+			var presentation = _presentationByRefLocator.FindByRefOrActive(
+				requestedSlideIds != null ? options?.PresentationRef : null);
 			var slideSelection = requestedSlideIds != null
 				? _slideSelector.FindSlideRangeByIds(presentation, requestedSlideIds)
 				: new Utilities.Office.PowerPoint.Models.SlideRangeLookupResult(
