@@ -60,9 +60,18 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Spreadsheet
                     foreach (dynamic s in copy.Sheets.Cast<object>().Where(s => !options.SheetNames.Contains((string)((dynamic)s).Name)).ToList())
                     {
                         // Hidden sheets are made visible before deletion.
-                        if (IsSheetVisible(s) != XlSheetVisibility.xlSheetVisible)
+                        // Chart and other non-worksheet sheets are handled through late binding.
+                        var ws = (object)s as Worksheet;
+                        if (ws == null)
                         {
-                            SetSheetVisible(s);
+                            if ((XlSheetVisibility)s.Visible != XlSheetVisibility.xlSheetVisible)
+                            {
+                                s.Visible = XlSheetVisibility.xlSheetVisible;
+                            }
+                        }
+                        else if (IsSheetVisible(ws) != XlSheetVisibility.xlSheetVisible)
+                        {
+                            SetSheetVisible(ws);
                         }
                         DeleteSheet(s);
                     }
@@ -126,7 +135,7 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Spreadsheet
         /// <param name="sheet"> The worksheet to be deleted</param>
         protected virtual void DeleteSheet(object sheet)
         {
-            ((Worksheet)sheet).Delete();
+            if (sheet is Worksheet worksheet) worksheet.Delete(); else ((dynamic)sheet).Delete();
         }
         /// <summary>
         /// Save the workbook
