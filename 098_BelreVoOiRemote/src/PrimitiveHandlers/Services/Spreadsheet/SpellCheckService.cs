@@ -415,6 +415,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Spreadsheet
                         // Numbers, dates and booleans are not strings and are skipped.
                         var text = cells[r, c] as string;
                         if (string.IsNullOrWhiteSpace(text)) continue;
+                        // Formula results are not rewritten, so the formula keeps recalculating.
+                        if ((bool)usedRange.Cells[r - rowStart + 1, c - colStart + 1].HasFormula) continue;
 
                         // Array indexes are turned into sheet coordinates relative to the used
                         // range's top-left cell.
@@ -432,6 +434,7 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Spreadsheet
             else if (value is string single)
             {
                 if (string.IsNullOrWhiteSpace(single)) return;
+                if ((bool)usedRange.HasFormula) return;
                 var cellRef = GetCellAddress(firstRow, firstCol);
                 ProcessText(single, worksheet.Name, cellRef, context, out var corrected);
                 if (!string.Equals(corrected, single, StringComparison.Ordinal))
