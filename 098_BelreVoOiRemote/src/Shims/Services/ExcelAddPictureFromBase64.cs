@@ -77,7 +77,7 @@ public partial class ExcelAddPictureFromBase64 : IExcelAddPictureFromBase64
             Shape picture = worksheet.Shapes.AddPicture(
                 tempFilePath,
                 MsoTriState.msoFalse,
-                MsoTriState.msoCTrue,
+                MsoTriState.msoTrue,
                 left,
                 top,
                 options.Width,

@@ -121,7 +121,7 @@ public partial class PresentationAddPictureFromBase64 : IPresentationAddPictureF
             Shape picture = slide.Shapes.AddPicture(
                 tempFilePath,
                 MsoTriState.msoFalse,
-                MsoTriState.msoCTrue,
+                MsoTriState.msoTrue,
                 options.Left,
                 options.Top,
                 options.Width ?? -1,
