@@ -652,7 +652,7 @@ namespace SyneTia.BenchmarkMenu
             m_mapLMICode["GLB_FTSE_GLOBAL_AC"] = $"VAR EXCH=P_EXCHANGE_NUM_TO_LOCAL_INDEX_MAP({EXCH});" +
                                                  $"IF(EXCH==\"SP50\",\"SP50-SPX\",EXCH){AT_SIGN}\"GEISAC00\"";
             m_mapLMICode["GLB_FTSE_GLOBAL_SC"] = $"VAR EXCH=P_EXCHANGE_NUM_TO_LOCAL_INDEX_MAP({EXCH});" +
-                                                 $"IF(EXCH==\"SP50\",\"SP50-SPX\",EXCH){AT_SIGN}\"GEISAC00\"";
+                                                 $"IF(EXCH==\"SP50\",\"SP50-SPX\",EXCH){AT_SIGN}\"GEISSC00\"";
             // A constant code, unlike the other FTSE entries, which map the exchange first.
             m_mapLMICode["GLB_FTSE_NAREIT"] = "\"FNCOXXXX\"";
             m_mapLMICode["GLB_DJGI"] = $"VAR EXCH=P_EXCHANGE_NUM_TO_LOCAL_INDEX_MAP({EXCH});" +
