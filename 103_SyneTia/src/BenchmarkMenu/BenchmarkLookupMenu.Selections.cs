@@ -450,13 +450,11 @@ namespace SyneTia.BenchmarkMenu
 				Mouse.OverrideCursor = Cursors.Wait;
 
 				Dictionary<string, List<string>> newlyComputedSelections = new Dictionary<string, List<string>>();
-				// One list is shared by every recalculated item, so each successful item appends
-				// to it and all entries in newlyComputedSelections point at the same accumulated
-				// list.
-				List<string> appIds = new List<string>();
-
+				// Each recalculated item gets its own list, so every entry in
+				// newlyComputedSelections holds only that item's results.
 				foreach (string item in m_setCurrMenuSelections)
 				{
+					List<string> appIds = new List<string>();
 					// Identifier lookup results come from a dialog, not a formula, so they cannot
 					// be recomputed here and are left out of the recalculation.
 					if ("ID_BENCHMARK_LOOKUP" != item && CalculateMenuSelection(item, ref appIds))
@@ -642,28 +640,29 @@ namespace SyneTia.BenchmarkMenu
 						Mouse.OverrideCursor = Cursors.Wait;
 
 						List<string> vectResults = new List<string>();
+						List<string> vectStored;
 						// clicking the same item again should toggle a deselection, current selections > vectAppId size tells you the returned vector is saved to multiple menu items
 						if (m_setCurrMenuSelections.Contains(selection) &&
-							m_mapMenuItemToCurrResults.TryGetValue(selection, out vectResults) && m_bmarkMenuParams.m_bMultiSelect )
+							m_mapMenuItemToCurrResults.TryGetValue(selection, out vectStored) && m_bmarkMenuParams.m_bMultiSelect )
 						{
+							vectResults = vectStored;
 							// check for other menu items share the current results
 							List<string> affectedMenuItems = new List<string>();
 							foreach (string sM in m_setCurrMenuSelections)
 							{
 								List<string> vectClrResults;
 								// Lists are compared by reference, so this only matches menu items
-								// whose results are the very same list instance, such as items
-								// filled from one shared list during recalculation, not items with
+								// whose results are the very same list instance, not items with
 								// equal contents.
 								if (m_mapMenuItemToCurrResults.TryGetValue(sM, out vectClrResults) && vectClrResults == vectResults)
 									affectedMenuItems.Add(sM);
 							}
 
 							m_mapMenuItemToPrevResults[selection] = m_mapMenuItemToCurrResults[selection];
-							// The same list instance was just stored as the previous results, so
-							// clearing it also empties those previous results and the vector later
-							// passed to FireOnMenuItemRemove.
-							m_mapMenuItemToCurrResults[selection].Clear();
+							// The old list instance is kept as the previous results, so a new empty
+							// list replaces the current results and the vector later passed to
+							// FireOnMenuItemRemove stays intact.
+							m_mapMenuItemToCurrResults[selection] = new List<string>();
 							int cnt = affectedMenuItems.Count;
 							for (int i=0; i<cnt; ++i)
 								ClearMenuSelection(affectedMenuItems[i]);
