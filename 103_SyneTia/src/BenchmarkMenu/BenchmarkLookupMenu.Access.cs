@@ -81,7 +81,10 @@ namespace SyneTia.BenchmarkMenu
             }
 
             // Debt only
-            m_menu.Add(m_utils.CreateMenuItem("Screen for IDs...", CreateEventHandler("ID_BMARK_UNIV_LOOKUP_DEBT"), "ID_BMARK_UNIV_LOOKUP_DEBT"));
+            if (hasDebt)
+            {
+                m_menu.Add(m_utils.CreateMenuItem("Screen for IDs...", CreateEventHandler("ID_BMARK_UNIV_LOOKUP_DEBT"), "ID_BMARK_UNIV_LOOKUP_DEBT"));
+            }
         }
 
         /// <summary>
