@@ -322,7 +322,7 @@ namespace SyneTia.BenchmarkMenu
                     // clear PAEE results and selection if there are no results or for those menu selections that are NOT currently selected in, 
                     // but DID have results from the last run
                     if (m_mapMenuItemToCurrResults[selection].Count == 0 ||
-                        !m_setCurrMenuSelections.Contains(m_mapMenuItemToCurrResults[selection][0]))
+                        !selections.Contains(m_mapMenuItemToCurrResults[selection][0]))
                     {
                         ClearMenuSelection(selection);
                     }
