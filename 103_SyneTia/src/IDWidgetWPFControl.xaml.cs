@@ -461,6 +461,7 @@ namespace SyneTia
                         if (m_clientParams.m_maxIds > -1 && (m_itemOrganizer.GetCount() + retAddIdents.Count) > m_clientParams.m_maxIds)
                         {
                             maxIdsError = "The maximum number of IDs have been added. No more can be added. This operation may not have fully succeeded";
+                            retAddIdents.Remove(idInfoBasic.m_output);
                             break;
                         }
 
@@ -1122,10 +1123,8 @@ namespace SyneTia
                     break;
 
                 case "SET_MULTI_IDS_MENU_ITEM_STATE":
-                    m_argMap.TryGetValue("SET_MULTI_IDS_MENU_ITEM_STATE", out string existingState);
-                    // Multiple-ID mode turns on only if the stored argument was already TRUE and
-                    // the new value is TRUE. The menu check mark follows the new value alone.
-                    m_bReturnAllIdents = (existingState == "TRUE" && splittedParams[1] == "TRUE" ? true : false);
+                    // Multiple-ID mode and the menu check mark both follow the new value.
+                    m_bReturnAllIdents = splittedParams[1] == "TRUE";
                     if (m_multipleIdsMenuItem == null)
                     {
                         m_multipleIdsMenuItem = new System.Windows.Controls.MenuItem();
@@ -1486,13 +1485,12 @@ namespace SyneTia
 
         public void LaunchIdentifierLookup(System.Action<List<string>> callback, Dictionary<string, string> args)
         {
-            // The dialog is created on every call, even when a running lookup makes the method
-            // return next.
-            m_identLookupDialog = new IdentifierLookupDlg(GetBelreVoAPI(true));
-
             // Only one lookup runs at a time; a second request while it runs is ignored.
             if (m_ilTask != null && m_ilTask.Status == TaskStatus.Running)
                 return;
+
+            // The dialog is created for each lookup that starts.
+            m_identLookupDialog = new IdentifierLookupDlg(GetBelreVoAPI(true));
 
             if (Environment.Is64BitProcess)
                 Utils.AllowSetForegroundWindow();
@@ -1585,12 +1583,8 @@ namespace SyneTia
                 m_bFireEventEnabled = false;
                 RemoveIdents(vectToBeRemoved.Union(toBeRemoved).ToList(), true);
 
-                System.Action<List<string>> postProcess = (postIdents) =>
+                System.Action finish = () =>
                 {
-                    m_benchmarkLookupMenu.UpdateMenuSelections(postIdents);
-                };
-                var filteredResults = Utils.GetFilteredResults(results.Except(commonInitSubset).ToList());
-                    AddIdentsImpl(filteredResults, postProcess);
                     m_itemOrganizer.GetAllIdentsInOrder(out List<string> vectAllItems);
                     // The selected item is checked only when something new came in, because in
                     // single-check mode AddIdentsInsert has already checked the last added ident.
@@ -1601,6 +1595,24 @@ namespace SyneTia
                     m_bFireEventEnabled = true;
 
                     FireIdentifierChangedWrapper(vectAllItems);
+                };
+                // In async mode the final steps run once the idents have been inserted.
+                bool deferred = false;
+                System.Action<List<string>> postProcess = (postIdents) =>
+                {
+                    m_benchmarkLookupMenu.UpdateMenuSelections(postIdents);
+                    if (deferred)
+                    {
+                        finish();
+                    }
+                };
+                var filteredResults = Utils.GetFilteredResults(results.Except(commonInitSubset).ToList());
+                    deferred = AddIdentsImpl(filteredResults, postProcess) &&
+                               m_argMap.ContainsKey("RESOLVE_ASYNC") && m_argMap["RESOLVE_ASYNC"] == "TRUE";
+                    if (!deferred)
+                    {
+                        finish();
+                    }
                 }
         }
 
@@ -1835,10 +1847,9 @@ namespace SyneTia
                 {
                     if (firstDelete > -1)
                     {
-                        // Items of the new menu result from index firstDelete onward are appended,
-                        // so firstDelete is used both as a position in the current list and as a
-                        // start index in the menu result.
-                        finalVect.AddRange(menuItems[menuKey].GetRange(firstDelete, menuItems[menuKey].Count - firstDelete));
+                        // The new menu result is inserted at firstDelete, the earliest position
+                        // blanked in the current list.
+                        finalVect.InsertRange(firstDelete, menuItems[menuKey]);
                     }
                     else
                     {
