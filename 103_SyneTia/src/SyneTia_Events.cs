@@ -488,7 +488,7 @@ namespace SyneTia
                 foreach (var categoryItem in category.Items) //For each item in the items
                 {
                     //If we found the item that has requested to be deleted
-                    if (idents.Contains(categoryItem.Name))
+                    if (idents.Contains(categoryItem.Symbol))
                     {
                         bool selected = categoryItem.IsChecked;
                         //Removed the item from the category list
