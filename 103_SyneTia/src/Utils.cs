@@ -219,12 +219,12 @@ namespace SyneTia
                     // The class label comes from the type, not from the raw category. This lets
                     // "mil" and "equity" both report "Public Companies".
                     ret.m_basicIdInfo.m_class = m_dictTypeToCategory[ itemType ];
-                    // The description delegate is called up to twice. Taking element [1] keeps the
-                    // text after the first tab; for example "A\tB\tC" gives "B".
+                    // The description delegate is called up to twice. Taking element [0] keeps the
+                    // text before the first tab; for example "A\tB\tC" gives "A".
                     if( m_dictTypeToDescription[itemType](typeaheadDataSetItem).Contains( "\t" ) )
                     {
                         // Some types have translation/other information appended after tab.  Strip it off.
-                        ret.m_basicIdInfo.m_name = m_dictTypeToDescription[itemType](typeaheadDataSetItem).Split('\t')[1];
+                        ret.m_basicIdInfo.m_name = m_dictTypeToDescription[itemType](typeaheadDataSetItem).Split('\t')[0];
                     }
                     else
                     {
