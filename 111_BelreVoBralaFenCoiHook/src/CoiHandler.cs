@@ -106,8 +106,8 @@ namespace BelreVo.BralaFen.CoiHook
             // thrown before any window is created.
             var onStartup = ParseValueFromObject<bool>(ExtractFromCoiEvent(coiEvent, "OnStartup"));
 
-            // The window is created once and reused; later LoadApp events only retry the load,
-            // which itself does nothing once loaded or loading.
+            // The window is created once and reused until a disconnect; later LoadApp events only
+            // retry the load, which itself does nothing once loaded or loading.
             if (_autocompleteWindow == null)
             {
                 if (onStartup)
@@ -205,6 +205,7 @@ namespace BelreVo.BralaFen.CoiHook
             _autocompleteWindow.Close();
             _autocompleteWindow.WebAppLoadFailed -= OnWebAppLoadFailed;
             _autocompleteWindow.WebAppLoadCancelled -= OnWebAppLoadCancelled;
+            _autocompleteWindow = null;
         }
 
         /// <summary>
