@@ -1,5 +1,6 @@
 using BelreVo.Utilities.Atlas;
 using System;
+using System.Globalization;
 
 namespace BelreVo.BralaFen.CoiHook
 {
@@ -15,17 +16,17 @@ namespace BelreVo.BralaFen.CoiHook
         public WindowResizeData(Array resizeArguments)
         {
             ValidateArguments(resizeArguments);
-            var heightInString = resizeArguments.GetValue(0).ToString();
-            var widthInString = resizeArguments.GetValue(1).ToString();
+            var heightInString = Convert.ToString(resizeArguments.GetValue(0), CultureInfo.InvariantCulture);
+            var widthInString = Convert.ToString(resizeArguments.GetValue(1), CultureInfo.InvariantCulture);
 
-            // double.TryParse uses the current culture, so the decimal separator the page sends
-            // has to match it.
-            if (!double.TryParse(heightInString, out Height))
+            // The page's sizes, text or numbers, are turned to text and parsed with the invariant
+            // culture, so the decimal separator is a dot whatever the host's culture.
+            if (!double.TryParse(heightInString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out Height))
             {
                 throw new InvalidBrowserDataException($"Unable to parse {heightInString} to double for the new Height of the window");
             }
 
-            if (!double.TryParse(widthInString, out Width))
+            if (!double.TryParse(widthInString, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out Width))
             {
                 throw new InvalidBrowserDataException($"Unable to parse {widthInString} to double for the new Width of the window");
             }
