@@ -133,16 +133,16 @@ namespace DMUtilities
 
             try
             {
-                // The AddRef is balanced by the release below. A result of zero means the RCW had
-                // no other references. The IUnknown pointer from GetIUnknownForObject also carries
-                // a reference that is never released here.
-                Marshal.AddRef(Marshal.GetIUnknownForObject(obj));
+                // A result of zero means the RCW had no other references. The reference carried by
+                // the IUnknown pointer from GetIUnknownForObject is released straight away.
+                IntPtr unknown = Marshal.GetIUnknownForObject(obj);
+                Marshal.Release(unknown);
                 // ReSharper disable once SuspiciousTypeConversion.Global
                 return Marshal.ReleaseComObject(obj) == 0;
             }
             catch (Exception ex)
             {
-                // If Marshal.AddRef errors, we definitely do not have a live RCW
+                // If Marshal.GetIUnknownForObject errors, we definitely do not have a live RCW
                 Logger.LogDebug("Failed to check Rcw status", ex);
                 return false;
             }
