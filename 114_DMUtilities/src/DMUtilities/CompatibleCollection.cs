@@ -49,7 +49,7 @@ namespace DMUtilities
         public IEnumerator GetEnumerator()
         {
 
-            return _items.Values.GetEnumerator();
+            return _list.GetEnumerator();
         }
 
         public Object Item(ref object index)
