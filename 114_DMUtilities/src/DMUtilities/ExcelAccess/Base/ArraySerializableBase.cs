@@ -45,9 +45,11 @@ namespace DMUtilities.ExcelAccess.Base
         public Array ToVariantArray()
         {
             var propertyDic = GetArraySerializableProperties();
-            // The array length equals the number of tagged properties, and each property is
+            // The array length is one past the highest tagged index, and each property is
             // written at its own index.
-            var array = new object[propertyDic.Keys.Count];
+            var length = 0;
+            foreach (var key in propertyDic.Keys) length = Math.Max(length, key + 1);
+            var array = new object[length];
             foreach (var index in propertyDic.Keys)
             {
                 var propertyValue = GetPropertyValue(index);
