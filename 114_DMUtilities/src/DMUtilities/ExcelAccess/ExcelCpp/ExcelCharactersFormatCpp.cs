@@ -111,11 +111,14 @@ namespace DMUtilities.ExcelAccess.ExcelCpp
         return;
       }
 
-      // Iterates over a's count only, and the 1-based lookups on b append blanks when b is
-      // shorter, so a longer b is never compared.
-      for (int i = 1; i <= a.Count; i++)
+      // Iterates over the longer count; a missing item on the shorter side is compared as a blank
+      // format without growing either list.
+      int count = System.Math.Max(a.Count, b.Count);
+      for (int i = 1; i <= count; i++)
       {
-        ExcelCharacterFormatCpp.AssertAreEqual(a[i, 1], b[i, 1]);
+        ExcelCharacterFormatCpp.AssertAreEqual(
+          i <= a.Count ? a[i, 1] : new ExcelCharacterFormatCpp(),
+          i <= b.Count ? b[i, 1] : new ExcelCharacterFormatCpp());
       }
     }
   }
