@@ -13,14 +13,14 @@ namespace DMUtilities.ExcelAccess.ExcelDirect
 
         public double? Color
         {
-            // Unboxed as a non-nullable double and then lifted, so this getter never yields null.
-            get => (double)_interior.Color;
+            // Unboxed as a nullable double, so this getter yields null for mixed values.
+            get => (double?)_interior.Color;
             set => _interior.Color = value;
         }
 
         public int? ColorIndex
         {
-            get => (int)_interior.ColorIndex;
+            get => (int?)_interior.ColorIndex;
             set => _interior.ColorIndex = value;
         }
     }
