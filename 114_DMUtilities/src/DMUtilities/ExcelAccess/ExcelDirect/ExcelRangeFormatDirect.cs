@@ -89,13 +89,13 @@ namespace DMUtilities.ExcelAccess.ExcelDirect
 
         public bool? ShrinkToFit
         {
-            get => (bool)_range.ShrinkToFit;
+            get => (bool?)_range.ShrinkToFit;
             set => _range.ShrinkToFit = value;
         }
 
         public bool? WrapText
         {
-            get => (bool)_range.WrapText;
+            get => (bool?)_range.WrapText;
             set => _range.WrapText = value;
         }
 
