@@ -66,7 +66,10 @@ namespace DMUtilities.StorageManager
                 return;
             }
 
-            SaveSettingsToFile(fullFilename);
+            if (!SaveSettingsToFile(fullFilename))
+            {
+                return;
+            }
 
             ShowExportConfirmationMessage(fullFilename);
         }
