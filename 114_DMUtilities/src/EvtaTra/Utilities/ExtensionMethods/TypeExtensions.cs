@@ -198,8 +198,7 @@ public static class TypeExtensions
 			if(string.IsNullOrEmpty(dtType))
 				return element.Value;
 
-			// Labels such as "i4, int" and "r8, float" match only that exact text, so a lone "i4"
-			// or "r8" falls to the default and stays a string.
+			// Each type name has its own label, so "i4" and "int", or "r8" and "float", parse alike.
 			switch (dtType.ToLower())
 			{
 				case "string":
@@ -207,10 +206,10 @@ public static class TypeExtensions
 				case "uuid":
 					return value;
 				case "int":
-				case "i4, int":
+				case "i4":
 					return int.Parse(value);
 				case "fixed.14.4":
-					return decimal.Parse(value);
+					return decimal.Parse(value, System.Globalization.CultureInfo.InvariantCulture);
 				case "date":
 				case "time":
 				case "time.tz":
@@ -219,7 +218,8 @@ public static class TypeExtensions
 					// Parsing uses the current culture, so the same text can give different dates
 					// or numbers on different machines.
 					return DateTime.Parse(value);
-				case "i1 byte":
+				case "i1":
+				case "byte":
 					return sbyte.Parse(value);
 				case "i2":
 					return short.Parse(value);
@@ -230,13 +230,14 @@ public static class TypeExtensions
 				case "ui4":
 					return uint.Parse(value);
 				case "r4":
-					return Convert.ToSingle(value);
-				case "r8, float":
-					return Convert.ToDouble(value);
+					return Convert.ToSingle(value, System.Globalization.CultureInfo.InvariantCulture);
+				case "r8":
+				case "float":
+					return Convert.ToDouble(value, System.Globalization.CultureInfo.InvariantCulture);
 				case "bin.hex":
-				case "bin.base64":
-					// Base64 text is also decoded as hex pairs here.
 					return StringToByteArray(value);
+				case "bin.base64":
+					return Convert.FromBase64String(value);
 				default:
 					return element.Value;
 			}
@@ -310,9 +311,8 @@ public static class TypeExtensions
 		{
 			int size = Marshal.SizeOf(typeof(T));
 			ptr = Marshal.AllocHGlobal(size);
-			// The true flag frees structure fields in memory that was just allocated and never
-			// initialised.
-			Marshal.StructureToPtr(obj, ptr, true);
+			// The false flag leaves the freshly allocated memory alone before writing the structure.
+			Marshal.StructureToPtr(obj, ptr, false);
 			byte[] bytes = new byte[size];
 			Marshal.Copy(ptr, bytes, 0, size);
 			return bytes;
@@ -689,10 +689,10 @@ public static class TypeExtensions
 		
 	public static string RemoveAllIgnoringCase(this string source, string subStringToRemove)
 	{
-		// With an empty substring, IndexOf returns 0 every time and this loop never ends.
+		// With an empty substring, IndexOf returns 0 every time, so nothing is removed.
 		var j = source.IndexOf(subStringToRemove, StringComparison.OrdinalIgnoreCase);
 		var result = source;
-		while(j >= 0)
+		while(j >= 0 && subStringToRemove.Length > 0)
 		{
 			result = result.Remove(j, subStringToRemove.Length);
 			// The search restarts from the start, so pieces joined by an earlier removal are
