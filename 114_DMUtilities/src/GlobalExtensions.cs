@@ -42,7 +42,7 @@ public static class GlobalExtensions
         bool isShiftDown = e.KeyboardDevice.IsKeyDown(Key.LeftShift) || e.KeyboardDevice.IsKeyDown(Key.RightShift);
 
         // we know that our Key maps 1:1
-        System.Windows.Forms.Keys key = (System.Windows.Forms.Keys)KeyInterop.VirtualKeyFromKey(e.Key);
+        System.Windows.Forms.Keys key = (System.Windows.Forms.Keys)KeyInterop.VirtualKeyFromKey(e.Key == Key.System ? e.SystemKey : e.Key);
 
         // Modifiers are read from the live keyboard state rather than from the event, and are
         // OR-ed onto the virtual-key code as WinForms modifier flags.
