@@ -240,9 +240,8 @@ static public class UIExtensions
             if (rowData.Length == 0)
                 continue;
             var item = new ListViewItem { Text = rowData[0].ToString() };
-            // A row with exactly one cell is skipped here before Items.Add, so such rows never
-            // appear in the list.
-            if (rowData.Length == 1) continue;
+            // A row with exactly one cell has no sub-items, so it is added here as it is.
+            if (rowData.Length == 1) { target.Items.Add(item); continue; }
             for (var i = 1; i < rowData.Length; i++)
             {
                 item.SubItems.Add(rowData[i].ToString());
@@ -703,11 +702,12 @@ static public class UIExtensions
     public static object ItemFromContainer(this TreeView treeView, TreeViewItem container)
     {
         var containerThatMightContainItem
-            = (TreeViewItem)treeView.ItemContainerGenerator.ItemFromContainer(container);
+            = treeView.ItemContainerGenerator.ItemFromContainer(container);
 
         // Despite the name, the value here is the data item, not a container.
-        return containerThatMightContainItem ??
-            ItemFromContainer(treeView.ItemContainerGenerator, treeView.Items, container);
+        return containerThatMightContainItem != null && containerThatMightContainItem != DependencyProperty.UnsetValue
+            ? containerThatMightContainItem
+            : ItemFromContainer(treeView.ItemContainerGenerator, treeView.Items, container);
     }
 
     /// <summary>
@@ -726,14 +726,14 @@ static public class UIExtensions
             if (parentContainer == null)
                 continue;
 
-            TreeViewItem containerThatMightContainItem
-                = (TreeViewItem) parentContainer.ItemContainerGenerator.ItemFromContainer(container);
+            var containerThatMightContainItem
+                = parentContainer.ItemContainerGenerator.ItemFromContainer(container);
 
-            if (containerThatMightContainItem != null)
+            if (containerThatMightContainItem != null && containerThatMightContainItem != DependencyProperty.UnsetValue)
                 return containerThatMightContainItem;
 
             if (ItemFromContainer(parentContainer.ItemContainerGenerator,
-                                  parentContainer.Items, container) is TreeViewItem recursionResult)
+                                  parentContainer.Items, container) is object recursionResult)
                 return recursionResult;
         }
 
