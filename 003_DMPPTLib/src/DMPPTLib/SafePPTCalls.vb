@@ -114,9 +114,8 @@ Public Class SafePPTCalls
     <DebuggerStepThrough()>
     Public Shared Sub SaveAndClosePresentation(vPresentation As PowerPoint.Presentation)
         Try
-            ' Setting Saved to true makes Close skip the save prompt; pending changes are
-            ' discarded, not written to disk.
-            vPresentation.Saved = Core.MsoTriState.msoTrue
+            ' Saving writes pending changes to disk, so Close does not show the save prompt.
+            vPresentation.Save()
             vPresentation.Close()
         Catch ex As Exception
             Logger.LogError(ex)
