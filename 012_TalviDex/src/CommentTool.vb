@@ -33,7 +33,10 @@ Public Class CommentTool
             Next
 
             ' With no comments, no undo entry is recorded.
-            If vCommentList.Count = 0 Then Exit Sub
+            If vCommentList.Count = 0 Then
+                If vActiveSheet IsNot Nothing Then vActiveSheet.Activate
+                Exit Sub
+            End If
 
             ' The undo snapshot must be taken before any shape is changed.
             oDMXLLib.iUndoRedo.CaptureCommentUndo(vCommentList, "Auto-Resize All Comments")
