@@ -50,7 +50,7 @@ Public Class ExamplesWorkbook
             _macroToNamedRange = macroToNamedRange
             Dim fileName As String = Path.GetFileName(fullPath)
             ' A workbook that is already open is reused and refreshed with the current hotkeys.
-            ' One opened here is not refreshed.
+            ' One opened here is refreshed as well.
             If HostApp.Workbooks.HasWorkbookWithName(fileName) Then
                 _workbook = HostApp.Workbooks(fileName)
                 UpdateHotKeyInfo()
@@ -58,6 +58,7 @@ Public Class ExamplesWorkbook
                 ' Opened read-only without updating links, ignoring the read-only recommendation,
                 ' without notify, and not added to the recent files list.
                 _workbook = HostApp.Workbooks.Open(fullPath, False, True, , , , True, , , , False, , False)
+                UpdateHotKeyInfo()
             End If
         Catch ex As Exception
             Logger.LogError("Could not create examples workbook: ", ex)
