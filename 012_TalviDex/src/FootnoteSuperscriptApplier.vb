@@ -34,7 +34,7 @@ Public Class FootnoteSuperscriptApplier
                         For Each index In indexesToSuperscript
                             ' The indexes are zero-based and Characters is one-based, hence the
                             ' +1.
-                            TryCast(range.Cells(1, 1), Excel.Range).Characters(index + 1).Font.Superscript = True
+                            TryCast(range.Cells(1, 1), Excel.Range).Characters(index + 1, 1).Font.Superscript = True
                         Next
                     End If
                 Else
