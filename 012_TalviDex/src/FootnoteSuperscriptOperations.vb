@@ -14,7 +14,7 @@ Public Class FootnoteSuperscriptOperations
     Public Shared Function FindIndexesToSuperscript(strData As String) As IEnumerable(Of Integer)
         Dim cellInfo As New FootnoteSuperscriptCellInfo
 
-        cellInfo.strData = strData
+        cellInfo.strData = If(strData, String.Empty)
         cellInfo.length = cellInfo.strData.Length
         cellInfo.position = cellInfo.length
 
@@ -81,6 +81,7 @@ Public Class FootnoteSuperscriptOperations
     Private Shared Sub GetIndexValue(c As FootnoteSuperscriptCellInfo)
         ' GetChar is one-based, so GetChar(s, position) reads the character just before the
         ' current run start.
+        If c.position = 0 Then Exit Sub
         Dim current As Char = GetChar(c.strData, c.position)
 
         ' This is not a mistake.
