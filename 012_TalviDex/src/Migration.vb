@@ -38,7 +38,7 @@ Public Module Migration
             Catch ex As Exception
                 ' Errors are logged per key, so one bad entry does not stop the rest of the
                 ' cleanup.
-                Logger.LogError($"An error occurred while trying to see if the following key needed to be cleaned up: {groupName}/{keyName}", ex)
+                Logger.LogError($"An error occurred while trying to see if the following key needed to be cleaned up: {settingPair.Key}", ex)
             End Try
         Next
     End Sub
