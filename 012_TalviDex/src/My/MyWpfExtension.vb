@@ -105,7 +105,11 @@ Namespace My
                     ' Hashtable.Add throws on a duplicate key, but the check above throws first
                     ' with a clearer message.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
