@@ -74,7 +74,8 @@ Public Class QuickDivisorAndMultiplier
         End If
 
         Dim emfla As New ExcelFormula(formula)
-        Dim in_parens As IEnumerable(Of ExcelFormulaToken) = emfla.Skip(1).Take(emfla.Count - Len(multiplier) - 1)
+        ' The tokens between the opening "(" and the closing ")", operator and factor.
+        Dim in_parens As IEnumerable(Of ExcelFormulaToken) = emfla.Skip(1).Take(emfla.Count - 4)
         Dim in_parens_array() As ExcelFormulaToken = in_parens.ToArray
         If Not in_parens_array.Any Then
             EvtaTra.Utilities.Logger.LogError("No inner tokens parsed from Excel formula. " & String.Format("Formula: {0}, Total Token Count: {1}", formula, emfla.Count))
@@ -105,7 +106,7 @@ Public Class QuickDivisorAndMultiplier
                     If target_cell.HasFormula Then
                         Dim original_formula As String = target_cell.Formula
                         If ShouldRemoveQuickMultiplierOrDivide(original_formula, denominatorOrMultiplier, isMultiplier) Then
-                            Dim new_formula As String = original_formula.Remove(1, 1).Remove(original_formula.Length - Len(denominatorOrMultiplier) - 1)
+                            Dim new_formula As String = original_formula.Remove(1, 1).Remove(original_formula.Length - denominatorOrMultiplier.ToString().Length - 3)
                             GaldaTro.SafeXLCalls.TrySetFormula(target_cell, new_formula)
                         Else
                             Dim divMultOp As String = If(isMultiplier, "*", "/")
