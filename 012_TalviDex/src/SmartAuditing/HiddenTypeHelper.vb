@@ -248,13 +248,17 @@ Partial Public Class HiddenTypeHelper
         Public Function Unhide() As Boolean Implements IHideableItem.Unhide
             Try
                 Dim hiddenComponents As HideableComponents
-                If _entireRow.Hidden Then
+                ' Partly hidden rows or columns (Hidden is then null) are unhidden but not recorded,
+                ' so Rehide never hides the ones that were visible.
+                Dim rowHidden As Object = _entireRow.Hidden
+                If Not Equals(rowHidden, False) Then
                     _entireRow.Hidden = False
-                    hiddenComponents = hiddenComponents Or HideableComponents.Row
+                    If Equals(rowHidden, True) Then hiddenComponents = hiddenComponents Or HideableComponents.Row
                 End If
-                If _entireColumn.Hidden Then
+                Dim columnHidden As Object = _entireColumn.Hidden
+                If Not Equals(columnHidden, False) Then
                     _entireColumn.Hidden = False
-                    hiddenComponents = hiddenComponents Or HideableComponents.Column
+                    If Equals(columnHidden, True) Then hiddenComponents = hiddenComponents Or HideableComponents.Column
                 End If
                 ' Overwritten on each Unhide. For example, a hidden row with a visible column
                 ' records Row only, so Rehide leaves the column alone. Returns True even when
