@@ -21,7 +21,7 @@ Partial Public Class fLabeledTable
         If dValue > 0 Then
             VB6_Round = Int((dValue * dCoef) + 0.5) / dCoef
         Else
-            VB6_Round = Int((dValue * dCoef) - 0.5) / dCoef
+            VB6_Round = Fix((dValue * dCoef) - 0.5) / dCoef
         End If
     End Function
     Private gFullSel As Excel.Range
@@ -149,6 +149,7 @@ Partial Public Class fLabeledTable
         ' workbook events. It is passed on to FormatLabeledTable and written back at the end.
         gEvents = ActiveWorkbook.Application.EnableEvents
         ActiveWorkbook.Application.EnableEvents = False
+        Try
         Dim tAddr As String
         Dim tColRng As Excel.Range
         Dim tRowRng As Excel.Range
@@ -174,9 +175,9 @@ Partial Public Class fLabeledTable
         End If
         
         If Me.QAchkboxLabel2.IsChecked And (gLabel2Cell.Column <> gFullSel.Column) Then
-            tColRng = Wks.Application.Union(tColRng, gLabel2Cell)
-        ElseIf Me.QAchkboxLabel2.IsChecked And gLabel2Cell.Column <> gFullSel.Column Then
-            tRowRng = Wks.Application.Union(tRowRng, gLabel2Cell)
+            If tColRng Is Nothing Then tColRng = gLabel2Cell Else tColRng = Wks.Application.Union(tColRng, gLabel2Cell)
+        ElseIf Me.QAchkboxLabel2.IsChecked And gLabel2Cell.Column = gFullSel.Column Then
+            If tRowRng Is Nothing Then tRowRng = gLabel2Cell Else tRowRng = Wks.Application.Union(tRowRng, gLabel2Cell)
         End If
         
         tFormulaText = ""
@@ -296,7 +297,9 @@ Partial Public Class fLabeledTable
         Me.Close()
         ' The macro is looked up by name in the host application at run time.
         Call Wks.Parent.Application.Run("NoChangeWorksheetName")
+        Finally
         ActiveWorkbook.Application.EnableEvents = gEvents
+        End Try
     End Sub
     
 End Class
