@@ -46,7 +46,7 @@ Partial Public Class fUserSettings
     Private Sub QAbtnRestorePreferences_Click() Handles QAbtnRestorePreferences.Click
         Try
             ' Only restore the default settings if the user clicks OK
-            If iScreen.DMMsgBox("", oDMVBLib.iString(False).DMLoadString(3133, 1), vbOKCancel + vbCritical + vbQuestion, "BelreVo", Nothing, 0UI) = vbOK Then
+            If iScreen.DMMsgBox("", oDMVBLib.iString(False).DMLoadString(3133, 1), vbOKCancel + vbQuestion, "BelreVo", Nothing, 0UI) = vbOK Then
                 ' The backup reads gUserSettings, so it must run before the defaults are loaded to
                 ' capture the settings as they stood.
                 BackupUserSettings()
@@ -154,6 +154,7 @@ Partial Public Class fUserSettings
             IntervalValueRight = 254
         Else
             IntervalValueRight = val
+            EnableApply()
             Exit Sub 'value is legal, nothing more to do
         End If
 
@@ -192,6 +193,7 @@ ErrorHandler:
             IntervalValueDown = 254
         Else
             IntervalValueDown = val
+            EnableApply()
             Exit Sub 'value is legal, nothing more to do
         End If
 
