@@ -118,7 +118,13 @@ Public Class fExportSheet: Inherits CompatibleWindow
                 Next
                 ' Value is read from Excel once, and then indexed by the row and column numbers
                 ' collected above.
-                WriteVisibleValuesToFile(fileStream, visibleRows, visibleCols, usedRange.Value, state)
+                Dim valueMatrix As Object = usedRange.Value
+                If Not TypeOf valueMatrix Is Array Then
+                    Dim singleValue(1, 1) As Object
+                    singleValue(1, 1) = valueMatrix
+                    valueMatrix = singleValue
+                End If
+                WriteVisibleValuesToFile(fileStream, visibleRows, visibleCols, valueMatrix, state)
                 ' Leaving the Using block disposes the writer, which flushes the written lines to
                 ' disk.
                 Return True
@@ -173,9 +179,9 @@ Public Class fExportSheet: Inherits CompatibleWindow
             Next
             'There is always a delimiter at the end of the string
             If line.Length <> 0 Then
-                ' Shortening Length by one drops the final character. For a one-character
-                ' delimiter, that character is the delimiter appended after the last column.
-                line.Length -= 1
+                ' Shortening Length by the delimiter length drops the delimiter appended after
+                ' the last column.
+                line.Length -= state.FieldDelimiter.Length
                 fileStream.WriteLine(line.ToString())
             End If
         Next
@@ -190,7 +196,7 @@ Public Class fExportSheet: Inherits CompatibleWindow
     ''' <param name="rowOrColEnd">The last row or column of the visible area.</param>
     Private Shared Sub StoreVisibleRowsCols(visibleRowsOrCols As SortedSet(Of Integer), rowOrColStart As Integer,
                                             rowOrColEnd As Integer)
-        If visibleRowsOrCols.Contains(rowOrColStart) Then Return
+        If visibleRowsOrCols.Contains(rowOrColStart) AndAlso visibleRowsOrCols.GetViewBetween(rowOrColStart, rowOrColEnd).Count = rowOrColEnd - rowOrColStart + 1 Then Return
         ' Both bounds are inclusive, so 5 To 7 stores 5, 6 and 7.
         For i As Integer = rowOrColStart To rowOrColEnd
             visibleRowsOrCols.Add(i)
@@ -367,6 +373,8 @@ Public Class fExportSheet: Inherits CompatibleWindow
             ' path or delimiter.
             If ExportVisibleValuesToFile(state) Then
                 Me.Close()
+            Else
+                Return
             End If
 
             ' Checked after Close, so the warning follows the closed dialog.
