@@ -1,6 +1,7 @@
 using System;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.Application.BatchingDialog;
+using BelreVo.Platform.Application.ICS.Application.Controls;
 using BelreVo.Platform.Application.ICS.Application.InputMasks;
 using Xunit;
 
@@ -77,6 +78,23 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
             var without = benchmarks.Without(benchmark);
             Assert.Equal(string.Empty, without.Current);
             Assert.Empty(without.All);
+        }
+    }
+
+    /// <summary>
+    /// Identifier sets (IdentifierCollection) written as the identifiers state a chart keeps, and
+    /// read back from it.
+    /// </summary>
+    public class IdentifierTests
+    {
+        [Fact]
+        public void ACollectionWrittenAsStateReadsBackAsItWasAndAnEmptyCurrentIsNotWrittenAsAnIdentifier()
+        {
+            var ids = new IdentifierCollection("GLOBEX-US", new[] { "ACME-US", "GLOBEX-US" }, new[] { "ACME-US", "INITECH-US", "GLOBEX-US" });
+            Assert.Equal(ids, IdentifierCollection.IdentifierStateToCollection(ids.ToIdentifiersState()));
+
+            var noCurrent = new IdentifierCollection("", new[] { "ACME-US", "GLOBEX-US" }, new[] { "ACME-US", "GLOBEX-US" });
+            Assert.Equal(new[] { "ACME-US", "GLOBEX-US" }, noCurrent.ToIdentifiersState().ActiveIdentifiers);
         }
     }
 }
