@@ -57,6 +57,12 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
             period = "20";
             Assert.Equal(string.Empty, validator.Error);
         }
+
+        [Fact]
+        public void ZeroIsRefusedByThePositiveIntegerField()
+        {
+            Assert.Equal("Value must be an integer greater than 0", new PositiveIntegerMask().Mask("0"));
+        }
     }
 
     /// <summary>
@@ -128,6 +134,68 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
 
             toast.Visible = false;
             Assert.Equal(new[] { "The chart was refreshed." }, toasts.ToastMessages.Select(t => t.MessageBeforeLink));
+        }
+    }
+}
+
+namespace BelreVo.Platform.Application.ICS.Application.Tests
+{
+    using System.Threading;
+    using System.Threading.Tasks;
+    using BelreVo.Platform.Application.ICS.Application.Infrastructure;
+    using BelreVo.Platform.Application.ICS.Model;
+
+    /// <summary>
+    /// Commands whose parameter is a value type, before the command parameter binding resolves.
+    /// </summary>
+    public class CommandTests
+    {
+        [Fact]
+        public void AValueTypeCommandCannotRunWithANullParameterAndExecutingItDoesNothing()
+        {
+            var runs = 0;
+            var command = new StrongRelayCommand<int>(i => runs++, i => i > 0);
+
+            Assert.False(command.CanExecute(null));
+            command.Execute(null);
+            Assert.Equal(0, runs);
+            Assert.True(command.CanExecute(3));
+        }
+    }
+
+    /// <summary>
+    /// The queue of a chart series' pending operations (ObservableViewModelOperationManager),
+    /// which reports the series busy while anything is queued.
+    /// </summary>
+    public class SeriesOperationQueueTests
+    {
+        private sealed class ThreadPoolCoordinator : CoordinatorBase
+        {
+            public override TaskScheduler ModelScheduler => TaskScheduler.Default;
+            public override TaskScheduler UIScheduler => TaskScheduler.Default;
+            protected override SynchronizationContext ModelSynchronizationContext => null;
+            protected override SynchronizationContext UISynchronizationContext => null;
+            public override bool CheckModelAccess() => true;
+            public override bool CheckUIAccess() => true;
+        }
+
+        [Fact]
+        public void AnOperationThatThrowsIsDequeuedAndTheNextOneStillRuns()
+        {
+            var type = typeof(Panes.BaseViewModel).Assembly.GetType("BelreVo.Platform.Application.ICS.Application.IcsChart.ObservableViewModelOperationManager");
+            var queue = Activator.CreateInstance(type, new ThreadPoolCoordinator());
+            var enqueue = type.GetMethod("EnqueueOperation", new[] { typeof(Action) });
+            var ran = 0;
+            // Holds the first operation until both are queued, as the UI thread would.
+            var queued = new ManualResetEventSlim();
+
+            enqueue.Invoke(queue, new object[] { new Action(() => { queued.Wait(); throw new InvalidOperationException("chart update failed"); }) });
+            var next = (Task)enqueue.Invoke(queue, new object[] { new Action(() => ran++) });
+            queued.Set();
+            try { next.Wait(5000); } catch (AggregateException) { }
+
+            Assert.Equal(1, ran);
+            Assert.False((bool)type.GetProperty("HasOperations").GetValue(queue));
         }
     }
 }
