@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using BelreVo.Platform.Application.ICS.General;
 using Xunit;
@@ -72,6 +73,33 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib.Tests
 
             Assert.Throws<FormatException>(() => IcsParser.Instance.ParseTemplate(string.Empty));
             Assert.Throws<FormatException>(() => IcsParser.Instance.ParseTemplate("<FDSChartTemplate><Header>"));
+        }
+    }
+
+    /// <summary>
+    /// A template variable's values and the chart list filters, as the application edits and
+    /// collects them.
+    /// </summary>
+    public class VariableAndFilterTests
+    {
+        [Fact]
+        public void SettingTheCurrentValueStartsANewVariableAndOverwritesOnlyTheFirstOfSeveralValues()
+        {
+            var variable = new AlvatecVariable();
+            variable.CurrentValue = "5";
+            Assert.Equal("5", variable.CurrentValue);
+
+            variable.CurrentValues = new[] { "a", "b" };
+            variable.CurrentValue = "c";
+            Assert.Equal(new[] { "c", "b" }, variable.CurrentValues);
+        }
+
+        [Fact]
+        public void FiltersReadFromTheSameSavedTextCountOnceInASet()
+        {
+            const string saved = "SECTOR-|-Sector-|-String = Energy";
+            var filters = new HashSet<Filter> { Filter.Create(saved), Filter.Create(saved) };
+            Assert.Single(filters);
         }
     }
 }
