@@ -89,4 +89,20 @@ Public Class PowerPointLibraryTests
             Directory.Delete(folder, True)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SaveAndCloseWritesThePendingChangesBeforeClosing()
+        Dim fullName = Path.Combine(Path.GetTempPath(), "DMPPTLib.Tests." & Guid.NewGuid().ToString("N") & ".pptx")
+        Try
+            _pres.SaveAs(fullName)
+            _pres.Slides.Add(4, PowerPoint.PpSlideLayout.ppLayoutBlank)
+
+            SafePPTCalls.SaveAndClosePresentation(_pres)
+
+            Assert.Equal(0, _app.Presentations.Count)
+            Assert.Equal(4, _app.Presentations.Open(fullName).Slides.Count)
+        Finally
+            File.Delete(fullName)
+        End Try
+    End Sub
 End Class
