@@ -169,6 +169,37 @@ Public Class SmartCommandsTests
         Assert.Equal("$C$5", CStr(DirectCast(_excel.Selection, Excel.Range).Address))
     End Sub
 
+    <Fact>
+    Public Sub UnhidingARangeShowsItsHiddenRowsWhenOnlySomeOfThemAreHiddenAndRehidingLeavesTheVisibleOnes()
+        _sheet.Rows(2).Hidden = True
+        Dim helper As New AlwaysUnhidingHelper()
+
+        Assert.True(helper.UnhideRangeIfDesired(_sheet.Range("A1:A3")))
+        Assert.False(CBool(_sheet.Rows(2).Hidden))
+
+        helper.RehideUnhiddenItemsIfDesired()
+        Assert.False(CBool(_sheet.Rows(1).Hidden))
+    End Sub
+
+    ''' <summary>Answers the unhide and rehide prompts with yes, as the remembered answers do.</summary>
+    Private Class AlwaysUnhidingHelper
+        Inherits TalviDex.SmartAuditing.HiddenTypeHelper
+        Friend Overrides Property AlwaysUnhideHidden As Boolean
+            Get
+                Return True
+            End Get
+            Set(value As Boolean)
+            End Set
+        End Property
+        Friend Overrides Property AlwaysRehideUnhidden As Boolean
+            Get
+                Return True
+            End Get
+            Set(value As Boolean)
+            End Set
+        End Property
+    End Class
+
     Private Shared Function NumberStyle(vName As String, vFormat As String) As TalviDex.cStyle
         Return New TalviDex.cStyle With {.FriendlyName = vName, .NumberFormat = vFormat, .bTransFontSetting = True, .bTransFontSize = True,
             .bTransFontStyle = True, .bTransUnderline = True, .bTransFontColor = True, .bTransStrikeThrough = True, .bTransCellColor = True,

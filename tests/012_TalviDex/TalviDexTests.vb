@@ -44,6 +44,21 @@ Public Class TalviDexTests
     End Sub
 
     <Fact>
+    Public Sub QuickMultiplyUnwrapsAFormulaThatQuickDivideWrapped()
+        _sheet.Range("A1").Value = 2000
+        _sheet.Range("A2").Value = 3000
+        _sheet.Range("B1").Formula = "=A1+A2"
+        _sheet.Range("B2").Formula = "=A1"
+
+        TalviDex.mMacros.QuickDivide(_sheet.Range("B1:B2"), 1000)
+        Assert.Equal("=(A1+A2)/1000", CStr(_sheet.Range("B1").Formula))
+
+        TalviDex.mMacros.QuickMultiply(_sheet.Range("B1:B2"), 1000)
+        Assert.Equal("=A1+A2", CStr(_sheet.Range("B1").Formula))
+        Assert.Equal("=A1", CStr(_sheet.Range("B2").Formula))
+    End Sub
+
+    <Fact>
     Public Sub FootnoteSuperscriptRaisesATrailingMarkerAndTogglesItOff()
         _sheet.Range("A5").Value = "Revenue (1)"
         _sheet.Range("A6").Value = "Revenue"
@@ -62,5 +77,11 @@ Public Class TalviDexTests
         Assert.Equal({7, 8, 9, 10}, TalviDex.FootnoteSuperscriptOperations.FindIndexesToSuperscript("Revenue (1)").ToArray())
         Assert.Equal({7, 8}, TalviDex.FootnoteSuperscriptOperations.FindIndexesToSuperscript("Revenue 1:").ToArray())
         Assert.Empty(TalviDex.FootnoteSuperscriptOperations.FindIndexesToSuperscript("Revenue 1)"))
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyCellOrAMarkerThatStartsTheTextIsAnsweredWithoutFailing()
+        Assert.Empty(TalviDex.FootnoteSuperscriptOperations.FindIndexesToSuperscript(Nothing))
+        Assert.Equal({0}, TalviDex.FootnoteSuperscriptOperations.FindIndexesToSuperscript("1:").ToArray())
     End Sub
 End Class
