@@ -71,6 +71,21 @@ namespace DMUtilities.Tests
         }
 
         [Fact]
+        public void RangeFormatDirect_GivesNullForAFillOrWrappingThatDiffersAcrossTheCells()
+        {
+            var app = NewExcel();
+            app.Range["B2"].Interior.Color = 255.0;
+            app.Range["B2"].WrapText = true;
+            app.Range["B2"].ShrinkToFit = true;
+
+            var format = new ExcelRangeFormatDirect(app, "B2:C2");
+
+            Assert.Null(format.Interior.Color);
+            Assert.Null(format.WrapText);
+            Assert.Null(format.ShrinkToFit);
+        }
+
+        [Fact]
         public void SerializableRangeFormula_GoesToAVariantArrayAndBack()
         {
             var formula = new SerializableRangeFormula("=A1+1", FormulaProperty.FormulaR1C1);

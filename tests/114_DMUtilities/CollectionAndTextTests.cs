@@ -1,0 +1,55 @@
+using System.Linq;
+using System.Threading.Tasks;
+using System.Xml.Linq;
+using EvtaTra.Utilities.ExtensionMethods;
+using Xunit;
+
+namespace DMUtilities.Tests
+{
+    public class CollectionAndTextTests
+    {
+        [Fact]
+        public void CompatibleCollection_EnumeratesInTheOrderItsPositionsGiveAfterARemoval()
+        {
+            object a = "A", b = "B", c = "C", d = "D", first = 1;
+            var collection = new CompatibleCollection();
+            collection.Add(ref a);
+            collection.Add(ref b);
+            collection.Add(ref c);
+            collection.Remove(ref first);
+            collection.Add(ref d);
+
+            Assert.Equal(new object[] { "B", "C", "D" }, collection.Cast<object>());
+        }
+
+        [Fact]
+        public void NodeTypedValue_ConvertsEachSingleTypeNameAndBase64()
+        {
+            XElement Typed(string type, string value) => new XElement("v", new XAttribute(XName.Get("dt", "dt"), type), value);
+
+            Assert.Equal(42, Typed("i4", "42").NodeTypedValue());
+            Assert.Equal(2.5, Typed("r8", "2.5").NodeTypedValue());
+            Assert.Equal((sbyte)-3, Typed("i1", "-3").NodeTypedValue());
+            Assert.Equal(new byte[] { 1, 2, 255 }, Typed("bin.base64", "AQL/").NodeTypedValue());
+        }
+
+        [Fact]
+        public void RemoveAllIgnoringCase_WithAnEmptySubstringGivesTheTextBack()
+        {
+            var removal = Task.Run(() => "12 kg".RemoveAllIgnoringCase(""));
+
+            Assert.True(removal.Wait(5000));
+            Assert.Equal("12 kg", removal.Result);
+        }
+
+        [Fact]
+        public void SetDataWith2DArray_ShowsRowsOfASingleCell()
+        {
+            var list = new System.Windows.Forms.ListView();
+
+            list.SetDataWith2DArray(new[] { new object[] { "North" }, new object[] { "South", "12" } });
+
+            Assert.Equal(new[] { "North", "South" }, list.Items.Cast<System.Windows.Forms.ListViewItem>().Select(i => i.Text));
+        }
+    }
+}
