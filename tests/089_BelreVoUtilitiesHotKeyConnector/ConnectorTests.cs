@@ -46,6 +46,18 @@ namespace BelreVo.Utilities.HotKeyConnector.Tests
             Assert.Equal("", macro.DefaultKey);
             Assert.Throws<ApplicationException>(() => new Macros.Macro(new Setting("NoSlash", "{}")));
         }
+
+        [Fact]
+        public void Macros_SkipAMalformedActionAndKeepTheOthers()
+        {
+            var macros = new Macros(SettingList.FromSettings(new[]
+            {
+                new Setting("NoSlash", "{}"),
+                new Setting("RalroMex/Hotkeys/Excel/Actions/PasteLinks", ConnectorTests.ActionJson("DM_PASTE", "Paste links"))
+            }));
+
+            Assert.Equal("DM_PASTE", Assert.Single(macros.MacroList).ActionId);
+        }
     }
 
     public class ConnectorTests
