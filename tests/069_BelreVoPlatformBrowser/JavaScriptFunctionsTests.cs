@@ -193,6 +193,20 @@ namespace BelreVo.Platform.Browser.Tests
         }
 
         [Fact]
+        public void ALockChangeReachesTheCallbackThePageRegisteredForOnLockedChanged()
+        {
+            var navigation = new NullNavigationProperties();
+            var callbacks = new JSEventCallbackRegistryImpl();
+            new NavigationPropertiesDispatcher(callbacks, properties, navigation);
+            var onLockedChanged = new Function();
+            callbacks.Set("onLockedChanged", JSNamespace.PromisesControllerEvents, onLockedChanged);
+
+            navigation.OnLockedChanged();
+
+            Assert.Equal(new object[] { false }, onLockedChanged.Calls.Single());
+        }
+
+        [Fact]
         public void ADownloadNeverOverwritesAFile()
         {
             var dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
