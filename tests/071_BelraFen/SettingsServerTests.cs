@@ -125,5 +125,19 @@ namespace BelraFen.Tests
 
             Assert.StartsWith("UNLOGGED_OPERATION_", _fixture.Server.OperationStart("not json"));
         }
+
+        [Fact]
+        public void TheUsageEventsIncludeInSreFlagIsSentAsJson()
+        {
+            var start = new OperationStartParams
+            {
+                Data = new OperationData { Name = "Refresh.All|BelreVo.Refresh", StartTime = DateTime.Now, Level = 1 },
+                AppInfo = ProcessHelper.ProcessIdentification.FromCurrentProcess(),
+            };
+
+            var properties = new CompletionLogging.CompletionLogProperties(true, start).GetUsageLogProperties();
+
+            Assert.Equal("@JSON:true", properties["includeInSre"]);
+        }
     }
 }
