@@ -97,5 +97,37 @@ namespace BrataRex.Tests
             Assert.Empty(model.SearchResults);
             Assert.Equal(Status.Idle, model.ActiveSearchStatus);
         }
+
+        private class SlowProvider : ISearchResultsProvider
+        {
+            public readonly List<TaskCompletionSource<bool>> Searches = new List<TaskCompletionSource<bool>>();
+
+            public ObservableCollection<object> SearchResults { get; } = new ObservableCollection<object>();
+
+            public void CancelActiveSearch() { }
+
+            public Task SearchAsync(string query)
+            {
+                Searches.Add(new TaskCompletionSource<bool>());
+                return Searches[Searches.Count - 1].Task;
+            }
+        }
+
+        [Fact]
+        public void ACancelledSearchThatEndsLateLeavesTheNewerSearchsProgressBarShown()
+        {
+            var provider = new SlowProvider();
+            var model = new TypeaheadSearchViewModel { SearchProvider = provider };
+
+            model.QueryText = "A";
+            model.QueryText = "Ac";
+            provider.Searches[0].SetCanceled();
+
+            Assert.True(model.IsProgressBarVisible);
+
+            provider.Searches[1].SetResult(true);
+
+            Assert.False(model.IsProgressBarVisible);
+        }
     }
 }
