@@ -42,24 +42,13 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions.YieldCu
             // be built.
             _primaryIdentifiers = TransformProperty(_primaryIdentifiersPropertyName, chart,
                 nameof(YieldCurveChartProxy.PrimaryIdentifiersState),
-                (IdentifiersState state) => IdentifierStateToCollection(state));
+                (IdentifiersState state) => IdentifierCollection.IdentifierStateToCollection(state));
 
             // Empty string when there is no active identifier.
             _baseCurveId =
                 TransformProperty(nameof(BaseCurveId), this, _primaryIdentifiersPropertyName, (IdentifierCollection idColl) => idColl.Active?.FirstOrDefault() ?? String.Empty);
         }
 
-        private static IdentifierCollection IdentifierStateToCollection(IdentifiersState state)
-        {
-            var activeIdentifiers = state.ActiveIdentifiers ?? Enumerable.Empty<string>();
-            var identifiers = (state.Identifiers ?? Enumerable.Empty<string>()).ToList();
-
-            // The first active identifier, or empty, becomes the collection's selected value. The
-            // active list is put back into the order of the full list, which the state may not
-            // keep.
-            return new IdentifierCollection(activeIdentifiers.FirstOrDefault() ?? String.Empty, activeIdentifiers.OrderBy(s => identifiers.IndexOf(s)),
-                identifiers);
-        }
         #endregion
 
         #region Private Methods
