@@ -196,7 +196,6 @@ Public Class fExportSheet: Inherits CompatibleWindow
     ''' <param name="rowOrColEnd">The last row or column of the visible area.</param>
     Private Shared Sub StoreVisibleRowsCols(visibleRowsOrCols As SortedSet(Of Integer), rowOrColStart As Integer,
                                             rowOrColEnd As Integer)
-        If visibleRowsOrCols.Contains(rowOrColStart) AndAlso visibleRowsOrCols.GetViewBetween(rowOrColStart, rowOrColEnd).Count = rowOrColEnd - rowOrColStart + 1 Then Return
         ' Both bounds are inclusive, so 5 To 7 stores 5, 6 and 7.
         For i As Integer = rowOrColStart To rowOrColEnd
             visibleRowsOrCols.Add(i)
