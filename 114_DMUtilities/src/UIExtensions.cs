@@ -240,8 +240,6 @@ static public class UIExtensions
             if (rowData.Length == 0)
                 continue;
             var item = new ListViewItem { Text = rowData[0].ToString() };
-            // A row with exactly one cell has no sub-items, so it is added here as it is.
-            if (rowData.Length == 1) { target.Items.Add(item); continue; }
             for (var i = 1; i < rowData.Length; i++)
             {
                 item.SubItems.Add(rowData[i].ToString());
