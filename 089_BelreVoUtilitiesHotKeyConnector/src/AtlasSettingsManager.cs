@@ -104,12 +104,13 @@ namespace BelreVo.Utilities.HotKeyConnector
             try
             {
                 var subset = new List<Setting>();
+                var fixPath = FixPath( path );
 
                 foreach( var setting in DefaultSettings )
                 {
                     // Plain case-insensitive prefix match on the path with forward slashes; "X/Ab" also
                     // matches when "X/A" is requested.
-                    if( setting.Name.StartsWith( FixPath( path ), StringComparison.OrdinalIgnoreCase ) )
+                    if( setting.Name.StartsWith( fixPath, StringComparison.OrdinalIgnoreCase ) )
                     {
                         subset.Add( setting );
                     }
