@@ -64,8 +64,6 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                         // For example, ["X1", " ", "Y2"] gives "X1,Y2".
                         _externalArgumentsKey = "";
 
-                        // Pre-populate the validity cache for external arguments
-                        // Note - this assumes that external arguments are composed of alphanumeric and underscore characters only
                         foreach (string outsideArgument in _externalArguments)
                         {
                             if (!String.IsNullOrWhiteSpace(outsideArgument)
@@ -76,6 +74,8 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                                 _externalArgumentsKey += outsideArgument;
                             }
                         }
+                        // Pre-populate the validity cache for external arguments
+                        // Note - this assumes that external arguments are composed of alphanumeric and underscore characters only
                         foreach (string outsideArgument in _externalArguments)
                         {
                             if (!String.IsNullOrWhiteSpace(outsideArgument))
