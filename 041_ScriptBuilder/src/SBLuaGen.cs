@@ -340,8 +340,7 @@ namespace ScriptBuilder
                             else
                             {
                                 //escape special characters
-                                str = str.Replace(@"\", @"\\");
-                                script.AppendFormat("\"{0}\"", str.Replace("\"", "\\\""));
+                                script.AppendFormat("\"{0}\"", LuaString(str));
                             }
                             break;
                         default:
