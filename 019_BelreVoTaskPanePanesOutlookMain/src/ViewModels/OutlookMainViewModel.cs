@@ -52,7 +52,6 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.ViewModels
         bool _isInitialized;
         bool _isListeningToConnection;
         bool _isNetworkAvailable;
-        bool _isHandlingControllerInitialized;
         private ISettingsDialog _settingsDialog;
 
         // Status messages
@@ -268,7 +267,42 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.ViewModels
         public void Setup(bool isNetworkAvailable)
         {
             _controller = new OutlookMainController();
-            _isHandlingControllerInitialized = false;
+            // One handler per controller; the controller raises Initialized only after an
+            // InitializeAsync started by Initialize.
+            _controller.Initialized += (o, e) =>
+            {
+                IsInitializing = false;
+                // Configuration fields are filled before IsInitialized is set, because
+                // InitializationComplete subscribers read them.
+                if (e.Initialized)
+                {
+                 _availableReportStates = _controller.AvailableReportStates;
+                 _availableFeatures = _controller.AvailableFeatures;
+                 _standardPanelConfigInfo = _controller.StandardPanelInfo;
+
+                 using (var contextManager = ContextManager.GetInstance())
+                 {
+                    contextManager.SioClientHostContainer = this;
+                 }
+
+                 // Done initializing Outlook Main and contained meeting(s), 
+                 // Configure Settings dialog if its available
+                 if (null != _settingsDialog)
+                 {
+                     ConfigureSettingsDialog(_settingsDialog);
+                 }
+
+                 IsInitialized = true;
+
+                }
+                else
+                {
+                    // The connection listener was removed by Initialize, so a retry only happens
+                    // through ReinitCommand or a change in network state.
+                    CurrentStatusMessage = StatusMessageType.FailedToInitialise;
+                }
+            
+            };
 
             // Set on the field directly so the property setter doesn't start initialization before
             // Setup finishes.
@@ -320,44 +354,6 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.ViewModels
                 CurrentStatusMessage = StatusMessageType.Loading;
 
                 // Initialize Model Data (asynchronously since this method is being invoked in the Dispatcher thread executuion)
-                if (!_isHandlingControllerInitialized)
-                {
-                    _isHandlingControllerInitialized = true;
-                    _controller.Initialized += (o, e) =>
-                    {
-                        IsInitializing = false;
-                        // Configuration fields are filled before IsInitialized is set, because
-                        // InitializationComplete subscribers read them.
-                        if (e.Initialized)
-                        {
-                         _availableReportStates = _controller.AvailableReportStates;
-                         _availableFeatures = _controller.AvailableFeatures;
-                         _standardPanelConfigInfo = _controller.StandardPanelInfo;
-
-                         using (var contextManager = ContextManager.GetInstance())
-                         {
-                            contextManager.SioClientHostContainer = this;
-                         }
-
-                         // Done initializing Outlook Main and contained meeting(s), 
-                         // Configure Settings dialog if its available
-                         if (null != _settingsDialog)
-                         {
-                             ConfigureSettingsDialog(_settingsDialog);
-                         }
-
-                         IsInitialized = true;
-
-                        }
-                        else
-                        {
-                            // The connection listener was removed above, so a retry only happens
-                            // through ReinitCommand or a change in network state.
-                            CurrentStatusMessage = StatusMessageType.FailedToInitialise;
-                        }
-                    
-                    };
-                }
                 _controller.InitializeAsync();
             }
             catch (Exception ex)
