@@ -73,12 +73,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
             if (ReportHandler == null)
                 return;
             EnsureNotCancelled();
-            Action<string, TextRange, ISet<Entity> > reportProcessingResults = (id, t, e) =>
-            {
-                EventHandler<ParseProcessReportArgs> handler = ReportHandler;
-                if (handler != null)
-                    handler(this, new ParseProcessReportArgs(id, t, e));
-            };
+            Action<string, TextRange, ISet<Entity> > reportProcessingResults = (id, t, e) => ReportHandler?.Invoke(this, new ParseProcessReportArgs(id, t, e));
             // BeginInvoke only queues the call. Results reach the handler later on the dispatcher
             // thread, in the order they were queued.
             _reportDispatcher.BeginInvoke(reportProcessingResults, _docID, textRange, possibleMatches);
