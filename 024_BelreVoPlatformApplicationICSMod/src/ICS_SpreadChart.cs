@@ -242,9 +242,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             DataRequestGroup fqlRequests = new DataRequestGroup();
             // The initial request creates the benchmark series together with a blank prim pair. It
             // is processed from index 0 so that all three series are processed.
-            RequestPrimSeries(string.Empty, fqlRequests, true);
-            _state.DataFetcher.Execute(fqlRequests);
-            ProcessAllPrimSeriesAfterIndex(0, fqlRequests, true);
+            AddPrimSeries(string.Empty, fqlRequests, true);
 
             GetDrawingToolsManager().DeactivateDrawingTool(DrawingTools.Crosshairs);
 
