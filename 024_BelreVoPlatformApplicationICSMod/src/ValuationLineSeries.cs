@@ -145,12 +145,12 @@ namespace BelreVo.Platform.Application.ICS.Model
         private double GetParentSeriesLastYOrNA()
         {
             var parentSeries = ParentSeries;
-            var dataSource = parentSeries == null ? null : parentSeries.GetDefaultPrimaryDataSource();
 
             if (null == parentSeries)
             {
                 return NA.Val;
             }
+            var dataSource = parentSeries.GetDefaultPrimaryDataSource();
             if (dataSource == null)
             {
                 return NA.Val;
