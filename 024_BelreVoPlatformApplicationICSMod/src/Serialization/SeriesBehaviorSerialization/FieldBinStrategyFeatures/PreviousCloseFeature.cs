@@ -31,11 +31,6 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             if (rtDef.BinStrategy == RepeatFirstValue && rtDef.RealTimeField == PREV_CLOSE)
             {
                 newRtDef = newRtDef.With(binStrategy: BinStrategy.RepeatFirstValue);
-                result = true;
-            }
-
-            if (result)
-            {
                 // The field is cleared to an empty string, not null; on loading,
                 // ApplyFeatureToRealTimeDefinition sets the field and strategy back together.
                 newRtDef = newRtDef.With(realTimeField: string.Empty);
