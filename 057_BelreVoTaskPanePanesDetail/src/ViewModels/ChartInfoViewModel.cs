@@ -934,24 +934,15 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                         }
 
                         // Get our value formatting right based on the column purpose
+                        ObservableCollection<string> formatted;
                         switch (column.ColumnType)
                         {
                             case ChartDataColumnType.Axis:
-                                var formatted = JulianToDateString(column.DataElements);
-                                // A formatted copy is shown for axis columns so the stored serial
-                                // values in ChartDataColumns stay unchanged.
-                                ChartDataColumn adjusted = new ChartDataColumn
-                                {
-                                    ColumnID = column.ColumnID,
-                                    ColumnFormula = column.ColumnFormula,
-                                    ColumnType = column.ColumnType,
-                                    DataElements = formatted
-                                };
-                                dataColumns.Add(adjusted);
-                                continue;
+                                formatted = JulianToDateString(column.DataElements);
+                                break;
 
                             case ChartDataColumnType.Y:
-                                var adjustedCell = new ObservableCollection<string> { column.DataElements[0] };
+                                formatted = new ObservableCollection<string> { column.DataElements[0] };
                                 for (var i = 1; i < column.DataElements.Count; i++)
                                 {
                                     float result;
@@ -960,24 +951,25 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                                         ? $"{result:0.00}"
                                         : column.DataElements[i];
 
-                                    adjustedCell.Add(cell);
+                                    formatted.Add(cell);
                                 }
+                                break;
 
-                                // Like the axis case, a formatted copy is shown for Y columns so
-                                // the stored values in ChartDataColumns keep their precision.
-                                ChartDataColumn adjustedY = new ChartDataColumn
-                                {
-                                    ColumnID = column.ColumnID,
-                                    ColumnFormula = column.ColumnFormula,
-                                    ColumnType = column.ColumnType,
-                                    DataElements = adjustedCell
-                                };
-
-                                // add to the list of adjusted columns
-                                dataColumns.Add(adjustedY);
+                            default:
+                                dataColumns.Add(column);
                                 continue;
                         }
-                        dataColumns.Add(column);
+
+                        // A formatted copy is shown for axis and Y columns, so the stored values
+                        // in ChartDataColumns (axis serials, full-precision Y values) stay
+                        // unchanged.
+                        dataColumns.Add(new ChartDataColumn
+                        {
+                            ColumnID = column.ColumnID,
+                            ColumnFormula = column.ColumnFormula,
+                            ColumnType = column.ColumnType,
+                            DataElements = formatted
+                        });
                     }
                 }
 
