@@ -756,14 +756,15 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
         /// </summary>
         /// <param name="axis"> X, Y, Y2
         /// </param>
+        /// <param name="isColumnUndo">Whether the column restores the most recent deletion.</param>
         /// <returns></returns>
-        private ChartDataColumnType GetChartDataColumnType(string axis)
+        private ChartDataColumnType GetChartDataColumnType(string axis, bool isColumnUndo)
         {
             // just make sure to not hit the null stack
-            if (_deletedColumns.Count > 0)
+            if (isColumnUndo && _deletedColumns.Count > 0)
             {
-                // The top deleted column's type takes priority over the axis argument while the
-                // stack is not empty.
+                // For an undo restore, the top deleted column's type takes priority over the axis
+                // argument.
                 return _deletedColumns.Peek().column.ColumnType;
             }
             return axis == "X" ? ChartDataColumnType.Axis : ChartDataColumnType.Y;
@@ -817,17 +818,17 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                     case "X":
                         // An undo restore takes the deleted column's type (see
                         // GetChartDataColumnType). A fresh add uses the requested axis type.
-                        c = new UserDefinedXDataColumn(columnID) { ColumnType = isColumnUndo ? GetChartDataColumnType(columnType) : ChartDataColumnType.Axis };
+                        c = new UserDefinedXDataColumn(columnID) { ColumnType = GetChartDataColumnType(columnType, isColumnUndo) };
                         c.ColumnFormula = c.DataElements[0];
                         break;
 
                     case "Y":
-                        c = new UserDefinedYDataColumn(columnID) { ColumnType = isColumnUndo ? GetChartDataColumnType(columnType) : ChartDataColumnType.Y };
+                        c = new UserDefinedYDataColumn(columnID) { ColumnType = GetChartDataColumnType(columnType, isColumnUndo) };
                         c.ColumnFormula = c.DataElements[0];
                         break;
 
                     default:
-                        c = new UserDefinedY2DataColumn(columnID) { ColumnType = isColumnUndo ? GetChartDataColumnType(columnType) : ChartDataColumnType.Y };
+                        c = new UserDefinedY2DataColumn(columnID) { ColumnType = GetChartDataColumnType(columnType, isColumnUndo) };
                         c.ColumnFormula = c.DataElements[0];
                         break;
                 }
