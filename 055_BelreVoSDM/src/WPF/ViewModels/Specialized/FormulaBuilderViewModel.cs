@@ -192,8 +192,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Specialized
                 {
                     // As in the delete branch, CaretIndex moves to the start of the removed
                     // selection.
-                    Formula = Formula.Remove(SelectionStartIndex, SelectionLength);
-                    CaretIndex = SelectionStartIndex;
+                    ReplaceSelectionWithText("");
                 }
                 else
                 {
