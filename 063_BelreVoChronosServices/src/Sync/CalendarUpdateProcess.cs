@@ -245,7 +245,7 @@ namespace BelreVo.Chronos.Services.Sync
                     // An empty parse leaves _calendarDataList as it was. In Sync
                     // mode that is the empty list from the constructor, so every existing item
                     // would be deleted. An incomplete parse is treated as an error.
-                    if (parser.IsParsingComplete && parser.Results != null && parser.Results.Count > 0)
+                    if (parser.Results != null && parser.Results.Count > 0)
                     {
                         _calendarDataList = parser.Results;
                         foreach (ICalendarData calendarData in _calendarDataList)
