@@ -276,7 +276,7 @@ namespace BelreVo.Utilities.Office.OiRemote
                 // This step only sets Referenced on candidates. Nothing is deleted until every
                 // worksheet has been scanned, so a name is never removed before all its uses are
                 // known.
-                MarkReferencedNamedRanges(targetWb, candidates);
+                MarkReferencedNamedRanges(targetWb, comNames, candidates);
 
                 var skippedReferenced = 0;
                 var removed = new List<string>();
@@ -320,7 +320,7 @@ namespace BelreVo.Utilities.Office.OiRemote
         /// Marks named ranges that are referenced by worksheet formulas, other names' definitions,
         /// validation rules, conditional formats or chart series.
         /// </summary>
-        private void MarkReferencedNamedRanges(Workbook workbook, List<NamedRangeCandidate> candidates)
+        private void MarkReferencedNamedRanges(Workbook workbook, List<Name> allNames, List<NamedRangeCandidate> candidates)
         {
             if (candidates.Count == 0)
                 return;
@@ -356,11 +356,8 @@ namespace BelreVo.Utilities.Office.OiRemote
 
             // A name can be used only inside another name's definition, so every definition is
             // scanned as well, resolved in the scope of the name that holds it.
-            var allNames = workbook.Names;
-            int nameCount = allNames.Count;
-            for (var i = 1; i <= nameCount; i++)
+            foreach (Name n in allNames)
             {
-                Name n = allNames.Item(i);
                 var nameScope = n.Parent is Worksheet nameWs ? nameWs.Index - 1 : -1;
                 MarkFromTexts(new string?[] { n.RefersTo?.ToString() }, byBareName, sheetScope, nameScope);
             }
