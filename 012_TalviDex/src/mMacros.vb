@@ -106,6 +106,7 @@ Module mMacros
 
             ' assume the error message does not contain any commas
             lErrPos = lFormula.LastIndexOf(mDOM.UserSettings.ErrorMsg)
+            If lErrPos < 0 Then lErrPos = lFormula.Length - 1
             ' Searches backward from the error message to find the comma that separates the
             ' IFERROR arguments. With the message 0, "A1/B1, 0)" has the message at index 7 and
             ' the comma at 5, leaving "A1/B1".
@@ -252,15 +253,17 @@ Module mMacros
             If Not isNew AndAlso Not extension = "" Then
                 Dim tempState As New xlb.iXLState
                 tempState.SaveState(88)
+                Dim lSkipSave As Boolean = False
                 Try
                     If IncrementedWorkbookAlreadyExists(excelApp, filename) Then
                         ' Yes falls through to SaveAs and overwrites. No lets the user pick a
                         ' name. Cancel does nothing.
                         Dim alertResults As MsgBoxResult = DMVBLibB.iScreen.DMMsgBox("", "There is already a workbook with the incremented version name, would you like to overwrite?", MsgBoxStyle.YesNoCancel, "Contoso", Nothing, 2)
                         If alertResults = MsgBoxResult.No Then
-                            excelApp.Dialogs(Microsoft.Office.Interop.Excel.XlBuiltInDialog.xlDialogSaveAs).Show(filename)
+                            If Not CBool(excelApp.Dialogs(Microsoft.Office.Interop.Excel.XlBuiltInDialog.xlDialogSaveAs).Show(filename)) Then lSkipSave = True
                             Exit Sub
                         ElseIf alertResults = MsgBoxResult.Cancel Then
+                            lSkipSave = True
                             Exit Sub
                         End If
                     End If
@@ -272,7 +275,7 @@ Module mMacros
                     tempState.RestoreState()
                     ' After a successful SaveAs, wkb refers to the new file, so this saves the
                     ' restored state there. If SaveAs failed, it saves the original file.
-                    wkb.Save()
+                    If Not lSkipSave Then wkb.Save()
                 End Try
             Else
                 excelApp.Dialogs(Microsoft.Office.Interop.Excel.XlBuiltInDialog.xlDialogSaveAs).Show(filename)
@@ -309,7 +312,7 @@ Module mMacros
         Dim lLastRow As Integer
         Dim lLastCol As Integer
 
-        ' Any error jumps to Err_Handler, which ends the sub without a message.
+        ' Any error jumps to Err_Handler, which logs it and reports it before ending the sub.
         On Error GoTo Err_Handler
 
         If vWks Is Nothing Then
@@ -359,6 +362,10 @@ Module mMacros
         Exit Sub
 
 Err_Handler:
+        Logger.LogError(Err.Description)
+        If Not vShhh Then
+            DMVBLibB.iScreen.DMMsgBox("", "Failed to reset the used range of this worksheet.")
+        End If
 
     End Sub
 
