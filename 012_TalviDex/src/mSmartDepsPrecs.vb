@@ -79,9 +79,12 @@ Partial Friend Module mSmartDepsPrecs
 ErrHandler:
         HostApp.ScreenUpdating = bScreenUpdate
         HostApp.DisplayAlerts = bDisplayAlerts
-        oSh.ClearArrows()
-        oSh.Activate()
-        oSel.Select()
+        If Not oSh Is Nothing Then
+            RestoreWorksheetVisibility(oWb, vVisSheets)
+            oSh.ClearArrows()
+            oSh.Activate()
+            oSel.Select()
+        End If
     End Sub
 
     Friend Sub ShowSmartAuditingSettings(ParentHandle As IntPtr)
