@@ -877,7 +877,7 @@ block_err:
         Call SetStatusText(dmNavInstructions.dmNavSearching)
         ' The search runs only when no previous highlight is pending. NextTable receives the
         ' inverse of vSearchKeyWords.
-        If ActiveDMHTMLPage.PrevHighlightedDMTR Is Nothing Then
+        If Not ActiveDMHTMLPage Is Nothing AndAlso ActiveDMHTMLPage.PrevHighlightedDMTR Is Nothing Then
             Dim lNextTable As IHTMLTable
             Dim tempSearchKeyWordObj As cSearch = cUserSettings.ActiveTableSearch
             If Not ActiveDMHTMLPage Is Nothing Then
@@ -920,7 +920,7 @@ block_err:
     Public Sub NavigatePrevTable(ByVal vSearchKeyWords As Boolean)
         On Error GoTo block_err
         Call SetStatusText(dmNavInstructions.dmNavSearching)
-        If ActiveDMHTMLPage.PrevHighlightedDMTR Is Nothing Then
+        If Not ActiveDMHTMLPage Is Nothing AndAlso ActiveDMHTMLPage.PrevHighlightedDMTR Is Nothing Then
             Dim lPrevTable As IHTMLTable
             Dim tempSearchKeyWordObj As cSearch = cUserSettings.ActiveTableSearch
             lPrevTable = PrevTable(ActiveDMHTMLPage.HighlightedDMTR.TableElement(), Not vSearchKeyWords,
@@ -1588,9 +1588,9 @@ block_err:
         For lIdx = 1 To TopDMHTMLPage.DMFrames.Count
             lBHOFrmHDoc = Nothing
             lTtmpFrmHDoc = Nothing
-            If lBHOFrmHDoc Is Nothing Or lTtmpFrmHDoc Is Nothing Then Return True
             lBHOFrmHDoc = TopDMHTMLPage.DMFrames.Item(lIdx).HTMLDoc
             lTtmpFrmHDoc = lBHOTtmpDMPage.DMFrames.Item(lIdx).HTMLDoc
+            If lBHOFrmHDoc Is Nothing Or lTtmpFrmHDoc Is Nothing Then Return True
             If Not lBHOFrmHDoc Is lTtmpFrmHDoc Then Return True
             If Not DMLinkLibB.iLocation.URLsMatch(oDMLinkLib.iLocation.GetURLUnencoded(lBHOFrmHDoc), oDMLinkLib.iLocation.GetURLUnencoded(lTtmpFrmHDoc)) Then
                 Return True
@@ -1803,7 +1803,7 @@ block_err:
             End If
         End If
 
-        lSrcBody = lHTMLDoc.body
+        If Not lHTMLDoc Is Nothing Then lSrcBody = lHTMLDoc.body
 
         If lHTMLDoc Is Nothing Or lSrcBody Is Nothing Then
             LocateSourceDMTR = dmLocateResult.dmDocNotOpen
@@ -2000,7 +2000,8 @@ block_err:
             End If
 
             ' CheckCellsAvailablility also returns False with an empty message when linking is
-            ' off. That case arrives here as a replace prompt.
+            ' off. That case returns False here without a replace prompt.
+            If Not isCellsAvailable AndAlso Not IsXlinkOn() Then Return False
             If Not isCellsAvailable Then
                 If DMVBLibB.iScreen.DMMsgBox("", "Some of the cells are pre-occupied. Do you want to replace them?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "BelreVo") <> MsgBoxResult.Yes Then
                     Return False
@@ -2067,6 +2068,12 @@ block_err:
             EvtaTra.Utilities.Logger.LogError("Failed to check cells availability", ex)
             Return False
         End Try
+    End Function
+
+    Private Function IsXlinkOn() As Boolean
+        Using lRensaLorDispatcherInvoker = New RensaLorDispatcherInvoker
+            Return lRensaLorDispatcherInvoker.XlinkOn
+        End Using
     End Function
 
     Public Function SendXlinkSource(ByVal vSource As iSource, _
@@ -2223,8 +2230,8 @@ block_err:
         Dim lSource As iSource = Nothing
         Dim lStyle = Nothing
 
-        ' The source and style are built only when a table is passed.
-        If Not vTable Is Nothing Then
+        ' The source and style are built only when no table is passed.
+        If vTable Is Nothing Then
             lSource = Me.LinkSourceToSend(cultureResolver, vIsContext)
             lStyle = LinkStyleToSend(vIsContext)
         End If
