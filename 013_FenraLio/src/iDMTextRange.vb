@@ -207,8 +207,8 @@ Partial Public Class iDMTextRange
                 ' length signed by direction.
                 lSearchScope = IIf(vReverse, -Len(lTR.text), Len(lTR.text))
                 lTextToSearch = lTR.text
-                lTR.findText(lNextNumericKeyword, lSearchScope, 0)
-                If lTR.text = lTextToSearch And Not (Len(lTR.text) = lTRLen) Then
+                Dim lFound As Boolean = lTR.findText(lNextNumericKeyword, lSearchScope, 0)
+                If Not lFound And lTR.text = lTextToSearch And Len(lTR.text) = lTRLen Then
                     Logger.LogError("lTR.findText failed when searching keyword:[" & lNextNumericKeyword & "] within text context:[" & Mid(lTextToSearch, 1, 100) & "...]")
                     Return False
                 End If
