@@ -106,7 +106,9 @@ Public NotInheritable Class DefaultSettingsConnector
         Try
             ' The defaults file is a flat JSON object of name/value strings read as UTF-8, located
             ' through its OnlineComponents identifier.
-            Return SettingList.FromNameValueDictionary(JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(New IO.StreamReader(GetPrometheusFileFromGuidOrHeader("{83A4CDF8-30C2-44E7-82A9-2F0E078CD468}"), Encoding.UTF8).ReadToEnd()))
+            Using reader As New IO.StreamReader(GetPrometheusFileFromGuidOrHeader("{83A4CDF8-30C2-44E7-82A9-2F0E078CD468}"), Encoding.UTF8)
+                Return SettingList.FromNameValueDictionary(JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(reader.ReadToEnd()))
+            End Using
         Catch ex As Exception
             Logger.LogError(ex)
             Return New SettingList
