@@ -24,10 +24,9 @@ Public Class HotkeyComparer
     Private _secondHotkeyComponentsLength As Integer
 
     ''' <summary>
-    ''' This field is Shared, so constructing any comparer changes the sort direction for every
-    ''' existing instance.
+    ''' Each comparer keeps its own sort direction.
     ''' </summary>
-    Private Shared _sortDirection As ListSortDirection
+    Private _sortDirection As ListSortDirection
 
 #End Region
 
