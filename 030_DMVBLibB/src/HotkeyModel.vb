@@ -47,7 +47,7 @@ Public Class HotkeyModel
     Private gHasChanged As Boolean
 
     ''' <summary>
-    ''' Shown by ToString only when DefaultKey is also non-empty.
+    ''' Shown by ToString whenever it is non-empty.
     ''' </summary>
     Private gHotKey As String ' Hotkey binding if created.
     Private gIsInHotKeyFrame As Boolean
@@ -144,7 +144,7 @@ Public Class HotkeyModel
 
         ' Any exception from reading vAction is logged and swallowed. The model keeps whatever
         ' was assigned before the failure. DefaultKey is never set here, so ToString returns
-        ' "" until it is assigned.
+        ' "" until it or HotKey is assigned.
         Try
             ' Populate basic Properties.
             PermanentName = vAction.Name
@@ -386,10 +386,10 @@ Public Class HotkeyModel
     ''' <remarks>In most cases, this table is used in a list. This allows
     ''' the class to display itself as it would show up in the list.</remarks>
     Public Overrides Function ToString() As String
-        ' Returns nothing when there is no default key, even if HotKey is set. Otherwise an
+        ' Returns nothing when there is neither a default key nor a hotkey. Otherwise an
         ' assigned hotkey overrides the default. For example, DefaultKey "Ctrl+K" with HotKey
         ' "" gives "Ctrl+K", and with HotKey "Alt+K" gives "Alt+K".
-        If String.IsNullOrEmpty(DefaultKey) Then
+        If String.IsNullOrEmpty(DefaultKey) AndAlso String.IsNullOrEmpty(HotKey) Then
             Return ""
         ElseIf String.IsNullOrEmpty(HotKey) Then
             Return DefaultKey
