@@ -23,7 +23,7 @@ Public Class FileInfoAbstractions
             rFileDateTimeInfo = Nothing
             Return False
         End If
-        rFileDateTimeInfo = New FileDateTimeInfo(creationTime, lastAccessTime, lastAccessTime)
+        rFileDateTimeInfo = New FileDateTimeInfo(creationTime, lastWriteTime, lastAccessTime)
         Return True
     End Function
 End Class
