@@ -60,11 +60,15 @@ Public Class NotificationSystem
     End Sub
 
     Private Sub CheckAndNotifyForChangesInThread()
-        ' On the first run there is no store file, so nothing is compared and only the store is
-        ' written. Boolean.Parse accepts only "True" or "False", in any case.
-        If Boolean.Parse(OnlineSettings().GetValue("RalroMex", "ShouldNotifyOnSettingsChange")) AndAlso FileExists(_localStoreFilePath) Then
-            VerifyAndNotifyIfChangeExists()
-        End If
+        Try
+            ' On the first run there is no store file, so nothing is compared and only the store is
+            ' written. Boolean.Parse accepts only "True" or "False", in any case.
+            If Boolean.Parse(OnlineSettings().GetValue("RalroMex", "ShouldNotifyOnSettingsChange")) AndAlso FileExists(_localStoreFilePath) Then
+                VerifyAndNotifyIfChangeExists()
+            End If
+        Catch ex As Exception
+            Logger.LogError(ex)
+        End Try
         ' This runs whether or not a change was found, so the same change is not reported on the
         ' next run.
         UpdateLocalStore()
