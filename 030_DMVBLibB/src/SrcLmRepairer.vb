@@ -55,9 +55,10 @@ Public Module SrcLmRepairer
     ''' <remarks></remarks>
     Private Function RepairFileUid(ByVal srcLm As iSrcLM) As Boolean
         Try
-            ' For non-DMS rows with a FilePathOrUrl path, FileUID is always rebuilt from FileName
-            ' and Path and reported as repaired, even when the value was already the same.
+            ' For non-DMS rows with a FilePathOrUrl path and a blank FileUID, FileUID is rebuilt
+            ' from FileName and Path and reported as repaired.
             If srcLm.IsDmsFile Then Return False
+            If Not String.IsNullOrWhiteSpace(srcLm.FileUID) Then Return False
             If {SrcLmUriType.Other, SrcLmUriType.Invalid}.Contains(SrcLmUriInfo.Create(srcLm.Path).UriType) Then Return False
 
             srcLm.FileUID = MakeFullName(srcLm.FileName, srcLm.Path)
