@@ -24,8 +24,8 @@ Public NotInheritable Class StyleFixConnector
                 Dim oldStyle As JObject = JObject.Parse(existingStyle)
                 Dim newStyle As JObject = JObject.Parse(vValue)
 
-                ' A missing or non-integer stored colour throws. The catch then logs it and
-                ' nothing is saved.
+                ' A missing or non-integer stored colour throws. The catch then logs it, nothing
+                ' is saved and the error goes on to the caller.
                 newStyle("AsCellColor") = Integer.Parse(oldStyle("AsCellColor"))
                 newStyle("AsBorderColor") = Integer.Parse(oldStyle("AsBorderColor"))
                 newStyle("AsFontColor") = Integer.Parse(oldStyle("AsFontColor"))
@@ -37,6 +37,7 @@ Public NotInheritable Class StyleFixConnector
             OnlineSettings().SetValue(vPath, vKeyName, vValue)
         Catch ex As Exception
             Logger.LogError("An error occurred while trying to fix a style before saving", ex)
+            Throw
         End Try
     End Sub
 End Class
