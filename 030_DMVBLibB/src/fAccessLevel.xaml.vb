@@ -84,8 +84,8 @@ Partial Public Class fAccessLevel
     Private Sub QAtxtPassword_Change(sender As Object, e As System.Windows.RoutedEventArgs) Handles QAtxtPassword.PasswordChanged
 
         ' Replace illegal characters in ActiveX controls with underscores
-        QAtxtPassword.Password = Replace(QAtxtPassword.Password, "?", "_")
-        QAtxtPassword.Password = Replace(QAtxtPassword.Password, "&", "_")
+        Dim cleaned As String = Replace(Replace(QAtxtPassword.Password, "?", "_"), "&", "_")
+        If cleaned <> QAtxtPassword.Password Then QAtxtPassword.Password = cleaned
 
     End Sub
 End Class
