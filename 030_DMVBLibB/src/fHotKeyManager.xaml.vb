@@ -152,7 +152,7 @@ Partial Public Class fHotKeyManager
         Dim ldIDMState As New iDMState
 
         ' Build, Dump and ClearAll must run in this order. The shared XML object is emptied
-        ' only after the file is written, so the next load or save starts clean.
+        ' after the file is written, or on failure, so the next load or save starts clean.
         BuildHotkeyXML()
         mDOM.oXML.Dump(vFileFullName)
         mDOM.oXML.ClearAll()
@@ -163,6 +163,8 @@ Partial Public Class fHotKeyManager
 
 please_dont_fire_us:
         Logger.LogError(Err.Description)
+        mDOM.oXML.ClearAll()
+        ldIDMState?.Dispose()
         Return False
 
     End Function
