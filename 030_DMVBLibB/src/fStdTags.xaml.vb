@@ -82,11 +82,12 @@ Partial Public Class fStdTags
    Private Sub ChangeTagItemInList(ByVal Index As Integer, ByVal NewText As String)
       Dim I As Integer
       With QAlstMain
-         .RemoveItem(Index)
+         .Items.Clear()
       End With
       For I = 0 To StdTags.Count - 1
          AddTagToList(StdTags.Item(I))
       Next I
+      QAlstMain.SelectedIndex = Index
    End Sub
 
    Private Sub QAlstMain_Change() Handles QAlstMain.SelectionChanged
@@ -245,9 +246,9 @@ Partial Public Class fStdTags
             Exit Sub
          End If
       End With
-      ' The list entry and the StdTags entry are removed by the same index, list first.
-      DeleteTagFromList(ResponseIndex)
+      ' The list entry and the StdTags entry are removed by the same index, collection first.
       StdTags.Delete(ResponseIndex)
+      DeleteTagFromList(ResponseIndex)
       With QAlstMain
          ' If no items remain, SetupButtons does nothing because Items.Count is 0.
          If .Items.Count > 0 Then
