@@ -43,8 +43,8 @@ Partial Public Class fTagName
 
    Private Sub QAwndTagName_GotFocus()
 
-      ' Setup runs only while HndlEvents is False; Form_Initialize sets it to True.
-      If HndlEvents Then
+      ' Setup runs only while HndlEvents is True; Form_Initialize sets it to True.
+      If Not HndlEvents Then
       Else
 
          gEditing = True
