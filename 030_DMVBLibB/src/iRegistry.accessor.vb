@@ -191,10 +191,13 @@ Partial Public Class iRegistry
     Public Shared Sub RemoveTextValue(ByVal vKey As Microsoft.Win32.RegistryKey, ByVal vValueName As String,
                                       ByVal vClose As Boolean)
         ' DeleteValue(name) throws when the value does not exist.
-        vKey.DeleteValue(vValueName)
-        If vClose = True Then
-            vKey.Close()
-        End If
+        Try
+            vKey.DeleteValue(vValueName)
+        Finally
+            If vClose = True Then
+                vKey.Close()
+            End If
+        End Try
     End Sub
 
     ''' <summary>
@@ -264,10 +267,10 @@ Partial Public Class iRegistry
             Dim fdsPath As String = ""
             If GetFDSSettingValues(vHKey, vKey, fdsHKey, fdsPath) Then
                 KeyExists = FDSKeyExists(fdsHKey, fdsPath)
-            ElseIf OpenRegistryKey(vHKey, vKey) Is Nothing Then
-                KeyExists = False
             Else
-                KeyExists = True
+                Using regKey As Microsoft.Win32.RegistryKey = OpenRegistryKey(vHKey, vKey)
+                    KeyExists = regKey IsNot Nothing
+                End Using
             End If
         Catch ex As Exception
         End Try
