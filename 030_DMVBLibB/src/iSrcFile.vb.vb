@@ -116,7 +116,7 @@ ProcError:
 
     Protected Overridable Sub StoreXMLValues()
         oXML.Attr(gcXMLAppType, AppType)
-        oXML.Attr(gcXMLFileUID, FileUID)
+        oXML.Attr(gcXMLFileUID, If(LocateResultFileLevel = iEnum.dmFileLevelConflictType.ctChangeToOpenFile, FileUIDOfOpenConflictFile, FileUID))
         oXML.Attr(gcXMLFileName, FileName)
         ' When the file was replaced by an open file, the conflict path and UID overwrite this
         ' object's own fields. The replacement therefore stays in memory as well as in the written
