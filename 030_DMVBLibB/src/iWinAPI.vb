@@ -93,6 +93,8 @@ Partial Public Class iWinAPI
 
         End If
 PROC_EXIT:
+        If D IsNot Nothing Then D.Dispose()
+        If f IsNot Nothing Then f.Dispose()
         Exit Function
 
 PROC_ERR:
