@@ -219,8 +219,9 @@ Public Class iXML
         If _root Is Nothing Then Return
 
         ' Save does not create missing folders. A bare file name gives an empty directory name,
-        ' which CreateDirectory rejects.
-        Directory.CreateDirectory(Path.GetDirectoryName(vFileFullName))
+        ' so no folder is created for it.
+        Dim vDirName As String = Path.GetDirectoryName(vFileFullName)
+        If Not String.IsNullOrEmpty(vDirName) Then Directory.CreateDirectory(vDirName)
         _root.Save(vFileFullName)
     End Sub
 
@@ -330,13 +331,14 @@ Public Class iXML
     Public Function gNodes(vNodeTypeName As String, Optional vFromNode As XElement = Nothing) As List(Of XElement)
         If vFromNode Is Nothing Then vFromNode = _currentElement
 
-        ' On success, oNodes is replaced with a new list. On failure, the previous oNodes is
-        ' returned, which may be stale or Nothing.
+        ' On success, oNodes is replaced with a new list. On failure, oNodes is replaced with an
+        ' empty list.
         Try
             Dim nodes As IEnumerable(Of XElement) = vFromNode.Elements(vNodeTypeName)
             oNodes = New List(Of XElement)()
             oNodes.AddRange(nodes)
         Catch ex As System.Exception
+            oNodes = New List(Of XElement)()
             EvtaTra.Utilities.Logger.LogError("Failed to get nodes", ex)
         End Try
         Return oNodes
