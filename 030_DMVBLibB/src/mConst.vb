@@ -1770,7 +1770,7 @@ Public Module mConst
     Public Const dm_30984 As String = "Just do it"
 
     Public Const dm_30990 As String = "Highlight Indirect Cell Dependents"
-    Public Const dm_30991 As String = "( Ctrl "
+    Public Const dm_30991 As String = "( Ctrl } )"
     Public Const dm_30992 As String = "Auditing"
     Public Const dm_30993 As String = "3"
     Public Const dm_30994 As String = "Just do it"
