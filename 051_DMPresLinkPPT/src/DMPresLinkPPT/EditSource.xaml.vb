@@ -213,8 +213,10 @@ Partial Public Class EditSource
                     mXLA.LocateSourceFileA(newFileName, newDirectoryPath, docId, locateResult, newFileOpenedReadOnly, "", srcDescription)
 
                     progressBar?.Hide()
-                Catch progressBarException As Exception
-                    Logger.LogWarning($"EditSource failed creating Progress Bar with exception: {progressBarException}")
+                Catch locateException As Exception
+                    Logger.LogError(locateException)
+                    popUpMessage = "Unable to access the file '" & newFileName & "'."
+                    Return Nothing
                 Finally
                     progressBar?.Dispose()
                     progressBar = Nothing
@@ -289,7 +291,7 @@ Partial Public Class EditSource
                 'makes more sense to me (so assume had previous bug in HasWriteInRights code, which has been corrected)
                 Dim v_no_write_access_flag As Boolean
                 If oDMVBLib.iFile.NoAccessRights(directoryPath, "", v_no_write_access_flag) Then directoryPath = ""
-                If Not v_no_write_access_flag Then directoryPath = ""
+                If v_no_write_access_flag Then directoryPath = ""
                 Return iFile.UseUNCs(iFile.GetOpenFileFullName("", directoryPath, browseFilters.filters, browseFilters.extension, "BelreVo -- Choose File", True))
             Else
                 Return iFile.UseUNCs(iFile.GetOpenFileFullName("", "C:\", browseFilters.filters, browseFilters.extension, "BelreVo -- Choose File", True))
