@@ -141,9 +141,9 @@ Namespace DMPresLinkPPT.Logos
                     ActiveStagingStatus = StagingStatus.Success
                     InsertDisabled = False
                 Catch ex As OperationCanceledException
-                    ClearStagedLogo(StagingStatus.Idle)
+                    If Object.ReferenceEquals(tokenSource, _stagingTokenSource) Then ClearStagedLogo(StagingStatus.Idle)
                 Catch ex As ObjectDisposedException
-                    ClearStagedLogo(StagingStatus.Idle)
+                    If Object.ReferenceEquals(tokenSource, _stagingTokenSource) Then ClearStagedLogo(StagingStatus.Idle)
                 Catch ex As NoContentException
                     ' A missing logo counts as a successful lookup rather than an error, so the
                     ' dialog can show its placeholder instead of an error state.
@@ -260,7 +260,8 @@ Namespace DMPresLinkPPT.Logos
 
         Public Async Function InsertLogo() As Task
 
-            If StagedLogoResult Is Nothing Then
+            Dim logoResult = StagedLogoResult
+            If logoResult Is Nothing Then
                 Logger.LogError("StageLogoResult is null")
                 Return
             End If
@@ -286,7 +287,7 @@ Namespace DMPresLinkPPT.Logos
 
                 Try
 
-                    Dim imageBytes = Await _logoService.GetLogoImage(StagedLogoResult, LogoUpdater.MaxLogoSize, tokenSource.Token)
+                    Dim imageBytes = Await _logoService.GetLogoImage(logoResult, LogoUpdater.MaxLogoSize, tokenSource.Token)
 
                     tokenSource.Token.ThrowIfCancellationRequested()
 
@@ -298,16 +299,16 @@ Namespace DMPresLinkPPT.Logos
                     pastedLogo.Top = _cascadingLogoPosition
                     _cascadingLogoPosition += 10
 
-                    pastedLogo.Name = StagedLogoResult.Name
+                    pastedLogo.Name = logoResult.Name
 
                     ' The identifier tag is what lets an inserted logo be found and refreshed
                     ' later.
-                    pastedLogo.Tags.Add(LogoUpdater.TickerTag, StagedLogoResult.Id)
+                    pastedLogo.Tags.Add(LogoUpdater.TickerTag, logoResult.Id)
 
                     ' The reference-name tag is added only when the staged company is the one last
                     ' picked from the reference manager. A later pick of another company from the
                     ' typeahead does not get it.
-                    If _currentReferenceUpdate IsNot Nothing AndAlso _currentReferenceUpdate.Reference IsNot Nothing AndAlso _currentReferenceUpdate.Reference.Value = StagedLogoResult.Id Then
+                    If _currentReferenceUpdate IsNot Nothing AndAlso _currentReferenceUpdate.Reference IsNot Nothing AndAlso _currentReferenceUpdate.Reference.Value = logoResult.Id Then
                         pastedLogo.Tags.Add(LogoUpdater.DMRefNameTag, _currentReferenceUpdate.Reference.Name)
                     End If
 
