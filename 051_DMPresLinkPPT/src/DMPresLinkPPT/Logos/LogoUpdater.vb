@@ -19,6 +19,7 @@ Public Class LogoUpdater
     ''' </summary>
     Private _ReferenceErrors As New HashSet(Of String)
     Private _referencesToUpdateShapes As New Dictionary(Of String, String)
+    Private ReadOnly _pendingReplacements As New List(Of Task)
     Private ReadOnly _refManager As ReferenceManagerWrapper.IReferenceManagerWrapper = ReferenceManagerWrapper.ReferenceManager.GetSingleton()
     Private ReadOnly _logoSearcher As New LogoSearchProvider()
     Private ReadOnly _logoService As New LogoServiceConnector()
@@ -50,6 +51,8 @@ Public Class LogoUpdater
                 Await UpdateLogo(shape)
             Next
         Next
+        Await Task.WhenAll(_pendingReplacements)
+        _pendingReplacements.Clear()
         Return ReferenceErrors.Count = 0
     End Function
 
@@ -59,6 +62,8 @@ Public Class LogoUpdater
         For Each shape As PowerPoint.Shape In shapes
             Await UpdateLogo(shape)
         Next
+        Await Task.WhenAll(_pendingReplacements)
+        _pendingReplacements.Clear()
         Return ReferenceErrors.Count = 0
     End Function
 
@@ -150,6 +155,7 @@ Public Class LogoUpdater
     End Function
 
     Private Sub ReplaceLogo(shape As PowerPoint.Shape, newLogoBytes() As Byte, newLogoResult As ILogoResult)
+        Dim done As New TaskCompletionSource(Of Boolean)
         MainThread.Post(
         Sub()
             Dim refName As String
@@ -181,8 +187,11 @@ Public Class LogoUpdater
             Catch ex As Exception
                 If Not String.IsNullOrEmpty(refName) Then ReferenceErrors.Add(refName)
                 Logger.LogError(ex)
+            Finally
+                done.TrySetResult(True)
             End Try
         End Sub, Nothing)
+        _pendingReplacements.Add(done.Task)
     End Sub
 End Class
 End Namespace
