@@ -17,8 +17,9 @@ Public Module PasteLogoHelper
 
             Using msPNG As New MemoryStream
                 ' Using PNG Format to get a bitmap with high fidelity
-                Dim image As Bitmap = New Bitmap(ms)
-                image.Save(msPNG, System.Drawing.Imaging.ImageFormat.Png)
+                Using image As Bitmap = New Bitmap(ms)
+                    image.Save(msPNG, System.Drawing.Imaging.ImageFormat.Png)
+                End Using
                 Dim dataObj As New System.Windows.DataObject
                 dataObj.SetData("PNG", msPNG, False)
 
