@@ -40,7 +40,9 @@ Partial Public Class PictureInfo
         Using memoryStream As IO.MemoryStream = New IO.MemoryStream()
             ' PNG keeps the alpha channel; True leaves the data on the clipboard after the
             ' application exits.
-            GraphicObject.Save(memoryStream, Drawing.Imaging.ImageFormat.Png)
+            Using bmp As Drawing.Bitmap = CType(GraphicObject, Drawing.Bitmap)
+                bmp.Save(memoryStream, Drawing.Imaging.ImageFormat.Png)
+            End Using
             Clipboard.SetDataObject(New DataObject("PNG", memoryStream), True)
         End Using
     End Sub
