@@ -55,8 +55,21 @@ Namespace DMPresLinkPPT.PitchFlair.Presentation
             End If
         End Sub
 
+        ''' <summary>
+        ''' Lefts within 20 points of a column's first (smallest) Left count as that column, which
+        ''' then sorts top to bottom. For example, Left 100 and 115 compare by Top, while 100 and 125
+        ''' compare by Left.
+        ''' </summary>
+        Private Const HorizontalTolerance As Integer = 20
+
         Private Sub OrderByPosition()
-            _shapeList.Sort(New ShapeDataComparer())
+            Dim columnLeft As Double = Double.NegativeInfinity
+            Dim columnLefts As New Dictionary(Of ShapeData, Double)
+            For Each item In _shapeList.OrderBy(Function(shape) Double.Parse(shape.Props("Left")))
+                If Double.Parse(item.Props("Left")) - columnLeft > HorizontalTolerance Then columnLeft = Double.Parse(item.Props("Left"))
+                columnLefts(item) = columnLeft
+            Next
+            _shapeList = _shapeList.OrderBy(Function(item) columnLefts(item)).ThenBy(Function(item) Double.Parse(item.Props("Top"))).ToList()
         End Sub
 
         ''' <summary>
@@ -107,43 +120,5 @@ Namespace DMPresLinkPPT.PitchFlair.Presentation
             Next
             Return res
         End Function
-
-        Private Class ShapeDataComparer
-            Implements IComparer(Of ShapeData)
-
-            ''' <summary>
-            ''' Lefts within 20 points count as one column and then sort top to bottom. For example,
-            ''' Left 100 and 115 compare by Top, while 100 and 125 compare by Left.
-            ''' </summary>
-            Private Const HorizontalTolerance As Integer = 20
-
-            Public Function Compare(ByVal x As ShapeData, ByVal y As ShapeData) As Integer Implements IComparer(Of ShapeData).Compare
-                Dim comparison As Integer = CompareHorizontalPosition(x, y)
-                If comparison = 0 Then comparison = CompareVerticalPosition(x, y)
-                Return comparison
-            End Function
-
-            Private Function CompareHorizontalPosition(ByVal x As ShapeData, ByVal y As ShapeData) As Integer
-                Dim xLeft As Double = Double.Parse(x.Props("Left"))
-                Dim yLeft As Double = Double.Parse(y.Props("Left"))
-                Dim difference As Double = xLeft - yLeft
-
-                If Math.Abs(difference) <= HorizontalTolerance Then Return 0
-                Return If(difference < 0, -1, 1)
-            End Function
-
-            Private Function CompareVerticalPosition(ByVal x As ShapeData, ByVal y As ShapeData) As Integer
-                Dim xTop As Double = Double.Parse(x.Props("Top"))
-                Dim yTop As Double = Double.Parse(y.Props("Top"))
-
-                If xTop < yTop Then
-                    Return -1
-                ElseIf xTop > yTop Then
-                    Return 1
-                Else
-                    Return 0
-                End If
-            End Function
-        End Class
     End Class
 End Namespace
