@@ -101,6 +101,8 @@ Module GridShapeResizer
                     ' Grid won't be able to fit all the shapes. Compress the shapes so that all the shapes fit in grid.
                     Dim newShapeWidth As Double = _
                         (sumOfShapeWidths - (widthOfRow - specifiedGridWidth)) / numberOfColumns
+                    ' When the gaps alone exceed the grid width, share the grid width among the shapes.
+                    If newShapeWidth <= 0 Then newShapeWidth = specifiedGridWidth / numberOfColumns
                     calculatedMaxShapeWidths.Add(newShapeWidth)
                 Else
                     ' All the shapes can fit into grid as is. Leave them untouched.
@@ -173,6 +175,8 @@ Module GridShapeResizer
 
                 If heightOfColumn > specifiedGridHeight Then
                     Dim newShapeHeight = (sumOfShapeHeightsInColumn - (heightOfColumn - specifiedGridHeight)) / numOfRows
+                    ' When the gaps alone exceed the grid height, share the grid height among the shapes.
+                    If newShapeHeight <= 0 Then newShapeHeight = specifiedGridHeight / numOfRows
                     calculateMaxShapeHeights.Add(newShapeHeight)
                 Else
                     ' All the shapes can fit in the grid as is. Leave them untouched
