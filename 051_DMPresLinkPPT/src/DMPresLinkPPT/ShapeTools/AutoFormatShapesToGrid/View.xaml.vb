@@ -150,6 +150,7 @@ Public Class View
             _acceptedModelCallback?.Invoke(_viewModel.Model)
         Catch ex As Exception
             Logger.LogError(ex)
+            DMVBLibB.iScreen.DMMsgBox("", "Unable to auto-format the shapes to the grid. Please try again.", MsgBoxStyle.OkOnly, mConst.dmPlainCaption(), Nothing, 0UI)
         End Try
 
     End Sub
