@@ -140,6 +140,7 @@ Partial Public Class PowerPointSelectionModel
         currentSelectedShapes = GetShapesFromTextSelection(selection)
       Case PpSelectionType.ppSelectionSlides
         ProcessSlideSelection(selection)
+        Return
     End Select
 
     'Second do additional validation
