@@ -12,9 +12,9 @@ Public Module ShapeNamesHelper
     Private _defaultNameMatchRules As List(Of Regex)
     Private _defaultShapeNames As List(Of String) = New List(Of String) From {"Action", "Arc", "Arrow", "Block Arc", "Bubble",
        "Callout", "Chart", "Chord", "Circle", "Cloud", "Connector", "Content", "Cross", "Cube", "Curve", "Cylinder",
-       "Decagon", "Diagnal", "Diamond", "Dodecagon", "Double", "Equal", "Equals", "Explosion", "FlowChart",
+       "Decagon", "Diagonal", "Diamond", "Dodecagon", "Double", "Equal", "Equals", "Explosion", "FlowChart",
        "Footer", "Footnotes", "Frame", "Freeform", "Graphic", "Group", "Header", "Heart", "Heptagon", "Hexagon",
-       "Ink", "Left", "Lightning", "Line", "L-Shape", "Logo", "Message", "Moon", "Octagon", "Oval", "Parellelogram",
+       "Ink", "Left", "Lightning", "Line", "L-Shape", "Logo", "Message", "Moon", "Octagon", "Oval", "Parallelogram",
        "Pentagon", "Picture", "Placeholder", "Plaque", "Rectangle", "Ribbon", "Right", "Round", "Scroll", "Sign",
        "Slide", "Smiley Face", "Star", "Subtitle", "Sun", "Symbol", "Table", "Teardrop", "Text box", "Textbox",
        "Title", "Trapezoid", "Triangle", "Wave"}
