@@ -225,6 +225,7 @@ Public Module ShapeToolsUtilities
             End If
         Catch ex As Exception
             Logger.LogError(Err.Description, ex)
+            Throw
         End Try
     End Sub
 
