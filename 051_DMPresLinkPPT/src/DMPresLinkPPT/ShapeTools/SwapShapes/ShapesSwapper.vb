@@ -28,6 +28,7 @@ Public Module ShapesSwapper
             ' Opened before the first change so the whole swap is undone as one step named after
             ' the action.
             mDOM.oDMPPTLib.iPres.BeginUndo()
+            Try
 
             Select Case action
                 Case SwapAction.TopAndLeftPosition
@@ -39,9 +40,12 @@ Public Module ShapesSwapper
                     SwapPositionAndSize(CType(shapes(1), Shape), CType(shapes(2), Shape))
             End Select
 
-            mDOM.oDMPPTLib.iPres.EndUndo(tmpActionName)
+            Finally
+                mDOM.oDMPPTLib.iPres.EndUndo(tmpActionName)
+            End Try
         Catch ex As Exception
             Logger.LogError(ex)
+            iScreen.DMMsgBox(String.Empty, "Unable to swap shapes.", MsgBoxStyle.OkOnly, mConst.dmPlainCaption, Nothing, 0UI)
         End Try
     End Sub
 
