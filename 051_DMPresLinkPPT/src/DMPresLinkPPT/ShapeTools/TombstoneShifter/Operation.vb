@@ -91,6 +91,7 @@ Public Module [Operation]
                 '** something other than what I expect happens, I will just replace the last tombstone.
             Catch ex As Exception
                 Logger.LogError(ex)
+                ungroupedTombstone = Nothing
                 '** The try catch just ensures that the grouping of tombstones continues to work.
             End Try
 
