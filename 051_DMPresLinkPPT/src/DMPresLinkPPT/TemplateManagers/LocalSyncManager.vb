@@ -153,7 +153,7 @@ Partial Public Class LocalSyncManager
 
                     'loop through sub folders not related to the documents folder and check to see if they have changed
                     Dim documentFolderNames = DMVBLibB.iFile.DirFolders(subFolderFromPath)
-                    For Each documentFolderName As String In documentFolderNames
+                    For Each documentFolderName As String In If(documentFolderNames, New Collection)
                         Dim fromDocumentFolderPath = Path.Combine(subFolderFromPath, documentFolderName)
                         Dim toDocumentFolderPath = Path.Combine(subFolderToPath, documentFolderName)
                         ' Themes is skipped because CopyThemeFiles above already handled it.
