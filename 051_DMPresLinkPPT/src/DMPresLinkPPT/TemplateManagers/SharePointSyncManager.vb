@@ -285,7 +285,11 @@ Namespace DMPresLinkPPT.TemplateManagers
 
         Private Sub EndProgressMeter()
             _progressMeter.Complete(False)
-            _cancellationTokenSource.Dispose()
+            Dim cancelableProgressMeter = TryCast(_progressMeter, ICancelableProgressMeter)
+            If cancelableProgressMeter IsNot Nothing Then
+                RemoveHandler cancelableProgressMeter.OnCancelled, AddressOf DownloadingCancel
+            End If
+            _cancellationTokenSource?.Dispose()
         End Sub
 
         Private Sub DownloadingCancel(ByVal sender As Object, ByVal args As EventArgs)
