@@ -79,9 +79,9 @@ Public MustInherit Class TemplateFileBase
     End Function
 
     Protected Function ShouldDownloadFile(ByVal serverLastModified As DateTime) As Boolean
-        ' A missing file is always downloaded. Otherwise the server copy must be strictly newer.
+        ' A missing file, or one with no known write time, is always downloaded. Otherwise the server copy must be strictly newer.
         ' For example, server 10:05 against local 10:00 gives True, and equal times give False.
-        Return Not Me.ExistsInLocalTemplateFolder OrElse (serverLastModified > Me.LastModified)
+        Return Not Me.ExistsInLocalTemplateFolder OrElse Not Me.LastModified.HasValue OrElse (serverLastModified > Me.LastModified.Value)
     End Function
 
 End Class
