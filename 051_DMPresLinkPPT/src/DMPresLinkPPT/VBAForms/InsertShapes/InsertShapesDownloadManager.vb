@@ -81,9 +81,10 @@ Public Class InsertShapesDownloadManager
             ' Get mixed files delta of deleted files (to support moved file scenario) and files we need to download.
             ' the deleted and downloadable files will be separated.
             Dim templateDirDelta As TemplateDirDelta = Await GetPreparedTemplateDirDeltaAsync(folderInformation)
-            ' If the delta is nothing then there was an un-retryable failure and we have already handled updating
-            ' the failed download attempt.
+            ' If the delta is nothing then there was an un-retryable failure and we handle updating
+            ' the failed download attempt here.
             If templateDirDelta Is Nothing Then
+                TryAddFailedFolderDuringDownload(folderInformation)
                 Return fileDownloadSuccess
             End If
             fileDownloadSuccess = Await TryDeleteAndDownloadFilesAsync(folderInformation, templateDirDelta, progressIndicator)
