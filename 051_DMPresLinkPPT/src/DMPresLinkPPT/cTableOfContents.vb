@@ -88,7 +88,7 @@ Partial Public Class cTableOfContents
         End If
 
         If _updateOldTocToNew Then
-            DMVBLibB.iScreen.DMMsgBox("", "Quillmark has updated the existing TOC to a new style TOC found in the template. The old TOC slide has been moved to the end of the presentation.", CShort(dmPlainCaption()), "", Nothing, 0UI)
+            DMVBLibB.iScreen.DMMsgBox("", "Quillmark has updated the existing TOC to a new style TOC found in the template. The old TOC slide has been moved to the end of the presentation.", MsgBoxStyle.OkOnly, dmPlainCaption(), Nothing, 0UI)
         End If
 
         CleanUp()
