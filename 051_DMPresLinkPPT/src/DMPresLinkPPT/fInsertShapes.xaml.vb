@@ -350,6 +350,7 @@ Partial Public Class fInsertShapes
         Else
             'User does not want to download the latest updates, don't ask again until they re-launch the add-in
             _viewModel.InsertShapesDownloadManager.ShowUpdateInsertShapesImagesPrompt = False
+            _viewModel.InsertShapesDownloadManager.FoldersFailedDuringDownload.Clear()
         End If
     End Sub
 
@@ -380,9 +381,12 @@ Partial Public Class fInsertShapes
                 Logger.LogInfo("SharePoint authentication cancelled by user.", ex1)
                 Return
             Catch exAll As Exception
-                ' After any other exception the list stays empty, so the code below takes the
-                ' success path and clears PreviousDownloadFailed.
+                ' Any other exception marks the download as failed and tells the user. The Return
+                ' still runs the outer Finally, so the bars are reset.
                 Logger.LogError(exAll)
+                _viewModel.InsertShapesDownloadManager.PreviousDownloadFailed = True
+                DMMsgBox("", "Couldn't update the SharePoint categories." & DefaultSharePointErrorMessage, MsgBoxStyle.OkOnly, dmPlainCaption())
+                Return
             End Try
 
             If foldersReportedAsFaileds.Count > 0 Then
@@ -478,10 +482,11 @@ Partial Public Class fInsertShapes
         Dim graphicsInfo As GraphicsInfo
         Dim imageCaption As String
         Dim preSortedImageBoxIndex = 0
-        ' This always fills from the first sixteen shapes, whatever page is active. Slots fill in
+        ' This fills from the sixteen shapes of the active page. Slots fill in
         ' order and stop at the first missing shape.
+        Dim pageOffset = Math.Max(gActivePage - 1, 0) * 16
         For originalActiveShapesIndex = 0 To 15
-            If TryGetGraphicsInfoAndImageCaptionByIndex(originalActiveShapesIndex, graphicsInfo, imageCaption) Then
+            If TryGetGraphicsInfoAndImageCaptionByIndex(pageOffset + originalActiveShapesIndex, graphicsInfo, imageCaption) Then
                 ReplaceImageInGrid(preSortedImageBoxIndex, graphicsInfo, imageCaption)
                 preSortedImageBoxIndex += 1
             Else
