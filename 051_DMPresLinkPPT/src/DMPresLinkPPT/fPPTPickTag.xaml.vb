@@ -45,7 +45,9 @@ Partial Public Class fPPTPickTag
         End If
         Me.QAcmbDetails.SelectedItem = Nothing
         ' Shows the first detail as default text while no item is selected.
-        Me.QAcmbDetails.Text = gCulledDetailList(gLMVar)(0)
+        If (gCulledDetailList(gLMVar) IsNot Nothing) AndAlso gCulledDetailList(gLMVar).Count() > 0 Then
+            Me.QAcmbDetails.Text = gCulledDetailList(gLMVar)(0)
+        End If
         UpdateName()
 
     End Sub
