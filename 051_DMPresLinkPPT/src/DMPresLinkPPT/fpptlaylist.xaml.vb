@@ -47,7 +47,7 @@ Public Class fPPTLayList
     End Sub
 
     Private Sub QAbtnOK_Click()
-        Me.Hide()
+        Me.DialogResult = True
     End Sub
 
     Private Sub QAlstMain_Change(sender As Object, e As EventArgs)
