@@ -156,7 +156,6 @@ Class fPPTLinkedSlides
 
                 Call DMUniqueSourceSlideID(arrayUnlink, 1)
 
-                NeedUnlinkSlides = NeedUnlinkSlides + 1
                 arrayUpdateSlide = DMVBLibB.ArrayMinus(scanRetVal.mArrayUpdateLink, NeedUnlinkSubLevel)
                 Call DMUniqueSourceSlideID(arrayUpdateSlide, 2)
                 If NeedUpdateSlides = 0 Then
