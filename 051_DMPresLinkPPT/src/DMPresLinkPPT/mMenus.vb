@@ -102,36 +102,39 @@ Module mMenus
         Try
 
             Dim vPres As PowerPoint.Presentation
+            Dim closeAction As Action
             SyncLock gCollectionLock
                 ' The timer state is the key created in CloseOnTimer.
                 Dim key = DirectCast(stateInfo, String)
-                Dim closeAction As New Action(Sub()
+                closeAction = New Action(Sub()
+                                                  SyncLock gCollectionLock
                                                   vPres = DirectCast(gColPresToClose.Item(key), PowerPoint.Presentation)
 
                                                   If vPres IsNot Nothing Then
                                                       Dim count = gColPresToClose.Count
 
-                                                      ' Collection indexes start at 1. The first entry
-                                                      ' holding the same object is removed, and the loop
-                                                      ' stops because later indexes shift.
+                                                      ' Collection indexes start at 1. Once an entry holding
+                                                      ' the same object is found, the entry under this key is
+                                                      ' removed, and the loop stops.
                                                       For indx = 1 To count
                                                           If gColPresToClose.Item(indx) Is vPres Then
-                                                              gColPresToClose.Remove(indx)
+                                                              gColPresToClose.Remove(key)
                                                               Exit For
                                                           End If
                                                       Next
                                                       DMPPTLib.SafePPTCalls.SaveAndClosePresentation(vPres)
                                                   End If
+                                                  End SyncLock
 
                                               End Sub)
 
                 ' The timer is disposed and forgotten before the close runs.
                 gPresCloseTimers(key).Dispose()
                 gPresCloseTimers.Remove(key)
-                ' The lock stays held until the main thread finishes closing, so no other close or
-                ' schedule runs meanwhile.
-                MainThreadExecutor.SyncExecute(closeAction)
+                ' The lock is released before waiting on the main thread; the close action takes it
+                ' again while it runs, so no other close or schedule runs meanwhile.
             End SyncLock
+            MainThreadExecutor.SyncExecute(closeAction)
 
         Catch ex As Exception
 
