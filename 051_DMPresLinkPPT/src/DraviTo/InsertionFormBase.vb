@@ -97,6 +97,7 @@ Partial Public MustInherit Class InsertionFormBase
                 End If
                 If Not ImageUtilities.IsImageValid(b, vFileName) Then
                     LogImageLoadFailure("GDI error with image data", vFileName)
+                    b.Dispose()
                     Return False
                 End If
                 ' The control receives the copy, never the file-backed bitmap.
