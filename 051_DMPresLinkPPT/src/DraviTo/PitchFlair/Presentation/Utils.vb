@@ -65,6 +65,10 @@ Public Module Utils
     Public Function TryGetShapeSelection(app As Microsoft.Office.Interop.PowerPoint.Application, ByRef shapeRange As ShapeRange, _
                                          ByRef failureReason As String) As Boolean
         shapeRange = Nothing
+        If app.ActiveWindow?.Selection Is Nothing Then
+            failureReason = "You must select at least one shape before using ReSlide."
+            Return False
+        End If
         If app.ActiveWindow?.Selection?.Type <> PpSelectionType.ppSelectionShapes Then
             ' A text selection is accepted because text being edited still belongs to a shape in
             ' ShapeRange.
@@ -112,7 +116,7 @@ Public Module Utils
     Private Function GetShapeFromId(id As String, allShapes As List(Of Shape)) As Shape
         Try
             ' Check if this is a table cell ID (contains colons)
-            If id.Contains(":") Then
+            If id IsNot Nothing AndAlso id.Contains(":") Then
                 Dim parts() As String = id.Split(":"c)
 
                 ' Ensure we have the expected format for a table cell ID
