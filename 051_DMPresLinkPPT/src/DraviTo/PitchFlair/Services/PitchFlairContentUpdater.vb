@@ -17,6 +17,7 @@ Namespace DMPresLinkPPT.PitchFlair.Services
             Implements IPitchFlairContentUpdater.UpdateContent
 
             _undoHelper.BeginUndo()
+            Try
 
             Dim destinationSlide As Microsoft.Office.Interop.PowerPoint.Slide
             ' With duplication the original slide stays untouched; otherwise the slide in the
@@ -34,7 +35,9 @@ Namespace DMPresLinkPPT.PitchFlair.Services
             ' Brings PowerPoint back to the foreground after the edit.
             destinationSlide.Application.Activate()
 
+            Finally
             _undoHelper.EndUndo("Generating slide and update content")
+            End Try
 
         End Sub
 
