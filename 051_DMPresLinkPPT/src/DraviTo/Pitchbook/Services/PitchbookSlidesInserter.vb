@@ -43,9 +43,10 @@ Namespace DMPresLinkPPT.Pitchbook.Services
 
                 Call InsertSlidesFromFile(activePresentation, filePath, options)
             Catch ex As Exception
-                ' Errors are logged and swallowed here, so callers of this overload never see an
-                ' insertion failure.
+                ' Errors are logged, shown to the user and swallowed here, so callers of this overload
+                ' never see an insertion failure.
                 Logger.LogError(If(options.Placeholder Is Nothing, "Error insert slide from file.", "Error insert tombstones into placeholder."), ex)
+                DMMsgBox("", "We were unable to insert the Pitchly slides, please try again.", MsgBoxStyle.OkOnly, mConst.dmPlainCaption, Nothing, 0UI)
             Finally
                 oDMPPTLib.iPres.EndUndo(If(options.Placeholder Is Nothing, "Export Slides From File", "Export Tombstones To Placeholder"))
             End Try
@@ -68,8 +69,8 @@ Namespace DMPresLinkPPT.Pitchbook.Services
                 ' 4.
                 startingIndex += 1
             Else
-                If options.Placeholder.SlideId < 0 Then
-                    options.Placeholder.SlideId = startingIndex
+                If options.Placeholder.SlideId < 0 AndAlso startingIndex > 0 Then
+                    options.Placeholder.SlideId = activePresentation.Slides(startingIndex).SlideID
                 End If
                 InsertShapesIntoPlaceholderFromFile(activePresentation, filePath, options, rootShapesWereGrouped)
             End If
@@ -80,8 +81,7 @@ Namespace DMPresLinkPPT.Pitchbook.Services
                 Logger.LogDebug("Error selecting inserted slide.", ex, 3)
             End Try
 
-            ' This reflects only the first grouping attempt. A later regroup for a fitter does not
-            ' clear this message.
+            ' A later regroup for a fitter that succeeds clears this message.
             If options.ShouldGroupElements AndAlso rootShapesWereGrouped = False Then
                 DMMsgBox("",
                          "We were unable to group some Elements",
@@ -282,7 +282,7 @@ Namespace DMPresLinkPPT.Pitchbook.Services
             Return targetSlide.SlideIndex
         End Function
 
-        Private Sub InsertShapesIntoPlaceholderFromFile(activePresentation As Presentation, filePath As String, options As InsertPitchbookPowerPointSlidesOptions, rootShapesWereGrouped As Boolean)
+        Private Sub InsertShapesIntoPlaceholderFromFile(activePresentation As Presentation, filePath As String, options As InsertPitchbookPowerPointSlidesOptions, ByRef rootShapesWereGrouped As Boolean)
             If options.Placeholder Is Nothing Then
                 Throw New ArgumentNullException("Placeholder")
             End If
@@ -324,9 +324,9 @@ Namespace DMPresLinkPPT.Pitchbook.Services
                 End If
 
                 ' The fitter needs grouped sources. Grouping is retried only when the earlier
-                ' attempt was skipped or failed, but the original flag still goes to Fit.
+                ' attempt was skipped or failed, and the retry's result goes to Fit.
                 If fitter.SourceShapesMustBePreGrouped AndAlso rootShapesWereGrouped = False Then
-                    _pitchbookSlidesHelper.TryGroupPitchbookElements(filePath)
+                    rootShapesWereGrouped = _pitchbookSlidesHelper.TryGroupPitchbookElements(filePath)
                 End If
 
                 ' The file is opened only after grouping, because grouping saves and closes it
@@ -349,7 +349,11 @@ Namespace DMPresLinkPPT.Pitchbook.Services
                 ' The source is saved, closed and its COM reference released even after a failed
                 ' fit.
                 If sourcePresentation IsNot Nothing Then
-                    sourcePresentation.Save()
+                    Try
+                        sourcePresentation.Save()
+                    Catch saveEx As Exception
+                        Logger.LogError(Err.Description, saveEx)
+                    End Try
                     sourcePresentation.Close()
                     Marshal.ReleaseComObject(sourcePresentation)
                 End If
