@@ -53,20 +53,25 @@ Namespace DMPresLinkPPT.Services
                     targetPresentation = HostApp.Presentations.Open(pptxFilePath, WithWindow:=MsoTriState.msoFalse)
                 End If
 
-                ' Return inside Try still runs Finally, so the grouped result is saved before the
-                ' value is returned.
-                Return TryGroupPitchbookElements(targetPresentation)
+                ' The grouped result is saved in Finally before the value is returned.
+                result = TryGroupPitchbookElements(targetPresentation)
             Catch ex As Exception
                 result = False
                 Logger.LogError(Err.Description, ex)
             Finally
                 If targetPresentation IsNot Nothing Then
-                    targetPresentation.Save()
-                    targetPresentation.Close()
+                    Try
+                        targetPresentation.Save()
+                    Catch saveEx As Exception
+                        result = False
+                        Logger.LogError(Err.Description, saveEx)
+                    Finally
+                        targetPresentation.Close()
+                    End Try
                 End If
             End Try
 
-            ' This is reached only after an exception, with result False.
+            ' result is False if grouping, saving or an earlier step failed.
             Return result
         End Function
 
