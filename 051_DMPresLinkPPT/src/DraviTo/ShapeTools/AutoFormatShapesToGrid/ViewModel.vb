@@ -482,14 +482,16 @@ Public Class ViewModel
                 Me.Model.GridHeight = _customGridHeight
                 Me.Model.GridWidth = _customGridWidth
             Case GridSizing.Placeholder
-                ' With no placeholder chosen, the Model keeps its previous grid values and
-                ' PlaceholderShape, so IsPlaceholderShapeMissing stays true until one is set.
+                ' With no placeholder chosen, the Model keeps its previous grid values but its
+                ' PlaceholderShape is cleared, so IsPlaceholderShapeMissing stays true until one is set.
                 If PlaceholderShape IsNot Nothing Then
                     Me.Model.GridTop = PlaceholderShape.Top
                     Me.Model.GridLeft = PlaceholderShape.Left
                     Me.Model.GridHeight = PlaceholderShape.Height
                     Me.Model.GridWidth = PlaceholderShape.Width
                     Me.Model.PlaceholderShape = PlaceholderShape
+                Else
+                    Me.Model.PlaceholderShape = Nothing
                 End If
         End Select
     End Sub
@@ -500,8 +502,8 @@ Public Class ViewModel
     Private Sub UpdateModelGridSpacing()
         Select Case Me.SelectedGridSpacing
             Case GridSpacing.AutoFit
-                Me.Model.RowSpacing = MinRowColumnSpacing
-                Me.Model.ColumnSpacing = MinRowColumnSpacing
+                Me.Model.RowSpacing = UnitsToPoints(MinRowColumnSpacing)
+                Me.Model.ColumnSpacing = UnitsToPoints(MinRowColumnSpacing)
             Case GridSpacing.Custom
                 Me.Model.RowSpacing = _customRowSpacing
                 Me.Model.ColumnSpacing = _customColumnSpacing
@@ -515,7 +517,7 @@ Public Class ViewModel
     ''' </summary>
     Friend Function IsPlaceholderShapeMissing() As Boolean
         ' Model.PlaceholderShape is only assigned in the Placeholder branch of
-        ' UpdateModelGridSizing, and only when a shape was chosen.
+        ' UpdateModelGridSizing: the chosen shape, or Nothing when none is.
         Return Me.SelectedGridSizing = GridSizing.Placeholder AndAlso Me.Model.PlaceholderShape Is Nothing
     End Function
 
