@@ -30,6 +30,9 @@ Namespace DMPresLinkPPT
                 Dim ppShapesAndNotFoundShapeRefs = GetPowerPointShapes(shapes)
                 Dim ppShapes = ppShapesAndNotFoundShapeRefs.Item1
                 Dim ppShapesNotFound = ppShapesAndNotFoundShapeRefs.Item2
+                If ppShapes.Count = 0 Then
+                    Return SetUnableToFindSuppliedShapes(shapes)
+                End If
                 ' Convert pp shapes to clinkitems so that we can refresh them
                 ' (pass in the clinkitems PP shape, we do not maintain this relationship)
                 Dim clinkItems = ConvertShapesTocLinkItems(ppShapes)
