@@ -23,7 +23,7 @@ Public Class fTableOfContent
     ''' </summary>
     Private Sub QAbtnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles QAbtnCancel.Click
         Cancel = True
-        System.Windows.Application.Current.Windows(0).Close()
+        Me.Close()
     End Sub
 
     ''' <summary>
@@ -65,7 +65,7 @@ Public Class fTableOfContent
         If QArbtnOnePageFit.IsChecked = True Then Layout_Renamed = "One Page Fit"
         If QArbtnOnePageMulti.IsChecked = True Then Layout_Renamed = "One Page Multi"
         If QArbtnTwoPageFit.IsChecked = True Then Layout_Renamed = "Two Page Fit"
-        System.Windows.Application.Current.Windows(0).Close()
+        Me.Close()
     End Sub
 
 End Class
