@@ -25,12 +25,13 @@ Partial Public Class FillInfo
             Dim tFontInfo As New FontInfo(vAxis.TickLabels.Font, Nothing)
             ' ExecuteMso acts on the current selection, so the axis must be selected first.
             vAxis.Select()
-            mDOM.HostApp.CommandBars.ExecuteMso("ChartResetToMatchStyle")
-            tLineInfo.PasteInto(vAxis)
-            tFontInfo.PasteInto(vAxis.TickLabels.Font)
 
             ' Selecting the axis moved the user's selection, and this flag records that.
             ChartTool.ChartResult.HaveChangedSelection = True
+
+            mDOM.HostApp.CommandBars.ExecuteMso("ChartResetToMatchStyle")
+            tLineInfo.PasteInto(vAxis)
+            tFontInfo.PasteInto(vAxis.TickLabels.Font)
 
         Catch ex As Exception
             ' Errors are logged and not rethrown, so a failed reset can leave the axis partly
