@@ -36,7 +36,7 @@ Public Class PitchFlairUtils
             sb &= Environment.NewLine
         Next
 
-        Return sb.TrimEnd(ControlChars.Cr)
+        Return If(sb.EndsWith(Environment.NewLine), sb.Remove(sb.Length - Environment.NewLine.Length), sb)
     End Function
 End Class
 End Namespace
