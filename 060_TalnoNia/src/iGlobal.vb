@@ -52,12 +52,12 @@ Partial Public Class iGlobal
                 vMS.FileName = vSrcFile.FileName
                 vMS.Path = vSrcFile.PathActive
                 vMS.FileDescrip = vSrcFile.Description
-                vMS.AddrAdjusted = vMS.AddrActual
                 Dim vWks As Microsoft.Office.Interop.Excel.Worksheet = GaldaTro.iShapeXL.GetWorksheetFromShape(vShape)
                 vMS.DMSheetSlide = mDOM.oDMXLLib.iWorksheet(False).AssignDMWksName(vWks, mConst.DirtyTagName)
                 vMS.NameConcat = vShape.Name
                 vMS.Friendly = vMS.NameConcat
                 vMS.AddrActual = GaldaTro.iShapeXL.ShapeNameSheetLevel(vShape)
+                vMS.AddrAdjusted = vMS.AddrActual
 
                 Dim vTestShape As Microsoft.Office.Interop.Excel.Shape
                 vTestShape = GaldaTro.iShapeXL.ShapeFromAddr(objxlWorkbook, vMS.AddrActual)
@@ -68,7 +68,7 @@ Partial Public Class iGlobal
                 End If
                 If vGetSrcWkbMD.LocateResult = mDOM.oDMVBLib.iConst2(False).dmLocateOKButOldVers Then
                     vMS.LocateResult = vGetSrcWkbMD.LocateResult
-                Else
+                ElseIf vTestShape Is vShape Then
                     vMS.LocateResult = mDOM.oDMVBLib.iConst2(False).dmLocateOK
                 End If
                 ' A read-only workbook with unsaved changes overrides any earlier locate result.
