@@ -89,7 +89,9 @@ Partial Public Class fEditSource : Inherits HorizontalResizableOnlyCompatibleWin
             End Select
             If oPB IsNot Nothing Then oPB.Hide()
         Catch ex As Exception
-            Logger.LogWarning(String.Format("EditSource failed creating Progress Bar with exception: {0}", ex))
+            Logger.LogWarning(String.Format("EditSource failed accessing file information with exception: {0}", ex))
+            popUpMessage = "Unable to access information for the file '" & newFileName & "'."
+            Return Nothing
         Finally
             ' Runs even if the lookup throws, so the bar is always released; oPB stays Nothing if
             ' its creation failed.
@@ -135,7 +137,7 @@ Partial Public Class fEditSource : Inherits HorizontalResizableOnlyCompatibleWin
                     directoryPath = ""
                 End If
 
-                If Not noAccessRights Then
+                If noAccessRights Then
                     directoryPath = ""
                 End If
                 PromptForNewSourceFileFullPath = iFile.UseUNCs(iFile.GetOpenFileFullName("", directoryPath, browseFilters.filter, browseFilters.filterNoBackSlash, "Contoso -- Choose File", True))
