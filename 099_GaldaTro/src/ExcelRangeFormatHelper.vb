@@ -146,8 +146,8 @@ Public Class ExcelRangeFormatHelper
         Dim excelRange As Excel.Range = mDOM.HostApp.Range(address)
         Dim propertyCount As Integer = excelRange.Count
         ' The bound is an upper index, not a length; for A1:B2 Count is 4, the array has slots
-        ' 0 to 4, and cells fill 0 to 3.
-        Dim propertyCollection(propertyCount) As Object
+        ' 0 to 3, and cells fill 0 to 3.
+        Dim propertyCollection(propertyCount - 1) As Object
         Dim cellIndex As Integer
         Dim cellCount As Integer = excelRange.Cells.Count
         Dim propertyValue As Object
@@ -173,9 +173,13 @@ Public Class ExcelRangeFormatHelper
                 propertyCollection(cellIndex - 1) = propertyValue
             Catch ex As Exception
                 Logger.LogDebug($"Failed to get range property {propertyType} from cell index {cellIndex} of range {address}")
+            Finally
+                ComObjectReleaser.ReleaseIfNotNull(excelCell)
+                excelCell = Nothing
             End Try
         Next
 
+        ComObjectReleaser.ReleaseIfNotNull(excelRange)
         Return propertyCollection
     End Function
 
@@ -231,8 +235,13 @@ Public Class ExcelRangeFormatHelper
                 End Select
             Catch ex As Exception
                 Logger.LogDebug($"Failed to get range property {propertyType} from cell index {cellIndex} of range {address}")
+            Finally
+                ComObjectReleaser.ReleaseIfNotNull(excelCell)
+                excelCell = Nothing
             End Try
         Next
+
+        ComObjectReleaser.ReleaseIfNotNull(excelRange)
     End Sub
 
 #End Region
