@@ -20,7 +20,7 @@ Public Class ChooseArrayFunctionPrecedent
         Try
             ' When evaluating the call itself yields a Range, it is used as is. Any other result,
             ' or an exception, falls back to the base's address-based resolution.
-            Dim ChooseResult As Excel.Range = TryCast(ApplicationProxy.Evaluate({FunctionCall}), Excel.Range)
+            Dim ChooseResult As Excel.Range = TryCast(ApplicationProxy.Evaluate(FunctionCall), Excel.Range)
             If ChooseResult IsNot Nothing Then
                 Return ChooseResult
             End If

@@ -20,7 +20,7 @@ Public Class XLookupArrayFunctionPrecedent
         Try
             ' When evaluating the call itself yields a Range, it is used as is. Any other result,
             ' or an exception, falls back to the base's address-based resolution.
-            Dim XLookupResult As Excel.Range = TryCast(ApplicationProxy.Evaluate({FunctionCall}), Excel.Range)
+            Dim XLookupResult As Excel.Range = TryCast(ApplicationProxy.Evaluate(FunctionCall), Excel.Range)
             If XLookupResult IsNot Nothing Then
                 Return XLookupResult
             End If
