@@ -26,9 +26,9 @@ Public Class IndirectArrayFunctionPrecedent
         ' Each inner array holds the pieces of one argument; argument 0 is the reference text.
         Dim indirectParamPieces As FmlaPiece()() = FunctionPiecesToParameterPieces(formulaPieces, True)
 
-        ' A range as the first piece, as in INDIRECT(A1), means the address is the text stored in
+        ' A range as the only piece, as in INDIRECT(A1), means the address is the text stored in
         ' that cell. Anything else is evaluated as an expression.
-        If indirectParamPieces(0)(0).IsRange Then
+        If indirectParamPieces(0).Length = 1 AndAlso indirectParamPieces(0)(0).IsRange Then
             _refTextType = RefTextType.CellAddress
         Else
             _refTextType = RefTextType.Expression
