@@ -68,7 +68,7 @@ Public MustInherit Class PrecedentBase
                 ' On the active workbook the address is qualified with the quoted sheet name, e.g.
                 ' 'Sheet 1'!B2. Otherwise the external form adds workbook and sheet.
                 If Range.IsOnActiveWorkbook() Then
-                    Return String.Format("'{0}'!{1}", Range.Worksheet.Name, Range.Address(False, False, Excel.XlReferenceStyle.xlA1, False))
+                    Return String.Format("'{0}'!{1}", Range.Worksheet.Name.Replace("'", "''"), Range.Address(False, False, Excel.XlReferenceStyle.xlA1, False))
                 Else
                     Return String.Format("{0}", Range.Address(False, False, Excel.XlReferenceStyle.xlA1, True))
                 End If
