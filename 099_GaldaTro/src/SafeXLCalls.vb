@@ -120,7 +120,7 @@ Public Class SafeXLCalls
     <DebuggerStepThrough>
     Public Shared Function TryGetUndoCaption(index As Integer) As String
         Try
-            Return oMenu.UndoButton()(1)
+            Return oMenu.UndoButton()(index)
         Catch ex As Exception
             Logger.LogDebug("Failed to get undo caption with index: " & index.ToString())
             Return Nothing
