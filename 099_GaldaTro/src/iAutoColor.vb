@@ -101,7 +101,9 @@ Partial Public Class iAutoColor
         If colorSettings.GetAutocolorHyperLinks Then
             Dim linkItemInfo As DMInterfaces.ILinkItemInfo = LinkItemInfoGetter(target.Cell)
             ' Context comments or context links take precedence over plain links.
-            If linkItemInfo.HasContextComments OrElse linkItemInfo.HasContextLinks Then
+            If linkItemInfo Is Nothing Then
+                ' No link info available; fall through to the remaining rules.
+            ElseIf linkItemInfo.HasContextComments OrElse linkItemInfo.HasContextLinks Then
                 Return colorSettings.GetContextLinkColor
             ElseIf linkItemInfo.HasLinks Then
                 Return colorSettings.GetHyperlinkColor
@@ -241,7 +243,11 @@ Partial Public Class iAutoColor
     End Function
 
     Private Function GetLinkItemInfo(cell As Excel.Range) As DMInterfaces.ILinkItemInfo
-        Dim linkItemInfo As DMInterfaces.ILinkItemInfo = TryCast(XLLibProductXLink.UndoRedoIF.GetRangeLinkItemInfo(cell), DMInterfaces.ILinkItemInfo)
+        Dim xLinkProduct As iXLLibProduct = XLLibProductXLink
+        If xLinkProduct Is Nothing OrElse xLinkProduct.UndoRedoIF Is Nothing Then
+            Return Nothing
+        End If
+        Dim linkItemInfo As DMInterfaces.ILinkItemInfo = TryCast(xLinkProduct.UndoRedoIF.GetRangeLinkItemInfo(cell), DMInterfaces.ILinkItemInfo)
         If linkItemInfo Is Nothing Then
             Logger.LogError("Failed to obtain link item info from cell")
         End If
