@@ -25,11 +25,13 @@ Public Class iClipboardSaver
     End Sub
 
     Protected Overrides Sub OnDispose()
-        'If gClipboardData has no text, that's OK as the SetText method clears the clipboard.
+        'If gClipboardData has no text, the clipboard is cleared instead of calling SetText.
         'Since it blanked out the clipboard on entry we don't need to take extra
         'steps to get rid of any DeepCopy data that may have gotten put on the clipboard by this code.
         If gClipboardData <> "" Then
             My.Computer.Clipboard.SetText(gClipboardData)
+        Else
+            My.Computer.Clipboard.Clear()
         End If
     End Sub
 End Class
