@@ -208,6 +208,7 @@ contin1:
                     Return i
                 End If
             Next
+            Return -1
         End Function
 
         ''' <summary>
