@@ -639,6 +639,7 @@ Partial Public Class iUndoRedo
 
     Private Function DMInterfaces_IRedoUndoController_Subscribe(productName As String, handler As DMInterfaces.IRedoUndoHandler) As Boolean Implements DMInterfaces.IRedoUndoController.Subscribe
         Subscribe(productName, handler)
+        Return True
     End Function
 
 
