@@ -15,7 +15,7 @@ Module mFormat
     If ExcelXLACurChar.Equals(DMCurCharToReplace) Then
       'Replacement of "$" is not necessary.
       vCell.NumberFormatLocal = vCell.NumberFormatLocal.ToString.Replace(DMCurCharToReplace, $"\{DMCurCharToReplace}")
-    Else
+    ElseIf DMCurCharToReplace IsNot Nothing Then
       'Replace "ExcelXLACurChar" with DMCurCharToReplace"
       vCell.NumberFormatLocal = vCell.NumberFormatLocal.Replace(ExcelXLACurChar, DMCurCharToReplace)
     End If
