@@ -207,9 +207,10 @@ Partial Public Class Dispatcher
             MainThreadExecutor.SyncExecuteOnNewStaThread(Sub()
                                                              MyBase.DisplayHotKeyPrint()
                                                          End Sub)
-            DmEventsOn = True
         Catch ex As Exception
             Logger.LogError(ex.Message)
+        Finally
+            DmEventsOn = True
         End Try
     End Sub
 
