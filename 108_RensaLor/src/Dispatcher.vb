@@ -49,7 +49,7 @@ Partial Public Class Dispatcher
                 ' A non-empty tag is passed ahead of the collected arguments, so a tagged action
                 ' needs a member whose first parameter takes the tag.
                 rRetVal = If(args.Any(),
-                         CallByName(Me, vActionID, CallType.Method, vTag, args.ToArray()),
+                         CallByName(Me, vActionID, CallType.Method, (New Object() {vTag}).Concat(args).ToArray()),
                          CallByName(Me, vActionID, CallType.Method, vTag))
             End If
 
