@@ -180,7 +180,7 @@ Module mDOM
             FirstOperationInitTime.LogInitTime(vProductCodeName, Nothing)
             Return dispatcher
         Catch ex As Exception
-            If Not _haveLoggedErrorForProductDispatcher(vProductCodeName) Then
+            If Not (_haveLoggedErrorForProductDispatcher.ContainsKey(vProductCodeName) AndAlso _haveLoggedErrorForProductDispatcher(vProductCodeName)) Then
                 EvtaTra.Utilities.Logger.LogError(
                     $"Failed to obtain dispatcher for product {vProductCodeName}",
                     ex)
