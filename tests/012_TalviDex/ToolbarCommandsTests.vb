@@ -167,6 +167,15 @@ Public Class ToolbarCommandsTests
     End Sub
 
     <Fact>
+    Public Sub CheckForErrorsUnwrapsAFormulaWrappedWithAnEarlierErrorMessage()
+        _sheet.Range("A1").Formula = "=IFERROR(B1/C1, NA())"
+        _sheet.Range("A1").Select()
+
+        _global.CheckForErrors()
+        Assert.Equal("=B1/C1", CStr(_sheet.Range("A1").Formula))
+    End Sub
+
+    <Fact>
     Public Sub LeaderDotsAreToggled()
         _sheet.Range("A1").Select()
         _global.LeaderDots()
