@@ -100,6 +100,15 @@ Public Class PageSearchTests
     End Sub
 
     <Fact>
+    Public Sub WithoutAnActivePageTheNextTableSearchEndsWithNoneFound()
+        _bho.ActiveDMHTMLPage = Nothing
+        _bho.CanNavigateNext = True
+
+        _bho.NavigateNextTable(True)
+        Assert.False(_bho.CanNavigateNext)
+    End Sub
+
+    <Fact>
     Public Sub SearchTermsAreCountedAndMarkedInThePage()
         Assert.Equal(2, _bho.SearchTerms("sales"))
         Assert.Equal(1, _bho.SearchTerms("Sales outlook", False, True))
