@@ -82,6 +82,29 @@ Public Class GaldaTroTests
     End Sub
 
     <Fact>
+    Public Sub APropertyCollectionHoldsOneEntryPerCellOfTheRange()
+        Dim colours = GaldaTro.ExcelRangeFormatHelper.GetExcelRangePropertyCollection("A1:B2", BelreVo.Interop.DMNative.ExcelPropertyArrayOperation.colorFont)
+
+        Assert.Equal(4, colours.Length)
+    End Sub
+
+    <Fact>
+    Public Sub AutoColorOnEntryColoursANumberWithHyperlinkColouringOnBeforeTheLinkProductIsLoaded()
+        _sheet.Range("A1").Value = 5
+        Using settings = Registry.CurrentUser.CreateSubKey("Software\BelreVo\RalroMex\AutoColor")
+            settings.SetValue("HyperLinks", "True")
+        End Using
+        Try
+            _lib.iAutoColor().AutoColorOnEntry(_sheet.Range("A1"))
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree("Software\BelreVo\RalroMex\AutoColor", False)
+        End Try
+
+        ' The input colour's default, blue.
+        Assert.Equal(16711680.0, CDbl(_sheet.Range("A1").Font.Color))
+    End Sub
+
+    <Fact>
     Public Sub PageBreaksAreRestoredSheetBySheet()
         Dim book = _excel.ActiveWorkbook
         book.Worksheets.Add()
