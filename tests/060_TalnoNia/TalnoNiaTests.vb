@@ -43,6 +43,16 @@ Public Class TalnoNiaTests
         Assert.Equal(_const.dmLocateNoGroupSel, _global.TestImportGroupAsPicture())
     End Sub
 
+    <Fact>
+    Public Sub ARangeSentToPitchFlairAsCsvHasARowPerLineAndNoLineBreakAfterTheLast()
+        _sheet.Range("A1").Value = "Year"
+        _sheet.Range("B1").Value = "Sales"
+        _sheet.Range("A2").Value = "2024"
+        _sheet.Range("B2").Value = "12"
+
+        Assert.Equal("Year,Sales" & Environment.NewLine & "2024,12", TalnoNia.PitchFlair.PitchFlairUtils.ConvertRangeToCsv(_sheet.Range("A1:B2")))
+    End Sub
+
     ''' <summary>An Excel that has the option FormatStaleValues (newer versions only).</summary>
     Public Class StaleValuesExcel
         Inherits Excel.ApplicationClass
