@@ -35,4 +35,20 @@ Public Class FilesAndXmlTests
         reader.ClearAll()
         Assert.Empty(reader.gNodes("Key"))
     End Sub
+
+    <Fact>
+    Public Sub AFilesLastWriteTimeIsTheTimeItWasWrittenNotLastRead()
+        Dim fileName = Path.GetTempFileName()
+        Try
+            Dim written = New DateTime(2020, 1, 2, 3, 4, 5, DateTimeKind.Utc)
+            File.SetLastWriteTimeUtc(fileName, written)
+            File.SetLastAccessTimeUtc(fileName, written.AddDays(100))
+            Dim times As Models.FileDateTimeInfo = Nothing
+
+            Assert.True(New Infrastructure.FileInfoAbstractions().TryGetFileTime(fileName, times))
+            Assert.Equal(written, times.LastWriteTime)
+        Finally
+            File.Delete(fileName)
+        End Try
+    End Sub
 End Class

@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports Xunit
 
 ''' <summary>
@@ -49,5 +50,16 @@ Public Class HotKeyTests
     Public Sub TheKeyDefinitionsAreReadWhenTheHotKeysFirstNeedThem()
         mDOM.gKeyCollection = Nothing
         Assert.True(New HotkeyCollection().Item("Ctrl+Shift+P").IsAdmin)
+    End Sub
+
+    <Fact>
+    Public Sub AnAscendingHotKeySortStaysAscendingAfterADescendingOneIsMade()
+        Dim ascending As New HotkeyComparer(ListSortDirection.Ascending)
+        Dim descending As New HotkeyComparer(ListSortDirection.Descending)
+        Dim altKey As New HotkeyModel With {.HotKey = "Alt X"}
+        Dim ctrlKey As New HotkeyModel With {.HotKey = "Ctrl X"}
+
+        Assert.True(ascending.Compare(altKey, ctrlKey) < 0)
+        Assert.True(descending.Compare(altKey, ctrlKey) > 0)
     End Sub
 End Class

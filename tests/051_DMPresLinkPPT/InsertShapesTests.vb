@@ -1,7 +1,12 @@
 Imports System.IO
+Imports System.Threading
+Imports System.Threading.Tasks
 Imports BelreVo.Interop.BelreVoUserInfo
 Imports BelreVo.Interop.CoiAddin
+Imports BelreVo.Office.Productivity.Core.Clients.SharePointOnline
+Imports BelreVo.Office.Productivity.Core.Clients.SharePointOnline.Models
 Imports DMPresLinkPPT
+Imports DMPresLinkPPT.VBAForms.InsertShapes
 Imports Extensibility
 Imports Microsoft.Office.Core
 Imports Xunit
@@ -122,5 +127,37 @@ Public Class InsertShapesTests
                 End Using
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub AnImageFolderWhoseChangesSharePointDoesNotGiveIsRecordedAsFailed()
+        Dim manager As New InsertShapesDownloadManager(Nothing, New NoDeltaClient(), Nothing, Nothing, Nothing)
+        manager.ShowUpdateInsertShapesImagesPrompt = False
+
+        Dim synced = manager.TrySyncFolderAsync(New SharePointLinkedFolderInformation("https://contoso.sharepoint.com/sites/a/Logos", "drive", "folder", "Logos")).GetAwaiter().GetResult()
+
+        Assert.False(synced)
+        Assert.True(manager.FoldersFailedDuringDownload.ContainsKey("Logos"))
+        Assert.True(manager.ShowUpdateInsertShapesImagesPrompt)
+    End Sub
+
+    Private Class NoDeltaClient
+        Implements ISharePointOnlineClient
+
+        Public Function GetFileInfoAsync(driveId As String, itemId As String, Optional token As CancellationToken = Nothing) As Task(Of Models.FileInfo) Implements ISharePointOnlineClient.GetFileInfoAsync
+            Return Task.FromResult(Of Models.FileInfo)(Nothing)
+        End Function
+
+        Public Function GetLatestVersionFileAsync(sharingUrl As String, Optional silent As Boolean = False, Optional token As CancellationToken = Nothing) As Task(Of LatestVersionFile) Implements ISharePointOnlineClient.GetLatestVersionFileAsync
+            Return Task.FromResult(Of LatestVersionFile)(Nothing)
+        End Function
+
+        Public Function GetTemplateDirDeltaAsync(sharingUrl As String, Optional deltaToken As String = "", Optional extensionFilter As String = "", Optional token As CancellationToken = Nothing) As Task(Of TemplateDirDelta) Implements ISharePointOnlineClient.GetTemplateDirDeltaAsync
+            Return Task.FromResult(Of TemplateDirDelta)(Nothing)
+        End Function
+
+        Public Function GetTemplateDirDeltaAsync(driveId As String, folderId As String, Optional deltaToken As String = "", Optional extensionFilter As String = "", Optional token As CancellationToken = Nothing) As Task(Of TemplateDirDelta) Implements ISharePointOnlineClient.GetTemplateDirDeltaAsync
+            Return Task.FromResult(Of TemplateDirDelta)(Nothing)
+        End Function
+    End Class
 
 End Class

@@ -94,4 +94,27 @@ Public Class LinkingEngineTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The user's selected linked table is not among the shapes OiRemote names, so it stays as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub RefreshingLinksOfShapesNotOnTheSlideLeavesTheSelectedLinkedShapeAlone()
+        OfficeThread.RunWithExcel(
+            Sub(handler, slide, excel)
+                Dim sheet As Excel.Worksheet = excel.Workbooks.Add().Worksheets(1)
+                sheet.Range("A1").Value = "North" : sheet.Range("B1").Value = 120
+                sheet.Range("A1:B1").Select()
+                Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.ImportXLRangeAsPPTTable(True))
+                Dim table = slide.Shapes(1)
+                sheet.Range("B1").Value = 999
+                table.Select()
+
+                Dim result = handler.UpdateLinkItemsForOIRemote({New ShapeRef("9999", "Missing", CStr(slide.SlideID))}, New RefreshShapeLinksOptions With {.Silent = True})
+
+                Assert.True(result.Error)
+                Assert.Equal("120", table.Table.Cell(1, 2).Shape.TextFrame.TextRange.Text)
+            End Sub)
+    End Sub
+
+
 End Class

@@ -146,6 +146,71 @@ Public Class ShapeToolsTests
         Assert.Equal({110.0F, 300.0F}, {third.Left, third.Top})
     End Sub
 
+    <Fact>
+    Public Sub ATombstoneShiftThatCannotPlaceTheNewOneRegroupsTheGridsOwnTombstones()
+        Dim first = AddBox(10, 10, 40, 40)
+        Dim second = AddBox(110, 10, 40, 40)
+        Dim third = AddBox(210, 10, 40, 40)
+        Dim grid = _slide.Shapes.Range(New Object() {first.Name, second.Name, third.Name}).Group()
+        grid.Name = "Grid"
+        Dim added = AddBox(110, 300, 40, 40)
+        ' After a tombstone that is not in the grid: the new one has no place.
+        Dim configuration As New TombstoneShifter.Operation.Configuration With {
+            .InsertBeforeOrAfterSelectedTombstone = TombstoneShifter.Operation.Configuration.PlaceRelativeToSelectedTombstone.After,
+            .SelectedTombstone = added}
+
+        TombstoneShifter.Operation.SafeShiftTombstones(New List(Of PowerPoint.Shape) From {grid}, added, configuration)
+
+        Dim regrouped = _slide.Shapes("Grid")
+        Assert.Equal({first.Id, second.Id, third.Id}, regrouped.GroupItems.Cast(Of PowerPoint.Shape).Select(Function(shape) shape.Id).OrderBy(Function(id) id))
+        Assert.Equal({110.0F, 300.0F}, {added.Left, added.Top})
+    End Sub
+
+    <Fact>
+    Public Sub SelectingAnotherSlideWhileTheShapePickerRunsReportsAChangedSlide()
+        Dim original = _presentation.Slides.Add(1, PowerPoint.PpSlideLayout.ppLayoutBlank)
+        Dim other = _presentation.Slides.Add(2, PowerPoint.PpSlideLayout.ppLayoutBlank)
+        original.Select()
+        Using model As New PowerPointSelectionModel(_ppt, Nothing, False, False, PowerPointOriginalSelectionBehavior.IgnoreRelationToOriginalSelection)
+            other.Select()
+
+            Assert.Equal(PowerPointSelectionModel.SelectionState.ChangedSlide, model.CurrentState)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AutoFitSpacingOfTheGridIsTheMinimumSpacingInTheDisplayedUnit()
+        Dim shapes = {AddBox(10, 10, 50, 50), AddBox(300, 20, 50, 50)}
+        Dim viewModel As New AutoFormatShapesToGrid.ViewModel(shapes)
+
+        viewModel.SelectedGridSpacing = AutoFormatShapesToGrid.ViewModel.GridSpacing.AutoFit
+
+        Assert.Equal(viewModel.MinRowColumnSpacing, viewModel.CustomRowSpacing, 4)
+        Assert.Equal(viewModel.MinRowColumnSpacing, viewModel.CustomColumnSpacing, 4)
+    End Sub
+
+    <Fact>
+    Public Sub APlaceholderGridWhosePlaceholderIsClearedReportsItMissing()
+        Dim shapes = {AddBox(10, 10, 50, 50), AddBox(300, 20, 50, 50)}
+        Dim viewModel As New AutoFormatShapesToGrid.ViewModel(shapes)
+        viewModel.SelectedGridSizing = AutoFormatShapesToGrid.ViewModel.GridSizing.Placeholder
+        viewModel.PlaceholderShape = AddBox(100, 100, 300, 200)
+
+        viewModel.PlaceholderShape = Nothing
+
+        Assert.True(viewModel.IsPlaceholderShapeMissing())
+    End Sub
+
+    <Fact>
+    Public Sub ReplacingContentOfAnInputWithoutAnIDFindsItsShapeByName()
+        Dim box = _slide.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, 10, 10, 200, 50)
+        box.TextFrame.TextRange.Text = "Old text"
+
+        DMPresLinkPPT.PitchFlair.Presentation.Utils.ReplaceContent(_slide, New List(Of DMPresLinkPPT.PitchFlair.Inputs.InputInfo) From {New DMPresLinkPPT.PitchFlair.Inputs.InputInfo(box.Name, "New text")})
+
+        Assert.Equal("New text", box.TextFrame.TextRange.Text)
+    End Sub
+
     Private Class RoundedComparer
         Implements IEqualityComparer(Of Double)
         Public Overloads Function Equals(x As Double, y As Double) As Boolean Implements IEqualityComparer(Of Double).Equals
@@ -155,5 +220,4 @@ Public Class ShapeToolsTests
             Return 0
         End Function
     End Class
-
 End Class

@@ -3,6 +3,7 @@ Imports BelreVo.Interop.BelreVoUserInfo
 Imports BelreVo.Interop.CoiAddin
 Imports DMPresLinkPPT
 Imports DMPresLinkPPT.TemplateManagers
+Imports DMPresLinkPPT.TemplateManagers.TemplateFiles
 Imports Extensibility
 Imports Xunit
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
@@ -54,5 +55,13 @@ Public Class TemplateManagerTests
             locations.SetUpdatesPresLinkRootPath(firmRoot)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ALocalTemplateFileWhoseWriteTimeCannotBeReadIsDownloadedFromTheServer()
+        Dim file As New TemplateMetadataFile("C:\Templates\MetaData\Themes.xml", Nothing, True)
+
+        Assert.True(file.ShouldDownloadFromServer(New Date(2026, 12, 1, 10, 5, 0)))
+    End Sub
+
 
 End Class
