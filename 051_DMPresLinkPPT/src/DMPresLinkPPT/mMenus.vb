@@ -111,17 +111,7 @@ Module mMenus
                                                   vPres = DirectCast(gColPresToClose.Item(key), PowerPoint.Presentation)
 
                                                   If vPres IsNot Nothing Then
-                                                      Dim count = gColPresToClose.Count
-
-                                                      ' Collection indexes start at 1. Once an entry holding
-                                                      ' the same object is found, the entry under this key is
-                                                      ' removed, and the loop stops.
-                                                      For indx = 1 To count
-                                                          If gColPresToClose.Item(indx) Is vPres Then
-                                                              gColPresToClose.Remove(key)
-                                                              Exit For
-                                                          End If
-                                                      Next
+                                                      gColPresToClose.Remove(key)
                                                       DMPPTLib.SafePPTCalls.SaveAndClosePresentation(vPres)
                                                   End If
                                                   End SyncLock
