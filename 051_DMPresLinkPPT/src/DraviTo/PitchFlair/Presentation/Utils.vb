@@ -65,14 +65,12 @@ Public Module Utils
     Public Function TryGetShapeSelection(app As Microsoft.Office.Interop.PowerPoint.Application, ByRef shapeRange As ShapeRange, _
                                          ByRef failureReason As String) As Boolean
         shapeRange = Nothing
-        If app.ActiveWindow?.Selection Is Nothing Then
-            failureReason = "You must select at least one shape before using ReSlide."
-            Return False
-        End If
-        If app.ActiveWindow?.Selection?.Type <> PpSelectionType.ppSelectionShapes Then
+        ' No window or no selection counts as no selection.
+        Dim selectionType = If(app.ActiveWindow?.Selection?.Type, PpSelectionType.ppSelectionNone)
+        If selectionType <> PpSelectionType.ppSelectionShapes Then
             ' A text selection is accepted because text being edited still belongs to a shape in
             ' ShapeRange.
-            If app.ActiveWindow?.Selection?.Type <> PpSelectionType.ppSelectionText Then
+            If selectionType <> PpSelectionType.ppSelectionText Then
                 failureReason = "You must select at least one shape before using ReSlide."
                 Return False
             End If
