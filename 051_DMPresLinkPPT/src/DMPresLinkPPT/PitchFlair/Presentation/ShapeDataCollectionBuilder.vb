@@ -66,7 +66,8 @@ Namespace DMPresLinkPPT.PitchFlair.Presentation
             Dim columnLeft As Double = Double.NegativeInfinity
             Dim columnLefts As New Dictionary(Of ShapeData, Double)
             For Each item In _shapeList.OrderBy(Function(shape) Double.Parse(shape.Props("Left")))
-                If Double.Parse(item.Props("Left")) - columnLeft > HorizontalTolerance Then columnLeft = Double.Parse(item.Props("Left"))
+                Dim left As Double = Double.Parse(item.Props("Left"))
+                If left - columnLeft > HorizontalTolerance Then columnLeft = left
                 columnLefts(item) = columnLeft
             Next
             _shapeList = _shapeList.OrderBy(Function(item) columnLefts(item)).ThenBy(Function(item) Double.Parse(item.Props("Top"))).ToList()
