@@ -45,7 +45,7 @@ namespace BelreVo.Interop.MelsaTor
 
         private void Init()
         {
-            IConnectionPoint connectionPoint = (IConnectionPoint)null;
+            IConnectionPoint connectionPoint = null;
             // The interface identifier of the outgoing event interface whose connection point this
             // provider subscribes to; it must match the one the host's connection point container
             // exposes.
@@ -71,7 +71,7 @@ namespace BelreVo.Interop.MelsaTor
             ((IConnectionPointContainer)this.m_wkConnectionPointContainer.Target).FindConnectionPoint(ref riid, out connectionPoint);
             // FindConnectionPoint is not checked for failure here; a host that does not expose
             // this interface leaves the field null, and the Advise call that follows then fails.
-            this.m_ConnectionPoint = (IConnectionPoint)connectionPoint;
+            this.m_ConnectionPoint = connectionPoint;
             this.m_aEventSinkHelpers = new ArrayList();
         }
 
@@ -82,7 +82,7 @@ namespace BelreVo.Interop.MelsaTor
             {
                 // All subscription changes lock this instance, so add and remove from different
                 // threads cannot interleave on the sink list or the connection point.
-                Monitor.Enter((object)this, ref obj_2);
+                Monitor.Enter(this, ref obj_2);
                 // The connection point is looked up lazily on the first subscription and again
                 // after the last one is removed, so a provider with no handlers holds no
                 // connection point.
@@ -93,18 +93,18 @@ namespace BelreVo.Interop.MelsaTor
                 // Advise is called before the delegate is stored, so a click that arrives during
                 // Advise finds a null delegate and is ignored by OnClick. If Advise throws,
                 // nothing is added to the list and the lock is still released.
-                this.m_ConnectionPoint.Advise((object)events_SinkHelper, out pdwCookie);
+                this.m_ConnectionPoint.Advise(events_SinkHelper, out pdwCookie);
                 events_SinkHelper.m_dwCookie = pdwCookie;
                 // Each handler gets its own sink and its own host connection, so the host calls
                 // every subscriber separately and remove_OnClick can disconnect one handler by its
                 // cookie.
                 events_SinkHelper.m_OnClickDelegate = handler;
-                this.m_aEventSinkHelpers.Add((object)events_SinkHelper);
+                this.m_aEventSinkHelpers.Add(events_SinkHelper);
             }
             finally
             {
                 if (obj_2)
-                    Monitor.Exit((object)this);
+                    Monitor.Exit(this);
             }
         }
 
@@ -114,7 +114,7 @@ namespace BelreVo.Interop.MelsaTor
             bool obj_1 = false;
             try
             {
-                Monitor.Enter((object)this, ref obj_1);
+                Monitor.Enter(this, ref obj_1);
                 // A null list means no handler has been added, or the last one was already
                 // removed; there is nothing to detach.
                 if (this.m_aEventSinkHelpers == null)
@@ -130,7 +130,7 @@ namespace BelreVo.Interop.MelsaTor
                     // Matching uses delegate Equals, so a handler added twice has two sinks and
                     // two cookies; each remove call detaches only the first match, and the second
                     // subscription keeps firing until removed again.
-                    if (events_SinkHelper.m_OnClickDelegate != null && events_SinkHelper.m_OnClickDelegate.Equals((object)handler))
+                    if (events_SinkHelper.m_OnClickDelegate != null && events_SinkHelper.m_OnClickDelegate.Equals(handler))
                     {
                         // The sink is taken out of the list before Unadvise, so if Unadvise throws
                         // the list no longer refers to a sink that may still be connected to the
@@ -145,8 +145,8 @@ namespace BelreVo.Interop.MelsaTor
                             // Dropping the runtime callable wrapper here lets the host release its
                             // connection point as soon as the last handler goes, rather than when
                             // the garbage collector runs.
-                            Marshal.ReleaseComObject((object)this.m_ConnectionPoint);
-                            this.m_ConnectionPoint = (IConnectionPoint)null;
+                            Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                            this.m_ConnectionPoint = null;
                             this.m_aEventSinkHelpers = (ArrayList)null;
                             break;
                         }
@@ -166,7 +166,7 @@ namespace BelreVo.Interop.MelsaTor
             finally
             {
                 if (obj_1)
-                    Monitor.Exit((object)this);
+                    Monitor.Exit(this);
             }
         }
 
@@ -175,7 +175,7 @@ namespace BelreVo.Interop.MelsaTor
             // Only a weak reference to the container is kept, so this provider does not keep the
             // host button alive. Once the container is collected, Target is null and the next Init
             // fails.
-            this.m_wkConnectionPointContainer = new WeakReference((object)(IConnectionPointContainer)container);
+            this.m_wkConnectionPointContainer = new WeakReference((IConnectionPointContainer)container);
         }
 
         public void Dispose()
@@ -184,7 +184,7 @@ namespace BelreVo.Interop.MelsaTor
             // Dispose and finalization one teardown path, and SuppressFinalize then stops it from
             // running a second time.
             this.Finalize();
-            GC.SuppressFinalize((object)this);
+            GC.SuppressFinalize(this);
         }
     }
 }
@@ -235,7 +235,7 @@ namespace BelreVo.Interop.MelsaTor
 
         private void Init()
         {
-            IConnectionPoint connectionPoint = (IConnectionPoint)null;
+            IConnectionPoint connectionPoint = null;
             // Identifier of the outgoing menu event interface; it must match the host's connection
             // point for menu close events.
             Guid riid = new Guid(new byte[16]
@@ -258,7 +258,7 @@ namespace BelreVo.Interop.MelsaTor
                 (byte) 32
             });
             ((IConnectionPointContainer)this.m_wkConnectionPointContainer.Target).FindConnectionPoint(ref riid, out connectionPoint);
-            this.m_ConnectionPoint = (IConnectionPoint)connectionPoint;
+            this.m_ConnectionPoint = connectionPoint;
             this.m_aEventSinkHelpers = new ArrayList();
         }
 
@@ -268,7 +268,7 @@ namespace BelreVo.Interop.MelsaTor
 
             try
             {
-                Monitor.Enter((object)this, ref obj_2);
+                Monitor.Enter(this, ref obj_2);
                 if (this.m_ConnectionPoint == null)
                     this.Init();
                 // Same one-sink-per-handler scheme as the button provider: each subscriber gets
@@ -276,15 +276,15 @@ namespace BelreVo.Interop.MelsaTor
                 _IMenuEvents_SinkHelper events_SinkHelper = new _IMenuEvents_SinkHelper();
 
                 int pdwCookie = 0;
-                this.m_ConnectionPoint.Advise((object)events_SinkHelper, out pdwCookie);
+                this.m_ConnectionPoint.Advise(events_SinkHelper, out pdwCookie);
                 events_SinkHelper.m_dwCookie = pdwCookie;
                 events_SinkHelper.m_OnCloseDelegate = handler;
-                this.m_aEventSinkHelpers.Add((object)events_SinkHelper);
+                this.m_aEventSinkHelpers.Add(events_SinkHelper);
             }
             finally
             {
                 if (obj_2)
-                    Monitor.Exit((object)this);
+                    Monitor.Exit(this);
             }
         }
 
@@ -295,7 +295,7 @@ namespace BelreVo.Interop.MelsaTor
 
             try
             {
-                Monitor.Enter((object)this, ref obj_1);
+                Monitor.Enter(this, ref obj_1);
                 if (this.m_aEventSinkHelpers == null)
                     return;
                 int count = this.m_aEventSinkHelpers.Count;
@@ -308,7 +308,7 @@ namespace BelreVo.Interop.MelsaTor
                     _IMenuEvents_SinkHelper events_SinkHelper = (_IMenuEvents_SinkHelper)this.m_aEventSinkHelpers[index];
                     // A handler subscribed twice must be removed twice, one connection per call,
                     // first match first.
-                    if (events_SinkHelper.m_OnCloseDelegate != null && events_SinkHelper.m_OnCloseDelegate.Equals((object)handler))
+                    if (events_SinkHelper.m_OnCloseDelegate != null && events_SinkHelper.m_OnCloseDelegate.Equals(handler))
                     {
                         this.m_aEventSinkHelpers.RemoveAt(index);
                         this.m_ConnectionPoint.Unadvise(events_SinkHelper.m_dwCookie);
@@ -317,8 +317,8 @@ namespace BelreVo.Interop.MelsaTor
                         // reconnects.
                         if (count <= 1)
                         {
-                            Marshal.ReleaseComObject((object)this.m_ConnectionPoint);
-                            this.m_ConnectionPoint = (IConnectionPoint)null;
+                            Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                            this.m_ConnectionPoint = null;
                             this.m_aEventSinkHelpers = (ArrayList)null;
                             break;
                         }
@@ -336,7 +336,7 @@ namespace BelreVo.Interop.MelsaTor
             finally
             {
                 if (obj_1)
-                    Monitor.Exit((object)this);
+                    Monitor.Exit(this);
             }
         }
 
@@ -344,7 +344,7 @@ namespace BelreVo.Interop.MelsaTor
         {
             // A weak reference lets the menu be collected while handlers are still attached; Init
             // relies on the target still being alive.
-            this.m_wkConnectionPointContainer = new WeakReference((object)(IConnectionPointContainer)container);
+            this.m_wkConnectionPointContainer = new WeakReference((IConnectionPointContainer)container);
         }
 
         public void Dispose()
@@ -352,7 +352,7 @@ namespace BelreVo.Interop.MelsaTor
             // Teardown is shared with the finalizer declared in the other part of this partial
             // class.
             this.Finalize();
-            GC.SuppressFinalize((object)this);
+            GC.SuppressFinalize(this);
         }
     }
 }

@@ -86,7 +86,7 @@ namespace BelreVo.Interop.MelsaTor
                 {
                     this.m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                 }
-                Marshal.ReleaseComObject((object)this.m_ConnectionPoint);
+                Marshal.ReleaseComObject(this.m_ConnectionPoint);
                 this.m_ConnectionPoint = null;
                 this.m_aEventSinkHelpers = null;
             }
@@ -117,7 +117,7 @@ namespace BelreVo.Interop.MelsaTor
                 {
                     this.m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                 }
-                Marshal.ReleaseComObject((object)this.m_ConnectionPoint);
+                Marshal.ReleaseComObject(this.m_ConnectionPoint);
                 this.m_ConnectionPoint = null;
                 this.m_aEventSinkHelpers = null;
             }
