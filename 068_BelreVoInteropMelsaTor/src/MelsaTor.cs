@@ -77,12 +77,12 @@ namespace BelreVo.Interop.MelsaTor
 
         public void add_OnClick(_IButtonEvents_OnClickEventHandler handler)
         {
-            bool obj_2 = false;
+            bool lockTaken = false;
             try
             {
                 // All subscription changes lock this instance, so add and remove from different
                 // threads cannot interleave on the sink list or the connection point.
-                Monitor.Enter(this, ref obj_2);
+                Monitor.Enter(this, ref lockTaken);
                 // The connection point is looked up lazily on the first subscription and again
                 // after the last one is removed, so a provider with no handlers holds no
                 // connection point.
@@ -103,7 +103,7 @@ namespace BelreVo.Interop.MelsaTor
             }
             finally
             {
-                if (obj_2)
+                if (lockTaken)
                     Monitor.Exit(this);
             }
         }
@@ -111,10 +111,10 @@ namespace BelreVo.Interop.MelsaTor
         public void remove_OnClick(_IButtonEvents_OnClickEventHandler handler)
         {
 
-            bool obj_1 = false;
+            bool lockTaken = false;
             try
             {
-                Monitor.Enter(this, ref obj_1);
+                Monitor.Enter(this, ref lockTaken);
                 // A null list means no handler has been added, or the last one was already
                 // removed; there is nothing to detach.
                 if (this.m_aEventSinkHelpers == null)
@@ -165,7 +165,7 @@ namespace BelreVo.Interop.MelsaTor
             }
             finally
             {
-                if (obj_1)
+                if (lockTaken)
                     Monitor.Exit(this);
             }
         }
@@ -264,11 +264,11 @@ namespace BelreVo.Interop.MelsaTor
 
         public void add_OnClose(_IMenuEvents_OnCloseEventHandler handler)
         {
-            bool obj_2 = false;
+            bool lockTaken = false;
 
             try
             {
-                Monitor.Enter(this, ref obj_2);
+                Monitor.Enter(this, ref lockTaken);
                 if (this.m_ConnectionPoint == null)
                     this.Init();
                 // Same one-sink-per-handler scheme as the button provider: each subscriber gets
@@ -283,7 +283,7 @@ namespace BelreVo.Interop.MelsaTor
             }
             finally
             {
-                if (obj_2)
+                if (lockTaken)
                     Monitor.Exit(this);
             }
         }
@@ -291,11 +291,11 @@ namespace BelreVo.Interop.MelsaTor
         public void remove_OnClose(_IMenuEvents_OnCloseEventHandler handler)
         {
 
-            bool obj_1 = false;
+            bool lockTaken = false;
 
             try
             {
-                Monitor.Enter(this, ref obj_1);
+                Monitor.Enter(this, ref lockTaken);
                 if (this.m_aEventSinkHelpers == null)
                     return;
                 int count = this.m_aEventSinkHelpers.Count;
@@ -335,7 +335,7 @@ namespace BelreVo.Interop.MelsaTor
             }
             finally
             {
-                if (obj_1)
+                if (lockTaken)
                     Monitor.Exit(this);
             }
         }
