@@ -174,8 +174,7 @@ namespace BelreVo.Utilities.Office.PowerPoint
         /// <returns>PowerPointSelection instance.</returns>
         protected virtual PowerPointSelectionInfoBase GetSelection ()
         {
-            var sel = PowerPointSelectionInfoFactory.NewPowerPointSelectionInfo(_pptApplication);
-            return sel;
+            return PowerPointSelectionInfoFactory.NewPowerPointSelectionInfo(_pptApplication);
         }
 
         #endregion "Convenience Methods (Getters)"

@@ -266,8 +266,7 @@ namespace BelreVo.Utilities.Office.ReferenceManagerFlyout
 
         private MinimalTypeaheadControl CreateTypeaheadControl()
         {
-            var controlWrapper = new MinimalTypeaheadControl();
-            return controlWrapper;
+            return new MinimalTypeaheadControl();
         }
 
         /// <summary>

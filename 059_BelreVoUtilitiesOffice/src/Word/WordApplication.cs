@@ -78,8 +78,7 @@ namespace BelreVo.Utilities.Office.Word
                 CheckContext();
                 // UserControl is false when Word was started by automation rather than by the
                 // user, so such an instance is reported as invalid.
-                var ret = WordApp != null && WordApp.UserControl;
-                return ret;
+                return WordApp != null && WordApp.UserControl;
             }
             catch (Exception e)
             {
