@@ -366,8 +366,7 @@ namespace BelreVo.Chronos.Services.Sync
                 
                 // This copies the keys, so callers can iterate over them after the lock on the
                 // subscription manager has been released.
-                var subscriptionIds = new List<int>(_subscriptionManager.Subscriptions.Keys);
-                return subscriptionIds;
+                return new List<int>(_subscriptionManager.Subscriptions.Keys);
             }
         }
 
