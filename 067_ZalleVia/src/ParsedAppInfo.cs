@@ -56,8 +56,7 @@ namespace ZalleVia
         {
             try
             {
-                string officeVersionName = OfficeVersionName.GetOfficeVersionName(AppVersion);
-                return officeVersionName;
+                return OfficeVersionName.GetOfficeVersionName(AppVersion);
             }
             catch (System.Exception e)
             {

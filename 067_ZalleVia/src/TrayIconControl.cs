@@ -379,18 +379,14 @@ namespace ZalleVia
                 // Count or Any.
                 string entry = items.Count() == 1 ? "entry was" : "entries were";
 
-                string result = items.Count().ToString() + " disabled Contoso Add-in " + entry + " cleared";
-
-                return result;
+                return items.Count().ToString() + " disabled Contoso Add-in " + entry + " cleared";
             }
 
             private static string IgnoredHeadline(IEnumerable<string> items)
             {
                 string entry = items.Count() == 1 ? "entry" : "entries";
 
-                string result = items.Count().ToString() + " Contoso Add-in " + entry + " will no longer be re-enabled";
-
-                return result;
+                return items.Count().ToString() + " Contoso Add-in " + entry + " will no longer be re-enabled";
             }
 
             public static string ClearedAddinsMessage(IEnumerable<string> items)
@@ -407,8 +403,7 @@ namespace ZalleVia
 
             public static string IgnoredAddinsMessage(IEnumerable<string> items)
             {
-                var notifyStr = ConstructMessage(IgnoredHeadline(items), items.Any(), items);
-                return notifyStr;
+                return ConstructMessage(IgnoredHeadline(items), items.Any(), items);
             }
         }
 
