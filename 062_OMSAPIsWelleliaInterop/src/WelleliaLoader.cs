@@ -188,9 +188,8 @@ namespace OMSAPIs.WelleliaInterop
         /// </summary>
         static string CreatePath(string basePath, string type, string dllName)
         {
-            var file = string.IsNullOrEmpty(basePath) ? string.Format(@"C:\Program Files\WelleliaTech\CTAthenaAPI\{0}\{1}", type, dllName) :
+            return string.IsNullOrEmpty(basePath) ? string.Format(@"C:\Program Files\WelleliaTech\CTAthenaAPI\{0}\{1}", type, dllName) :
                 string.Format(@"{0}\{1}\{2}", basePath, type, dllName);
-            return file;
         }
     }
 }
