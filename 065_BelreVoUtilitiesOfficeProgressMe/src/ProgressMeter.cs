@@ -144,8 +144,7 @@ namespace BelreVo.Utilities.OfficeProgressMeter
         /// <returns></returns>
 	    public PROGRESSMETER_RESULT Warn(string warning)
 	    {
-	        string warn = warning;
-	        return UpdateImpl(warning:warn);
+	        return UpdateImpl(warning:warning);
 	    }
 
         /// <summary>
