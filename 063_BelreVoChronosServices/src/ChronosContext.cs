@@ -39,17 +39,17 @@ namespace BelreVo.Chronos.Services
         /// <summary>
         /// Create the Chronos Context before addin activation
         /// </summary>
-        /// <param name="cioDirectorInternal"></param>
-        public ChronosContext(ICoiDirectorInternal cioDirectorInternal)
+        /// <param name="coiDirectorInternal"></param>
+        public ChronosContext(ICoiDirectorInternal coiDirectorInternal)
         {
             // Checked first because the next step dereferences the back pointer's Context to reach
             // the host application.
-            if (cioDirectorInternal == null)
+            if (coiDirectorInternal == null)
             {
                 throw new ArgumentException("Expected Back Pointer to be set");
             }
             
-            object tmpAppObj = cioDirectorInternal.Context.Application;
+            object tmpAppObj = coiDirectorInternal.Context.Application;
             if (tmpAppObj == null)
             {
                 throw new ArgumentException("Expected Application to be set");
@@ -65,7 +65,7 @@ namespace BelreVo.Chronos.Services
             
             // Properties are assigned only after every check passes, so a context that throws
             // never holds a partial state.
-            CoiDirectorInternal = cioDirectorInternal;
+            CoiDirectorInternal = coiDirectorInternal;
             Application = new ChronosOutlookApplication(tmpApp);
             AppInfo = Application.GetOfficeAppInfo();
             // Captures the synchronization context of the calling thread, so the constructor must
