@@ -104,7 +104,7 @@ namespace BelreVo.Utilities.Office.OiRemote
             {
                 // Only codes already confirmed as keys by IsErrorValue reach here, so the lookup
                 // does not throw in this flow.
-                var errorNumber = (int)intValue;
+                var errorNumber = intValue;
                 cellErrorInfo.Error = ExcelErrorCodes[errorNumber];
             }
 

@@ -25,7 +25,7 @@ namespace BelreVo.Utilities.Office.Word
             Microsoft.Office.Interop.Word._Document d = document;
             // The cast goes through _Document so that Range resolves to the method and not to an
             // event of the same name on the coclass.
-            Microsoft.Office.Interop.Word._Document document1 = (Microsoft.Office.Interop.Word._Document)d;
+            Microsoft.Office.Interop.Word._Document document1 = d;
 
             // calc MD5 hash over the text of the document's range.
 
