@@ -104,8 +104,7 @@ namespace BelreVo.Utilities.Office.OiRemote
             {
                 // Only codes already confirmed as keys by IsErrorValue reach here, so the lookup
                 // does not throw in this flow.
-                var errorNumber = intValue;
-                cellErrorInfo.Error = ExcelErrorCodes[errorNumber];
+                cellErrorInfo.Error = ExcelErrorCodes[intValue];
             }
 
             return cellErrorInfo;

@@ -22,10 +22,9 @@ namespace BelreVo.Utilities.Office.Word
                 return null;
             }
 
-            Microsoft.Office.Interop.Word._Document d = document;
             // The cast goes through _Document so that Range resolves to the method and not to an
             // event of the same name on the coclass.
-            Microsoft.Office.Interop.Word._Document document1 = d;
+            Microsoft.Office.Interop.Word._Document document1 = document;
 
             // calc MD5 hash over the text of the document's range.
 
