@@ -325,8 +325,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
                 () => this._services.GetServiceOrThrow<ReferenceEngine>().Binder.Load(activeChartDoc.ReferenceData),
                 TaskContinuationOptions.OnlyOnRanToCompletion);
 
-            Task task = this._coordinator.ContinueOnUI(applyCheckpointThenTask, this.PrepareResult, TaskContinuationOptions.OnlyOnRanToCompletion);
-            return task;
+            return this._coordinator.ContinueOnUI(applyCheckpointThenTask, this.PrepareResult, TaskContinuationOptions.OnlyOnRanToCompletion);
         }
 
         private Task ApplyStylesetAsync(ActiveChartDocument activeChartDoc)

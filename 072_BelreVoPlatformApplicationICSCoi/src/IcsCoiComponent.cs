@@ -366,8 +366,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             app.Close(acceptChanges: result.GetValueOrDefault());
             app.ClearDataFetcherCache();
 
-            IcsCoiResult ret = app.Result;
-            return ret;
+            return app.Result;
         }
 
         /// <summary>
@@ -411,8 +410,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
             // Dispose and return the output.
             app.Close(acceptChanges: true);
 
-            IcsCoiResult ret = app.Result;
-            return ret;
+            return app.Result;
         }
 
         /// <summary>

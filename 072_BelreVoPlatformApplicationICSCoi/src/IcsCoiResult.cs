@@ -31,8 +31,7 @@ namespace BelreVo.Platform.Application.ICS.Coi
                 // The constructor requires non-null XML and the field is readonly, so this
                 // guarantee always holds.
                 Contract.Ensures(Contract.Result<string>() != null);
-                string ret = _chartXml;
-                return ret;
+                return _chartXml;
             }
         }
 

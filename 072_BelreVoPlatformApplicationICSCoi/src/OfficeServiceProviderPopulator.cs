@@ -63,10 +63,8 @@ namespace BelreVo.Platform.Application.ICS.Coi
             // The base catalog is primary. The assembly that holds IcsCoiApplication is the
             // secondary catalog, so its parts supplement the base parts rather than displacing
             // them.
-            ComposablePartCatalog ret =
-                new ShadowCatalog(baseCatalog: new OptimizedAssemblyCatalog(assembly: typeof(IcsCoiApplication).Assembly),
-                                  catalog: baseCatalog);
-            return ret;
+            return new ShadowCatalog(baseCatalog: new OptimizedAssemblyCatalog(assembly: typeof(IcsCoiApplication).Assembly),
+                                     catalog: baseCatalog);
         }
 
         /// <summary>

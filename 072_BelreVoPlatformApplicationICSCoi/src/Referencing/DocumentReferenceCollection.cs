@@ -32,10 +32,8 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
             get
             {
                 Contract.Ensures(Contract.Result<DocumentReferenceCollection>() != null);
-                DocumentReferenceCollection ret =
-                    new DocumentReferenceCollection(references: Enumerable.Empty<KeyValuePair<string,
-                                                                                               DocumentReferenceValue>>());
-                return ret;
+                return new DocumentReferenceCollection(references: Enumerable.Empty<KeyValuePair<string,
+                                                                                                  DocumentReferenceValue>>());
             }
         }
 
@@ -56,8 +54,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
             get
             {
                 Contract.Ensures(Contract.Result<IEnumerable<string>>() != null);
-                IEnumerable<string> ret = _references.Keys;
-                return ret;
+                return _references.Keys;
             }
         }
 
@@ -69,8 +66,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
             get
             {
                 Contract.Ensures(Contract.Result<IEnumerable<DocumentReferenceValue>>() != null);
-                IEnumerable<DocumentReferenceValue> ret = _references.Values;
-                return ret;
+                return _references.Values;
             }
         }
 
@@ -88,8 +84,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
                 Contract.Requires(referenceName != null);
                 Contract.Ensures(Contract.Result<DocumentReferenceValue>() != null);
                 // An unknown name throws KeyNotFoundException. Check with ContainsName first.
-                DocumentReferenceValue ret = _references[key: referenceName];
-                return ret;
+                return _references[key: referenceName];
             }
         }
 
@@ -127,8 +122,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
         public bool ContainsName([NotNull] string referenceName)
         {
             Contract.Requires(referenceName != null);
-            bool ret = _references.ContainsKey(key: referenceName);
-            return ret;
+            return _references.ContainsKey(key: referenceName);
         }
 
         /// <summary>
@@ -141,8 +135,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
         public bool TryGetValue([NotNull] string name, out DocumentReferenceValue value)
         {
             Contract.Requires(name != null);
-            bool ret = _references.TryGetValue(key: name, value: out value);
-            return ret;
+            return _references.TryGetValue(key: name, value: out value);
         }
 
         #region IEnumerable implementation
@@ -155,8 +148,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
         [NotNull]
         public IEnumerator<KeyValuePair<string, DocumentReferenceValue>> GetEnumerator()
         {
-            IEnumerator<KeyValuePair<string, DocumentReferenceValue>> ret = _references.GetEnumerator();
-            return ret;
+            return _references.GetEnumerator();
         }
 
         /// <summary>
@@ -169,8 +161,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
         [Pure]
         IEnumerator IEnumerable.GetEnumerator()
         {
-            IEnumerator ret = GetEnumerator();
-            return ret;
+            return GetEnumerator();
         }
         #endregion
 

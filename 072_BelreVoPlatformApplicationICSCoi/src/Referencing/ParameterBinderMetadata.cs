@@ -25,9 +25,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
             Contract.Requires(@this != null);
             // The descriptor is looked up from ParameterType alone, so binders that declare the
             // same type get the same descriptor.
-            ApplicationParameterDescriptor ret =
-                ApplicationParameterFactory.GetDescriptor(@this.ParameterType);
-            return ret;
+            return ApplicationParameterFactory.GetDescriptor(@this.ParameterType);
         }
     }
 }

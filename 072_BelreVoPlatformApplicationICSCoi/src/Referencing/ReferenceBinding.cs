@@ -46,8 +46,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Referencing
             // An empty name is accepted and still counts as set. It is distinct from Unset because
             // IsSet takes part in equality.
             Contract.Requires(referenceName != null);
-            ReferenceBinding ret = new ReferenceBinding(isSet: true, referenceName: referenceName);
-            return ret;
+            return new ReferenceBinding(isSet: true, referenceName: referenceName);
         }
 
         /// <summary>

@@ -17,8 +17,7 @@ namespace BelreVo.Platform.Application.ICS.Coi.Panes.References
             Contract.Requires(name != null);
             Contract.Requires(value != null);
 
-            var model = new ReferenceBindingItemViewModel(ReferenceBinding.Create(name), value);
-            return model;
+            return new ReferenceBindingItemViewModel(ReferenceBinding.Create(name), value);
         }
 
         private readonly ReferenceBinding _binding;
