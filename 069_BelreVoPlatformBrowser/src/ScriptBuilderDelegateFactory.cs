@@ -13,9 +13,8 @@ namespace BelreVo.Platform.Browser
         {
             TimeSpan timeout = TimeSpan.FromMinutes(5);
             ScriptBuilderHandlerImpl scriptBuilderHandler = new ScriptBuilderHandlerImpl(jsEventCallbackRegistry);
-            ScriptBuilderDelegateImpl scriptBuilderDelegate = new ScriptBuilderDelegateImpl(timeout, scriptBuilderHandler);
 
-            return scriptBuilderDelegate;
+            return new ScriptBuilderDelegateImpl(timeout, scriptBuilderHandler);
         }
     }
 }
