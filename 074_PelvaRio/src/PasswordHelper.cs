@@ -65,7 +65,7 @@ namespace PelvaRio
 
             // Skipped when the change came from the box itself, so the text and caret are not
             // reset while typing.
-            if (!(bool)GetIsUpdating(passwordBox))
+            if (!GetIsUpdating(passwordBox))
             {
                 passwordBox.Password = ConvertToUnsecureString((SecureString)e.NewValue);
 
