@@ -188,7 +188,7 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The stand-in's columns all have the standard width.</summary>
         public dynamic UseStandardWidth { get => true; set { } }
 
-        public dynamic Locked { get => GetFormat("Locked") ?? (object)null; set => SetFormat("Locked", value); }
+        public dynamic Locked { get => GetFormat("Locked"); set => SetFormat("Locked", value); }
         public dynamic FormulaHidden { get => GetFormat("FormulaHidden"); set => SetFormat("FormulaHidden", value); }
         public dynamic Style { get => GetFormat("Style"); set => SetFormat("Style", Convert.ToString(value is Style style ? style.Name : value)); }
         public dynamic NumberFormatLocal { get => NumberFormat; set => NumberFormat = value; }
