@@ -126,8 +126,7 @@ Module mCutCopyPaste
         Try
             ' Default and current key are set alike. Nothing is returned on failure, which
             ' AddNativeHotkey skips.
-            Dim retval = New DMVBLibB.HotkeyModel(vAction) With {.DefaultKey = vKey, .HotKey = vKey}
-            Return retval
+            Return New DMVBLibB.HotkeyModel(vAction) With {.DefaultKey = vKey, .HotKey = vKey}
         Catch ex As Exception
             EvtaTra.Utilities.Logger.LogError(ex)
         End Try
