@@ -73,8 +73,7 @@ public static class TypeExtensions
 	public static string ToHexString(this System.Drawing.Color color)
 	{
 		// Alpha is left out, so the brush built from this string is always fully opaque.
-		var rgb = $"#{color.R:X2}{color.G:X2}{color.B:X2}";
-		return rgb;
+		return $"#{color.R:X2}{color.G:X2}{color.B:X2}";
 	}
 
 	public static System.Windows.Media.Brush ToBrush(this System.Drawing.Color color)
