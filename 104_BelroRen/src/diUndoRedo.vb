@@ -5,9 +5,7 @@ Public Class diUndoRedo
     ''' Builds a new LinkItemInfo for the range on every call; nothing is cached.
     ''' </summary>
     Public Function GetRangeLinkItemInfo(vRange As Range) As LinkItemInfo
-        Dim XLLII As LinkItemInfo = New LinkItemInfo(vRange)
-
-        Return XLLII
+        Return New LinkItemInfo(vRange)
     End Function
 
 
