@@ -341,15 +341,15 @@ namespace SyneTia
             toBeRemoved = new List<string>();
 
             var idxSearchIn = 0;
-            // idx4 moves forward only on a match, so the loop stops once either list runs out.
-            for (var idx4 = 0;
-                 idxSearchIn < searchIn.Count && idx4 < searchFor.Count;
+            // idxSearchFor moves forward only on a match, so the loop stops once either list runs out.
+            for (var idxSearchFor = 0;
+                 idxSearchIn < searchIn.Count && idxSearchFor < searchFor.Count;
                  idxSearchIn++)
             {
-                if (searchIn[idxSearchIn] == searchFor[idx4])
+                if (searchIn[idxSearchIn] == searchFor[idxSearchFor])
                 {
-                    initSubset.Add(searchFor[idx4]);
-                    ++idx4;
+                    initSubset.Add(searchFor[idxSearchFor]);
+                    ++idxSearchFor;
                 }
                 else
                 {
