@@ -403,8 +403,7 @@ namespace SyneTia
         private List<IdInfo> AddIdentsResolve(List<string> identifiers, out List<string> postProcessIdents)
         {
             postProcessIdents = new List<string>();
-            var tmpConvIdents = identifiers.ToArray();
-            m_widgetApi.Resolve(tmpConvIdents, out object resolvedIdJson);
+            m_widgetApi.Resolve(identifiers.ToArray(), out object resolvedIdJson);
 
             var resolvedIdList = JsonConvert.DeserializeObject<List<IdInfo>>((string)resolvedIdJson);
             var idInfoList = new List<IdInfo>();
