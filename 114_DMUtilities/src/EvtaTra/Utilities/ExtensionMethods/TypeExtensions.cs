@@ -563,10 +563,8 @@ public static class TypeExtensions
 
 	public static object GetOfficeAddin(object addin)
 	{
-		object theobject = addin.GetType().InvokeMember("Object", BindingFlags.GetProperty | BindingFlags.Public, null,
+		return addin.GetType().InvokeMember("Object", BindingFlags.GetProperty | BindingFlags.Public, null,
 			addin, null);
-
-		return theobject;
 
 	}
 
