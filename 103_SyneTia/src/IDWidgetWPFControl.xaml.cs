@@ -1806,7 +1806,7 @@ namespace SyneTia
             var pOldSelectedItem = m_itemOrganizer.GetSelectedItem();
             new List<string>();
             var newResults = new List<string>();
-            var remesults = new List<string>();
+            var previousResults = new List<string>();
             m_itemOrganizer.GetAllIdents(out var vectCurrentIdents);
 
             var finalVect = vectCurrentIdents;
@@ -1815,8 +1815,8 @@ namespace SyneTia
             var vectPreviousSelectionInput = new List<string>();
             foreach (string menuKey in menuItems.Keys)
             {
-                m_benchmarkLookupMenu.GetPreviousMenuSelectionResults(menuKey, ref remesults);
-                m_utils.ConvertInputIdents(remesults, true, out vectPreviousSelectionInput);
+                m_benchmarkLookupMenu.GetPreviousMenuSelectionResults(menuKey, ref previousResults);
+                m_utils.ConvertInputIdents(previousResults, true, out vectPreviousSelectionInput);
 
                 int item = vectPreviousSelectionInput.Count;
                 for (int j = 0; j < item; j++)
