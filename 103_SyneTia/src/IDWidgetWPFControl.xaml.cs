@@ -1804,8 +1804,6 @@ namespace SyneTia
             }
 
             var pOldSelectedItem = m_itemOrganizer.GetSelectedItem();
-            new List<string>();
-            var newResults = new List<string>();
             var previousResults = new List<string>();
             m_itemOrganizer.GetAllIdents(out var vectCurrentIdents);
 
