@@ -86,12 +86,12 @@ namespace KratosCommunication
         private static int WriteToKratosListener(String rawMessage)
         {
             String listenerPath = GetListenerPath();
-            if (listenerPath == null) return (int)1;
+            if (listenerPath == null) return 1;
 
             // The stream is opened once outside the retry loop, so only the lock and write are
             // retried; a failure to open throws rather than returning 2.
             FileStream fs = new FileStream(listenerPath, FileMode.Append, FileAccess.Write, FileShare.ReadWrite);
-            if (fs == null) return (int)2;
+            if (fs == null) return 2;
 
             ASCIIEncoding ascii = new ASCIIEncoding();
             for (int i = 0; i < KratosConstants.NumFileWriteTries; i++)
@@ -115,7 +115,7 @@ namespace KratosCommunication
 
             fs.Close();
             
-            return (int)0;
+            return 0;
         }
     }
 }
