@@ -340,8 +340,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         /// <returns>The response object for the request.</returns>
         internal static TimeSalesChartingResponse GenerateResponse(string rawResults)
         {
-            TimeSalesChartingResponse response = JsonConvert.DeserializeObject<TimeSalesChartingResponse>(rawResults);
-            return response;
+            return JsonConvert.DeserializeObject<TimeSalesChartingResponse>(rawResults);
         }
     }
 }

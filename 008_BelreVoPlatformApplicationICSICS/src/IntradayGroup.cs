@@ -82,8 +82,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             Contract.Assert(this.FetchingStatus == FetchingStatus.Fetched);
             Contract.Assert(_requests.ContainsKey(request));
 
-            var result = this._requests[request];
-            return result;
+            return this._requests[request];
         }
 
         /// <summary> Attempts to get the requested results for the given <see cref="IntradayRequest"/>. </summary>

@@ -88,8 +88,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         public Task FlushMessages()
         {
             Contract.Ensures(Contract.Result<Task>() != null);
-            var ret = Tasks.NoOp;
-            return ret;
+            return Tasks.NoOp;
         }
 
         public void RequestSnapshots(SnapshotGroup requests)

@@ -77,8 +77,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         {
             AppContracts.Contract.Requires(messageAdapter != null);
 
-            var tmpTime = ExtractDateTimeValueFrom(messageAdapter);
-            return tmpTime;
+            return ExtractDateTimeValueFrom(messageAdapter);
         }
 
         private DateTime ExtractDateTimeValueFrom(RealTime.RealTimeMessageAdapter rtMessageAdapter)
@@ -318,8 +317,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 res = NA.Val;
             }
 
-            var tmpResult = NaConvert.Convert<T>(res);
-            return tmpResult;
+            return NaConvert.Convert<T>(res);
         }
 
         private string MapResult(string res,

@@ -276,8 +276,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         {
             // The reply is deserialized straight into the shared response type; a null or empty
             // body gives null.
-            TimeSalesServiceResponse response = JsonConvert.DeserializeObject<TimeSalesServiceResponse>(rawResults);
-            return response;
+            return JsonConvert.DeserializeObject<TimeSalesServiceResponse>(rawResults);
         }
         #endregion
     }

@@ -127,8 +127,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
         {
             Contract.Requires(null != requestParameters);
             IncrementFetchCounter();
-            var response = _thirdPipeWrapper.ResolveBenchmarks(requestParameters);
-            return response;
+            return _thirdPipeWrapper.ResolveBenchmarks(requestParameters);
         }
 
         public IResponse ExecuteIcsServiceMethod(IEnumerable<ThirdPipeRequestParameter> requestParameters)

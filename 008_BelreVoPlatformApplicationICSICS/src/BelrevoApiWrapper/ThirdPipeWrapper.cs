@@ -78,8 +78,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
                 request.SetParameter(parameter.ParameterType, parameter.ParameterName, parameter.ParameterValue);
 			}
 
-			var response = executor.Execute ( request );
-			return response;
+			return executor.Execute ( request );
 		}
 
 		public IResponse GetTickHistory(IEnumerable<ThirdPipeRequestParameter> requestParameters)
@@ -162,8 +161,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
 				request.Data = Encoding.UTF8.GetBytes ( eaRequest.SerializeRequest () ).ToArray ();
 			}
 
-			var response = executor.Execute ( request );
-			return response;
+			return executor.Execute ( request );
 		}
 
 		public IResponse ExecuteIcsServiceMethod(IEnumerable<ThirdPipeRequestParameter> requestParameters)

@@ -38,8 +38,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             }
             // Equal inputs must yield equal requests, because GenerateRawIntradayResponse rebuilds
             // them later to look up the responses queued here.
-            TimeSalesRequest req = new TimeSalesRequest(ticker, timezone, freq, fieldToUse, st.TimeSalesDateTime, et.TimeSalesDateTime);
-            return req;
+            return new TimeSalesRequest(ticker, timezone, freq, fieldToUse, st.TimeSalesDateTime, et.TimeSalesDateTime);
         }
 
         public static IEnumerable<DateTimeFieldDataPair> GenerateDataPairList(IEnumerable<DateTime> dateTime, IEnumerable<ResultData> fieldData)
@@ -49,8 +48,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
 
             // Zip stops at the shorter sequence, so any field values past the last timestamp are
             // dropped. Each timestamp keeps the metadata of the field value it is paired with.
-            var res = dateTime.Zip(fieldData, (x, y) => new DateTimeFieldDataPair(y.WithType<DateTime>(x), y));
-            return res;
+            return dateTime.Zip(fieldData, (x, y) => new DateTimeFieldDataPair(y.WithType<DateTime>(x), y));
         }
 
         public static IEnumerable<DateTimeFieldDataPair> GenerateDataPairList(IEnumerable<ResultData> dateTime, IEnumerable<ResultData> fieldData)
@@ -60,8 +58,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
 
             // Overload for timestamps that arrive as ResultData. Pairs are cut to the shorter of
             // the two sequences, as above.
-            var res = dateTime.Zip(fieldData, (x, y) => new DateTimeFieldDataPair(x.WithType<DateTime>(), y));
-            return res;
+            return dateTime.Zip(fieldData, (x, y) => new DateTimeFieldDataPair(x.WithType<DateTime>(), y));
         }
 
         public static void InjectTimeSalesOrSnapshotRequests(RequestExecutionContext rec, InternalExecutionGroup groups)
@@ -224,8 +221,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
                 }
             }
 
-            var rt = new RTSnapshotRequest(new RTRequest(request.Ticker, inputFields));
-            return rt;
+            return new RTSnapshotRequest(new RTRequest(request.Ticker, inputFields));
         }
     }
 }

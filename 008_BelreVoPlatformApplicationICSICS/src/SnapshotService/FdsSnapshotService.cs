@@ -161,8 +161,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.SnapshotService
                 sb.Append(uniqueElement);
             }
 
-            var concatenatedUniqueElements = sb.ToString();
-            return concatenatedUniqueElements;
+            return sb.ToString();
         }
 
         #endregion
@@ -308,8 +307,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.SnapshotService
             TickerResponse tickerResponse;
             _tickerResponsesByTicker.TryGetValue(ticker, out tickerResponse);
             // A ticker that is absent from the reply gets an error response instead of null.
-            var retrievedResponse = tickerResponse ?? TickerResponse.GenerateErrorResponse(ticker, "Unrequested ticker.");
-            return retrievedResponse;
+            return tickerResponse ?? TickerResponse.GenerateErrorResponse(ticker, "Unrequested ticker.");
         }
 
         private SnapshotServiceResponse(String errorDescription, IEnumerable<TickerResponse> tickerResponses, Boolean successful)
@@ -512,8 +510,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.SnapshotService
 
                 String value;
                 _fieldValuesByName.TryGetValue(fieldName, out value);
-                var retrievedValue = value ?? NA.Val;
-                return retrievedValue;
+                return value ?? NA.Val;
             }
 
             private TickerResponse(String ticker, IDictionary<String, String> fieldValuesByName, String errorDescription)

@@ -206,8 +206,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.FxRateConve
 		private bool FieldDataNeedToBeConverted(IntradayFieldInfo field) {
 			Contract.Requires(field != null);
 
-			var isNumber = _fieldTypes.GetFieldType(field) == FieldType.RT_PriceType;
-			return isNumber;
+			return _fieldTypes.GetFieldType(field) == FieldType.RT_PriceType;
 		}
 
 		public void Dispose() {

@@ -163,8 +163,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.RealTimeBin
             }
 
             // Falls back to current itself when no close is at or before it.
-            var r = result ?? current;
-            return r;
+            return result ?? current;
         }
 
     }
