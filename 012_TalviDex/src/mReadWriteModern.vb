@@ -633,8 +633,7 @@ Partial Module mReadWriteModern
             ' All toggle kinds share this one path, so node names must be unique across long,
             ' style, table and row/column toggles.
             Dim serializedToggle As String = OnlineSettings.GetValue("RalroMex/Spreadsheet Tools/Toggles", vNodeName)
-            Dim toggle As cLongToggle = JsonConvert.DeserializeObject(Of cLongToggle)(serializedToggle)
-            Return toggle
+            Return JsonConvert.DeserializeObject(Of cLongToggle)(serializedToggle)
         Catch ex As Exception
             Logger.LogError(ex)
             ' Callers must handle Nothing, because any read or parse failure ends here.
@@ -692,8 +691,7 @@ Partial Module mReadWriteModern
     Private Function LoadTableOrRowColumnStyleToggleFromDatabase(Of T)(vNodeName As String) As T
         Try
             Dim serializedToggle As String = OnlineSettings.GetValue("RalroMex/Spreadsheet Tools/Toggles", vNodeName)
-            Dim toggle As T = JsonConvert.DeserializeObject(Of T)(serializedToggle)
-            Return toggle
+            Return JsonConvert.DeserializeObject(Of T)(serializedToggle)
         Catch ex As Exception
             Logger.LogError(ex)
             ' This returns the default of T, which is Nothing for the toggle classes used here.
@@ -730,8 +728,7 @@ Partial Module mReadWriteModern
     Private Function LoadStyleToggleFromDatabase(vNodeName As String) As cStyleToggle
         Try
             Dim serializedToggle As String = OnlineSettings.GetValue("RalroMex/Spreadsheet Tools/Toggles", vNodeName)
-            Dim toggle As cStyleToggle = JsonConvert.DeserializeObject(Of cStyleToggle)(serializedToggle)
-            Return toggle
+            Return JsonConvert.DeserializeObject(Of cStyleToggle)(serializedToggle)
         Catch ex As Exception
             Logger.LogError(ex)
             ' Callers must handle Nothing when the toggle is missing or cannot be parsed.
