@@ -17,7 +17,7 @@ Partial Friend Module mSmartDepsPrecs
     ''' Read from the registry once, when the module is first initialized; it is not re-read
     ''' afterwards.
     ''' </summary>
-    Private _highlightSelectedPrecedentDependent As Boolean = oDMVBLib.iString(False).ConvertToBool(oDMVBLib.iProduct().DMProductGetRegKeyValue("HighlightSelectedPrecedentDependent", False, "", -2147483647))
+    Private _highlightSelectedPrecedentDependent As Boolean = oDMVBLib.iString(False).ConvertToBool(oDMVBLib.iProduct().DMProductGetRegKeyValue("HighlightSelectedPrecedentDependent", False, "", HKEY_CURRENT_USER))
 
 
     ''' <summary>
@@ -236,7 +236,7 @@ ErrHandler:
         End Get
         Set(value As Boolean)
             _highlightSelectedPrecedentDependent = value
-            oDMVBLib.iProduct().DMProductSetRegKeyValue("HighlightSelectedPrecedentDependent", value, False, "", -2147483647)
+            oDMVBLib.iProduct().DMProductSetRegKeyValue("HighlightSelectedPrecedentDependent", value, False, "", HKEY_CURRENT_USER)
         End Set
     End Property
 

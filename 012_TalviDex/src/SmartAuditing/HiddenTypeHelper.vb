@@ -355,12 +355,12 @@ Partial Public Class HiddenTypeHelper
     ''' </summary>
     Friend Shared Property AlwaysUnhideHiddenSetting As Boolean
         Get
-            If Not _cachedAlwaysUnhideHidden.HasValue Then _cachedAlwaysUnhideHidden = oDMVBLib.iString(False).ConvertToBool(oDMVBLib.iProduct().DMProductGetRegKeyValue("AlwaysUnhideHidden", False, "", -2147483647))
+            If Not _cachedAlwaysUnhideHidden.HasValue Then _cachedAlwaysUnhideHidden = oDMVBLib.iString(False).ConvertToBool(oDMVBLib.iProduct().DMProductGetRegKeyValue("AlwaysUnhideHidden", False, "", HKEY_CURRENT_USER))
             Return _cachedAlwaysUnhideHidden.Value
         End Get
         Set(value As Boolean)
             _cachedAlwaysUnhideHidden = value
-            oDMVBLib.iProduct().DMProductSetRegKeyValue("AlwaysUnhideHidden", value, False, "", -2147483647)
+            oDMVBLib.iProduct().DMProductSetRegKeyValue("AlwaysUnhideHidden", value, False, "", HKEY_CURRENT_USER)
         End Set
     End Property
 
@@ -370,12 +370,12 @@ Partial Public Class HiddenTypeHelper
     ''' </summary>
     Friend Shared Property AlwaysRehideUnhiddenSetting As Boolean
         Get
-            If Not _cachedAlwaysRehideUnhidden.HasValue Then _cachedAlwaysRehideUnhidden = oDMVBLib.iString(False).ConvertToBool(oDMVBLib.iProduct().DMProductGetRegKeyValue("AlwaysRehideUnhidden", False, "", -2147483647))
+            If Not _cachedAlwaysRehideUnhidden.HasValue Then _cachedAlwaysRehideUnhidden = oDMVBLib.iString(False).ConvertToBool(oDMVBLib.iProduct().DMProductGetRegKeyValue("AlwaysRehideUnhidden", False, "", HKEY_CURRENT_USER))
             Return _cachedAlwaysRehideUnhidden.Value
         End Get
         Set(value As Boolean)
             _cachedAlwaysRehideUnhidden = value
-            oDMVBLib.iProduct().DMProductSetRegKeyValue("AlwaysRehideUnhidden", value, False, "", -2147483647)
+            oDMVBLib.iProduct().DMProductSetRegKeyValue("AlwaysRehideUnhidden", value, False, "", HKEY_CURRENT_USER)
         End Set
     End Property
 End Class
