@@ -560,16 +560,16 @@ namespace BelreVo.TaskPane.Lib
 
                     // Back up the time axis series id.
                     // Regex for when updating user attribute time axis series id
-                    Regex ay2stkxmlregex = new Regex("<Attr>seriesId = ([0-9]+)<\\/Attr>");
-                    Match ay2stkmatch = ay2stkxmlregex.Match(updatedXml);
+                    Regex seriesIdRegex = new Regex("<Attr>seriesId = ([0-9]+)<\\/Attr>");
+                    Match seriesIdMatch = seriesIdRegex.Match(updatedXml);
                     int seriesId = 0;
 
                     // Every seriesId attribute ends with the value of the last match, decremented
                     // once when above 1; e.g. matches 3 and 5 both become 4, and a match of 1
                     // stays 1.
-                    for (; ay2stkmatch.Success; ay2stkmatch = ay2stkmatch.NextMatch())
+                    for (; seriesIdMatch.Success; seriesIdMatch = seriesIdMatch.NextMatch())
                     {
-                        int.TryParse(ay2stkmatch.Groups[1].Captures[0].ToString(), out seriesId);
+                        int.TryParse(seriesIdMatch.Groups[1].Captures[0].ToString(), out seriesId);
                         if (seriesId > 1) {
                             seriesId--;
                         }
@@ -577,7 +577,7 @@ namespace BelreVo.TaskPane.Lib
 
                     // All matched seriesId attributes are rewritten to that single value before
                     // the chart is reloaded.
-                    updatedXml = ay2stkxmlregex.Replace(updatedXml, "<Attr>seriesId = " + seriesId + "</Attr>");
+                    updatedXml = seriesIdRegex.Replace(updatedXml, "<Attr>seriesId = " + seriesId + "</Attr>");
 
                     RefreshChartRender(updatedXml);
                 }

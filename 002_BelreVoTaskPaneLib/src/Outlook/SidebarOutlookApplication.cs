@@ -245,11 +245,11 @@ namespace BelreVo.TaskPane.Lib.Outlook
 		public bool IsInspectorInCompositionMode(IntPtr handle)
 		{
 			Microsoft.Office.Interop.Outlook.Inspector inspector = null;
-			bool inComposuteMode = false;
+			bool inCompositionMode = false;
 			try
 			{
 				inspector = GetInspectorFromWindowHandle(handle);
-				inComposuteMode = IsInspectorInCompositionMode(inspector);
+				inCompositionMode = IsInspectorInCompositionMode(inspector);
 			}
 			catch (Exception ex)
 			{
@@ -260,7 +260,7 @@ namespace BelreVo.TaskPane.Lib.Outlook
 				if (inspector != null) Marshal.ReleaseComObject(inspector);
 			}
 
-			return inComposuteMode;
+			return inCompositionMode;
 		}
 
 		#endregion FetchCurrentObjContainerKey  
