@@ -15,7 +15,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 {
     public class RTDataFetcher : IRTDataFetcher, IDisposable
     {
-        private const string _envirmentVar = "ICS_REAL_TIME";
+        private const string _environmentVar = "ICS_REAL_TIME";
 
         private static bool? _disabled;
 
@@ -35,7 +35,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         private readonly FidsInfoServiceWrapper _fidsInfoService;
 
-        private object _initSychObject;
+        private object _initSyncObject;
 
         private bool _isInitialized;
 
@@ -63,7 +63,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 // value "1" disables real-time requests.
                 if (!_disabled.HasValue)
                 {
-                    _disabled = System.Environment.GetEnvironmentVariable(RTDataFetcher._envirmentVar, EnvironmentVariableTarget.User) == "1";
+                    _disabled = System.Environment.GetEnvironmentVariable(RTDataFetcher._environmentVar, EnvironmentVariableTarget.User) == "1";
                 }
                 return _disabled.GetValueOrDefault();
             }
@@ -80,7 +80,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             _requestsLock = new object();
             _liveRequests = new Dictionary<FdfRequest, RTRequestsInfo>();
             _canceledRequests = new List<RTRequestsInfo>();
-            _initSychObject = new object();
+            _initSyncObject = new object();
             _flushLock = new object();
             _fdf = new BelrevoDataFeedApiWrapper(fdfWrapper, upgradeToFsByDefault);
             _snapshotService = snapshotService;
@@ -355,18 +355,18 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         private void InitializeTimerThread()
         {
             // Runs the dispatcher and a 250 ms DispatcherTimer on a dedicated thread. The
-            // constructor blocks on _initSychObject until the thread has set _isInitialized and
+            // constructor blocks on _initSyncObject until the thread has set _isInitialized and
             // pulsed, so _dispatcher and _timer exist before the constructor returns.
             _timerThread = new Thread(() =>
             {
-                lock (_initSychObject)
+                lock (_initSyncObject)
                 {
                     // These need to be created within timerThread
                     _dispatcher = System.Windows.Threading.Dispatcher.CurrentDispatcher;
                     _isInitialized = true;
                     // 1000 / 4 is integer division, giving a 250 ms tick.
                     _timer = new DispatcherTimer(TimeSpan.FromMilliseconds(1000 / 4), DispatcherPriority.Normal, _timer_Tick, _dispatcher);
-                    Monitor.Pulse(_initSychObject);
+                    Monitor.Pulse(_initSyncObject);
                 }
                 // Dispatcher.Run blocks until InvokeShutdown is called from Dispose, which keeps
                 // the timer firing on this thread; Dispose then joins the thread. The thread is a
@@ -377,13 +377,13 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             {Name = "ICS Real Time Timer Thread", IsBackground = true};
             _timerThread.Start();
 
-            lock (_initSychObject)
+            lock (_initSyncObject)
             {
                 // The flag is checked before waiting because the thread may already have pulsed;
                 // Monitor.Wait would then block for good since a missed pulse is not queued.
                 if (!_isInitialized)
                 {
-                    Monitor.Wait(_initSychObject);
+                    Monitor.Wait(_initSyncObject);
                 }
 
                 if (!_isInitialized)

@@ -18,9 +18,9 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         public readonly bool Error;
 
-        private readonly bool _containsSnasphotMessageResults;
+        private readonly bool _containsSnapshotMessageResults;
 
-        public bool ContainsSnapshotMessageResults => _containsSnasphotMessageResults;
+        public bool ContainsSnapshotMessageResults => _containsSnapshotMessageResults;
 
         #region public methods
 
@@ -33,7 +33,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         {
             _dataResults = result;
             Error = error;
-            _containsSnasphotMessageResults = containsSnapshotMessageResults;
+            _containsSnapshotMessageResults = containsSnapshotMessageResults;
         }
 
         /// <summary>

@@ -37,7 +37,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
 
         private readonly Dictionary<IntradayRequest, int> _subscribedRequests = new Dictionary<IntradayRequest, int>();
 
-        private readonly IntradayFxRateConvertersManager _fxRateConvetor;
+        private readonly IntradayFxRateConvertersManager _fxRateConverter;
 
         private readonly BinnerCollectionManager _binner;
 
@@ -92,7 +92,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             _fqlFetcher = fqlFetcher;
             _tickerMetadataFetcher = new TickerMetadataFetcher(_realTimeFetcher, _fqlFetcher);
 
-            _fxRateConvetor = new IntradayFxRateConvertersManager(_fieldTypeCache, _tickerMetadataFetcher, rtFetcher, tsFetcher);
+            _fxRateConverter = new IntradayFxRateConvertersManager(_fieldTypeCache, _tickerMetadataFetcher, rtFetcher, tsFetcher);
             _binner = new BinnerCollectionManager();
 
             _queueAction = queueAction;
@@ -216,9 +216,9 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
                 InjectRequiredFieldsIfMissing(request);
 
                 var validForConversion = true;
-                if (_fxRateConvetor.ShouldInjectFxRatesRequests(rctx))
+                if (_fxRateConverter.ShouldInjectFxRatesRequests(rctx))
                 {
-                    validForConversion = _fxRateConvetor.InjectFxRatesRequests(rctx, ieg);
+                    validForConversion = _fxRateConverter.InjectFxRatesRequests(rctx, ieg);
                 }
 
                 // A request that cannot be converted gets no time-sales or snapshot request;
@@ -242,7 +242,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             var tsGroup = ieg.TimeSalesGroup;
 
             // FX rate responses are pulled out first so the conversions below find their rates.
-            _fxRateConvetor.ExtractFxRateResponses(intradayGroup, ieg);
+            _fxRateConverter.ExtractFxRateResponses(intradayGroup, ieg);
 
             // The keys are copied to an array because registering a response can change the
             // group's request collection during the loop.
@@ -273,21 +273,21 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
 
                 if (request.NeedsTimeSalesRequest)
                 {
-                    var rtsponse = IntradayFetcherHelper.GenerateRawIntradayResponse(rctx, ieg);
+                    var timeSalesResponse = IntradayFetcherHelper.GenerateRawIntradayResponse(rctx, ieg);
 
                     // Binning runs before currency conversion, so conversion sees binned values.
-                    rtsponse = _binner.BinTimeSalesResult(request, rtsponse);
+                    timeSalesResponse = _binner.BinTimeSalesResult(request, timeSalesResponse);
 
-                    rtsponse = _fxRateConvetor.ConvertFxRateForTimeSalesResult(request, rtsponse);
+                    timeSalesResponse = _fxRateConverter.ConvertFxRateForTimeSalesResult(request, timeSalesResponse);
 
-                    response.SetResponse(rtsponse);
+                    response.SetResponse(timeSalesResponse);
 
                     // A request without a live part is finished here, so its binner and converter
                     // state is released at once; otherwise CancelRealTimeSubscription releases it.
                     if (!request.NeedsRealTimeRequest)
                     {
                         _binner.RemoveRequest(request);
-                        _fxRateConvetor.RemoveRequest(request);
+                        _fxRateConverter.RemoveRequest(request);
                     }
                 }
                 AddRealTimeRequest(rctx, ieg.SnapshotGroup);
@@ -317,7 +317,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             request.Cancel -= CancelRealTimeSubscription;
 
             _realTimeFetcher.CancelRequest(requestId);
-            _fxRateConvetor.RemoveRequest(request);
+            _fxRateConverter.RemoveRequest(request);
             _binner.RemoveRequest(request);
         }
 
@@ -366,7 +366,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
 
                             rtResult = _binner.BinRealTimeResult(ir, rtResult);
 
-                            rtResult = _fxRateConvetor.ConvertFxRateForRealTimeResult(ir, rtResult);
+                            rtResult = _fxRateConverter.ConvertFxRateForRealTimeResult(ir, rtResult);
 
                             // Cancellation is queued rather than run inline so the subscription is
                             // not removed while the fetcher is still inside this callback; ticks
@@ -524,12 +524,12 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
                 return new RTResult();
             }
 
-            var trimmedRtResesult = new RTResult(new Dictionary<FIDS, IEnumerable<ResultData>>(), false, original.ContainsSnapshotMessageResults);
+            var trimmedRtResult = new RTResult(new Dictionary<FIDS, IEnumerable<ResultData>>(), false, original.ContainsSnapshotMessageResults);
             foreach (var fieldInfo in ir.Fields)
             {
-                trimmedRtResesult.SetResult(fieldInfo.RealTimeField, original.GetResultsOf(fieldInfo.RealTimeField).ToList().GetRange(0, idx + 1));
+                trimmedRtResult.SetResult(fieldInfo.RealTimeField, original.GetResultsOf(fieldInfo.RealTimeField).ToList().GetRange(0, idx + 1));
             }
-            return trimmedRtResesult;
+            return trimmedRtResult;
         }
 
         private Func<DateTime, DateTime, int> GetComparatorForDateTime(TimeSalesDateTime dt)
@@ -597,7 +597,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
                 
                 _realTimeFetcher.OneTimerTickCompeleted -= OnTickCompleted;
 
-                _fxRateConvetor.Dispose();
+                _fxRateConverter.Dispose();
                 _cancellationTokenSource.Dispose();
                 _disposed = true;
             }

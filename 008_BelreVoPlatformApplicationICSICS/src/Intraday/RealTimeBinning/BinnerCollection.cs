@@ -63,30 +63,30 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.RealTimeBin
 
                     if (fillEmptyBins)
                     {
-                        EmptyBinFiller.EmptyBinFiller empttyBinFiller;
+                        EmptyBinFiller.EmptyBinFiller emptyBinFiller;
                         switch (fieldInfo.BinStrategy)
                         {
                             case BinStrategy.Last:
                             case BinStrategy.RepeatFirstValue:
                                 // Empty Last Bins should be filled with the last value
-                                empttyBinFiller = new CarryForwardEmptyBinFiller(binSize, timezone);
+                                emptyBinFiller = new CarryForwardEmptyBinFiller(binSize, timezone);
                                 break;
                             case BinStrategy.First:
                             case BinStrategy.Max:
                             case BinStrategy.Min:
                                 // Empty First, Max and Min bins take the last closing price rather
                                 // than the field's own last value.
-                                empttyBinFiller = new CarryForwardLastClosedEmptyBinFiller(binSize, timezone);
+                                emptyBinFiller = new CarryForwardLastClosedEmptyBinFiller(binSize, timezone);
                                 break;
                             case BinStrategy.Accumulative:
                                 // Running totals gain nothing in an empty bucket, so zero is
                                 // filled in.
-                                empttyBinFiller = new ZeroEmptyBinFiller(binSize, timezone);
+                                emptyBinFiller = new ZeroEmptyBinFiller(binSize, timezone);
                                 break;
                             default:
                                 throw new NotImplementedException("Unknown binning strategy");
                         }
-                        lb.Add(empttyBinFiller);
+                        lb.Add(emptyBinFiller);
                     }
 
                     _allFieldBinners.Add(fieldInfo, lb);

@@ -61,10 +61,10 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.RealTimeBin
             // point and starts with an NA value.
             if (_currentBin.DateTime.Value == NA.Val)
             {
-                var repturnedTimeValue = BinnerHelpers.GetNearestBucketDateTime(firstNonEmptyBin.DateTime.Value,
+                var nearestBucketTime = BinnerHelpers.GetNearestBucketDateTime(firstNonEmptyBin.DateTime.Value,
                     BinSize); // Get closest bucket for a time
                 _currentBin = new DateTimeFieldDataPair(
-                   firstNonEmptyBin.DateTime.With(repturnedTimeValue, createdNewBin: true),
+                   firstNonEmptyBin.DateTime.With(nearestBucketTime, createdNewBin: true),
                     ResultData.Create(NA.NAFromT<double>(), createdNewBin: true));// here logic is to start from the first non-empty bucket, and create buckets (based on binsize) untill we get the to date of rtdata.. will repeat as many as nec buckets and fill with NAFromT noBin.prevbin..imp:does not take closed price..or at least it does not pass it to data packets, therfore not used in bucket algorithm
 
             }
