@@ -116,7 +116,7 @@ Partial Public Class cDMHTMLPage
     If vDMTR Is Nothing Then Exit Sub
     vDMTR.Highlight(dmSelectionColor, vHighlightTable)
     vDMTR.ScrollIntoView(vScroll)
-    gDMBHO.SetHighilightedDMTRStr(vDMTR.InnerText, True)
+    gDMBHO.SetHighlightedDMTRStr(vDMTR.InnerText, True)
     Dirty = True
   End Sub
 

@@ -150,7 +150,7 @@ Partial Public Class iDMBHO
     End Sub
 
     ''' <summary>Tells the listeners the text of the highlighted range (vSelected: it is also selected).</summary>
-    Friend Sub SetHighilightedDMTRStr(ByVal vText As String, ByVal vSelected As Boolean)
+    Friend Sub SetHighlightedDMTRStr(ByVal vText As String, ByVal vSelected As Boolean)
         If vSelected Then RaiseEvent SelectedTextChange(vText)
     End Sub
 

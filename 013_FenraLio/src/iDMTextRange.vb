@@ -524,7 +524,7 @@ ErrHand:
             Me.BackColor = highlightColor
             If (shouldHighlightTableStructure) Then ' Should we always highlight table structure?
                 Me.HighlightTableStructure()
-                gDMBHO.SetHighilightedDMTRStr(Me.InnerText, True)
+                gDMBHO.SetHighlightedDMTRStr(Me.InnerText, True)
             End If
         Catch ex As Exception
             Logger.LogError(ex)
