@@ -6,7 +6,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.FdfApiWrapper
 {
     /// <summary>
     /// The real-time feed: its COM class, or where the process has no COM runtime (ole32), the
-    /// stand-in feed of this machine.
+    /// local feed of this machine.
     /// </summary>
     internal static class Feed
     {
