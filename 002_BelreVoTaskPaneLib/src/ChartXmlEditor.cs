@@ -626,15 +626,15 @@ namespace BelreVo.TaskPane.Lib
                         ?? chartElementNode.SelectSingleNode("fdsch:FDSAppAttributes/fdsch:Attr[starts-with(.,'" + attribute + "')]", _chartNamespaces);
                     if (attributeNode == null)
                     {
-                        XmlNode attibutesNode = chartElementNode.SelectSingleNode("fdsch:FDSAppAttributes", _chartNamespaces);
+                        XmlNode attributesNode = chartElementNode.SelectSingleNode("fdsch:FDSAppAttributes", _chartNamespaces);
 
-                        if (attibutesNode == null)
+                        if (attributesNode == null)
                         {
-                            attibutesNode = _chart.CreateElement("FDSAppAttributes", NamespaceString);
-                            chartElementNode.AppendChild(attibutesNode);
+                            attributesNode = _chart.CreateElement("FDSAppAttributes", NamespaceString);
+                            chartElementNode.AppendChild(attributesNode);
                         }
                         attributeNode = _chart.CreateElement("Attr", NamespaceString);
-                        attibutesNode.AppendChild(attributeNode);
+                        attributesNode.AppendChild(attributeNode);
                     }
                     attributeNode.RemoveAll();
                     // Stored as "name = value", the same form GetChartTitle and GetYColumnType
@@ -650,14 +650,14 @@ namespace BelreVo.TaskPane.Lib
                         ?? templateElementNode.SelectSingleNode("fdsch:FDSAppAttributes/fdsch:Attr[starts-with(.,'" + attribute + "')]", _templateNamespaces);
                     if (attributeNode == null)
                     {
-                        XmlNode attibutesNode = templateElementNode.SelectSingleNode("fdsch:FDSAppAttributes", _templateNamespaces);
-                        if (attibutesNode == null)
+                        XmlNode attributesNode = templateElementNode.SelectSingleNode("fdsch:FDSAppAttributes", _templateNamespaces);
+                        if (attributesNode == null)
                         {
-                            attibutesNode = _template.CreateElement("FDSAppAttributes", NamespaceString);
-                            templateElementNode.AppendChild(attibutesNode);
+                            attributesNode = _template.CreateElement("FDSAppAttributes", NamespaceString);
+                            templateElementNode.AppendChild(attributesNode);
                         }
                         attributeNode = _template.CreateElement("Attr", NamespaceString);
-                        attibutesNode.AppendChild(attributeNode);
+                        attributesNode.AppendChild(attributeNode);
                     }
                     attributeNode.RemoveAll();
                     attributeNode.InnerText = attribute + " = " + value;
