@@ -122,16 +122,16 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 		/// <returns>The field meta info</returns>
 		public static FieldMetainfo GetFieldMetaInfo(string field)
 		{
-			FieldMetainfo fieldMetinfo;
+			FieldMetainfo fieldMetainfo;
 			// Two threads can both miss and both build a default. TryAdd keeps the first one, but
 			// each caller returns the instance it built.
-			if (!FieldsMetadata.TryGetValue(field, out fieldMetinfo))
+			if (!FieldsMetadata.TryGetValue(field, out fieldMetainfo))
 			{
-				fieldMetinfo = FieldMetainfo.GetDefaultFieldMeta(field);
-				FieldsMetadata.TryAdd(field, fieldMetinfo);
+				fieldMetainfo = FieldMetainfo.GetDefaultFieldMeta(field);
+				FieldsMetadata.TryAdd(field, fieldMetainfo);
 			}
 
-			return fieldMetinfo;
+			return fieldMetainfo;
 		}
 
 		/// <summary>

@@ -26,7 +26,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
         private readonly TickerMetadata.TickerMetadata _tickerMetadata;
         public TickerMetadata.TickerMetadata TickerMetadata => _tickerMetadata;
 
-        public RequestExecutionContext(IntradayRequest request, IntradayResponse response, RTSnapshotRequest ssRequset, TickerMetadata.TickerMetadata tickerMetadata, bool isRequestValid)
+        public RequestExecutionContext(IntradayRequest request, IntradayResponse response, RTSnapshotRequest ssRequest, TickerMetadata.TickerMetadata tickerMetadata, bool isRequestValid)
         {
             Contract.Requires(request != null);
             Contract.Requires(response != null);
@@ -38,7 +38,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             _isRequestValid = isRequestValid;
 
             // Snapshot request is not required to be non-null, unlike the other references.
-            _snapshotRequest = ssRequset;
+            _snapshotRequest = ssRequest;
         }
 
         /// <summary>
