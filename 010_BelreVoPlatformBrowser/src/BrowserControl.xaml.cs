@@ -66,7 +66,7 @@ namespace BelreVo.Platform.Browser
             browserApp.ZoomResetHandler = browserWindow.ZoomReset;
             browserApp.RefreshDataHandler = browserWindow.RefreshData;
             browserApp.ScreenPositionChangingHandler = browserWindow.OnScreenPositionChanging;
-            browserApp.ToolbarVisibilityHandler = SetToolbarVisiblity;
+            browserApp.ToolbarVisibilityHandler = SetToolbarVisibility;
 
             browserApp.Closing += browserApp_Closing;
             browserApp.Closed += browserApp_Closed;
@@ -180,9 +180,9 @@ namespace BelreVo.Platform.Browser
             browserWindow.ArgsLoaded(appState);
         }
 
-        public void SetSymbols(IList<string> activeSymobls)
+        public void SetSymbols(IList<string> activeSymbols)
         {
-            browserWindow.BroadcastSymbolsDelegate.SetSymbols(activeSymobls);
+            browserWindow.BroadcastSymbolsDelegate.SetSymbols(activeSymbols);
         }
 
         public void SetPortfolios(IEnumerable<Dictionary<string, object>> portfoliosAsMaps, PortfolioSource source)
@@ -322,7 +322,7 @@ namespace BelreVo.Platform.Browser
             var popupBrowserState = new CombinedBrowserStateDecorator(popupBrowserStateMap);
             popupBrowserControl.LoadSettings(popupConfig, popupBrowserState, new CustomConfiguration(), popupFeatures);
             // Only has an effect if LoadSettings loaded a toolbar from popupConfig.
-            popupBrowserControl.SetToolbarVisiblity(popupFeatures.ToolBarVisible);
+            popupBrowserControl.SetToolbarVisibility(popupFeatures.ToolBarVisible);
             popupBrowserControl.SetStatusBarVisibility(popupFeatures.StatusBarVisible);
 
             // A close request from the page raises Closed here, which closes the window. The
@@ -495,14 +495,14 @@ namespace BelreVo.Platform.Browser
                 toolbar.Visibility = Visibility.Collapsed;
             }
 
-            SetToolbarVisiblity(toolbar.Visibility != Visibility.Visible);
+            SetToolbarVisibility(toolbar.Visibility != Visibility.Visible);
         }
 
         /// <summary>
         /// Does nothing without a toolbar, so browserApp.ToolbarVisible changes only when a toolbar
         /// exists.
         /// </summary>
-        private void SetToolbarVisiblity(bool isVisible)
+        private void SetToolbarVisibility(bool isVisible)
         {
             var toolbar = browserToolbar;
 

@@ -17,7 +17,7 @@ namespace BelreVo.Platform.Browser.Toolbar
 	{
 		protected static readonly string IDWidgetJSPromisesNamespace = JSNamespace.PromisesToolbar + ".IdWidget";
 		private readonly ActiveSymbolsObservable activeSymbolsObservable;
-		private readonly IdWidgetAdapter widgetAdpater;
+		private readonly IdWidgetAdapter widgetAdapter;
 
 		internal string LocalExchange { set => Widget.SetLocalExchange(value); }
 
@@ -51,7 +51,7 @@ namespace BelreVo.Platform.Browser.Toolbar
 
 			this.Properties = new IdWidgetControlProperties(this);
 
-			this.widgetAdpater = new IdWidgetAdapter(this.Widget);
+			this.widgetAdapter = new IdWidgetAdapter(this.Widget);
 		}
 
 		public string ID { get; set; }
@@ -110,8 +110,8 @@ namespace BelreVo.Platform.Browser.Toolbar
 
 			try
 			{
-				MethodInfo method = widgetAdpater.GetMethod(methodName);
-				result = widgetAdpater.InvokeMethod(method, arguments);
+				MethodInfo method = widgetAdapter.GetMethod(methodName);
+				result = widgetAdapter.InvokeMethod(method, arguments);
 			}
 			catch (Exception e)
 			{
@@ -128,7 +128,7 @@ namespace BelreVo.Platform.Browser.Toolbar
 				return;
 			}
 
-			foreach (MethodInfo methodInfo in widgetAdpater.GetMethods())
+			foreach (MethodInfo methodInfo in widgetAdapter.GetMethods())
 			{
 				// Copied into a local so each registered lambda calls its own method name.
 				var name = methodInfo.Name;

@@ -13,22 +13,22 @@ namespace BelreVo.Platform.Browser.Toolbar
    {
       public ToolbarComponentFactory(string localExchange)
       {
-         _localEchange = localExchange;
+         _localExchange = localExchange;
       }
 
-      private string _localEchange = null;
+      private string _localExchange = null;
       public string LocalExchange
       {
          get
          {
-            return _localEchange;
+            return _localExchange;
          }
          set
          {
-            _localEchange = value;
+            _localExchange = value;
             if (LocalExchangeChanged != null)
             {
-               LocalExchangeChanged(_localEchange);
+               LocalExchangeChanged(_localExchange);
             }
          }
       }
