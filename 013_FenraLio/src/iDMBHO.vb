@@ -1992,14 +1992,14 @@ block_err:
             ' The count goes into a Short parameter, so more than 32767 numbers raises an
             ' overflow; block_err logs it and the function returns False. Availability is checked
             ' as a vertical run.
-            Dim isCellsAvailable = CheckCellsAvailablility(lTRC.Count, True, lError)
+            Dim isCellsAvailable = CheckCellsAvailability(lTRC.Count, True, lError)
 
             If lError <> "" Then
                 DMVBLibB.iScreen.DMMsgBox("", lError, MsgBoxStyle.Exclamation, "BelreVo")
                 Return False
             End If
 
-            ' CheckCellsAvailablility also returns False with an empty message when linking is
+            ' CheckCellsAvailability also returns False with an empty message when linking is
             ' off. That case returns False here without a replace prompt.
             If Not isCellsAvailable AndAlso Not IsXlinkOn() Then Return False
             If Not isCellsAvailable Then
@@ -2053,7 +2053,7 @@ block_err:
 
     End Function
 
-    Private Function CheckCellsAvailablility(ByVal vNumberOfCellsToCheck As Short, ByVal vVertical As Boolean, ByRef rErrorMessage As String) As Boolean
+    Private Function CheckCellsAvailability(ByVal vNumberOfCellsToCheck As Short, ByVal vVertical As Boolean, ByRef rErrorMessage As String) As Boolean
         Try
             Using lRensaLorDispatcherInvoker = New RensaLorDispatcherInvoker
                 ' With linking off, this returns False and leaves rErrorMessage empty.
@@ -2340,18 +2340,18 @@ block_err:
         End If
 
         'Find owning relavent element.
-        Dim lRelaventElem As IHTMLElement = lDMTR.CellElement
+        Dim lRelevantElem As IHTMLElement = lDMTR.CellElement
         ' The cell itself anchors the element steps.
-        If lRelaventElem Is Nothing Then Exit Function
+        If lRelevantElem Is Nothing Then Exit Function
 
-        If Not BuildHtmlElementSteps(lNewSource, lRelaventElem) Then Exit Function
+        If Not BuildHtmlElementSteps(lNewSource, lRelevantElem) Then Exit Function
 
         If Not rDocDefn Is Nothing Then
             lNewSource.DocDefn = rDocDefn
         Else
             ' The first cell builds the DocDefn and hands it back through rDocDefn. Later cells
             ' that pass it in share it instead of building their own.
-            rDocDefn = BuildHtmlElementDocDefn(lNewSource, lRelaventElem)
+            rDocDefn = BuildHtmlElementDocDefn(lNewSource, lRelevantElem)
         End If
         If rDocDefn Is Nothing Then Exit Function
 
