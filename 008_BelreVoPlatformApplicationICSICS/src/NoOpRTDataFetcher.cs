@@ -75,9 +75,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         public int GetRequestCountForIdentifier(string id)
         {
             Contract.Requires(id != null);
-            var ret = 0;
-
-            return ret;
+            return 0;
         }
 
         public void Disconnect()

@@ -200,9 +200,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             Contract.Requires(request != null, "request != null");
             Contract.Requires(call != null, "call != null");
 
-            bool addedRequest = AddRequestCore(request, call, false, out appTag);
-
-            return addedRequest;
+            return AddRequestCore(request, call, false, out appTag);
         }
 
         private bool AddRequestCore(RTRequest request, Action<RTResult, Action> call, bool isSnapshotRequest, out int appTag)

@@ -98,9 +98,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
             Contract.Requires(requestParameters != null);
 
             IncrementFetchCounter();
-            var response = _thirdPipeWrapper.GetSnapshotServiceResponse(requestParameters);
-
-            return response;
+            return _thirdPipeWrapper.GetSnapshotServiceResponse(requestParameters);
         }
 
         public IResponse GetTickHistory(IEnumerable<ThirdPipeRequestParameter> requestParameters)
@@ -108,9 +106,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
             Contract.Requires(null != requestParameters);
 
             IncrementFetchCounter();
-            var response = _thirdPipeWrapper.GetTickHistory(requestParameters);
-
-            return response;
+            return _thirdPipeWrapper.GetTickHistory(requestParameters);
         }
 
         public IResponse GetChartingServiceResponse(IEnumerable<ThirdPipeRequestParameter> requestParameters)
@@ -118,9 +114,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
             Contract.Requires(null != requestParameters);
 
             IncrementFetchCounter();
-            var response = _thirdPipeWrapper.GetChartingServiceResponse(requestParameters);
-
-            return response;
+            return _thirdPipeWrapper.GetChartingServiceResponse(requestParameters);
         }
 
         public IResponse ResolveBenchmarks(IEnumerable<ThirdPipeRequestParameter> requestParameters)
@@ -135,9 +129,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
             Contract.Requires(null != requestParameters);
 
             IncrementFetchCounter();
-            var response = _thirdPipeWrapper.ExecuteIcsServiceMethod(requestParameters);
-
-            return response;
+            return _thirdPipeWrapper.ExecuteIcsServiceMethod(requestParameters);
         }
 
         public IResponse RequestWFSFile(string filePath)
@@ -145,9 +137,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
             Contract.Requires(null != filePath);
 
             IncrementFetchCounter();
-            var responseProperties = _thirdPipeWrapper.RequestWFSFile(filePath);
-
-            return responseProperties;
+            return _thirdPipeWrapper.RequestWFSFile(filePath);
         }
 
         public IResponse GetIntradayLimits()

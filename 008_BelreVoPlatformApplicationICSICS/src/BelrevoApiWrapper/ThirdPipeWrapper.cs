@@ -91,9 +91,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
 				request.SetParameter ( parameter.ParameterType, parameter.ParameterName, parameter.ParameterValue );
 			}
 
-			var response = executor.Execute ( request );
-
-			return response;
+			return executor.Execute ( request );
 		}
 
 		public IResponse GetChartingServiceResponse(IEnumerable<ThirdPipeRequestParameter> requestParameters)
@@ -106,9 +104,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
                 request.SetParameter(parameter.ParameterType, parameter.ParameterName, parameter.ParameterValue);
 			}
 
-			var response = executor.Execute ( request );
-
-			return response;
+			return executor.Execute ( request );
 		}
 
 		public IResponse ResolveBenchmarks(IEnumerable<ThirdPipeRequestParameter> requestParameters)
@@ -121,9 +117,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
 				request.SetParameter ( parameter.ParameterType, parameter.ParameterName, parameter.ParameterValue );
 			}
 
-			var response = executor.Execute ( request );
-
-			return response;
+			return executor.Execute ( request );
 		}
 
 		public IResponse GetUserSettingsForSection(string sectionId)
@@ -135,9 +129,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
 			// or "?" change the query.
 			var request = executor.CreateRequest ( UserSettingsRequest, "settings?section=" + sectionId );
 
-			var response = executor.Execute ( request );
-
-			return response;
+			return executor.Execute ( request );
 		}
 
 		public IResponse RequestWFSFile(string filePath)
@@ -145,9 +137,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
 			var executor = new Executor ();
 			var request = executor.CreateRequest ( WorkstationFilesRequest, filePath );
 
-			var responseProperties = executor.Execute ( request );
-
-			return responseProperties;
+			return executor.Execute ( request );
 		}
 
 		public IResponse ExecuteEaServiceMethod(EaServiceRequest eaRequest)
@@ -190,9 +180,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
 			}
 
 			request.Data = allDataBytes.ToArray ();
-			var response = executor.Execute ( request );
-
-			return response;
+			return executor.Execute ( request );
 		}
 
         public IResponse GetIntradayLimits()
@@ -203,9 +191,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
             // Shares the tick-history service and adds a single get_limit=ALL parameter.
             request.SetParameter(ParameterType_t.FDS_PARAM_TYPE_STRING, "get_limit", "ALL");
 
-            var response = executor.Execute(request);
-
-            return response;
+            return executor.Execute(request);
         }
 
 		public IResponse GetMarketTime(string ticker, string reqId)
@@ -214,9 +200,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.BelrevoApiWrapper
 		    // Ticker and request id are concatenated into the query unescaped.
 		    var request = executor.CreateRequest(TimeSaleService, "market_hours?symbol=" + ticker +"&request_id=" + reqId);
 
-			var response = executor.Execute(request);
-
-			return response;
+			return executor.Execute(request);
 		}
 
         public BelreVo.Interop.FQLDLL.IResponse FetchFql(BelreVo.Interop.FQLDLL.IRequestBase req)
