@@ -428,9 +428,9 @@ namespace SDMUtilities.Utilities
 			return result;
 		}
 
-		public static bool NumbersAreMappable(double str1, double str2)
+		public static bool NumbersAreMappable(double number1, double number2)
 		{
-			if (str1.IsAlmostEqual(str2))
+			if (number1.IsAlmostEqual(number2))
 			{
 				return true;
 			}
@@ -439,7 +439,7 @@ namespace SDMUtilities.Utilities
 			// direction. For example, 1500 and 1.5 match with a factor of 1000.
 			foreach (var factor in SupportedUnitsFactors.GetSupportedNumericFactors())
 			{
-				if (str2.IsAlmostEqual(str1 / factor) || str2.IsAlmostEqual(str1 * factor))
+				if (number2.IsAlmostEqual(number1 / factor) || number2.IsAlmostEqual(number1 * factor))
 				{
 					return true;
 				}
