@@ -630,7 +630,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.JavaScriptExtensions
             // Result codes: 0 means missing or unparsable input, or no application. -2 means the
             // target is a shared calendar and the feature is off. -1 means an invalid subscription
             // or one the manager refused. A positive value is the new subscription id.
-            result = (int)0;
+            result = 0;
 
             try
             {
@@ -694,7 +694,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.JavaScriptExtensions
                     }
                 }
 
-                result = (int)id;
+                result = id;
             }
             catch (Exception ex)
             {
@@ -878,7 +878,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.JavaScriptExtensions
                 (arguments.Length >= 1 ? arguments.GetValue(0).ToString() : "Missing") + "'"
                 );
 
-            result = (int)0;
+            result = 0;
 
             try
             {
@@ -916,7 +916,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.JavaScriptExtensions
                 (arguments.Length >= 1 ? arguments.GetValue(0).ToString() : "Missing") + "'"
                 );
 
-            result = (int)0;
+            result = 0;
 
             try
             {

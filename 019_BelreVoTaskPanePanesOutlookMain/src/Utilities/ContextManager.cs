@@ -911,7 +911,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
                 // A snapshot is taken only when it belongs to the window this manager is attached
                 // to; snapshots of other windows are skipped, though their sequence number is
                 // still recorded below.
-                if ((contextSnapshot != null) && ((IntPtr)_windowRef.Handle == contextSnapshot.WindowRef.Handle))
+                if ((contextSnapshot != null) && (_windowRef.Handle == contextSnapshot.WindowRef.Handle))
                 {
                     var latestSidebarContextSnapshot = PostProcessSnapshot(contextSnapshot);
 
@@ -994,7 +994,7 @@ namespace BelreVo.TaskPane.Panes.OutlookMain.Utilities
                 var contentRelevantSnapshot = _contentRelevantSnapshot;
                 _contentRelevantSnapshot = null;
 
-                if ((contentRelevantSnapshot != null) && ((IntPtr)_windowRef.Handle == contentRelevantSnapshot.WindowRef.Handle))
+                if ((contentRelevantSnapshot != null) && (_windowRef.Handle == contentRelevantSnapshot.WindowRef.Handle))
                 {
                     if (String.CompareOrdinal(contentRelevantSnapshot.ActionId, "AnalyzeTextOfSelection") == 0)
                     {
