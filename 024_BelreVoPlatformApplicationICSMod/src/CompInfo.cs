@@ -26,7 +26,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         /// </summary>
         public static CompInfo DeepClone(CompInfo orig)
         {
-            var result = new CompInfo
+            return new CompInfo
             {
                 CompSeries = orig.CompSeries,
                 HasDefaultSettings = orig.HasDefaultSettings,
@@ -40,7 +40,6 @@ namespace BelreVo.Platform.Application.ICS.Model
                 SeriesDrawingDataList = new List<SeriesDrawingData>(orig.SeriesDrawingDataList),
                 ColorSetting = orig.ColorSetting
             };
-            return result;
         }
 
         /// <summary>

@@ -325,8 +325,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		public override string ToString()
 		{
 			Contract.Ensures(Contract.Result<string>() != null);
-			var res = _prettyDateString;
-			return res;
+			return _prettyDateString;
 		}
 
 		public string GetFqlCompliantString()

@@ -525,8 +525,7 @@ namespace BelreVo.Platform.Application.ICS.Model
         public DataType GetDateDataType()
         {
             Contract.Ensures(Contract.Result<DataType>() == DataType.Date || Contract.Result<DataType>() == DataType.DateTime);
-            var result = _dateDataType;
-            return result;
+            return _dateDataType;
         }
 
         public void SetDateDataType(DataType dataType)

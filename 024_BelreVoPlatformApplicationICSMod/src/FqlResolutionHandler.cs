@@ -20,9 +20,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             // Runs the entire batch as one group and blocks until it finishes; no cancellation is
             // possible.
             _fqlFetcher.Execute(requestTuple.FqlGroup, CancellationToken.None);
-            var result = ProcessResults(requestTuple.FqlGroup, requestTuple.RequestDictionary);
-
-            return result;
+            return ProcessResults(requestTuple.FqlGroup, requestTuple.RequestDictionary);
         }
 
         private static FqlRequest GetFqlRequest(string ticker, IdResolutionDao.MetadataField metadataField)

@@ -80,8 +80,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             get
             {
                 Contract.Ensures(Contract.Result<string>() != null);
-                string ret = "Median";
-                return ret;
+                return "Median";
             }
         }
 
@@ -90,8 +89,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             get
             {
                 Contract.Ensures(Contract.Result<string>() != null);
-                string ret = "Medians";
-                return ret;
+                return "Medians";
             }
         }
 

@@ -30,8 +30,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			get
 			{
 				System.Diagnostics.Contracts.Contract.Ensures(System.Diagnostics.Contracts.Contract.Result<string>() != null);
-				string retVal = "Change Tool";
-				return retVal;
+				return "Change Tool";
 			}
 		}
 
@@ -43,8 +42,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 			get
 			{
 				System.Diagnostics.Contracts.Contract.Ensures(System.Diagnostics.Contracts.Contract.Result<string>() != null);
-				string retVal = "Change Tools";
-				return retVal;
+				return "Change Tools";
 			}
 		}
 
@@ -84,8 +82,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		protected override string GenerateTooltipText()
 		{
 			System.Diagnostics.Contracts.Contract.Ensures(System.Diagnostics.Contracts.Contract.Result<string>() != null);
-			string retVal = "Change Over Range";
-			return retVal;
+			return "Change Over Range";
 		}
 
 		/// <summary>

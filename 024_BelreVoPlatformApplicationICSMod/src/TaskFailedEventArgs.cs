@@ -16,8 +16,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             {
                 // Never null, because the constructor requires a task.
                 Contract.Ensures(Contract.Result<Task>() != null);
-                var result = _task;
-                return result;
+                return _task;
             }
         }
 

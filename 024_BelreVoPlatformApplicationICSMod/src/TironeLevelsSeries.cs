@@ -67,23 +67,20 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             get
             {
-                string result = "Tirone Levels";
-                return result;
+                return "Tirone Levels";
             }
         }
         public override string PluralToolName
         {
             get
             {
-                string result = "Tirone Levels";
-                return result;
+                return "Tirone Levels";
             }
         }
 
         protected override string GenerateTooltipText()
         {
-            string result = "Tirone Levels";
-            return result;
+            return "Tirone Levels";
         }
 
         /// <summary>

@@ -30,9 +30,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
         {
             Contract.Requires(point != null);
 
-            DataPoint result = point;
-
-            return result;
+            return point;
 
         }
 
@@ -40,9 +38,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
         {
             Contract.Requires(points != null);
 
-            IEnumerable<DataPoint> result = points;
-
-            return result;
+            return points;
         }
 
         public void AddPoints(IEnumerable<DataPoint> points)
@@ -62,9 +58,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
         {
             Contract.Requires(points != null);
 
-            IEnumerable<DataPoint> result = points;
-
-            return result;
+            return points;
         }
     }
 }

@@ -88,9 +88,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Axis
             }
 
             // If the point does not translate, overwrite both X and Y with NA
-            DataPoint result = dataPoint.With(NA.NAFromT<int>(), NA.NAFromType(dataPoint.Y.Value.GetType()));
-
-            return result;
+            return dataPoint.With(NA.NAFromT<int>(), NA.NAFromType(dataPoint.Y.Value.GetType()));
         }
 
         public void AddPoints(IEnumerable<DataPoint> points)

@@ -26,9 +26,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Batching
                 Version = (int)Version.CurrentVersion
             };
 
-            var result = JsonConvert.SerializeObject(proxy);
-
-            return result;
+            return JsonConvert.SerializeObject(proxy);
         }
 
         public BatchPreferences Deserialize(

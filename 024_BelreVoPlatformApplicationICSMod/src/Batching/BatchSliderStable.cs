@@ -34,9 +34,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Batching
             // Every slider reports position 0, whatever its name.
             Contract.Requires(sliderName != null);
 
-            double result = 0;
-
-            return result;
+            return 0;
         }
 
         /// <summary>

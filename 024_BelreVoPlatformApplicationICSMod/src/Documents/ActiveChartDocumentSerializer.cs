@@ -72,8 +72,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Documents
             using (JsonWriter jsonWriter = new JsonTextWriter(stringWriter))
                 chartJson.WriteTo(jsonWriter);
 
-            string result = serializedJson.ToString();
-            return result;
+            return serializedJson.ToString();
         }
 
         public ActiveChartDocument Deserialize(string serializedDoc)
@@ -137,9 +136,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Documents
                 return ActiveChartDocument.Empty;
             }
 
-            var result = new ActiveChartDocument(chartDoc, activeChartInfo.Styleset, activeChartInfo.ReferenceData);
-
-            return result;
+            return new ActiveChartDocument(chartDoc, activeChartInfo.Styleset, activeChartInfo.ReferenceData);
         }
 
         /// <summary>

@@ -45,9 +45,8 @@ namespace BelreVo.Platform.Application.ICS.Model.DrawStyles
         {
             Contract.Ensures(Contract.Result<string>() != null);
             // A null RelativeValueType is formatted as an empty string.
-            var result = string.Format("Data Mode Wrapper | Data Mode = {0} | Relative Value Type = {1}", DataMode,
+            return string.Format("Data Mode Wrapper | Data Mode = {0} | Relative Value Type = {1}", DataMode,
                 RelativeValueType);
-            return result;
         }
     }
 }

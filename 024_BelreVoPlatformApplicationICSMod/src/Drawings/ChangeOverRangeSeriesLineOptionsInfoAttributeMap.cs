@@ -114,8 +114,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             Contract.Requires(input != null);
 
-            var ret = new SeriesLineOptionsInfo(input.LineUpColor, input.LineWidth, input.LineStyle);
-            return ret;
+            return new SeriesLineOptionsInfo(input.LineUpColor, input.LineWidth, input.LineStyle);
         }
     }
 }

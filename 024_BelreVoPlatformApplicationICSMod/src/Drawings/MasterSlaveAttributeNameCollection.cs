@@ -54,16 +54,13 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
         {
             // The master name is always enumerated first. Union removes duplicates, so a slave
             // equal to the master, or a repeated slave, appears only once.
-            IEnumerator<string> result = SingletonEnumerable.Create(MasterAttributeName)
+            return SingletonEnumerable.Create(MasterAttributeName)
                 .Union(SlaveAttributeNames).GetEnumerator();
-
-            return result;
         }
 
         IEnumerator IEnumerable.GetEnumerator()
         {
-            IEnumerator result = GetEnumerator();
-            return result;
+            return GetEnumerator();
         }
     }
 }

@@ -186,7 +186,7 @@ namespace BelreVo.Platform.Application.ICS.Model.FdsChart {
             // for large series.
             Contract.Ensures(Contract.Result<string>() != null);
 
-            var result = string.Format("Name: '{0}'{1}AddFlag: '{2}'{3}Label: '{4}'{5}Data: [{6}]{7}Build Attributes: [{8}]{9}User Attributes: [{10}]",
+            return string.Format("Name: '{0}'{1}AddFlag: '{2}'{3}Label: '{4}'{5}Data: [{6}]{7}Build Attributes: [{8}]{9}User Attributes: [{10}]",
                 Name,
                 Environment.NewLine,
                 AddFlag,
@@ -198,8 +198,6 @@ namespace BelreVo.Platform.Application.ICS.Model.FdsChart {
                 string.Join(Environment.NewLine, BuildAttributes),
                 Environment.NewLine,
                 string.Join(Environment.NewLine, UserAttributes));
-
-            return result;
         }
 
         /// <summary>

@@ -68,9 +68,8 @@ namespace BelreVo.Platform.Application.ICS.Model.FormulaMetadata
         public static FormulaDescriptor CreateFormulaDescriptorFromJsonString(string json)
         {
             Contract.Requires(json != null);
-            FormulaDescriptor retObject =
+            return
                 CreateFormulaDescriptorFromJsonToken(JToken.Load(new JsonTextReader(new StringReader(json))));
-            return retObject;
         }
 
         /// <summary>
@@ -81,9 +80,8 @@ namespace BelreVo.Platform.Application.ICS.Model.FormulaMetadata
         public static FormulaDescriptor CreateFormulaDescriptorFromJsonToken(JToken jToken)
         {
             Contract.Requires(jToken != null);
-            FormulaDescriptor retObject =
+            return
                 CreateFormulaDescriptorFromSerialationProxy(jToken.ToObject<FormulaDescriptorSerializationProxy>());
-            return retObject;
         }
 
         /// <summary>

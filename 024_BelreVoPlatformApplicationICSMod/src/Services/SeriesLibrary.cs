@@ -106,9 +106,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
         {
             Contract.Requires(seriesId != null);
 
-            var result = Parse().Series.TryGetValue(seriesId, out seriesBehavior);
-
-            return result;
+            return Parse().Series.TryGetValue(seriesId, out seriesBehavior);
         }
 
 

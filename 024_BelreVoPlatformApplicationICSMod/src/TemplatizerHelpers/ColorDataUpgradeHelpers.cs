@@ -142,8 +142,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
 
             // The new behaviour clears the context menu, draggers action and series param while
             // swapping in the extended reference list.
-            SeriesInfo result = new SeriesInfo(newSeriesBehavior.With(menuTitle: null, dataSources: seriesInfoDataSourceReferences));
-            return result;
+            return new SeriesInfo(newSeriesBehavior.With(menuTitle: null, dataSources: seriesInfoDataSourceReferences));
         }
     }
 }

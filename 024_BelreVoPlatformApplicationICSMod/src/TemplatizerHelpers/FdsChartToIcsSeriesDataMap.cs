@@ -107,9 +107,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
            Contract.Requires(chartData != null, "chartData != null");
            // Looks up the data by id in DataMap and then its parents in DataParentMap. It returns
            // false when the id is unknown or the data has no parent entry.
-           bool result = TryGetWithInternalReferenceToObjectByUsingASemanticallySimilarObject(_hierarchyMap.DataMap, _hierarchyMap.DataParentMap, chartData.Id, out seriesParents);
-
-            return result;
+           return TryGetWithInternalReferenceToObjectByUsingASemanticallySimilarObject(_hierarchyMap.DataMap, _hierarchyMap.DataParentMap, chartData.Id, out seriesParents);
         }
 
         /// <summary>
@@ -123,9 +121,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             Contract.Requires(chartData != null, "chartData != null");
             // Same two-step lookup as for parents, but it reads DataDescendantsMap, which by the
             // property's name holds all descendants and not only immediate ones.
-            bool result = TryGetWithInternalReferenceToObjectByUsingASemanticallySimilarObject(_hierarchyMap.DataMap, _hierarchyMap.DataDescendantsMap, chartData.Id, out chartDataDescendents);
-
-            return result;
+            return TryGetWithInternalReferenceToObjectByUsingASemanticallySimilarObject(_hierarchyMap.DataMap, _hierarchyMap.DataDescendantsMap, chartData.Id, out chartDataDescendents);
         }
 
         /// <summary>
@@ -139,9 +135,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
         {
             Contract.Requires(name != null, "name != null");
 
-            bool result = _hierarchyMap.SeriesMap.TryGetValue(name, out series);
-
-            return result;
+            return _hierarchyMap.SeriesMap.TryGetValue(name, out series);
         }
 
         /// <summary>
@@ -155,9 +149,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
         {
             Contract.Requires(name != null, "name != null");
 
-            bool result = _hierarchyMap.DataMap.TryGetValue(name, out data);
-
-            return result;
+            return _hierarchyMap.DataMap.TryGetValue(name, out data);
         }
 
         /// <summary>
@@ -175,13 +167,11 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             // Keys by the series name, so the argument need not be the instance held in SeriesMap.
             // It reads AllSeriesDataChildrenMap, whereas the immediate variant below reads
             // ImmediateSeriesDataChildrenMap.
-            bool result = TryGetWithInternalReferenceToObjectByUsingASemanticallySimilarObject(
+            return TryGetWithInternalReferenceToObjectByUsingASemanticallySimilarObject(
                 _hierarchyMap.SeriesMap, 
                 _hierarchyMap.AllSeriesDataChildrenMap, 
                 parentSeries.Name, 
                 out chartData);
-
-            return result;
         }
 
         /// <summary>
@@ -196,13 +186,11 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
         {
             Contract.Requires(parentSeries != null, "parentSeries != null");
 
-            bool result = TryGetWithInternalReferenceToObjectByUsingASemanticallySimilarObject(
+            return TryGetWithInternalReferenceToObjectByUsingASemanticallySimilarObject(
                 _hierarchyMap.SeriesMap, 
                 _hierarchyMap.ImmediateSeriesDataChildrenMap, 
                 parentSeries.Name, 
                 out chartData);
-
-            return result;
         }
 
         /// <summary>
@@ -217,9 +205,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
         {
             Contract.Requires(parentSeries != null, "parentSeries != null");
             Contract.Requires(fdsChartData != null, "fdsChartData != null");    
-            bool result = TryGetIcsDataFromFdsChartSeriesAndFdsChartData(parentSeries.Name, fdsChartData.Id, out data);
-
-            return result;
+            return TryGetIcsDataFromFdsChartSeriesAndFdsChartData(parentSeries.Name, fdsChartData.Id, out data);
         }
 
         /// <summary>
@@ -256,9 +242,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             // keys stored by AddFdsChartSeriesToIcsDataMapping. It uses the same series and data
             // instances whenever the name and id resolve the same way.
             var tuple = new SeriesChartDataTuple(fdsChartSeries, fdsChartData);      
-            bool result = _fdsChartSeriesAndDataToIcsDataMap.TryGetValue(tuple, out data);
-
-            return result;
+            return _fdsChartSeriesAndDataToIcsDataMap.TryGetValue(tuple, out data);
         }
 
 
@@ -410,9 +394,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
             {
                 // The "as" cast gives null for any object that is not a SeriesChartDataTuple, and
                 // the typed overload returns false for null.
-                bool result = Equals(obj as SeriesChartDataTuple);
-
-                return result;
+                return Equals(obj as SeriesChartDataTuple);
             }
 
             /// <summary>
@@ -424,9 +406,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 // Combines the hash codes of both members with XOR. Pairs that are equal under
                 // Equals therefore hash alike as long as Series and ChartData keep their Equals
                 // and GetHashCode consistent. Note that a swapped pair gives the same hash.
-                int result = Series.GetHashCode() ^ Data.GetHashCode();
-
-                return result;
+                return Series.GetHashCode() ^ Data.GetHashCode();
             }
 
             /// <summary>
@@ -458,9 +438,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers
                 // Uses the static object.Equals, so the comparison follows whatever equality
                 // Series and ChartData define. Under plain reference equality, two pairs match
                 // only when they hold the same instances.
-                bool result = Equals(Series, other.Series) && Equals(Data, other.Data);
-
-                return result;
+                return Equals(Series, other.Series) && Equals(Data, other.Data);
             }
         }
 

@@ -94,8 +94,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
         public System.Collections.Generic.IDictionary<string,string> GetAttributeKeyValue(ConfigurationOption configOption)
         {
             System.Diagnostics.Contracts.Contract.Requires(configOption != null);
-            var retVal = GetAttributeKeyValueCore(configOption);
-            return retVal;
+            return GetAttributeKeyValueCore(configOption);
         }
 
         /// <summary>
@@ -219,8 +218,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
             // A T that is null is rejected; value types always pass this check.
             System.Diagnostics.Contracts.Contract.Requires(!object.ReferenceEquals(optionValue, null));
 
-            var retVal = GetAttributeKeyValueFromValueCore(optionValue);
-            return retVal;
+            return GetAttributeKeyValueFromValueCore(optionValue);
         }
 
         /// <summary>
@@ -235,9 +233,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
         {
             System.Diagnostics.Contracts.Contract.Requires(attributeKeyValues != null);
 
-            var retVal = GetConfigurationOptionCore(attributeKeyValues, currentOptionValue);
-
-            return retVal;
+            return GetConfigurationOptionCore(attributeKeyValues, currentOptionValue);
         }
 
        
@@ -258,9 +254,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
             // Throws if the option does not carry a value of type T.
             var customOptValue = ConfigurationOption.TranslateOptionOrThrow<T>(configOption);
 
-            var retVal = GetAttributeKeyValueFromValue(customOptValue.Value);
-
-            return retVal;
+            return GetAttributeKeyValueFromValue(customOptValue.Value);
         }
                 
         /// <summary>

@@ -85,8 +85,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
         {
             // The order follows the dictionary and is not guaranteed. Changing the collection
             // while enumerating it throws.
-            IEnumerator<ConfigurationOption> retVal = _options.Values.GetEnumerator();
-            return retVal;
+            return _options.Values.GetEnumerator();
         }
 
         #endregion IEnumerable<ConfigrationOption> Members
@@ -95,8 +94,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions
 
         IEnumerator IEnumerable.GetEnumerator()
         {
-            var retVal = this.GetEnumerator();
-            return retVal;
+            return this.GetEnumerator();
         }
 
         #endregion IEnumerable Members

@@ -121,9 +121,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Definition
             // staying one.
             Contract.Ensures(Contract.Result<IInitialSourceDefinition>().GetType() == this.GetType());
 
-            IInitialSourceDefinition res = With(formula, null, null);
-
-            return res;
+            return With(formula, null, null);
         }
 
         /// <summary>Determines if this object is equal to another object.</summary>

@@ -51,9 +51,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Property.Definition
             // Promises the copy stays a PlainTextDefinition, which matches the type created below.
             Contract.Ensures(Contract.Result<IInitialSourceDefinition>().GetType() == this.GetType());
 
-            IInitialSourceDefinition res = new PlainTextDefinition(formula);
-
-            return res;
+            return new PlainTextDefinition(formula);
         }
 
         /// <summary>Determines if this object is equal to another object.</summary>

@@ -271,9 +271,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
 
             // Parameters are cleared because, once variables are substituted into the FQL, the
             // definition no longer depends on them.
-            IDataItemDefinition retVal = dataDefinition.With(fqlDataItem: fqlDataItem, technicalParamters: new List<string>());
-
-            return retVal;
+            return dataDefinition.With(fqlDataItem: fqlDataItem, technicalParamters: new List<string>());
         }
 
         /// <summary>
@@ -289,8 +287,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             Contract.Requires(ternarySearchTree != null, "ternarySearchTree != null");
             // Yield curve spread definitions carry no substitution; they are returned as they are,
             // so the tree is not used here.
-            IDataItemDefinition retVal = definition as YieldCurveSpreadDataItemDefinition;
-            return retVal;
+            return definition as YieldCurveSpreadDataItemDefinition;
         }
 
         /// <summary>
@@ -312,12 +309,10 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
             var newIntradayDefinition = GetResolvedIntradayDefinition(calcDef.Intraday, ternarySearchTree);
             var newHistoricalDefinition = GetResolvedHistoricalDefinition(calcDef.Historical, ternarySearchTree);
 
-            IDataItemDefinition retVal = calcDef.With(
+            return calcDef.With(
                 tran: newTransformation,
                 intraday: newIntradayDefinition,
                 historical: newHistoricalDefinition);
-
-            return retVal;
         }
 
         /// <summary>

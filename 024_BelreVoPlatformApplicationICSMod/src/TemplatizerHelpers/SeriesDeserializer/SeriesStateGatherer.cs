@@ -47,8 +47,7 @@ namespace BelreVo.Platform.Application.ICS.Model.TemplatizerHelpers.SeriesDeseri
         public override string ToString()
         {
             Contract.Ensures(Contract.Result<string>() != null);
-            var result = string.Format("Series State Gatherer: Label: {0} | Axis: {1} | IcsVariable: {2}", Label, Axis, IcsVariable);
-            return result;
+            return string.Format("Series State Gatherer: Label: {0} | Axis: {1} | IcsVariable: {2}", Label, Axis, IcsVariable);
         }
 
         private static IcsVariable GetIcsVariable(Series series, IDictionary<string, IcsVariable> variableMap)

@@ -248,8 +248,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
                     ? Math.Max(0, downCandidate)
                     : 0;
 
-                var res = new TrvUpDown(trv, up, down);
-                return res;
+                return new TrvUpDown(trv, up, down);
             }
         }
 
@@ -328,8 +327,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
                 var trv = _originalCachedTrvUpDown.Select(x => x.Trv).Sum();
                 var up = _originalCachedTrvUpDown.Select(x => x.Up).Sum();
                 var down = _originalCachedTrvUpDown.Select(x => x.Down).Sum();
-                var res = new TrvUpDown(trv, up, down);
-                return res;
+                return new TrvUpDown(trv, up, down);
             }
         }
 

@@ -57,8 +57,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
           tickList.Add(outTick);
         }
       }
-      DataPoint[] result = tickList.ToArray();
-      return result;
+      return tickList.ToArray();
     }
 
     #endregion
@@ -148,8 +147,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
       foreach (double priceValue in _cachedDataPoint) {
         standardDeviationSum += Math.Pow((priceValue - centerBand), 2);
       }
-      double result = Math.Sqrt(standardDeviationSum/_bollingerPeriod);
-      return result;
+      return Math.Sqrt(standardDeviationSum/_bollingerPeriod);
     }
 
     #endregion

@@ -17,8 +17,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
     }
 
     protected override double CalculateResult(double centerBand, double offset) {
-      double result = centerBand + offset;
-      return result;
+      return centerBand + offset;
     }
   }
 }

@@ -13,8 +13,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
     /// Lower band, computed as center minus the offset, which mirrors the upper band.
     /// </summary>
     protected override double CalculateResult(double centerBand, double offset) {
-      double result = centerBand - offset;
-      return result;
+      return centerBand - offset;
     }
   }
 }

@@ -45,8 +45,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
           tickList.Add(outDataPoint);
         }
       }
-      DataPoint[] result = tickList.ToArray();
-      return result;
+      return tickList.ToArray();
     }
 
     public IIntradayTransformation Copy() {
@@ -126,8 +125,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
 
     private double CalculateAverage() {
       Contract.Requires(_savedDataPoint.Count == _backwardFacingPeriod);
-      double result = _savedDataPoint.Average();
-      return result;
+      return _savedDataPoint.Average();
     }
 
     private double CalculateCurrentTickResult(double currentTickValue, double lastTickResult) {

@@ -41,8 +41,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
           tickList.Add(outTick);
         }
       }
-      DataPoint[] result = tickList.ToArray();
-      return result;
+      return tickList.ToArray();
     }
 
     public IIntradayTransformation Copy() {

@@ -9,8 +9,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
   public class NaTransformation : IIntradayTransformation {
     public DataPoint[] TransformRT(IDictionary<string, DataPoint[]> rtTicksIn) {
       Contract.Requires(rtTicksIn != null);
-      var result = new[] {new DataPoint(ResultData.NaData, ResultData.NaData)};
-      return result;
+      return new[] {new DataPoint(ResultData.NaData, ResultData.NaData)};
     }
 
     public IIntradayTransformation Copy() {

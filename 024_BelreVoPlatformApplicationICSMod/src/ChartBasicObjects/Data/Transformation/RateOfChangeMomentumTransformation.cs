@@ -34,8 +34,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
         }
       }
 
-      DataPoint[] result = tickList.ToArray();
-      return result;
+      return tickList.ToArray();
     }
 
     public IIntradayTransformation Copy() {

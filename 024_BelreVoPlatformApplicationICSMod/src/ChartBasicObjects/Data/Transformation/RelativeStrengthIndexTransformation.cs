@@ -261,8 +261,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
       // 4/3 and avgDown 2/3.
       var avgUp = total1 / _backwardPeriod;
       var avgDown = total2 / _backwardPeriod;
-      var result = new Tuple<double, double>(avgUp, avgDown);
-      return result;
+      return new Tuple<double, double>(avgUp, avgDown);
     }
 
     /// <summary>
@@ -297,8 +296,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
       // Down is stored positive, so a drop of 0.5 gives up 0 and down 0.5.
       var down = Math.Min(d, 0d) * -1;
 
-      var ret = new Tuple<double, double>(up, down);
-      return ret;
+      return new Tuple<double, double>(up, down);
     }
 
     /// <summary>

@@ -191,8 +191,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
     {
       Contract.Requires(_cachedDataPoint.Count == _backwardFacingPeriods);
       // Window 2, 4, 6 with n=3 averages to 4.
-      var result = _cachedDataPoint.Average();
-      return result;
+      return _cachedDataPoint.Average();
     }
   }
 }

@@ -306,8 +306,7 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data.Transfor
       var priceLowOffset = price - lowestLow;
       var highLowOffset = highestHigh - lowestLow;
 
-      var result = new Tuple<double, double>(priceLowOffset, highLowOffset);
-      return result;
+      return new Tuple<double, double>(priceLowOffset, highLowOffset);
     }
 
     /// <summary>

@@ -63,7 +63,7 @@ namespace BelreVo.Platform.Application.ICS.Exporting
 
             // Always starts from North America Letter; the constructor then orients and sets the
             // resolution of that page.
-            var result = new ExportJobInfo(
+            return new ExportJobInfo(
                 chartlist.BatchOptions,
                 PageSetupInfo.NorthAmericaLetter)
             {
@@ -71,8 +71,6 @@ namespace BelreVo.Platform.Application.ICS.Exporting
                 ExportOptions = chartlist.ExportOptions,
                 ChartlistGuiFilePath = chartlist.DocumentInfo.GuiFilePathInfo,
             };
-
-            return result;
         }
 
         /// <summary>

@@ -182,8 +182,7 @@ namespace BelreVo.Platform.Application.ICS.Exporting
             public override string ToString()
             {
                 Contract.Ensures(Contract.Result<string>() != null);
-                var result = this.DirectoryPath + FileName + Extension;
-                return result;
+                return this.DirectoryPath + FileName + Extension;
             }
 
             /// <summary>
@@ -284,9 +283,7 @@ namespace BelreVo.Platform.Application.ICS.Exporting
             // Invariant culture keeps page numbers free of culture-specific digits or separators
             // in file names.
             newFileName.Replace("<PAGENUM>", args.PageNumber.ToString(CultureInfo.InvariantCulture));
-            string result = newDirPath.ToString() + newFileName + ext;
-
-            return result;
+            return newDirPath.ToString() + newFileName + ext;
         }
 
         /// <summary>
