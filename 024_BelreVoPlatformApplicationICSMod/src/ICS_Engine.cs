@@ -299,7 +299,7 @@ namespace BelreVo.Platform.Application.ICS.Model
     {
       // Every price-chart-backed type shares a single snapshot slot under PriceChart, so switching
       // between those types restores the same state.
-      var chartTypeConversion = (ChartType) m_pState.GetIcsChart().GetChartType();
+      var chartTypeConversion = m_pState.GetIcsChart().GetChartType();
       if (chartTypeConversion.IsPriceChartBacked())
       {
         chartTypeConversion = ChartType.PRICE;

@@ -586,7 +586,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             list.Add(myName);
             // The returned number is the index of the name just appended. A name that is already
             // stored is appended again rather than reused, so it ends up holding two numbers.
-            return (int) _seriesNumbers[plotName].Count() - 1;
+            return _seriesNumbers[plotName].Count() - 1;
         }
 
         public void RemoveSeriesNumber(string plotName, string seriesName)

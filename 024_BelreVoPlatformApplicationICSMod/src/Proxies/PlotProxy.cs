@@ -66,7 +66,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Proxies
             // The series groups are rebuilt whenever the series list changes or any series changes
             // its SeriesGroup, so the groups always follow the series.
             _series.CollectionChanged += OnSeriesChanged;
-            ((TransformedCollectionProperty<ICS_Series, SeriesProxy>) _series).RegisterItemPropertyChangedHandler(SeriesProxy.SeriesGroupPropertyName, OnSeriesGroupChanged);
+            _series.RegisterItemPropertyChangedHandler(SeriesProxy.SeriesGroupPropertyName, OnSeriesGroupChanged);
 
             _dataMode = BindProperty<PlotDataModeInfo>(DataModePropertyName, plot, ICS_Plot.DataModeInfoPropertyName);
 
