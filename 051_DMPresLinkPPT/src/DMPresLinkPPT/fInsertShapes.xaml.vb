@@ -412,8 +412,8 @@ Partial Public Class fInsertShapes
         Dim failedFoldersJoined = String.Join(", ", foldersFailedToDownload)
         Dim messageHead = $"The Categories: {failedFoldersJoined} were unable to be updated."
         Dim messageTail = DefaultSharePointErrorMessage
-        Dim failedFolderLocallyDownloadedImagesStillAvailable = " Would you like to retry updating category folders?"
-        Dim message As String = messageHead & messageTail & failedFolderLocallyDownloadedImagesStillAvailable
+        Dim retryQuestion = " Would you like to retry updating category folders?"
+        Dim message As String = messageHead & messageTail & retryQuestion
         Return message
     End Function
 

@@ -53,9 +53,9 @@ Public Module ShapeToolsUtilities
             If Not isAllocated Then
                 ' A shape that fits no band starts its own. For example, top 90 and height 30 give
                 ' the band (90, 120).
-                Dim newPforational = New Tuple(Of Single, Single)(currentShape.Top, currentShape.Top + currentShape.Height)
-                perfectFillingLineSegs(newPforational) = New List(Of Shape)()
-                perfectFillingLineSegs(newPforational).Add(currentShape)
+                Dim newLineSeg = New Tuple(Of Single, Single)(currentShape.Top, currentShape.Top + currentShape.Height)
+                perfectFillingLineSegs(newLineSeg) = New List(Of Shape)()
+                perfectFillingLineSegs(newLineSeg).Add(currentShape)
             End If
         Next currentShape
         Dim periodsList = perfectFillingLineSegs.Keys.ToList()
