@@ -413,8 +413,7 @@ Partial Public Class fInsertShapes
         Dim messageHead = $"The Categories: {failedFoldersJoined} were unable to be updated."
         Dim messageTail = DefaultSharePointErrorMessage
         Dim retryQuestion = " Would you like to retry updating category folders?"
-        Dim message As String = messageHead & messageTail & retryQuestion
-        Return message
+        Return messageHead & messageTail & retryQuestion
     End Function
 
     ''' <summary>

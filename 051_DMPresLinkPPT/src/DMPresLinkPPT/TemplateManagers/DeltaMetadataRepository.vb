@@ -104,8 +104,7 @@ Public Class DeltaMetadataRepository
     Private Function ReadFromFile() As DeltaMetadata
         Try
             Dim deltaMetadataJson As String = _fileSystem.File.ReadAllText(GetDeltaMetadataFilePath())
-            Dim deltaMetadata As DeltaMetadata = JsonConvert.DeserializeObject(Of DeltaMetadata)(deltaMetadataJson)
-            Return deltaMetadata
+            Return JsonConvert.DeserializeObject(Of DeltaMetadata)(deltaMetadataJson)
         Catch ex As Exception
             Logger.LogError("Failed to read SharePoint template folder delta metadata.", ex)
             ' Rethrows so a corrupt file is not mistaken for a missing one, which would return

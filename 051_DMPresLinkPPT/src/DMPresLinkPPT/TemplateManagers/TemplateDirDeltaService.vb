@@ -32,8 +32,7 @@ Public Class TemplateDirDeltaService
             Return deltaOrNull
         End If
 
-        Dim deltaOrNull2 = Await GetTemplateDirDeltaWithServerTemplatePathAsync(serverPath, cancellationToken)
-        Return deltaOrNull2
+        Return Await GetTemplateDirDeltaWithServerTemplatePathAsync(serverPath, cancellationToken)
     End Function
 
     Private Async Function GetTemplateDirDeltaWithMetadataOrNullAsync(deltaMetadata As DeltaMetadata, cancellationToken As Threading.CancellationToken) As Task(Of TemplateDirDelta)
@@ -79,8 +78,7 @@ Public Class TemplateDirDeltaService
         If String.IsNullOrEmpty(serverPath) Then
             Throw New InvalidOperationException("Unable to get server template path.")
         End If
-        Dim result = Await _client.GetTemplateDirDeltaAsync(serverPath, String.Empty, String.Empty, cancellationToken)
-        Return result
+        Return Await _client.GetTemplateDirDeltaAsync(serverPath, String.Empty, String.Empty, cancellationToken)
     End Function
 
 

@@ -185,8 +185,7 @@ Public Module Utils
         Dim presentation = app.ActivePresentation
         Dim slideRange As SlideRange = app.ActiveWindow.Selection.SlideRange
         ' Duplicate returns a SlideRange; only the first selected slide is duplicated.
-        Dim duplicatedSlide As Slide = slideRange(1).Duplicate()(1)
-        Return duplicatedSlide
+        Return slideRange(1).Duplicate()(1)
     End Function
 
 End Module
