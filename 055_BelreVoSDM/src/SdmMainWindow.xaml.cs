@@ -218,8 +218,7 @@ namespace BelreVo.SDM {
                 // The lookup walks the visual tree, so it is marshalled onto the window's
                 // dispatcher and may be called from any thread. Any failure gives back an empty
                 // Rect.
-                var result = (Rect)Dispatcher.Invoke(DispatcherPriority.Normal, new Func<Rect>(GetProgressBarTargetRectangleImpl));
-                return result;
+                return (Rect)Dispatcher.Invoke(DispatcherPriority.Normal, new Func<Rect>(GetProgressBarTargetRectangleImpl));
             }
             catch (Exception ex) {
                 Logger.LogError("Failed to get progress bar target rectangle", ex);
@@ -234,8 +233,7 @@ namespace BelreVo.SDM {
                     Logger.LogWarning("Failed to obtain progress bar placeholder.");
                     return new Rect();
                 } else {
-                    var result = target.GetAbsoluteRect();
-                    return result;
+                    return target.GetAbsoluteRect();
                 }
             } catch (Exception ex) {
                 Logger.LogWarning("Failed to get progress bar target rectangle - returning empty rectangle instead.", ex);

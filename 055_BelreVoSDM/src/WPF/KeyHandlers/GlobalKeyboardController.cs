@@ -24,8 +24,7 @@ namespace BelreVo.SDM.WPF.KeyHandlers
         {
             try
             {
-                var ret = AppEnvironment.Instance.IsActiveWindowForegroundWindow;
-                return ret;
+                return AppEnvironment.Instance.IsActiveWindowForegroundWindow;
             }
             catch (Exception ex)
             {

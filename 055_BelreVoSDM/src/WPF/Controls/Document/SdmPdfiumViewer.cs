@@ -256,8 +256,7 @@ namespace BelreVo.SDM.WPF.Controls.Document
             // undoing it is 270.
             var combinedRotation = PdfiumUtilities.ToPdfRotation((int)currentViewerRotation + (int)pdfRotation);
             var diffNeeded = GetDiffRotation(combinedRotation, PdfRotation.Rotate0);
-            var newPoint = GetRotatedPoint(point, viewablePageSize, diffNeeded);
-            return newPoint;
+            return GetRotatedPoint(point, viewablePageSize, diffNeeded);
         }
 
         private static PdfRotation GetDiffRotation(PdfRotation oldRotation, PdfRotation newRotation)
@@ -416,8 +415,7 @@ namespace BelreVo.SDM.WPF.Controls.Document
             // The location depends on the current zoom and rotation, so it is not necessarily in
             // PDF points.
             var pdfPoint = PointToPdf(screenLocation);
-            var pageCoordinate = new PageCoordinate(pdfPoint.Page, pdfPoint.Location.X, pdfPoint.Location.Y, screenLocation);
-            return pageCoordinate;
+            return new PageCoordinate(pdfPoint.Page, pdfPoint.Location.X, pdfPoint.Location.Y, screenLocation);
         }
 
         public SdmPdfPage GetSdmPdfPage(int pageNumber, IPdfTableInfoExtractor extractor)

@@ -351,8 +351,7 @@ namespace BelreVo.SDM.WPF.ViewModels.Specialized
 
         private bool IsNumeric(string valueToTest)
         {
-            var isNumeric = double.TryParse(valueToTest, out _);
-            return isNumeric;
+            return double.TryParse(valueToTest, out _);
         }
 
         private int FmlaPieceCount(string formula, string formulaPiece)
