@@ -76,8 +76,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             var keyRing = new HashSet<TK>(keysToIgnore);
             // The result is a new Dictionary with the default key comparer, not the comparer of
             // sourceSet.
-            var results = sourceSet.Where(tuple => !keyRing.Contains(tuple.Key)).ToDictionary(tuple => tuple.Key, tuple => tuple.Value);
-            return results;
+            return sourceSet.Where(tuple => !keyRing.Contains(tuple.Key)).ToDictionary(tuple => tuple.Key, tuple => tuple.Value);
         }
 
         /// <summary>

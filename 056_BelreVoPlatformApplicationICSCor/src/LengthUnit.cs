@@ -170,8 +170,7 @@ namespace BelreVo.Platform.Application.ICS.Core {
 
         public override string ToString() {
             Contract.Ensures(Contract.Result<string>() != null);
-            var result = "{" + Description + "}";
-            return result;
+            return "{" + Description + "}";
         }
 
     }

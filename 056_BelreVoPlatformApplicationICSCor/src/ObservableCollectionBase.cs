@@ -54,16 +54,14 @@ namespace BelreVo.Platform.Application.ICS.Core {
         public T this[int index] {
             get {
                 Contract.Requires(index >= 0 && index < Count);
-                var result = _items[index];
-                return result;
+                return _items[index];
             }
         }
 
         protected BulkObservableCollection<T> Items {
             get {
                 Contract.Ensures(Contract.Result<BulkObservableCollection<T>>() != null);
-                var result = _items;
-                return result;
+                return _items;
             }
         }
 
@@ -99,14 +97,12 @@ namespace BelreVo.Platform.Application.ICS.Core {
             Contract.Ensures(Contract.Result<IEnumerator<T>>() != null);
             // Enumerates the live inner list, so changing the collection during enumeration
             // throws.
-            var result = _items.GetEnumerator();
-            return result;
+            return _items.GetEnumerator();
         }
 
         IEnumerator IEnumerable.GetEnumerator() {
             Contract.Ensures(Contract.Result<IEnumerator>() != null);
-            var result = GetEnumerator();
-            return result;
+            return GetEnumerator();
         }
     }
 }

@@ -209,8 +209,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             Contract.Requires(source != null);
             Contract.Requires(transform != null);
 
-            var target = BoundCollection.Create(source, transform);
-            return target;
+            return BoundCollection.Create(source, transform);
         }
 		class CollectionPropertyListener : IDisposable
 		{

@@ -141,8 +141,7 @@ namespace BelreVo.Platform.Application.ICS.Core
                 Contract.Requires(!ReferenceEquals(key, null));
                 // A missing key throws from the dictionary indexer instead of returning a default
                 // value.
-                var result = _dictionary[key];
-                return result;
+                return _dictionary[key];
             }
             set
             {

@@ -102,8 +102,7 @@ namespace BelreVo.Platform.Application.ICS.Core {
             Contract.Ensures(Contract.Result<string>() != null);
             // Shows at most two decimals and drops trailing zeros, so 12.50 by 8 appears as "{12.5
             // x 8 label}".
-            var result = string.Format("{{{0:0.##} x {1:0.##} {2}}}", _width, _height, _unit.Label);
-            return result;
+            return string.Format("{{{0:0.##} x {1:0.##} {2}}}", _width, _height, _unit.Label);
         }
     }
 }

@@ -81,8 +81,7 @@ namespace BelreVo.Platform.Application.ICS.Core
                 _tasks.Dequeue();
             }
 
-            var wasSuccessful = base.TryExecuteTask(task);
-            return wasSuccessful;
+            return base.TryExecuteTask(task);
         }
 
         protected override IEnumerable<Task> GetScheduledTasks()

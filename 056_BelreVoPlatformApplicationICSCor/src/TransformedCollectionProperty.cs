@@ -110,8 +110,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             Contract.Requires(values != null);
             // ToList runs the transform once per item now, instead of again every time the result
             // is enumerated.
-            var results = values.Select(value => _Transform(value)).ToList();
-            return results;
+            return values.Select(value => _Transform(value)).ToList();
         }
     }
 }

@@ -13,30 +13,26 @@ namespace BelreVo.Platform.Application.ICS.Core.Logging
       public ILogInfoManager CreateLogger(string loggingKey)
       {
          Contract.Ensures(Contract.Result<ILogInfoManager>() != null);
-         var logger = new PassthroughLogManager(loggingKey);
-         return logger;
+         return new PassthroughLogManager(loggingKey);
       }
 
       public ILogInfoManager GetLogger(string loggingKey)
       {
          Contract.Ensures(Contract.Result<ILogInfoManager>() != null);
-         var logger = new PassthroughLogManager(loggingKey);
-         return logger;
+         return new PassthroughLogManager(loggingKey);
       }
 
       public ILogInfoManager GetOrCreateLogger(string loggingKey)
       {
          Contract.Ensures(Contract.Result<ILogInfoManager>() != null);
-         var logger = new PassthroughLogManager(loggingKey);
-         return logger;
+         return new PassthroughLogManager(loggingKey);
       }
 
       public ILoggerCollectionManager GetLoggers(ISet<string> loggingKeys)
       {
          // An empty set is accepted; a null set is not.
          Contract.Requires(loggingKeys != null);
-         var loggerCollectionManager = new PassthroughLoggerCollectionManager(loggingKeys);
-         return loggerCollectionManager;
+         return new PassthroughLoggerCollectionManager(loggingKeys);
       }
 
       public bool IsCurrentlyLoggingForKey(string loggingKey)
