@@ -25,8 +25,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             Contract.Requires(enumerable != null);
             // The result is lazy, so the source is enumerated only when the caller iterates it,
             // and again on every iteration.
-            IEnumerable<T> appendedResults = enumerable.Concat(SingletonEnumerable.Create(t));
-            return appendedResults;
+            return enumerable.Concat(SingletonEnumerable.Create(t));
         }
 
         /// <summary>
@@ -65,8 +64,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             Contract.Requires(e != null);
             // The split keeps the contract check outside the iterator, so it runs at call time
             // instead of being deferred until the first MoveNext.
-            IEnumerable<T> flattenResults = FlattenImpl(e);
-            return flattenResults;
+            return FlattenImpl(e);
         }
 
         private static IEnumerable<T> FlattenImpl<T>(IEnumerable<IEnumerable<T>> e)
@@ -146,8 +144,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             Contract.Requires(comparison != null);
             // The sort is stable, as with LINQ OrderBy, so elements comparing equal keep their
             // source order.
-            IOrderedEnumerable<T> orderByResults = e.OrderBy(x => x, new ComparisonComparer<T>((x, y) => comparison(x, y)));
-            return orderByResults;
+            return e.OrderBy(x => x, new ComparisonComparer<T>((x, y) => comparison(x, y)));
         }
 
         /// <summary>
@@ -159,8 +156,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             Contract.Requires(comparison != null);
             // Descending reverses the comparison result, not the source order; equal elements
             // still keep their source order.
-            IOrderedEnumerable<T> orderByResult = e.OrderByDescending(x => x, new ComparisonComparer<T>((x, y) => comparison(x, y)));
-            return orderByResult;
+            return e.OrderByDescending(x => x, new ComparisonComparer<T>((x, y) => comparison(x, y)));
         }
 
         /// <summary>

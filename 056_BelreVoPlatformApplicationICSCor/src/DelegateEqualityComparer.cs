@@ -23,8 +23,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             // equality function.
             Contract.Requires(equalityFunc != null);
 
-            IEqualityComparer<T> comparer = new DelegateEqualityComparer<T>(equalityFunc);
-            return comparer;
+            return new DelegateEqualityComparer<T>(equalityFunc);
         }
 
         /// <summary>
@@ -42,8 +41,7 @@ namespace BelreVo.Platform.Application.ICS.Core
             Contract.Requires(equalityFunc != null);
             Contract.Requires(hashCodeFunc != null);
 
-            IEqualityComparer<T> comparer = new DelegateEqualityComparer<T>(equalityFunc, hashCodeFunc);
-            return comparer;
+            return new DelegateEqualityComparer<T>(equalityFunc, hashCodeFunc);
         }
     }
 }

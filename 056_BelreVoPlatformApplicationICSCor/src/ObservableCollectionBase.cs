@@ -46,8 +46,7 @@ namespace BelreVo.Platform.Application.ICS.Core {
         public int Count {
             get {
                 Contract.Ensures(Contract.Result<int>() >= 0);
-                int result = _items.Count;
-                return result;
+                return _items.Count;
             }
         }
 
