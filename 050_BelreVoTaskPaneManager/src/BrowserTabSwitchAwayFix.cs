@@ -147,8 +147,7 @@ namespace BelreVo.TaskPane.Manager
             TPLogger.Debug($"Elapsed time since stopwatch started: {timeInMilliseconds:F4} milliseconds");
             // Anything under 500 ms since the monitored switch is treated as a system event rather
             // than a manual click.
-            bool isWithinThreshold = timeInMilliseconds < ManualTabSwitchThresholdInMilliseconds;
-            return isWithinThreshold;
+            return timeInMilliseconds < ManualTabSwitchThresholdInMilliseconds;
         }
     }
 }
