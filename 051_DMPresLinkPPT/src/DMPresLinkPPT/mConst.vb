@@ -638,7 +638,7 @@ Module mConst
     Public Const dmColorMakeTransparent As String = "Make transparent (remove)"
     Public Const dmColorSetToSelected As String = "Set to selected color:"
 
-    Public Const dmNoColorColor As Integer = CInt(15658729)
+    Public Const dmNoColorColor As Integer = 15658729
 
 #End Region
 #Region "Properties"
