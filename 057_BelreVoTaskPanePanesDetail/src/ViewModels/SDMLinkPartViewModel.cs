@@ -334,18 +334,18 @@ namespace BelreVo.TaskPane.Panes.Detail.ViewModels
                                 int x;
                                 var formulaParts = new System.Collections.Generic.Dictionary<int, string>();
                                 var ctr = 1;
-                                var ctr1 = 1;
+                                var currentPartStart = 1;
                                 // Splits at each operator into parts numbered from 1. Example:
                                 // "=A+B" gives 1 as "A" and 2 as "B", and two operators side by
                                 // side give an empty part.
                                 for (x = 1; x < fullText.Length; x++)
                                 {
                                     if (!IsFormulaOperator(fullText.Substring(x, 1))) continue;
-                                    formulaParts.Add(ctr, fullText.Substring(ctr1, x - ctr1));
+                                    formulaParts.Add(ctr, fullText.Substring(currentPartStart, x - currentPartStart));
                                     ctr++;
-                                    ctr1 = x + 1;
+                                    currentPartStart = x + 1;
                                 }
-                                formulaParts.Add(ctr, fullText.Substring(ctr1, x - ctr1));
+                                formulaParts.Add(ctr, fullText.Substring(currentPartStart, x - currentPartStart));
 
                                 // using part index if its a resolvable itemtext then its visible in FullItemText
                                 if (_linkPart.PartIndex > formulaParts.Count)
