@@ -59,14 +59,12 @@ namespace BelreVo.Utilities.Atlas
 		/// </summary>
 		public static string EncryptString(string stringToEncrypt)
 		{
-			var enc = AesEncryptionHelper.Encrypt(CryptKey, stringToEncrypt);
-			return enc;
+			return AesEncryptionHelper.Encrypt(CryptKey, stringToEncrypt);
 		}
 
 		public static string DecryptString(string encryptedString)
 		{
-			var dec = AesEncryptionHelper.Decrypt(CryptKey, encryptedString);
-			return dec;
+			return AesEncryptionHelper.Decrypt(CryptKey, encryptedString);
 		}
 
 		/// <summary>
