@@ -114,8 +114,7 @@ namespace BelreVo.Platform.Application.ICS.Application
         {
             Contract.Ensures(Contract.Result<string>() != null);
             // Doubled braces are literal braces, so a static "ABC" prints as {[Static] ABC}.
-            var result = string.Format("{{[{0}] {1}}}", _Type, _Value);
-            return result;
+            return string.Format("{{[{0}] {1}}}", _Type, _Value);
         }
     }
 }

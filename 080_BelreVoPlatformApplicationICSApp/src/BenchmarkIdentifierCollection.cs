@@ -556,8 +556,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                 return string.Format("{{{0} ({1}, {2}, {3})", b.Value, b.Type, status, resolution);
             });
 
-            var result = string.Format("{{Current={0}, Benchmarks={{{1}}}}}", _Current, string.Join(", ", states.ToArray()));
-            return result;
+            return string.Format("{{Current={0}, Benchmarks={{{1}}}}}", _Current, string.Join(", ", states.ToArray()));
         }
         #endregion
 

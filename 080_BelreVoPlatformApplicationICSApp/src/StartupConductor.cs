@@ -324,8 +324,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                 () =>
                 {
                     Contract.Requires(_engineProxy != null);
-                    var initTask = _engineProxy.EnsureInitializedAsync();
-                    return initTask;
+                    return _engineProxy.EnsureInitializedAsync();
                 },
                 TaskContinuationOptions.OnlyOnRanToCompletion);
 
@@ -354,8 +353,7 @@ namespace BelreVo.Platform.Application.ICS.Application
                     Contract.Requires(_coordinator != null);
                     Contract.Requires(_uiServiceProvider != null);
                     Contract.Requires(_modelServiceProvider != null);
-                    var bag = new ContextBag(_engine, _coordinator, _uiServiceProvider, _modelServiceProvider, _scriptBuilderApplication);
-                    return bag;
+                    return new ContextBag(_engine, _coordinator, _uiServiceProvider, _modelServiceProvider, _scriptBuilderApplication);
                 },
                 TaskContinuationOptions.OnlyOnRanToCompletion);
 

@@ -147,8 +147,7 @@ namespace BelreVo.Platform.Application.ICS.Application.ChartApplication
         {
             Contract.Requires(tab != null);
 
-            ChartTabViewModel result = new ChartTabViewModel(_coordinator, _chartService, _dialogService, _tabService, tab);
-            return result;
+            return new ChartTabViewModel(_coordinator, _chartService, _dialogService, _tabService, tab);
         }
 
         private bool CanActivateTab(ChartTabViewModel tabViewModel)

@@ -15,8 +15,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Converters
             // The value is cast without a check, so a null or other type throws
             // InvalidCastException or NullReferenceException.
             Contract.Requires(targetType == typeof (string));
-            var o = ((IdentifierResolutionTypeOption) value).GetDescription();
-            return o;
+            return ((IdentifierResolutionTypeOption) value).GetDescription();
         }
 
         public object ConvertBack(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)

@@ -22,8 +22,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Converters
             }
 
             // Indented JSON gives multi-line output meant for display.
-            var json = JsonConvert.SerializeObject(tick, Formatting.Indented);
-            return json;
+            return JsonConvert.SerializeObject(tick, Formatting.Indented);
         }
     }
 }

@@ -167,8 +167,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsChart
                 return new object[] { dataValue };
             }
 
-            var dataVector = GetObjectAttribute<object[]>(FdsChartConstants.Value);
-            return dataVector;
+            return GetObjectAttribute<object[]>(FdsChartConstants.Value);
         }
 
         public void ReplaceData(IEnumerable<object> data)

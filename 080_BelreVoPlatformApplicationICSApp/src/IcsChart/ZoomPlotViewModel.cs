@@ -429,8 +429,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
         private object DenormalizeDate(string normedDate)
         {
             TimeZoneInfo hostTimeZone = Services.GetServiceOrThrow<IHostSettingsService>().TimeZone;
-            var value =  FdsChartUtilities.DenormalizeDateTimeValues(new[] { normedDate }, GetDataType(), hostTimeZone).First();
-            return value;
+            return FdsChartUtilities.DenormalizeDateTimeValues(new[] { normedDate }, GetDataType(), hostTimeZone).First();
         }
 
         protected override void Dispose(bool isDisposing)

@@ -55,8 +55,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Parameters
             Contract.Requires(parameter != null);
             // A lookup creates an empty entry if none exists, so this returns null for an unknown
             // identifier rather than throwing.
-            var controller = GetInfo(parameter.Identifier).Controller;
-            return controller;
+            return GetInfo(parameter.Identifier).Controller;
         }
 
         public void SetController(ParameterIdentifier parameter, IParameterController controller)

@@ -376,8 +376,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             document.BatchOptions = batchPreferneces.BatchOptions;
             document.ExportOptions = batchPreferneces.ExportOptions;
 
-            var task = SaveDocumentAsync(document);
-            return task;
+            return SaveDocumentAsync(document);
         }
         #endregion
     }

@@ -975,8 +975,7 @@
         {
             Contract.Requires(fileTypes != null);
             // The chooser starts with an empty initial name. The result is passed through as is.
-            string selectedFile = FileChooser.GetFileName(String.Empty, fileTypes, dialogType);
-            return selectedFile;
+            return FileChooser.GetFileName(String.Empty, fileTypes, dialogType);
         }
 
         /// <summary>

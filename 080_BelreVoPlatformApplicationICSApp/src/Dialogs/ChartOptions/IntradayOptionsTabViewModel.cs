@@ -82,8 +82,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
                 //To make sure the swatchview for the custom color will display, we add it to the hashset.
                 fdsDefaultColors.Add(CustomAlternatingBackgroundColor);
 
-                var colorCollection = new ObservableCollection<Color>(fdsDefaultColors);
-                return colorCollection;
+                return new ObservableCollection<Color>(fdsDefaultColors);
             }
         }
 

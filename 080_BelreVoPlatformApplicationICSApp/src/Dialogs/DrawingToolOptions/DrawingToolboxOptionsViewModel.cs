@@ -177,8 +177,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOption
 
 		private ZoomToolViewModel GetZoomToolViewModelFromToolbox()
 		{
-			var zoomToolDescriptor = ToolboxViewModel.InteractionTools.Tools.OfType<ZoomToolViewModel>().SingleOrDefault();
-			return zoomToolDescriptor;
+			return ToolboxViewModel.InteractionTools.Tools.OfType<ZoomToolViewModel>().SingleOrDefault();
 		}
 
 		private IEnumerable<DrawingToolViewModel> GetToolViewModelsFromToolbox()

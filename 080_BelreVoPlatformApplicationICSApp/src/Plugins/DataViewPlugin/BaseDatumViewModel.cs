@@ -111,8 +111,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
         public override string ToString()
         {
             Contract.Ensures(Contract.Result<string>() != null);
-            var str = _dataAsString;
-            return str;
+            return _dataAsString;
         }
 
         protected BaseDatumViewModel(IComparable data, string dataAsString, System.Windows.Media.Color textColor, System.Windows.Media.Color backgroundColor)

@@ -613,8 +613,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.PcmPlugin
                 endDate = endDate.ConvertTimeOfDayOnlyFromUtc(Services.GetServiceOrThrow<IHostSettingsService>().TimeZone);
             }
 
-            var widgetContext = new DateTimeWidgetViewModel(startDate, endDate, contextRelativeDates, IsIntradayMode, ServiceProvider);            
-            return widgetContext;
+            return new DateTimeWidgetViewModel(startDate, endDate, contextRelativeDates, IsIntradayMode, ServiceProvider);
         }
 
         /// <summary>

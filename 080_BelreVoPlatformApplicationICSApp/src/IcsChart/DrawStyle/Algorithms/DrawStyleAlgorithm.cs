@@ -55,8 +55,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle.Algori
         {
             Contract.Requires(drawStyleCategory != null);
 
-            DataProxy dataProxy = this.GetDataProxyByRole(drawStyleCategory.ColorRole);
-            return dataProxy;
+            return this.GetDataProxyByRole(drawStyleCategory.ColorRole);
         }
 
         protected IEnumerable<DataProxy> DataProxies
@@ -157,8 +156,7 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart.DrawStyle.Algori
 
         protected virtual IEnumerable<string> GetChildrenEnumerableForDrawStyleInOrder(IcsDrawStyle drawStyle)
         {
-            IEnumerable<string> childrenNamesFromDrawStyleInOrder = drawStyle.DrawStyleCategory.GetChildrenForDrawStyleInOrder(this.DataProxiesByRoles);
-            return childrenNamesFromDrawStyleInOrder;
+            return drawStyle.DrawStyleCategory.GetChildrenForDrawStyleInOrder(this.DataProxiesByRoles);
         }
 
         private void SetChildrenOfSeriesParents(
