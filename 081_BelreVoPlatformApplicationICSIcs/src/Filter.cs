@@ -22,8 +22,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
         public override string ToString()
         {
             Contract.Ensures(Contract.Result<string>() != null);
-            var ret = this.FriendlyName;
-            return ret;
+            return this.FriendlyName;
         }
 
         public bool Equals(FilterInfo other)

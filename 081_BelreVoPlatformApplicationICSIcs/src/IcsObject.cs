@@ -40,8 +40,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
         object ICloneable.Clone()
         {
             Contract.Ensures(Contract.Result<object>() != null);
-            var results = this.Clone();
-            return results;
+            return this.Clone();
         }
 
         #endregion

@@ -53,8 +53,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
       get
       {
         // A new wrapper is built on every read; changes made through it reach the shared element.
-        var m = new IcsDatas(XmlElement.IcsDataObjects);
-        return m;
+        return new IcsDatas(XmlElement.IcsDataObjects);
       }
       set
       {

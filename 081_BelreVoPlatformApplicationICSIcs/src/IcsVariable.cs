@@ -58,8 +58,7 @@ namespace BelreVo.Platform.Application.ICS.IcsChartTemplateLib
         }
         else
         {
-          var res = new List<Annotation>(); 
-          return res;
+          return new List<Annotation>();
         }
       }
       set
