@@ -13,7 +13,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Converters
     public class ContextRelativeDateToStringConverter : IValueConverter, IDateConverter
     {
         private string _dateFormat = "yyyy/MM/dd";
-        public string DateFormat { get { return _dateFormat; } set { _dateFormat = (string)value; } }
+        public string DateFormat { get { return _dateFormat; } set { _dateFormat = value; } }
 
         public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
         {

@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Plugins.DataViewPlugin
             var lview = this._grid.Children[0];
             // Each page step moves the list view by one whole page width or height, so the next
             // slice lands in the clipped area.
-            lview.RenderTransform = new TranslateTransform(-((double)_pageSize.Width * leftOrder), -((double)_pageSize.Height * horzHorder));
+            lview.RenderTransform = new TranslateTransform(-(_pageSize.Width * leftOrder), -(_pageSize.Height * horzHorder));
             lview.Measure(new Size(Double.PositiveInfinity, Double.PositiveInfinity));
             lview.Arrange(new Rect(new Point(0,0), lview.DesiredSize));
 
