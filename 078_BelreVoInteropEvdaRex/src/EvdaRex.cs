@@ -50,7 +50,7 @@ namespace BelreVo.Interop.EvdaRex
 
     /// <summary>
     /// The feed's coclass. This program has no COM runtime: the class is managed and hands each
-    /// call to the feed server registered for it on this machine (the stand-in feed,
+    /// call to the feed server registered for it on this machine (here
     /// BelreVo.Interop.EvdaRex.Feed), as COM would hand it to the native server.
     /// </summary>
     [Guid("7CA1482D-CE46-49EB-8BEC-63481DC21F58"), ClassInterface(ClassInterfaceType.None),
