@@ -85,7 +85,7 @@ namespace BelreVo.TemplateLibrary
                 if (timeout == TemplateListManager.Timeout.Short)
                 {
                     // A short timeout of 500 ms is used for checks that must not block the caller.
-                    request.Timeout = 500;
+                    request.Timeout = TemplateListManager.Constants.ShortTimeoutInMs;
                 }
                 response = executor.Execute(request);
             }
