@@ -83,7 +83,7 @@ namespace BelreVo.Utilities.Atlas
 				settings.open(registryPath, (int)FDSSettingsConstants.FDS_RA,
 					(int)FDSSettingsConstants.FDS_MP);
 
-				return Array.Exists((string[])(object)settings.getValueNames(), s => s.Equals(settingName));
+				return Array.Exists((string[])settings.getValueNames(), s => s.Equals(settingName));
 			}
 			finally
 			{
