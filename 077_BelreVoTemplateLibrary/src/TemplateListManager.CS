@@ -476,7 +476,7 @@ namespace BelreVo.TemplateLibrary
                                     responseText = System.Text.Encoding.UTF8.GetString(response, 0, response.Length).Trim();
                             }
 
-                            TLLog.Error($"Failed to download '{_key}': {(uint) (responseWrapper?.StatusCode ?? 0)} {responseText}");
+                            TLLog.Error($"Failed to download '{_key}': {responseWrapper?.StatusCode ?? 0} {responseText}");
                             break;
                     }
 
