@@ -102,7 +102,7 @@ namespace BelreVo.Interop.EvdaRex
             // matching connection point on the source object.
             Guid gUID = new Guid(new byte[] { 0x42, 0x43, 0xca, 0xef, 0x29, 0xb3, 0x42, 0x40, 0xb5, 0xe9, 0x8d, 0xa9, 0x3d, 0x98, 170, 0x80 });
             ((IConnectionPointContainer) this.m_wkConnectionPointContainer.Target).FindConnectionPoint(ref gUID, out point);
-            this.m_ConnectionPoint = (IConnectionPoint) point;
+            this.m_ConnectionPoint = point;
             this.m_aEventSinkHelpers = new ArrayList();
         }
 
