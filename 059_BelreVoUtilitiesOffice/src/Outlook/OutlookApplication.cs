@@ -1129,7 +1129,7 @@ namespace BelreVo.Utilities.Office.Outlook
             }
         }
 
-        private void DoInspectorPersitentKeyMapCleanup()
+        private void DoInspectorPersistentKeyMapCleanup()
         {
             if (_inspectorPersistentKey.Count == 0)
                 return;
@@ -1171,7 +1171,7 @@ namespace BelreVo.Utilities.Office.Outlook
             {
                 OfficeLogger.Error(e);
             }
-            DoInspectorPersitentKeyMapCleanup();
+            DoInspectorPersistentKeyMapCleanup();
         }
 
         private OutlookObjKey GetPersistentKeyFromInspector(IntPtr inspectorHandle)
@@ -1186,7 +1186,7 @@ namespace BelreVo.Utilities.Office.Outlook
             // Auto-refresh a key if it gets used
             inspectorPersistentKey.ExpirationTime = DateTime.UtcNow + InspectorPersistentKey.LifeSpan;
 
-            DoInspectorPersitentKeyMapCleanup();
+            DoInspectorPersistentKeyMapCleanup();
 
             return inspectorPersistentKey.PersistentKey;
         }
@@ -1658,7 +1658,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
             /// <summary>
             /// The lifetime of a captured persistent key. It is renewed on each lookup and swept by
-            /// DoInspectorPersitentKeyMapCleanup.
+            /// DoInspectorPersistentKeyMapCleanup.
             /// </summary>
             public static readonly TimeSpan LifeSpan = new TimeSpan(0 /* hour */, 5 /* minutes */, 0 /* seconds */);   // 5 minutes
 

@@ -305,38 +305,38 @@ namespace BelreVo.Utilities.Office.Outlook
         }
 
         // Convert MAPI PR_ACCESS flags into our abstracted Outlook access flags.
-        private static OutlookAccessFlags ConvertMsOutlookAccesFlag(int msOutlookAccesFlag)
+        private static OutlookAccessFlags ConvertMsOutlookAccessFlag(int msOutlookAccessFlag)
         {
             // Bits outside 0x01 to 0x20 are ignored, so unknown access bits never reach the
             // abstracted flags.
             OutlookAccessFlags accessFlags = 0;
 
-            if ((msOutlookAccesFlag & 0x01) != 0)
+            if ((msOutlookAccessFlag & 0x01) != 0)
             {
                 accessFlags |= OutlookAccessFlags.Modify;
             }
 
-            if ((msOutlookAccesFlag & 0x02) != 0)
+            if ((msOutlookAccessFlag & 0x02) != 0)
             {
                 accessFlags |= OutlookAccessFlags.Read;
             }
 
-            if ((msOutlookAccesFlag & 0x04) != 0)
+            if ((msOutlookAccessFlag & 0x04) != 0)
             {
                 accessFlags |= OutlookAccessFlags.Delete;
             }
 
-            if ((msOutlookAccesFlag & 0x08) != 0)
+            if ((msOutlookAccessFlag & 0x08) != 0)
             {
                 accessFlags |= OutlookAccessFlags.CreateHierarchy;
             }
 
-            if ((msOutlookAccesFlag & 0x10) != 0)
+            if ((msOutlookAccessFlag & 0x10) != 0)
             {
                 accessFlags |= OutlookAccessFlags.CreateContents;
             }
 
-            if ((msOutlookAccesFlag & 0x20) != 0)
+            if ((msOutlookAccessFlag & 0x20) != 0)
             {
                 accessFlags |= OutlookAccessFlags.CreateAssociated;
             }
@@ -542,7 +542,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
                 // A missing or non-integer value makes the cast throw, which lands in the catch
                 // and returns null rather than a partly filled permissions object.
-                folderPermissions.Access = ConvertMsOutlookAccesFlag((int)propertyValues[0]);
+                folderPermissions.Access = ConvertMsOutlookAccessFlag((int)propertyValues[0]);
                 // Only an access level of exactly 1 counts as modifiable; any other value,
                 // including 0, leaves CanBeModified false.
                 folderPermissions.CanBeModified = propertyValues[1] == 1;
@@ -599,7 +599,7 @@ namespace BelreVo.Utilities.Office.Outlook
 
                 OutlookAppointmentPermissions appointmentPermissions = new OutlookAppointmentPermissions();
 
-                appointmentPermissions.Access = OutlookModelTypeFactory.ConvertMsOutlookAccesFlag((int)propertyValues[0]);
+                appointmentPermissions.Access = OutlookModelTypeFactory.ConvertMsOutlookAccessFlag((int)propertyValues[0]);
                 appointmentPermissions.CanBeModified = propertyValues[1] == 1;
                 permissions = appointmentPermissions;
             }

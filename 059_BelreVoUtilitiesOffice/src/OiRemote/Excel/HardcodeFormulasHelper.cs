@@ -169,7 +169,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
 
             // A null set and an empty set are treated the same, as "no restriction".
             bool hardCodeAllowedOnly = formulasToHardCode != null && formulasToHardCode.Count > 0;
-            bool hardCodeFobidOnly = formulasToNotHardCode != null && formulasToNotHardCode.Count > 0;
+            bool hardCodeForbidOnly = formulasToNotHardCode != null && formulasToNotHardCode.Count > 0;
 
             // The list is materialized so the formula is parsed once, even though several branches
             // enumerate it.
@@ -177,7 +177,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
 
             // Any on an empty function list is false, so a formula with no recognized functions is
             // not hardcoded when only an allow list is given.
-            if (hardCodeAllowedOnly && !hardCodeFobidOnly)
+            if (hardCodeAllowedOnly && !hardCodeForbidOnly)
             {
                 /* If hardCodeAllowedOnly, then check if any of the functions of the formula are those that are
                  * expected. If there is at least one function of that, then it is considered to be expected.
@@ -187,15 +187,15 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
 
             // If parsing fails, or the formula holds no functions, the list is empty and All
             // returns true, so the cell is left as a formula in this branch.
-            if (!hardCodeAllowedOnly && hardCodeFobidOnly)
+            if (!hardCodeAllowedOnly && hardCodeForbidOnly)
             {
-                //If !hardCodeAllowedOnly, then hardCodeFobidOnly, and we need to check
+                //If !hardCodeAllowedOnly, then hardCodeForbidOnly, and we need to check
                 // that the formula doesn't consist of only forbidden functions.
 
                 return !workbookFunctions.All(func => formulasToNotHardCode.Contains(func, StringComparer.OrdinalIgnoreCase));
             }
 
-            if (hardCodeAllowedOnly && hardCodeFobidOnly)
+            if (hardCodeAllowedOnly && hardCodeForbidOnly)
             {
                 bool hardCodeAllowedResult = workbookFunctions.Any(func => formulasToHardCode.Contains(func));
 
