@@ -1115,7 +1115,7 @@ namespace BelreVo.Chronos.Services.Sync
         /// <summary>
         /// Launches a sync of all subscriptions unless one is already running.
         /// </summary>
-        private void DoLaunchSyncSubcriptions(SyncServiceDisplayMode displayMode)
+        private void DoLaunchSyncSubscriptions(SyncServiceDisplayMode displayMode)
         {
             if (IsRunning)
             {
@@ -1149,7 +1149,7 @@ namespace BelreVo.Chronos.Services.Sync
 
             // The mode is chosen from the sidebar setting: a balloon icon when it is enabled, the
             // progress bar otherwise.
-            DoLaunchSyncSubcriptions(IsNotificationIconEnabled ? SyncServiceDisplayMode.NotificationIconWithBalloon : SyncServiceDisplayMode.ProgressBar);
+            DoLaunchSyncSubscriptions(IsNotificationIconEnabled ? SyncServiceDisplayMode.NotificationIconWithBalloon : SyncServiceDisplayMode.ProgressBar);
         }
 
         /// <summary>
@@ -1161,7 +1161,7 @@ namespace BelreVo.Chronos.Services.Sync
             // not delay again.
             _lastFolderSyncTime = DateTime.UtcNow;
 
-            DoLaunchSyncSubcriptions(IsNotificationIconEnabled ? SyncServiceDisplayMode.NotificationIconWithBalloon : SyncServiceDisplayMode.ProgressBar);
+            DoLaunchSyncSubscriptions(IsNotificationIconEnabled ? SyncServiceDisplayMode.NotificationIconWithBalloon : SyncServiceDisplayMode.ProgressBar);
         }
 
         /// <summary>
