@@ -89,10 +89,10 @@ namespace ZalleVia
         {
             // This reassigns the list instead of filtering in place, so any reference taken
             // earlier from Entries keeps the old entries.
-            _entries = _entries.Where(entry => !ExceedsThreshhold(entry.EnableDate)).ToList();
+            _entries = _entries.Where(entry => !ExceedsThreshold(entry.EnableDate)).ToList();
         }
 
-        static bool ExceedsThreshhold(DateTime testDate)
+        static bool ExceedsThreshold(DateTime testDate)
         {
             var today = DateTime.Today;
             // Dates in the future are always kept. With the default of 2 days, an entry from 3
