@@ -42,11 +42,11 @@ namespace BelreVo.OfficeExtractor.PowerPoint.OfficeInterop.Extensions
             // check below turns into the fallback.
             var highestCount = counter.OrderByDescending(x => x.Value.count).FirstOrDefault();
 
-            var highesMaster = highestCount.Key is { } && highestCount.Value.count > 0 
+            var highestMaster = highestCount.Key is { } && highestCount.Value.count > 0 
                 ? highestCount.Value.slideMaster
                 : null;
 
-            return highesMaster ?? slideMaster;
+            return highestMaster ?? slideMaster;
         }
     }
 }
