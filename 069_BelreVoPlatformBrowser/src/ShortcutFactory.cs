@@ -15,8 +15,8 @@ namespace BelreVo.Platform.Browser
 
             foreach (var shortcut in shortcuts)
             {
-                var shorcutWrapper = new ShortcutWrapperImpl(shortcut);
-                shortcutWrappers.Add(shorcutWrapper);
+                var shortcutWrapper = new ShortcutWrapperImpl(shortcut);
+                shortcutWrappers.Add(shortcutWrapper);
             }
 
             return shortcutWrappers;
