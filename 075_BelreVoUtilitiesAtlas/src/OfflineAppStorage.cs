@@ -201,17 +201,17 @@ namespace BelreVo.Utilities.Atlas
 
             // Create an RijndaelManaged object
             // with the specified key and IV.
-            using (var raijndael = new RijndaelManaged())
+            using (var rijndael = new RijndaelManaged())
             {
-                raijndael.BlockSize = EncryptionBlockSize;
-                raijndael.Key = EncryptionKey;
-                raijndael.IV = EncryptionIv;
-                raijndael.Mode = EncryptionCipherMode;
-                raijndael.Padding = EncryptionPaddingMode;
-                raijndael.FeedbackSize = EncryptionFeedbackSize;
+                rijndael.BlockSize = EncryptionBlockSize;
+                rijndael.Key = EncryptionKey;
+                rijndael.IV = EncryptionIv;
+                rijndael.Mode = EncryptionCipherMode;
+                rijndael.Padding = EncryptionPaddingMode;
+                rijndael.FeedbackSize = EncryptionFeedbackSize;
 
                 // Create a decrytor to perform the stream transform.
-                var decryptor = raijndael.CreateDecryptor();
+                var decryptor = rijndael.CreateDecryptor();
 
                 // original len
                 var len = cipherText.Length - offset;
