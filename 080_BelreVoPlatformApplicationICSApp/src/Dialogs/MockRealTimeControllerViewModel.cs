@@ -27,7 +27,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs
         /// itself.
         /// </summary>
         private const int _minTickDelay = 1;
-        private const int _maxTickDealy = 10000;
+        private const int _maxTickDelay = 10000;
 
         private readonly ObservableProperty<int> _tickDelay;
         private readonly ObservableProperty<MockTickMode> _tickMode;
@@ -60,7 +60,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs
         {
             get
             {
-                return _maxTickDealy;
+                return _maxTickDelay;
             }
         }
 

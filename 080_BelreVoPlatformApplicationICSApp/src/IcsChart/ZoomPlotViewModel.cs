@@ -185,11 +185,11 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             FdsChartDataPresenter xDataPresenter = GetXChildOfMirrorSeries();
             if(ShouldResetZoomExtent(extents[0]))
             {
-                var intialVale =  xDataPresenter.Data.First().ToString();
+                var initialValue =  xDataPresenter.Data.First().ToString();
                 var normedValue = DataPointComponentFactory.CreateDataPointComponent(value: (double) 0,type:DataType.Float);
                 // Index data resets the begin to index 0; value data takes the first raw value and
                 // converts it back to a date or value of the series type.
-                extents[0] = xDataPresenter.TreatDataAsIndexValues ? (DataPointComponent) normedValue :  DenormalizeZoomExtents(new[] { intialVale }).First();
+                extents[0] = xDataPresenter.TreatDataAsIndexValues ? (DataPointComponent) normedValue :  DenormalizeZoomExtents(new[] { initialValue }).First();
 
                 rTooperated = true;
             }

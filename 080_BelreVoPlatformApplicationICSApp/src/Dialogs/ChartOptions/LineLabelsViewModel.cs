@@ -117,11 +117,11 @@ namespace BelreVo.Platform.Application.ICS.Application.Dialogs.ChartOptions
         /// Maps a description back to its enum by comparing descriptions. A string that matches
         /// nothing, or null, gives LatestValue.
         /// </summary>
-        static EndOfLineLabelsType GetEndOfLineLabelFromDescription(string descrption)
+        static EndOfLineLabelsType GetEndOfLineLabelFromDescription(string description)
         {
             foreach (var enumDefaultValue in Enum.GetValues(typeof(EndOfLineLabelsType)).Cast<EndOfLineLabelsType>())
             {
-                if (enumDefaultValue.GetDescription() == descrption)
+                if (enumDefaultValue.GetDescription() == description)
                 {
                     return enumDefaultValue;
                 }
