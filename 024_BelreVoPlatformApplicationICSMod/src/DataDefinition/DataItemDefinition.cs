@@ -303,7 +303,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
             bool? needsTicker = null,
             bool? supportsFiscalFrequencies = null,
             bool? supportsAllTicksMode = null,
-            IEnumerable<string> technicalParamters = null)
+            IEnumerable<string> technicalParameters = null)
         {
             // A null argument keeps the current value, so With cannot be used to clear a part; the
             // constructor would reject a null part anyway.
@@ -317,7 +317,7 @@ namespace BelreVo.Platform.Application.ICS.Model.DataDefinition
             var supportsAllTicksMode2 = supportsAllTicksMode ?? this.SupportsAllTicksMode;
             // The existing parameter names are passed again, so the copy gets a new
             // TechnicalParametersDefinition built from them.
-            var technicalParameters2 = technicalParamters ?? this.TechnicalParameters.TechnicalParameters;
+            var technicalParameters2 = technicalParameters ?? this.TechnicalParameters.TechnicalParameters;
             return new DataItemDefinition(id2, fqlDataItem2, realTimeDataItem2, intradayDataItem2, types2, needsTicker2, supportsFiscalFrequencies2, supportsAllTicksMode2, technicalParameters2);
         }
     }

@@ -271,7 +271,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Serialization.SeriesBehaviorSer
 
             // Parameters are cleared because, once variables are substituted into the FQL, the
             // definition no longer depends on them.
-            return dataDefinition.With(fqlDataItem: fqlDataItem, technicalParamters: new List<string>());
+            return dataDefinition.With(fqlDataItem: fqlDataItem, technicalParameters: new List<string>());
         }
 
         /// <summary>
