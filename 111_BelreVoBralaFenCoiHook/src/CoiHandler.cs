@@ -28,7 +28,7 @@ namespace BelreVo.BralaFen.CoiHook
         private const string RegularFDSFormulas = "RegularFormulas";
         private const string RealtimeFDSFormulas = "RealtimeFormulas";
         private CellRefPickerLaunchProperties _cellRefPickerLaunchProperties;
-        private bool _closedBecasueOfCellRefPicker;
+        private bool _closedBecauseOfCellRefPicker;
         private ExcelApplication _excel;
 
         /// <summary>
@@ -134,7 +134,7 @@ namespace BelreVo.BralaFen.CoiHook
             // Launch is allowed only when the web app is ready and Excel is in edit mode, or when
             // the previous launch closed to let the user pick a cell reference, since Excel has
             // then left edit mode.
-            if (!_autocompleteWindow.IsReadyToLaunch || (!_excel.IsInEditMode && !_closedBecasueOfCellRefPicker))
+            if (!_autocompleteWindow.IsReadyToLaunch || (!_excel.IsInEditMode && !_closedBecauseOfCellRefPicker))
             {
                 // Can't launch at the moment, perhaps we are reopening from Atlas bar widget?
                 return;
@@ -145,7 +145,7 @@ namespace BelreVo.BralaFen.CoiHook
 
             // On a relaunch after the cell reference picker, the formula mode chosen on the first
             // launch is kept.
-            if (!_closedBecasueOfCellRefPicker)
+            if (!_closedBecauseOfCellRefPicker)
             {
                 _autocompleteWindow.SetFormulaMode(DetermineFormulaMode(fdsFormula));
             }
@@ -160,11 +160,11 @@ namespace BelreVo.BralaFen.CoiHook
             // Launch event resume without edit mode.
             if (_autocompleteWindow.CellRefPickerWasLaunched)
             {
-                _closedBecasueOfCellRefPicker = true;
+                _closedBecauseOfCellRefPicker = true;
             }
             else
             {
-                _closedBecasueOfCellRefPicker = false;
+                _closedBecauseOfCellRefPicker = false;
                 // Edit mode is left before writing, because the cell contents cannot be set while
                 // Excel is still editing the cell.
                 ExitExcelEditMode();
