@@ -124,9 +124,9 @@ Public Class BlackFontsSettings
 
         Dim hexStr As String
 
-        ' A stored -2 is swapped for a fixed colour, so -2 never reaches the hex conversion.
-        If colorValue = -2 Then
-            hexStr = iString.RGBTo32BitHex(15658729)
+        ' A stored dmNoColor is swapped for dmNoColorColor, so dmNoColor never reaches the hex conversion.
+        If colorValue = dmNoColor Then
+            hexStr = iString.RGBTo32BitHex(dmNoColorColor)
         Else
             hexStr = iString.RGBTo32BitHex(colorValue)
         End If
