@@ -62,8 +62,7 @@ namespace BelreVo.TaskPane.DockingContainer
 		{
 			get
 			{
-				var rect = Handle.GetWindowRect();
-				return rect;
+				return Handle.GetWindowRect();
 			}
 		}
 

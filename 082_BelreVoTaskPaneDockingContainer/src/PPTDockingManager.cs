@@ -46,8 +46,7 @@ namespace BelreVo.TaskPane.DockingContainer
             {
                 // The panel stays hidden in views that do not support the sidebar, even when the
                 // base class would show it.
-                bool shouldBeVisible = Globals.PowerPointApplication.IsSidebarSupportedView && base.ShouldBeVisible;
-                return shouldBeVisible;
+                return Globals.PowerPointApplication.IsSidebarSupportedView && base.ShouldBeVisible;
             }
         }
         /// <summary>

@@ -50,8 +50,7 @@ namespace BelreVo.TaskPane.DockingContainer
             {
                 // Hidden in Word views that do not support the sidebar, regardless of the base
                 // visibility.
-                bool shouldBeVisible = Globals.WordApplication.IsSidebarSupportedView && base.ShouldBeVisible;
-                return shouldBeVisible;
+                return Globals.WordApplication.IsSidebarSupportedView && base.ShouldBeVisible;
             }
         }
     }
