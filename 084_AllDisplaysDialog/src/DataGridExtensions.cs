@@ -83,9 +83,7 @@ namespace AllDisplaysDialog
 					presenter = DataGridExtensions.GetVisualChild<DataGridCellsPresenter>(row);
 				}
 
-				DataGridCell cell = presenter.ItemContainerGenerator.ContainerFromIndex(column) as DataGridCell;
-
-				return cell;
+				return presenter.ItemContainerGenerator.ContainerFromIndex(column) as DataGridCell;
 			}
 			return null;
 		}
