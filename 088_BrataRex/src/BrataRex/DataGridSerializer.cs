@@ -95,8 +95,7 @@ namespace BrataRex
             }
             // A null result, from JSON that is just null, makes the restore call throw and the
             // error is logged.
-            var persistedDataGridModel = JsonConvert.DeserializeObject<SerializableDataGridModel>(persistedJson);
-            return persistedDataGridModel;
+            return JsonConvert.DeserializeObject<SerializableDataGridModel>(persistedJson);
         }
 
         /// <summary>
