@@ -21,8 +21,7 @@ namespace BelreVo.Utilities.HotKeyConnector
                 var path = BasePath;
                 var name = CurrentRegionSettingName;
 
-                var region = AtlasSettingsManager.Instance.GetValue(path, name);
-                return region;
+                return AtlasSettingsManager.Instance.GetValue(path, name);
             }
         }
     }

@@ -24,8 +24,7 @@ namespace BelreVo.Utilities.HotKeyConnector.Models
 
             // The value is an XML fragment named by region; a null or invalid value makes
             // XElement.Parse throw.
-            var region = AtlasSettingsManager.Instance.GetValue( path, name );
-            return region;
+            return AtlasSettingsManager.Instance.GetValue( path, name );
         }
     }
 }
