@@ -59,8 +59,8 @@ namespace BelreVo.Utilities.HotKeyConnector
         {
             try
             {
-                var deskop = System.Environment.GetFolderPath( System.Environment.SpecialFolder.Desktop );
-                var path = Path.Combine( deskop, @"Output.xml" );
+                var desktop = System.Environment.GetFolderPath( System.Environment.SpecialFolder.Desktop );
+                var path = Path.Combine( desktop, @"Output.xml" );
 
                 File.WriteAllText( path, xml.ToString() );
             }
