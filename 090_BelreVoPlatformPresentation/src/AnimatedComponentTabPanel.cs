@@ -190,9 +190,7 @@ namespace BelreVo.Platform.Presentation
             AnimatedComponentTabPanel animatedComponentTabPanel = 
                 (AnimatedComponentTabPanel)d;
 
-            double newFractionPerTick = (double)value;
-
-            return newFractionPerTick;
+            return (double)value;
         }
 
         public int MillisecondsPerTick
@@ -241,9 +239,7 @@ namespace BelreVo.Platform.Presentation
             AnimatedComponentTabPanel animatedComponentTabPanel = 
                 (AnimatedComponentTabPanel)d;
 
-            int newMillisecondsPerTick = (int)value;
-
-            return newMillisecondsPerTick;
+            return (int)value;
         }
 
         /// <summary>

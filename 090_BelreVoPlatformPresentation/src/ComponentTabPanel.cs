@@ -293,9 +293,7 @@ namespace BelreVo.Platform.Presentation
         private static object CoerceEdgeScrollThickness(DependencyObject d, object value)
         {
             ComponentTabPanel source = (ComponentTabPanel)d;
-            Thickness returnValue = (Thickness)value;
-
-            return returnValue;
+            return (Thickness)value;
         }
 
         public bool IsLeftEdgeScrolling

@@ -34,13 +34,11 @@ namespace BelreVo.Platform.Presentation.Animators
             double widthFraction = ((desiredSize.Width - currentSize.Width) * this.Fraction);
             double heightFraction = ((desiredSize.Height - currentSize.Height) * this.Fraction);
 
-            var rect =
-                new Rect(
+            return new Rect(
                     currentPosition.X + xFraction,
                     currentPosition.Y + yFraction,
                     currentSize.Width + widthFraction,
                     currentSize.Height + heightFraction);
-            return rect;
         }
 
         #endregion
