@@ -49,8 +49,7 @@ namespace BelreVo.QRLib
                 if (attr == null)
                     return enumObj.ToString();
 
-                string description = (attr as DescriptionAttribute).Description;
-                return description;
+                return (attr as DescriptionAttribute).Description;
             }
 
             // A null value that is not an enum throws here.
