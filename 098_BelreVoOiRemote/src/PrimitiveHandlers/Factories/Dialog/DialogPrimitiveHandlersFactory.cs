@@ -40,13 +40,11 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Factories.Dialog
             // A new list per call, so each window gets its own handlers; the context handler
             // reports the Dialog UI type and the close handler is bound to this window and runs
             // through the given dispatcher.
-            var list = new List<IPrimitiveHandler>
+            return new List<IPrimitiveHandler>
             {
                 new GetHostContextPrimitiveHandler(_hostContextProvider, HostContextUiType.Dialog),
                 new CloseDialogPrimitiveHandler(window, _applicationCurrentDispatcher)
             };
-
-            return list;
         }
     }
 }

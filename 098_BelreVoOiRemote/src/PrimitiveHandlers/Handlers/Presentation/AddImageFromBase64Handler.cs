@@ -43,7 +43,7 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
 
             // Left and Top default to zero and selection to false. Width, Height, slide and aspect
             // lock stay null so the picture service applies its own defaults.
-            var resultShapeModel = _addPicture.AddPicture(imageBase64, new PresentationAddPictureOptions()
+            return _addPicture.AddPicture(imageBase64, new PresentationAddPictureOptions()
             {
                 TargetSlideId = addImageOptions?.TargetSlideId,
                 Left = addImageOptions?.Left ?? default,
@@ -54,8 +54,6 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
                 TargetPresentation = _locator.FindByRefOrActive(addImageOptions?.PresentationRef),
                 LockAspectRatio = addImageOptions?.LockAspectRatio ?? null,
             });
-            
-            return resultShapeModel;
         }
     }
 }

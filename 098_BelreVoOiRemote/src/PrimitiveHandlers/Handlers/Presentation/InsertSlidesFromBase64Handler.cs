@@ -49,10 +49,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
                                        _locator.FindByRefOrActive(options.PresentationRef).FullName;
             }
 
-            var result = await _dmShim.InsertPowerPointSlidesFromBase64Async(pptxPresentationBase64, options,
+            return await _dmShim.InsertPowerPointSlidesFromBase64Async(pptxPresentationBase64, options,
                 destPresentationPath);
-
-            return result;
         }
     }
 }

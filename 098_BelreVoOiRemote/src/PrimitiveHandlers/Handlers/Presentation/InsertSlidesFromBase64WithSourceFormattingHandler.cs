@@ -46,11 +46,8 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation
                                        _locator.FindByRefOrActive(options.PresentationRef).FullName;
             }
 
-            var result =
-                await _dmShim.InsertPowerPointSlidesFromBase64WithSourceFormattingAsync(pptxPresentationBase64, options,
+            return await _dmShim.InsertPowerPointSlidesFromBase64WithSourceFormattingAsync(pptxPresentationBase64, options,
                     destPresentationPath);
-
-            return result;
         }
     }
 }

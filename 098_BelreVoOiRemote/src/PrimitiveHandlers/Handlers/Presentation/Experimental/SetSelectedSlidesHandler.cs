@@ -70,11 +70,9 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Handlers.Presentation.Experimental
 
             // Success means no errors at all. If any ID failed, only the errors are returned, even
             // though the valid slides were selected.
-            var result = errors.Count == 0
+            return errors.Count == 0
                 ? new PrimitivesResult<object, SlideIdWithIndex>(data: null)
                 : new PrimitivesResult<object, SlideIdWithIndex>(errors: errors);
-
-            return result;
         }
     }
 }
