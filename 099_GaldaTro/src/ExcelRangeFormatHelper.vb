@@ -62,9 +62,7 @@ Public Class ExcelRangeFormatHelper
             ' before submitting and read only afterwards.
             mDOM.DMCoiCom.SubmitGeneralEvent(mDOM.HostApp, coiEvent.ActionID, coiEvent)
 
-            Dim format As ExcelRangeFormatCpp = ExcelRangeFormatCpp.Parse(CType(coiEvent.GetProperty(RangeFormatKey), Object()))
-
-            Return format
+            Return ExcelRangeFormatCpp.Parse(CType(coiEvent.GetProperty(RangeFormatKey), Object()))
         Catch ex As Exception
             Logger.LogError("Failed to obtain range format from Native (C++) layer")
             Return Nothing
@@ -137,8 +135,7 @@ Public Class ExcelRangeFormatHelper
         coiEvent.SetProperty(RangePropertyTypeKey, propertyType)
         mDOM.DMCoiCom.SubmitGeneralEvent(mDOM.HostApp, coiEvent.ActionID, coiEvent)
 
-        Dim propertyCollection As Object() = CType(coiEvent.GetProperty(RangePropertyValueKey), Object())
-        Return propertyCollection
+        Return CType(coiEvent.GetProperty(RangePropertyValueKey), Object())
 
     End Function
 

@@ -22,8 +22,7 @@ Public MustInherit Class FunctionPrecedentBase
     Friend Sub New(ByVal formulaPieces As IEnumerable(Of iFormula.FmlaPiece), ByVal hostApp As ExcelApplicationProxy)
         MyBase.New(hostApp)
 
-        Dim functionCall As String = iFormula.FormulaPiecesToString(formulaPieces)
-        _FunctionCall = functionCall
+        _FunctionCall = iFormula.FormulaPiecesToString(formulaPieces)
         ' This overridable call runs from the constructor, before any derived constructor body.
         ' Overrides can rely only on base state; ApplicationProxy is already set by MyBase.New
         ' above.
