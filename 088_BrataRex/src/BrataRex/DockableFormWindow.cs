@@ -4,7 +4,7 @@ namespace BrataRex
 {
     /// <summary>
     /// The spacing of the program's form windows, which their root containers take as margin
-    /// (051's EditSource: Margin="{x:Static BrataRex:DockableFormWindow.PaddingStack}").
+    /// (DMPresLinkPPT's EditSource: Margin="{x:Static BrataRex:DockableFormWindow.PaddingStack}").
     /// </summary>
     public static class DockableFormWindow
     {
