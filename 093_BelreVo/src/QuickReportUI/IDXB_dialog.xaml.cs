@@ -238,7 +238,7 @@ namespace QuickReportUI
 
         public object Selection
         {
-            get { return (object)GetValue(SelectionProperty); }
+            get { return GetValue(SelectionProperty); }
             set { SetValue(SelectionProperty, value); }
         }
 

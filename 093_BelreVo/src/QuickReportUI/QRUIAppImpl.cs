@@ -385,7 +385,7 @@ namespace QuickReportUI
 
             // The repository is loaded before InitMembers and before the dialog is built, so the
             // configuration and culture are set when the dialog is constructed.
-            InitRepository((JToken)jCommand.SelectToken("command[0].parameters.repository"));
+            InitRepository(jCommand.SelectToken("command[0].parameters.repository"));
             InitMembers(jCommand);
             Process currProcess = Process.GetCurrentProcess();
 

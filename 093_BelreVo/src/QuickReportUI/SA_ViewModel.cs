@@ -352,8 +352,8 @@ namespace QuickReportUI
 
             // Makes sure dateMax is always the last row, even when the stepping overshoots it
             // or the loop added no date.
-            if (datesList.Count == 0 || datesList[datesList.Count - 1].label != ((DateTime)settings.dateMax).ToString(frm))
-                datesList.Add(new PeriodString { label = ((DateTime)settings.dateMax).ToString(frm) });
+            if (datesList.Count == 0 || datesList[datesList.Count - 1].label != settings.dateMax.ToString(frm))
+                datesList.Add(new PeriodString { label = settings.dateMax.ToString(frm) });
 
             // Reversed only after the dateMax row is appended, so that date ends up first when the
             // order is descending.

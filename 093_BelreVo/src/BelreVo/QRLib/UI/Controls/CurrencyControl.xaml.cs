@@ -133,7 +133,7 @@ namespace BelreVo.QRLib.UI.Controls
 
         public Object SelectedItem
         {
-            get { return (Object)GetValue(SelectedItemProperty); }
+            get { return GetValue(SelectedItemProperty); }
             set { SetValue(SelectedItemProperty, value); }
         }
 

@@ -83,7 +83,7 @@ namespace BelreVo.QRLib.UI.Controls
             {
                 modulo = (dividend - 1) % 26;
                 columnName = Convert.ToChar(65 + modulo).ToString() + columnName;
-                dividend = (int)((dividend - modulo) / 26);
+                dividend = (dividend - modulo) / 26;
             }
             return columnName;
         }
@@ -180,7 +180,7 @@ namespace BelreVo.QRLib.UI.Controls
 
         private static void XRptModePropertyChanged(DependencyObject obj, DependencyPropertyChangedEventArgs e)
         {
-            DownloadToControl dwControl = (DownloadToControl)(((DownloadToControl)obj));
+            DownloadToControl dwControl = (DownloadToControl)obj;
 
             if ((int)e.NewValue == ARG_XMODE_NONE_CTRL_DISABLED_NS)
             {
@@ -216,7 +216,7 @@ namespace BelreVo.QRLib.UI.Controls
         }
         private static void ChartModePropertyChanged(DependencyObject obj, QuickReportUI.eChartMode eNewChartMode)
         {
-            DownloadToControl control = (DownloadToControl)((DownloadToControl)obj);
+            DownloadToControl control = (DownloadToControl)obj;
 
             // The panel and checkbox live inside the selector's template and are null until the
             // template is applied, hence the null checks below.
@@ -246,7 +246,7 @@ namespace BelreVo.QRLib.UI.Controls
                 new PropertyChangedCallback(ChartVisibilityPropertyChanged)));
         private static void ChartVisibilityPropertyChanged(DependencyObject obj, DependencyPropertyChangedEventArgs e)
         {
-            DownloadToControl control = (DownloadToControl)((DownloadToControl)obj);
+            DownloadToControl control = (DownloadToControl)obj;
             // SelContent drops or adds the chart part with visibility, and the enabled states
             // depend on it too, so both are refreshed.
             control.NotifyPropertyChanged("SelContent");
