@@ -41,8 +41,7 @@ namespace BelreVo.Platform.Application.ICS.General
             sb.AppendFormat( "Attribute Name: '{0}'{1}", AttributeName, Environment.NewLine );
             sb.AppendFormat( "Attribute Value: '{0}'{1}", AttributeValue, Environment.NewLine );
 
-            string retVal = sb.ToString();
-            return retVal;
+            return sb.ToString();
         }
     }
 }

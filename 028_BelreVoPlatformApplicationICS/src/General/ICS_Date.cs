@@ -81,8 +81,7 @@ namespace BelreVo.Platform.Application.ICS.General
         public override string ToString()
         {
             Contract.Ensures(Contract.Result<string>() != null);
-            string result = this.ToString("MM-dd-yyyy");
-            return result;
+            return this.ToString("MM-dd-yyyy");
         }
 
         public String ToString(String format)

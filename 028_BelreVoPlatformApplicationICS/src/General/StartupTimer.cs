@@ -18,8 +18,7 @@ namespace BelreVo.Platform.Application.ICS.General
             get
             {
                 Contract.Ensures(Contract.Result<IStartupTimer>() != null);
-                IStartupTimer result = _noOpTimer;
-                return result;
+                return _noOpTimer;
             }
         }
 

@@ -16,8 +16,7 @@ namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
         {
             // The pattern is built again on every call.
             Regex rxColumn = new Regex(@"{|}|\(|\)|\[|\]|\/|\.|\,|=");
-            string ret = rxColumn.Replace(originalPath, "");
-            return ret;
+            return rxColumn.Replace(originalPath, "");
         }
 
         /// <summary>

@@ -60,8 +60,7 @@ namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
             Contract.Requires(labelString != null);
             Contract.Requires(parentObjectName != null);
             Contract.Requires(chart != null);
-            ReportViewTitle title = new ReportViewTitle(labelString, true, parentObjectName, chart);
-            return title;
+            return new ReportViewTitle(labelString, true, parentObjectName, chart);
         }
 
         /// <summary>
@@ -70,8 +69,7 @@ namespace BelreVo.Platform.Application.ICS.General.DataViewPlugin
         public static ReportViewTitle CreateTitle(string displayString)
         {
             Contract.Requires(displayString != null);
-            ReportViewTitle title = new ReportViewTitle(displayString, false, string.Empty, null);
-            return title;
+            return new ReportViewTitle(displayString, false, string.Empty, null);
         }
 
         public static readonly ReportViewTitle Default = CreateTitle(string.Empty);
