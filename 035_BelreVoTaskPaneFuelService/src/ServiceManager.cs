@@ -177,8 +177,7 @@ namespace BelreVo.TaskPane.FuelService
 
         public static FormulaListResults GetFormulaList(FormulaListServiceArgs args)
         {
-            var results = FormulaListService.GetFormulaList(args);
-            return results;
+            return FormulaListService.GetFormulaList(args);
         }
 
         public static InsertTabInfo GetInsertTabInfo(InsertTabInfoService.InsertTabInfoArgsBase infoArgs, bool forceRefresh = false)
@@ -193,8 +192,7 @@ namespace BelreVo.TaskPane.FuelService
 
         public static FormulaListResults GetWrapperFormulaList(WrapperFormulaListServiceArgs args)
         {
-            var results = WrapperFormulaListService.GetWrapperFormulaList(args);
-            return results;
+            return WrapperFormulaListService.GetWrapperFormulaList(args);
         }
 
         public static DetailServiceData GetDetailServiceData(DetailServiceArgs args)
