@@ -165,8 +165,7 @@ namespace BelreVo.LEO.CoiHook
 				return null;
 			}
 
-			var datalinkDataFetch = coordinator.GetAuditInformation(auditableTableFormula);
-			return datalinkDataFetch;
+			return coordinator.GetAuditInformation(auditableTableFormula);
 		}
 
 		/// <summary>

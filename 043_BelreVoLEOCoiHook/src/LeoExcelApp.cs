@@ -906,8 +906,7 @@ namespace BelreVo.LEO.CoiHook
         /// <returns>The JSON string representing the formula cache</returns>
         internal static string SerializeCache(Dictionary<string, Object> formulaCache)
         {
-            string cacheJson = JsonConvert.SerializeObject(formulaCache, new ErrorWrapperToStringConverter());
-            return cacheJson;
+            return JsonConvert.SerializeObject(formulaCache, new ErrorWrapperToStringConverter());
         }
 
         /// <summary>

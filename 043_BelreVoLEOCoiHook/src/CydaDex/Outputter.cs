@@ -261,8 +261,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             totalColumnOffset += GapCalculator.NumberOfGapsBeforeIndex(colGapsInfo, metadata.ColumnOffset);
             totalRowOffset += GapCalculator.NumberOfGapsBeforeIndex(rowGapsInfo, metadata.RowOffset);
 
-            var leftStartOfBlock = table.TableBodyStartingCell.Offset[totalRowOffset, totalColumnOffset];
-            return leftStartOfBlock;
+            return table.TableBodyStartingCell.Offset[totalRowOffset, totalColumnOffset];
         }
 
         public static void ClearOutputAndLabelRanges(IProcessedTable table)
@@ -367,8 +366,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             int rowLabelsColumnIndex = Array.IndexOf(table.ColumnIDs, "rowLabels");
             // Positions are filtered by index, so the labels must line up one-to-one with
             // ColumnIDs.
-            var xAxisLabels = table.ColumnLabels(useNameIfNoDescription).Where((label, i) => i != rowLabelsColumnIndex).ToArray();
-            return xAxisLabels;
+            return table.ColumnLabels(useNameIfNoDescription).Where((label, i) => i != rowLabelsColumnIndex).ToArray();
         }
 
         private static object[,] GetCydaDexData(IStachData table)

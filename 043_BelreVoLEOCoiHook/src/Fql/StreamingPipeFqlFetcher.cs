@@ -24,8 +24,7 @@ namespace BelreVo.LEO.CoiHook.Fql
 		{
 			try
 			{
-				var response = _fqlApi.Fetch(formula) ?? new FqlError();
-				return response;
+				return _fqlApi.Fetch(formula) ?? new FqlError();
 			}
 			catch (Exception ex)
 			{
