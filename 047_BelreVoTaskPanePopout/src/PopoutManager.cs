@@ -146,8 +146,7 @@ namespace BelreVo.TaskPane.Popout
 
 		private static UserControl WrapControl(FrameworkElement control)
 		{
-			StyledWrapperControl wrapper = new StyledWrapperControl { Content = control };
-			return wrapper;
+			return new StyledWrapperControl { Content = control };
 		}
 
 		/// <summary>
