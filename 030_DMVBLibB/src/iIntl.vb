@@ -104,7 +104,7 @@ Handler:
 Handler:
 
         ' Only these codes get readable descriptions; others keep their existing text.
-        Select Case CInt(Err.Number)
+        Select Case Err.Number
             Case DMUtilities.Win.DISP_E_TYPEMISMATCH 'The argument could not be coerced to the specified type.
                 Err.Description = "The argument could not be coerced to the specified type."
             Case DMUtilities.Win.E_INVALIDARG 'One of the arguments is invalid.
