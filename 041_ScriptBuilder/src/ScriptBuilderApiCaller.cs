@@ -66,11 +66,10 @@ namespace ScriptBuilder
 			lock (_threadLock)
 			{
 				BelreVo_API api = GetAPI();
-				string bsApp2 = bsApp;
 				// The reference is copied, so the caller's ppsaArgs stays unchanged if
 				// StartApplication replaces the array.
 				object[] ppsaArgs2 = ppsaArgs;
-				((IBelreVo)api).StartApplication(bsApp2, ref ppsaArgs2);
+				((IBelreVo)api).StartApplication(bsApp, ref ppsaArgs2);
 			}
 		}
 
