@@ -26,7 +26,7 @@ namespace ScriptBuilder
 		public ScriptBuilderApiCaller()
 		{
 			_fqlapi = null;
-			_fdsapi = (IBelreVo2)null;
+			_fdsapi = null;
 			_threadLock = new object();
 		}
 
