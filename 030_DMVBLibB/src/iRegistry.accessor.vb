@@ -48,17 +48,16 @@ Partial Public Class iRegistry
     ''' </summary>
     Public Shared Function GetRegistryKeyFromHkey(vHKey As Integer) As Microsoft.Win32.RegistryKey
         Dim baseKey As Microsoft.Win32.RegistryKey
-        Dim hKey = vHKey
 
-        If CType(hKey, IntPtr) = Win.HKEY_CURRENT_USER Then
+        If CType(vHKey, IntPtr) = Win.HKEY_CURRENT_USER Then
             baseKey = Microsoft.Win32.Registry.CurrentUser
-        ElseIf CType(hKey, IntPtr) = Win.HKEY_LOCAL_MACHINE Then
+        ElseIf CType(vHKey, IntPtr) = Win.HKEY_LOCAL_MACHINE Then
             baseKey = Microsoft.Win32.Registry.LocalMachine
-        ElseIf CType(hKey, IntPtr) = Win.HKEY_CURRENT_CONFIG Then
+        ElseIf CType(vHKey, IntPtr) = Win.HKEY_CURRENT_CONFIG Then
             baseKey = Microsoft.Win32.Registry.CurrentConfig
-        ElseIf CType(hKey, IntPtr) = Win.HKEY_CLASSES_ROOT Then
+        ElseIf CType(vHKey, IntPtr) = Win.HKEY_CLASSES_ROOT Then
             baseKey = Microsoft.Win32.Registry.ClassesRoot
-        ElseIf CType(hKey, IntPtr) = Win.HKEY_USERS Then
+        ElseIf CType(vHKey, IntPtr) = Win.HKEY_USERS Then
             baseKey = Microsoft.Win32.Registry.Users
         Else
             baseKey = Nothing

@@ -45,9 +45,8 @@ Partial Public Class iVBLibProduct
             Dim propertiesValues As New List(Of String) From {isEnabled.ToString}
 
             If isEnabled Then
-                Dim p = settingValue
                 propertiesSent.Add("flexibleLinkingPath")
-                propertiesValues.Add(p)
+                propertiesValues.Add(settingValue)
             End If
 
             EvtaTra.Utilities.Logger.LogUsage(usageEventName, propertiesSent.ToArray(), propertiesValues.ToArray())
