@@ -29,9 +29,7 @@ namespace BelreVo.Platform.Application.ICS.General
             Contract.Requires(tokenTimer != null);
             Contract.Ensures(Contract.Result<IStartupTimer>() != null);
 
-            IStartupTimer result = new TokenStartupTimer(tokenTimer);
-
-            return result;
+            return new TokenStartupTimer(tokenTimer);
         }
 
         /// <summary>
@@ -102,9 +100,7 @@ namespace BelreVo.Platform.Application.ICS.General
                 Contract.Requires(token != null);
                 Contract.Ensures(Contract.Result<IDisposable>() != null);
 
-                IDisposable result = _tokenTimer.CreateSnapshotScopeGuard(message, token);
-
-                return result;
+                return _tokenTimer.CreateSnapshotScopeGuard(message, token);
             }
 
             public IDisposable CreateSnapshotScopeGuard(string message)
@@ -112,9 +108,7 @@ namespace BelreVo.Platform.Application.ICS.General
                 Contract.Requires(message != null);
                 Contract.Ensures(Contract.Result<IDisposable>() != null);
 
-                IDisposable result = _tokenTimer.CreateSnapshotScopeGuard(message);
-
-                return result;
+                return _tokenTimer.CreateSnapshotScopeGuard(message);
             }
 
             public int GenerateNewSectionSliceId()
@@ -194,9 +188,7 @@ namespace BelreVo.Platform.Application.ICS.General
 
                 // Returns a fresh handle with an empty action so callers can always use the result
                 // in a using block.
-                IDisposable result = new DisposableHandle(() => {}); 
-
-                return result;
+                return new DisposableHandle(() => {});
             }
 
             public IDisposable CreateSnapshotScopeGuard(string message)
@@ -204,9 +196,7 @@ namespace BelreVo.Platform.Application.ICS.General
                 Contract.Requires(message != null);
                 Contract.Ensures(Contract.Result<IDisposable>() != null);
 
-                IDisposable result = new DisposableHandle(() => {}); 
-
-                return result;
+                return new DisposableHandle(() => {});
             }
 
             public int GenerateNewSectionSliceId()
