@@ -153,9 +153,7 @@ namespace BelreVo.TaskPane.FuelService
                     ServiceDataCache.Remove(serviceName, input);
                 }
             }
-            var result = ProcessServiceRequest(serviceName, input, progressCallbackAction);
-
-            return result;
+            return ProcessServiceRequest(serviceName, input, progressCallbackAction);
         }
 
 
