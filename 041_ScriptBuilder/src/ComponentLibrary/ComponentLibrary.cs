@@ -58,9 +58,7 @@ namespace ScriptBuilder.ComponentLibrary
 
         public System.Collections.Generic.ICollection<ComponentInfo> GetComponents()
         {
-            var compLib = new ScriptBuilder.ComponentLibrary.XmlParser.DomXmlParser().Parse(GetComponentLibraryXml());
-
-            return compLib;
+            return new ScriptBuilder.ComponentLibrary.XmlParser.DomXmlParser().Parse(GetComponentLibraryXml());
         }
     }
 }
