@@ -349,7 +349,7 @@ namespace BelreVo.TaskPane.Widgets
                 {
                     // Assumes each area's Contents is an object array whose first element is a
                     // string; an empty or null string skips the area.
-                    string fullOutput = (string)((object[])excelArea.Contents)[0];
+                    string fullOutput = (string)excelArea.Contents[0];
 
                     if (string.IsNullOrEmpty(fullOutput))
                     {
