@@ -51,8 +51,8 @@ namespace BelreVo.Platform.Application.ICS.General.TradingRecord
             {
                 // Each result is read as a list whose index 0 is the first trading date and index
                 // 1 the last; a shorter list throws.
-                var firstDate = NaConvert.Convert<string>(((IList<object>) fqlGroup.GetResult(mapping.Value))[0]);
-                var lastDate = NaConvert.Convert<string>(((IList<object>) fqlGroup.GetResult(mapping.Value))[1]);
+                var firstDate = NaConvert.Convert<string>(fqlGroup.GetResult(mapping.Value)[0]);
+                var lastDate = NaConvert.Convert<string>(fqlGroup.GetResult(mapping.Value)[1]);
 
                 tradingRecords.Add(mapping.Key, new TradingRecord(mapping.Key, firstDate, lastDate));
             }
