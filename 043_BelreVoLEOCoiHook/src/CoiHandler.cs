@@ -673,7 +673,7 @@ namespace BelreVo.LEO.CoiHook
 			}
 			else
 			{
-				if(((OfficeApplication)_excel).IsSingleDocumentInterface)
+				if(_excel.IsSingleDocumentInterface)
 				{
 					// In the single-document interface, files are processed in reverse order.
 					Array.Reverse(multipleDataFilesInDDResult);

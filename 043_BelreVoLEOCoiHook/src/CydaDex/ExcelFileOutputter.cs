@@ -235,7 +235,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
                     try
                     {
                         using (new Utilities.Office.Excel.ExcelDisableDisplayAlerts(_excel))
-                        using (new ConditionalExcelDisableEvents(((Utilities.Office.OfficeApplication)_excel).OfficeApp as Application, Settings.DisableExcelEventsOnWbCloseForFdsReport))
+                        using (new ConditionalExcelDisableEvents(_excel.OfficeApp as Application, Settings.DisableExcelEventsOnWbCloseForFdsReport))
                         {
                             // This line clears the clipboard
                             // Needed according to https://support.microsoft.com/en-us/kb/316889

@@ -376,7 +376,7 @@ namespace BelreVo.LEO.CoiHook.CydaDex
             {
                 // Drops "rowLabels" and every column before it. The body is only the columns after
                 // that column, through the last one.
-                return (object[,])table.Values.Slice(0, table.RowCount - 1, rowLabelsColumnIndex + 1, table.ColCount - 1);
+                return table.Values.Slice(0, table.RowCount - 1, rowLabelsColumnIndex + 1, table.ColCount - 1);
             }
 
             // Cloned because later transforms change cells in place, and the source Values must
