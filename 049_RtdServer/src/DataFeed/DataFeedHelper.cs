@@ -198,7 +198,7 @@ namespace RtdServer.DataFeed
                 _dataFeedInstance.disconnect(false);
                 _dataFeedInstance.OnControl -= OnControl;
                 _dataFeedInstance.OnMessage -= OnMessage;
-                ((IDisposable)_dataFeedInstance).Dispose();
+                _dataFeedInstance.Dispose();
                 _dfSubscriptionMap.Clear();
                 // Raises ConnectionStatusChanged one last time unless the status was already
                 // Inactive.
