@@ -6,9 +6,9 @@ namespace BelreVo.Platform.Application.ICS.General.Axis
     [AttributeUsage(AttributeTargets.Field, AllowMultiple = false, Inherited = false)]
     public sealed class IsSingleton : Attribute
     {
-        public IsSingleton(bool isSinglton)
+        public IsSingleton(bool isSingleton)
         {
-            Value = isSinglton;
+            Value = isSingleton;
         }
 
         public bool Value { get; }
