@@ -42,7 +42,7 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function QuickSendPPT(vFromPPT As Boolean, Optional vAutoKillBMs As Boolean = False, Optional vAskedReScaling As Boolean = False, Optional vRestoreFullScale As Boolean = False, Optional vOKToReplaceSel As Boolean = False) As Integer
-        Throw New NotImplementedException("QuickSendPPT: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("QuickSendPPT: no file holds the Word linking engine")
     End Function
 
     ''' <summary>
@@ -120,7 +120,7 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub ImportByName()
-        Throw New NotImplementedException("ImportByName: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("ImportByName: no file holds the Word linking engine")
     End Sub
 
     Public Overridable Sub ChangeTableProps(vTable As Word.Table, vStetRowsAtTop As Integer, vStetRowsAtBottom As Integer, vStetBlankRows As Boolean, vStetBlankCols As Boolean, Optional vOtherProps As Object = Nothing)
@@ -190,7 +190,7 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub ShapeFlip()
-        Throw New NotImplementedException("ShapeFlip: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("ShapeFlip: no file holds the Word linking engine")
     End Sub
 
     ''' <summary>
@@ -700,7 +700,7 @@ Partial Public Class iGlobalBase
     End Function
 
     Public Overridable Function BuildWordTableCalledFromPPT(Optional vArgs As Object = Nothing)
-        Throw New NotImplementedException("BuildWordTableCalledFromPPT: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("BuildWordTableCalledFromPPT: no file holds the Word linking engine")
     End Function
 
     Public Overridable Sub BuildWordTableCalledFromWord()
@@ -712,7 +712,7 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Sub QuickSendPPTFromWord()
-        Throw New NotImplementedException("QuickSendPPTFromWord: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("QuickSendPPTFromWord: no file holds the Word linking engine")
     End Sub
 
     ''' <summary>The selected pictures scaled up or down by a step (ScaleShape), as the scaling hot keys do.</summary>
@@ -725,7 +725,7 @@ Partial Public Class iGlobalBase
     End Sub
 
     Public Overridable Function QuickSendPPTFromPPT(Optional vArgs As Object = Nothing) As Integer
-        Throw New NotImplementedException("QuickSendPPTFromPPT: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("QuickSendPPTFromPPT: no file holds the Word linking engine")
     End Function
 
     ''' <summary>

@@ -37,7 +37,7 @@ Friend Module mWordDLL
     ''' Refreshes the linked items from their sources: the Word linking engine, which no file holds.
     ''' </summary>
     Private Sub UpdateLinkedShapesItems(vProgressMeter As BelreVo.Utilities.OfficeProgressMeter.ProgressMeter, vLinkObjects As iCollection, vAdjustRanges As Object, vFromXL As Boolean, ByRef rShowErrs As Boolean, ByRef rCancelled As Boolean, ByRef rRestoreFullScale As Boolean, ByRef rOKs As Integer, vSilent As Boolean)
-        Throw New NotImplementedException("UpdateLinkedShapesItems: the Word linking engine is not in the first commit")
+        Throw New NotImplementedException("UpdateLinkedShapesItems: no file holds the Word linking engine")
     End Sub
 
     ''' <summary>
