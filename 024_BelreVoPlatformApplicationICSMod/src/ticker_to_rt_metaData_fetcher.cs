@@ -176,7 +176,7 @@ namespace BelreVo.Platform.Application.ICS.Model
             foreach (var result in snapshotGroup.GetAllRequests())
             {
                 // A missing response or missing field is treated as NA.
-                var currencyResult = snapshotGroup.GetReponseByRequestOrDefault(result).GetResultOrDefault<string>("PRICE_CURRENCY").SingleOrDefault();
+                var currencyResult = snapshotGroup.GetResponseByRequestOrDefault(result).GetResultOrDefault<string>("PRICE_CURRENCY").SingleOrDefault();
                 string priceCurrency = currencyResult != null ? currencyResult.Value : NA.Val;
                 // Empty or NA currencies keep the NA default that the request already holds.
                 if (!string.IsNullOrEmpty(priceCurrency) && priceCurrency != NA.Val)

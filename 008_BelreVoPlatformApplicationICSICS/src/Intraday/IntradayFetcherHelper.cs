@@ -139,7 +139,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             }
 
             // Fetch and Handle the snapshot.
-            RTResult ssFetched = ieg.SnapshotGroup.GetReponseByRequestOrDefault(snapshotReq);
+            RTResult ssFetched = ieg.SnapshotGroup.GetResponseByRequestOrDefault(snapshotReq);
             // A missing or failed snapshot leaves its fields out of the response instead of
             // filling them with NA.
             if (ssFetched != null)
@@ -191,7 +191,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
             }
 
             // Fetch and Handle the snapshot.
-            RTResult ssFetched = ssGroup.GetReponseByRequestOrDefault(snapshotReq);
+            RTResult ssFetched = ssGroup.GetResponseByRequestOrDefault(snapshotReq);
             if (ssFetched != null)
             {
                 if (!ssFetched.Error)

@@ -64,7 +64,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.RealTime
         /// Returns a response if the response was found in the Dictionary, null otherwise
         /// </summary>
         /// <param name="request">The request</param>
-        public RTResult GetReponseByRequestOrDefault(RTSnapshotRequest request)
+        public RTResult GetResponseByRequestOrDefault(RTSnapshotRequest request)
         {
             // Returns null both for an unknown request and for one that was added but not yet
             // answered.

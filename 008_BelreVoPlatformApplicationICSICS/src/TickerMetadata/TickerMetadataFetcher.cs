@@ -132,7 +132,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.TickerMetadata
 
             foreach (var snapshotRequest in snapshotGroup.GetAllRequests())
             {
-                var response = snapshotGroup.GetReponseByRequestOrDefault(snapshotRequest);
+                var response = snapshotGroup.GetResponseByRequestOrDefault(snapshotRequest);
                 // Missing or empty values leave the placeholder currency in place.
                 var currencyResult = response.GetResultOrDefault<String>("PRICE_CURRENCY").SingleOrDefault();
                 var currencyIsoCode = currencyResult != null ? currencyResult.Value : NA.Val;

@@ -52,7 +52,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.FxRateConve
             {
                 return;
             }
-            var rateResponse = responses.GetReponseByRequestOrDefault(_prevCloseFxRateRequest);
+            var rateResponse = responses.GetResponseByRequestOrDefault(_prevCloseFxRateRequest);
             if ((rateResponse != null) && !rateResponse.Error && rateResponse.Any())
             {
                 var results = rateResponse.GetResultsOf("PREV_CLOSE");
