@@ -286,7 +286,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             // The time zone must be known because the start and end are converted from GMT into
             // it.
             Contract.Requires(request != null);
-            Contract.Requires(!request.TimeZone.Equals(TimeZoneWrapper.UnkownTimeZone));
+            Contract.Requires(!request.TimeZone.Equals(TimeZoneWrapper.UnknownTimeZone));
 
             TimeSalesServiceResponse fixedResponse;
             try

@@ -19,7 +19,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         private readonly object _cancelationTokenSourceLock = new object();
         private readonly TickerMetadataFetcher _tickerMetadataFetcher;
         private ExecutionSessionTasksAggregator _executionSessionTasksAggregator;
-        private TimeSalesExecuteAggregator _timeSalesExcuteAggregator;
+        private TimeSalesExecuteAggregator _timeSalesExecuteAggregator;
 
         private bool IsDisposed { get; set; }
 
@@ -158,14 +158,14 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             SetExecutionSessionTasksAggregator(null);
         }
 
-        public void SetTimeSalesExcuteAggregator(TimeSalesExecuteAggregator tsAggregator)
+        public void SetTimeSalesExecuteAggregator(TimeSalesExecuteAggregator tsAggregator)
         {
-            _timeSalesExcuteAggregator = tsAggregator;
+            _timeSalesExecuteAggregator = tsAggregator;
         }
 
         public void ClearTimeSalesLastRequest()
         {
-            SetTimeSalesExcuteAggregator(null);
+            SetTimeSalesExecuteAggregator(null);
         }
 
         private bool HasBeenCancelled => _cancellationToken.IsCancellationRequested;
@@ -208,7 +208,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 }
 
                 // Time-and-sales responses are recorded only when the run was not cancelled.
-                _timeSalesExcuteAggregator?.AddRequestsResponses(fqlRequests.IntradayGroup.ServiceRequestResponse);
+                _timeSalesExecuteAggregator?.AddRequestsResponses(fqlRequests.IntradayGroup.ServiceRequestResponse);
             }
         }
 
@@ -230,7 +230,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 {
                     // Runs after the intraday task finishes, whatever its outcome, because the
                     // continuation has no completion filter.
-                    _timeSalesExcuteAggregator?.AddRequestsResponses (requestGroup.IntradayGroup.ServiceRequestResponse);
+                    _timeSalesExecuteAggregator?.AddRequestsResponses (requestGroup.IntradayGroup.ServiceRequestResponse);
                 });
 
                 // The combined task is registered with the current session aggregator before it is

@@ -18,7 +18,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher {
 
         int GetRequestCountForIdentifier(string id);
 
-        event EventHandler<OneTimerTickCompletedEventArgs> OneTimerTickCompeleted;
+        event EventHandler<OneTimerTickCompletedEventArgs> OneTimerTickCompleted;
 
         void SetDefaultUpdateToFS(bool fs);
 

@@ -13,7 +13,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
     {
         #region IRTDataFetcher
 
-        public event EventHandler<OneTimerTickCompletedEventArgs> OneTimerTickCompeleted;
+        public event EventHandler<OneTimerTickCompletedEventArgs> OneTimerTickCompleted;
 
         public bool Is_Connected => true;
 
@@ -31,7 +31,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
 
         private void RaiseOneTimerTickCompleted()
         {
-            OneTimerTickCompeleted?.Invoke(this, new OneTimerTickCompletedEventArgs());
+            OneTimerTickCompleted?.Invoke(this, new OneTimerTickCompletedEventArgs());
         }
 
         public bool SetupConnection()

@@ -69,7 +69,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             }
         }
 
-        public event EventHandler<OneTimerTickCompletedEventArgs> OneTimerTickCompeleted;
+        public event EventHandler<OneTimerTickCompletedEventArgs> OneTimerTickCompleted;
 
         public RTDataFetcher(IFdfWrapper fdfWrapper, IFdsSnapshotService snapshotService, FidsInfoServiceWrapper fidsInfoService, bool upgradeToFsByDefault)
         {
@@ -562,7 +562,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         {
             // Copied to a local so a handler unsubscribing on another thread cannot null the field
             // between the check and the call.
-            var handler = OneTimerTickCompeleted;
+            var handler = OneTimerTickCompleted;
 
             if (handler != null)
             {

@@ -120,7 +120,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         public TimeSalesServiceResponse GetTimeSalesResponse(TimeSalesServiceRequest request)
         {
             Contract.Requires(request != null);
-            Contract.Requires(!request.TimeZone.Equals(TimeZoneWrapper.UnkownTimeZone));
+            Contract.Requires(!request.TimeZone.Equals(TimeZoneWrapper.UnknownTimeZone));
 
             // Parameters are built outside the try block, so a failure while building them reaches
             // the caller instead of becoming an empty response.

@@ -111,7 +111,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         public static TimeSalesDateTime ConvertFromGmtToTimeZone(TimeSalesDateTime dt, TimeZoneWrapper timezone)
         {
             Contract.Requires(timezone != null);
-            Contract.Requires(!timezone.Equals(TimeZoneWrapper.UnkownTimeZone));
+            Contract.Requires(!timezone.Equals(TimeZoneWrapper.UnknownTimeZone));
             Contract.Requires(dt != null);
 
             // Date-only and empty values skip time zone conversion, because shifting them could

@@ -68,7 +68,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             // The aggregator is registered with the fetcher right away and stays registered until
             // Dispose runs the clearing action.
             var aggregator = new TimeSalesExecuteAggregator(new DisposableHandle(dataFetcher.ClearTimeSalesLastRequest));
-            dataFetcher.SetTimeSalesExcuteAggregator(aggregator);
+            dataFetcher.SetTimeSalesExecuteAggregator(aggregator);
             return aggregator;
         }
 

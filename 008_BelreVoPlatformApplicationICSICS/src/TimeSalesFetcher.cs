@@ -72,7 +72,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                     // An unknown time zone has no GMT offset, and converting bar times later would
                     // throw. Such keys get a placeholder response instead of a service call, and
                     // that response is not recorded in ServiceRequestResponse.
-                    if (!originalReq.Key.TimeZone.Equals(TimeZoneWrapper.UnkownTimeZone)) 
+                    if (!originalReq.Key.TimeZone.Equals(TimeZoneWrapper.UnknownTimeZone)) 
                     {
                         serviceResponse = _timeSalesServerWrapper.GetTimeSalesResponse(serviceReq);
                         // Several keys can finish at once, which is why this uses a concurrent
@@ -413,7 +413,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 {
                     var zone = key.TimeZone;
                     // The unknown zone uses a zero offset, because GmtOffset would throw for it.
-                    var timezoneOffset = zone.Equals(TimeZoneWrapper.UnkownTimeZone) ? TimeSpan.FromMilliseconds(0) : zone.GmtOffset;
+                    var timezoneOffset = zone.Equals(TimeZoneWrapper.UnknownTimeZone) ? TimeSpan.FromMilliseconds(0) : zone.GmtOffset;
                     // A bar is off-hour only when the flag column exists and its value converts to
                     // the string "1".
                     var isOffHour = isOffHourIdx.HasValue && oneBar[isOffHourIdx.Value].Convert<string>() == "1";

@@ -14,7 +14,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         private readonly TimeSpan? _gmtOffset;
 
         /// <summary>
-        /// Throws for the unknown zone, so callers must compare against UnkownTimeZone first.
+        /// Throws for the unknown zone, so callers must compare against UnknownTimeZone first.
         /// </summary>
         public TimeSpan GmtOffset
         {
@@ -32,7 +32,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
         private TimeZoneWrapper()
         {
             // Json.NET builds through this constructor. Without a "TimeSpan" value the result
-            // equals UnkownTimeZone.
+            // equals UnknownTimeZone.
             _gmtOffset = null;
         }
 
@@ -41,7 +41,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             _gmtOffset = gmtOffset;
         }
 
-        public static TimeZoneWrapper UnkownTimeZone { get { return _unkownTimeZone; } }
+        public static TimeZoneWrapper UnknownTimeZone { get { return _unknownTimeZone; } }
 
         public override bool Equals(object obj)
         {
@@ -95,6 +95,6 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
             return _gmtOffset.HasValue ? _gmtOffset.Value.GetHashCode() : 0;
         }
 
-        private static readonly TimeZoneWrapper _unkownTimeZone = new TimeZoneWrapper();
+        private static readonly TimeZoneWrapper _unknownTimeZone = new TimeZoneWrapper();
     }
 }

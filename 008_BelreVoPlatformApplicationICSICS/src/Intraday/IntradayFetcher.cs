@@ -97,7 +97,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
 
             _queueAction = queueAction;
             _onRealTimeTickUpdateCompleted = onUpdateComplete;
-            _realTimeFetcher.OneTimerTickCompeleted += OnTickCompleted;
+            _realTimeFetcher.OneTimerTickCompleted += OnTickCompleted;
         }
 
         public static void PopulateRequestsWithNA(IntradayGroup intradayGroup)
@@ -595,7 +595,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday
                     CancelRealTimeSubscription(this, new IntradayCancellationEventArgs(ir));
                 }
                 
-                _realTimeFetcher.OneTimerTickCompeleted -= OnTickCompleted;
+                _realTimeFetcher.OneTimerTickCompleted -= OnTickCompleted;
 
                 _fxRateConverter.Dispose();
                 _cancellationTokenSource.Dispose();

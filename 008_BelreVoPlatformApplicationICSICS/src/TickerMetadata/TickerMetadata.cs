@@ -25,7 +25,7 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.TickerMetadata
             return new TickerMetadata(
                 ticker,
                 NA.Val,
-                TimeZoneWrapper.UnkownTimeZone);
+                TimeZoneWrapper.UnknownTimeZone);
         }
 
         /// <summary>

@@ -116,8 +116,8 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Intraday.RealTimeBin
                 return result;
             }
 
-            // 2017-06-05: Fix Exception "Range argument is empty" that occurs when 'TimeZoneWrapper.UnkownTimeZone' is passed
-            var gmtOffset = _timeZone.Equals(TimeZoneWrapper.UnkownTimeZone) ?
+            // 2017-06-05: Fix Exception "Range argument is empty" that occurs when 'TimeZoneWrapper.UnknownTimeZone' is passed
+            var gmtOffset = _timeZone.Equals(TimeZoneWrapper.UnknownTimeZone) ?
                            TimeSpan.FromMilliseconds(0) : _timeZone.GmtOffset;
             
             var beginLocal = Fetcher_Globals.ConvertFromUtc(begin, gmtOffset);
