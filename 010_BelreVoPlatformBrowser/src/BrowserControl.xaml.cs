@@ -251,7 +251,7 @@ namespace BelreVo.Platform.Browser
         {
             browserWindow.SetFocusOnIdentifierWidget();
             if (browserToolbar != null)
-                browserToolbar.SetFocusOnIdentiferWidget();
+                browserToolbar.SetFocusOnIdentifierWidget();
         }
 
         public void Action(string action, string payload)

@@ -55,7 +55,7 @@ namespace BelreVo.Platform.Browser.Toolbar
                 throw new ArgumentException("Unknown function support ID: " + id, e);
             }
         }
-        public void SetFocusOnIdentiferWidget()
+        public void SetFocusOnIdentifierWidget()
         {
             try
             {
