@@ -30,7 +30,7 @@ namespace BelreVo.Platform.Browser
         /// Builds the script-side object from this instance's public properties, so a new property
         /// also appears on the page.
         /// </summary>
-        public object ToJavaScriptOjbect()
+        public object ToJavaScriptObject()
         {
             return JavaScriptObjectBuilder.FromObject(this);
         }

@@ -57,7 +57,7 @@ namespace BelreVo.Platform.Browser
                 {
                     return;
                 }
-                var jsNavState = navState.ToJavaScriptOjbect();
+                var jsNavState = navState.ToJavaScriptObject();
                 var jsArguments = new object[] { jsNavState };
                 // Fire-and-forget; the page's return value is not awaited.
                 jsEventHandler.AsyncExecute(jsArguments);
