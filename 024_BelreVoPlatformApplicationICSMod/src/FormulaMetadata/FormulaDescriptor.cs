@@ -50,7 +50,7 @@ namespace BelreVo.Platform.Application.ICS.Model.FormulaMetadata
         /// </summary>
         /// <param name="sp">a serialization proxy, MUST NOT BE NULL</param>
         /// <returns>A FormulaDescriptor</returns>
-        public static FormulaDescriptor CreateFormulaDescriptorFromSerialationProxy(FormulaDescriptorSerializationProxy sp)
+        public static FormulaDescriptor CreateFormulaDescriptorFromSerializationProxy(FormulaDescriptorSerializationProxy sp)
         {
             // The proxy's transformations are wrapped in a new SeriesTransformationsList; the FQL
             // string is passed through unchanged.
@@ -81,7 +81,7 @@ namespace BelreVo.Platform.Application.ICS.Model.FormulaMetadata
         {
             Contract.Requires(jToken != null);
             return
-                CreateFormulaDescriptorFromSerialationProxy(jToken.ToObject<FormulaDescriptorSerializationProxy>());
+                CreateFormulaDescriptorFromSerializationProxy(jToken.ToObject<FormulaDescriptorSerializationProxy>());
         }
 
         /// <summary>

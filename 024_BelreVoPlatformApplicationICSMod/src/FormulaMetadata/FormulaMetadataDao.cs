@@ -73,7 +73,7 @@ namespace BelreVo.Platform.Application.ICS.Model.FormulaMetadata
                         .ToObject<FormulasMetadataResponseProtocolSerializationProxy>()
                         .Formulas
                         .ToDictionary(
-                            formulaMetadataResposeItem => FormulaDescriptor.CreateFormulaDescriptorFromSerialationProxy(
+                            formulaMetadataResposeItem => FormulaDescriptor.CreateFormulaDescriptorFromSerializationProxy(
                                 formulaMetadataResposeItem.FormulaDescriptor),
                                 formulaMetadataResposeItem =>
                                     new FormulaMetadata(
