@@ -71,7 +71,7 @@ namespace BelreVo.TaskPane.Lib
 
 		protected override bool LogInnerExceptions { get { return true; } }
 		protected override bool LogRepeatedErrors { get { return false; } }
-		protected override string ExceptionDelimeter { get { return "\n"; } }
+		protected override string ExceptionDelimiter { get { return "\n"; } }
 		protected override string SourceFilename { get { return "Sidebar"; } }
 		protected override string ErrorEventName { get { return "DMError"; } }
 		protected override string FailsafeLog { get { return "SidebarFailsafeLog.log"; } }

@@ -136,7 +136,7 @@ namespace BelreVo.TaskPane.FuelService
         public FuelServiceLoggerImpl() { }
         protected override bool LogInnerExceptions { get { return true; } }
         protected override bool LogRepeatedErrors { get { return false; } }
-        protected override string ExceptionDelimeter { get { return "\n"; } }
+        protected override string ExceptionDelimiter { get { return "\n"; } }
         protected override string SourceFilename { get { return "FuelService"; } }
         protected override string ErrorEventName { get { return "DMError"; } }
         protected override string FailsafeLog { get { return "FuelServiceFailsafeLog.log"; } }

@@ -119,7 +119,7 @@ namespace BelreVo.Utilities.Office
             get { return false; }
         }
 
-        protected override string ExceptionDelimeter
+        protected override string ExceptionDelimiter
         {
             get { return "\n"; }
         }

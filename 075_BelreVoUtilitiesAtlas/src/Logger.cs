@@ -82,7 +82,7 @@ namespace BelreVo.Utilities.Atlas
 			get { return Constants.DefaultTimingEventName; }
 		}
 
-		protected virtual string ExceptionDelimeter
+		protected virtual string ExceptionDelimiter
 		{
 			get { return Constants.DefaultExceptionDelimeter; }
 		}
@@ -470,7 +470,7 @@ namespace BelreVo.Utilities.Atlas
 				{
 					exceptionMessage.Append(".");
 				}
-				exceptionMessage.Append(ExceptionDelimeter);
+				exceptionMessage.Append(ExceptionDelimiter);
 			}
 			exceptionMessage.Append(exceptionString);
 

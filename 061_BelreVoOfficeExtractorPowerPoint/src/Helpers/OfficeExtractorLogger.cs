@@ -119,7 +119,7 @@ internal class OfficeExtractorLoggerImpl : Logger
 
     protected override bool LogRepeatedErrors => false;
 
-    protected override string ExceptionDelimeter => "\n";
+    protected override string ExceptionDelimiter => "\n";
 
     protected override string SourceFilename => "OfficeExtractor";
 
