@@ -880,24 +880,22 @@ block_err:
         If Not ActiveDMHTMLPage Is Nothing AndAlso ActiveDMHTMLPage.PrevHighlightedDMTR Is Nothing Then
             Dim lNextTable As IHTMLTable
             Dim tempSearchKeyWordObj As cSearch = cUserSettings.ActiveTableSearch
-            If Not ActiveDMHTMLPage Is Nothing Then
-                If Not ActiveDMHTMLPage.HighlightedDMTR Is Nothing Then
-                    If Not ActiveDMHTMLPage.HighlightedDMTR.TableElement() Is Nothing Then
-                        lNextTable = NextTable(ActiveDMHTMLPage.HighlightedDMTR.TableElement(), Not vSearchKeyWords,
-                                           Me, tempSearchKeyWordObj)
-                        If Not lNextTable Is Nothing Then
-                            Call ActiveDMHTMLPage.HighlightDMTR2(ActiveDMHTMLPage.NextHighlightedDMTRTable, dmSrollIntoViewOption.dmScrollAlways, True)
-                            ActiveDMHTMLPage.RevertTableSearchObj = tempSearchKeyWordObj
-                            Call ActiveDMHTMLPage.UpdateCurrentHighlightedDMTRTable()
-                            ActiveDMHTMLPage.LastTable = lNextTable
-                            CanNavigateNext = True
-                            CanNavigatePrev = True
-                            ' The raw value 1 is also the value SendXlinkSource treats as table
-                            ' mode.
-                            NavigationMode = 1
+            If Not ActiveDMHTMLPage.HighlightedDMTR Is Nothing Then
+                If Not ActiveDMHTMLPage.HighlightedDMTR.TableElement() Is Nothing Then
+                    lNextTable = NextTable(ActiveDMHTMLPage.HighlightedDMTR.TableElement(), Not vSearchKeyWords,
+                                       Me, tempSearchKeyWordObj)
+                    If Not lNextTable Is Nothing Then
+                        Call ActiveDMHTMLPage.HighlightDMTR2(ActiveDMHTMLPage.NextHighlightedDMTRTable, dmSrollIntoViewOption.dmScrollAlways, True)
+                        ActiveDMHTMLPage.RevertTableSearchObj = tempSearchKeyWordObj
+                        Call ActiveDMHTMLPage.UpdateCurrentHighlightedDMTRTable()
+                        ActiveDMHTMLPage.LastTable = lNextTable
+                        CanNavigateNext = True
+                        CanNavigatePrev = True
+                        ' The raw value 1 is also the value SendXlinkSource treats as table
+                        ' mode.
+                        NavigationMode = 1
 
-                            GoTo block_exit
-                        End If
+                        GoTo block_exit
                     End If
                 End If
             End If
@@ -1586,8 +1584,6 @@ block_err:
 
         If lBHOTtmpDMPage.DMFrames.Count <> TopDMHTMLPage.DMFrames.Count Then Return True
         For lIdx = 1 To TopDMHTMLPage.DMFrames.Count
-            lBHOFrmHDoc = Nothing
-            lTtmpFrmHDoc = Nothing
             lBHOFrmHDoc = TopDMHTMLPage.DMFrames.Item(lIdx).HTMLDoc
             lTtmpFrmHDoc = lBHOTtmpDMPage.DMFrames.Item(lIdx).HTMLDoc
             If lBHOFrmHDoc Is Nothing Or lTtmpFrmHDoc Is Nothing Then Return True
