@@ -53,13 +53,12 @@ Public Class ExamplesWorkbook
             ' One opened here is refreshed as well.
             If HostApp.Workbooks.HasWorkbookWithName(fileName) Then
                 _workbook = HostApp.Workbooks(fileName)
-                UpdateHotKeyInfo()
             Else
                 ' Opened read-only without updating links, ignoring the read-only recommendation,
                 ' without notify, and not added to the recent files list.
                 _workbook = HostApp.Workbooks.Open(fullPath, False, True, , , , True, , , , False, , False)
-                UpdateHotKeyInfo()
             End If
+            UpdateHotKeyInfo()
         Catch ex As Exception
             Logger.LogError("Could not create examples workbook: ", ex)
             Throw
