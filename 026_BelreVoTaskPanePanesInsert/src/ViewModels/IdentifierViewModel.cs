@@ -403,19 +403,11 @@ namespace BelreVo.TaskPane.Panes.Insert.ViewModels
                     var bw = new ContextCheckingBackgroundWorker();
                     bw.DoWork += (o, e) =>
                     {
-                        try
-                        {
-                            // The lookup reads the field _id when the worker runs, so a later ID
-                            // change can make this request use the newer value.
-                            e.Result = ServiceManager.GetCompanyInfo(new CompanyInfoServiceArgs(_id));
-                        }
-                        catch (Exception ex)
-                        {
-                            // Exceptions are logged here and rethrown, so the completion handler
-                            // receives them in e.Error and marks the identifier invalid.
-                            Error(ex);
-                            throw;
-                        }
+                        // The lookup reads the field _id when the worker runs, so a later ID
+                        // change can make this request use the newer value. An exception reaches
+                        // the completion handler in e.Error, which logs it and marks the
+                        // identifier invalid.
+                        e.Result = ServiceManager.GetCompanyInfo(new CompanyInfoServiceArgs(_id));
                     };
                     bw.RunWorkerCompleted += (o, e) =>
                     {
