@@ -396,28 +396,26 @@ failed:
             vFullName = vPath + "\" + iGUID.Gen()
         End If
 
-        If Not String.IsNullOrEmpty(vFullName) Then
-            Dim obj As FileStream
-            Try
-                ' OpenOrCreate creates the file when it is absent. A named file remains afterward;
-                ' a generated test file is removed.
-                obj = New FileStream(vFullName, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+        Dim obj As FileStream
+        Try
+            ' OpenOrCreate creates the file when it is absent. A named file remains afterward;
+            ' a generated test file is removed.
+            obj = New FileStream(vFullName, FileMode.OpenOrCreate, FileAccess.ReadWrite)
 
-                If obj IsNot Nothing Then
-                    obj.Dispose()
-                    If String.IsNullOrEmpty(vFileName) Then TryKill(vFullName)
-                    CanWriteFile = True
-                    Exit Function
-                Else
-                    CanWriteFile = False
-                    Exit Function
-
-                End If
-            Catch ex As Exception
+            If obj IsNot Nothing Then
+                obj.Dispose()
+                If String.IsNullOrEmpty(vFileName) Then TryKill(vFullName)
+                CanWriteFile = True
+                Exit Function
+            Else
                 CanWriteFile = False
                 Exit Function
-            End Try
-        End If
+
+            End If
+        Catch ex As Exception
+            CanWriteFile = False
+            Exit Function
+        End Try
 
     End Function
 
