@@ -115,18 +115,18 @@ ProcError:
     End Sub
 
     Protected Overridable Sub StoreXMLValues()
-        oXML.Attr(gcXMLAppType, AppType)
-        oXML.Attr(gcXMLFileUID, If(LocateResultFileLevel = iEnum.dmFileLevelConflictType.ctChangeToOpenFile, FileUIDOfOpenConflictFile, FileUID))
-        oXML.Attr(gcXMLFileName, FileName)
         ' When the file was replaced by an open file, the conflict path and UID overwrite this
-        ' object's own fields. The replacement therefore stays in memory as well as in the written
-        ' paths.
+        ' object's own fields before any is written. The replacement therefore stays in memory as
+        ' well as in the written UID and paths.
         If LocateResultFileLevel = iEnum.dmFileLevelConflictType.ctChangeToOpenFile Then
             PathLocal = PathOfOpenConflictFile
             PathNet = PathOfOpenConflictFile
             PathActive = PathOfOpenConflictFile
             FileUID = FileUIDOfOpenConflictFile
         End If
+        oXML.Attr(gcXMLAppType, AppType)
+        oXML.Attr(gcXMLFileUID, FileUID)
+        oXML.Attr(gcXMLFileName, FileName)
         oXML.Attr(gcXMLPathLocal, PathLocal)
         oXML.Attr(gcXMLPathNet, PathNet)
         oXML.Attr(gcXMLPathActive, PathActive)
