@@ -44,8 +44,7 @@ Partial Public Class fTagName
    Private Sub QAwndTagName_GotFocus()
 
       ' Setup runs only while HndlEvents is True; Form_Initialize sets it to True.
-      If Not HndlEvents Then
-      Else
+      If HndlEvents Then
 
          gEditing = True
 
