@@ -1541,27 +1541,27 @@ namespace ScriptBuilder
 
             // Filtering works on clones, so removing nodes never changes the unfiltered tree.
             List<AdditionalDisplaysTree> tree = _unfilteredDisplays.Select(twig => (AdditionalDisplaysTree)twig.Clone()).ToList();
-            string pattern = _additionalDisplaysFilter;
+            Regex filter;
             try
             {
-                new Regex(pattern, RegexOptions.IgnoreCase);
+                filter = new Regex(_additionalDisplaysFilter, RegexOptions.IgnoreCase);
             }
             catch (ArgumentException)
             {
-                pattern = Regex.Escape(pattern);
+                filter = new Regex(Regex.Escape(_additionalDisplaysFilter), RegexOptions.IgnoreCase);
             }
-            FilterHelper(tree, null, pattern, tree);
+            FilterHelper(tree, null, filter, tree);
             _additionalDisplays = tree;
         }
 
-        private void FilterHelper(List<AdditionalDisplaysTree> tree, AdditionalDisplaysTree current, string text, List<AdditionalDisplaysTree> top)
+        private void FilterHelper(List<AdditionalDisplaysTree> tree, AdditionalDisplaysTree current, Regex filter, List<AdditionalDisplaysTree> top)
         {
             // Iterates backwards so that removals do not shift the indexes still to be visited.
             for (int i = tree.Count - 1; i >= 0; i--)
             {
                 if (tree[i].Children != null)
                 {
-                    FilterHelper(tree[i].Children, tree[i], text, top);
+                    FilterHelper(tree[i].Children, tree[i], filter, top);
                     // Branches left with no matching leaves are removed. Branches that keep any
                     // are expanded.
                     if (tree[i].Children.Count == 0)
@@ -1587,7 +1587,7 @@ namespace ScriptBuilder
                 else
                 {
                     // The filter text is used as a regex pattern, case-insensitive.
-                    if (!Regex.IsMatch(tree[i].Label, text, RegexOptions.IgnoreCase))
+                    if (!filter.IsMatch(tree[i].Label))
                     {
                         if (current != null)
                         {
