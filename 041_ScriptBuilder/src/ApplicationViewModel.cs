@@ -970,11 +970,14 @@ namespace ScriptBuilder
             Component component = _model.CreateComponent(componentString, null);
             // The error is reported when a handler is set, and nothing is added or recorded for a
             // null component.
-            if (component == null && ShowError != null)
+            if (component == null)
             {
-                ShowError("Error adding component to Script.", "");
+                if (ShowError != null)
+                {
+                    ShowError("Error adding component to Script.", "");
+                }
+                return;
             }
-            if (component == null) { return; }
             Action redo = Curryer.Curry(_model.AddComponent, component);
             Action undo = Curryer.Curry(_model.RemoveComponent, component);
             this.OnCommandExecuted(new ScriptBuilderCommandExecutedEventArgs()
