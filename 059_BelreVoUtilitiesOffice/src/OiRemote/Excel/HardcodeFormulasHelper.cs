@@ -69,7 +69,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
 
                         // Error values are replaced by their displayed text, so the error stays
                         // visible as a plain string instead of a live error.
-                        target.Value2 = ReplaceErrorsWithText(target, target.Value2);
+                        target.Value2 = ReplaceErrorsWithText(target);
                     }
                     else
                     {
@@ -84,15 +84,15 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                         if (target is null)
                         {
                             // Default case
-                            cell.Value2 = ReplaceErrorsWithText(cell, cell.Value2);
+                            cell.Value2 = ReplaceErrorsWithText(cell);
                             return;
                         }
 
                         // Writing a constant into the anchor removes its formula and clears the
                         // spilled cells, so the spilled values are read first and written back
                         // afterwards to keep them as fixed values.
-                        object spillValuesHolder = ReplaceErrorsWithText(target, target.Value2);
-                        cell.Value2 = ReplaceErrorsWithText(cell, cell.Value2);
+                        object spillValuesHolder = ReplaceErrorsWithText(target);
+                        cell.Value2 = ReplaceErrorsWithText(cell);
 
                         // This restores the spilled values captured before the anchor was
                         // overwritten, including the anchor's own position, with error values
@@ -103,8 +103,9 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
             }
         }
 
-        private static object ReplaceErrorsWithText(Range range, object values)
+        private static object ReplaceErrorsWithText(Range range)
         {
+            object values = range.Value2;
             if (values is object[,] array)
             {
                 int rowBase = array.GetLowerBound(0);
