@@ -68,8 +68,6 @@ Partial Public Class iGlobal
                 End If
                 If vGetSrcWkbMD.LocateResult = mDOM.oDMVBLib.iConst2(False).dmLocateOKButOldVers Then
                     vMS.LocateResult = vGetSrcWkbMD.LocateResult
-                ElseIf vTestShape Is vShape Then
-                    vMS.LocateResult = mDOM.oDMVBLib.iConst2(False).dmLocateOK
                 End If
                 ' A read-only workbook with unsaved changes overrides any earlier locate result.
                 If mDOM.oDMXLLib.iWorkbook(False).FileIsReadOnly(objxlWorkbook) And Not objxlWorkbook.Saved Then
