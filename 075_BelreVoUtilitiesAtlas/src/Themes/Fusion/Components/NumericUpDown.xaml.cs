@@ -358,17 +358,10 @@ namespace BelreVo.Utilities.Atlas.Themes.Fusion.Components
                 return;
             }
 
-            if (!double.TryParse(combinedText, out _))
-            {
-                // Block input if it's not parsable as a double and not a partial input.
-                e.Handled = true;
-
-                return;
-            }
-
-            // The range is not checked per keystroke, because intermediate text such as the first
-            // digit of an in-range value may lie outside it. CommitOrRevertValue checks the range.
-            e.Handled = false;
+            // Block input if it's not parsable as a double and not a partial input. The range is not
+            // checked per keystroke, because intermediate text such as the first digit of an
+            // in-range value may lie outside it. CommitOrRevertValue checks the range.
+            e.Handled = !double.TryParse(combinedText, out _);
         }
 
         private void NumberInputTextBox_Pasting(object sender, DataObjectPastingEventArgs e)
