@@ -260,20 +260,6 @@ namespace BelreVo.LEO.CoiHook.Tests
         }
 
         [Fact]
-        public void AnActionQueuedWhileDelayedActionsRunRunsNextTime()
-        {
-            var delayed = new DelayedAction();
-            var runs = 0;
-            delayed.QueueAction(() => { runs++; delayed.QueueAction(() => runs += 10); });
-            delayed.QueueAction(() => runs++);
-
-            delayed.ExecuteActions();
-            Assert.Equal(2, runs);
-            delayed.ExecuteActions();
-            Assert.Equal(12, runs);
-        }
-
-        [Fact]
         public void OfficeHostsExcelShowsLeosRibbonAndPassesItsCommandsToLeo()
         {
             var output = new StringWriter();
@@ -300,6 +286,24 @@ namespace BelreVo.LEO.CoiHook.Tests
             Assert.Equal(105.18, (object)first.Range["A1"].Value2);
             Assert.Equal(43.56, (object)first.Range["C3"].Value2);
             Assert.Equal(104.36, (object)second.Range["B2"].Value2);
+        }
+    }
+
+    /// <summary>LEO's queue of actions put off until its next run: a plain list, needing no Excel.</summary>
+    public class DelayedActionTests
+    {
+        [Fact]
+        public void AnActionQueuedWhileDelayedActionsRunRunsNextTime()
+        {
+            var delayed = new DelayedAction();
+            var runs = 0;
+            delayed.QueueAction(() => { runs++; delayed.QueueAction(() => runs += 10); });
+            delayed.QueueAction(() => runs++);
+
+            delayed.ExecuteActions();
+            Assert.Equal(2, runs);
+            delayed.ExecuteActions();
+            Assert.Equal(12, runs);
         }
     }
 }

@@ -56,12 +56,14 @@ Public Class TemplateManagerTests
         End Try
     End Sub
 
+End Class
+
+''' <summary>A template file's own download rule: it reads only its constructor's arguments, needing no PowerPoint.</summary>
+Public Class TemplateMetadataFileTests
     <Fact>
     Public Sub ALocalTemplateFileWhoseWriteTimeCannotBeReadIsDownloadedFromTheServer()
         Dim file As New TemplateMetadataFile("C:\Templates\MetaData\Themes.xml", Nothing, True)
 
         Assert.True(file.ShouldDownloadFromServer(New Date(2026, 12, 1, 10, 5, 0)))
     End Sub
-
-
 End Class
