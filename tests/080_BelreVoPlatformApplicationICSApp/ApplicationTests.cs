@@ -37,6 +37,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
             Assert.Equal(string.Empty, new PositiveIntegerMask().Mask("14"));
             Assert.Equal("Value is not an integer", new PositiveIntegerMask().Mask("1.5"));
             Assert.Equal("Value must be an integer greater than 0", new PositiveIntegerMask().Mask("-2"));
+            Assert.Equal("Value must be an integer greater than 0", new PositiveIntegerMask().Mask("0"));
             Assert.Equal(string.Empty, new PositiveDoubleMask().Mask("1.5"));
             Assert.Equal("Value is not a floating point number", new PositiveDoubleMask().Mask("abc"));
             Assert.Equal("Value must be positive", new PositiveDoubleMask().Mask("-0.5"));
@@ -56,12 +57,6 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
 
             period = "20";
             Assert.Equal(string.Empty, validator.Error);
-        }
-
-        [Fact]
-        public void ZeroIsRefusedByThePositiveIntegerField()
-        {
-            Assert.Equal("Value must be an integer greater than 0", new PositiveIntegerMask().Mask("0"));
         }
     }
 
