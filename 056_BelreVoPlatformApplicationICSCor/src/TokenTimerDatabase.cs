@@ -315,14 +315,8 @@ namespace BelreVo.Platform.Application.ICS.Core
         /// <param name="tag">thread tag</param>
         public void AddAndTagThread(Thread thread, ThreadTag tag)
         {
-            // AddThread runs here under the lock. TagThread adds the thread again under the
-            // lock, so the result does not depend on this call.
-            lock (this._lockObject)
-            {
-                this.AddThread(thread);
-
-                this.TagThread(thread, tag);
-            }
+            // TagThread adds the thread when it is missing and tags it, under the lock.
+            this.TagThread(thread, tag);
         }
 
         public bool TrySetGuid(Guid guid)
