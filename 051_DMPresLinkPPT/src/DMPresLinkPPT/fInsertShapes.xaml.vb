@@ -483,7 +483,7 @@ Partial Public Class fInsertShapes
         Dim preSortedImageBoxIndex = 0
         ' This fills from the sixteen shapes of the active page. Slots fill in
         ' order and stop at the first missing shape.
-        Dim pageOffset = Math.Max(gActivePage - 1, 0) * 16
+        Dim pageOffset = Math.Max(gActivePage - 1, 0) * ShapesPerPage
         For originalActiveShapesIndex = 0 To 15
             If TryGetGraphicsInfoAndImageCaptionByIndex(pageOffset + originalActiveShapesIndex, graphicsInfo, imageCaption) Then
                 ReplaceImageInGrid(preSortedImageBoxIndex, graphicsInfo, imageCaption)
