@@ -153,8 +153,6 @@ namespace BelreVo.Platform.Application.ICS.Application.MessageManagers
                 {
                     vm.CancelEdit();
                 }
-                // Not reached if anything above throws; the caller clears the flag in that case.
-                _dialogAlreadyLaunched = false;
             }
         }
 
