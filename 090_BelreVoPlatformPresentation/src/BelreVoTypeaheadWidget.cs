@@ -124,16 +124,12 @@ namespace BelreVo.Platform.Presentation
                 // for non-dataset items.
                 Search.IsEnabled = false;
 
-                // Take the active item and update the editable text part to use it
-                if (!(newActiveItem is TypeaheadDataSetItem))
+                // Take the active item and update the editable text part to use it. Non-dataset
+                // items, such as UnknownTypeaheadItem, leave the text as typed; the finally still
+                // runs, and the event is still raised below.
+                if (newActiveItem is TypeaheadDataSetItem)
                 {
-                    // Non-dataset items, such as UnknownTypeaheadItem, leave the text as typed.
-                    // The finally still runs, and the event is still raised below.
-                }
-                else
-                {
-                    if (newActiveItem != null
-                        && ItemStringFormatConverter != null)
+                    if (ItemStringFormatConverter != null)
                     {
                         var content = ItemStringFormatConverter.Convert(newActiveItem, null, null, CultureInfo.CurrentCulture) as string;
                         if (content != null)
