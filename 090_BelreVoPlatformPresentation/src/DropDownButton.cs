@@ -455,12 +455,12 @@ namespace BelreVo.Platform.Presentation
 
             // A null focused element also counts, so focus leaving to nowhere still closes the
             // drop-down.
-            bool newFocusInPopup = newFocus == null ||
+            bool newFocusOutside = newFocus == null ||
                 (newFocus != null && !IsDescendant(this, newFocus as DependencyObject));
 
 
             if ((IsOpen && !IsKeyboardFocusWithin) &&
-                newFocusInPopup)
+                newFocusOutside)
             {
                 Close();
             }
