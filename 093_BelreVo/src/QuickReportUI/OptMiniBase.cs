@@ -150,8 +150,6 @@ namespace QuickReportUI
                     switch (e.PropertyName)
                     {
                         case "source":
-                            NotifyPropertyChanged("basedOnIsEnabled");
-                            break;
                         case "type":
                             NotifyPropertyChanged("basedOnIsEnabled");
                             break;
