@@ -133,11 +133,7 @@ Partial Public Class fEditSource : Inherits HorizontalResizableOnlyCompatibleWin
             ' The previous directory is only offered when the last browse also used the local
             ' drive; otherwise the picker opens at C:\.
             If _viewModel.PreviousBrowseOption = BrowseOption.LocalDrive Then
-                If mDOM.oDMVBLib.iFile.NoAccessRights(directoryPath, "", noAccessRights) Then
-                    directoryPath = ""
-                End If
-
-                If noAccessRights Then
+                If mDOM.oDMVBLib.iFile.NoAccessRights(directoryPath, "", noAccessRights) OrElse noAccessRights Then
                     directoryPath = ""
                 End If
                 PromptForNewSourceFileFullPath = iFile.UseUNCs(iFile.GetOpenFileFullName("", directoryPath, browseFilters.filter, browseFilters.filterNoBackSlash, "Contoso -- Choose File", True))
