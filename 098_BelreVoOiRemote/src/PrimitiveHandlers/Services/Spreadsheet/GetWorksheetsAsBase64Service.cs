@@ -59,19 +59,10 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Spreadsheet
                     // in copy.Sheets, delete all sheets that we don't want
                     foreach (dynamic s in copy.Sheets.Cast<object>().Where(s => !options.SheetNames.Contains((string)((dynamic)s).Name)).ToList())
                     {
-                        // Hidden sheets are made visible before deletion.
-                        // Chart and other non-worksheet sheets are handled through late binding.
-                        var ws = (object)s as Worksheet;
-                        if (ws == null)
+                        // Hidden sheets, worksheets or not, are made visible before deletion.
+                        if (IsSheetVisible(s) != XlSheetVisibility.xlSheetVisible)
                         {
-                            if ((XlSheetVisibility)s.Visible != XlSheetVisibility.xlSheetVisible)
-                            {
-                                s.Visible = XlSheetVisibility.xlSheetVisible;
-                            }
-                        }
-                        else if (IsSheetVisible(ws) != XlSheetVisibility.xlSheetVisible)
-                        {
-                            SetSheetVisible(ws);
+                            SetSheetVisible(s);
                         }
                         DeleteSheet(s);
                     }
@@ -157,18 +148,18 @@ namespace BelreVo.OiRemote.PrimitiveHandlers.Services.Spreadsheet
         /// <summary>
         /// Get the visibility of a sheet
         /// </summary>
-        /// <param name="sheet"> The worksheet to be checked</param>
-        protected virtual XlSheetVisibility IsSheetVisible(Worksheet sheet)
+        /// <param name="sheet"> The sheet to be checked; a chart or other non-worksheet sheet through late binding</param>
+        protected virtual XlSheetVisibility IsSheetVisible(object sheet)
         {
-            return sheet.Visible;
+            return sheet is Worksheet worksheet ? worksheet.Visible : (XlSheetVisibility)((dynamic)sheet).Visible;
         }
         /// <summary>
         /// Set a sheet to be visible
         /// </summary>
-        /// <param name="sheet"> The worksheet to have its visibility set</param>
-        protected virtual void SetSheetVisible(Worksheet sheet)
+        /// <param name="sheet"> The sheet to have its visibility set; a chart or other non-worksheet sheet through late binding</param>
+        protected virtual void SetSheetVisible(object sheet)
         {
-            sheet.Visible = XlSheetVisibility.xlSheetVisible;
+            if (sheet is Worksheet worksheet) worksheet.Visible = XlSheetVisibility.xlSheetVisible; else ((dynamic)sheet).Visible = XlSheetVisibility.xlSheetVisible;
         }
         /// <summary>
         /// Get the string that will serve as the file extension
