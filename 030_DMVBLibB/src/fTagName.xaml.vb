@@ -49,11 +49,12 @@ Partial Public Class fTagName
          gEditing = True
 
          ' With no ActiveTag the form is in create mode: gEditing stays False and the name box
-         ' binds to nothing.
+         ' binds to a new tag, which OK names and the caller adds.
          If ActiveTag Is Nothing Then
 
             gEditing = False
             Me.Title = "New Tag"
+            ActiveTag = New iStdTag
             Me.DataContext = ActiveTag
 
          Else
