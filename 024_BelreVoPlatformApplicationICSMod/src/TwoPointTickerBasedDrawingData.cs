@@ -41,6 +41,8 @@ namespace BelreVo.Platform.Application.ICS.Model {
         /// </summary>
         /// <param name="twoPointTickerBasedDrawingData">The TwoPointTickerBasedDrawingData.</param>
         public TwoPointTickerBasedDrawingData(TwoPointTickerBasedDrawingData twoPointTickerBasedDrawingData) : base(twoPointTickerBasedDrawingData) {
+            // The date type is copied first, so the dates below are stored with the source's type.
+            _dateDataType = twoPointTickerBasedDrawingData._dateDataType;
             // The date is copied before the value; each setter rebuilds the point from the other
             // half already stored, so both halves survive the copy.
             UtcFirstDateTime = twoPointTickerBasedDrawingData.UtcFirstDateTime;
@@ -51,10 +53,6 @@ namespace BelreVo.Platform.Application.ICS.Model {
             // NOTE: The version number should always be reset to the latest version number of the implementing class,
             // we have no need to preserve anything from previous versions.
             _versionNumbers.Add(VersionKey, VersionNum);
-
-            // Copied last, so the dates above are stored with this instance's default date type,
-            // not the source's, and only later lookups use the copied type.
-            _dateDataType = twoPointTickerBasedDrawingData._dateDataType;
         }
 
         /// <summary>

@@ -138,5 +138,22 @@ namespace BelreVo.Platform.Application.ICS.Model.Tests
             Assert.Equal(local, back);
             Assert.Equal(DateTimeKind.Utc, back.Kind);
         }
+
+        [Fact]
+        public void CopiedTrendlinePointsKeepTheDateTimeType()
+        {
+            var original = new TrendlineData();
+            original.SetDateDataType(DataType.DateTime);
+            original.UtcFirstDateTime = new DateTime(2023, 6, 30, 14, 30, 0, DateTimeKind.Utc);
+            original.UtcSecondDateTime = new DateTime(2023, 6, 30, 16, 0, 0, DateTimeKind.Utc);
+
+            var copy = new TrendlineData(original);
+
+            // Both points are saved with the date type the copy reports, not the default Date.
+            var points = copy.GetConfigurationOptions().Select(option => option.Value).OfType<DataPointWithDataTypes>().ToList();
+            Assert.Equal(2, points.Count);
+            Assert.All(points, point => Assert.Equal(DataType.DateTime, point.X.Type));
+            Assert.Equal(DataType.DateTime, copy.GetDateDataType());
+        }
     }
 }
