@@ -76,10 +76,9 @@ namespace BelreVo.Platform.Application.ICS.Model.ChartBasicObjects.Data
 
 			DataPoint result = null;
 
-			int i = 0;
-			// The counter only advances on points where both x and y are valid. Index 0 therefore
-			// returns the first point, even one containing NA, and an index past the valid points
-			// returns null.
+			int i = -1;
+			// The counter only advances on points where both x and y are valid, so index 0 returns
+			// the first valid point, and an index past the valid points returns null.
 			foreach( DataPoint point in data )
 			{
 				if( point.X.Value != NA.Val && point.Y.Value != NA.Val )
