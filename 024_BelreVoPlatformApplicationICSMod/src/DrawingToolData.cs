@@ -598,8 +598,8 @@ namespace BelreVo.Platform.Application.ICS.Model
         #region Hash code
 
         /// <summary>
-        /// Text is never null through the getter, because a missing option gives an empty string,
-        /// but a null passed to the setter may be stored and returned.
+        /// Text is never null through the getter, because a missing option or a null text gives an
+        /// empty string.
         /// </summary>
         public override int GetDataId()
         {
@@ -633,7 +633,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 var comp = text.Value as DataPointComponent<string>;
                 if (comp != null)
                 {
-                    return comp.Value;
+                    return comp.Value ?? string.Empty;
                 }
 
                 return string.Empty;

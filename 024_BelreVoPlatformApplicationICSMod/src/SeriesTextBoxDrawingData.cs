@@ -51,8 +51,8 @@ namespace BelreVo.Platform.Application.ICS.Model
         {
             unchecked
             {
-                // This call assumes Text is never null. The getter returns string.Empty when the
-                // option is missing, but the setter stores whatever value it is given.
+                // Text is never null: the getter returns string.Empty when the option is missing
+                // or holds a null text.
                 return base.GetDataId() * 397 ^ Text.GetHashCode();
             }
         }
@@ -95,7 +95,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                 var textItem = configurationOption.Value as DataPointComponent<string>;
                 if (textItem != null)
                 {
-                    return textItem.Value;
+                    return textItem.Value ?? string.Empty;
                 }
                 return string.Empty;
             }

@@ -155,5 +155,23 @@ namespace BelreVo.Platform.Application.ICS.Model.Tests
             Assert.All(points, point => Assert.Equal(DataType.DateTime, point.X.Type));
             Assert.Equal(DataType.DateTime, copy.GetDateDataType());
         }
+
+        [Fact]
+        public void TextBoxesReadWithANullTextHaveAnEmptyText()
+        {
+            var textBox = JObject.Parse(DrawingDataJsonConverter.Serialize(new TextBoxData()));
+            var seriesTextBox = JObject.Parse(DrawingDataJsonConverter.Serialize(new SeriesTextBoxDrawingData()));
+            textBox["TEXT"] = null;
+            seriesTextBox["TEXT"] = null;
+
+            var textBoxBack = (TextBoxData)DrawingDataJsonConverter.Deserialize<BaseDrawingData>(textBox.ToString());
+            var seriesTextBoxBack = (SeriesTextBoxDrawingData)DrawingDataJsonConverter.Deserialize<BaseDrawingData>(seriesTextBox.ToString());
+
+            // Drawings are told apart by their data id, which hashes the text.
+            Assert.Equal(string.Empty, textBoxBack.Text);
+            textBoxBack.GetDataId();
+            Assert.Equal(string.Empty, seriesTextBoxBack.Text);
+            seriesTextBoxBack.GetDataId();
+        }
     }
 }
