@@ -367,9 +367,8 @@ namespace BelreVo.Platform.Application.ICS.Model
       }
       else
       {
-        // On this fallback path _CurrentChart is not reassigned, so CurrentChart can still refer
-        // to the previous chart object.
         m_pState.SetIcsChart(ICS_Factories.CreateChartObject(m_pState, docInfo, ChartType.PRICE, m_PluginDispatcher));
+        _CurrentChart.Value = m_pState.GetIcsChart();
         var warningMessage = string.Format("Attempted to create a chart of invalid type: '{0}' Creating a price chart instead", type);
         AtlasLogger.Warn(warningMessage);
       }
