@@ -284,12 +284,27 @@ namespace BelreVo.TaskPane.Panes.Insert
             {
                 // Flag to track whether a word begins.
                 bool startReading = false;
+                // The quote that opened the literal being read, or '\0' outside quotes.
+                char quote = '\0';
 
                 // The string shrinks in place, so the loop bound is reread on every pass.
                 for (int index = 0; index < fql.Length; index++)
                 {
+                    if (quote != '\0')
+                    {
+                        // Inside a literal nothing is removed; only its own quote closes it.
+                        if (fql[index] == quote)
+                        {
+                            quote = '\0';
+                        }
+                    }
+                    else if (fql[index] == '"' || fql[index] == '\'')
+                    {
+                        quote = fql[index];
+                        startReading = false;
+                    }
                     // Check if this is a valid character.
-                    if ((fql[index] >= '0' && fql[index] <= '9') || // Numbers
+                    else if ((fql[index] >= '0' && fql[index] <= '9') || // Numbers
                         (fql[index] >= 'A' && fql[index] <= 'Z') || // Uppercase
                         (fql[index] >= 'a' && fql[index] <= 'z') || // Lowercase
                         (fql[index] == '_')) // Underscore

@@ -64,5 +64,12 @@ namespace BelreVo.TaskPane.Panes.Insert.Tests
             Assert.Equal(OutputFormula.NaValueType.Zero, caret.NaValue);
             Assert.Equal(OutputFormula.OrientationType.Horizontal, caret.Orientation);
         }
+
+        [Fact]
+        public void SpacesBeforeABracketAreRemovedOutsideQuotesOnly()
+        {
+            Assert.Equal("AVG(P_PRICE(0),\"NOTE  (x)\",'A (b)')",
+                OutputFormula.RemoveSpacesBetweenFunctionAndArguments("AVG  (P_PRICE (0),\"NOTE  (x)\",'A (b)')"));
+        }
     }
 }
