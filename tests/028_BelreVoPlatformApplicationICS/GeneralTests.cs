@@ -4,6 +4,7 @@ using System.Linq;
 using BelreVo.Platform.Application.ICS.Batching;
 using BelreVo.Platform.Application.ICS.Exporting;
 using BelreVo.Platform.Application.ICS.General;
+using BelreVo.Platform.Application.ICS.General.ChartTypeBehavior;
 using BelreVo.Platform.Application.ICS.General.DataViewPlugin;
 using BelreVo.Platform.Application.ICS.General.Frequency;
 using BelreVo.Platform.Application.ICS.General.Serialization;
@@ -90,6 +91,19 @@ namespace BelreVo.Platform.Application.ICS.Tests
             Assert.Equal(3, JsonConvert.DeserializeObject<Point>(json, new PointConverter()).X);
 
             Assert.Null(JsonConvert.DeserializeObject<FrequencySetting>("null", new FrequencyJsonConverter()));
+        }
+
+        [Fact]
+        public void SeriesDefaultsForKeysWithoutADefinitionLeaveTheDefaultOfOtherKeysAlone()
+        {
+            var collection = new ChartTypeDefinitionCollection("{}");
+            collection.UpdatePlotChartTypeOptionsDefault("FIRST", PlotDefinition.Pure);
+            collection.UpdateSpecificPlotsSeriesChartTypeOptionsDefaults("FIRST", 1, SeriesDefinition.Pure);
+            collection.UpdateSpecificPlotsSeriesChartTypeOptionsDefaults("SECOND", 1, SeriesDefinition.Pure);
+
+            Assert.Single(collection.GetChartTypeDefintion("FIRST").PlotDefinitions);
+            Assert.Single(collection.GetChartTypeDefintion("SECOND").PlotDefinitions);
+            Assert.Empty(collection.GetChartTypeDefintion("UNKNOWN").PlotDefinitions);
         }
     }
 }

@@ -105,8 +105,9 @@ namespace BelreVo.Platform.Application.ICS.General.ChartTypeBehavior
             plotDef = new PlotDefinition(plotDef.ChartTypeBehavior, plotDef.SeriesDefintions, seriesDef);
 
             var chartDef = GetChartTypeDefintion(key);
-            // The plot list is mutated in place, so a Default definition returned for an unknown
-            // key is changed too.
+            // The plot list is copied before it changes, so the shared Default definition returned
+            // for an unknown key, or a list shared with it, is left as it was.
+            chartDef = new ChartTypeDefinition(chartDef.ChartTypeBehavior, new List<PlotDefinition>(chartDef.PlotDefinitions), chartDef.PlotDefinitionDefault);
             if (chartDef.PlotDefinitions.Count >= plotNum)
             {
                 chartDef.PlotDefinitions[plotNum - 1] = plotDef;
