@@ -50,9 +50,9 @@ namespace ScriptBuilder
 		/// </summary>
 		[Description("N/A")]
 		NONE,
-		[Description("SEC.ID > Z to A")]
-		ID_ASC,
 		[Description("SEC.ID > A to Z")]
+		ID_ASC,
+		[Description("SEC.ID > Z to A")]
 		ID_DESC,
 		[Description("NAME > A to Z")]
 		NAME_ASC,

@@ -1,8 +1,10 @@
 using System;
 using System.Collections.Generic;
+using System.ComponentModel;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Xml;
 using BelreVo.Interop.BelreVoApp;
 using BelreVo.Interop.BelreVoUserInfo;
@@ -115,6 +117,17 @@ namespace ScriptBuilder.Tests
 
             application.RedoCommand.Execute(null);
             Assert.Equal(new[] { "SP50" }, application.WidgetTickers.Select(t => t.Symbol));
+        }
+
+        [Fact]
+        public void TheIdSortsAreLabelledWithTheOrderTheyGive()
+        {
+            var application = new ApplicationViewModel();
+            application.UpdateTickers(new List<string> { "SP500", "ACME" }, SortType.ID_ASC);
+
+            Assert.Equal(new[] { "ACME-US", "SP50" }, application.WidgetTickers.Select(t => t.Symbol));
+            Assert.Equal("SEC.ID > A to Z", typeof(SortType).GetField("ID_ASC").GetCustomAttribute<DescriptionAttribute>().Description);
+            Assert.Equal("SEC.ID > Z to A", typeof(SortType).GetField("ID_DESC").GetCustomAttribute<DescriptionAttribute>().Description);
         }
 
         [Fact]
