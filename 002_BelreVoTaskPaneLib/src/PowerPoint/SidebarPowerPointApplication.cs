@@ -291,8 +291,8 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
                 if (restoredName == name)
                     return true;
 
-                // The reported name is the entry on top of the list after the undo, so a name that
-                // never matches is caught by this check rather than looping forever.
+                // A name that has left the list without being reported as undone is caught by this
+                // check rather than looping forever.
                 if (!HasUndoItemInStack(name))
                 {
                     TPLogger.Error("The undo item " + name + " can no longer be found in the undo stack");
@@ -307,8 +307,6 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
 
             try
             {
-                PPTApp.CommandBars.ExecuteMso("Undo");
-
                 string undoItem, redoItem;
 
                 GetUndoRedoItems(out undoItem, out redoItem);
@@ -326,6 +324,8 @@ namespace BelreVo.TaskPane.Lib.PowerPoint
                 string undoItem2 = undoItem;
                 string redoItem2 = redoItem;
                 int undoCount2 = undoCount;
+
+                PPTApp.CommandBars.ExecuteMso("Undo");
 
                 int attempt = 0;
 
