@@ -250,6 +250,7 @@ namespace RMSContribution
         rtb.SelectionLength = 0;
         bool initStyleSet = false;
         bool selectionSet = false;
+        bool addStyle = false;
 
         do
         {
@@ -271,23 +272,23 @@ namespace RMSContribution
               rtb.SelectionLength--;
             }
 
-            // The first run decides the direction. If it lacks the style, selectionSet is forced
-            // true here, and that forced value is also what ends the loop after this pass.
+            // The first run decides the direction. If it lacks the style, the style is added to
+            // every run.
             if (!initStyleSet)
             {
               if ((rtb.SelectionFont.Style & style) == 0)
               {
-                selectionSet = true;
+                addStyle = true;
               }
 
               initStyleSet = true;
             }
 
-            // With selectionSet true, the style is added where missing. With it false, the style
+            // With addStyle true, the style is added where missing. With it false, the style
             // is removed where present. This way every run ends up in the same state instead of
             // each run flipping on its own.
-            if (((selectionSet) && ((rtb.SelectionFont.Style & style) == 0)) ||
-            ((!selectionSet) && ((rtb.SelectionFont.Style & style) != 0)))
+            if (((addStyle) && ((rtb.SelectionFont.Style & style) == 0)) ||
+            ((!addStyle) && ((rtb.SelectionFont.Style & style) != 0)))
             {
               rtb.SelectionFont = new System.Drawing.Font(rtb.SelectionFont.FontFamily.Name, rtb.SelectionFont.Size, rtb.SelectionFont.Style ^ style);
             }
