@@ -198,8 +198,10 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 try
                 {
                     // The wait observes the token, so disposal ends the wait instead of blocking
-                    // until intraday completes.
+                    // until intraday completes. The intraday task ends on the same token too, so
+                    // the token is checked again after a wait that returned.
                     task.Wait(_cancellationToken);
+                    _cancellationToken.ThrowIfCancellationRequested();
                 }
                 catch (OperationCanceledException)
                 {
@@ -275,11 +277,11 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher
                 return;
             }
 
+            // Cancellation comes first, before the lock that a waiting Execute holds, so that waits
+            // and NA fill-ins trigger before the fetchers are disposed.
+            _cancellationTokenSource.Cancel(true);
             lock (_cancelationTokenSourceLock)
             {
-                // Cancellation comes first so that waits and NA fill-ins trigger before the
-                // fetchers are disposed.
-                _cancellationTokenSource.Cancel(true);
                 _intradayFetcher?.Dispose();
 
                 (_realtimeFetcher as System.IDisposable)?.Dispose();

@@ -170,6 +170,36 @@ namespace BelreVo.Platform.Application.ICS.ICS_Data_Fetcher.Tests
             Assert.Equal(2 * sessionsOfOneExecute, sessions.SessionCount);
         }
 
+        private sealed class TimeSalesFetcherThatNeverAnswers : ITimeSalesFetcher
+        {
+            public readonly System.Threading.ManualResetEventSlim Asked = new System.Threading.ManualResetEventSlim();
+
+            public void SetIsOffHour(bool isOffHour) { }
+
+            public System.Threading.Tasks.Task ExecuteAsync(TimeSalesGroup tsRequests)
+            {
+                Asked.Set();
+                return new System.Threading.Tasks.TaskCompletionSource<bool>().Task;
+            }
+        }
+
+        [Fact]
+        public void DisposeEndsAnExecuteWaitingOnIntradayAndFillsItWithNotAvailable()
+        {
+            var timeSales = new TimeSalesFetcherThatNeverAnswers();
+            var fetcher = new DataFetcher(TimeSpan.FromMinutes(10), CacheMode.ENABLED, () => new FqlFetcher(new DefaultLoggingService()),
+                () => new NoOpRTDataFetcher(), () => timeSales, string.Empty, action => action(), () => { });
+            var request = TradesOfTheMorning("ACME-US");
+            var group = new DataRequestGroup();
+            group.AddRequest(request);
+            var execute = System.Threading.Tasks.Task.Run(() => fetcher.Execute(group));
+            Assert.True(timeSales.Asked.Wait(TimeSpan.FromSeconds(10)));
+
+            Assert.True(System.Threading.Tasks.Task.Run(() => fetcher.Dispose()).Wait(TimeSpan.FromSeconds(10)));
+            Assert.True(execute.Wait(TimeSpan.FromSeconds(10)));
+            Assert.Equal(new double[] { NA.Val }, group.GetResult(request).GetResult("LAST_1").Select(d => d.ValueAs<double>()));
+        }
+
         [Fact]
         public void EmptyMinuteBinsAreFilledByTheRuleOfEachField()
         {
