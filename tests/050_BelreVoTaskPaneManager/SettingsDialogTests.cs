@@ -56,6 +56,19 @@ namespace BelreVo.TaskPane.Manager.Tests
         });
 
         [Fact]
+        public void ASavedCustomChoiceFallsBackToNaOutsideInsertMode() => InExcel(ModeType.FQL, DataNAType.Custom, () =>
+        {
+            var dialog = new SidebarSettingsDialogViewModel();
+
+            Assert.Equal((int)DataNAType.NA, dialog.DataNA.SelectedComboBoxIndex);
+            Assert.False(dialog.IsDataNACustomized);
+
+            dialog.OkCommand.Execute(null);
+
+            Assert.Equal(DataNAType.NA, SidebarSettings.DataNA.Value);
+        });
+
+        [Fact]
         public void OkWritesTheChoicesToTheSettings() => InExcel(ModeType.FQL, DataNAType.NA, () =>
         {
             var dialog = new SidebarSettingsDialogViewModel();

@@ -198,8 +198,8 @@ namespace BelreVo.TaskPane.Manager.ViewModel
 
 		/// <summary>
 		/// Rebuilds DataNA with the previous selection; when removeCustomNA is true and Custom was
-		/// selected, the selection falls back to the default before the Custom item is removed by
-		/// its enum index.
+		/// selected, the selection falls back to the default (the first item when the saved
+		/// setting is Custom) before the Custom item is removed by its enum index.
 		/// </summary>
 		public void UpdateDataNAComboItems(bool removeCustomNA)
 		{
@@ -220,7 +220,10 @@ namespace BelreVo.TaskPane.Manager.ViewModel
 			if (removeCustomNA)
 			{
 				if ((int)DataNAType.Custom == selectedIndex)
+				{
+					DataNA.ComboBoxItems[(int)DataNAType.Custom].IsVisible = false;
 					DataNA.SetSelectedItemToDefault();
+				}
 
 				// Assumes the items are still in enum order so that the Custom value equals its
 				// list position.
