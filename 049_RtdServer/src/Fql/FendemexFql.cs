@@ -53,7 +53,7 @@ namespace RtdServer.Fql
 				// Ending adding lets the consuming loop finish the queued items and exit, so Join
 				// can return.
 				_asyncRequests.CompleteAdding();
-				_updateThread.Join();
+				_updateThread?.Join();
 			}
 
 			base.Dispose(disposing);
