@@ -251,6 +251,7 @@ nextSrcObj:
                         k += 1
 
                     Next
+                    Exit For
                 End If
 
             Next i
@@ -270,8 +271,8 @@ nextSrcObj:
         Dim itm As GenericItemStruc, SrcSlide As iSrcSlide
         For Each itm In returnStucture.SourceItems
 
-            ' gSrcFile holds whichever file the loop above last assigned, or its earlier value
-            ' when the loop did not run.
+            ' gSrcFile holds the file matched above, else the last one the loop assigned, or its
+            ' earlier value when the loop did not run.
             SrcSlide = gSrcFile.SrcSlide(itm.strSourceSlideID)
             srcSignature = SrcSlide.Name
             QAcmbSlide.Items.Add(srcSignature)
@@ -355,6 +356,7 @@ nextSrcObj:
                         k += 1
 
                     Next
+                    Exit For
                 End If
 
             Next i
