@@ -144,10 +144,16 @@ namespace BelreVo.SDM.WPF.Controls.General
                     tabItem.SetDocument(newDocumentViewModel);
 
                     break;
-                // Move and Reset leave the tabs unchanged, so a cleared collection keeps its tabs
-                // and mappings.
+                // Move leaves the tabs unchanged; Reset (a cleared collection) removes every tab
+                // and mapping.
                 case NotifyCollectionChangedAction.Move:
+                    break;
                 case NotifyCollectionChangedAction.Reset:
+                    foreach (var document in new List<DocumentViewModel>(_documentTabItemMapping.Keys))
+                    {
+                        RemoveDocument(document);
+                    }
+
                     break;
                 default:
                     throw new ArgumentOutOfRangeException();
