@@ -90,7 +90,7 @@ namespace BelreVo.Chronos.Services.Sync
         /// Every set built here orders entries with this comparer, so duplicates are whatever it
         /// ranks equal rather than reference equality.
         /// </summary>
-        private readonly IComparer<SubscriptionHistoryEntry> _historyEntryComparer = new SubscriptionHistoryEntryComparer();
+        private static readonly IComparer<SubscriptionHistoryEntry> _historyEntryComparer = new SubscriptionHistoryEntryComparer();
 
         [DataMember]
         public IDictionary<int, ISet<SubscriptionHistoryEntry>> Entries { get; private set; }
