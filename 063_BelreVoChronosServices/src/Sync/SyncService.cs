@@ -1141,8 +1141,8 @@ namespace BelreVo.Chronos.Services.Sync
         private void Application_FolderSyncCompleted(object sender, EventArgs args)
         {
             // Folder syncs are reported even when the service is not listening, for example during
-            // shutdown. Those reports are ignored here.
-            if (!IsListeningForFolderSync)
+            // shutdown, or before the startup delay has elapsed. Those reports are ignored here.
+            if (!IsListeningForFolderSync || IsDelayedSyncTimerRunning)
             {
                 return;
             }
