@@ -22,10 +22,9 @@ namespace BelreVo.TemplateLibrary
         internal bool HasAlreadyDownloaded(string key, TemplateMetadata templateMetadata)
         {
             if (!Data.ContainsKey(key)) return false;
-            // A template counts as already downloaded when either the etag or the new-until date
-            // matches what was stored, so re-publishing with the same new-until date does not show
-            // it as new again.
-            if (Data[key].Etag == templateMetadata.Etag) return true;
+            // A template counts as already downloaded only when both the etag and the new-until
+            // date match what was stored, so re-publishing with new content shows it as new again.
+            if (Data[key].Etag != templateMetadata.Etag) return false;
             if (Data[key].NewUntil == templateMetadata.NewUntil) return true;
 
             return false;

@@ -125,6 +125,20 @@ namespace BelreVo.TemplateLibrary.Tests
         }
 
         [Fact]
+        public void ATemplateRepublishedSinceItWasOpenedShowsItsNewIconAgain()
+        {
+            // Comparables was opened when it had other content; the list now gives a new etag and,
+            // as before, no new-until date.
+            Directory.CreateDirectory(_cache);
+            File.WriteAllText(Path.Combine(_cache, "history.json"),
+                "{\"Financial Models/Comparables.xlsx\":{\"Etag\":\"0b1c2d3e4f5a6b7c8d9e0f1a2b3c4d5e\",\"NewUntil\":\"0001-01-01T00:00:00\",\"RefreshOnOpen\":false}}");
+
+            Post("TemplateLibrary.UpdateMenu");
+
+            Assert.Contains("<menu label=\"Financial Models\" imageMso=\"WhatsNewRecentUpdates\"", MenuContent());
+        }
+
+        [Fact]
         public void ForAMorphedUserAnOpenedTemplateJoinsTheRecentlyViewedMenu()
         {
             using (var environment = Registry.CurrentUser.CreateSubKey(EnvironmentSettings))
