@@ -409,9 +409,17 @@ namespace BelreVo.Platform.Presentation.Typeahead
                     {
                         if(userSettingsResponse.IsCompleted)
                         {
-                            if(userSettingsResponse.Result.RequestSucceeded())
+                            if(!userSettingsResponse.IsFaulted && userSettingsResponse.Result.RequestSucceeded())
                             {
-                                var userSettings = JObject.Parse(userSettingsResponse.Result.DataAsString);
+                                JObject userSettings = null;
+                                try
+                                {
+                                    userSettings = JObject.Parse(userSettingsResponse.Result.DataAsString);
+                                }
+                                catch (Newtonsoft.Json.JsonReaderException ex)
+                                {
+                                    Log.Error("WPF typeahead widget could not parse the user settings", ex);
+                                }
                                 if (userSettings != null)
                                 {
                                     JToken langToken;
@@ -422,8 +430,8 @@ namespace BelreVo.Platform.Presentation.Typeahead
                                 }
                             }
                             // This check sits inside the IsCompleted branch, which is true for
-                            // faulted tasks too. On a fault, however, reading Result above throws
-                            // before this line is reached.
+                            // faulted tasks too. A fault skips the settings above and keeps the
+                            // en-US default.
                             if(userSettingsResponse.IsFaulted)
                             {
                                 BelreVoTypeaheadSearch.LogTaskException(userSettingsResponse);
