@@ -148,11 +148,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Controls
 
         /// <summary>Gets or sets the selected font color.</summary>
         /// <value>The selected font color.</value>
-        public Color SelectedFontColor
+        public ChartColorData SelectedFontColor
         {
-            // The registered type is ChartColorData, so this cast to Color throws when the stored
-            // value is a ChartColorData.
-            get { return (Color)this.GetValue(SelectedFontColorProperty); }
+            get { return (ChartColorData)this.GetValue(SelectedFontColorProperty); }
             set { this.SetValue(SelectedFontColorProperty, value); }
         }
 
