@@ -312,7 +312,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus
                                       });
                     },
                 ToggleType.CanToggle,
-                selectedAnnotations.Contains(annotId) ? IsToggled.Off : IsToggled.On));
+                selectedAnnotations.Contains(annotId) ? IsToggled.On : IsToggled.Off));
         }
 
         private FdsSeriesMenuViewModel SeriesMenuFromProxy(SeriesProxy serProx)
