@@ -19,8 +19,7 @@
         #region Fields
         
         /// <summary>
-        /// Never assigned in the constructor, so it is null when passed to
-        /// SpreadModeViewModel.Create.
+        /// The chart of the plot options, passed to SpreadModeViewModel.Create.
         /// </summary>
         private readonly YieldCurveChartProxy _chart;
         private readonly SpreadPlotProxy _plot;
@@ -95,6 +94,7 @@
             : base(services, plotOptions, plot)
         {
             this._plot = plot;
+            this._chart = plotOptions.Chart;
             // A new SpreadModeViewModel is built each time the plot's spread mode changes.
             Func<Model.ChartTypes.YieldCurve.SpreadMode, SpreadModeViewModel> modeToVM = spreadMode => SpreadModeViewModel.Create(spreadMode, this.Services, this._chart, plot);
             this._spreadMode = TransformProperty<Model.ChartTypes.YieldCurve.SpreadMode, SpreadModeViewModel>("SpreadModeVM", plot, nameof(plot.SpreadMode), modeToVM);
