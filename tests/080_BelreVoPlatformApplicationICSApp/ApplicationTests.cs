@@ -194,3 +194,54 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
         }
     }
 }
+
+namespace BelreVo.Platform.Application.ICS.Application.Tests
+{
+    using System.Runtime.Remoting.Messaging;
+    using System.Runtime.Remoting.Proxies;
+    using BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOptions;
+    using BelreVo.Platform.Application.ICS.Core;
+    using BelreVo.Platform.Application.ICS.General.Drawings;
+    using BelreVo.Platform.Application.ICS.Model.Drawings;
+    using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
+
+    /// <summary>
+    /// A service that answers every call with one value.
+    /// </summary>
+    internal sealed class StandIn<T> : RealProxy
+    {
+        private readonly object _answer;
+
+        private StandIn(object answer) : base(typeof(T)) { _answer = answer; }
+
+        public static T Answering(object answer) => (T)new StandIn<T>(answer).GetTransparentProxy();
+
+        public override IMessage Invoke(IMessage msg)
+        {
+            var call = (IMethodCallMessage)msg;
+            return new ReturnMessage(_answer, null, 0, call.LogicalCallContext, call);
+        }
+    }
+
+    /// <summary>
+    /// The drawing tools' option editors (ToolOptionViewModelBase) as the options dialog lists them.
+    /// </summary>
+    public class DrawingToolOptionTests
+    {
+        [Fact]
+        public void AnEditorShowsItsLabelOnlyWhenItHasOne()
+        {
+            var services = new ServiceProvider();
+            services.Register(StandIn<IDrawingToolConfigurationOptionService>.Answering(ConfigurationOptionClassificationDescriptor.Unclassified));
+
+            var toggle = new ToggleOptionViewModel(services, new ConfigurationOption<bool>(
+                new ConfigurationOptionDescriptor("Toggle", DrawingTools.Trendlines, ConfigurationOptionType.ToggleOption), true), "Show label");
+            var precision = new DecimalPrecisionOptionViewModel(services, new ConfigurationOption<DecimalPrecision>(
+                new ConfigurationOptionDescriptor("Precision", DrawingTools.Trendlines, ConfigurationOptionType.DecimalPrecision), DecimalPrecision.CreateAutomaticPrecision()), "Decimal places");
+
+            // The toggle keeps its caption apart and gives its base no label.
+            Assert.False(toggle.IsLabelVisible);
+            Assert.True(precision.IsLabelVisible);
+        }
+    }
+}

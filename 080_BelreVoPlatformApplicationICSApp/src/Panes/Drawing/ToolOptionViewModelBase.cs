@@ -48,10 +48,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.Drawing {
         public string Label { get; protected set; }
 
         /// <summary>
-        /// True only when Label is null or empty, the reverse of what the name suggests, so the
-        /// view binding decides how that is used.
+        /// True only when Label is neither null nor empty.
         /// </summary>
-        public bool IsLabelVisible { get { return String.IsNullOrEmpty(Label); } }
+        public bool IsLabelVisible { get { return !String.IsNullOrEmpty(Label); } }
 
         public string CategoryName {
             get { return _categoryName.Value; }
