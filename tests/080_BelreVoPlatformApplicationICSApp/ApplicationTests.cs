@@ -164,7 +164,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
     /// </summary>
     public class SeriesOperationQueueTests
     {
-        private sealed class ThreadPoolCoordinator : CoordinatorBase
+        internal sealed class ThreadPoolCoordinator : CoordinatorBase
         {
             public override TaskScheduler ModelScheduler => TaskScheduler.Default;
             public override TaskScheduler UIScheduler => TaskScheduler.Default;
@@ -197,11 +197,16 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
 
 namespace BelreVo.Platform.Application.ICS.Application.Tests
 {
+    using System.Reflection;
     using System.Runtime.Remoting.Messaging;
     using System.Runtime.Remoting.Proxies;
+    using System.Runtime.Serialization;
     using BelreVo.Platform.Application.ICS.Application.Dialogs.DrawingToolOptions;
+    using BelreVo.Platform.Application.ICS.Application.Services;
     using BelreVo.Platform.Application.ICS.Core;
     using BelreVo.Platform.Application.ICS.General.Drawings;
+    using BelreVo.Platform.Application.ICS.IO;
+    using BelreVo.Platform.Application.ICS.Model;
     using BelreVo.Platform.Application.ICS.Model.Drawings;
     using BelreVo.Platform.Application.ICS.Model.Drawings.ConfigurationOptions;
 
@@ -242,6 +247,32 @@ namespace BelreVo.Platform.Application.ICS.Application.Tests
             // The toggle keeps its caption apart and gives its base no label.
             Assert.False(toggle.IsLabelVisible);
             Assert.True(precision.IsLabelVisible);
+        }
+    }
+
+    /// <summary>
+    /// Opening a styleset chosen in the open dialog (StylesetsServices).
+    /// </summary>
+    public class StylesetTests
+    {
+        [Fact]
+        public void CancellingTheOpenDialogKeepsTheWorkspaceStyleset()
+        {
+            // The state wrapper's batch options and the dialog services' interface name WPF types,
+            // which Mono cannot load, so their constructors are passed by and only what an open
+            // uses is set.
+            void Set(object target, string field, object value) => target.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance).SetValue(target, value);
+            var state = (ControllerStateWrapper)FormatterServices.GetUninitializedObject(typeof(ControllerStateWrapper));
+            Set(state, "_controllerState", new State());
+            state.WorkspaceStyleset = new FilePathInfo { Volume = "Client:", Directory = "/Stylesets/", Name = "House", Signature = ".XMLSS" };
+            var saved = state.WorkspaceStyleset;
+            var stylesets = (StylesetsServices)FormatterServices.GetUninitializedObject(typeof(StylesetsServices));
+            Set(stylesets, "_coordinator", new SeriesOperationQueueTests.ThreadPoolCoordinator());
+            Set(stylesets, "_state", state);
+
+            Assert.True(stylesets.OpenStylesetAsync(FilePathInfo.Empty).Wait(5000));
+
+            Assert.Equal(saved, state.WorkspaceStyleset);
         }
     }
 }

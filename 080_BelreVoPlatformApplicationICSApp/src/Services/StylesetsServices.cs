@@ -140,8 +140,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
             Exception error = default(Exception);
             var loadTask = _coordinator.ScheduleOnModel(() =>
             {
-                // Empty means there is nothing to open. Error stays null, so the continuation
-                // still runs and records Empty as the workspace styleset.
+                // Empty means there is nothing to open.
                 if (IO.FilePathInfo.Empty == stylesetPath)
                     return;
                 loadedStylesetFilePathInfo = stylesetPath;
@@ -154,7 +153,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                 {
                     HandleLoadStylesetExceptionAsync(loadedStylesetFilePathInfo, error);
                 }
-                else
+                else if (IO.FilePathInfo.Empty != stylesetPath)
                 {
             // The workspace styleset is recorded only after a successful load.
             SaveStylesetToWorkspace(loadedStylesetFilePathInfo);
