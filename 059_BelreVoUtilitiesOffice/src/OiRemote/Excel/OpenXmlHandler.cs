@@ -116,7 +116,10 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                 // Assumes every sheet relationship points at a worksheet part; a chartsheet id
                 // would make this cast throw and abort the whole parallel scan.
                 var sheetPart = (WorksheetPart)workbookPart.GetPartById(sheet.Id!);
-                var worksheet = sheetPart.Worksheet;
+                // Parts load from the one package stream, which is not thread-safe, so each load
+                // takes the lock; the loaded parts are then scanned in parallel.
+                Worksheet worksheet;
+                lock (workbookPart) worksheet = sheetPart.Worksheet;
                 string sheetName = sheet.Name!.Value!;
 
                 // A sheet whose name is not in the map gets -1, which makes unqualified names fall
@@ -192,7 +195,8 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                 {
                     // Only line-chart series are inspected; other chart types in the plot area are
                     // passed over.
-                    Charts.Chart chart = chartPart.ChartSpace.Descendants<Charts.Chart>().FirstOrDefault();
+                    Charts.Chart chart;
+                    lock (workbookPart) chart = chartPart.ChartSpace.Descendants<Charts.Chart>().FirstOrDefault();
                     var seriesList = chart.PlotArea.ChildElements.OfType<Charts.LineChartSeries>();
                     foreach (var series in seriesList)
                     {
