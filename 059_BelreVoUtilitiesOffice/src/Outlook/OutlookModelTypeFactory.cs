@@ -258,9 +258,11 @@ namespace BelreVo.Utilities.Office.Outlook
                     Microsoft.Office.Interop.Outlook.PropertyAccessor memberPropAccessor = memberRecipient.PropertyAccessor;
                     string smtpEmailAddress = OutlookModelTypeFactory.FetchEmailAddress(memberPropAccessor);
                     // Both member COM objects are released inside the loop so each iteration frees
-                    // its references before the next CreateRecipient call.
+                    // its references before the next CreateRecipient call; the cleared reference
+                    // keeps the finally block from releasing the member a second time.
                     OfficeApplication.ReleaseComObject(memberPropAccessor);
                     OfficeApplication.ReleaseComObject(memberRecipient);
+                    memberRecipient = null;
 
                     if (string.IsNullOrEmpty(smtpEmailAddress))
                     {
