@@ -70,12 +70,12 @@ namespace BelreVo.Utilities.Office.OiRemote.Charting
 
             // The ?. operator yields a null colour when info has no Fill, so this step does not
             // throw for a partial style.
-            TrySetColor((int v) => ((dynamic)series).MarkerForegroundColor = v,
+            TrySetColor((int v) => ((dynamic)series).MarkerBackgroundColor = v,
                 info.Fill?.ColorRgb, applied, Path(prefix, "fill.colorRgb"));
 
             // The recorded name is "line.colorRgb", so reports follow the style's structure, not
             // the interop member name.
-            TrySetColor((int v) => ((dynamic)series).MarkerBackgroundColor = v,
+            TrySetColor((int v) => ((dynamic)series).MarkerForegroundColor = v,
                 info.Line?.ColorRgb, applied, Path(prefix, "line.colorRgb"));
         }
     }

@@ -234,7 +234,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
         if (IsLine(ChartType) || IsScatter(ChartType) || IsRadar(ChartType))
         {
           ChartStyleReader.TryRead(() =>
-            ChartStyleReader.OleColorToHex(series.MarkerForegroundColor), v =>
+            ChartStyleReader.OleColorToHex(series.MarkerBackgroundColor), v =>
           {
             // A null colour from the conversion leaves the marker fill unset rather than recording
             // an invisible one.
@@ -248,7 +248,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel.Models
             }
           });
           ChartStyleReader.TryRead(() =>
-            ChartStyleReader.OleColorToHex(series.MarkerBackgroundColor), v =>
+            ChartStyleReader.OleColorToHex(series.MarkerForegroundColor), v =>
           {
             if (v != null)
             {
