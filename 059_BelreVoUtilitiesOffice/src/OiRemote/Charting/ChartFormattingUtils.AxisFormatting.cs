@@ -82,9 +82,10 @@ namespace BelreVo.Utilities.Office.OiRemote.Charting
                 axis.MajorTickMark = info.MajorTickMark;
                 axis.MinorTickMark = info.MinorTickMark;
 
-                axis.Crosses = info.Crosses;
-                // A null CrossesAt becomes 0.
+                // A null CrossesAt becomes 0. Writing CrossesAt switches the axis to custom
+                // crossing, so Crosses is written after it and decides the final mode.
                 axis.CrossesAt = info.CrossesAt.GetValueOrDefault();
+                axis.Crosses = info.Crosses;
 
                 try
                 {
