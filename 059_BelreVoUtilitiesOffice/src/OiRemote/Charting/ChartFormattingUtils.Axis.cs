@@ -116,10 +116,12 @@ namespace BelreVo.Utilities.Office.OiRemote.Charting
             TrySetPiaEnum<ExcelInterop.XlTickMark, PowerPointInterop.XlTickMark>(
                 v => axis.MinorTickMark = v, info.MinorTickMark, PowerPointInterop.XlTickMark.xlTickMarkNone,
                 context, null, null, null);
+            // CrossesAt switches the axis to custom crossing, so Crosses is set after it and
+            // decides the final mode.
+            TrySet(v => axis.CrossesAt = v, info.CrossesAt);
             TrySetPiaEnum<ExcelInterop.XlAxisCrosses, PowerPointInterop.XlAxisCrosses>(
                 v => axis.Crosses = v, info.Crosses, PowerPointInterop.XlAxisCrosses.xlAxisCrossesAutomatic,
                 context, null, null, null);
-            TrySet(v => axis.CrossesAt = v, info.CrossesAt);
 
             TrySetPiaEnum<ExcelInterop.XlTimeUnit, PowerPointInterop.XlTimeUnit>(
                 v => axis.BaseUnit = v, info.BaseUnit, PowerPointInterop.XlTimeUnit.xlDays,
