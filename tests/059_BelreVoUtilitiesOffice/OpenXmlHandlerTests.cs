@@ -43,5 +43,35 @@ namespace BelreVo.Utilities.Office.Tests
                 File.Delete(path);
             }
         }
+
+        [Fact]
+        public void FindReferredNamedObjects_PassesOverAChartSheet()
+        {
+            string path = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xlsx");
+            try
+            {
+                using (var document = SpreadsheetDocument.Create(path, DocumentFormat.OpenXml.SpreadsheetDocumentType.Workbook))
+                {
+                    var workbookPart = document.AddWorkbookPart();
+                    var chartSheetPart = workbookPart.AddNewPart<ChartsheetPart>();
+                    chartSheetPart.Chartsheet = new Chartsheet();
+                    var sheetPart = workbookPart.AddNewPart<WorksheetPart>();
+                    sheetPart.Worksheet = new Worksheet(new SheetData(new Row(
+                        new Cell { CellReference = "A1", CellFormula = new CellFormula("Total*2") })));
+                    workbookPart.Workbook = new Workbook(new Sheets(
+                        new Sheet { Id = workbookPart.GetIdOfPart(chartSheetPart), SheetId = 1, Name = "Chart1" },
+                        new Sheet { Id = workbookPart.GetIdOfPart(sheetPart), SheetId = 2, Name = "Sheet1" }));
+                }
+                var names = new[] { new ExcelNamedObject { Name = "Total", Scope = -1 } };
+
+                OpenXmlHandler.FindReferredNamedObjects(path, names);
+
+                Assert.True(names[0].IsReferred);
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
     }
 }

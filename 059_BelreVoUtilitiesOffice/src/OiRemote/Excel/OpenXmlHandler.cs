@@ -113,9 +113,9 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
             // object; this is tolerated because they only ever write true.
             Parallel.ForEach(sheets, parallelOptions, (sheet) =>
             {
-                // Assumes every sheet relationship points at a worksheet part; a chartsheet id
-                // would make this cast throw and abort the whole parallel scan.
-                var sheetPart = (WorksheetPart)workbookPart.GetPartById(sheet.Id!);
+                // A chart sheet's id points at a chartsheet part, which holds no cells or rules,
+                // so it is passed over instead of aborting the whole parallel scan.
+                if (!(workbookPart.GetPartById(sheet.Id!) is WorksheetPart sheetPart)) return;
                 // Parts load from the one package stream, which is not thread-safe, so each load
                 // takes the lock; the loaded parts are then scanned in parallel.
                 Worksheet worksheet;
