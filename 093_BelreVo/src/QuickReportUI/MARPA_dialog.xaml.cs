@@ -18,8 +18,6 @@ namespace QuickReportUI
         public MARPA_dialog()
         {
             InitializeComponent();
-            // The parameterless constructor passes null options, and Load then throws on Loaded
-            // when it reads LsXReportPA.
             Initialize(null, null);
         }
         public MARPA_dialog(OptMultipleAreaPA optMultipleAreaPA_, InvokeMode invokeMode)
@@ -30,6 +28,8 @@ namespace QuickReportUI
 
         void Initialize(OptMultipleAreaPA optMultipleAreaPA_, InvokeMode invokeMode)
         {
+            if (optMultipleAreaPA_ == null)
+                return;
             MARPA_ViewModel vm = new MARPA_ViewModel(optMultipleAreaPA_, invokeMode);
             // Load runs on Loaded, after InitializeComponent and after the DataContext is set, so
             // the bound ListBox sees the items being added.
