@@ -305,8 +305,8 @@ namespace BelreVo.TaskPane.RalroMex
         {
             try
             {
-                // XLItem and LinkedItem are each fetched once into locals, so the same instances
-                // are passed to StoreLinkInfo that were null-checked.
+                // XLItem and LinkedItem are each fetched once into locals and null-checked; the XL
+                // item is the one StoreLinkInfo is called on.
                 object xlItem = XLItem;
                 if (xlItem == null)
                 {
@@ -321,8 +321,8 @@ namespace BelreVo.TaskPane.RalroMex
                     return;
                 }
 
-                object[] parameters = new object[] { linkedItem };
-                // StoreLinkInfo is called on the XL item with the linked item as its only
+                object[] parameters = new object[] { RawLinkInfoObject };
+                // StoreLinkInfo is called on the XL item with this link info as its only
                 // argument; a false result is only logged, so callers cannot tell whether the save
                 // worked.
                 if (!(bool)_iLinkedItemXlType.InvokeMember(
