@@ -482,10 +482,10 @@ namespace SyneTia
 
         public void RemoveListIdents(List<string> idents)
         {
-            foreach (var category in _Items)
+            foreach (var category in _Items.ToList())
             {
-                //Find the item then remove the item
-                foreach (var categoryItem in category.Items) //For each item in the items
+                //Find the items then remove them
+                foreach (var categoryItem in category.Items.ToList()) //For each item in the items
                 {
                     //If we found the item that has requested to be deleted
                     if (idents.Contains(categoryItem.Symbol))
@@ -513,9 +513,6 @@ namespace SyneTia
                                 // Widget is used here without a null check, unlike in CheckItem.
                                 Widget.SelectionChanged();
                             }
-
-                        //If removal was successful we can stop
-                        return;
                     }
                 }
             }
