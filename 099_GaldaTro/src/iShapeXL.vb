@@ -224,9 +224,8 @@ Partial Public Class iShapeXL
         Try
             Dim lIdxUniqueGroupNames As Object = New iCollection
 
-            ' AllShapes is called without onlyGroupShapes, so every shape in the workbook is
-            ' checked, not only groups.
-            For Each lGrpShp As Shape In AllShapes(vWkb)
+            ' Only the workbook's group shapes are indexed and renamed; other shapes keep their names.
+            For Each lGrpShp As Shape In AllShapes(vWkb, True)
                 RenameShapeIfNeeded(lIdxUniqueGroupNames, lGrpShp)
                 ' Added after any rename so the index holds the name the shape ends up with.
                 lIdxUniqueGroupNames.Add(lGrpShp, ShapeNameNoBang(lGrpShp))
