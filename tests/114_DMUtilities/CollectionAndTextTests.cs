@@ -1,3 +1,5 @@
+using System.Collections.Generic;
+using System.Diagnostics;
 using System.Linq;
 using System.Threading.Tasks;
 using System.Xml.Linq;
@@ -20,6 +22,35 @@ namespace DMUtilities.Tests
             collection.Add(ref d);
 
             Assert.Equal(new object[] { "B", "C", "D" }, collection.Cast<object>());
+        }
+
+        /// <summary>
+        /// A first sequence one item longer than the second is unequal, and the assertion reports it.
+        /// </summary>
+        [Fact]
+        public void MemberwiseComparison_AFirstSequenceOneItemLongerIsUnequal()
+        {
+            Assert.False(new[] { 1, 2, 3 }.IsMemberwiseEqual(new[] { 1, 2 }));
+
+            var failures = new FailureRecorder();
+            Debug.Listeners.Add(failures);
+            try
+            {
+                new[] { 1, 2, 3 }.AssertIsMemberwiseEqual(new[] { 1, 2 });
+            }
+            finally
+            {
+                Debug.Listeners.Remove(failures);
+            }
+            Assert.Equal(new[] { "Enumerations differ in length" }, failures.Messages);
+        }
+
+        private sealed class FailureRecorder : TraceListener
+        {
+            public readonly List<string> Messages = new List<string>();
+            public override void Fail(string message, string detailMessage) => Messages.Add(message);
+            public override void Write(string message) { }
+            public override void WriteLine(string message) { }
         }
 
         [Fact]

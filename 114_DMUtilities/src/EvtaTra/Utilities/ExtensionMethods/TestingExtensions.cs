@@ -71,8 +71,10 @@ namespace EvtaTra.Utilities.ExtensionMethods
             var enumerator1 = a1.GetEnumerator();
             var enumerator2 = a2.GetEnumerator();
 
-            while (enumerator1.MoveNext() && enumerator2.MoveNext())
+            while (enumerator1.MoveNext())
             {
+                if (!enumerator2.MoveNext())
+                    return false;
                 if (enumerator1.Current is System.Collections.IEnumerable && enumerator2.Current is System.Collections.IEnumerable)
                 {
                     //if we are enumerating enumerables, just call ourselves
@@ -115,8 +117,13 @@ namespace EvtaTra.Utilities.ExtensionMethods
 
             int currentIndex = 0;
 
-            while (enumerator1.MoveNext() && enumerator2.MoveNext())
+            while (enumerator1.MoveNext())
             {
+                if (!enumerator2.MoveNext())
+                {
+                    Debug.Fail("Enumerations differ in length");
+                    return;
+                }
                 if (enumerator1.Current is System.Collections.IEnumerable && enumerator2.Current is System.Collections.IEnumerable)
                 {
                     //if we are enumerating enumerables, just call ourselves
