@@ -25,10 +25,11 @@ namespace DMUtilities.Tests
         }
 
         /// <summary>
-        /// A first sequence one item longer than the second is unequal, and the assertion reports it.
+        /// A first sequence one item longer than the second is unequal, and the assertion reports it,
+        /// as it reports items that differ after a null both sequences hold.
         /// </summary>
         [Fact]
-        public void MemberwiseComparison_AFirstSequenceOneItemLongerIsUnequal()
+        public void MemberwiseComparison_FindsSequencesThatDiffer()
         {
             Assert.False(new[] { 1, 2, 3 }.IsMemberwiseEqual(new[] { 1, 2 }));
 
@@ -37,12 +38,13 @@ namespace DMUtilities.Tests
             try
             {
                 new[] { 1, 2, 3 }.AssertIsMemberwiseEqual(new[] { 1, 2 });
+                new object[] { null, 1 }.AssertIsMemberwiseEqual(new object[] { null, 2 });
             }
             finally
             {
                 Debug.Listeners.Remove(failures);
             }
-            Assert.Equal(new[] { "Enumerations differ in length" }, failures.Messages);
+            Assert.Equal(new[] { "Enumerations differ in length", "Items differ" }, failures.Messages);
         }
 
         private sealed class FailureRecorder : TraceListener

@@ -139,7 +139,7 @@ namespace EvtaTra.Utilities.ExtensionMethods
                     else if (enumerator1.Current != null && enumerator2.Current == null)
                         Debug.Fail("Only the second item is null");
                     if (enumerator1.Current == null && enumerator2.Current == null)
-                        return;
+                        continue;
                     //null is not equality, so this is safe
                     else if (!enumerator1.Current.Equals(enumerator2.Current))
                         Debug.Fail("Items differ");
