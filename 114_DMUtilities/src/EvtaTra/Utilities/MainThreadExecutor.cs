@@ -80,12 +80,17 @@ namespace EvtaTra.Utilities
 
                 _mainDispatcher.BeginInvoke(DispatcherPriority.Normal, new Action(() =>
                 {
-                    using (_stateHandler.PushState())
+                    try
                     {
-                        action();
+                        using (_stateHandler.PushState())
+                        {
+                            action();
+                        }
                     }
-
-                    frame.Continue = false;
+                    finally
+                    {
+                        frame.Continue = false;
+                    }
                 }));
 
                 Dispatcher.PushFrame(frame);
@@ -111,11 +116,17 @@ namespace EvtaTra.Utilities
 
                 _mainDispatcher.BeginInvoke(DispatcherPriority.Normal, new Action(() =>
                 {
-                    using (_stateHandler.PushState())
+                    try
                     {
-                        retVal = action();
+                        using (_stateHandler.PushState())
+                        {
+                            retVal = action();
+                        }
                     }
-                    frame.Continue = false;
+                    finally
+                    {
+                        frame.Continue = false;
+                    }
                 }));
 
                 Dispatcher.PushFrame(frame);
