@@ -124,7 +124,7 @@ namespace DMUtilities
         /// Checks if the object is a proxy (RCW) for a COM object.
         /// </summary>
         /// <param name="obj">The object to check.</param>
-        /// <returns>FALSE if not a COM object or if the check fails, otherwise whether releasing the RCW brings its reference count to zero.</returns>
+        /// <returns>FALSE if not a COM object or if the check fails, otherwise TRUE.</returns>
         [DebuggerStepThrough]
         public static bool IsRcwAttachedTo(object obj)
         {
@@ -133,12 +133,11 @@ namespace DMUtilities
 
             try
             {
-                // A result of zero means the RCW had no other references. The reference carried by
-                // the IUnknown pointer from GetIUnknownForObject is released straight away.
+                // The reference carried by the IUnknown pointer from GetIUnknownForObject is released
+                // straight away; the RCW's own count is left as it was.
                 IntPtr unknown = Marshal.GetIUnknownForObject(obj);
                 Marshal.Release(unknown);
-                // ReSharper disable once SuspiciousTypeConversion.Global
-                return Marshal.ReleaseComObject(obj) == 0;
+                return true;
             }
             catch (Exception ex)
             {
