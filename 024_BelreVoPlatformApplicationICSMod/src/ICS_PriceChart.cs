@@ -437,7 +437,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                         }
                     }
                     // The legacy mode is mapped to plot options. Indexed gives IndexOnCompMode or
-                    // Index. Absolute gives AbsOnCompMode or IndexOnCompMode. Relative gives
+                    // Index. Absolute gives IndexOnCompMode or AbsOnCompMode. Relative gives
                     // Relative, and any other value gives AbsOnCompMode.
                     switch (legacyDataMode)
                     {
@@ -445,7 +445,7 @@ namespace BelreVo.Platform.Application.ICS.Model
                             dataModeOptions = setIndexValAsMax ? PlotDataModeOptions.IndexComps : PlotDataModeOptions.Index;
                             break;
                         case DataMode.ABS_MODE:
-                            dataModeOptions = setIndexValAsMax ? PlotDataModeOptions.Absolute : PlotDataModeOptions.IndexComps;
+                            dataModeOptions = setIndexValAsMax ? PlotDataModeOptions.IndexComps : PlotDataModeOptions.Absolute;
                             break;
                         case DataMode.REL_MODE:
                             dataModeOptions = PlotDataModeOptions.Relative;
