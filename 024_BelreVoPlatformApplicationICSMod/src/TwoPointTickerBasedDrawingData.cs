@@ -73,7 +73,8 @@ namespace BelreVo.Platform.Application.ICS.Model {
                    UtcFirstDateTime == other.UtcFirstDateTime &&
                    UtcSecondDateTime == other.UtcSecondDateTime &&
                    this.FirstValue.AlmostEqualOrBothNaN( other.FirstValue ) && 
-                   this.SecondValue.AlmostEqualOrBothNaN( other.SecondValue );
+                   this.SecondValue.AlmostEqualOrBothNaN( other.SecondValue ) &&
+                   PinnedSeries == other.PinnedSeries;
         }
 
         /// <summary>
@@ -84,7 +85,7 @@ namespace BelreVo.Platform.Application.ICS.Model {
             unchecked {
                 var hashCode = base.GetDataId();
                 // Hashes the Julian doubles rather than the DateTime values, and includes
-                // PinnedSeries, which IsEqualTo does not compare.
+                // PinnedSeries, which IsEqualTo also compares.
                 hashCode = (hashCode * 397) ^ FirstDate.GetHashCode();
                 hashCode = (hashCode * 397) ^ SecondDate.GetHashCode();
                 hashCode = (hashCode * 397) ^ FirstValue.GetHashCode();

@@ -157,6 +157,25 @@ namespace BelreVo.Platform.Application.ICS.Model.Tests
         }
 
         [Fact]
+        public void TrendlinesPinnedToDifferentSeriesAreDifferentDrawings()
+        {
+            Func<string, TrendlineData> pinnedTo = series => new TrendlineData
+            {
+                PinnedSeries = series,
+                UtcFirstDateTime = new DateTime(2023, 6, 1, 0, 0, 0, DateTimeKind.Utc),
+                UtcSecondDateTime = new DateTime(2023, 6, 30, 0, 0, 0, DateTimeKind.Utc),
+                FirstValue = 36.81,
+                SecondValue = 40.98,
+            };
+            var onPrice = pinnedTo("Price");
+            var onVolume = pinnedTo("Volume");
+
+            // Loading matches drawings by equality, so one pinned elsewhere must not stand for the other.
+            Assert.True(onPrice.IsEqualTo(pinnedTo("Price")));
+            Assert.False(onPrice.IsEqualTo(onVolume));
+        }
+
+        [Fact]
         public void TextBoxesReadWithANullTextHaveAnEmptyText()
         {
             var textBox = JObject.Parse(DrawingDataJsonConverter.Serialize(new TextBoxData()));
