@@ -25,14 +25,12 @@ namespace BelreVo.Platform.Application.ICS.Model
     public class TrendlineData : TwoPointTickerBasedDrawingData
     {
         /// <summary>
-        /// Copies the stretch flag, slope and intraday flag on top of what the base copy takes.
-        /// IsStretched only writes StretchDirection, so a Left or Right direction on the source
-        /// becomes None in the copy.
+        /// Copies the stretch direction, slope and intraday flag on top of what the base copy takes.
         /// </summary>
         public TrendlineData(TrendlineData trendData) : base(trendData)
         {
             ToolType = DrawingTools.Trendlines;
-            IsStretched = trendData.IsStretched;
+            StretchDirection = trendData.StretchDirection;
             Slope = trendData.Slope;
             IsIntraday = trendData.IsIntraday;
             // Records this type's version under its own key next to the keys added by base types.

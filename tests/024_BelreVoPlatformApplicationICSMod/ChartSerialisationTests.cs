@@ -157,6 +157,14 @@ namespace BelreVo.Platform.Application.ICS.Model.Tests
         }
 
         [Fact]
+        public void CopiedTrendlinesKeepTheirOneSidedExtension()
+        {
+            var original = new TrendlineData { StretchDirection = ExtendLineDirection.Left };
+
+            Assert.Equal(ExtendLineDirection.Left, new TrendlineData(original).StretchDirection);
+        }
+
+        [Fact]
         public void TrendlinesPinnedToDifferentSeriesAreDifferentDrawings()
         {
             Func<string, TrendlineData> pinnedTo = series => new TrendlineData
