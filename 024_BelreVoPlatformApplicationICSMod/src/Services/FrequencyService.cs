@@ -75,7 +75,7 @@ namespace BelreVo.Platform.Application.ICS.Model.Services
 
             // Fundamentals do not support intraday freqs or automatic.
             if (chartBehavior.SupportedFrequencyType == FrequencyType.Historical)
-                return true;
+                return !frequency.IsIntraday();
 
             // Automatic is valid only for ranges longer than 20 days; AutomaticIntraday is valid
             // only up to exactly 20 days. For example, 20 days accepts AutomaticIntraday and 21
