@@ -67,7 +67,8 @@ namespace BelreVo.TaskPane.Lib.Controls
         }
 
         /// <summary>
-        /// Exceptions from DoWork subscribers are logged here and not rethrown to the worker.
+        /// Exceptions from DoWork subscribers are logged here and rethrown to the worker, which
+        /// reports them to RunWorkerCompleted subscribers in the completion args' Error.
         /// </summary>
         private void OnDoWork(object sender, DoWorkEventArgs eventArgs)
         {
@@ -78,7 +79,7 @@ namespace BelreVo.TaskPane.Lib.Controls
                     this.DoWork(sender, eventArgs);
                 }
             }
-            catch (Exception e) { TPLogger.Error(e); }
+            catch (Exception e) { TPLogger.Error(e); throw; }
         }
 
         private void OnRunWorkerCompleted(object sender, RunWorkerCompletedEventArgs eventArgs)
