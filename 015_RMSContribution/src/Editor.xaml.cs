@@ -1125,6 +1125,12 @@ namespace RMSContribution
 
     private void OpenAttachment(Attachment attachment)
     {
+      // Return or Open with no attachment selected has nothing to open.
+      if (attachment == null)
+      {
+        return;
+      }
+
       // Opens the local file with the shell. It runs directly, or as the callback once an
       // asynchronous download finishes.
       RetrieveComplete retrieveComplete = () =>
