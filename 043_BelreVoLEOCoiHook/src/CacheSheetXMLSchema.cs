@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -126,6 +127,14 @@ namespace BelreVo.LEO.CoiHook
         [XmlElement("D")]
         public object[] Data;
 
+        /// <summary>
+        /// Set for two-dimensional data, so a single column of it is not read back as a
+        /// one-dimensional array; left out of the XML when not set.
+        /// </summary>
+        [XmlElement("T")]
+        [DefaultValue(false)]
+        public bool IsTable;
+
         #endregion
 
 
@@ -145,6 +154,7 @@ namespace BelreVo.LEO.CoiHook
                 var multiData = dataArg as object[,];
                 Rows = multiData.GetLength( 0 );
                 Columns = multiData.GetLength( 1 );
+                IsTable = true;
                 // A 2x3 array becomes six entries in row order:
                 // [0,0],[0,1],[0,2],[1,0],[1,1],[1,2].
                 Data = new object[ Rows * Columns ];
@@ -228,7 +238,7 @@ namespace BelreVo.LEO.CoiHook
                         return Data[ 0 ];
                 }
             }
-            else if ( Columns == 1 )
+            else if ( Columns == 1 && !IsTable )
             {
                 var array = new object[ Rows ];
                 for ( int row = 0; row < Rows; row++ )
