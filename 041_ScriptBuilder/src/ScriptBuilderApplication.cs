@@ -168,8 +168,9 @@ namespace ScriptBuilder
     private void LoadState(IApplicationState state)
     {
       var translatedState = new TranslatedState(state);
-      // The first-load flag is passed here but never cleared in this class.
+      // Only the first load reads the saved script; later updates keep the one being edited.
       translatedState.Load(_firstLoad);
+      _firstLoad = false;
 
       string load;
       translatedState.Values.TryGetValue("LOAD", out load);
