@@ -83,18 +83,18 @@ namespace BelreVo.COIWidgets.CoiHook
                         rmAppWin.ShowDialog();
                         break;
                     case "Widgets.UploadPortfolio":
-                        // Only one Upload Portfolio window at a time. The flag is set before Show,
-                        // and UploadPortfolioClosed clears it.
+                        // Only one Upload Portfolio window at a time. The flag is set once the window
+                        // shows, and UploadPortfolioClosed clears it.
                         if (_uploadPortfolioLaunched)
                             break;
                         // This assumes the host is Excel. In other hosts the as cast yields null.
                         var excelApp = new ExcelApplication(((ICoiContext)CoiDirectorInternal.Context).Application as Microsoft.Office.Interop.Excel.Application);
                         var newCreateIdListApp = new CreateIdentifierList(excelApp);
-                        _uploadPortfolioLaunched = true;
                         WinApi.SetWindowOwner(newCreateIdListApp, excelApp.Hwnd);
                         newCreateIdListApp.Closed += UploadPortfolioClosed;
                         newCreateIdListApp.Closing += WinApi.SetOwnerAsForegroundOnClosing;
                         newCreateIdListApp.Show();
+                        _uploadPortfolioLaunched = true;
                         break;
                     case "Widgets.WebIMSupport":
                         BelreVoIMSupport.OpenWebIM();
