@@ -1158,9 +1158,9 @@ namespace RMSContribution
 
         try
         {
-          // The file is downloaded again only when there is no local path or the hashes differ.
-          // Otherwise the existing local copy is opened.
-          if ((attachment.LocalFile == null) || (attachment.LocalHash != attachment.RemoteHash))
+          // The file is downloaded again when there is no local path, the local copy is gone or
+          // the hashes differ. Otherwise the existing local copy is opened.
+          if ((attachment.LocalFile == null) || (!File.Exists(attachment.LocalFile)) || (attachment.LocalHash != attachment.RemoteHash))
           {
             Logger.Info("Downloading attachment \"" + attachment.Name + "\".");
             AttachmentProvider.RetrieveAsync(attachment, retrieveComplete);
