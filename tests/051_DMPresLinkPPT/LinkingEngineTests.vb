@@ -68,6 +68,30 @@ Public Class LinkingEngineTests
     End Sub
 
     ''' <summary>
+    ''' The shape without a link has no update of its own, so the failure named is the linked shape's.
+    ''' </summary>
+    <Fact>
+    Public Sub ASilentUpdateNamesTheLinkedShapeThatFailedAndNotAnUnlinkedShapeBeforeIt()
+        OfficeThread.RunWithExcel(
+            Sub(handler, slide, excel)
+                Dim plain = slide.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, 0, 0, 100, 20)
+                Dim book = excel.Workbooks.Add()
+                Dim sheet As Excel.Worksheet = book.Worksheets(1)
+                sheet.Range("A1").Value = "North"
+                sheet.Range("A1").Select()
+                Assert.Equal(DMVBLibB.mConst.dmLocateOK, handler.ImportCellFromXLAsTextFromPPA(True))
+                Dim text = slide.Shapes(2)
+                book.Close(False)
+
+                Dim result = handler.UpdateLinkItemsForOIRemote({New ShapeRef(CStr(plain.Id), plain.Name, CStr(slide.SlideID)), New ShapeRef(CStr(text.Id), text.Name, CStr(slide.SlideID))}, New RefreshShapeLinksOptions With {.Silent = True})
+
+                Dim failed = Assert.Single(result.FailedRefreshes)
+                Assert.Equal(text.Name, failed.ShapeRef.Name)
+                Assert.Equal("The source could not be located (" & failed.ErrorCode & ")", failed.ErrorMessage)
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Excel saves the range as a workbook of its own, which the slide embeds as an Excel sheet;
     ''' an update embeds it again in the old one's place, at its size.
     ''' </summary>

@@ -41,10 +41,12 @@ Namespace DMPresLinkPPT
                 If clinkItems.Count() = 0 Then
                     Return SetUnableToFindSuppliedShapes(shapes)
                 End If
+                ' Each link item's shape Id, taken before the update, which may replace the shape
+                Dim linkShapeIds = clinkItems.Cast(Of cLinkItem).Select(Function(l) l.Shape.Id).ToList()
                 ' Update the link items
                 Dim results As Object
                 UpdateLinkItems(clinkItems, DBNull.Value, False, False, options.Silent, results, False)
-                Return FillInResultsFollowingRefresh(shapes, ppShapes, results, ppShapesNotFound, options)
+                Return FillInResultsFollowingRefresh(shapes, ppShapes, linkShapeIds, results, ppShapesNotFound, options)
             Catch ex As Exception
                 Logger.LogError("Failed to update shape links for OI remote", ex)
                 Return CreateResultForException(ex, shapes)
@@ -148,24 +150,27 @@ Namespace DMPresLinkPPT
             Return result
         End Function
 
-        Private Function FillInResultsFollowingRefresh(shapes As ShapeRef(), ppShapes As IEnumerable(Of ShapeRefLinks), results As Object(), shapesNotFound As IEnumerable(Of ShapeRef), options As RefreshShapeLinksOptions) As RefreshShapeLinksResult
+        Private Function FillInResultsFollowingRefresh(shapes As ShapeRef(), ppShapes As IEnumerable(Of ShapeRefLinks), linkShapeIds As IList(Of Integer), results As Object(), shapesNotFound As IEnumerable(Of ShapeRef), options As RefreshShapeLinksOptions) As RefreshShapeLinksResult
             Dim result As New RefreshShapeLinksResult
             Dim constants As New iVBLibConst2
             Dim failedRefreshes = New List(Of FailedRefreshShapeLink)
             If options.Silent Then
-                Dim index As Integer = 0
                 For Each ppLinks In ppShapes
-                    ' Results are read by position, in the same order as ppShapes. Per-shape
-                    ' refresh failures are only checked in silent mode; otherwise only shapes that
-                    ' were not found are reported.
-                    If (results(index) IsNot Nothing And CInt(results(index)) <> constants.dmLocateOK) Then
-                        Dim failed As New FailedRefreshShapeLink
-                        failed.ShapeRef = ppLinks.shapeRef
-                        failed.ErrorMessage = LocateResultMsg(CInt(results(index)), 0, False, "", "", False, "", -1, False, False, False, "", False)
-                        failed.ErrorCode = results(index).ToString()
-                        failedRefreshes.Add(failed)
-                    End If
-                    index += 1
+                    ' Results are read by link item, in the order of linkShapeIds; a shape reports
+                    ' the first failure among its own link items, and a shape without any reports
+                    ' none. Per-shape refresh failures are only checked in silent mode; otherwise
+                    ' only shapes that were not found are reported.
+                    For index As Integer = 0 To linkShapeIds.Count - 1
+                        If linkShapeIds(index) <> CInt(ppLinks.shapeRef.Id) Then Continue For
+                        If (results(index) IsNot Nothing And CInt(results(index)) <> constants.dmLocateOK) Then
+                            Dim failed As New FailedRefreshShapeLink
+                            failed.ShapeRef = ppLinks.shapeRef
+                            failed.ErrorMessage = LocateResultMsg(CInt(results(index)), 0, False, "", "", False, "", -1, False, False, False, "", False)
+                            failed.ErrorCode = results(index).ToString()
+                            failedRefreshes.Add(failed)
+                            Exit For
+                        End If
+                    Next
                 Next
             End If
             For Each sNotFound In shapesNotFound
