@@ -229,7 +229,7 @@ nextSrcObj:
             If (i% <> 0) Then
                 ' Text before the separator is taken as the file name.
                 stof.FileName = Microsoft.VisualBasic.Left(txt$, i% - 1) '' this should be FileName only
-                stof.Path = Microsoft.VisualBasic.Right(txt$, Len(txt$) - i% - Len(DM0060LinkSource.c_Separator))
+                stof.Path = Microsoft.VisualBasic.Right(txt$, Len(txt$) - i% - Len(DM0060LinkSource.c_Separator) + 1)
 
             End If
 
@@ -337,7 +337,7 @@ nextSrcObj:
             i = InStr(Me.QAcmbSrcFile.Text, DM0060LinkSource.c_Separator)
             If (i <> 0) Then
                 stof.FileName = Microsoft.VisualBasic.Left(Me.QAcmbSrcFile.Text, i - 1) '' this should be FileName only
-                stof.Path = Microsoft.VisualBasic.Right(Me.QAcmbSrcFile.Text, Len(Me.QAcmbSrcFile.Text) - i - Len(DM0060LinkSource.c_Separator))
+                stof.Path = Microsoft.VisualBasic.Right(Me.QAcmbSrcFile.Text, Len(Me.QAcmbSrcFile.Text) - i - Len(DM0060LinkSource.c_Separator) + 1)
                 ' Found something
             End If
 
@@ -457,7 +457,7 @@ nextSrcObj:
                 lSrcSlideNo = gSrcSlideID
 
                 If (i$ <> 0) Then
-                    stof.Path = Microsoft.VisualBasic.Right(Me.QAcmbSrcFile.Text, Len(Me.QAcmbSrcFile.Text) - i$ - Len(DM0060LinkSource.c_Separator))
+                    stof.Path = Microsoft.VisualBasic.Right(Me.QAcmbSrcFile.Text, Len(Me.QAcmbSrcFile.Text) - i$ - Len(DM0060LinkSource.c_Separator) + 1)
 
                 End If
                 ' Otherwise the slide number comes from the source file path and gSrcSlideID.
