@@ -190,7 +190,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                 }
 
                 // Check chart references in a lightweight way
-                var chartParts = sheetPart.GetPartsOfType<ChartPart>();
+                var chartParts = sheetPart.DrawingsPart?.ChartParts ?? Enumerable.Empty<ChartPart>();
                 foreach (var chartPart in chartParts)
                 {
                     // Only line-chart series are inspected; other chart types in the plot area are
