@@ -6,6 +6,8 @@ using BelreVo.Utilities.Office.OiRemote.Excel.Models;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Spreadsheet;
 using Xunit;
+using Charts = DocumentFormat.OpenXml.Drawing.Charts;
+using Xdr = DocumentFormat.OpenXml.Drawing.Spreadsheet;
 
 namespace BelreVo.Utilities.Office.Tests
 {
@@ -69,6 +71,28 @@ namespace BelreVo.Utilities.Office.Tests
                 workbookPart.Workbook = new Workbook(new Sheets(
                     new Sheet { Id = workbookPart.GetIdOfPart(chartSheetPart), SheetId = 1, Name = "Chart1" },
                     new Sheet { Id = workbookPart.GetIdOfPart(sheetPart), SheetId = 2, Name = "Sheet1" }));
+            }, names);
+
+            Assert.True(names[0].IsReferred);
+        }
+
+        [Fact]
+        public void FindReferredNamedObjects_MarksANameThatOnlyALineChartSeriesOnTheSheetRefersTo()
+        {
+            var names = new[] { new ExcelNamedObject { Name = "Sales", Scope = 0 } };
+
+            FindReferredNamedObjects(workbookPart =>
+            {
+                var sheetPart = workbookPart.AddNewPart<WorksheetPart>();
+                sheetPart.Worksheet = new Worksheet(new SheetData());
+                var drawingsPart = sheetPart.AddNewPart<DrawingsPart>();
+                drawingsPart.WorksheetDrawing = new Xdr.WorksheetDrawing();
+                var chartPart = drawingsPart.AddNewPart<ChartPart>();
+                chartPart.ChartSpace = new Charts.ChartSpace(new Charts.Chart(new Charts.PlotArea(new Charts.LineChart(
+                    new Charts.LineChartSeries(new Charts.Index { Val = 0 }, new Charts.Order { Val = 0 },
+                        new Charts.Values(new Charts.NumberReference(new Charts.Formula("Sheet1!Sales"))))))));
+                workbookPart.Workbook = new Workbook(new Sheets(
+                    new Sheet { Id = workbookPart.GetIdOfPart(sheetPart), SheetId = 1, Name = "Sheet1" }));
             }, names);
 
             Assert.True(names[0].IsReferred);

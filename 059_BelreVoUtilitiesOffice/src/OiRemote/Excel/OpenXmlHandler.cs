@@ -197,7 +197,7 @@ namespace BelreVo.Utilities.Office.OiRemote.Excel
                     // passed over.
                     Charts.Chart chart;
                     lock (workbookPart) chart = chartPart.ChartSpace.Descendants<Charts.Chart>().FirstOrDefault();
-                    var seriesList = chart.PlotArea.ChildElements.OfType<Charts.LineChartSeries>();
+                    var seriesList = chart.PlotArea.Elements<Charts.LineChart>().SelectMany(lineChart => lineChart.Elements<Charts.LineChartSeries>());
                     foreach (var series in seriesList)
                     {
                         var values = series.GetFirstChild<Charts.Values>();
