@@ -34,19 +34,27 @@ namespace BelreVo.Utilities.OfficeProgressMeter
         private readonly object _refCountLock = new object();
 
         /// <summary>
-        /// Handlers attach only to the current implementation. Subscribing before the first Start,
-        /// or after a Complete disposes it, silently does nothing, and a new window after a restart
-        /// does not inherit earlier handlers.
+        /// The handlers subscribed on any instance, kept until removed, because the window they
+        /// reach is shared. Each window a Start creates takes them.
+        /// </summary>
+        private static EventHandler<EventArgs> _onCancelled;
+
+        /// <summary>
+        /// Handlers attach to the current implementation and to each one a later Start creates, so
+        /// subscribing before the first Start, or after a Complete disposes it, still reaches the
+        /// window of the next Start.
         /// </summary>
         public event EventHandler<EventArgs> OnCancelled
         {
             add
             {
+                _onCancelled += value;
                 if (_progressMeterImpl != null)
                     _progressMeterImpl.OnCancelled += value;
             }
             remove
             {
+                _onCancelled -= value;
                 if (_progressMeterImpl != null)
                     _progressMeterImpl.OnCancelled -= value;
             }
@@ -191,7 +199,10 @@ namespace BelreVo.Utilities.OfficeProgressMeter
                         // The implementation survives here only if a previous instance left one
                         // behind. Complete normally nulls it at zero.
                         if (_progressMeterImpl == null)
+                        {
                             _progressMeterImpl = NewWindowImpl();
+                            _progressMeterImpl.OnCancelled += _onCancelled;
+                        }
 
                         // Parameters must be set before Show, because Show builds the window from
                         // these stored values on its own thread.
