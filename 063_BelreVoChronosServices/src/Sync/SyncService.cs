@@ -1165,8 +1165,9 @@ namespace BelreVo.Chronos.Services.Sync
         }
 
         /// <summary>
-        /// Switches a running headless sync to the visible progress bar. It closes the icon, stops
-        /// waiting for idle, opens the bar, and fills in the current stage and progress.
+        /// Switches a running headless sync to the visible progress bar. It closes the icon, makes
+        /// the bar the batch's display mode, stops waiting for idle, opens the bar, and fills in
+        /// the current stage and progress.
         /// </summary>
         private void NotificationIcon_ShowProgressRequested(object sender, EventArgs args)
         {
@@ -1174,6 +1175,9 @@ namespace BelreVo.Chronos.Services.Sync
             {
                 // Remove access to the notification icon
                 ShutdownNotificationIcon();
+                // The end of the batch then shuts the bar down and shows a failure as the bar's
+                // mode does, instead of through the icon just shut down.
+                _displayMode = SyncServiceDisplayMode.ProgressBar;
 
                 if (_currentUpdateProcess == null) return;
 
