@@ -199,15 +199,15 @@ namespace BelreVo.Chronos.Services.Research
         /// <returns>True if the item contains research, false otherwise</returns>
         public bool HasResearchData()
         {
-            // Recurring items always report no research here, although data for them is stored on
-            // the series master.
-            if (_appointment.Recurrence != OutlookAppointmentRecurrence.NotRecurring)
-            {
-                return false;
-            }
+            // Looks where FetchResearchData reads: on the series master when there is one.
             var matchAttachFilter = GetAttachmentFilter(_appointment);
-            var matchingList = _appointment.FetchAttachmentList(matchAttachFilter);
-            return matchingList !=null && matchingList.Count > 0;
+            bool hasResearchData = false;
+            UpdateAttachmentsContainer(delegate(OutlookAppointment item)
+            {
+                var matchingList = item.FetchAttachmentList(matchAttachFilter);
+                hasResearchData = matchingList !=null && matchingList.Count > 0;
+            });
+            return hasResearchData;
         }
 
 
