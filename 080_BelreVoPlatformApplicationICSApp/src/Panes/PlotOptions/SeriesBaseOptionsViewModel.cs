@@ -220,17 +220,17 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions {
 				throw new ArgumentNullException("chart");
 			}
 			this._Chart = chart;
-			this._SupportsComparison = base.CreateProperty<bool>("SupportsComparison", true, null);
-			this._PrimaryItemOptions = base.CreateProperty<SeriesBaseItemOptionsViewModel>("PrimaryItemOptions", null, null);
+			this._SupportsComparison = base.CreateProperty<bool>("SupportsComparison", true);
+			this._PrimaryItemOptions = base.CreateProperty<SeriesBaseItemOptionsViewModel>("PrimaryItemOptions");
 			this._ComparisonItemOptions = base.CreateCollection<SeriesBaseItemOptionsViewModel>("ComparisonItemOptions");
-			this._SelectedItemOptions = base.CreateProperty<SeriesBaseItemOptionsViewModel>("SelectedItemOptions", null, null);
-			this._TechnicalParametersOptions = base.CreateProperty<TechnicalParametersOptionsViewModel>("SelectedTechnicalParametersOptions", null, null);
-			this._SupportsAdvancedOptions = base.CreateProperty<bool>("SupportsAdvancedOptions", true, null);
-			this._IsComparable = base.CreateProperty<bool>("IsComparable", false, null);
-			this._IsIndexable = base.CreateProperty<bool>("IsIndexable", false, null);
-			this._IsRelable = base.CreateProperty<bool>("IsRelable", false, null);
-			this._IsHideInRelAndInd = base.CreateProperty<bool>("IsHideInRelAndInd", false, null);
-			this._BusyCount = base.CreateProperty<int>("BusyCount", 0, null);
+			this._SelectedItemOptions = base.CreateProperty<SeriesBaseItemOptionsViewModel>("SelectedItemOptions");
+			this._TechnicalParametersOptions = base.CreateProperty<TechnicalParametersOptionsViewModel>("SelectedTechnicalParametersOptions");
+			this._SupportsAdvancedOptions = base.CreateProperty<bool>("SupportsAdvancedOptions", true);
+			this._IsComparable = base.CreateProperty<bool>("IsComparable", false);
+			this._IsIndexable = base.CreateProperty<bool>("IsIndexable", false);
+			this._IsRelable = base.CreateProperty<bool>("IsRelable", false);
+			this._IsHideInRelAndInd = base.CreateProperty<bool>("IsHideInRelAndInd", false);
+			this._BusyCount = base.CreateProperty<int>("BusyCount", 0);
 			// IsBusy is derived from BusyCount, so it is true while at least one apply is in
 			// flight.
 			this._IsBusy = base.TransformProperty<int, bool>("IsBusy", this, "BusyCount", (int i) => i > 0);
