@@ -22,7 +22,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions {
 
 		public const string SelectedItemOptionsPropertyName = "SelectedItemOptions";
 
-		public const string SelectedTechnicalParametersOptionsPropertyName = "SelectedTechnicalParametersOptions";
+		public const string SelectedTechnicalParametersOptionsPropertyName = "TechnicalParameterOptions";
 
 		public const string SupportsAdvancedOptionsPropertyName = "SupportsAdvancedOptions";
 
@@ -224,7 +224,7 @@ namespace BelreVo.Platform.Application.ICS.Application.Panes.PlotOptions {
 			this._PrimaryItemOptions = base.CreateProperty<SeriesBaseItemOptionsViewModel>("PrimaryItemOptions");
 			this._ComparisonItemOptions = base.CreateCollection<SeriesBaseItemOptionsViewModel>("ComparisonItemOptions");
 			this._SelectedItemOptions = base.CreateProperty<SeriesBaseItemOptionsViewModel>("SelectedItemOptions");
-			this._TechnicalParametersOptions = base.CreateProperty<TechnicalParametersOptionsViewModel>("SelectedTechnicalParametersOptions");
+			this._TechnicalParametersOptions = base.CreateProperty<TechnicalParametersOptionsViewModel>("TechnicalParameterOptions");
 			this._SupportsAdvancedOptions = base.CreateProperty<bool>("SupportsAdvancedOptions", true);
 			this._IsComparable = base.CreateProperty<bool>("IsComparable", false);
 			this._IsIndexable = base.CreateProperty<bool>("IsIndexable", false);
