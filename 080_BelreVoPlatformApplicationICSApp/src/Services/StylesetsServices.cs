@@ -75,8 +75,9 @@ namespace BelreVo.Platform.Application.ICS.Application.Services
                         }
                     }
                 }
-                catch (FormatException)
+                catch (FormatException formatError)
                 {
+                    error = formatError;
                     failbackToDefaultStyleset = true;
                     failedStylesetPath = _state.InitialStylesetPath;
                 }
