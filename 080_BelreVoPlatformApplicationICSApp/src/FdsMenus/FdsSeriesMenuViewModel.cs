@@ -207,13 +207,13 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 			// InvalidCastException.
 			Task<string> identifierTask = ((YieldCurveChartProxy)_chartProx).GetTimeSeriesIdentifierAsync(_seriesProx, pointIndex);
 			ICoordinator coordinator = Services.GetServiceOrThrow<ICoordinator>();
-			// Both continuations use OnlyOnRanToCompletion, so a faulted or cancelled identifier
-			// lookup silently does nothing and leaves the UI enabled.
+			// The outer continuation uses OnlyOnRanToCompletion, so a faulted or cancelled
+			// identifier lookup silently does nothing and leaves the UI enabled.
 			coordinator.ContinueOnUI<string>(identifierTask, ticker => {
 				ISymbolService symbolService = Services.GetServiceOrThrow<ISymbolService>();
 				// The UI is disabled before the new tab and document are created and re-enabled
-				// only in the inner continuation; if NewDocumentAsync faults or is cancelled,
-				// EnableUI is never reached.
+				// in the inner continuations, whether NewDocumentAsync succeeds, faults or is
+				// cancelled.
 				Services.GetServiceOrThrow<BindableInstancePropertiesService>().DisableUI();
 				// The travelling identifiers must be set before the new document is created so the
 				// new time-series chart picks up the clicked ticker.
@@ -231,6 +231,7 @@ namespace BelreVo.Platform.Application.ICS.Application.FdsMenus {
 					}
 					Services.GetServiceOrThrow<BindableInstancePropertiesService>().EnableUI();
 				}, TaskContinuationOptions.OnlyOnRanToCompletion);
+				coordinator.ContinueOnUI(documentTask, () => Services.GetServiceOrThrow<BindableInstancePropertiesService>().EnableUI(), TaskContinuationOptions.NotOnRanToCompletion);
 			}, TaskContinuationOptions.OnlyOnRanToCompletion);
 		}
 
