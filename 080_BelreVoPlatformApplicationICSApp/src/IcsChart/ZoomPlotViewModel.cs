@@ -246,8 +246,9 @@ namespace BelreVo.Platform.Application.ICS.Application.IcsChart
             if (!xMirrorChild.TreatDataAsIndexValues)
             {
                 // Likewise, an extent that is not a date or time cannot sit on value-based date
-                // data and is reset.
-                if (extent.Type != DataType.Date && extent.Type != DataType.DateTime)
+                // data and is reset; on numeric value data it is judged by the bounds below.
+                if (extent.Type != DataType.Date && extent.Type != DataType.DateTime
+                    && xMirrorChild.DataType != AddFlags.ADD_INT_DATA && xMirrorChild.DataType != AddFlags.ADD_FLOAT_DATA)
                     return true;
             }
 
