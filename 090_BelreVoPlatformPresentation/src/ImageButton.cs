@@ -40,9 +40,7 @@ namespace BelreVo.Platform.Presentation
                 new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.AffectsMeasure));
 
             ActiveSourceProperty = ActiveSourcePropertyKey.DependencyProperty;
-            // The CLR property is named Source but the dependency property is registered as
-            // "SourceImage", so styles and bindings must use "SourceImage".
-            SourceProperty = DependencyProperty.Register("SourceImage", typeof(ImageSource), typeof(ImageButton));
+            SourceProperty = DependencyProperty.Register("Source", typeof(ImageSource), typeof(ImageButton));
             MouseOverSourceProperty = DependencyProperty.Register("MouseOverSource", typeof(ImageSource), typeof(ImageButton));
 
             PressedSourceProperty = DependencyProperty.Register("PressedSource", typeof(ImageSource), typeof(ImageButton));
