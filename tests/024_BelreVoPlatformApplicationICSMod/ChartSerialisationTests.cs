@@ -1,12 +1,15 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
+using System.Reflection;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
 using BelreVo.Platform.Application.ICS.Model.Documents;
 using BelreVo.Platform.Application.ICS.Model.Drawings;
 using BelreVo.Platform.Application.ICS.Model.Serialization;
+using BelreVo.Platform.Application.ICS.Model.SystemWidePreferences;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using Xunit;
@@ -123,6 +126,35 @@ namespace BelreVo.Platform.Application.ICS.Model.Tests
             var legacy = JObject.Parse(json);
             ((JObject)legacy["Definition"]).Remove("DataItemDefinitionType");
             Assert.Equal(definition, JsonConvert.DeserializeObject<DefinitionInfo>(legacy.ToString()).Definition);
+        }
+
+        /// <summary>
+        /// Names the dates' enum values by their resource keys. The model composes its own
+        /// preferences over its whole assembly, whose WPF types Mono cannot load.
+        /// </summary>
+        private sealed class KeyPreferences : ISystemWidePreferences
+        {
+            public CultureInfo UserCulture { get { return CultureInfo.InvariantCulture; } }
+            public string UserLanguage { get { return "en"; } }
+            public string GetStringBasedOnUserLanguage(Type resourceType, string resourceKey) { return resourceKey; }
+        }
+
+        static ChartSerialisationTests()
+        {
+            typeof(SwpEnumExtensions).GetField("_systemWidePreferences", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, new KeyPreferences());
+        }
+
+        [Fact]
+        public void SeriesDatesAreReadBackFromTheirSavedForm()
+        {
+            var converter = new ContextRelativeDateConverter();
+
+            var yearAgo = JsonConvert.DeserializeObject<ContextRelativeDate>("{\"FQL\":\"0/0/-1\",\"CRDEnum\":\"OneYearAgo\"}", converter);
+            var latest = JsonConvert.DeserializeObject<ContextRelativeDate>("{\"FQL\":null,\"CRDEnum\":\"Latest\"}", converter);
+
+            Assert.Equal(ContextRelativeDateEnum.OneYearAgo, yearAgo.DateEnum);
+            Assert.Equal("0/0/-1", yearAgo.GetFqlCompliantString());
+            Assert.Equal(new ContextRelativeDate(ContextRelativeDateEnum.Latest), latest);
         }
 
         [Fact]

@@ -966,14 +966,23 @@ namespace BelreVo.Platform.Application.ICS.General {
 		///   Dates of other versions that the application's date lists leave out (080's start and
 		///   end date, period toolbars and yield curves leave them out); no list here holds them.
 		/// </summary>
+		[Description("Specific Date")]
 		SpecificDate,
+		[Description("Specific Date from Year End")]
 		SpecificDateFromYearEnd,
+		[Description("Two Months Ago")]
 		TwoMonthsAgo,
+		[Description("Twenty Four Weeks Ago")]
 		TwentyFourWeeksAgo,
+		[Description("Forty Two Week High")]
 		FortyTwoWeekHigh,
+		[Description("Forty Two Week Low")]
 		FortyTwoWeekLow,
+		[Description("Fifty Two Day High")]
 		FiftyTwoDayHigh,
+		[Description("Fifty Two Day Low")]
 		FiftyTwoDayLow,
+		[Description("Use Bond Client Setting")]
 		UseBondClientSetting,
 	}
 
