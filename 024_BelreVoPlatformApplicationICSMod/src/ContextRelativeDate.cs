@@ -34,7 +34,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		public static readonly ContextRelativeDate Default = new ContextRelativeDate(ContextRelativeDateEnum.None, "None", "");
 		public static readonly ContextRelativeDate Na = new ContextRelativeDate(ContextRelativeDateEnum.None, "Chart", NA.NAFromT<string>());
 
-		private readonly TimeSpan _time;
+		private TimeSpan _time;
 
 		private const string FQLStringDateFormat = "yyyyMMdd";
 		private static readonly Regex DigitRegex = new Regex(@"\d+");
@@ -50,7 +50,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 		private static readonly IDictionary<string, ContextRelativeDateEnum> MappingFromFQLToEnum =
 		  new ConcurrentDictionary<string, ContextRelativeDateEnum>();
 
-		private readonly int _hashCode;
+		private int _hashCode;
 
 		static ContextRelativeDate()
 		{
@@ -72,7 +72,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
 		}
 
-		private readonly string _prettyDateString;
+		private string _prettyDateString;
 
 		[DataMember(Name = "FQL", IsRequired = true)]
 		[JsonProperty("FQL")]
@@ -383,6 +383,25 @@ namespace BelreVo.Platform.Application.ICS.Model
 		public override int GetHashCode()
 		{
 			return _hashCode;
+		}
+
+		/// <summary>
+		/// The data contract carries only the FQL string and the enum, so the display string, time
+		/// and hash are rebuilt from the FQL string, or from the enum's description when it has
+		/// none, with no time. Binary serialization carries every field, so nothing is rebuilt.
+		/// </summary>
+		[OnDeserialized]
+		private void OnDeserialized(StreamingContext context)
+		{
+			if (null != _prettyDateString)
+			{
+				return;
+			}
+
+			var rebuilt = new ContextRelativeDate(_fqlCompliantString ?? SwpEnumExtensions.GetDisplayDescription(_dateEnum));
+			_prettyDateString = rebuilt._prettyDateString;
+			_time = rebuilt._time;
+			_hashCode = rebuilt._hashCode;
 		}
 	}
 }

@@ -1,8 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.Serialization;
 using BelreVo.Platform.Application.ICS.General;
 using BelreVo.Platform.Application.ICS.IO;
 using BelreVo.Platform.Application.ICS.Model.DataDefinition;
@@ -155,6 +157,24 @@ namespace BelreVo.Platform.Application.ICS.Model.Tests
             Assert.Equal(ContextRelativeDateEnum.OneYearAgo, yearAgo.DateEnum);
             Assert.Equal("0/0/-1", yearAgo.GetFqlCompliantString());
             Assert.Equal(new ContextRelativeDate(ContextRelativeDateEnum.Latest), latest);
+        }
+
+        [Fact]
+        public void DatesReadThroughTheirDataContractEqualTheDatesWritten()
+        {
+            var serializer = new DataContractSerializer(typeof(ContextRelativeDate));
+            foreach (var date in new[] { new ContextRelativeDate(ContextRelativeDateEnum.Latest), new ContextRelativeDate("20230630") })
+            {
+                var stream = new MemoryStream();
+                serializer.WriteObject(stream, date);
+                stream.Position = 0;
+                var back = (ContextRelativeDate)serializer.ReadObject(stream);
+
+                Assert.Equal(date, back);
+                Assert.Equal(date.ToString(), back.ToString());
+                Assert.Equal(date.GetHashCode(), back.GetHashCode());
+                Assert.False(back.IsFixedTime);
+            }
         }
 
         [Fact]
