@@ -132,8 +132,8 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
                 return;
             }
 
-            // A tool is removed from each active ticker's list. When an active ticker has no
-            // entry, the chart-scoped list is searched instead.
+            // A tool is removed from each active ticker's list that has an entry, and from the
+            // chart-scoped list whatever the tickers hold.
             foreach (var ticker in _icsChartWrapper.GetActiveTicker())
             {
                 IList<BaseDrawingData> tools;
@@ -143,12 +143,10 @@ namespace BelreVo.Platform.Application.ICS.Model.Drawings
                     var dataToRemove = tools.Where(bdd => bdd.Name == drawingToolName).FirstOrDefault();
                     tools.Remove(dataToRemove);
                 }
-                else
-                {
-                    var dataToRemove = _chartScopedTools.Where(bdd => bdd.Name == drawingToolName).FirstOrDefault();
-                    _chartScopedTools.Remove(dataToRemove);
-                }
             }
+
+            var chartScopedDataToRemove = _chartScopedTools.Where(bdd => bdd.Name == drawingToolName).FirstOrDefault();
+            _chartScopedTools.Remove(chartScopedDataToRemove);
 
             // A series text box removes itself. Every other drawing series is removed through its
             // parent plot.
