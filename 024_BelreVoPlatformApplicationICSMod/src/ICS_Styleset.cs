@@ -268,7 +268,7 @@ namespace BelreVo.Platform.Application.ICS.Model
 
         /// <summary>
         /// When crosshairs are off, only the enabled, tooltip and interactivity attributes are
-        /// built, and none of them are applied to the chart. The snap mode is still set either way.
+        /// built and applied to the chart. The snap mode is still set either way.
         /// ToolTips is the inverse of the crosshair tooltip, so the two kinds of tooltip are not
         /// shown at the same time.
         /// </summary>
@@ -326,18 +326,18 @@ namespace BelreVo.Platform.Application.ICS.Model
                 {
                     cs.Add("CrosshairsTooltipText=" + GenerateCrosshairsTooltip());
                 }
-
-                // All chart-level attributes are written in one call, before the per-plot
-                // settings.
-                _state.GetChart().SetAttributes("", SetFlags.SET_ROOT_FLAG, cs);
-
-                foreach (var p in _state.GetIcsChart().GetPlotList())
-                {
-                    string plotName = p.Name;
-                    _state.GetChart().SetAttribute<string>(plotName, SetFlags.SET_NO_FLAGS, "CrosshairsDrawOnPlot=", (on ? trueString : falseString));
-                }
-                _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
             }
+
+            // All chart-level attributes are written in one call, before the per-plot
+            // settings.
+            _state.GetChart().SetAttributes("", SetFlags.SET_ROOT_FLAG, cs);
+
+            foreach (var p in _state.GetIcsChart().GetPlotList())
+            {
+                string plotName = p.Name;
+                _state.GetChart().SetAttribute<string>(plotName, SetFlags.SET_NO_FLAGS, "CrosshairsDrawOnPlot=", (on ? trueString : falseString));
+            }
+            _state.GetIcsChart().RaiseChartEvent(new RefreshALVATECChart());
         }
 
         /// <summary>
