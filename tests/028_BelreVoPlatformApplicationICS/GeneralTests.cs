@@ -105,5 +105,18 @@ namespace BelreVo.Platform.Application.ICS.Tests
             Assert.Single(collection.GetChartTypeDefintion("SECOND").PlotDefinitions);
             Assert.Empty(collection.GetChartTypeDefintion("UNKNOWN").PlotDefinitions);
         }
+
+        [Fact]
+        public void SeriesDefaultsOfASecondPlotLeaveTheFirstPlotOnItsDefault()
+        {
+            var collection = new ChartTypeDefinitionCollection("{}");
+            var firstPlot = collection.GetPlotChartTypeDefinitionOrDefinitionDefault("PRICE", 1);
+            var seriesDef = new SeriesDefinition(new SeriesBehavior(), new List<SeriesBehavior>());
+
+            collection.UpdateSpecificPlotsSeriesChartTypeOptionsDefaults("PRICE", 2, seriesDef);
+
+            Assert.Same(seriesDef, collection.GetSeriesChartTypeDefinitionOrDefinitionDefault("PRICE", 2));
+            Assert.Same(firstPlot, collection.GetPlotChartTypeDefinitionOrDefinitionDefault("PRICE", 1));
+        }
     }
 }

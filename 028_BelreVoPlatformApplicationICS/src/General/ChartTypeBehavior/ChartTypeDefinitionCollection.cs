@@ -114,7 +114,12 @@ namespace BelreVo.Platform.Application.ICS.General.ChartTypeBehavior
             }
             else
             {
-                // Insert requires plotNum - 1 to be at most Count; a gap beyond the end throws.
+                // The plots before plotNum that have no definition take the one they fall back to,
+                // so that the new definition lands at plotNum.
+                while (chartDef.PlotDefinitions.Count < plotNum - 1)
+                {
+                    chartDef.PlotDefinitions.Add(chartDef.PlotDefinitionDefault ?? PlotDefinition.Pure);
+                }
                 chartDef.PlotDefinitions.Insert(plotNum - 1, plotDef);
             }
 
